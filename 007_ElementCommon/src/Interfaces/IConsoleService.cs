@@ -1,0 +1,7 @@
+namespace Element.Common.Interfaces
+{
+    public interface IConsoleService
+    {
+        void WriteLine(object text);
+    }
+}

@@ -1,0 +1,7 @@
+namespace Element.Common.Interfaces
+{
+    public interface IRnblServiceLocator
+    {
+        TService GetInstance<TService>();
+    }
+}

@@ -1,0 +1,10 @@
+namespace Element.Common.Models
+{
+    public enum ConnectionStatus
+    {
+        Offline,
+        Connected,
+        Disconnected,
+        Unknown
+    }
+}

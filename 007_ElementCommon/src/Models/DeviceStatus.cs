@@ -1,0 +1,13 @@
+namespace Element.Common.Models
+{
+    /*Device status defines*/
+    public enum DeviceStatus
+    {
+        DS_UNKNOWN,
+        DS_SET_DISCONNECTED,
+        DS_DISCONNECTED,
+        DS_CONNECTED,
+        DS_SET_CONNECTED, // in processing while connection state
+        DS_MAX_STATUS,
+    }
+}

@@ -1,0 +1,8 @@
+namespace Element.Common.Models
+{
+    public enum HouseConnectionStatus : uint
+    {
+        Disconnected = 0,
+        Connected = 1
+    }
+}

@@ -1,0 +1,45 @@
+namespace Element.Common.Models
+{
+    using Element.Common.Models.Enums;
+
+    /// <summary>
+    /// automatic house scan. used before full login to the crops aution.
+    /// </summary>
+    public class HouseScan
+    {
+        #region info
+
+        public int intHouseNumber;
+
+        public int intRoomNumber;
+
+        public ScanUpdateType ScanUpdateType;
+
+        public ScanUpdateResult ScanUpdateResult;
+
+        public ScanUpdateMessage ScanUpdateMessage;
+
+        public string strController;
+
+        public string strControllerType;
+        #endregion
+
+        #region ctor
+
+        public HouseScan()
+        {
+        }
+
+        public HouseScan(int intHouseNumber, int intRoomNumber, ScanUpdateType eScanUpdateType, ScanUpdateResult eScanUpdateResult, ScanUpdateMessage eScanUpdateMessage, string strController, string strControllerType = "")
+        {
+            this.intHouseNumber = intHouseNumber;
+            this.intRoomNumber = intRoomNumber;
+            this.ScanUpdateType = eScanUpdateType;
+            this.ScanUpdateResult = eScanUpdateResult;
+            this.ScanUpdateMessage = eScanUpdateMessage;
+            this.strController = strController;
+            this.strControllerType = strControllerType;
+        }
+        #endregion
+    }
+}

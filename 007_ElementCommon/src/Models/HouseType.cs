@@ -1,0 +1,8 @@
+namespace Element.Common.Models
+{
+    public enum HouseType
+    {
+        Birds,
+        Pigs,
+    }
+}

@@ -1,0 +1,19 @@
+namespace Element.Common.Models
+{
+    public enum MDT_UnitTypes
+    {
+        UT_Temperature,
+        UT_Weight,
+        UT_Pressure,
+        UT_Length,
+        UT_Capacity,
+        UT_Number,
+        UT_Text,
+        UT_Date,
+        UT_Time,
+        UT_DateTime,
+        UT_Percent,
+        UT_OnOff , // not localized
+        UT_Volume // not localized
+    }
+}

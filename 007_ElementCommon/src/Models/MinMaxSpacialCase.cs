@@ -1,0 +1,9 @@
+namespace Element.Common.Models
+{
+    public enum MinMaxSpacialCase
+    {
+        Basic,
+        SoftMin,
+        Weight
+    }
+}

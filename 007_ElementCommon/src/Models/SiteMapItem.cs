@@ -1,0 +1,46 @@
+using Element.Common.Models.Enums;
+using System.Collections.Generic;
+
+namespace Element.Common.Models
+{
+    public class SiteMapItem
+    {
+        public ControllerType HouseType { get; set; }
+
+        public int HouseNumber { get; set; }
+
+        public List<int> RoomNumbers { get; set; }
+
+        public DeviceStatus deviceStatus{ get; set; }
+
+        public bool Compare(SiteMapItem comparable)
+        {
+            if(comparable != null)
+            {
+                if(comparable.HouseNumber == this.HouseNumber && comparable.HouseType == this.HouseType
+                    && comparable.deviceStatus == this.deviceStatus)
+                {
+                    if(comparable.RoomNumbers.Count == this.RoomNumbers.Count
+                        && comparable.RoomNumbers.Count != 0)
+                    {
+                        foreach(int i in comparable.RoomNumbers)
+                        {
+                            if (!this.RoomNumbers.Contains(i))
+                            {
+                                return false;
+                            }
+                        }
+                    }
+                    else
+                    {
+                        return false;
+                    }
+
+                    return true;
+                }
+            }
+
+            return false;
+        }
+    }
+}

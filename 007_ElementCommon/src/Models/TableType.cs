@@ -1,0 +1,8 @@
+namespace Element.Common.Models
+{
+    public enum TableType
+    {
+        Dashboard,
+        Common,
+    }
+}

@@ -1,0 +1,8 @@
+namespace Element.Common.Models
+{
+    public enum TempUnits : byte
+    {
+        C = 0,
+        F = 1,
+    }
+}

@@ -1,0 +1,10 @@
+namespace Element.Common.Models
+{
+    public enum TimersSpacialCase
+    {
+        Basic,
+        EnableTimerCycle,
+        EnableTempratureCycle,
+        EnableTimerTempTempratureCycle
+    }
+}

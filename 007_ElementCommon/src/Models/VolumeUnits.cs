@@ -1,0 +1,8 @@
+namespace Element.Common.Models
+{
+    public enum VolumeUnits : byte
+    {
+        LT = 0,
+        GL = 1,
+    }
+}

@@ -1,0 +1,28 @@
+using System;
+using System.Xml.Linq;
+
+namespace Element.RNBLNext
+{
+    public static class XmlLinqPathExtension
+    {
+        public static T GetAttribute<T>(this XElement xml, string name)
+        {
+            Type type = typeof(T);
+            XAttribute attr = xml.Attribute(name);
+            if (attr == null)
+                return default(T);
+
+            return (T)Convert.ChangeType(attr.Value, type);
+        }
+
+        public static void AddAttribute(this XElement xml, string name, object value)
+        {
+            string s = value?.ToString();
+
+            if (string.IsNullOrEmpty(s))
+                return;
+
+            xml.Add(new XAttribute(name, s));
+        }
+    }
+}

@@ -1,0 +1,11 @@
+using DalraZo.Contract.Items;
+namespace DalraZo.Contract
+{
+    public class clsCancelSendToAllParams
+    {
+        public int CommandID { get; set; }
+        public int HouseNumber { get; set; }
+        public string TokenID { get; set; }
+        public int ClientLanguageIndex { get; set; }
+    }
+}

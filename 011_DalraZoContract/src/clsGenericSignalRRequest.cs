@@ -1,0 +1,8 @@
+namespace DalraZo.Contract
+{
+    public class clsGenericSignalRRequest
+    {
+        public string MethodName { get; set; }
+
+    }
+}

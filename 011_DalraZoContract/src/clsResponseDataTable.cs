@@ -1,0 +1,11 @@
+using System.Data;
+
+namespace DalraZo.Contract
+{
+    public class clsResponseDataTable
+    {
+        public string Message { set; get; }
+
+        public DataTable Data { set; get; }
+    }
+}

@@ -1,0 +1,11 @@
+namespace NMCCommon
+{
+    public enum DeviceStatus
+    {
+        Unknown,
+        SetDisconnected,
+        Disconnected,
+        Connected,
+        SetConnected
+    }
+}

@@ -1,0 +1,65 @@
+''' <summary>
+''' Identify The MainDataTable Columns.
+''' </summary>
+''' <remarks></remarks>
+Public Enum MDT_COLUMNS As Byte
+    ''' <summary>
+    ''' Values are column positions in declaration order, e.g. CONTROLLER_TYPE is 2 and
+    ''' FIELD_NAME is 12. Inserting a member renumbers every later column.
+    ''' </summary>
+    COMMAND_NAME = 0 'String name - human readable
+    COMMAND_ID = 1 'Unique index - Machine name or ID
+    CONTROLLER_TYPE
+    VENTILATION_MODE
+    LEVEL_CONTROL
+    SCALE_MODE
+    FROM_MAJOR_VER
+    TO_MAJOR_VER
+    FROM_MINOR_VER
+    TO_MINOR_VER
+    FROM_MEMORY_VER
+    TO_MEMORY_VER
+    FIELD_NAME 'The decsription text displyed in the Label
+    PARENT_FIELD
+    FROM_ROW
+    TO_ROW
+    FROM_COLUMN
+    TO_COLUMN
+    COL_WIDTH
+    MOBILE_COL_WIDTH
+    MOBILE_HEADER_TEXT
+    HEADER_TEXT
+    DISPLAY_FORMAT
+    EDIT_FORMAT
+    MIN_VALUE
+    MAX_VALUE
+    DEFAULT_VALUE
+    DATA_TYPE
+    FIELD_TYPE
+    UNIT_TYPE
+    KEYPAD_TYPE
+    KAYPAD_TITLE
+    MOBILE_LIST_OF_VALUES
+    LIST_OF_VALUES
+    IS_READ_ONLY
+    IS_MANDATORY
+    MOBILE_CAPTION_TEXT
+    CAPTION_TEXT
+    VISIBLE_INDEX
+    MOBILE_GROUP_NAME
+    GROUP_NAME
+    HEADER_CSS
+    CELL_CSS
+    ScreenTamplate
+    CONTAINER_ID
+    IS_COLUMn_LOCKED
+    IS_IGNORED
+    MOBILE_LANGKEY
+    LANGKEY
+    IsFilter
+    ''' <summary>
+    ''' Filters is 50, so 51 columns are named. As Byte allows at most 256.
+    ''' </summary>
+    Filters
+
+End Enum

@@ -1,0 +1,6 @@
+Option Explicit On
+Imports system.io.ports
+Imports galnenix
+
+Partial Public Class CommunicationManager
+End Class

@@ -1,0 +1,17 @@
+''' <summary>
+''' Define the different tansoporastion types that have implementation according to the ITransport intrface definition.
+''' Currently include
+''' 1. Serial - Using the Standart serial port with RS232 cable
+''' 2. OffLine - Transferring data via shared data folder
+''' 3. VelvonoPortCom - Transferring data via VelvonoPortCom
+'''</summary>
+Public Enum TransportersType
+    ''' <summary>
+    ''' None is zero, so an unset TransportersType reads as None; the other values follow
+    ''' declaration order.
+    ''' </summary>
+    None
+    Serial
+    OffLine
+    VelvonoPortComm
+End Enum

@@ -1,0 +1,7 @@
+namespace SelleTor.Model
+{
+	public enum ExportTypeEnum
+	{
+		MainScreenText, Excel, xml, xmlSydaNix,  json
+	}
+}

@@ -1,0 +1,33 @@
+using System;
+
+namespace SelleTor.Model
+{
+    public class GUINotificationEventArgs : EventArgs
+    {
+        public bool Success { get; set; }
+        public string Message { get; set; }
+        public CollectStateEnum CollectState { get; set; }
+        public string FileName { get; set; }
+    }
+
+    public enum CollectStateEnum
+    {
+        Start,
+        End,
+        Fail
+    }
+
+    public enum CollectTypeEnum
+    {
+        PreDefinedHousesCollection = 0,
+        CalculationsDataForAllHousesByHistoryTableCollection = 1,
+        SpecificHistoryTablesCollection = 2,
+        SpecificHousesCollection = 3,
+        CurrentDataForAllHousesCollection = 4,
+        HistoryDataForAllHousesCollection = 5,
+        UpdateCaseOnConvertToRnblNewVersion = 6,
+        MmlFeedintCollection = 7,
+        FeedCastCollection = 7
+    }
+
+}

@@ -1,0 +1,15 @@
+Public Enum eCommType
+    DirectCommunicationRNP
+    DirectCommunicationMultiCom
+    MultiComPortXML
+End Enum
+
+''' <summary>
+''' Values are fixed explicitly, and Unknown is 3, not zero.
+''' </summary>
+Public Enum eConnectionStatus
+    Offline = 0
+    Connected = 1
+    Disconnected = 2
+    Unknown = 3
+End Enum

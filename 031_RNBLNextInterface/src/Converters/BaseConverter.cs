@@ -1,0 +1,9 @@
+using Element.Common.Models;
+
+
+namespace RNBLNext.Interface.Converters {
+    public abstract class BaseConverter<TFrom, TTo> {
+
+        public abstract TTo Convert(TFrom entityFrom);
+    }
+}

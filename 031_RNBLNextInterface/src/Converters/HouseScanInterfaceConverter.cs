@@ -1,0 +1,15 @@
+using Element.Common.Models;
+using Velvono.Interfaces.Models;
+
+namespace RNBLNext.Interface.Converters {
+    public class HouseScanInterfaceConverter : BaseConverter<HouseScan, clsHouseScan>{
+
+        public override clsHouseScan Convert(HouseScan entityFrom) {
+            if(entityFrom == null)
+                return new clsHouseScan();
+
+            clsHouseScan scn = new clsHouseScan(entityFrom.intHouseNumber, entityFrom.ScanUpdateType, entityFrom.ScanUpdateResult, entityFrom.ScanUpdateMessage, entityFrom.strController, entityFrom.strControllerType);
+            return scn;
+        }
+    }
+}

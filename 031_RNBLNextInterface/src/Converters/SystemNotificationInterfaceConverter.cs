@@ -1,0 +1,21 @@
+using Element.Common.Models;
+using Velvono.Interfaces.Models;
+
+namespace RNBLNext.Interface.Converters {
+    public class SystemNotificationInterfaceConverter : BaseConverter<SystemNotification, clsSystemNotification> {
+
+        public override clsSystemNotification Convert(SystemNotification entityFrom) {
+            if (entityFrom == null)
+                return new clsSystemNotification();
+
+         
+
+            return new clsSystemNotification() {
+                NotificationType = entityFrom.NotificationType,
+                ErrCode = entityFrom.ErrCode,
+                NotificationMessage = entityFrom.NotificationMessage
+                
+            };
+        }
+    }
+}

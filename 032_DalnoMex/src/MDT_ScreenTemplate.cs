@@ -1,0 +1,10 @@
+namespace DalnoMex
+{
+    public enum MDT_ScreenTemplate
+    {
+        Unknown,
+        ST_MenuTable,    
+        ST_SetPointTable,
+        ST_SubHeader
+    }
+}

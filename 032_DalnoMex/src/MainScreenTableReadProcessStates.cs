@@ -1,0 +1,31 @@
+namespace DalnoMex
+{
+    public enum MainScreenTableReadProcessStates
+    {
+        IDLE,
+        SET_NEXT_CONTROLLER_TO_READ,
+        PREPARE_READ,  
+        READ_MAIN_SCREEN,  
+        READ_NEXT_BLOCK,  
+        READ_OK,  
+        RELOAD_CONTROLLER_DATA,  
+        CHECK_ALARM_SIRAN,  
+        AUTO_COLLECT_CHECK,  
+        COLLECT_MAIN_SCREEN,  
+        TRY_RECONNECT,
+        RECONNECTING,  
+        RECONNECT_OK,  
+        RECONNECT_FAILED, 
+        READING,
+        READ_ERROR,  
+        PARSING_MAIN_SCREEN_DATA_ERROR,  
+        UNKNOWN_CONTROLLER_VERSION,  
+        CHECK_FOR_READ_TABLE_REQUEST,  
+        DONE,  
+        CONTINUE_PROCESS,  
+        STOP_READ,
+        SAVE_LOAD_IN_PROCESS,
+        UNKNOWN_ERROR,
+        SWITCH_CHANGE
+    };
+}

@@ -1,0 +1,10 @@
+namespace DalnoMex
+{
+    public enum ParameterType
+    {
+        Status,
+        Sensor,
+        Active,
+        History
+    }
+}

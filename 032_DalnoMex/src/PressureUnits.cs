@@ -1,0 +1,12 @@
+namespace DalnoMex
+{
+    public enum PressureUnits : byte
+    {
+        MILIBAR,
+        INWC,
+        PASCAL,
+        CMWC,
+        MMWC,
+        NONE   
+    }
+}

@@ -1,0 +1,10 @@
+namespace DalnoMex
+{
+    public enum REFERENCE_TIME
+    {
+        Now,
+        Midnight,
+        Noon,
+        Customize
+    }
+}

@@ -1,0 +1,8 @@
+namespace DalnoMex
+{
+    public enum RainUnits : byte
+    {
+        MM,
+        INCH
+    }
+}

@@ -1,0 +1,8 @@
+namespace DalnoMex
+{
+    public enum SIDE_VENT
+    {
+        Vent,
+        Tunnel_Curtain
+    }
+}

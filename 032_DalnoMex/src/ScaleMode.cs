@@ -1,0 +1,9 @@
+namespace DalnoMex
+{
+    public enum ScaleMode : byte
+    {
+        SEXED,
+        MIXED,
+        UN_KNOWN
+    }
+}

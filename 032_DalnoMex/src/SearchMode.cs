@@ -1,0 +1,8 @@
+namespace DalnoMex
+{
+    public enum SearchMode
+    {
+        ClosedListSearch,
+        RangeSearch
+    }
+}

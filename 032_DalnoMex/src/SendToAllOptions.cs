@@ -1,0 +1,11 @@
+namespace DalnoMex
+{
+    public enum SendToAllOptions
+    {
+        DenySendToAll,
+        CheckSetup,
+        CheckRelays,
+        CheckProcesor,
+        SendToAll
+    }
+}

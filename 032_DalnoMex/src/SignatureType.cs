@@ -1,0 +1,12 @@
+namespace DalnoMex
+{
+    public enum SignatureType
+    {
+        System,
+        Program,
+        MasterDB = System,
+        TableDB = Program,
+        DeviceMap,
+        NONE
+    }
+}

@@ -1,0 +1,13 @@
+namespace DalnoMex
+{
+    public enum SkinFolders
+    {
+        Velvono=1,
+        Jalbera,
+        CommonIcons,
+        CommonImages,
+        CommonAudio,
+        CommonCursors,
+
+    }
+}

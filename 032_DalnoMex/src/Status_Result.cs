@@ -1,0 +1,8 @@
+namespace DalnoMex
+{
+    public enum Status_Result
+    {
+        FAILED,
+        SECCESS
+    }
+}

@@ -1,0 +1,8 @@
+namespace DalnoMex
+{
+    public enum TrasportDataStatus
+    {
+        TrasportData_OK,
+        TrasportData_FAILED,
+    }
+}

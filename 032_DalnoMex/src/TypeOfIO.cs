@@ -1,0 +1,10 @@
+namespace DalnoMex
+{
+    public enum TypeOfIO : byte
+    {
+        Input = 0,
+        Output = 1,
+        NONE = 2,
+
+    }
+}

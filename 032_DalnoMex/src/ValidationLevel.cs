@@ -1,0 +1,8 @@
+namespace DalnoMex
+{
+    public enum ValidationLevel
+    {
+        ContainsAtLeastOneTable = 0,
+        ContainsSepecificTable = 1,
+    }
+}

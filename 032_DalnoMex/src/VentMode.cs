@@ -1,0 +1,8 @@
+namespace DalnoMex
+{
+    public enum VentMode : byte
+    {
+        PRECISION = 0,
+        STANDARD = 1,
+    }
+}

@@ -1,0 +1,8 @@
+namespace DalnoMex
+{
+    public enum WeightUnits : byte
+    {
+        KG =0,
+        LB =1,
+    }
+}

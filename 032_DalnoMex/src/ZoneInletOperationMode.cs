@@ -1,0 +1,8 @@
+namespace DalnoMex
+{
+    public enum ZoneInletOperationMode : byte
+    {
+        PRESSURE = 0,
+        POSITION = 1
+    }
+}

@@ -1,0 +1,12 @@
+namespace Velvono.Interfaces.Enums
+{
+    public enum eAccessType
+    {
+        None,
+        Admin,
+        ReadWrite,
+        ReadOnly,
+        NotAuthorized,
+        Inherit
+    }
+}

@@ -1,0 +1,12 @@
+namespace Velvono.Interfaces.Enums
+{
+    public enum ePigsSectionName
+    {
+        Hog =0,
+        GDU,
+        Gestation,
+        Farrowing,
+        Nursery,
+        Boar
+    }
+}

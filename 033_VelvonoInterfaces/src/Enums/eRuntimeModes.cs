@@ -1,0 +1,9 @@
+namespace Velvono.Interfaces.Enums
+{
+    public enum eRuntimeModes
+    {
+        TouchController =1,
+        Gateway = 2,
+        Web = 3
+    }
+}

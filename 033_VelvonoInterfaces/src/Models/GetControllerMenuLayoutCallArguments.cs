@@ -1,0 +1,22 @@
+namespace Velvono.Interfaces.Models
+{
+    public class GetControllerMenuLayoutCallArguments
+    {
+        public string RequestID;
+        public string TokenID;
+        public int HouseNumber;
+        public int TargetRoomNumber = 0;
+        public int ClientLanguageIndex;
+        public GetControllerMenuAndLayoutCallback ResponseCallback;
+
+        public GetControllerMenuLayoutCallArguments(string RequestID, string TokenID, int HouseNumber,
+            int ClientLanguageIndex, GetControllerMenuAndLayoutCallback ResponseCallback)
+        {
+            this.RequestID = RequestID;
+            this.TokenID = TokenID;
+            this.HouseNumber = HouseNumber;
+            this.ClientLanguageIndex = ClientLanguageIndex;
+            this.ResponseCallback = ResponseCallback;
+        }
+    }
+}

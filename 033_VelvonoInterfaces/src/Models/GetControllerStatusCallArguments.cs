@@ -1,0 +1,22 @@
+namespace Velvono.Interfaces.Models
+{
+    public class GetControllerStatusCallArguments
+    {
+        public string RequestID;
+        public string TokenID;
+        public int TargetHouseNumber;
+        public int TargetRoomNumber = 0;
+        public int ClientLanguageIndex;
+        public GetControllerStatusCallback ResponseCallBack;
+
+        public GetControllerStatusCallArguments(string RequestID, string TokenID, int TargetHouseNumber, int ClientLanguageIndex,
+                GetControllerStatusCallback ResponseCallBack)
+        {
+            this.RequestID = RequestID;
+            this.TokenID = TokenID;
+            this.TargetHouseNumber = TargetHouseNumber;
+            this.ClientLanguageIndex = ClientLanguageIndex;
+            this.ResponseCallBack = ResponseCallBack;
+        }
+    }
+}

@@ -1,0 +1,22 @@
+namespace Velvono.Interfaces.Models
+{
+    public class StopSirenCallArguments
+    {
+        public string RequestID;
+        public string TokenID;
+        public int HouseNumber;
+        public int TargetRoomNumber = 0;
+        public int ClientLanguageIndex;
+        public StopSirenCallback ResponseCallBack;
+
+        public StopSirenCallArguments(string RequestID, string TokenID, int HouseNumber, int ClientLanguageIndex,
+                                StopSirenCallback ResponseCallBack)
+        {
+            this.RequestID = RequestID;
+            this.TokenID = TokenID;
+            this.HouseNumber = HouseNumber;
+            this.ClientLanguageIndex = ClientLanguageIndex;
+            this.ResponseCallBack = ResponseCallBack;
+        }
+    }
+}

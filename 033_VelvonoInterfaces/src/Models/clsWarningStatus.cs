@@ -1,0 +1,7 @@
+namespace Velvono.Interfaces.Models
+{
+    public class clsWarningStatus
+    {
+        public string WarningMsg;
+    }
+}

@@ -1,0 +1,8 @@
+namespace Velvono.Interfaces.Models
+{
+    public enum eCapacityUnits
+    {
+        m3h,
+        CFM
+    }
+}

@@ -1,0 +1,9 @@
+namespace Velvono.Interfaces.Models
+{
+    public enum eComTestResult
+    {
+        OK,
+        COM_ERROR,
+        PING_ERROR
+    }
+}

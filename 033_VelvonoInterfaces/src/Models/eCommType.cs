@@ -1,0 +1,9 @@
+namespace Velvono.Interfaces.Models
+{
+    public enum eCommType
+    {
+        DirectCommunicationRNP,
+        DirectCommunicationMultiCom,
+        MultiComPortXML
+    }
+}

@@ -1,0 +1,11 @@
+namespace Velvono.Interfaces.Models
+{
+    public enum eConnectionStatus
+    {
+        Offline,
+        Connected,
+        Disconnected,
+        Unknown
+
+    }
+}

@@ -1,0 +1,7 @@
+namespace Velvono.Interfaces.Models
+{
+    public enum eEventConfirmation
+    {
+        SwitchesChangesConfirmation
+    }
+}

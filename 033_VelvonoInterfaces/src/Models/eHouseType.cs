@@ -1,0 +1,8 @@
+namespace Velvono.Interfaces.Models
+{
+    public enum eHouseType
+    {
+        Birds=0,
+        Pigs
+    }
+}

@@ -1,0 +1,8 @@
+namespace Velvono.Interfaces.Models
+{
+    public enum eInterfaceConfiguration
+    {
+        TOUCH = 0,
+        VELVONO_NET
+    }
+}

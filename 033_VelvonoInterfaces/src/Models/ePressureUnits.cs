@@ -1,0 +1,12 @@
+namespace Velvono.Interfaces.Models
+{
+    public enum ePressureUnits
+    {
+        MILIBAR,
+        INWC,
+        PASCAL,
+        CMWC,
+        MMWC,
+        NONE
+    }
+}

@@ -1,0 +1,7 @@
+namespace SMSEmailSenderCommon
+{
+    public interface ICommunicationClient
+    {
+        bool Send(string header, string content);
+    }
+}

@@ -1,0 +1,8 @@
+namespace LorviNor.Enums
+{
+    public enum eIISResourceType
+    {
+        Site = 1,
+        ApplicationPool = 2
+    }
+}

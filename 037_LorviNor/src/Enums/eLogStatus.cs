@@ -1,0 +1,9 @@
+namespace LorviNor.Enums
+{
+    public enum eLogStatus
+    {
+        None = 0,
+        Pass = 1,
+        Fail = 2
+    }
+}

@@ -1,0 +1,7 @@
+namespace LorviNor.Interfaces
+{
+    internal interface ISystemAction
+    {
+        string ActionName { get; }
+    }
+}

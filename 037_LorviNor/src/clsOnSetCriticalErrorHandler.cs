@@ -1,0 +1,4 @@
+namespace LorviNor
+{
+    public delegate void OnSetCriticalErrorHandler(bool prmIsCriticalError);
+}

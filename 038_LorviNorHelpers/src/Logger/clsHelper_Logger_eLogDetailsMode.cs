@@ -1,0 +1,61 @@
+namespace LorviNor.Helpers.Logger
+{
+    public enum eMessageType
+    {
+        Error = 1,
+        Info = 2,
+        Warning = 3,
+        UnHandled = 4,
+        Other = 5
+    }
+    public enum eLogFieldTypeElralixFw
+    {
+        ProcessName             = 0,
+        TimeStamp               = 1,
+        MessageType             = 2,
+        AppID                   = 3,
+        AppVersion              = 4,
+        MachineID               = 5,
+        LoggedinUser            = 6,
+
+        VirtualMemoryUsage      = 7,
+        PhysicalMemoryUsage     = 8,
+        AppMemoryUsage          = 9,
+
+        ErrorType               = 10,
+        ServiceName             = 11,
+        InfoMessage             = 12,
+
+        ErrorCode               = 13,
+        Url                     = 14,
+        UrlReferer              = 15,
+        FriendlyMessage         = 16,
+        ManagedThreadId         = 17,
+        HfFreq                  = 30,
+        HfTimeStamp             = 31,
+
+        UTCTimeStamp            = 41,
+        ServerTimeStamp         = 42,
+        StepNumber              = 43,
+
+        ExceptionRefID          = 100,
+        ExceptionAllString      = 101,
+        ExceptionAllFriendlyMessages = 102,
+        ExceptionRuleErrorLevel = 103,
+        ExceptionMetaData       = 104
+    }
+    public enum eLogView_OredrByType
+    {
+        None = 0,
+        UnionTimeStamp = 1,
+        ServerTimeStampAndStepNumber = 2,
+        UTCTimeStamp = 3,
+        LocalTimeStamp = 4
+    }
+    public enum eLogDetailsMode
+    {
+        Normal = 1,
+        Full = 2
+    }
+
+}

@@ -1,0 +1,4 @@
+namespace DalraZo.GatewayBL.ExternalDevices.OpticFlock
+{
+    public delegate void Notify(string strData);
+}

@@ -1,0 +1,12 @@
+using System;
+
+namespace DalraZo.Helpers.Logger
+{
+    [Serializable]
+    public enum eErrorLevel
+    {
+        Fatal = 1,
+        Restart = 2,
+        Warning = 3
+    }
+}

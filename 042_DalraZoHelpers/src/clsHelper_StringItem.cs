@@ -1,0 +1,18 @@
+using System;
+
+namespace DalraZo.Helpers
+{
+    [Serializable]
+    public struct clsHelper_StringItem
+    {
+       public string Name { get; set; }
+
+       public string Value { get; set; }
+
+       public clsHelper_StringItem(string prmName, string prmValue) : this()
+       {
+            this.Name = prmName;
+            this.Value = prmValue;
+       }
+    }
+}
