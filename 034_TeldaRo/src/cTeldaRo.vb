@@ -481,10 +481,11 @@ Public Class cTeldaRo
         Else
             m_intArchiveCleanerCounter = 1
         End If
-        Dim archiveFiles As Collections.ObjectModel.ReadOnlyCollection(Of String) = FileIO.FileSystem.GetFiles(Archive)
         Dim tmpfile As IO.FileInfo = Nothing
         Dim tmpFileDate As Date = Nothing
         Try
+            ' Inside the Try: before the first archive move the folder does not exist yet.
+            Dim archiveFiles As Collections.ObjectModel.ReadOnlyCollection(Of String) = FileIO.FileSystem.GetFiles(Archive)
             For Each File As String In archiveFiles
                 tmpfile = New FileInfo(File)
                 tmpFileDate = tmpfile.LastWriteTime

@@ -56,6 +56,7 @@ namespace SelveMex.Enums
 		PLATINUM_PLUS_LAYERS_STANDARD   = 1118,
 		PLATINUM_PLUS_PRO_LAYERS_STANDARD	= 1119,
 		PLATINUM_PLUS_PRO_PIGS_STANDARD	= 1120,
+        AC2000_PLUS_PIG_Rack = 1121, // last type of the new-platinum families in clsMngIns_DashboardParameters
 		VIRTUAL_PLATINUM_CONTROLS_END	= 1121,
 
 		VIRTUAL_RFS6_CONTROLS_START = 1122,
