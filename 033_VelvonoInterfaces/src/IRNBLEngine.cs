@@ -60,6 +60,7 @@ namespace Velvono.Interfaces
         event OnKeepAliveEventHandler OnKeepAlive;
         event OnSiteMappingChangeEventHandler OnSiteMappingChange;
         event OnSendToAllStatusEventHandler OnSendToAllStatus;
+        event OnWarningMsgShowEventHandler OnWarningMsgShow;
 
         #endregion
 
@@ -68,6 +69,8 @@ namespace Velvono.Interfaces
         clsCheckValidationResult CheckValidition(CheckValidationCallArguments args);
         void ConfirmSwitchChanges(int houseNumber);
         void ConfirmTempReminder(int houseNumber);
+        void ConfirmWarning(int houseNumber);
+        bool CancelHouseScan();
         void Dispose();
         void GetControllerLayout(GetControllerMenuLayoutCallArguments arguments);
         void GetControllerStatus(GetControllerStatusCallArguments arguments);

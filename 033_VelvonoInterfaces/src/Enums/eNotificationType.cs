@@ -7,6 +7,8 @@ namespace Velvono.Interfaces.Enums
         NT_Warning      = 2,
         ColdStart       = 3,
         DisconnectionComplete = 4,
-        KeepAliveSignal = 5
+        KeepAliveSignal = 5,
+        ItemReset = 6,
+        ResetAll = 7
     }
 }

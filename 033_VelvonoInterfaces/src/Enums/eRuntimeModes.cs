@@ -4,6 +4,7 @@ namespace Velvono.Interfaces.Enums
     {
         TouchController =1,
         Gateway = 2,
-        Web = 3
+        Web = 3,
+        Standby = 4
     }
 }

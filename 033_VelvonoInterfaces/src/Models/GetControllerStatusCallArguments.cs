@@ -7,6 +7,7 @@ namespace Velvono.Interfaces.Models
         public int TargetHouseNumber;
         public int TargetRoomNumber = 0;
         public int ClientLanguageIndex;
+        [System.NonSerialized] // the engine wrapper copies these arguments by JSON and keeps the callback itself
         public GetControllerStatusCallback ResponseCallBack;
 
         public GetControllerStatusCallArguments(string RequestID, string TokenID, int TargetHouseNumber, int ClientLanguageIndex,

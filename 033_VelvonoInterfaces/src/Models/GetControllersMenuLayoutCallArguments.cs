@@ -9,6 +9,7 @@ namespace Velvono.Interfaces.Models
         public List<int> TargetHousesNumber;
         public int TargetRoomNumber = 0;
         public int ClientLanguageIndex;
+        [System.NonSerialized] // the engine wrapper copies these arguments by JSON and keeps the callback itself
         public GetControllersMenusAndLayoutsCallback ResponseCallback;
 
         public GetControllersMenuLayoutCallArguments(string RequestID, string TokenID,

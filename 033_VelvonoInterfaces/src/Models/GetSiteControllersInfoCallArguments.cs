@@ -5,6 +5,7 @@ namespace Velvono.Interfaces.Models
         public string RequestID;
         public string TokenID;
         public int ClientLanguageIndex;
+        [System.NonSerialized] // the engine wrapper copies these arguments by JSON and keeps the callback itself
         public GetControllersSiteInfoCallback ResponseCallback;
 
         public GetSiteControllersInfoCallArguments(string RequestID, string TokenID,

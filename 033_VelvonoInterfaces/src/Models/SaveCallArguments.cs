@@ -11,6 +11,7 @@ namespace Velvono.Interfaces.Models
         public int MenuID;
         public DataSet DataToTransmit;
         public int ClientLanguageIndex;
+        [System.NonSerialized] // the engine wrapper copies these arguments by JSON and keeps the callback itself
         public SaveCallback ResponseCallback;
 
         public SaveCallArguments(string RequestID, string TokenID, int TargetHouseNumber, int TargetRoomNumber, int MenuID, DataSet DataToTransmit, int ClientLanguageIndex, SaveCallback ResponseCallback)

@@ -13,6 +13,7 @@ namespace Velvono.Interfaces.Models
         public int MenuID;
         public DataSet DataToTransmit;
         public int ClientLanguageIndex;
+        [System.NonSerialized] // the engine wrapper copies these arguments by JSON and keeps the callback itself
         public SendToAllCallback ResponseCallback;
 
         public SendToAllCallArguments(string RequestID, string TokenID, int TargetHouseNumber, List<int> DestinationHousesList, int MenuID, DataSet DataToTransmit, int ClientLanguageIndex, SendToAllCallback ResponseCallback)

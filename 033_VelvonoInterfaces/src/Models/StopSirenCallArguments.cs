@@ -7,6 +7,7 @@ namespace Velvono.Interfaces.Models
         public int HouseNumber;
         public int TargetRoomNumber = 0;
         public int ClientLanguageIndex;
+        [System.NonSerialized] // the engine wrapper copies these arguments by JSON and keeps the callback itself
         public StopSirenCallback ResponseCallBack;
 
         public StopSirenCallArguments(string RequestID, string TokenID, int HouseNumber, int ClientLanguageIndex,

@@ -3,6 +3,10 @@ namespace Velvono.Interfaces.Models
     public enum eCapacityUnits
     {
         m3h,
-        CFM
+        CFM,
+        BTU = 2,
+        KwCoolingHeat,
+        KG1000SquareMeters,
+        PPM
     }
 }

@@ -4,6 +4,9 @@ namespace Velvono.Interfaces.Models
     {
         DirectCommunicationRNP,
         DirectCommunicationMultiCom,
-        MultiComPortXML
+        MultiComPortXML,
+        SerialPort = DirectCommunicationRNP,
+        CommunicatorService = MultiComPortXML,
+        Tcp = 3
     }
 }

@@ -15,6 +15,7 @@ namespace Velvono.Interfaces.Models
         Accordion = 11,
         ToggleSeries,
         MessageControl,
-        SwitchesAndRelays
+        SwitchesAndRelays,
+        Table_History = 15
     }
 }

@@ -8,6 +8,10 @@ namespace Velvono.Interfaces.Models
         THIRD_BROOD,
         EMPTY_HOUSE,
         FULL_ROOM,
-        EMPTY_ROOM
+        EMPTY_ROOM,
+        SelectedMode = 7,
+        Automatic,
+        Debugging,
+        RemoteDebugging
     }
 }

@@ -3,6 +3,9 @@ namespace Velvono.Interfaces.Models
     public enum eHouseType
     {
         Birds=0,
-        Pigs
+        Pigs,
+        Unknwon = 3,
+        PEG,
+        Family
     }
 }

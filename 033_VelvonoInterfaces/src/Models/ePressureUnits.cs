@@ -7,6 +7,9 @@ namespace Velvono.Interfaces.Models
         PASCAL,
         CMWC,
         MMWC,
-        NONE
+        NONE,
+        InHg = 6,
+        PSI,
+        Bar
     }
 }

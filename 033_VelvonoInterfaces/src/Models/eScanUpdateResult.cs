@@ -6,6 +6,7 @@ namespace Velvono.Interfaces.Models
         FAILED = 1,
         IN_PROGRESS = 2,
         NOT_SUPPORTED =3,
-        LOADING =4
+        LOADING =4,
+        TaskRemoval = 5
     }
 }

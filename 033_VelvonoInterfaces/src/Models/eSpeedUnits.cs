@@ -6,6 +6,7 @@ namespace Velvono.Interfaces.Models
         MILE_H,
         M_SEC,
         FEET_SEC,
-        FEET_MIN
+        FEET_MIN,
+        Feetperhour = 5
     }
 }

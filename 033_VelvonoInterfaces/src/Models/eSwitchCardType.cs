@@ -7,6 +7,7 @@ namespace Velvono.Interfaces.Models
         NORMALY_CLOSE,
         WINTCH,
         EMERGENCY,
-        CURRENT_SENSE
+        CURRENT_SENSE,
+        Digital = 6
     }
 }
