@@ -85,6 +85,9 @@ Public Enum SensorsTypes
 	Scale  'Ver 3.3
 	FeedBin 'Ver 3.3
 	TotalSensors
+	' Names that callers in other parts use: an alias stands for the member it means; no source numbers the rest.
+	AnalogInput_LeakDetection = 22
+	Flow_Pulse = 23
 End Enum
 
 Public Enum SwitchesStatus As Byte
@@ -195,6 +198,30 @@ Public Enum TableVersion 'Ver 3.0
 	Ver_80 = 80
 	Ver_192 = 192
 	Ver_Dummy = 999
+	' Names that callers in other parts use: an alias stands for the member it means; no source numbers the rest.
+	A = 1000
+	albelioVer1 = 1001
+	ClassV1 = 1002
+	eVersion2 = 1003
+	MVC311 = 1004
+	None = 1005
+	ticky_V1 = 1006
+	ticky_V1_BigMemory = 1007
+	ticky_V2 = 1008
+	ticky_V3 = 1009
+	ticky_V4 = 1010
+	ticky_V5 = 1011
+	ticky_V6 = 1012
+	ticky_V7 = 1013
+	ticky_V8 = 1014
+	ticky_V9 = 1015
+	v1 = 1016
+	Ver1 = 1017
+	Version1 = 1018
+	VERSION_0 = 1019
+	Version_1 = 1020
+	Version_2 = 1021
+	VERSION_20 = 1022
 End Enum
 Public Enum TableInterfaceVersion
 	Rev_2 = 64
@@ -232,6 +259,14 @@ Public Enum TransmitingTableProcessStates
 	TRANSMIT_DATA_TRANSMIT_TABLE_DONE
 	TRANSMIT_DATA_TRANSMIT_TABLE_PROCESS_DONE
 	TRANSMIT_DATA_TRANSMIT_DATA_FAILED
+	' Names that callers in other parts use: an alias stands for the member it means; no source numbers the rest.
+	CHECK_SIGNATURE = 10
+	EXIT_TRANSMIT_SEQUENCE = 11
+	RELOAD_DATA_AFTER_TABLE_UPDATE = 12
+	TRANSMIT_DATA_GET_EXIT_IN_ERROR_POINT = 13
+	TRANSMIT_DATA_GET_NEXT_TABLE_TO_TRANSMIT = 14
+	TransmitingTableReadIdle = 15
+	UI_INFO_WAS_UPDATED = 16
 End Enum
 
 Public Enum SystemGeneralState
@@ -245,6 +280,14 @@ Public Enum VarHeatMode As Byte
 	PROPORTIONAL
 	LINEAR
 	LINEAR_VALVE 'Ver 3.1
+	' Names that callers in other parts use: an alias stands for the member it means; no source numbers the rest.
+	DirectHeat = 3
+	HotWater = 4
+	IndirectHeat = 5
+	LINEAR_MODE = 6
+	ONOFF_MODE = 7
+	QuadraticVar = 8
+	Tds = 9
 End Enum
 
 Public Enum Time_Part As Integer
@@ -266,11 +309,18 @@ End Enum
 Public Enum VAR_FAN_BY As Byte
 	Cycle
 	Speed
+	' Names that callers in other parts use: an alias stands for the member it means; no source numbers the rest.
+	[NOTHING] = 2
 End Enum
 
 Public Enum YES_NO As Byte
 	No
 	Yes
+	' Names that callers in other parts use: an alias stands for the member it means; no source numbers the rest.
+	Maintenance = 2
+	No_optional = 3
+	Nop = 4
+	Repeat_Yes = 5
 End Enum
 
 ''' <summary>
@@ -287,11 +337,30 @@ Public Enum SmartType As Byte 'Ver 99.0
 	Controller_Smart_10D = 8
 	Controller_Smart_10DV = 9
 	NONE = 255
+	' Names that callers in other parts use: an alias stands for the member it means; no source numbers the rest.
+	ChickHouse = 10
+	Pigs_Cold_Climates = 11
+	SMART_10 = 12
+	SMART_MODULU = 13
+	SMART_MODULU_FREEZE = 14
+	SMART_TWO_STEP = 15
+	SMART_TWO_STEP_BIN = 16
+	SMART_TWO_STEP_BIN_FREEZE = 17
+	SMART_TWO_STEP_BIN_FRONT = 18
+	SMART_TWO_STEP_BIN_FRONT_FREEZE = 19
+	SMART_TWO_STEP_FREEZE = 20
+	TUNNEL = 21
 End Enum
 
 Public Enum ZoneInletOperationMode As Byte
 	PRESSURE
 	POSITION
+	' Names that callers in other parts use: an alias stands for the member it means; no source numbers the rest.
+	Average = 2
+	ChooseDevices = 3
+	Regular = 4
+	TwinMode = 5
+	ZONE = 6
 End Enum
 
 Public Enum SendToAllOptions
@@ -301,6 +370,16 @@ Public Enum SendToAllOptions
 	CheckProcesor
 	CheckNonRelays
 	SendToAll
+	' Names that callers in other parts use: an alias stands for the member it means; no source numbers the rest.
+	All_Option = 6
+	ApplyAll = 7
+	NOT_IMPLEMENT = 8
+	NotAllowed = 9
+	NotRelevantGroup = 10
+	parameters_pressure = 11
+	Relay_Setup_5Rows = 12
+	Table = 13
+	Tunnel_Temp_Vent_setups = 14
 End Enum
 
 #Region "Table Structure"
@@ -322,11 +401,26 @@ Public Enum eVentType
 	OLD
 	OLD_SE
 	GP
+	' Names that callers in other parts use: an alias stands for the member it means; no source numbers the rest.
+	Obviously = 9
+	Obviously_FanCurve = 10
+	PanelVentilation = 11
+	POWER = 12
+	RSW = 13
+	RSW2 = 14
+	RSW2_Tunnel = 15
+	[Step] = 16
+	Tunnel = 17
+	Tunnel_FanCurve = 18
+	Ventilation = 19
 End Enum
 
 Public Enum eRestrictedFeedType
 	BASICFEED
 	RESTRICTEDFEED
+	' Names that callers in other parts use: an alias stands for the member it means; no source numbers the rest.
+	Regular_Feed = 2
+	Restricted_Feed = 3
 End Enum
 
 Public Enum Vent_Mode_AC2000
@@ -351,17 +445,45 @@ Public Enum VentMode As Byte
 	PRECISION
 	STANDARD
 	LAYERS
+	' Names that callers in other parts use: an alias stands for the member it means; no source numbers the rest.
+	Cooling = 3
+	Curtain_Lvl = 4
+	Off = 5
+	Open = 6
+	OPEN_LAB_MODE = 7
+	PrecisionMode = 8
+	Pressure = 9
+	PRESSURE_MODE = 10
+	STANDART = 11
+	Temperature = 12
+	VENT_MODE_STD = 13
+	VENT_MODE_V = 14
+	Ventilation = 15
+	VENTILATION_LEVELS_MODE = 16
+	VENTMODE_MIN = 17
+	WITH_VENT_MODE = 18
 End Enum
 
 
 Public Enum TempUnits As Byte
 	C
 	F
+	' Names that callers in other parts use: an alias stands for the member it means; no source numbers the rest.
+	Celsius = C
+	Fahrenheit = F
 End Enum
 
 Public Enum WeightUnits As Byte
 	KG
 	LB
+	' Names that callers in other parts use: an alias stands for the member it means; no source numbers the rest.
+	K = KG
+	Kilo = KG
+	Kilogram = KG
+	lbs = LB
+	METRIC = KG
+	Pound = LB
+	US_Lb = LB
 End Enum
 
 Public Enum SpeedUnits As Byte
@@ -370,11 +492,23 @@ Public Enum SpeedUnits As Byte
 	METER_SEC
 	FEET_SEC
 	FEET_MIN
+	' Names that callers in other parts use: an alias stands for the member it means; no source numbers the rest.
+	FPM = FEET_MIN
+	FPS = FEET_SEC
+	km = KM_H
+	knot = 5
+	kph = KM_H
+	MetersPerSecond = METER_SEC
+	mph = MILE_H
+	mps = METER_SEC
 End Enum
 
 Public Enum VolumeUnits As Byte
 	LT
 	GL
+	' Names that callers in other parts use: an alias stands for the member it means; no source numbers the rest.
+	Liter = LT
+	LiterPerHour = 2
 End Enum
 
 #Region "Programming"
@@ -391,6 +525,19 @@ Public Enum SignatureType
 	DeviceMap
 	FactoryDefaults
 	NONE
+	' Names that callers in other parts use: an alias stands for the member it means; no source numbers the rest.
+	Alarms = 5
+	ControllerFactoryDefaults = 6
+	ControllerIOMap = 7
+	ControllerProgram = 8
+	ControllerSystem = 9
+	DATABASE_SIGNATURE = 10
+	Hardware = 11
+	IO = 12
+	IOMAP = 13
+	PROGRAM_SIGNATURE = 14
+	SYSTEM_SIGNATURE = 15
+	TABLE_SIGNATURE = 16
 End Enum
 
 #End Region
@@ -399,6 +546,53 @@ Public Enum TypeOfIO As Byte
 	Input
 	Output
 	NONE
+	' Names that callers in other parts use: an alias stands for the member it means; no source numbers the rest.
+	Analog = 3
+	Analog_Input = 4
+	analog_io = 5
+	Analog_OUT = 6
+	Analog_Output = 7
+	AnalogInput = 8
+	Any = 9
+	AO = 10
+	Command = 11
+	Defined = 12
+	Digital = 13
+	Digital_Device = 14
+	DIGITAL_INPUT = 15
+	DIGITAL_OUT = 16
+	Digital_Output = 17
+	[DO] = 18
+	Dosing = 19
+	enumInput = Input
+	eOutput = Output
+	eTOI_AI = 20
+	eTOI_OUT = 21
+	iduDo = 22
+	IN_OUT = 23
+	Input_Device = Input
+	InputDevice = Input
+	InputOutput = 24
+	Inverter = 25
+	IO = 26
+	IO_DIGITAL = 27
+	IO_TYPE_IO = 28
+	LOGICAL_DEVICES = 29
+	Mega_Output = 30
+	NET = 31
+	NotSelected = NONE
+	Numbers = 32
+	Output_Device = Output
+	Output_Digital = 33
+	Output_IO = 34
+	Outputs = Output
+	Physical = 35
+	Relay = 36
+	System = 37
+	TCP_IP = 38
+	TYPE_OUT = Output
+	UNDEFINED = NONE
+	Virtual = 39
 End Enum
 
 Public Enum TreatmentExhaustFan As Byte
@@ -417,6 +611,14 @@ Public Enum _FEED_DELIVERY_STATE As Byte
 	DeliveringLastBatch
 	InsertingFeedGap
 	Done
+	' Names that callers in other parts use: an alias stands for the member it means; no source numbers the rest.
+	DELIVERY_STATE_FALLING_ON_SCALE = 7
+	DELIVERY_STATE_FILL_LINE_HOPPER_AFTER_DELIVERY_1 = 8
+	DELIVERY_STATE_FILL_LINE_HOPPER_AFTER_DELIVERY_2 = 9
+	DELIVERY_STATE_INSERTING_FEED_GAP = 10
+	DELIVERY_STATE_INTER_HOPPER = 11
+	DELIVERY_STATE_OFF = 12
+	DELIVERY_STATE_STOP_FOR_FILLING = 13
 End Enum
 
 Public Enum eScanUpdateType

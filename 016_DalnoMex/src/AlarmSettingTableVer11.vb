@@ -91,6 +91,11 @@ Public Enum EnumAlarmSettingTableVer11
     ''' above.
     ''' </summary>
     ENDLIST
+    ' Names that callers in other parts use: an alias stands for the member it means; no source numbers the rest.
+    ASPIRATION_LIMIT = 78
+    DISPENCE_LIMIT = 79
+    NOZZLE_CLEAN_FIRST_PRESSURE = 80
+    NOZZLE_CLEAN_SECOND_PRESSURE = 81
 End Enum
 
 ''' <summary>
@@ -176,4 +181,35 @@ Public Enum EnumAlarmSettingTableVer11_Layers
     HEADER_AUGER_UNDER_RUNTIME
     AUGER_UNDER_RUNTIME
     ENDLIST
+    ' Names that callers in other parts use: an alias stands for the member it means; no source numbers the rest.
+    ChanelCooling_Layers = 78
+    CO2_HIGH_SENSOR_Layers = 79
+    CO2_LOW_SENSOR_Layers = 80
+    COMP_REQUEST_LINEAR_layers = 81
+    COMP_REQUEST_SPLIT_Layers = 82
+    COMP_STOP_MIN_TIME_Layers = 83
+    COMP_STOP_MIN_TIME_LINEAR_Layers = 84
+    DIFF_Insensitivity_layers = 85
+    FIRING_TEMP_TYPE = 86
+    HIGH_LOW_LAYERS = 87
+    HUMIDITY_AVERAGE_sens_layers = 88
+    Language_Combo = 89
+    LOW_HIGH_LAYERS = 90
+    NO_YES_LAYERS = 91
+    ON_OFF_LAYERS = 92
+    ORIGIN_Layers = 93
+    Pressure_100_High_Alarm = 94
+    Pressure_100_Low_Alarm = 95
+    PSI_2000 = 96
+    PSI_2001 = 97
+    RETURN_Layers = 98
+    TEMP_AVERAGE_sens_CO2_layers = 99
+    TEMP_AVERAGE_sens_layers = 100
+    TEMP_AVERAGE_sens_ROD_layers = 101
+    TEMP_SENSITIVITY_layers = 102
+    TIME_2005 = 103
+    TIME_2403 = 104
+    UNIT_TYPE_Layers = 105
+    WEIGHT_700 = 106
+    WEIGHT_800 = 107
 End Enum

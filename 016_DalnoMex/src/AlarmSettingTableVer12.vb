@@ -90,6 +90,37 @@ Public Enum EnumAlarmSettingTableVer12
     ''' ENDLIST is 78, one more than in the Ver11 table.
     ''' </summary>
     ENDLIST
+    ' Names that callers in other parts use: an alias stands for the member it means; no source numbers the rest.
+    AS_ALARM_RESTARTING_MANUALY_RESET = 79
+    AS_CHAMBER_ID_FOR_ALARM_CO2_FAN = 80
+    AS_CO2_ALARM_HIGH_LEVEL = 81
+    AS_CO2_ALARM_HIGH_LEVEL_ALERT = 82
+    AS_CO2_HIGH_LIMIT = 83
+    AS_IGU_ALARM_DELAY_TIME = 84
+    AS_IGU_ALARM_TEMP_HIGH = 85
+    AS_IGU_ALARM_TEMP_LOW = 86
+    AS_IGU_MAX_VALUE_OF_TEMP_FOR_HOTTING = 87
+    AS_IGU_MIN_VALUE_OF_TEMP_FOR_HOTTING = 88
+    AS_IGU_PROTECTION_DELAY = 89
+    AS_MAIN_ALARM_ENABLED = 90
+    AS_MULTY_PURPOSE_DELAY_ALARM_DY_TIME = 91
+    AS_SPRAY_ALARM_DELAY_TIME = 92
+    AS_SPRAY_ALARM_LOW_PRESSURE = 93
+    AS_SPRAY_ALARM_LOW_PRESSURE_ALERT = 94
+    AS_STIR_WORK_ACTIVE_IN_ALARM = 95
+    AS_Stirers_Status_In_Alarm_IGU = 96
+    ASPIRATION_LIMIT = 97
+    CO2_ALARM_IN_OUT_ENABLED = 98
+    CO2_ALARM_WORK_MODE = 99
+    DISPENCE_LIMIT = 100
+    MULTY_PURPOSE_ALARM_EXTRA_COMP = 101
+    MULTY_PURPOSE_ALARM_IN_OUT_ENABLED = 102
+    MULTY_PURPOSE_ALARM_RH_ATTACHED_DS = 103
+    MULTY_PURPOSE_ALARM_WORK_MODE = 104
+    NOZZLE_CLEAN_FIRST_PRESSURE = 105
+    NOZZLE_CLEAN_SECOND_PRESSURE = 106
+    RH_HIGH_LIMIT = 107
+    RH_LOW_LIMIT = 108
 End Enum
 
 ''' <summary>
@@ -176,4 +207,36 @@ Public Enum EnumAlarmSettingTableVer12_Layers
     HEADER_AUGER_UNDER_RUNTIME
     AUGER_UNDER_RUNTIME
     ENDLIST
+    ' Names that callers in other parts use: an alias stands for the member it means; no source numbers the rest.
+    ActionLowAirPressureAlarmForStartFan = 79
+    ActionLowAirPressureAlarmForStopFan = 80
+    ActionTimeOutAlarmForStartFan = 81
+    ActionTimeOutAlarmForStopFan = 82
+    AL_AIR_DEFROST_MAX_TEMP = 83
+    AL_AIR_DEFROST_RETURN_TEMP = 84
+    AL_FP_ALARM_PRESSURE = 85
+    AL_FP_WARNING_PRESSURE = 86
+    AL_HEAD_PRESSURE_DIFF_MAX_TIME = 87
+    AL_HIGH_DIFF_RUNTIME = 88
+    AL_HIGH_TEMP = 89
+    AL_LOW_DIFF_RUNTIME = 90
+    AL_PASS_HEAD_PRESSURE_DIFF_MAX_TIME = 91
+    AL_PASS_HIGH_TEMP = 92
+    AL_SMART_DEFROST_MAX_TIME = 93
+    AlarmDiffFromAvgTempForSensorAlarm = 94
+    COND_SENSOR_TYPE = 95
+    CUT_IN_OUT_SENSOR_TYPE = 96
+    DI3_SENSOR_TYPE = 97
+    DI4_SENSOR_TYPE = 98
+    HIGH_SUPER_HEAT = 99
+    LEAK_DETECTOR_INSTALLED = 100
+    LiquidSensorType = 101
+    LOW_SUPER_HEAT = 102
+    OIL_SENSOR_TYPE = 103
+    OilLevelSensorType = 104
+    PipeTemp2Sensortype = 105
+    RETURN_SENSOR_TYPE = 106
+    ROOM_SENSOR_TYPE = 107
+    SmallDiffFromAvgTempForSensorAlarm = 108
+    SUPER_HEAT_OFF_OV = 109
 End Enum

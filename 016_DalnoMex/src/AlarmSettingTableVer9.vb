@@ -81,6 +81,41 @@ Public Enum EnumAlarmSettingTableVer9
     ''' members before it. It moves whenever a member is added or removed.
     ''' </summary>
     ENDLIST
+    ' Names that callers in other parts use: an alias stands for the member it means; no source numbers the rest.
+    AIR_BLOW_ON_TIME_DAY_CHANGE = 73
+    AUTO_DILUTION_THREEWAY_VALVE_OPERATE = 74
+    AUX_MACHINES_FAULT = 75
+    CATCH_FOR_FAULT = 76
+    cmbPreasureloadunload = 77
+    cmdPreasureoilalarm = 78
+    CULK_DELIVERY_CONTROL = 79
+    CURRENT_HOPER_NUM_OFF = 80
+    CURRENT_HOPER_NUM_ON = 81
+    CURRENT_MOTOR_VFD_ALARM = 82
+    DELAY_FAULT_CONVERTER_POWER_SUPPLY_ON_GAS = 83
+    DELAY_MOTOR_ALARM_ACTIVE_W = 84
+    ID_ALARM_CAN_SYSTEM_NUM = 85
+    InletFilterWeight = 86
+    IS_ROUTE = 87
+    losTempForDefPurge = 88
+    MOTOR_FAULT = 89
+    PRESS_LIMITER_HI_HI = 90
+    PRESS_LIMITER_LO_LO = 91
+    SALIENT_PRESSURE_VIOLATION = 92
+    START_MIXING_PUMP = 93
+    T_HOT_GAS_SENSOR_FAULT = 94
+    TEMPERATURE_MOTOR_ALARM = 95
+    TIME_DAY_BOILER_HOPER_LOSS_WORK = 96
+    TIME_DAY_CIP = 97
+    TIME_DAY_CIP_SCR = 98
+    TIME_DAY_FAN_FAULT = 99
+    TIME_DAY_G_DUP_DRAIN = 100
+    TIME_DAY_GENERAL_ALARM_CLOCK_VAR = 101
+    TIMER_ALARM = 102
+    TIMER_SETTING_RINSE_BACK_FLUSHING = 103
+    VOLTAGE_MOTOR_ALARM = 104
+    WEIGHT_FRAK_CULTURE_L = 105
+    WEIGHT_SEGMENT = 106
 End Enum
 
 ''' <summary>
@@ -162,4 +197,33 @@ Public Enum EnumAlarmSettingTableVer9_Layers
     POTENTIOMETER_ALARM_ALLOW_FROM_TIME
     POTENTIOMETER_ALARM_ALLOW_TO_TIME
     ENDLIST
+    ' Names that callers in other parts use: an alias stands for the member it means; no source numbers the rest.
+    AIR_SPEED = 73
+    AJAR_AL_TYPE = 74
+    COMP_VIBRATION_TYPE = 75
+    COMPRESSOR_START_TIME = 76
+    FLOOR_COOLING_VALVE_LIMIT = 77
+    G_AL1_TEXT = 78
+    G_AL2_TEXT = 79
+    G_TIMER_AI1 = 80
+    HI_EXH_ALARM = 81
+    ICING_ALARM_TYPE = 82
+    LEFT_HEATING_RELEASE_PER = 83
+    NAKED_ALARM_RESET_TIME = 84
+    NO_FILTER_ALARM = 85
+    PLANT_SELFCHECK_RESTART_TIME = 86
+    PSI_2000 = 87
+    PSI_2001 = 88
+    RIGHT_HEATING_RELEASE_PER = 89
+    RIGHT_TEMP_DIFF_AFTER_ALARM = 90
+    RTU_COMMUNICATION_ERROR_TIME = 91
+    SMS_ENABLED = 92
+    TARGET_HUMID_SUB_SUMMER = 93
+    TARGET_HUMID_SUB_WINTER = 94
+    TIME_2005 = 95
+    TIME_2403 = 96
+    USER_PROBE_ADR3 = 97
+    USER_TEMP_DIFF = 98
+    WEIGHT_700 = 99
+    WEIGHT_800 = 100
 End Enum

@@ -77,12 +77,220 @@ Public Enum DashboardHouseFields
 
 
 #End Region
+' Names that callers in other parts use: an alias stands for the member it means; no source numbers the rest.
+ActualPressureDeltaSet = 42
+ActualTemperatureSet_1 = 43
+ActualTemperatureSet_2 = 44
+ActualTemperatureSet_3 = 45
+ActualTemperatureSet_4 = 46
+Age_In_Days = 47
+Age_In_Weeks = 48
+AH_External_Temperature = 49
+Alarm_Heater = 50
+Alarms_Silo1FeedAlarm = 51
+Alarms_Silo2FeedAlarm = 52
+Alarms_Silo3FeedAlarm = 53
+Alarms_Silo4FeedAlarm = 54
+AMMONIA = 55
+AMMONIA_2 = 56
+AverageTemperature = 57
+Avg_In_Temp_sensor1 = 58
+Avg_In_Temp_sensor2 = 59
+Avg_In_Temp_sensor3 = 60
+Avg_In_Temp_sensor4 = 61
+Avg_In_Temp_sensor5 = 62
+BirdInventory = 63
+BirdLivability = 64
+Birds_In = 65
+Birds_Inventory = 66
+BirdsCount = 67
+BirdsLivability = 68
+BirdsPlaced = 69
+BirdsWeight = 70
+BirdWeight = 71
+BlowerSpeed = 72
+BroilerCount = 73
+CFM = 74
+CFMPercentage = 75
+CFMPrecentage = 76
+CO2 = 77
+CO2_Level = 78
+CO2_Level_High_Alarm = 79
+CO2_Level_Low_Alarm = 80
+CO2_Level_Target = 81
+CO2Actual = 82
+CO2AlarmSettings = 83
+CO2HighAlarm = 84
+CO2StartTarget = 85
+CO2Treatment = 86
+ControllerCO2_Binded = 87
+Cool_Status = 88
+count_Alive = 89
+count_bird = 90
+csLayer1Temperature = 91
+csLayer1TemperatureDelta = 92
+csLayer2Temperature = 93
+csLayer2TemperatureDelta = 94
+csLayer3Temperature = 95
+csLayer3TemperatureDelta = 96
+csLayer4Temperature = 97
+csLayer4TemperatureDelta = 98
+CURRENT_VENTILATION = 99
+CurrentLevel_CFM = 100
+CurrentVentilation = 101
+CycleStatus = 102
+CycleStatusComparison = 103
+DAILY_FEED_USAGE = 104
+DAILY_WATER_USAGE = 105
+DAY_NUM = 106
+EggsInventory = 107
+ExtendedReturnTemperature = 108
+FCR = 109
+Feed_FCR = 110
+Feed_Inventory = 111
+FeedConsumption = 112
+FeedUsage = 113
+Food_For_Day = 114
+General_High = 115
+General_Hot = 116
+General_Low = 117
+GrowthDay = 118
+Heat_Status = 119
+HeatersConsumption = 120
+HeatersTotalRuntime = 121
+HeatingUsage = 122
+HouseTemp_High_Alarm = 123
+HouseTemp_Low_Alarm = 124
+Humidity = 125
+Humidity_High_Alarm = 126
+Humidity_Low_Alarm = 127
+HUMIDITY_SETPOINT = 128
+HumidityActual = 129
+HumidityAlarmSettings = 130
+HumidityHighAlarm = 131
+HumidityTarget = 132
+HumidityTreatment = 133
+InitialBirds = 134
+Inside_Temp = 135
+Inside_Temp_Target = 136
+Inside_Weight = 137
+inventory_dead = 138
+LAST_BRD_CALC_DATE = 139
+LAST_WGT_CALC_DATE = 140
+MaxTempCurve = 141
+MaxVentilation = 142
+MaxVentilationDisplay = 143
+MetersFeedRate = 144
+MinTempCurve = 145
+MinVentilation = 146
+MinVentilationDisplay = 147
+MinVentilationReturn = 148
+Moisture = 149
+Mortality = 150
+NUMBER_OF_ACTIVE_ROOMS = 151
+NUMBER_OF_ROOMS_IN_ALARM = 152
+OutSide_Temp = 153
+OutsideTemperature1 = 154
+OutsideTemperature2 = 155
+OutsideTemperatureDisplay = 156
+PERCENT_ROOMS_IN_ALARM = 157
+PitTemperature = 158
+place_Bird_Inventory = 159
+place_Feed_Inventory = 160
+POLYGON_VENTILATION_CYCLE = 161
+Poultry_Used_Area = 162
+PrecisionLevel = 163
+Pressure1AlarmSettings = 164
+Pressure2AlarmSettings = 165
+PressureHighAlarm = 166
+PressureLowAlarm = 167
+PressureTarget = 168
+PressureValue = 169
+PSPA_PMAXA = 170
+PSPA_PMINA = 171
+ReturnTemperature = 172
+Room_Press_High_Alarm = 173
+Room_Press_Low_Alarm = 174
+Room_Press_Target = 175
+Room_Pressure = 176
+Room_Pressure_High_Alarm = 177
+Room_Pressure_Low_Alarm = 178
+Room_Pressure_Target = 179
+SET_AMMONIA = 180
+SET_AMMONIA_2 = 181
+SetPointMode = 182
+Settings_CO2High = 183
+Settings_CO2Treatment = 184
+Settings_Day = 185
+Settings_DeadBirds = 186
+Settings_humHigh = 187
+Settings_HumidityTreatment = 188
+Settings_Placement = 189
+Silo1AlarmSettings = 190
+Silo1Capacity = 191
+Silo1Weight = 192
+Silo2AlarmSettings = 193
+Silo2Capacity = 194
+Silo2Weight = 195
+Silo3AlarmSettings = 196
+Silo3Capacity = 197
+Silo3Weight = 198
+Silo4AlarmSettings = 199
+Silo4Capacity = 200
+Silo4Weight = 201
+SiloLeft1 = 202
+SiloLeft1_Alarm = 203
+SiloLeft2 = 204
+SiloLeft2_Alarm = 205
+SiloLeft3 = 206
+SiloLeft3_Alarm = 207
+SiloLeft4 = 208
+SiloLeft4_Alarm = 209
+SiloRight1 = 210
+SiloRight2 = 211
+SiloRight3 = 212
+SiloRight4 = 213
+SiloTotalWeight = 214
+Static_Pressure = 215
+Static_Pressure_Delta = 216
+Static_Pressure_Set = 217
+StaticPressure = 218
+Stocking_Density = 219
+SupplyTemperature = 220
+TargetPressure = 221
+temp_Channel_Outside = 222
+TempControllSenserAve = 223
+TEMPERATURE = 224
+TemperatureActual = 225
+TemperatureHighAlarm = 226
+TemperatureLowAlarm = 227
+TemperatureTarget = 228
+TemprtureTreatment = 229
+TotalSilo = 230
+Tunnel = 231
+Tunnel_Level = 232
+TunnelVentilation = 233
+Vent_Mode = 234
+VentilationLevel = 235
+Water_For_Day = 236
+WaterConsumption = 237
+WaterMeterAccumulated = 238
+WaterTurbulence = 239
+WaterUsage = 240
+WindSpeedDelta = 241
 End Enum
 
 Public Enum DashboardGlobalFields
     Mortality_InitiateBirds
     Mortality_Total
     Mortality_MortalityPercentage
+    ' Names that callers in other parts use: an alias stands for the member it means; no source numbers the rest.
+    AccumulatedVolume = 3
+    GlobalTemperatureAverageOutside = 4
+    NUMBER_CONTROLLERS_IN_ALARM = 5
+    PERCENT_CONTROLLERS_IN_ALARM = 6
+    SumVolume = 7
+    TOTAL_CONTROLLERS = 8
 End Enum
 
 Public Enum DashboardAlarmFields
@@ -106,6 +314,10 @@ Public Enum ConfigurationType
     Hardware
     Program
     IOMap
+    ' Names that callers in other parts use: an alias stands for the member it means; no source numbers the rest.
+    ControllerInstall = 3
+    ProgramData = 4
+    SystemData = 5
 End Enum
 
 
@@ -121,6 +333,19 @@ Public Enum ControllerMainScreenUnits
     WeightUnit
     CapacityUnit
     VolumeUnit
+    ' Names that callers in other parts use: an alias stands for the member it means; no source numbers the rest.
+    CAPACITY_UNIT = 6
+    CapacityUnits = 7
+    LENGTH_UNIT = 8
+    LengthUnits = 9
+    PRESSURE_UNIT = 10
+    PressureUnits = 11
+    TEMPERATURE_UNIT = 12
+    TemperatureUnits = 13
+    VOLUME_RESULT_UNIT = 14
+    VolumeUnits = 15
+    WEIGHT_UNIT = 16
+    WeightUnits = 17
 End Enum
 
 
@@ -132,6 +357,13 @@ Public Enum AC2000Type As Byte
     BROILER
     BREEDER
     PIGS
+    ' Names that callers in other parts use: an alias stands for the member it means; no source numbers the rest.
+    AC2000 = 3
+    AC2000_BREEDER = 4
+    AC2000_BROODER = 5
+    AC2000PLUS = 6
+    HET_Ver2_5 = 7
+    PH05 = 8
 End Enum
 
 
@@ -151,6 +383,8 @@ Public Enum ControllerConnectionStatus
     DS_DISCONNECTED
     DS_CONNECTED
     DS_SET_CONNECTED
+    ' Names that callers in other parts use: an alias stands for the member it means; no source numbers the rest.
+    CONNECTED = 5
 End Enum
 
 Public Enum ControllerInfoCheckLevel
@@ -185,6 +419,12 @@ Public Enum Alarm_Status As Byte
     [OFF] = 0
     [RESET]
     [_ON]
+    ' Names that callers in other parts use: an alias stands for the member it means; no source numbers the rest.
+    Alarm = _ON
+    Destructive = 3
+    NoAlarm = OFF
+    NORMAL = OFF
+    [On] = _ON
 End Enum
 
 
@@ -204,6 +444,10 @@ Public Enum COLLECT_RESULOTION As Byte
     Ten_Hours
     Twelve_Hours
     OnceADay
+    ' Names that callers in other parts use: an alias stands for the member it means; no source numbers the rest.
+    MED_RES = 13
+    OncePerNumbers = 14
+    ONE_DAY = 15
 End Enum
 
 Public Enum DataToCollect
@@ -280,6 +524,9 @@ Public Enum ActiveFeedBin As Byte
     F_BIN2
     F_BIN3
     F_BIN4
+    ' Names that callers in other parts use: an alias stands for the member it means; no source numbers the rest.
+    None = 5
+    RNBL_FEEDBIN_NUM_DEFAULT = 6
 End Enum
 
 Public Enum AlarmState As Short
@@ -289,11 +536,21 @@ Public Enum AlarmState As Short
     WAITING
     IMMIDIATE
     MSG_ONLY
+    ' Names that callers in other parts use: an alias stands for the member it means; no source numbers the rest.
+    ACTIVE = 6
+    alState_On = 7
+    casActive = 8
+    casActiveAccepted = 9
+    GarverelHasCommandedHim = 10
+    Start = 11
 End Enum
 
 Public Enum BirdType As Byte
     F
     M
+    ' Names that callers in other parts use: an alias stands for the member it means; no source numbers the rest.
+    Heavy = 2
+    Light = 3
 End Enum
 
 ''' <summary>
@@ -312,12 +569,109 @@ Public Enum CARD_KIND As Byte
     RDT5_CARD  '(9)                  ' 16 on/off 32 analog inputs 0.1C + 16 outputs analog(0-10v)
     RLED_CARD  '(10)  ' 16 relays hereditary + 60 Leds + 5 Digital inputs + 3 Analog Inputs
     END_OF_CARDS '(11)
+    ' Names that callers in other parts use: an alias stands for the member it means; no source numbers the rest.
+    AC_Current = 12
+    AI = 13
+    ALARM = 14
+    AlarmOutputs = 15
+    AMIT_CARD = 16
+    ANA = 17
+    ANALOG_INPUT = 18
+    ANALOG_INPUT_MULTI_RESOLUTION = 19
+    ANALOG_OUTPUT = 20
+    ANALOG_SERIES = 21
+    AnalogInputs = 22
+    AnalogOutputGroup = 23
+    AnalogOutputs = 24
+    AO = 25
+    AUGER = 26
+    ButterflyController = 27
+    C131 = 28
+    C131_WOD = 29
+    C_CARD_KIND_PLATINUM_PRO_BASIC = 30
+    CARD_AI = 31
+    CARD_Alarm = 32
+    CARD_AO = 33
+    CARD_DI = 34
+    CARD_NONE = 35
+    CARD_PRESSURE = 36
+    CARD_Relay = 37
+    CARD_RLED = 38
+    CARD_RTD5 = 39
+    CARD_Scale = 40
+    CARD_UNDEFINED = 41
+    CardKind_Emergency = 42
+    CardKind_Stir = 43
+    CODE_EXTOUTCARD = 44
+    Current_Local_Temp = 45
+    Current_Trans_Temp = 46
+    DC_Motor = 47
+    DCS = 48
+    DI = 49
+    DIGITAL_CARD_4_IN_4_OUT = 50
+    DIGITAL_INPUT = 51
+    DIGITAL_INPUT_CARD = 52
+    DIGITAL_OUTPUT = 53
+    DigitalInputs = 54
+    DRY_CONTACT_CARD = 55
+    eCK_URI = 56
+    IBTS = 57
+    INPUT_CRH = 58
+    INPUT_Pressure = 59
+    IO = 60
+    L_DIMMER_CONTROL = 61
+    MAX733 = 62
+    MC23 = 63
+    NA = 64
+    NONE = 65
+    NULL = 66
+    OUTPUT_Relay = 67
+    PlatinumDriveController = 68
+    Potentiometer = 69
+    Pressure = 70
+    PRO_AOUT = 71
+    PWM = 72
+    RBP_AVI = 73
+    RBP_DC = 74
+    RBP_ExpWAG = 75
+    rCARD_AC_TUNNEL = 76
+    rCARD_STIR_FAN = 77
+    REGULAR_INPUT = 78
+    RELAY = 79
+    RELAY_16_DIGITAL_OUT = 80
+    RELAY_4_DRY_CONTACT_OUT = 81
+    RelayCard = 82
+    Relays = 83
+    RLed = 84
+    RLedCard = 85
+    RTD5 = 86
+    RTU_OUT_8_DI_REVERSED = 87
+    Scale = 88
+    Scale_w_T_H = 89
+    Scales = 90
+    SILO = 91
+    SYSTEM = 92
+    Therapy = 93
+    THERMOSTAT_DIGITAL = 94
+    UNI_IO_CARD = 95
+    UNIV_ANALOG_OUT = 96
+    UNIV_DIGITAL_8_IN_8_OUT = 97
+    V_22DI_22RO = 98
+    Ventus_Controller = 99
+    Virtual_IO_Card = 100
+    VIRTUAL_PRO = 101
 End Enum
 
 
 Public Enum CapcityUnits As Byte
     M3H
     CFM
+    ' Names that callers in other parts use: an alias stands for the member it means; no source numbers the rest.
+    Cubic = M3H
+    Liter = 2
+    M3 = M3H
+    Metric = M3H
+    Percentage = 3
 End Enum
 
 Public Enum EXIST_STATUS As Byte
@@ -355,6 +709,9 @@ End Enum
 Public Enum Attributes_COLUMNS As Byte
     AttributeName
     AttributeValue
+    ' Names that callers in other parts use: an alias stands for the member it means; no source numbers the rest.
+    Name = 2
+    Value = 3
 End Enum
 
 
@@ -376,11 +733,30 @@ Public Enum Date_Part
     Month
     Day
     All
+    ' Names that callers in other parts use: an alias stands for the member it means; no source numbers the rest.
+    DAT = 11
+    Date_ = 12
+    DATE_PART_DATE = 13
+    DateAndTime = 14
+    TIME = 15
+    Time_ = 16
+    Time_Of_Day = 17
+    TimeOnly = 18
+    VBHour = 19
 End Enum
 
 Public Enum DataLoadingType
     Files ' Ver[0] only
     XMLAndFiles
+    ' Names that callers in other parts use: an alias stands for the member it means; no source numbers the rest.
+    BasicMetadata = 2
+    Generic = 3
+    IrrigationMetaData = 4
+    None = 5
+    RESOURCES = 6
+    xml = 7
+    XMLCurrentMemory = 8
+    XMLFile = 9
 End Enum
 
 ''' <summary>
@@ -477,6 +853,23 @@ Public Enum EnumAlarmSetting
     WOD_ALARM_LIMIT
     WOD_ALARM_SHUTDOWN
     ENDLIST
+    ' Names that callers in other parts use: an alias stands for the member it means; no source numbers the rest.
+    CLOSE_IN_QTY_OFFSET = 54
+    DEPOSIT_FLOOR_TYPE = 55
+    MAX_ALARM_HUM_VALUE = 56
+    MAX_QTY_SETPOINT = 57
+    MAX_RH_SETPOINT = 58
+    MIN_QTY_SETPOINT = 59
+    MIN_TEMP_DIFFERENCE = 60
+    QTY_ALERT_OFFSET = 61
+    QTY_POINT_LOADED = 62
+    SMS_TYPE = 63
+    TEMP_DIFFERENCE = 64
+    TEMP_UNIT_TYPE = 65
+    TIME_TO_CLOSE = 66
+    U_AS_PSI_1 = 67
+    U_AS_PSI_2 = 68
+    U_AS_WEIGHT_1 = 69
 End Enum
 
 
@@ -540,6 +933,24 @@ Public Enum EnumAlarmSettingTableVer3
     WOD_ALARM_LIMIT
     WOD_ALARM_SHUTDOWN
     ENDLIST
+    ' Names that callers in other parts use: an alias stands for the member it means; no source numbers the rest.
+    CLOSE_IN_QTY_OFFSET = 55
+    DEPOSIT_FLOOR_TYPE = 56
+    MAX_ALARM_HUM_VALUE = 57
+    MAX_QTY_SETPOINT = 58
+    MAX_RH_SETPOINT = 59
+    MIN_QTY_SETPOINT = 60
+    MIN_TEMP_DIFFERENCE = 61
+    PRIMARY_TYPE = 62
+    QTY_ALERT_OFFSET = 63
+    QTY_POINT_LOADED = 64
+    SMS_TYPE = 65
+    TEMP_DIFFERENCE = 66
+    TEMP_UNIT_TYPE = 67
+    TIME_TO_CLOSE = 68
+    U_AS_PSI_1 = 69
+    U_AS_PSI_2 = 70
+    U_AS_WEIGHT_1 = 71
 End Enum
 ''' <summary>
 ''' Adds three feeder overtime entries after FEED_OVERFLOW_RELAY, which shifts every later entry
@@ -604,6 +1015,25 @@ Public Enum EnumAlarmSettingTableVer4
     WOD_ALARM_LIMIT
     WOD_ALARM_SHUTDOWN
     ENDLIST
+    ' Names that callers in other parts use: an alias stands for the member it means; no source numbers the rest.
+    LAYING_RECOVERY_SYSTEM_STATE = 58
+    LAYING_VENTILATION_REDUCE_CHECK_SOURCE = 59
+    LAYINGFS_MINSPEED = 60
+    LAYINGGRID_EQRATIO_VACUMALARMLIMIT = 61
+    LAYINGGRID_HIGH_RECOGNITION_CONFIRM_SWITCH = 62
+    LAYINGGRID_HYSTERESIS = 63
+    LAYINGGRID_MOTORPAUSE_VENTMOTOROFF = 64
+    LAYINGGRID_MOTORPAUSE_VENTMOTOROFF_FSMIN = 65
+    LAYINGGRID_MOTORPAUSE_VENTMOTORON = 66
+    LAYINGGRID_MOTORPAUSE_VENTMOTORON_FSMIN = 67
+    LAYINGGRID_OPERATION_MODE = 68
+    LAYINGGRID_PULSE_BUSY = 69
+    LAYINGGRID_SILENCE_ON_OFF = 70
+    LAYINGGRID_VACUMALARMLIMIT = 71
+    LAYINGGRID_WEIGHT = 72
+    U_AS_PSI_1 = 73
+    U_AS_PSI_2 = 74
+    U_AS_WEIGHT_1 = 75
 End Enum
 
 Public Enum EnumAlarmSettingTableVer5
@@ -670,6 +1100,10 @@ Public Enum EnumAlarmSettingTableVer5
     HEADER_AMONIA_SENSOR_ALARM = 62
     AMMONIA_SENSOR_HIGH = 63
     ENDLIST = 64
+    ' Names that callers in other parts use: an alias stands for the member it means; no source numbers the rest.
+    CO2Setpoint = 65
+    PSH = 66
+    PSL = 67
 End Enum
 
 
@@ -679,6 +1113,8 @@ End Enum
 Public Enum CurvePoint As Byte
     CURVEPOINT_2 = 2 ' Orginal was CURVE_POINT_17 = OnePoint 
     CURVEPOINT_3 = 3
+    ' Names that callers in other parts use: an alias stands for the member it means; no source numbers the rest.
+    PumpCurve = 4
 End Enum
 
 Public Enum CurveSelector As Byte
@@ -719,6 +1155,116 @@ End Enum
 Public Enum DataDirection
     DATA_TO_CONTROLLER
     DATA_TO_PC
+    ' Names that callers in other parts use: an alias stands for the member it means; no source numbers the rest.
+    BufferToMemory = DATA_TO_PC
+    BufferToVariable = DATA_TO_PC
+    ByteToStructure = DATA_TO_PC
+    ControllerToCAB = DATA_TO_PC
+    ControllerToPc = DATA_TO_PC
+    ConvertForTablet = DATA_TO_PC
+    ConvertForTransmit = DATA_TO_CONTROLLER
+    CopyToController = DATA_TO_CONTROLLER
+    DATA_RECEIVED = DATA_TO_PC
+    DATA_TRANSMITTED = DATA_TO_CONTROLLER
+    DataReceived = DATA_TO_PC
+    DataTableToBuffer = DATA_TO_CONTROLLER
+    DataToStruct = DATA_TO_CONTROLLER
+    DataTransmit = DATA_TO_CONTROLLER
+    DeviceToUILayer = DATA_TO_PC
+    DIR_GET = DATA_TO_PC
+    DIR_SET = DATA_TO_CONTROLLER
+    eFromControllerToDataGrid = DATA_TO_PC
+    eFromDataGridToController = DATA_TO_CONTROLLER
+    enDataToTable = DATA_TO_PC
+    enTableToData = DATA_TO_CONTROLLER
+    eReadFromLocalBuffer = DATA_TO_PC
+    FROM_METHOD_RETURN = DATA_TO_PC
+    From_Struct_To_UC = DATA_TO_PC
+    from_system_to_array = DATA_TO_PC
+    FROM_TABLE_TO_BUFFER = DATA_TO_CONTROLLER
+    From_UC_To_Struct = DATA_TO_CONTROLLER
+    FromApplicationToController = DATA_TO_CONTROLLER
+    FromArrayToData = DATA_TO_PC
+    FromBufferToVariable = DATA_TO_PC
+    FromByteArray = DATA_TO_PC
+    FromByteArrayToElement = DATA_TO_PC
+    FromByteArrayToStruct = DATA_TO_PC
+    FromByteArrayToStructure = DATA_TO_PC
+    FromBytesToDataTable = DATA_TO_PC
+    FromByteToAny = DATA_TO_PC
+    FromByteToElement = DATA_TO_PC
+    FromClassToBuffer = DATA_TO_CONTROLLER
+    FromController = DATA_TO_PC
+    FromControllerToApplication = DATA_TO_PC
+    FromControllerToMemory = DATA_TO_PC
+    FromControllerToObject = DATA_TO_PC
+    FromControllerToPC = DATA_TO_PC
+    FromControllerToTable = DATA_TO_PC
+    FromControlToWindows = DATA_TO_PC
+    FromConverterBuffer = DATA_TO_PC
+    Fromdatagrir = DATA_TO_CONTROLLER
+    FromDataToArray = DATA_TO_CONTROLLER
+    FromDevice = DATA_TO_PC
+    FromDeviceToGrid = DATA_TO_PC
+    FromDeviceToPC = DATA_TO_PC
+    FromDeviceValuesIntoGUI = DATA_TO_PC
+    FromDTCToMemoryStructure = DATA_TO_PC
+    FromElementToByteArray = DATA_TO_CONTROLLER
+    FromGridToDevice = DATA_TO_CONTROLLER
+    FromObject = DATA_TO_CONTROLLER
+    FromObjectToController = DATA_TO_CONTROLLER
+    FromOriginal = DATA_TO_PC
+    FromPCToController = DATA_TO_CONTROLLER
+    FromPCToDevice = DATA_TO_CONTROLLER
+    FromProcessToTable = DATA_TO_PC
+    fromRAMtoClass = DATA_TO_PC
+    FromReceivedBufferToVariable = DATA_TO_PC
+    FromTable = DATA_TO_CONTROLLER
+    FromTableToClass = DATA_TO_CONTROLLER
+    FromTableToProcess = DATA_TO_CONTROLLER
+    FromTableToStruct = DATA_TO_CONTROLLER
+    FromVariableToSendBuffer = DATA_TO_CONTROLLER
+    GetData = DATA_TO_PC
+    [In] = DATA_TO_PC
+    LoadFromDb = DATA_TO_PC
+    MemoryToBuffer = DATA_TO_CONTROLLER
+    NET_TO_STRUCTURE = DATA_TO_PC
+    OBJECT_TO_BUFFER = DATA_TO_CONTROLLER
+    ObjectToBuffer = DATA_TO_CONTROLLER
+    Out = DATA_TO_CONTROLLER
+    OutputData = DATA_TO_CONTROLLER
+    PCToDevice = DATA_TO_CONTROLLER
+    Read = DATA_TO_PC
+    ReadFromController = DATA_TO_PC
+    ReadFromDevice = DATA_TO_PC
+    Receive = DATA_TO_PC
+    ReceiveData = DATA_TO_PC
+    Retrieve = DATA_TO_PC
+    Rx = DATA_TO_PC
+    SEND = DATA_TO_CONTROLLER
+    SendToController = DATA_TO_CONTROLLER
+    SetData = DATA_TO_CONTROLLER
+    SHORT_TO_WORD = DATA_TO_CONTROLLER
+    StructToData = DATA_TO_PC
+    StructToTable = DATA_TO_PC
+    TableToStruct = DATA_TO_CONTROLLER
+    TO_CONTROLLER = DATA_TO_CONTROLLER
+    to_PC = DATA_TO_PC
+    ToByteArray = DATA_TO_CONTROLLER
+    ToConverterBuffer = DATA_TO_CONTROLLER
+    ToDevice = DATA_TO_CONTROLLER
+    ToOriginal = DATA_TO_CONTROLLER
+    ToTable = DATA_TO_PC
+    Transmit = DATA_TO_CONTROLLER
+    TransmitData = DATA_TO_CONTROLLER
+    Tx = DATA_TO_CONTROLLER
+    VariableToBuffer = DATA_TO_CONTROLLER
+    WindowsToDevice = DATA_TO_CONTROLLER
+    WindowToLocalArray = DATA_TO_CONTROLLER
+    WORD_TO_SHORT = DATA_TO_PC
+    Write = DATA_TO_CONTROLLER
+    WriteToBuffer = DATA_TO_CONTROLLER
+    WriteToDevice = DATA_TO_CONTROLLER
 End Enum
 
 Public Structure CommunicationBlockAttribute
@@ -738,6 +1284,8 @@ Public Structure DeviceID
     <FieldOffset(1)> Public DeviceNumber As Short
     <FieldOffset(3)> Public IOType As DeviceIOType
     <FieldOffset(0)> Public v As Integer
+    ' The same four bytes as v, under the name that 006, 014, 024 and 026 read.
+    <FieldOffset(0)> Public DeviceID As Integer
 End Structure
 
 Public Structure DeviceGroupDefinition

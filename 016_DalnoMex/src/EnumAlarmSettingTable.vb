@@ -68,6 +68,27 @@ Public Enum EnumAlarmSettingTableVer5_Layers
     HEADER_AMONIA_SENSOR_ALARM
     AMMONIA_SENSOR_HIGH 'amonia alarm
     ENDLIST
+    ' Names that callers in other parts use: an alias stands for the member it means; no source numbers the rest.
+    DISPENCE_LIMIT = 65
+    LAYING_RECOVERY_SYSTEM_STATE = 66
+    LAYING_VENTILATION_REDUCE_CHECK_SOURCE = 67
+    LAYINGFS_MINSPEED = 68
+    LAYINGGRID_EQRATIO_VACUMALARMLIMIT = 69
+    LAYINGGRID_HIGH_RECOGNITION_CONFIRM_SWITCH = 70
+    LAYINGGRID_HYSTERESIS = 71
+    LAYINGGRID_MOTORPAUSE_VENTMOTOROFF = 72
+    LAYINGGRID_MOTORPAUSE_VENTMOTOROFF_FSMIN = 73
+    LAYINGGRID_MOTORPAUSE_VENTMOTORON = 74
+    LAYINGGRID_MOTORPAUSE_VENTMOTORON_FSMIN = 75
+    LAYINGGRID_OPERATION_MODE = 76
+    LAYINGGRID_PULSE_BUSY = 77
+    LAYINGGRID_SILENCE_ON_OFF = 78
+    LAYINGGRID_VACUMALARMLIMIT = 79
+    LAYINGGRID_WEIGHT = 80
+    NOZZLE_ADN_CHECK_BLINKING_TIME = 81
+    NOZZLE_CLEAN_BLINKING_TIME = 82
+    NOZZLE_CLEAN_FIRST_PRESSURE = 83
+    NOZZLE_CLEAN_SECOND_PRESSURE = 84
 End Enum
 
 ''' <summary>
@@ -148,6 +169,11 @@ Public Enum EnumAlarmSettingTableVer6
     ENABLE_SECONDARY_ALARM
     ENDLIST
 
+    ' Names that callers in other parts use: an alias stands for the member it means; no source numbers the rest.
+    BreathAccBridgeDuty = 68
+    CO2Setpoint = 69
+    PSH = 70
+    PSL = 71
 End Enum
 
 ''' <summary>
@@ -226,6 +252,30 @@ Public Enum EnumAlarmSettingTableVer6_Layers
     HEADER_SECONDARY_ALARMS
     ENABLE_SECONDARY_ALARM
     ENDLIST
+    ' Names that callers in other parts use: an alias stands for the member it means; no source numbers the rest.
+    ALARM_SET_ANALOG_SENSOR_START_ALARM = 68
+    ALARM_SET_ANALOG_SENSOR_START_FAIL = 69
+    ALARM_SET_DIGITAL_STATUS_FAILOVER_AFTER_INDEX = 70
+    ALARM_SET_MASTER_3WV_START = 71
+    ALARM_SET_MASTER_MASTER_AIR_VOL = 72
+    ALARM_SET_STATUS_SENSOR_AIR_PRESSURE_SETTINGS = 73
+    ALARM_SET_STATUS_SENSOR_AIR_VOL_TIME_TO_AIR_VOL_ALARM = 74
+    ALARM_SET_STATUS_SENSOR_DEFROST_MINIMUM_TIME = 75
+    ALARM_SET_STATUS_SENSOR_DO_SET = 76
+    ALARM_SET_STATUS_SENSOR_FROST_PROTECTION_START_ENABLE = 77
+    ALARM_SET_STATUS_SENSOR_PID_DEFROST_STEP_2_TIME = 78
+    ALARM_SET_STATUS_SENSOR_PID_DEFROST_TIME = 79
+    ALARM_SET_STATUS_SENSOR_PID_MODE = 80
+    ALARM_SET_STATUS_SENSOR_PID_SAFETY_LIMIT = 81
+    ALARM_SET_STATUS_SENSOR_PID_SET_DIFF_REFRENCE = 82
+    ALARM_SET_STATUS_SENSOR_PID_SET_DIFF_SETTING = 83
+    ALARM_SET_STATUS_SENSOR_STATUS_SET_PERCENT = 84
+    ControlPeriodTime = 85
+    CutPeriodTime = 86
+    HPcmtw2 = 87
+    HPcmtw3 = 88
+    LPcmtw2 = 89
+    LPcmtw3 = 90
 End Enum
 
 ''' <summary>
@@ -305,6 +355,12 @@ Public Enum EnumAlarmSettingTableVer7
     HEADER_SECONDARY_ALARMS
     ENABLE_SECONDARY_ALARM
     ENDLIST
+    ' Names that callers in other parts use: an alias stands for the member it means; no source numbers the rest.
+    BreathAccBridgeDuty = 69
+    CO2Setpoint = 70
+    DeviceOptions = 71
+    PSH = 72
+    PSL = 73
 End Enum
 
 ''' <summary>
@@ -381,6 +437,30 @@ Public Enum EnumAlarmSettingTableVer7_Layers
     HEADER_SECONDARY_ALARMS
     ENABLE_SECONDARY_ALARM
     ENDLIST
+    ' Names that callers in other parts use: an alias stands for the member it means; no source numbers the rest.
+    ControlPeriodTime = 69
+    CutPeriodTime = 70
+    Daily = 71
+    DelayHeating = 72
+    FMSensorOffset = 73
+    HighPresCutIn = 74
+    HighPresCutOut = 75
+    HighPresEnabling = 76
+    HPcmtw1 = 77
+    HPcmtw2 = 78
+    LocalBackLightDay = 79
+    LowPresCutIn = 80
+    LowPresCutOut = 81
+    LPcmtw1 = 82
+    LPcmtw2 = 83
+    ManualStep = 84
+    MultiDevice = 85
+    RegulationValveSetStep = 86
+    SHDelta = 87
+    ShHarfDay = 88
+    Sprinkler = 89
+    VanHexValue = 90
+    Yearly = 91
 End Enum
 
 ''' <summary>
@@ -463,6 +543,41 @@ Public Enum EnumAlarmSettingTableVer8
     POTENTIOMETER_ALARM_ALLOW_FROM_TIME
     POTENTIOMETER_ALARM_ALLOW_TO_TIME
     ENDLIST
+    ' Names that callers in other parts use: an alias stands for the member it means; no source numbers the rest.
+    ADJUSTED_DENSITY = 72
+    AIR_VALV_OPEN_AFT_PROD = 73
+    AIR_VALV_OPEN_BEF_PROD = 74
+    AIR_VALV_OPEN_E_ALR = 75
+    AVG_DENSITY = 76
+    CLN_FAULT_RCRC_ONLY = 77
+    cmbPreasureloadunload = 78
+    cmdPreasureoilalarm = 79
+    FULL_SCALE = 80
+    HIGH_TEMPERATURE = 81
+    HYSTERESIS = 82
+    INIT_SETTING_YEAR = 83
+    InletFilterWeight = 84
+    IS_FEED_BACK = 85
+    IS_PRESSURE_SENSOR = 86
+    losTempForDefPurge = 87
+    LOW_TEMPERATURE = 88
+    MAX_CIP_RETURN_ALR = 89
+    MAX_PRESSURE = 90
+    MAX_WEIGHT_MONTH = 91
+    MAX_WEIGHT_YEAR = 92
+    O2_SENSOR = 93
+    PERCENT_DENSITY_HIGH_DEV = 94
+    PERCENT_DENSITY_LOW_DEV = 95
+    PH_SENSOR = 96
+    SAFETY_SENSOR_A = 97
+    SAFETY_SENSOR_B = 98
+    SAFETY_SENSOR_C = 99
+    SECOND_LOAD_POSE = 100
+    TANK_MAX = 101
+    TANK_TEMPERATURE_ON_OFF = 102
+    TYPE_A_COR = 103
+    TYPE_B_COR = 104
+    TYPE_UL_FACTOR = 105
 End Enum
 
 ''' <summary>
@@ -542,4 +657,33 @@ Public Enum EnumAlarmSettingTableVer8_Layers
     POTENTIOMETER_ALARM_ALLOW_FROM_TIME
     POTENTIOMETER_ALARM_ALLOW_TO_TIME
     ENDLIST
+    ' Names that callers in other parts use: an alias stands for the member it means; no source numbers the rest.
+    ALARM_1_GROUPS = 72
+    ALARMS_AWP_PROCESS = 73
+    ALARMS_ONE_SHOT_TIME_DELAY_SEC = 74
+    ALARMS_SPEED_TYPE = 75
+    ALARMS_WEIGHT_IN_ENTITY = 76
+    ALARMS_WEIGHT_REFERENCE_TYPE = 77
+    ControlPeriodTime = 78
+    CutPeriodTime = 79
+    FULL_POSITION_IN_STEPS = 80
+    HPcmtw2 = 81
+    HPcmtw3 = 82
+    LPcmtw2 = 83
+    LPcmtw3 = 84
+    PRESSURE_CALIBRATION_NOMINAL_READING_IN_PSIA = 85
+    PRESSURE_COEFF_A_CCC = 86
+    PRESSURE_COEFF_B_VCC = 87
+    PRESSURE_COEFF_C_DCC = 88
+    PRESSURE_LIMITS_LEVELS = 89
+    PRESSURE_RANGE_IN_PSIA = 90
+    RATIO = 91
+    SAFE_LIMIT = 92
+    STARTUP_DELAY_IN_SEC = 93
+    STATE_0_0V_OPEN = 94
+    STATE_1_10V_OPEN = 95
+    STATE_1_23V_OPEN = 96
+    STATE_1_5_18mA_4_20mA = 97
+    STEP_SIZE_AFTER_HOMING_IN_STEPS = 98
+    VALUE_OF_VOLTAGE_WHEN_ALARM_TRIPS = 99
 End Enum

@@ -7,6 +7,14 @@ Public Enum Analog_Outputs
     VAR_FAN = 2
     VAR_HEATER = 3
     INLET = 4
+    ' Names that callers in other parts use: an alias stands for the member it means; no source numbers the rest.
+    AI_Inlet = 5
+    Fan_Driven_Multi_Step_Temp_Diff = 6
+    Heat_Temp_Inputs_Driven_Multi_Step = 7
+    set_Inlet = 8
+    VAR_FAN_BY_SPEED = 9
+    VAR_HEAT = 10
+    Ventilation = 11
 End Enum
 
 ''' <summary>
@@ -20,11 +28,26 @@ Public Enum CurveSelectorBre As Byte
     EditFemaleViewOnlyMale = 2
     EditFemaleEditMale = 3
     Auto = 4
+    ' Names that callers in other parts use: an alias stands for the member it means; no source numbers the rest.
+    CURVE = 5
+    CURVE_BY_TYPE = 6
+    Custom = 7
+    DiagramCommon = 8
+    DiagramFemale = 9
+    DiagramMale = 10
+    Female = 11
+    MANUAL = 12
+    NONE = 13
+    RegimeGraph = 14
 End Enum
 
 Public Enum BroAsBre As Byte
     AsBro = 0
     AsBre = 1
+    ' Names that callers in other parts use: an alias stands for the member it means; no source numbers the rest.
+    AS_BRO = 2
+    Bro = 3
+    PlatinumBroAsBroNewVer33 = 4
 End Enum
 
 ''' <summary>
@@ -44,6 +67,14 @@ Public Enum DevicesGroups As Byte
     COOL
     TIMER
     VAR_SPEED_FAN
+    ' Names that callers in other parts use: an alias stands for the member it means; no source numbers the rest.
+    Atmospheric_Light = 12
+    Cooling_Controls = 13
+    DEV_GROUP_SILO = 14
+    Exhausters_2_speeds = 15
+    Exhausters_ON_OFF = 16
+    Heat_Controls = 17
+    Screen_Curtains_Open_Close = 18
 End Enum
 
 
@@ -176,6 +207,42 @@ Public Enum EnumAlarmSettingTableVer10
     ''' </summary>
     ENDLIST
 
+    ' Names that callers in other parts use: an alias stands for the member it means; no source numbers the rest.
+    AirfilterPressDiff = 75
+    AlarmRelay3State = 76
+    BatteryExistenceHeater = 77
+    BatteryExistenceLighter = 78
+    cmbPreasureloadunload = 79
+    cmdPreasureoilalarm = 80
+    CommunicationPortUsage = 81
+    DI6role = 82
+    DI7role = 83
+    EndGreenFeedDay = 84
+    EndMinimalVentilationDay = 85
+    GasType = 86
+    IncorrectLidOpenPressure = 87
+    IncubationAlarmFlag = 88
+    InletFilterWeight = 89
+    losTempForDefPurge = 90
+    NominalMv = 91
+    NominalTv = 92
+    StartGreenFeedDay = 93
+    StartHeatDay = 94
+    StartMinimalVentilationDay = 95
+    T2HighAlarm1Enable = 96
+    T2HighAlarm2Enable = 97
+    T2LowAlarm1Enable = 98
+    T2LowAlarm2Enable = 99
+    T3HighAlarm1Enable = 100
+    T3HighAlarm2Enable = 101
+    T3LowAlarm1Enable = 102
+    T3LowAlarm2Enable = 103
+    T4HighAlarm1Enable = 104
+    T4HighAlarm2Enable = 105
+    T4LowAlarm1Enable = 106
+    T4LowAlarm2Enable = 107
+    ThermoCurve = 108
+    WindScrubberPressDiff = 109
 End Enum
 ''' <summary>
 ''' Spells out explicitly the same numbers that EnumAlarmSettingTableVer10 gets implicitly. A
@@ -258,4 +325,34 @@ Public Enum EnumAlarmSettingTableVer10_Layers
     LOW_LIGHT_ALARM = 73
     ENDLIST = 74
 
+    ' Names that callers in other parts use: an alias stands for the member it means; no source numbers the rest.
+    A1 = 75
+    A2 = 76
+    CONE_CORRECTION_FACTOR = 77
+    CONE_DETECTOR = 78
+    CONE_JAM = 79
+    ENABLE_DISABLE_POSTPONE_CONVERT_BUCKET_ELEVATOR_TO_LOW_SPEED = 80
+    EXIT_STATION_1_HZ = 81
+    EXIT_STATION_2_HZ = 82
+    FEED_BACK_MODE = 83
+    HEIGHT_FROM_CELLAR = 84
+    HIGH_ALARM = 85
+    HPS_FUNC = 86
+    KG_CONE = 87
+    LOAD_CELL_COMMUNICATION_ALARM_DELAY = 88
+    LOAD_CELL_CONNECTION_FAILURE_DELAY = 89
+    LOW_ALARM = 90
+    LPS_FUNC = 91
+    MODE = 92
+    PSI_2000 = 93
+    PSI_2001 = 94
+    SMART_CONVEYOR_BELT = 95
+    TIME_2005 = 96
+    TIME_2403 = 97
+    TRANSFER_SPEED = 98
+    TRANSFER_SPEED_BIS = 99
+    VERIFY_TOP_HOPPER = 100
+    WEIGHT_700 = 101
+    WEIGHT_800 = 102
+    WEIGHT_FILTER = 103
 End Enum

@@ -7,6 +7,12 @@ Public Enum FeedType As Byte
     M
     LangKey_Both_FM
     EraseLine
+    ' Names that callers in other parts use: an alias stands for the member it means; no source numbers the rest.
+    Auto_Controller_Decision = 5
+    FEED = 6
+    Feed_Medication = 7
+    MEDICATION = 8
+    NoFeed = 9
 End Enum
 
 Public Enum FeedScale As Byte

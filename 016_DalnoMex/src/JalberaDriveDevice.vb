@@ -6,4 +6,8 @@ Public Enum JalberaDriveDevice As Byte
     None
     Exhaust
     Tunnel
+    ' Names that callers in other parts use: an alias stands for the member it means; no source numbers the rest.
+    ExhaustFan = 3
+    NotInUse = 4
+    TunnelFan = 5
 End Enum

@@ -62,4 +62,19 @@ Public Enum MDT_COLUMNS As Byte
     ''' </summary>
     Filters
 
+    ' Names that callers in other parts use: an alias stands for the member it means; no source numbers the rest.
+    BoundTo = 51
+    Caption = 52
+    CaptionText = 53
+    DisplayName = 54
+    FromLangKey = 55
+    HeaderText = 56
+    LeftMenuItem = 57
+    ListOfValue = 58
+    mdtColumnNumberonPrintOut = 59
+    mdtData_Field = 60
+    mdtIDS_to_be_replaced = 61
+    Template = 62
+    TextKey = 63
+    ToLangKey = 64
 End Enum

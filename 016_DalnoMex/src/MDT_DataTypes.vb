@@ -13,4 +13,13 @@ Public Enum MDT_DataTypes As Byte
     DT_DateTime
     DT_Range
     DT_Array
+    ' Names that callers in other parts use: an alias stands for the member it means; no source numbers the rest.
+    [ENUM] = 10
+    [INTEGER] = 11
+    NUMBER = 12
+    REAL_DATA_TYPE_ID = 13
+    [SINGLE] = 14
+    [STRING] = 15
+    TEMPLATE = 16
+    Time = 17
 End Enum

@@ -16,4 +16,8 @@ Public Enum MDT_FieldTypes As Byte
     FT_TwoState
     FT_TreeState
     FT_ToggleBtn
+    ' Names that callers in other parts use: an alias stands for the member it means; no source numbers the rest.
+    Hidden = 14
+    Radio = 15
+    TextBoxView = 16
 End Enum

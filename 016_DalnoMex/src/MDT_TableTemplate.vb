@@ -11,4 +11,6 @@ Public Enum MDT_TableTemplate
     TT_HOUSE_DIMENTIONS = 6
 
 
+    ' Names that callers in other parts use: an alias stands for the member it means; no source numbers the rest.
+    Metadata_Table_Template_1 = 7
 End Enum

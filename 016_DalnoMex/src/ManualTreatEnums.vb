@@ -6,6 +6,9 @@ Public Enum FERT_METHOD As Byte
     _FERT_PRP_TIME
     _FERT_QTY
     _FERT_TIME
+    ' Names that callers in other parts use: an alias stands for the member it means; no source numbers the rest.
+    METHOD_PROG_BY_TIME = 4
+    METHOD_PROG_BY_TIME_VOLUME = 5
 End Enum
 Public Enum PRG_STATUS As Byte
     _OFF

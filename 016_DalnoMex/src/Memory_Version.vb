@@ -3,6 +3,7 @@
 ''' </summary>
 Public Enum Memory_Version As Integer
 
+    VER0 = 0
     VER1 = 1
     VER2 = 2
     VER3 = 3
@@ -28,4 +29,9 @@ Public Enum Memory_Version As Integer
     VER23 = 23
     VER24 = 24
 
+    ' Names that callers in other parts use: an alias stands for the member it means; no source numbers the rest.
+    V16_Version = VER16
+    V17_Version = VER17
+    V1_Version = VER1
+    V4_Version = VER4
 End Enum

@@ -44,6 +44,8 @@ Partial Public Class Utilities
         Internet = 3
         Demo = 4
         OffLine = 5
+        ' The name that callers in other parts use for the network transport.
+        LAN = Internet
     End Enum
 #End Region
 

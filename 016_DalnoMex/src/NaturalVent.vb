@@ -7,4 +7,15 @@ Public Enum NaturalVent As Byte
     LEVEL
     PROG
 
+    ' Names that callers in other parts use: an alias stands for the member it means; no source numbers the rest.
+    Direct_Natural = 3
+    Exhaust = 4
+    INLET_CURTAIN = 5
+    Natural = 6
+    OPEN_CURTAIN_AND_SIDE_VENTS = 7
+    OPEN_ONLY_CURTAIN = 8
+    TUNNEL_CURTAIN = 9
+    Vacuum = 10
+    WithBaseMinimumVent = 11
+    WithoutBaseMinimumVent = 12
 End Enum

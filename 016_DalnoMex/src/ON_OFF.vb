@@ -5,4 +5,7 @@ Public Enum ON_OFF As Byte
     _Off
     _On
 
+    ' Names that callers in other parts use: an alias stands for the member it means; no source numbers the rest.
+    OFF = _Off
+    [ON] = _On
 End Enum

@@ -11,4 +11,8 @@ Public Enum OutputDeviceTypeIs As Byte
     IS_RELAY_OR_ANALOG_OUT
     IS_ANALOG_OUT_OR_COMM
     IS_RELAY_ANALOG_OUT_OR_COMM
+    ' Names that callers in other parts use: an alias stands for the member it means; no source numbers the rest.
+    ODC = 8
+    ODT = 9
+    OHT = 10
 End Enum

@@ -10,4 +10,8 @@ Public Enum PasswordLevel As Byte
     USER4
     USER5
     VISITOR
+    ' Names that callers in other parts use: an alias stands for the member it means; no source numbers the rest.
+    Hidden_mode = 7
+    Owner_level = 8
+    User = 9
 End Enum

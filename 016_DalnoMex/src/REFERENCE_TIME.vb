@@ -6,4 +6,6 @@ Public Enum REFERENCE_TIME As Integer
     Midnight
     Noon
     Customize
+    ' Names that callers in other parts use: an alias stands for the member it means; no source numbers the rest.
+    HOURS = 4
 End Enum

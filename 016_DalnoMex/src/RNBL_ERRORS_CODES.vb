@@ -51,4 +51,14 @@ Public Enum RNBL_ERRORS_CODES As Integer
     ErrInletDefineConditionNotMet
     ErrTunnelInletDefineConditionNotMet
     ErrCurtainsDefineConditionNotMet
+    ' Names that callers in other parts use: an alias stands for the member it means; no source numbers the rest.
+    CONTROLLER_NOT_FOUND = 46
+    GetData_TableFromCacheFailed = 47
+    NO_ERROR = 48
+    NoError = 49
+    NONE = 50
+    SiteFindFailure = 51
+    TransmitTableFailed = 52
+    UNKNOWN_ERROR_CODE = 53
+    UpdateFastMainScreen = 54
 End Enum

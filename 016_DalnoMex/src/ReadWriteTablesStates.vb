@@ -89,4 +89,24 @@ Public Enum ReadWriteTablesStates As Integer
     ''' </summary>
     ABORT_BY_USER
     HANGUP_BY_USER
+    ' Names that callers in other parts use: an alias stands for the member it means; no source numbers the rest.
+    Check_If_Object_Is_Table = 67
+    Check_Need_Sync = 68
+    Convert_Buffer_To_DataTable = 69
+    Create_New_Object = 70
+    DoneSuccessfuly = 71
+    Failure_to_read_table_from_controller = 72
+    Failure_To_Start_Reading_Buffer = 73
+    Get_Table_Command_Size = 74
+    illegal_command = 75
+    INVALID_TABLE_NAME = 76
+    Nodata = 77
+    Read_Last_Table_After_SYNC = 78
+    Read_Related_Tables = 79
+    Read_Related_Tables_Main_Cont = 80
+    Read_Table = 81
+    ReadRefreshMenu = 82
+    Stop_Reading = 83
+    TransmitFailWrongInputData = 84
+    TransmitSuccess = 85
 End Enum

@@ -15,4 +15,17 @@ Public Enum RelayGruop As Integer
     Tunnel_And_Exh_Funs_VirtualCard
     FeedLine
     Nest ' for reset total count on panel 12
+    ' Names that callers in other parts use: an alias stands for the member it means; no source numbers the rest.
+    CONTROLLER_HUMIDITY_MENUS = 13
+    FEEDER_MOTOR = 14
+    NIGHT_LIGHT = 15
+    PLUKER_DISABLE = 16
+    POWER_RELAY = 17
+    STIR_FAN = 18
+    VARIABLE_SPEED_Fan = 19
+    VARIABLE_SPEED_Motor = 20
+    VARIABLE_SPEED_StirFan = 21
+    WATER_ON_DEAMND = 22
+    zMotor = 23
+    zVariableSpeed = 24
 End Enum

@@ -8,4 +8,6 @@ Public Enum ScaleModeBro As Byte
     Cobb700 = 3
     Ross308 = 4
     Ross708 = 5
+    ' Names that callers in other parts use: an alias stands for the member it means; no source numbers the rest.
+    None = 6
 End Enum

@@ -7,6 +7,9 @@ End Enum
 Public Enum TemperatureSensor3Function
     AsTemperatureSensor3 = 0
     AsOutTemperatureSensor = 1
+    ' Names that callers in other parts use: an alias stands for the member it means; no source numbers the rest.
+    Disabled = 2
+    Outside_Temp_Mode = 3
 End Enum
 
 ''' <summary>

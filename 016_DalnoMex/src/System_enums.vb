@@ -13,11 +13,27 @@ Public Enum InputDeviceTypeIs As Byte
   IS_DIGITAL_IN
   IS_ANALOG_IN
   IS_SCALE
+  ' Names that callers in other parts use: an alias stands for the member it means; no source numbers the rest.
+  GCA = 4
+  GCH = 5
+  ILC = 6
+  ILT = 7
+  MAM = 8
+  PIT = 9
 End Enum
 
 Public Enum LengthUnits As Byte
     METERIC
     NON_METRIC
+    ' Names that callers in other parts use: an alias stands for the member it means; no source numbers the rest.
+    Centimeter = METERIC
+    cm = METERIC
+    Inches = NON_METRIC
+    M = METERIC
+    meters = METERIC
+    Metric = METERIC
+    Milimeter = METERIC
+    NoneMetric = NON_METRIC
 End Enum
 
 
@@ -28,6 +44,8 @@ Public Enum LevelControl As Short
   CM_SoftMin
   CM_ByWeight
   CM_NONE
+  ' Names that callers in other parts use: an alias stands for the member it means; no source numbers the rest.
+  Level5 = 6
 End Enum
 
 Public Enum FAN_PRESSURE As Byte

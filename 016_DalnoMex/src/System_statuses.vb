@@ -14,6 +14,18 @@ Public Enum InitControllerProcessStates As Integer
     LOAD_CONTROLLER_SUCCEDD
     LOAD_CONTROLLER_FAILED
     DONE
+    ' Names that callers in other parts use: an alias stands for the member it means; no source numbers the rest.
+    Controller_Info_Fail_Cause_No_Version_read = 12
+    Controller_Info_Succeded = 13
+    Controller_Load_Notify_Gateway_Controller_Is_Ready = 14
+    Controller_Version_Read = 15
+    FAILED_TO_LOAD_CONTROLLER = 16
+    Get_Controller_Version_Fail = 17
+    GET_SIGNATURE = 18
+    INIT_CONTROLLER = 19
+    INIT_OBJECTS = 20
+    LOADED_CONTROLLER_SUCCEDED = 21
+    VERIFY_CONTROLLER_PASSWORD = 22
 End Enum
 
 Public Enum LoadControllerConfigurationStates As Integer
@@ -23,6 +35,14 @@ Public Enum LoadControllerConfigurationStates As Integer
     LOAD_DEVICE_MAP
     LOAD_INSTALL
     DONE
+    ' Names that callers in other parts use: an alias stands for the member it means; no source numbers the rest.
+    DONE_SUCCESSFULLY = 6
+    eStartLoading = 7
+    LOAD_CONTROLLER_NEW_INSTALL_DATA = 8
+    LOAD_DEVICES_GROUP_DEFINITION = 9
+    LOAD_DEVICES_MAP = 10
+    LOAD_SYSTEM_CONFIG = 11
+    NONE = 12
 End Enum
 
 ''' <summary>
@@ -60,4 +80,24 @@ Public Enum FastMainScreenTableReadProcessStates As Integer
     UNKNOWN_ERROR
 
     SWITCH_CHANGE
+    ' Names that callers in other parts use: an alias stands for the member it means; no source numbers the rest.
+    ACK_ALARM = 22
+    ActiveAlarmsTable_Start = 23
+    ALARM_MESSAGE = 24
+    ALARM_SENT_TO_CONTROLLER = 25
+    CHECK_IN_SYNC_ACTIONS = 26
+    DONE_SUCCESSFULLY = 27
+    eIdle = IDLE
+    ERROR_DONE = 28
+    MainTableReadIdle = IDLE
+    PREPARE_TO_READ_ALARM = 29
+    PREPARE_TO_READ_FAST_MAIN_SCREEN_TABLE = 30
+    READ_ALARM_OK = 31
+    READ_FAST_MAIN_SCREEN_TABLE_DONE = 32
+    READ_MAIN_SCREEN_TABLE_DONE = 33
+    READ_MAIN_SCREEN_TABLE_ERROR = 34
+    READ_SWITCH_CHANGE = 35
+    WAIT_FOR_ALARM = 36
+    WAIT_FOR_FAST_MAIN_SCREEN_TABLE = 37
+    WAIT_FOR_SAVE_SETTING_TO_FINISH = 38
 End Enum

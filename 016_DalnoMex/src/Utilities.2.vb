@@ -114,6 +114,21 @@ Partial Public Class Utilities
     Public Shared LANG_KEY_RLED_ADDRESS As New List(Of String)({"Rled_LightDimmer_1", "Rled_LightDimmer_2", "Rled_LightDimmer_3", "Rled_LightDimmer_4", "Rled_LightDimmer_5", "Rled_LightDimmer_6", "Rled_LightDimmer_7", "Rled_LightDimmer_8", "Rled_LightDimmer_9", "Rled_LightDimmer_10"})
 
     Public Shared LANG_KEY_FEED_NO_FEED As New List(Of String)({"PP_NoFeed", "PP_Feed"})
+    ' Feed scale mode: 0 automatic, 1 manual.
+    Public Shared LANG_KEY_MODE As New List(Of String)({"LangKey_Auto", "LangKey_Manual"})
+
+    ' Last index of the search image settings, one per TransportDevices value (None to OffLine).
+    Public Const image_setting_size As Byte = TransportDevices.OffLine
+
+    Public Enum enumYesNo
+        No = 0
+        Yes = 1
+    End Enum
+
+    ' Keys of the fixed texts that GetConstStringByEnumAndLang looks up.
+    Public Enum CONST_STRING_ENUM_TYPES
+        TEXT_DEFAULT_FILTER_NAME
+    End Enum
 
     Private Shared m_loggedManagedThreadIDs As New List(Of Integer)
 

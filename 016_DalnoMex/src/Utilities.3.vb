@@ -240,7 +240,7 @@ Partial Public Class Utilities
     ''' <summary>
     ''' Only the low byte is used, so 773 gives "Alarm_List_5" and the high part is dropped.
     ''' </summary>
-    Public Shared Function GetElementAlarmMessage(ByVal AlarmCode As Integer, AlarmLanguage As DalnoMex_Consts.Lang)
+    Public Shared Function GetElementAlarmMessage(ByVal AlarmCode As Integer, AlarmLanguage As Lang)
         Dim AlarmStr As String
 
         AlarmStr = $"Alarm_List_{Trim(Str(AlarmCode And &HFF))}"
@@ -253,7 +253,7 @@ Partial Public Class Utilities
     ''' held in Data (Short, UInt16, Integer, UInt32, Single or Byte) selects the width, so callers
     ''' must preset Data to a value of the wanted type. Errors are logged, not rethrown.
     ''' </summary>
-    Public Shared Sub ElementConverter(ByRef Buff() As Byte, ByRef Data As Object, ByVal ConvertDirection As DalnoMex_Consts.DataDirection, ByRef Index As Integer, ByVal IsBigEndian As Boolean)
+    Public Shared Sub ElementConverter(ByRef Buff() As Byte, ByRef Data As Object, ByVal ConvertDirection As DataDirection, ByRef Index As Integer, ByVal IsBigEndian As Boolean)
         Try
             Dim dataArray As Byte()
 
@@ -368,7 +368,7 @@ Partial Public Class Utilities
     ''' <summary>
     ''' Index is passed ByVal here, so the caller's position is never advanced.
     ''' </summary>
-    Public Shared Sub ElementConverter(ByRef Buff() As Byte, ByRef Data_Type As Object, ByVal ConvertDirection As DalnoMex_Consts.DataDirection, ByVal Index As Integer)
+    Public Shared Sub ElementConverter(ByRef Buff() As Byte, ByRef Data_Type As Object, ByVal ConvertDirection As DataDirection, ByVal Index As Integer)
 
         Dim temp As Integer
         Dim TempArr() As Byte
@@ -415,7 +415,7 @@ Partial Public Class Utilities
     ''' <summary>
     ''' Little-endian only. Enum values are handed to ElementConverterE.
     ''' </summary>
-    Public Shared Sub ElementConverterA(ByRef Buff() As Byte, ByRef Data_Type As Object, ByVal ConvertDirection As DalnoMex_Consts.DataDirection, ByRef Index As Integer)
+    Public Shared Sub ElementConverterA(ByRef Buff() As Byte, ByRef Data_Type As Object, ByVal ConvertDirection As DataDirection, ByRef Index As Integer)
         Dim TempArr() As Byte
         Dim DataSize As Integer
         Try
@@ -500,7 +500,7 @@ Partial Public Class Utilities
     ''' value, not the enum. Nothing is caught here, so errors reach the caller, and
     ''' ElementConverterA catches them.
     ''' </summary>
-    Public Shared Sub ElementConverterE(ByRef Buff() As Byte, ByRef Data_Type As Object, ByVal ConvertDirection As DalnoMex_Consts.DataDirection, ByRef Index As Integer)
+    Public Shared Sub ElementConverterE(ByRef Buff() As Byte, ByRef Data_Type As Object, ByVal ConvertDirection As DataDirection, ByRef Index As Integer)
         Dim temp As Integer
         Dim TempArr() As Byte
         Dim DataSize As Integer

@@ -636,4 +636,109 @@ err_:
     End Function
 
 
+#Region "Seconds and clock text"
+    ''' <summary>
+    ''' Returns the old value and increments the caller's row counter, as increase does for Short.
+    ''' </summary>
+    Public Shared Function GetIncrementValue(ByRef value As Integer) As Integer
+        GetIncrementValue = value
+        value += 1
+    End Function
+
+    ''' <summary>
+    ''' Seconds to clock text with two-digit fields; hours are not wrapped at 24. With ShowSeconds
+    ''' 3725 gives "01:02:05", without it "01:02". With HoursPart False the minutes are not
+    ''' wrapped either, so 3725 gives "62:05".
+    ''' </summary>
+    Private Shared Function SecondsToClockText(ByVal Seconds As Object, ByVal HoursPart As Boolean, ByVal ShowSeconds As Boolean) As String
+        Dim total As Long = CLng(Val(Seconds))
+        If Not HoursPart Then
+            Return String.Format("{0:00}:{1:00}", total \ 60, total Mod 60)
+        End If
+        If ShowSeconds Then
+            Return String.Format("{0:00}:{1:00}:{2:00}", total \ 3600, (total \ 60) Mod 60, total Mod 60)
+        End If
+        Return String.Format("{0:00}:{1:00}", total \ 3600, (total \ 60) Mod 60)
+    End Function
+
+    ''' <summary>
+    ''' Clock text back to seconds. The fields are read from the right: the last is the smallest
+    ''' unit given by LastFieldSeconds, so "01:02" with 60 gives 3720 and with 1 gives 62.
+    ''' </summary>
+    Private Shared Function ClockTextToSeconds(ByVal Time As Object, ByVal LastFieldSeconds As Integer) As Integer
+        Dim parts() As String = CStr(Time).Trim.Split(":"c)
+        Dim result As Integer = 0
+        Dim unit As Integer = LastFieldSeconds
+        For i As Integer = parts.Length - 1 To 0 Step -1
+            result += CInt(Val(parts(i))) * unit
+            unit *= 60
+        Next
+        Return result
+    End Function
+
+    Public Shared Function FromSecondsToHHMM(ByVal Seconds As Object) As Object
+        Return SecondsToClockText(Seconds, True, False)
+    End Function
+
+    Public Shared Function FromSecondsToHHMMSS(ByVal Seconds As Object) As String
+        Return SecondsToClockText(Seconds, True, True)
+    End Function
+
+    Public Shared Function FromSecondsToHH99MM59(ByVal Seconds As Object) As String
+        Return SecondsToClockText(Seconds, True, False)
+    End Function
+
+    Public Shared Function FromSecondsToHH99MM59SS(ByVal Seconds As Object) As String
+        Return SecondsToClockText(Seconds, True, True)
+    End Function
+
+    Public Shared Function FromSecondsToMMSS(ByVal Seconds As Object) As String
+        Return SecondsToClockText(Seconds, False, True)
+    End Function
+
+    Public Shared Function FromSecondsToMM99SS59(ByVal Seconds As Object) As String
+        Return SecondsToClockText(Seconds, False, True)
+    End Function
+
+    ''' <summary>
+    ''' Seconds to "HH:mm:ss", e.g. 45045 gives "12:30:45".
+    ''' </summary>
+    Public Shared Function FromNumToTimesecNew(ByVal Seconds As Object) As String
+        Return SecondsToClockText(Seconds, True, True)
+    End Function
+
+    Public Shared Function FromTimeHHMMToNum(ByVal Time As Object) As Integer
+        Return ClockTextToSeconds(Time, 60)
+    End Function
+
+    Public Shared Function FromHH99MM59ToSeconds(ByVal Time As Object) As Integer
+        Return ClockTextToSeconds(Time, 60)
+    End Function
+
+    Public Shared Function FromTimeMMSSToNum(ByVal Time As Object) As Integer
+        Return ClockTextToSeconds(Time, 1)
+    End Function
+
+    ''' <summary>
+    ''' "HH:mm:ss" to seconds, e.g. "12:30:45" gives 45045.
+    ''' </summary>
+    Public Shared Function FromTimeHHMMSS_ToNumNew(ByVal Time As Object) As Integer
+        Return ClockTextToSeconds(Time, 1)
+    End Function
+
+    ''' <summary>
+    ''' A packed date number (the FromIntToDate layout) as a Date, for history value converters.
+    ''' </summary>
+    Public Shared Function FromNumToDate(ByVal Num As Object) As Object
+        Return FromIntToDate(CShort(Num))
+    End Function
+
+    ''' <summary>
+    ''' Converter that leaves the value as it is.
+    ''' </summary>
+    Public Shared Function Same_Val_Delegate_Conversion(ByVal Value As Object) As Object
+        Return Value
+    End Function
+#End Region
+
 End Class

@@ -112,6 +112,7 @@ Partial Public Class Utilities
 
       Try
          search_string &= controller_info.ControllerType.ToString & "_"
+         search_string += controller_info.ControllerID & "_"
          search_string += controller_info.ControllerVersionMajor & "_"
          search_string += controller_info.ControllerVersionMinor & "_"
          search_string &= controller_info.ControllerVersionRevision.ToString
@@ -520,6 +521,30 @@ Partial Public Class Utilities
          Return rain * 2.54
       End If
       Return rain
+   End Function
+
+   ''' <summary>
+   ''' EC and pH arrive in hundredths, so 215 gives "2.15". 10000 marks a missing reading and
+   ''' 10001 an undefined one, as for the other irrigation readings.
+   ''' </summary>
+   Public Shared Function ECPHToView_Int(ByVal Value As Object) As String
+      If Value = 10000 Then Return DASHBOARD_NONE_STRING
+      If Value = 10001 Then Return "N/A"
+      Return CStr(Value / 100)
+   End Function
+
+   ''' <summary>
+   ''' Water quantity or flow with one decimal, e.g. 12.345 gives "12.3".
+   ''' </summary>
+   Public Shared Function FormattedWaterToView(ByVal Water As Single) As String
+      Return String.Format("{0:0.0}", Water)
+   End Function
+
+   ''' <summary>
+   ''' The water to feed ratio arrives in hundredths, so 185 gives "1.85".
+   ''' </summary>
+   Public Shared Function WaterFeedRateToView(ByVal Rate As UInt32) As String
+      Return String.Format("{0:0.00}", Rate / 100)
    End Function
 
 End Class

@@ -125,6 +125,9 @@ Public Class clsEventsManager
         COLD_START_NOTIFICATION
         DISCONNECTION_COMPLETE_NOTIFICATION
         SITE_CONTROLLERS_INFO_PROGRESS
+        ' Names that callers in other parts use for the cold start they request.
+        CombinedRawDataEvent = COLD_START_NOTIFICATION
+        ReloadController_Event = COLD_START_NOTIFICATION
     End Enum
 
     Public Event AbortControllerTableReading()
