@@ -749,7 +749,7 @@ Public Class clsRNP
                                 If _RequestType = Request_Type.ReqDbFile OrElse _IsHistoryRequest = True Then
                                     Array.Copy(_InBuffer, 0, _conv_buf, 0, _BlockSize)
                                 Else
-                                    Array.Copy(_InBuffer, 0, _conv_buf, _DataAddress, _BlockSize)
+                                    Array.Copy(_InBuffer, 0, _conv_buf, CLng(_DataAddress), _BlockSize)
                                 End If
 
                             Catch ex As Exception
@@ -968,7 +968,7 @@ Public Class clsRNP
                         If Process.GetCurrentProcess.ProcessName = "VelvonoNet" Or Process.GetCurrentProcess.ProcessName = "FarmNet" Then
                             Array.Copy(conv_buf, 0, _UtilityBuffer, 0, _BlockSize)
                         Else
-                            Array.Copy(conv_buf, _DataAddress, _UtilityBuffer, 0, _BlockSize)
+                            Array.Copy(conv_buf, CLng(_DataAddress), _UtilityBuffer, 0, _BlockSize)
                         End If
 
                         ' _UtilityBuffer is one byte longer than the block, and that byte is still
