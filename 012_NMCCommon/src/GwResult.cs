@@ -13,7 +13,22 @@ namespace NMCCommon
         GW_NOT_CONNECTED,   // try to call API to a disconnected device
         GW_BAD_PARAM,       // one of the APIs has invalid parameter
         GW_BUSY,            // an other operation ongoing in this handle
-        GW_FAIL             // some error sending data to (or receiving it from) the device
+        GW_FAIL,            // some error sending data to (or receiving it from) the device
+
+        // The results named by the parser's request layer (003) and the gateway folder wrapper (025).
+        GW_TimeOut = 10,
+        GW_OutOfSequence,
+        GW_NAK,
+        GW_BadArg,
+        GW_RequestStateError,
+        GW_BusyTimeOut,
+        GW_UnsupportedVersion,
+        GW_BadResponse,
+        DataMismatch,       // the answer's size differs from the size asked for
+        WrapperInitFail,    // no answer came in time
+        UI,                 // dumped without an $ERRnnn number
+        Ok = GW_Ok,
+        Fail = GW_FAIL
     };    
 
     public static class GwResultMethods  {
