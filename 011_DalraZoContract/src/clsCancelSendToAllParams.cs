@@ -1,4 +1,3 @@
-using DalraZo.Contract.Items;
 namespace DalraZo.Contract
 {
     public class clsCancelSendToAllParams

@@ -1,5 +1,4 @@
 using Velvono.Interfaces.Models;
-using DalraZo.Contract.Items;
 namespace DalraZo.Contract
 {
     public class clsControllerDT

@@ -1,7 +1,5 @@
 using Velvono.Interfaces.Models;
 using DalraZo.Contract.Enums;
-using Velvono.Interfaces.Items;
-using DalraZo.Contract.Items;
 using System;
 namespace DalraZo.Contract
 {

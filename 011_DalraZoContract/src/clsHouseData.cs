@@ -1,4 +1,3 @@
-using DalraZo.Contract.Items;
 using Velvono.Interfaces.Models;
 using System.Collections.Generic;
 

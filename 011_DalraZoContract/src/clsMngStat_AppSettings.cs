@@ -199,6 +199,16 @@ namespace DalraZo.Contract {
 
         public static int SendEmailAlarmWaitInMilliseconds { get; set; }
 
+        public static string LittleBirdRegisterListenerUrl { get; set; }
+        public static int LocalWepAppPortNumber { get; set; }
+        public static string GlobalFolderAvailbleForWritingFiles { get; set; }
+        public static int SignalRConnectionWatchDogIntervalInSeconds { get; set; }
+        public static int SignalRConnectionWatchDogForceInitConnectionInSeconds { get; set; }
+        public static int CheckGatewayCommunicationStatusIntervalInSeconds { get; set; }
+        public static int DelayStartSec { get; set; }
+        public static int UpdateGatewayInfoToDBIntervalInSec { get; set; }
+        public static bool IsHideLogosAndRegions { get; set; }
+
         /// <summary>
         /// Add to the end of web projects constructors
         /// </summary>
@@ -953,6 +963,72 @@ namespace DalraZo.Contract {
             else
             {
                 SendEmailAlarmWaitInMilliseconds = 500;
+            }
+
+            LittleBirdRegisterListenerUrl = System.Web.Configuration.WebConfigurationManager.AppSettings["LittleBirdRegisterListenerUrl"];
+            GlobalFolderAvailbleForWritingFiles = System.Web.Configuration.WebConfigurationManager.AppSettings["GlobalFolderAvailbleForWritingFiles"];
+
+            if (int.TryParse(System.Web.Configuration.WebConfigurationManager.AppSettings["LocalWepAppPortNumber"], out intTemp))
+            {
+                LocalWepAppPortNumber = intTemp;
+            }
+            else
+            {
+                LocalWepAppPortNumber = 80;
+            }
+
+            if (int.TryParse(System.Web.Configuration.WebConfigurationManager.AppSettings["SignalRConnectionWatchDogIntervalInSeconds"], out intTemp))
+            {
+                SignalRConnectionWatchDogIntervalInSeconds = intTemp;
+            }
+            else
+            {
+                SignalRConnectionWatchDogIntervalInSeconds = 30;
+            }
+
+            if (int.TryParse(System.Web.Configuration.WebConfigurationManager.AppSettings["SignalRConnectionWatchDogForceInitConnectionInSeconds"], out intTemp))
+            {
+                SignalRConnectionWatchDogForceInitConnectionInSeconds = intTemp;
+            }
+            else
+            {
+                SignalRConnectionWatchDogForceInitConnectionInSeconds = 0;
+            }
+
+            if (int.TryParse(System.Web.Configuration.WebConfigurationManager.AppSettings["CheckGatewayCommunicationStatusIntervalInSeconds"], out intTemp))
+            {
+                CheckGatewayCommunicationStatusIntervalInSeconds = intTemp;
+            }
+            else
+            {
+                CheckGatewayCommunicationStatusIntervalInSeconds = 30;
+            }
+
+            if (int.TryParse(System.Web.Configuration.WebConfigurationManager.AppSettings["DelayStartSec"], out intTemp))
+            {
+                DelayStartSec = intTemp;
+            }
+            else
+            {
+                DelayStartSec = 0;
+            }
+
+            if (int.TryParse(System.Web.Configuration.WebConfigurationManager.AppSettings["UpdateGatewayInfoToDBIntervalInSec"], out intTemp))
+            {
+                UpdateGatewayInfoToDBIntervalInSec = intTemp;
+            }
+            else
+            {
+                UpdateGatewayInfoToDBIntervalInSec = 60;
+            }
+
+            if (bool.TryParse(System.Web.Configuration.WebConfigurationManager.AppSettings["IsHideLogosAndRegions"], out booTemp))
+            {
+                IsHideLogosAndRegions = booTemp;
+            }
+            else
+            {
+                IsHideLogosAndRegions = false;
             }
 
         }

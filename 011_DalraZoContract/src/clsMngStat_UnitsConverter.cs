@@ -26,7 +26,7 @@ namespace DalraZo.Contract
                 value = ConvertUnitValue(value, prmUnitType, prmDirection, prmUserUnitSettings, prmControllerUnitSettings);
                 if ((prmUnitType == eUnitType.Pressure || prmUnitType == eUnitType.PressureAC2000)
                     && prmDirection == eDataDirection.ToUser 
-                    && prmUserUnitSettings.PressureUnit == ePressureUnits.Pascals)
+                    && prmUserUnitSettings.PressureUnit == ePressureUnits.PASCAL)
                 {
                     value = Math.Floor(value);
                     prmFormat = "N0";
@@ -305,11 +305,11 @@ namespace DalraZo.Contract
             double result = prmValue;
             if (prmSourceUnitType != prmTargetUnitType)
             {
-                if (prmSourceUnitType == eTempUnits.Celsius && prmTargetUnitType == eTempUnits.Fahreneit)
+                if (prmSourceUnitType == eTempUnits.Celsius && prmTargetUnitType == eTempUnits.Fahrenheit)
                 {
                     result = (1.0 + 0.8 * ((short)prmTargetUnitType)) * prmValue + 32 * ((short)prmTargetUnitType);
                 }
-                else if (prmSourceUnitType == eTempUnits.Fahreneit && prmTargetUnitType == eTempUnits.Celsius)
+                else if (prmSourceUnitType == eTempUnits.Fahrenheit && prmTargetUnitType == eTempUnits.Celsius)
                 {
                     result = ((prmValue - 32 * ((int)prmSourceUnitType)) / (1.0 + 0.8 * ((int)prmSourceUnitType)));
                 }
@@ -323,11 +323,11 @@ namespace DalraZo.Contract
             double result = prmValue;
             if (prmSourceUnitType != prmTargetUnitType)
             {
-                if (prmSourceUnitType == eTempUnits.Celsius && prmTargetUnitType == eTempUnits.Fahreneit)
+                if (prmSourceUnitType == eTempUnits.Celsius && prmTargetUnitType == eTempUnits.Fahrenheit)
                 {
                     result = prmValue * (1.0 + 0.8 * ((short)prmTargetUnitType));
                 }
-                else if (prmSourceUnitType == eTempUnits.Fahreneit && prmTargetUnitType == eTempUnits.Celsius)
+                else if (prmSourceUnitType == eTempUnits.Fahrenheit && prmTargetUnitType == eTempUnits.Celsius)
                 {
                     result = prmValue / (1.0 + 0.8 * ((short)prmSourceUnitType));
                 }
@@ -348,11 +348,11 @@ namespace DalraZo.Contract
             double result = prmValue;
             if (prmSourceUnitType != prmTargetUnitType)
             {
-                if (prmSourceUnitType == eLengthUnits.Meters && prmTargetUnitType == eLengthUnits.Feet)
+                if (prmSourceUnitType == eLengthUnits.METERIC && prmTargetUnitType == eLengthUnits.NON_METRIC)
                 {
                     result = prmValue * (3.281);
                 }
-                else if (prmSourceUnitType == eLengthUnits.Feet && prmTargetUnitType == eLengthUnits.Meters)
+                else if (prmSourceUnitType == eLengthUnits.NON_METRIC && prmTargetUnitType == eLengthUnits.METERIC)
                 {
                     result = prmValue / (3.281);
                 }
@@ -374,11 +374,11 @@ namespace DalraZo.Contract
             double result = prmValue;
             if (prmSourceUnitType != prmTargetUnitType)
             {
-                if (prmSourceUnitType == eLengthUnits.Meters && prmTargetUnitType == eLengthUnits.Feet)
+                if (prmSourceUnitType == eLengthUnits.METERIC && prmTargetUnitType == eLengthUnits.NON_METRIC)
                 {
                     result = prmValue * (2.54);
                 }
-                else if (prmSourceUnitType == eLengthUnits.Feet && prmTargetUnitType == eLengthUnits.Meters)
+                else if (prmSourceUnitType == eLengthUnits.NON_METRIC && prmTargetUnitType == eLengthUnits.METERIC)
                 {
                     result = prmValue / (2.54);
                 }
@@ -448,11 +448,11 @@ namespace DalraZo.Contract
             double result = prmValue;
             if (prmSourceUnitType != prmTargetUnitType)
             {
-                if (prmSourceUnitType == eVolumeFluidUnits.Liter && prmTargetUnitType == eVolumeFluidUnits.Gallon)
+                if (prmSourceUnitType == eVolumeFluidUnits.Litter && prmTargetUnitType == eVolumeFluidUnits.Gallon)
                 {
                     result = prmValue * (0.264);
                 }
-                else if (prmSourceUnitType == eVolumeFluidUnits.Gallon && prmTargetUnitType == eVolumeFluidUnits.Liter)
+                else if (prmSourceUnitType == eVolumeFluidUnits.Gallon && prmTargetUnitType == eVolumeFluidUnits.Litter)
                 {
                     result = prmValue / (0.264);
                 }
@@ -474,17 +474,17 @@ namespace DalraZo.Contract
             double result = prmValue;
             if (prmSourceUnitType != prmTargetUnitType)
             {
-                if (prmSourceUnitType == eSpeedUnits.Meterspersecond)
+                if (prmSourceUnitType == eSpeedUnits.M_SEC)
                 {
                     switch (prmTargetUnitType)
                     {
-                        case eSpeedUnits.Milesperhour:
+                        case eSpeedUnits.MILE_H:
                             result = prmValue / (0.447);
                             break;
-                        case eSpeedUnits.Kilometersperhour:
+                        case eSpeedUnits.KM_H:
                             result = prmValue * (3.6);
                             break;
-                        case eSpeedUnits.Feetperseconds:
+                        case eSpeedUnits.FEET_SEC:
                             result = prmValue * (3.2808);
                             break;
                         case eSpeedUnits.Feetperhour:
@@ -492,17 +492,17 @@ namespace DalraZo.Contract
                             break;
                     }
                 }
-                else if (prmTargetUnitType == eSpeedUnits.Meterspersecond)
+                else if (prmTargetUnitType == eSpeedUnits.M_SEC)
                 {
                     switch (prmSourceUnitType)
                     {
-                        case eSpeedUnits.Milesperhour:
+                        case eSpeedUnits.MILE_H:
                             result = prmValue * (0.447);
                             break;
-                        case eSpeedUnits.Kilometersperhour:
+                        case eSpeedUnits.KM_H:
                             result = prmValue / (3.6);
                             break;
-                        case eSpeedUnits.Feetperseconds:
+                        case eSpeedUnits.FEET_SEC:
                             result = prmValue / 3.2808;
                             break;
                         case eSpeedUnits.Feetperhour:
@@ -526,7 +526,7 @@ namespace DalraZo.Contract
             double result = prmValue;
             if (prmSourceUnitType != prmTargetUnitType)
             {
-                if (prmSourceUnitType == ePressureUnits.Pascals)
+                if (prmSourceUnitType == ePressureUnits.PASCAL)
                 {
                     if (prmValue < 0)
                     {
@@ -534,16 +534,16 @@ namespace DalraZo.Contract
                     }
                     switch (prmTargetUnitType)
                     {
-                        case ePressureUnits.InWC:
+                        case ePressureUnits.INWC:
                             result = Math.Round((prmValue * (0.00999)), 3); //Before changes of format was 0.00376; because we want to known the delta we changed the formula
                             break;
                         case ePressureUnits.InHg:
                             result = Math.Round((prmValue * (0.0040147)), 3);
                             break;
-                        case ePressureUnits.MmWG:
+                        case ePressureUnits.MMWC:
                             result = Math.Round((prmValue * (0.010197)), 3);
                             break;
-                        case ePressureUnits.Millibars:
+                        case ePressureUnits.MILIBAR:
                             result = Math.Round((prmValue * (0.10197)), 2);
                             break;
                         case ePressureUnits.PSI:
@@ -551,7 +551,7 @@ namespace DalraZo.Contract
                             break;
                     }
                 }
-                else if (prmTargetUnitType == ePressureUnits.Pascals) //Add bounds to value of millibar because once = C_IgnoredValue?
+                else if (prmTargetUnitType == ePressureUnits.PASCAL) //Add bounds to value of millibar because once = C_IgnoredValue?
                 {
                     if (prmValue < 0)
                     {
@@ -563,7 +563,7 @@ namespace DalraZo.Contract
                     }
                     switch (prmSourceUnitType)
                     {
-                        case ePressureUnits.InWC:
+                        case ePressureUnits.INWC:
                             if ((prmValue / 0.00999) > 0.5) // There is an edge behaviour in the convertion - close values to zerom map to the maximum value of 830
                             {
                                 result = 0.004995;
@@ -575,12 +575,12 @@ namespace DalraZo.Contract
                             { result = 0.00200735; }
                             result = (prmValue) / (0.0040147);
                             break;
-                        case ePressureUnits.MmWG:
+                        case ePressureUnits.MMWC:
                             if ((prmValue / 0.010197) > 0.5) // There is an edge behaviour in the convertion - close values to zerom map to the maximum value
                             { result = 0.0050985; }
                             result = (prmValue) / (0.010197);
                             break;
-                        case ePressureUnits.Millibars:
+                        case ePressureUnits.MILIBAR:
                             if ((prmValue / 0.10197) > 0.5) // There is an edge behaviour in the convertion - close values to zerom map to the maximum value
                             { result = 0.050985; }
                             result = (prmValue) / (0.10197);
@@ -601,19 +601,19 @@ namespace DalraZo.Contract
             double alpha = 0;
             switch (prmTargetUnitType)
             {
-                case ePressureUnits.InWC:
+                case ePressureUnits.INWC:
                     alpha = 2.49;
                     break;
                 case ePressureUnits.InHg:
                     alpha = 1;
                     break;
-                case ePressureUnits.Pascals:
+                case ePressureUnits.PASCAL:
                     alpha = 249.08;
                     break;
-                case ePressureUnits.MmWG:
+                case ePressureUnits.MMWC:
                     alpha = 2.54;
                     break;
-                case ePressureUnits.Millibars:
+                case ePressureUnits.MILIBAR:
                     alpha = 25.4;
                     break;
             }
@@ -649,11 +649,11 @@ namespace DalraZo.Contract
                     return result; 
 
                 }
-                if (prmSourceUnitType == eLengthUnits.Meters && prmTargetUnitType == eLengthUnits.Feet) // From meter to feet
+                if (prmSourceUnitType == eLengthUnits.METERIC && prmTargetUnitType == eLengthUnits.NON_METRIC) // From meter to feet
                 {
                     result = prmValue / 0.00001d * 0.0001450377378;
                 }
-                else if (prmSourceUnitType == eLengthUnits.Feet && prmTargetUnitType == eLengthUnits.Meters) // From feet to meter
+                else if (prmSourceUnitType == eLengthUnits.NON_METRIC && prmTargetUnitType == eLengthUnits.METERIC) // From feet to meter
                 {
                     result = prmValue * 0.00001d  / 0.0001450377378;
                 }

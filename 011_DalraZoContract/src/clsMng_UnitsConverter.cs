@@ -27,12 +27,12 @@ namespace DalraZo.Contract
         {
             TemperatureUnit = eTempUnits.Celsius;
             WeightUnit = eWeightUnits.Kg;
-            PressureUnit = ePressureUnits.Psi;
+            PressureUnit = ePressureUnits.PSI;
             CapacityUnit = eCapacityUnits.KwCoolingHeat;
-            LengthUnit = eLengthUnits.Meter;
-            VolumeFluidUnit = eVolumeFluidUnits.Lit;
-            SpeedUnit = eSpeedUnits.MeterPerSec;
-            RainUnit = eRainUnits.MilliMeter;
+            LengthUnit = eLengthUnits.METERIC;
+            VolumeFluidUnit = eVolumeFluidUnits.Litter;
+            SpeedUnit = eSpeedUnits.M_SEC;
+            RainUnit = eRainUnits.MM;
         }
 
         public void SetUnits(clsMngIns_UnitConverterSettings prmUnitConverterSettings)
@@ -84,7 +84,7 @@ namespace DalraZo.Contract
                 SpeedUnit = (eSpeedUnits)int.Parse(clsHelperMngStat_Convert.ChkNullStr(prmDrSetting["WindSpeedUnity"]));
             }
 
-            RainUnit = eRainUnits.MilliMeter;
+            RainUnit = eRainUnits.MM;
         }
     }
 }

@@ -433,12 +433,12 @@ namespace DalraZo.Contract
         {
             TemperatureUnit = eTempUnits.Celsius;
             WeightUnit = eWeightUnits.Kg;
-            PressureUnit = ePressureUnits.Psi;
+            PressureUnit = ePressureUnits.PSI;
             CapacityUnit = eCapacityUnits.KwCoolingHeat;
-            LengthUnit = eLengthUnits.Meter;
-            VolumeFluidUnit = eVolumeFluidUnits.Lit;
-            SpeedUnit = eSpeedUnits.KmPerHour;
-            RainUnit = eRainUnits.MilliMeter;
+            LengthUnit = eLengthUnits.METERIC;
+            VolumeFluidUnit = eVolumeFluidUnits.Litter;
+            SpeedUnit = eSpeedUnits.KM_H;
+            RainUnit = eRainUnits.MM;
         }
 
         public void SetUnits(eTempUnits prmTemperatureUnit, eWeightUnits prmWeightUnit, ePressureUnits prmPressureUnit, eCapacityUnits prmCapacityUnit, eLengthUnits prmLengthUnit, eVolumeFluidUnits prmVolumeFluidUnits, eSpeedUnits prmSpeedUnit, eRainUnits prmRainUnit)
@@ -466,7 +466,7 @@ namespace DalraZo.Contract
                 LengthUnit = prmUnits.LengthUnit;
                 VolumeFluidUnit = prmUnits.VolumeFluidUnits;
                 SpeedUnit = prmUnits.SpeedUnit;
-                RainUnit = eRainUnits.MilliMeter;
+                RainUnit = eRainUnits.MM;
 
                 Set_Metric_Or_NonMetric_UnitTypes();
             }
@@ -521,7 +521,7 @@ namespace DalraZo.Contract
                 SpeedUnit = (eSpeedUnits)IntValue;
             }
 
-            RainUnit = eRainUnits.MilliMeter;
+            RainUnit = eRainUnits.MM;
 
             Set_Metric_Or_NonMetric_UnitTypes();
         }
@@ -535,15 +535,15 @@ namespace DalraZo.Contract
         {
             if (clsMngStat_AppSettings.RuntimeMode != eRuntimeModes.TouchController)
             {
-                if (LengthUnit == eLengthUnits.Meter) // Metric
+                if (LengthUnit == eLengthUnits.METERIC) // Metric
                 {
                     WeightUnit = eWeightUnits.Kg;
                     CapacityUnit = eCapacityUnits.KwCoolingHeat;
-                    VolumeFluidUnit = eVolumeFluidUnits.Lit;
+                    VolumeFluidUnit = eVolumeFluidUnits.Litter;
                 }
                 else // Non metric
                 {
-                    WeightUnit = eWeightUnits.Pound;
+                    WeightUnit = eWeightUnits.Lb;
                     CapacityUnit = eCapacityUnits.BTU;
                     VolumeFluidUnit = eVolumeFluidUnits.Gallon;
                 }

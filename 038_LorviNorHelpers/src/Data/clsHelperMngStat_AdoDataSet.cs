@@ -117,7 +117,7 @@ namespace LorviNor.Helpers.Data
             bool blRet = false;
             try
             {
-                System.Data.OleDb.OleDbConnection conn = new System.Data.OleDb.OleDbConnection(prmConnStr);
+                System.Data.Common.DbConnection conn = clsHelperMngIns_AdoDataSet.CreateConnection(prmConnStr);
                 conn.Open();
                 conn.Close();
 

@@ -87,7 +87,7 @@ namespace LorviNor.Helpers.Logger
             {
                 Process _CurrentProcessHandle = Process.GetCurrentProcess();
 
-                return String.Format("{0} run as {1}", _CurrentProcessHandle.ProcessName, (clsHelperMngStat_Reflection.IsWin64(_CurrentProcessHandle) ? "64-bit" : "32-bit "));
+                return String.Format("{0} run as {1}", _CurrentProcessHandle.ProcessName, (clsHelper_Reflection.IsWin64(_CurrentProcessHandle) ? "64-bit" : "32-bit "));
             }
         }
 
@@ -409,15 +409,15 @@ namespace LorviNor.Helpers.Logger
             {
                 setTimeStamp();
 
-                logMessage.Fields.TryAdd((int)eLogFieldTypeElralixFw.LogTimeStampUtc, _utcTimeStampMsgStr);
-                logMessage.Fields.TryAdd((int)eLogFieldTypeElralixFw.LogTimeStamp, _timeStampMsgStr);
-                logMessage.Fields.TryAdd((int)eLogFieldTypeElralixFw.LogTimeFrequency, _hfFreq.ToString());
-                logMessage.Fields.TryAdd((int)eLogFieldTypeElralixFw.LogTimeCount, _lastHfTimeStamp.ToString());
+                logMessage.Fields.TryAdd((int)eLogFieldTypeElralixFw.UTCTimeStamp, _utcTimeStampMsgStr);
+                logMessage.Fields.TryAdd((int)eLogFieldTypeElralixFw.TimeStamp, _timeStampMsgStr);
+                logMessage.Fields.TryAdd((int)eLogFieldTypeElralixFw.HfFreq, _hfFreq.ToString());
+                logMessage.Fields.TryAdd((int)eLogFieldTypeElralixFw.HfTimeStamp, _lastHfTimeStamp.ToString());
             }
 
-            logMessage.Fields.TryAdd((int)eLogFieldTypeElralixFw.LogMessageTypeName, prmMessageType.ToString());
-            logMessage.Fields.TryAdd((int)eLogFieldTypeElralixFw.LogProcessName, _CurrProcessName);
-            logMessage.Fields.TryAdd((int)eLogFieldTypeElralixFw.LogThreadName, System.Threading.Thread.CurrentThread.ManagedThreadId.ToString());
+            logMessage.Fields.TryAdd((int)eLogFieldTypeElralixFw.MessageType, prmMessageType.ToString());
+            logMessage.Fields.TryAdd((int)eLogFieldTypeElralixFw.ProcessName, _CurrProcessName);
+            logMessage.Fields.TryAdd((int)eLogFieldTypeElralixFw.ManagedThreadId, System.Threading.Thread.CurrentThread.ManagedThreadId.ToString());
 
             increaceMessageTypeCounter(prmMessageType);
 
@@ -428,7 +428,7 @@ namespace LorviNor.Helpers.Logger
         {
             clsHelper_LogMessage logMessage = CreateLogMessage(eMessageType.Info);
 
-            logMessage.Fields.TryAdd((int)eLogFieldTypeElralixFw.LogReportMessage, prmMsg);
+            logMessage.Fields.TryAdd((int)eLogFieldTypeElralixFw.InfoMessage, prmMsg);
 
             return logMessage;
         }
@@ -437,7 +437,7 @@ namespace LorviNor.Helpers.Logger
         {
             clsHelper_LogMessage logMessage = CreateLogMessage(eMessageType.Info);
 
-            logMessage.Fields.TryAdd((int)eLogFieldTypeElralixFw.LogReportMessage, CpuAndPerformenceMessage);
+            logMessage.Fields.TryAdd((int)eLogFieldTypeElralixFw.InfoMessage, CpuAndPerformenceMessage);
 
             return logMessage;
         }
@@ -446,8 +446,8 @@ namespace LorviNor.Helpers.Logger
         {
             clsHelper_LogMessage logMessage = CreateLogMessage(eMessageType.Info);
 
-            logMessage.Fields.TryAdd((int)eLogFieldTypeElralixFw.LogHostName, _MachineIDMsgStr);
-            logMessage.Fields.TryAdd((int)eLogFieldTypeElralixFw.LogHostUserName, _LoggedinUserMsgStr);
+            logMessage.Fields.TryAdd((int)eLogFieldTypeElralixFw.MachineID, _MachineIDMsgStr);
+            logMessage.Fields.TryAdd((int)eLogFieldTypeElralixFw.LoggedinUser, _LoggedinUserMsgStr);
 
             return logMessage;
         }
@@ -485,14 +485,14 @@ namespace LorviNor.Helpers.Logger
             }
 
             outErrorCode = DateTime.Now.ToString("yyyy-MM-dd-HH-mm-ss-fff");
-            logMessage.Fields.TryAdd(((int)eLogFieldTypeElralixFw.LogErrorCode), outErrorCode);
+            logMessage.Fields.TryAdd(((int)eLogFieldTypeElralixFw.ErrorCode), outErrorCode);
 
 
             var exceptionInnerLevelMultipler = 0;
             parseExceptionInnerLevelsMessages(prmException, ref logMessage, exceptionInnerLevelMultipler);
 
-            logMessage.Fields.TryAdd(((int)eLogFieldTypeElralixFw.LogExceptionMessage), prmException.ToString());
-            logMessage.Fields.TryAdd(((int)eLogFieldTypeElralixFw.LogMessageParam), prmMetaData);
+            logMessage.Fields.TryAdd(((int)eLogFieldTypeElralixFw.ExceptionAllString), prmException.ToString());
+            logMessage.Fields.TryAdd(((int)eLogFieldTypeElralixFw.ExceptionMetaData), prmMetaData);
 
             return logMessage;
         }

@@ -120,7 +120,7 @@ namespace LorviNor.Helpers.Logger
                                 if (columnName.Trim().ToLower() == "TimeStamp".Trim().ToLower() && refDtLog.Columns["TimeStamp"].DataType == typeof(DateTime))
                                 {
                                     DateTime tmpDateTimeValue;
-                                    if (DateTime.TryParse(value, out tmpDateTimeValue))
+                                    if (DateTime.TryParseExact(value, clsHelperMngBase_Log.TimeStampFormat, System.Globalization.CultureInfo.InvariantCulture, System.Globalization.DateTimeStyles.None, out tmpDateTimeValue))
                                     {
                                         curDataRow["TimeStamp"] = tmpDateTimeValue;
                                         isAnyFieldWasInserted = true;
@@ -129,7 +129,7 @@ namespace LorviNor.Helpers.Logger
                                 else if (columnName.Trim().ToLower() == "UTCTimeStamp".Trim().ToLower() && refDtLog.Columns["UTCTimeStamp"].DataType == typeof(DateTime))
                                 {
                                     DateTime tmpDateTimeValue;
-                                    if (DateTime.TryParse(value, out tmpDateTimeValue))
+                                    if (DateTime.TryParseExact(value, clsHelperMngBase_Log.TimeStampFormat, System.Globalization.CultureInfo.InvariantCulture, System.Globalization.DateTimeStyles.None, out tmpDateTimeValue))
                                     {
                                         curDataRow["UTCTimeStamp"] = tmpDateTimeValue;
                                         isAnyFieldWasInserted = true;
@@ -138,7 +138,7 @@ namespace LorviNor.Helpers.Logger
                                 else if (columnName.Trim().ToLower() == "ServerTimeStamp".Trim().ToLower() && refDtLog.Columns["ServerTimeStamp"].DataType == typeof(DateTime))
                                 {
                                     DateTime tmpDateTimeValue;
-                                    if (DateTime.TryParse(value, out tmpDateTimeValue))
+                                    if (DateTime.TryParseExact(value, clsHelperMngBase_Log.TimeStampFormat, System.Globalization.CultureInfo.InvariantCulture, System.Globalization.DateTimeStyles.None, out tmpDateTimeValue))
                                     {
                                         curDataRow["ServerTimeStamp"] = tmpDateTimeValue;
                                         isAnyFieldWasInserted = true;

@@ -424,5 +424,13 @@ namespace LorviNor.Helpers.Reflactions
 
             return lResult;
         }
+
+        /// <summary>
+        /// Whether the process runs as 64-bit.
+        /// </summary>
+        public static bool IsWin64(System.Diagnostics.Process prmProcess)
+        {
+            return Environment.Is64BitProcess;
+        }
     }
 }

@@ -130,7 +130,7 @@ namespace DalraZo.Helpers.Data
             bool isConnectionOK = false;
             try
             {
-                OleDbConnection conn = new OleDbConnection(prmConnStr);
+                System.Data.Common.DbConnection conn = clsHelperMngIns_AdoDataSet.CreateConnection(prmConnStr);
 
                 conn.Open();
                 conn.Close();

@@ -6,10 +6,13 @@ namespace DalraZo.Helpers.Services
 
         public clsResponseError ErrorObj { get; set; }
         
+        [Newtonsoft.Json.JsonProperty] // set when a client reads the response back
         public string exceptionMessage { get; private set; }
 
+        [Newtonsoft.Json.JsonProperty] // set when a client reads the response back
         public bool isInSession { get; private set; }
 
+        [Newtonsoft.Json.JsonProperty] // set when a client reads the response back
         public bool isAuthorize { get; private set; }
 
         public bool isSucceed

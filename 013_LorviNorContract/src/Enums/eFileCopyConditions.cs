@@ -1,0 +1,10 @@
+namespace LorviNor.Contract.Enums
+{
+    public enum eFileCopyConditions
+    {
+        Always,
+        IfNewer,
+        ChecksumDiff,
+        ConditionalCopy
+    }
+}

@@ -1,0 +1,24 @@
+// DalraZo copy of the LorviNor.Helpers class of the same name (038), as the DalraZo callers name it.
+using System;
+using System.IO;
+using System.Reflection;
+
+namespace DalraZo.Helpers.Reflactions
+{
+    /// <summary>
+    /// Loads an assembly from its file (a full path, or a file name beside the program) and the types in it.
+    /// </summary>
+    public class AssemblyLoader
+    {
+        public Assembly LoadAssembly(string prmAssemblyName)
+        {
+            string lPath = File.Exists(prmAssemblyName) ? prmAssemblyName : Path.Combine(AppDomain.CurrentDomain.BaseDirectory, prmAssemblyName);
+            return Assembly.LoadFrom(lPath);
+        }
+
+        public Type GetTypeFromAssembly(string prmAssemblyName, string prmTypeName)
+        {
+            return LoadAssembly(prmAssemblyName).GetType(prmTypeName, true);
+        }
+    }
+}
