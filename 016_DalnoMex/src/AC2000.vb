@@ -200,28 +200,30 @@ Public Enum TableVersion 'Ver 3.0
 	Ver_Dummy = 999
 	' Names that callers in other parts use: an alias stands for the member it means; no source numbers the rest.
 	A = 1000
-	albelioVer1 = 1001
-	ClassV1 = 1002
-	eVersion2 = 1003
-	MVC311 = 1004
-	None = 1005
-	ticky_V1 = 1006
-	ticky_V1_BigMemory = 1007
-	ticky_V2 = 1008
-	ticky_V3 = 1009
-	ticky_V4 = 1010
-	ticky_V5 = 1011
-	ticky_V6 = 1012
-	ticky_V7 = 1013
-	ticky_V8 = 1014
-	ticky_V9 = 1015
-	v1 = 1016
-	Ver1 = 1017
-	Version1 = 1018
-	VERSION_0 = 1019
-	Version_1 = 1020
-	Version_2 = 1021
-	VERSION_20 = 1022
+	AC = 1001
+	albelioVer1 = 1002
+	ClassV1 = 1003
+	eVersion2 = 1004
+	MVC311 = 1005
+	None = 1006
+	ticky_V1 = 1007
+	ticky_V1_BigMemory = 1008
+	ticky_V2 = 1009
+	ticky_V3 = 1010
+	ticky_V4 = 1011
+	ticky_V5 = 1012
+	ticky_V6 = 1013
+	ticky_V7 = 1014
+	ticky_V8 = 1015
+	ticky_V9 = 1016
+	UX300 = 1017
+	v1 = 1018
+	Ver1 = 1019
+	Version1 = 1020
+	VERSION_0 = 1021
+	Version_1 = 1022
+	Version_2 = 1023
+	VERSION_20 = 1024
 End Enum
 Public Enum TableInterfaceVersion
 	Rev_2 = 64
@@ -527,17 +529,18 @@ Public Enum SignatureType
 	NONE
 	' Names that callers in other parts use: an alias stands for the member it means; no source numbers the rest.
 	Alarms = 5
-	ControllerFactoryDefaults = 6
-	ControllerIOMap = 7
-	ControllerProgram = 8
-	ControllerSystem = 9
-	DATABASE_SIGNATURE = 10
-	Hardware = 11
-	IO = 12
-	IOMAP = 13
-	PROGRAM_SIGNATURE = 14
-	SYSTEM_SIGNATURE = 15
-	TABLE_SIGNATURE = 16
+	ControllerFactoryDefaults = FactoryDefaults
+	ControllerIOMap = DeviceMap
+	ControllerProgram = Program
+	ControllerSystem = System
+	DATABASE_SIGNATURE = MasterDB
+	Hardware = 6
+	IO = DeviceMap
+	IOMAP = DeviceMap
+	LastRequestSignature = 7
+	PROGRAM_SIGNATURE = Program
+	SYSTEM_SIGNATURE = System
+	TABLE_SIGNATURE = TableDB
 End Enum
 
 #End Region

@@ -426,19 +426,20 @@ Public Enum ControllerType
     Turkey_8 = 6314
     UnityPro = 6315
     UnityProLayers = 6316
-    Vector = 6317
-    VELVONO_CONTROLLER_CONFIGURABLE = 6318
-    Ver36 = 6319
-    Ver40 = 6320
-    Ver44 = 6321
-    Ver48 = 6322
-    VERSUS_W_SC2 = 6323
-    WM_60 = 6324
-    WM_60_42 = 6325
-    WNC = 6326
-    WSC = 6327
-    WSC_Max = 6328
-    X_088 = 6329
+    UX300 = 6317
+    Vector = 6318
+    VELVONO_CONTROLLER_CONFIGURABLE = 6319
+    Ver36 = 6320
+    Ver40 = 6321
+    Ver44 = 6322
+    Ver48 = 6323
+    VERSUS_W_SC2 = 6324
+    WM_60 = 6325
+    WM_60_42 = 6326
+    WNC = 6327
+    WSC = 6328
+    WSC_Max = 6329
+    X_088 = 6330
 End Enum
 
 ''' <summary>

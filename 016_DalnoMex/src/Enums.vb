@@ -356,3 +356,77 @@ Public Enum EnumAlarmSettingTableVer10_Layers
     WEIGHT_800 = 102
     WEIGHT_FILTER = 103
 End Enum
+
+' Types that callers in other parts name in this namespace and that no file defines.
+
+''' <summary>
+''' Column names of the parameter tables that the engine builds (used through ToString).
+''' </summary>
+Public Enum ColName
+    ParameterRoomNumber
+    ParameterKeyName
+    ParameterDisplayName
+    ParameterValue
+    ParameterData
+    ParameterCategory
+    ParameterPosition
+    ParameterTitle
+    ParameterUnitType
+    UnitOfMeasurement
+    Icon
+    IsDeviceActive
+End Enum
+
+''' <summary>
+''' AC2000 controller kinds that the AC2000 tables test for.
+''' </summary>
+Public Enum enumControllerType
+    BroodController
+    DosingController
+End Enum
+
+''' <summary>
+''' Platinum models that the Platinum tables compare with their ControllerType. No source gives
+''' their codes, so they sit apart from every ControllerType value.
+''' </summary>
+Public Enum PlatinumType
+    Platinum2000 = 7000
+    PlatinumE
+    PlatinumV4
+    Compact_Fans
+    Compact_Windows
+    Compact_Nested_Loop
+    Evolution_Fans
+    Evolution_Windows
+    Evolution_Nested_Loop
+    Premium_Windows
+    Supreme_Nested_Loop
+    Dynamic_Tunnel
+    Tropical
+    EnviPro
+    Layers_400Digital
+    Layers_400Mini
+End Enum
+
+''' <summary>
+''' MCL models that the Platinum tables compare with their ControllerType; codes apart as above.
+''' </summary>
+Public Enum MCL_TYPE
+    MCL_8000i = 7100
+    MCL_CONCEPT
+    MCL_RES
+    MCL_BREEDERS
+    MCL_BREEDERS_200
+    MCL_CF_BRE
+    MCL_CF_BRE_200
+End Enum
+
+''' <summary>
+''' Log levels that callers pass as the control number of Utilities.WriteLoggerFile; XTRA is 0, so
+''' such lines carry no house field.
+''' </summary>
+Public Class LoggingEditor
+    Public Enum LogLevel As Byte
+        XTRA
+    End Enum
+End Class

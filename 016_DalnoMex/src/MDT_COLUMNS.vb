@@ -65,16 +65,16 @@ Public Enum MDT_COLUMNS As Byte
     ' Names that callers in other parts use: an alias stands for the member it means; no source numbers the rest.
     BoundTo = 51
     Caption = 52
-    CaptionText = 53
-    DisplayName = 54
-    FromLangKey = 55
-    HeaderText = 56
-    LeftMenuItem = 57
-    ListOfValue = 58
-    mdtColumnNumberonPrintOut = 59
-    mdtData_Field = 60
-    mdtIDS_to_be_replaced = 61
-    Template = 62
-    TextKey = 63
-    ToLangKey = 64
+    CaptionText = CAPTION_TEXT
+    DisplayName = 53
+    FromLangKey = 54
+    HeaderText = HEADER_TEXT
+    LeftMenuItem = 55
+    ListOfValue = 56
+    mdtColumnNumberonPrintOut = 57
+    mdtData_Field = 58
+    mdtIDS_to_be_replaced = 59
+    Template = 60
+    TextKey = 61
+    ToLangKey = 62
 End Enum

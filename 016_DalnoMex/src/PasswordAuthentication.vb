@@ -11,4 +11,6 @@ Public Enum PasswordAuthentication As Byte
     USER4
     USER5
     OWNER
+    ' Names that callers in other parts use: an alias stands for the member it means; no source numbers the rest.
+    E_CUSTOMER = 8
 End Enum

@@ -358,7 +358,9 @@ Partial Public Class Utilities
     Public Shared Sub WriteLoggerFile(Optional ByVal module_nm As String = "", Optional ByVal func_nm As String = "", Optional ByVal control_num As Byte = 0, Optional ByVal table_number As Integer = 0, _
                                       Optional ByVal log_str As String = "", Optional ByVal attempt As Integer = 0, Optional ByVal write_anyway As Boolean = False, Optional ShowMiliSec As Boolean = False, _
                                       Optional ByVal debugModule As String = "", Optional ByVal WriteToDebugModuleOnly As Boolean = False, Optional ByVal EmphasisMsg As Boolean = False,
-                                      Optional ByVal controllerTime As String = "")
+                                      Optional ByVal controllerTime As String = "", Optional ByVal LogProcess As Boolean = False)
+        ' Callers in other parts pass their process's log switch as LogProcess, and only ever set
+        ' it together with write_anyway, which alone decides whether the line is written.
 
         ' Logging for tables 2 and 121 is dropped before anything else, even with write_anyway.
         ' The spaces around the number keep messages such as " table 21 " from matching. "Or" does

@@ -562,10 +562,10 @@ Partial Public Class Utilities
     Private Shared Function CheckSettingSelectedControllerInfo(ByVal target_controller_info As Object, ByVal setting_controller_info As XmlNodeList, Optional ByRef src As String = "", Optional ByRef target As String = "") As DOWNLOAD_UPLOAD_SETTING_MESSAGES
 
         Try
-            ' Relies on attribute order: position 1 is the controller type, 3 is the major version
-            ' and 4 the minor. Type is checked first, so a type mismatch never reports versions. A
+            ' Relies on attribute order: position 1 is the controller type (its name, as
+            ' AddControllerToSettingFile writes it), 3 is the major version and 4 the minor. Type is checked first, so a type mismatch never reports versions. A
             ' missing attribute ends in the Catch and yields General_Error.
-            If setting_controller_info(1).InnerText = target_controller_info.ControllerType Then
+            If setting_controller_info(1).InnerText = target_controller_info.ControllerType.ToString Then
                 If (setting_controller_info(3).InnerText = target_controller_info.ControllerVersionMajor) And
                         (setting_controller_info(4).InnerText = target_controller_info.ControllerVersionMinor) Then
 

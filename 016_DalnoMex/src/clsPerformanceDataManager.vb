@@ -23,12 +23,12 @@ Public Class clsPerformanceDataManager
         _isCacheActive = True
         _requests = New Dictionary(Of String, PerformanceData)
         ' A host that has not configured log4net gets the two CSV loggers from the log4net.config
-        ' shipped beside this assembly, writing to the two file names above.
+        ' shipped in the application folder, writing to the two file names above.
         Dim repository = log4net.LogManager.GetRepository(GetType(clsPerformanceDataManager).Assembly)
         If Not repository.Configured Then
             log4net.GlobalContext.Properties("PerformanceLoggerFileName") = PerformanceLoggerFileName
             log4net.GlobalContext.Properties("PerformanceMainScreenFileName") = PerformanceMainScreenFileName
-            log4net.Config.XmlConfigurator.Configure(repository, New FileInfo(Path.Combine(Path.GetDirectoryName(GetType(clsPerformanceDataManager).Assembly.Location), "log4net.config")))
+            log4net.Config.XmlConfigurator.Configure(repository, New FileInfo(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "log4net.config")))
         End If
         ' Every new instance writes both headers again, so each construction adds header rows
         ' to the logs.

@@ -20,6 +20,7 @@ namespace LorviNor
         UrlReferer = 15,
         FriendlyMessage = 16,
         ManagedThreadId = 17,
+        Message = 18,
 
         LogActionTypeID = 20,
         LogActionTypeStr = 21,

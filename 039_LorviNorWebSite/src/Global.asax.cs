@@ -36,9 +36,9 @@ namespace LorviNor.WebSite
             clsMngStat_FileSystemHelpers.AcionMaxRetryTimes = clsMngStat_AppSettings.AcionMaxRetryTimes;
             clsMngStat_FileSystemHelpers.AcionRetryWaitTimeInSeconds = clsMngStat_AppSettings.AcionRetryWaitTimeInSeconds;
 
+            clsMngIns_Log.LogFileName = clsMngStat_AppSettings.LogFileName;
             LogManagerObj = new clsMngIns_Log();
             LogManagerObj.Init();
-            clsMngIns_Log.LogFileName = clsMngStat_AppSettings.LogFileName;
 
             try
             {

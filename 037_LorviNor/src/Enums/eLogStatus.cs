@@ -4,6 +4,9 @@ namespace LorviNor.Enums
     {
         None = 0,
         Pass = 1,
-        Fail = 2
+        Fail = 2,
+        eStart = 3,
+        eDetails = 4,
+        eError = 5
     }
 }

@@ -40,11 +40,11 @@ namespace LorviNor.SystemActions
                 var killProcesses = new List<Process>();
                 if (prmArgumentsToExclude != null && prmArgumentsToExclude.Length > 0)
                 {
-                    killProcesses = Process.GetProcesses().Where(ee => ee.ProcessName == prmProcessName && IsExistsInCommandLine(ee, prmArgumentsToExclude) == false).ToList();
+                    killProcesses = Process.GetProcessesByName(prmProcessName).Where(ee => ee.ProcessName == prmProcessName && IsExistsInCommandLine(ee, prmArgumentsToExclude) == false).ToList();
                 }
                 else
                 {
-                    killProcesses = Process.GetProcesses().Where(ee => ee.ProcessName == prmProcessName).ToList();
+                    killProcesses = Process.GetProcessesByName(prmProcessName).Where(ee => ee.ProcessName == prmProcessName).ToList();
                 }
 
                 foreach (var killProcess in killProcesses)

@@ -20,7 +20,7 @@ namespace LorviNor.WebSite.BL
             _LogTimerIntervalInSec = 1;
             _LogWriters = new ConcurrentDictionary<string, clsHelperBase_LogWriter>();
 
-            clsHelperBase_LogWriter lWriter = new clsHelper_LogWriterFile<eLogFieldType>(clsHelperMngStat_Validations.ChangePathToDriveDIfExists(
+            clsHelperBase_LogWriter lWriter = new clsHelper_LogWriterFile<eLogFieldType>(Helpers.clsHelperMngStat_Validations.ChangePathToDriveDIfExists(
                                                                                                Helpers.clsHelperMngStat_Path.ParsePathVaribles(clsMngStat_AppSettings.LogFileName)),
                                                                                          100L, false);
             _LogWriters.TryAdd(_logName, lWriter);
@@ -45,7 +45,7 @@ namespace LorviNor.WebSite.BL
                 lMsgToClient = "Exception_ErrorOccurredDuringTheServerProcess";
             }
 
-            lLm.Fields.TryAdd(eLogFieldType.Message, lMsgToClient);
+            lLm.Fields.TryAdd((int)eLogFieldType.Message, lMsgToClient);
 
             AddToLog(_logName, lLm);
 
@@ -60,7 +60,7 @@ namespace LorviNor.WebSite.BL
 
         public void AddFullLogDetailsModeInfoMassageToLog(string prmMsg)
         {
-            if (clsMngStat_AppSettings.LogDetailsMode.Trim().ToLower() == eLogDetailsMode.FullDetails.ToString().Trim().ToLower())
+            if (clsMngStat_AppSettings.LogDetailsMode.Trim().ToLower() == eLogDetailsMode.Full.ToString().Trim().ToLower())
             {
                 AddInfoMessageToLog(prmMsg);
             }

@@ -64,7 +64,7 @@ namespace LorviNor.WebSite.BL
                         OnlineLorviNorLogItem.Version = prmSelectedUpgrade.FullVersionNumber;
                     }
 
-                    AddLorviNorLogRecord(Enums.eUpgradeActionTypes.DownloadRequestedOrDownloadResume);
+                    AddLorviNorLogRecord(Contract.Enums.eUpgradeActionTypes.DownloadRequestedOrDownloadResume);
 
                     if (prmSelectedUpgrade.DeviceTypeID == 0)
                         clsGlobals.SetUpgradeDeviceType(prmSelectedUpgrade);
@@ -133,7 +133,7 @@ namespace LorviNor.WebSite.BL
                 {
                     IsDownloadCompletedSuccessfully = true;
                     this.ResultMessageLangKey = "AP_LorviNor_Download_Completed_Successfully";
-                    AddLorviNorLogRecord(Enums.eUpgradeActionTypes.DownloadRequestCompletedSuccessfully);
+                    AddLorviNorLogRecord(Contract.Enums.eUpgradeActionTypes.DownloadRequestCompletedSuccessfully);
                 }
                 else
                 {
@@ -183,7 +183,7 @@ namespace LorviNor.WebSite.BL
         /// Sends a POST request to http://[Server URL (clsMngStat_AppSettings.WebServerURL)]/Services/AllServices.svc/AddLorviNorLogRecord (OnlineLorviNorLogItem serialized in the request body)
         /// </summary>
         /// <param name="prmUpgradeActionType"></param>
-        public static void AddLorviNorLogRecord(Enums.eUpgradeActionTypes prmUpgradeActionType)
+        public static void AddLorviNorLogRecord(Contract.Enums.eUpgradeActionTypes prmUpgradeActionType)
         {
             if (OnlineLorviNorLogItem != null && clsMngStat_AppSettings.WebServerURL != null)
             {

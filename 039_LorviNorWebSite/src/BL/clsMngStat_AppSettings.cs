@@ -28,7 +28,7 @@ namespace LorviNor.WebSite.BL
         /// <summary>
         /// RuntimeMode can be RuntimeMode="Gateway" Or RuntimeMode="Web" but not application
         /// </summary>
-        public static Enums.eProductType ProductType { get; set; }
+        public static Contract.Enums.eProductType ProductType { get; set; }
 
         public static string MainAppUrl { get; set; }
 
@@ -87,16 +87,16 @@ namespace LorviNor.WebSite.BL
                 UpgradesAvailableOnlyFromRemovableDrives = true;
             }
 
-            Enums.eProductType tempProductType;
-            if (Enum.TryParse<Enums.eProductType>(WebConfigurationManager.AppSettings["ProductType"], out tempProductType))
+            Contract.Enums.eProductType tempProductType;
+            if (Enum.TryParse<Contract.Enums.eProductType>(WebConfigurationManager.AppSettings["ProductType"], out tempProductType))
                 ProductType = tempProductType;
             else
-                ProductType = Enums.eProductType.TP4NS;
+                ProductType = Contract.Enums.eProductType.TP4NS;
 
             MainAppUrl = WebConfigurationManager.AppSettings["MainAppUrl"];
             if (string.IsNullOrWhiteSpace(MainAppUrl))
             {
-                if (ProductType == Enums.eProductType.TP4NS)
+                if (ProductType == Contract.Enums.eProductType.TP4NS)
                     MainAppUrl = "http://localhost/Main.html";
                 else
                     MainAppUrl = "http://localhost/velvonoWebApp/Main.html";
@@ -135,18 +135,18 @@ namespace LorviNor.WebSite.BL
                         }
                     }
 
-                    if (ProductType == Enums.eProductType.Unknown && webConfig.AppSettings.Settings.AllKeys.Any(key => key == "RuntimeMode"))
+                    if (ProductType == Contract.Enums.eProductType.Unknown && webConfig.AppSettings.Settings.AllKeys.Any(key => key == "RuntimeMode"))
                     {
                         switch (webConfig.AppSettings.Settings["RuntimeMode"].Value)
                         {
                             case "Web":
-                                ProductType = Enums.eProductType.TP5;
+                                ProductType = Contract.Enums.eProductType.TP5;
                                 break;
                             case "Gateway":
-                                ProductType = Enums.eProductType.TP4Gateway;
+                                ProductType = Contract.Enums.eProductType.TP4Gateway;
                                 break;
                             default:
-                                ProductType = Enums.eProductType.TP4NS;
+                                ProductType = Contract.Enums.eProductType.TP4NS;
                                 break;
                         }
                     }
@@ -160,8 +160,8 @@ namespace LorviNor.WebSite.BL
                     }
                 }
             }
-            if (ProductType == Enums.eProductType.Unknown)
-                ProductType = Enums.eProductType.TP4NS;
+            if (ProductType == Contract.Enums.eProductType.Unknown)
+                ProductType = Contract.Enums.eProductType.TP4NS;
 
             if (int.TryParse(WebConfigurationManager.AppSettings["AcionMaxRetryTimes"], out intTemp))
                 AcionMaxRetryTimes = intTemp;

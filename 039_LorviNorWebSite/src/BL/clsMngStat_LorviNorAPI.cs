@@ -43,34 +43,34 @@ namespace LorviNor.WebSite.BL
         {
             Dictionary<eSystemActionParameter, object> DicExternalParameters = new Dictionary<eSystemActionParameter, object>();
 
-            DicExternalParameters.Add(eSystemActionParameter.prmProdPath, clsMngStat_AppSettings.ProdPath);
+            DicExternalParameters.Add(eSystemActionParameter.ProdPath, clsMngStat_AppSettings.ProdPath);
 
             
-            DicExternalParameters.Add(eSystemActionParameter.prmUpgradePath, clsMngStat_AppSettings.UpgradePath);
-            DicExternalParameters.Add(eSystemActionParameter.prmDevicePath, DicExternalParameters[eSystemActionParameter.prmUpgradePath].ToString() + "CurrentVersion\\");
-            DicExternalParameters.Add(eSystemActionParameter.prmUpdateProgressFolderPath, DicExternalParameters[eSystemActionParameter.prmUpgradePath].ToString() + "UpgradeProgress\\");
+            DicExternalParameters.Add(eSystemActionParameter.UpgradePath, clsMngStat_AppSettings.UpgradePath);
+            DicExternalParameters.Add(eSystemActionParameter.CurrentVersionPath, DicExternalParameters[eSystemActionParameter.UpgradePath].ToString() + "CurrentVersion\\");
+            DicExternalParameters.Add(eSystemActionParameter.UpgradeProgressPath, DicExternalParameters[eSystemActionParameter.UpgradePath].ToString() + "UpgradeProgress\\");
 
-            DicExternalParameters.Add(eSystemActionParameter.prmNewVersionFolderPath, DicExternalParameters[eSystemActionParameter.prmUpdateProgressFolderPath].ToString() + "NewVersionFiles\\");
-            DicExternalParameters.Add(eSystemActionParameter.prmOldVersionFolderPath, DicExternalParameters[eSystemActionParameter.prmUpdateProgressFolderPath].ToString() + "BackupOldVersionFiles\\");
-            DicExternalParameters.Add(eSystemActionParameter.prmBackupFolderPath, LorviNor.Contract.clsMngStat_FileSystemHelpers.GetOldVersionFolderPath(DicExternalParameters[eSystemActionParameter.prmDevicePath].ToString(), false, true));
+            DicExternalParameters.Add(eSystemActionParameter.NewFolderPath, DicExternalParameters[eSystemActionParameter.UpgradeProgressPath].ToString() + "NewVersionFiles\\");
+            DicExternalParameters.Add(eSystemActionParameter.BackupFolderPath, DicExternalParameters[eSystemActionParameter.UpgradeProgressPath].ToString() + "BackupOldVersionFiles\\");
+            DicExternalParameters.Add(eSystemActionParameter.OldCurrentVersionPath, LorviNor.Contract.clsMngStat_FileSystemHelpers.GetOldVersionFolderPath(DicExternalParameters[eSystemActionParameter.CurrentVersionPath].ToString(), false, true));
 
-            DicExternalParameters.Add(eSystemActionParameter.prmLogFilePath, Path.Combine(DicExternalParameters[eSystemActionParameter.prmUpdateProgressFolderPath].ToString(), "UpgradeLog.txt"));
-            DicExternalParameters.Add(eSystemActionParameter.prmJASonPath, DicExternalParameters[eSystemActionParameter.prmUpdateProgressFolderPath].ToString() + "UpgradeStatus.json");
+            DicExternalParameters.Add(eSystemActionParameter.UpgradeLogFilenamePath, Path.Combine(DicExternalParameters[eSystemActionParameter.UpgradeProgressPath].ToString(), "UpgradeLog.txt"));
+            DicExternalParameters.Add(eSystemActionParameter.UpgradeProgressFilename, DicExternalParameters[eSystemActionParameter.UpgradeProgressPath].ToString() + "UpgradeStatus.json");
 
 
 
-            string destDBFile = Path.Combine(DicExternalParameters[eSystemActionParameter.prmProdPath].ToString(), "DalraZo.WebSite", "GatewayDB.sdf");
+            string destDBFile = Path.Combine(DicExternalParameters[eSystemActionParameter.ProdPath].ToString(), "DalraZo.WebSite", "GatewayDB.sdf");
             string sConnString = string.Format("Data Source={0}; Max Database Size=4091;", destDBFile);
 
 
 
-            DicExternalParameters.Add(eSystemActionParameter.prmConnectionString, sConnString);
+            DicExternalParameters.Add(eSystemActionParameter.ComboxSqlCeConnStr, sConnString);
 
          
-            DicExternalParameters.Add(eSystemActionParameter.prmDestinationWebSite, DicExternalParameters[eSystemActionParameter.prmProdPath].ToString() + "WebApps\\DalraZo.WebSite");
-            DicExternalParameters.Add(eSystemActionParameter.prmDestinationWrapperApp, DicExternalParameters[eSystemActionParameter.prmProdPath].ToString() + "WrapperApp\\");
-            DicExternalParameters.Add(eSystemActionParameter.prmAppPath, DicExternalParameters[eSystemActionParameter.prmProdPath].ToString() + "DalraZo.ServiceActivator");
-            DicExternalParameters.Add(eSystemActionParameter.prmManagerPath, DicExternalParameters[eSystemActionParameter.prmProdPath].ToString() + "WebApps\\VELVONO\\ValbeTix");
+            DicExternalParameters.Add(eSystemActionParameter.Touch_DalraZoFolder, DicExternalParameters[eSystemActionParameter.ProdPath].ToString() + "WebApps\\DalraZo.WebSite");
+            DicExternalParameters.Add(eSystemActionParameter.Touch_WrapperAppFolder, DicExternalParameters[eSystemActionParameter.ProdPath].ToString() + "WrapperApp\\");
+            DicExternalParameters.Add(eSystemActionParameter.ServiceActivatorAppFolder, DicExternalParameters[eSystemActionParameter.ProdPath].ToString() + "DalraZo.ServiceActivator");
+            DicExternalParameters.Add(eSystemActionParameter.Touch_RNBLFolder, DicExternalParameters[eSystemActionParameter.ProdPath].ToString() + "WebApps\\VELVONO\\ValbeTix");
 
             LorviNor.clsGlobals.CurrentLorviNorObj = new clsLorviNorAPI(DicExternalParameters, clsMngStat_AppSettings.ProductType);
             LorviNor.clsGlobals.CurrentLorviNorObj.OnSetCriticalError += CurrentLorviNorObj_OnSetCriticalError;
@@ -385,13 +385,13 @@ namespace LorviNor.WebSite.BL
                             }
 
 
-                            if (!(LorviNor.clsGlobals.CurrentLorviNorObj.DicExternalParameters.ContainsKey(eSystemActionParameter.prmUpgradeZipFilePath)))
+                            if (!(LorviNor.clsGlobals.CurrentLorviNorObj.DicExternalParameters.ContainsKey(eSystemActionParameter.SourcePath)))
                             {
-                                LorviNor.clsGlobals.CurrentLorviNorObj.DicExternalParameters.Add(eSystemActionParameter.prmUpgradeZipFilePath, prmSelectedUpgrade.FullFilePath);
+                                LorviNor.clsGlobals.CurrentLorviNorObj.DicExternalParameters.Add(eSystemActionParameter.SourcePath, prmSelectedUpgrade.FullFilePath);
                             }
                             else
                             {
-                                LorviNor.clsGlobals.CurrentLorviNorObj.DicExternalParameters[eSystemActionParameter.prmUpgradeZipFilePath] = prmSelectedUpgrade.FullFilePath;
+                                LorviNor.clsGlobals.CurrentLorviNorObj.DicExternalParameters[eSystemActionParameter.SourcePath] = prmSelectedUpgrade.FullFilePath;
                             }
 
                             LorviNor.clsGlobals.CurrentLorviNorObj.SetNewVersion(prmSelectedUpgrade);

@@ -28,6 +28,7 @@ namespace LorviNor.WebSite.BL
         UrlReferer = 15,
         FriendlyMessage = 16, //eLogFieldType.FriendlyMessage
         ManagedThreadId = 17,
+        Message = 18,
 
         LogActionTypeID = 20, //eLogFieldType.LogActionTypeID
         LogActionTypeStr = 21, //eLogFieldType.LogActionTypeStr

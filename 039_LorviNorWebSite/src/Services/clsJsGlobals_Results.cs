@@ -4,7 +4,6 @@ using System.ComponentModel.DataAnnotations;
 using System.ServiceModel;
 using System.ServiceModel.Web;
 using LorviNor.Contract;
-using LorviNor.WebSite.Classes;
 using LorviNor.WebSite.BL;
 using LorviNor.Helpers.Services;
 

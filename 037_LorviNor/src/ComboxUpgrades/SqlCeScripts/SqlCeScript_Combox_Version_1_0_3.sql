@@ -1,0 +1,1 @@
+-- GatewayDB.sdf upgrade script for Combox version 1.0.3: this version changes no table.

@@ -1,0 +1,48 @@
+Public Class GridHelpersTests
+
+    Private Shared Function Groups() As Dictionary(Of String, GroupDataForDisplay)
+        Dim fans As New GroupDataForDisplay With {.GroupKeyName = "Fans", .GroupID = 2, .GroupMaxDevices = 2}
+        fans.GroupAvialableNumbersForConnect.AddRange({1S, 2S})
+        Dim heaters As New GroupDataForDisplay With {.GroupKeyName = "Heaters", .GroupID = 3, .GroupMaxDevices = 3}
+        heaters.GroupAvialableNumbersForConnect.AddRange({1S, 2S, 3S})
+        Return New Dictionary(Of String, GroupDataForDisplay) From {{"Fans", fans}, {"Heaters", heaters}}
+    End Function
+
+    <Fact>
+    Public Sub ChannelsTakeTheNextFreeNumberOfTheirGroup_AndGiveItBack()
+        Dim helper As New clsDeviceTablesUIHelper(Groups(), DeviceIOType.Relay, -1, 1, 4)
+        Assert.Equal(1S, helper.AssignChannelAndGetNextDeviceNumber(1, "Fans", 0))
+        Assert.Equal(2S, helper.AssignChannelAndGetNextDeviceNumber(2, "Fans", 1))
+        ' The group is full now.
+        Assert.Equal(-2S, helper.AssignChannelAndGetNextDeviceNumber(3, "Fans", 2))
+        ' Moving channel 2 to heaters frees fan number 2.
+        Assert.Equal(1S, helper.AssignChannelAndGetNextDeviceNumber(2, "Heaters", 1))
+        Assert.Equal(2S, helper.GetGroupNextAvailableDeviceNumber("Fans"))
+
+        ' The device ID packs group, zero-based number and IO type.
+        Dim id As New DeviceID With {.v = helper.SelectedDeviceIDByChannel(2)}
+        Assert.Equal({3, 0, CInt(DeviceIOType.Relay)}, {CInt(id.GroupID), CInt(id.DeviceNumber), CInt(id.IOType)})
+        Assert.Equal(id.v, id.DeviceID)
+        Assert.Equal(New SortedSet(Of Short)({3S, 4S}), helper.GetUnAssignChannels())
+        Assert.True(helper.UnAssignChannel(1))
+        Assert.False(helper.UnAssignChannel(1))
+        Assert.Equal(1S, helper.GetGroupNextAvailableDeviceNumber("Fans"))
+    End Sub
+
+    <Fact>
+    Public Sub GridTableValuesAreFoundByKey()
+        Dim dt As New DataTable
+        dt.Columns.Add("key")
+        dt.Columns.Add("value")
+        dt.Rows.Add("Temp", "")
+        dt.Rows.Add("O'Hara", "")
+        Dim grid As New datagridTable
+        grid.Initialize(dt)
+        grid.AddData(21.5F, 0, 1)
+        grid(1, 1) = "x"
+        Assert.Equal("21.5", Utilities.GetValueFromGridByName(grid, "Temp"))
+        Assert.Equal("x", Utilities.GetValueFromGridByName(grid, "O'Hara"))
+        Assert.Equal("none", Utilities.GetValueFromGridByName(grid, "Missing", DefaultValue:="none"))
+        Assert.Equal(1, Utilities.GetRowNumFromGridByName(grid, "O'Hara"))
+    End Sub
+End Class
