@@ -79,7 +79,6 @@ namespace SmsSenderService
                 m_ReceivedQueue.Sent += (message, MessageContent) => ParseSuccessMessageAndAddToDbEvents(message, MessageContent);
                 m_ReceivedQueue.Failed += (message, MessageContent) => Failed(message, MessageContent);
 
-                PhoneClient.EventUSBDisconnected += () => this.OnEventUSBDisconnected();
 
                 m_SerialWatcher = new MySerialWatcher(PhoneClient._singletonClient);
                 m_FileWatcher = new MyFileSystemWatcher(m_ReceivedQueue);
