@@ -70,6 +70,7 @@ Public Class cDeviceGroup : Implements IDisposable
             ConfigData.CardSlotNumber = 0
         End If
         m_objDevice.ConfigData = ConfigData
+        m_objDevice.DeviceGroupKeyName = m_listStrGroupNames.FirstOrDefault
         m_listGroupDevices.Add(DeviceNumber, m_objDevice)
     End Sub
 
@@ -78,7 +79,7 @@ Public Class cDeviceGroup : Implements IDisposable
     ''' מקבל או מגדיר שם לקבוצה כתלות בשפה
     ''' </summary>
     ''' <param name="lang">.Whatever = Hebrew (default) or 0 או English =1</param>
-    Default Public Property Name(Optional lang As Lang = Lang.Hebrew) As String
+    Default Public Property Item(lang As Lang) As String
         Get
             ' Index 0 holds the key name and later entries hold language names. With fewer than
             ' two names, or a language index past the end, the key name is returned; an empty
@@ -317,7 +318,7 @@ Public Class cDeviceGroup : Implements IDisposable
     Public Shared Function ToSortedList(Of TSource, TKey, TValue)(ByVal source As IEnumerable(Of TSource), ByVal keySelector As Func(Of TSource, TKey), ByVal valueSelector As Func(Of TSource, TValue)) As SortedList(Of TKey, TValue)
         Dim lst = New SortedList(Of TKey, TValue)()
 
-        For Each item In source
+        For Each item As TSource In source
             lst.Add(keySelector(item), valueSelector(item))
         Next
 

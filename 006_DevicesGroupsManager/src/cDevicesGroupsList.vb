@@ -20,7 +20,7 @@ Public Class cDevicesGroupsList
 	''' Duplicate IDs or names in SrcList are skipped, the same way AddGroup skips them.
 	''' </summary>
 	Friend Sub New(ByVal SrcList As List(Of cDeviceGroup))
-		For Each item In SrcList
+		For Each item As cDeviceGroup In SrcList
 			AddGroup(item)
 		Next
 	End Sub
@@ -34,12 +34,12 @@ Public Class cDevicesGroupsList
 	''' <summary>
 	''' Throws KeyNotFoundException when no group has this ID, so call ContainsGroup first to test.
 	''' </summary>
-	Default Friend ReadOnly Property DeviceGroup(ByVal GroupID As Short) As cDeviceGroup
+	Default Friend ReadOnly Property Item(ByVal GroupID As Short) As cDeviceGroup
 		Get
 			Return m_objListDevicesGroupsByID.Item(GroupID)
 		End Get
 	End Property
-	Default Friend ReadOnly Property DeviceGroup(ByVal GroupName As String) As cDeviceGroup
+	Default Friend ReadOnly Property Item(ByVal GroupName As String) As cDeviceGroup
 		Get
 			Return m_objListDevicesGroupsByName.Item(GroupName)
 		End Get
@@ -106,12 +106,12 @@ Public Class cDevicesGroupsList
 		End Try
 	End Sub
 	Friend Sub AddRange(ByVal SrcList As List(Of cDeviceGroup))
-		For Each item In SrcList
+		For Each item As cDeviceGroup In SrcList
 			AddGroup(item)
 		Next
 	End Sub
 	Friend Sub AddRange(ByVal SrcList As cDeviceGroup())
-		For Each item In SrcList
+		For Each item As cDeviceGroup In SrcList
 			AddGroup(item)
 		Next
 	End Sub
@@ -232,7 +232,7 @@ Public Class cDevicesGroupsList
 																  ) As SortedList(Of TKey, TValue)
 		Dim dictionary As New SortedList(Of TKey, TValue)
 
-		For Each item In source
+		For Each item As TSource In source
 			' Throws ArgumentException on a duplicate key, as SortedList.Add does.
 			dictionary.Add(keySelector(item), valueSelector(item))
 		Next

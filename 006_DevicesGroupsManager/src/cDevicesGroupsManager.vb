@@ -1225,7 +1225,7 @@ Public Class cDevicesGroupsManager
         Try
             '
             SetWorkingList(TypeOfIO.OUTPUT)
-            Dim sum As Short = (From g As cDeviceGroup In m_objWorkingList Where g.TotalConnectedDevices(CARD_KIND.OUTPUT_Relay) > 0 Select g.TotalConnectedDevices(CARD_KIND.OUTPUT_Relay)).Sum '
+            Dim sum As Short = (From g As cDeviceGroup In m_objWorkingList Where g.TotalConnectedDevices(CARD_KIND.OUTPUT_Relay) > 0 Select CInt(g.TotalConnectedDevices(CARD_KIND.OUTPUT_Relay))).Sum '
             '
             Return (sum)
         Catch ex As Exception
@@ -1237,7 +1237,7 @@ Public Class cDevicesGroupsManager
         Try
             '
             SetWorkingList(TypeOfIO.OUTPUT)
-            Dim sum As Short = (From g As cDeviceGroup In m_objWorkingList Where g.TotalConnectedDevices(CARD_KIND.INPUT_CRH) > 0 Select g.TotalConnectedDevices(CARD_KIND.INPUT_CRH)).Sum '
+            Dim sum As Short = (From g As cDeviceGroup In m_objWorkingList Where g.TotalConnectedDevices(CARD_KIND.INPUT_CRH) > 0 Select CInt(g.TotalConnectedDevices(CARD_KIND.INPUT_CRH))).Sum '
             '
             Return (sum)
         Catch ex As Exception
@@ -1249,7 +1249,7 @@ Public Class cDevicesGroupsManager
         Try
             '
             SetWorkingList(TypeOfIO.OUTPUT)
-            Dim sum As Short = (From g As cDeviceGroup In m_objWorkingList Where g.TotalConnectedDevices(CARD_KIND.Therapy) > 0 Select g.TotalConnectedDevices(CARD_KIND.Therapy)).Sum '
+            Dim sum As Short = (From g As cDeviceGroup In m_objWorkingList Where g.TotalConnectedDevices(CARD_KIND.Therapy) > 0 Select CInt(g.TotalConnectedDevices(CARD_KIND.Therapy))).Sum '
             '
             Return (sum)
         Catch ex As Exception
@@ -1287,7 +1287,7 @@ Public Class cDevicesGroupsManager
                 SetWorkingList(TypeOfIO.OUTPUT)
             End If
             '
-            Dim sum As Short = (From g As cDeviceGroup In m_objWorkingList Where g.TotalConnectedDevices(CARD_KIND.OUTPUT_Relay) > 0 And g.DisplayOutsideLayoutScreen Select g.TotalConnectedDevices(CARD_KIND.OUTPUT_Relay)).Sum
+            Dim sum As Short = (From g As cDeviceGroup In m_objWorkingList Where g.TotalConnectedDevices(CARD_KIND.OUTPUT_Relay) > 0 And g.DisplayOutsideLayoutScreen Select CInt(g.TotalConnectedDevices(CARD_KIND.OUTPUT_Relay))).Sum
             Return (sum)
         Catch ex As Exception
             Return (0)
@@ -1300,7 +1300,7 @@ Public Class cDevicesGroupsManager
                 SetWorkingList(TypeOfIO.OUTPUT)
             End If
             '
-            Dim sum As Short = (From g As cDeviceGroup In m_objWorkingList Where g.TotalConnectedDevices(CARD_KIND.INPUT_CRH) > 0 And g.DisplayOutsideLayoutScreen Select g.TotalConnectedDevices(CARD_KIND.INPUT_CRH)).Sum
+            Dim sum As Short = (From g As cDeviceGroup In m_objWorkingList Where g.TotalConnectedDevices(CARD_KIND.INPUT_CRH) > 0 And g.DisplayOutsideLayoutScreen Select CInt(g.TotalConnectedDevices(CARD_KIND.INPUT_CRH))).Sum
             Return (sum)
         Catch ex As Exception
             Return (0)
@@ -1313,7 +1313,7 @@ Public Class cDevicesGroupsManager
                 SetWorkingList(TypeOfIO.OUTPUT)
             End If
             '
-            Dim sum As Short = (From g As cDeviceGroup In m_objWorkingList Where g.TotalConnectedDevices(CARD_KIND.Therapy) > 0 And g.DisplayOutsideLayoutScreen Select g.TotalConnectedDevices(CARD_KIND.Therapy)).Sum
+            Dim sum As Short = (From g As cDeviceGroup In m_objWorkingList Where g.TotalConnectedDevices(CARD_KIND.Therapy) > 0 And g.DisplayOutsideLayoutScreen Select CInt(g.TotalConnectedDevices(CARD_KIND.Therapy))).Sum
             Return (sum)
 
         Catch ex As Exception

@@ -534,7 +534,7 @@ Public Enum SignatureType
 	ControllerProgram = Program
 	ControllerSystem = System
 	DATABASE_SIGNATURE = MasterDB
-	Hardware = 6
+	Hardware = System
 	IO = DeviceMap
 	IOMAP = DeviceMap
 	LastRequestSignature = 7

@@ -314,10 +314,12 @@ Public Enum ConfigurationType
     Hardware
     Program
     IOMap
-    ' Names that callers in other parts use: an alias stands for the member it means; no source numbers the rest.
-    ControllerInstall = 3
-    ProgramData = 4
-    SystemData = 5
+    ' Names that callers in other parts use: each stands for the configuration slot it means.
+    ControllerInstall = Program
+    ProgramData = Program
+    SystemData = Hardware
+    HardwareSetup = Hardware
+    System = Hardware
 End Enum
 
 

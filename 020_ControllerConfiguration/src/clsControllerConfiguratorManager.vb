@@ -30,6 +30,44 @@ Public Class clsControllerConfiguratorManager
     Public m_objHouseInfo As ControllerInfo
     Private m_ventMode As Integer
 
+    ''' <summary>
+    ''' Loads the card map, program and IO map saved under the given signatures from the house's
+    ''' folder under ConfigFolder. A signature with no saved configuration starts as changed, so the
+    ''' configuration is read from the controller again.
+    ''' </summary>
+    Public Sub New(ByVal ConfigFolder As String, ByVal FarmName As String, ByVal ControllerInfo As ControllerInfo, ByVal SystemSignature As String, ByVal ProgramSignature As String, ByVal IOMapSignature As String, ByVal FactoryDefaultsSignature As String)
+        m_objControllerInfo = ControllerInfo
+        m_objHouseInfo = ControllerInfo
+        m_objConfigFolder = New System.IO.DirectoryInfo(ConfigFolder)
+        m_objCardsConfiguration = New clsCardsHardwareConfiguration(ConfigFolder, FarmName, ControllerInfo, SystemSignature)
+        m_objProgramConfiguration = New clsProgramConfiguration(ConfigFolder, FarmName, ControllerInfo, ProgramSignature)
+        m_objIOMap = New clsIOMap(ConfigFolder, FarmName, ControllerInfo, IOMapSignature)
+
+        ' One slot for each value of SignatureType and ConfigurationType, which index the lists.
+        Dim intSlots As Integer = Math.Max([Enum].GetValues(GetType(SignatureType)).Cast(Of Integer).Max, [Enum].GetValues(GetType(ConfigurationType)).Cast(Of Integer).Max) + 1
+        m_listStringSignature = Enumerable.Repeat(Of Object)("", intSlots).ToList
+        m_listBoolSignatureChange = Enumerable.Repeat(False, intSlots).ToList
+        m_listObjSignatureUpdateFunc = Enumerable.Repeat(Of Action(Of String))(Nothing, intSlots).ToList
+        m_listObjConfigurationUpdateFunc = Enumerable.Repeat(Of Action(Of Object))(Nothing, intSlots).ToList
+        m_listObjConfigurationData = Enumerable.Repeat(Of Object)(Nothing, intSlots).ToList
+        m_listObjConfiguration = Enumerable.Repeat(Of clsConfiguration)(Nothing, intSlots).ToList
+
+        AddConfiguration(SignatureType.SYSTEM, ConfigurationType.Hardware, m_objCardsConfiguration)
+        AddConfiguration(SignatureType.PROGRAM, ConfigurationType.Program, m_objProgramConfiguration)
+        AddConfiguration(SignatureType.IOMAP, ConfigurationType.IOMap, m_objIOMap)
+        m_listStringSignature(SignatureType.FactoryDefaults) = FactoryDefaultsSignature
+        m_listObjSignatureUpdateFunc(SignatureType.FactoryDefaults) = Sub(NewSignature) m_listStringSignature(SignatureType.FactoryDefaults) = NewSignature
+    End Sub
+
+    Private Sub AddConfiguration(ByVal SignatureType As SignatureType, ByVal ConfigType As ConfigurationType, ByVal Configuration As clsConfiguration)
+        m_listStringSignature(SignatureType) = Configuration.Signature
+        m_listBoolSignatureChange(SignatureType) = Configuration.SignatureChanged
+        m_listObjSignatureUpdateFunc(SignatureType) = Sub(NewSignature) Configuration.Signature = NewSignature
+        m_listObjConfiguration(ConfigType) = Configuration
+        m_listObjConfigurationUpdateFunc(ConfigType) = AddressOf Configuration.UpdateConfiguration
+        If Not Configuration.SignatureChanged Then m_listObjConfigurationData(ConfigType) = Configuration.m_objConfig
+    End Sub
+
     Default Public ReadOnly Property Signature(ByVal SignatureType As SignatureType) As String
         Get
             ' The list holds Object; the value is returned as String and indexed by the enum
@@ -356,6 +394,17 @@ Public Class clsControllerConfiguratorManager
         RelayNCValue
         AnalogOutMin
         AnalogOutMax
+        ' Names that 026 uses for the same values.
+        NC = RelayNCValue
+        MIN_VOLT_OUT = AnalogOutMin
+        MAX_VOLT_OUT = AnalogOutMax
+    End Enum
+
+    ''' <summary>
+    ''' Card kinds under the names 026 passes to TotalCards.
+    ''' </summary>
+    Enum eCardkind
+        VIRTUAL_ANALOG_OUT = CARD_KIND.VIRTUAL_PRO
     End Enum
 
     Public Property VentMode As Integer

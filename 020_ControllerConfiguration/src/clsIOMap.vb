@@ -35,10 +35,19 @@ Friend Class clsIOMap
     End Sub
 
     ''' <param name="CardKind"></param>
-    Default Friend ReadOnly Property FirstExistChannelNumber(CardKind As CARD_KIND) As Short
+    Default Friend ReadOnly Property FirstChannelAbsNumber(CardKind As CARD_KIND) As Short
         Get
             ' Min throws when no output device has this card kind.
             Return (From m_objDevcieAttribute As DeviceConfigData In Me.m_ObjIOMap.OutputDevicesMap Where m_objDevcieAttribute.CardKind = CardKind Select m_objDevcieAttribute.AbsChannel).Min
+        End Get
+    End Property
+
+    ''' <summary>
+    ''' The highest absolute channel of the output devices of this card kind; Max throws when none has it.
+    ''' </summary>
+    Friend ReadOnly Property LastChannelAbsNumber(CardKind As CARD_KIND) As Short
+        Get
+            Return (From m_objDevcieAttribute As DeviceConfigData In Me.m_ObjIOMap.OutputDevicesMap Where m_objDevcieAttribute.CardKind = CardKind Select m_objDevcieAttribute.AbsChannel).Max
         End Get
     End Property
 

@@ -176,7 +176,7 @@ namespace SelleTor
                 //act4.8: if json and ftp not supplied then use sydanix ftp
                 if (settings.ExportTypes.Contains(ExportTypeEnum.json) && string.IsNullOrWhiteSpace(settings.FtpHostAddress))
                 {
-                    settings.FtpHostAddress = "ftp.collector-upload.example";
+                    settings.FtpHostAddress = Properties.Settings.Default.FallbackFtpHostAddress;
                     settings.FtpPortNumber = 21;
                     settings.FtpUserName = "FTP_USERNAME";
                     settings.FtpPassword = "FTP_PASSWORD";
@@ -205,7 +205,7 @@ namespace SelleTor
             if (!settings.IsAutoCollect
                 || ((string.IsNullOrWhiteSpace(settings.FtpHostAddress)
                 && settings.ExportTypes.Contains(ExportTypeEnum.json))
-                || (settings.FtpHostAddress == "ftp.collector-upload.example" && settings.ExportTypes.Contains(ExportTypeEnum.json)))) //act4.8
+                || (settings.FtpHostAddress == Properties.Settings.Default.FallbackFtpHostAddress && settings.ExportTypes.Contains(ExportTypeEnum.json)))) //act4.8
             {
                 return SkipTest();
             }
@@ -421,7 +421,7 @@ namespace SelleTor
                         TableToExport = curTableResponse,
                         TablesToExport = _tableResponsesByHouse[realKey],
                         ListOfCommands = _selectedTablesByHouses[fromHouse],
-                        DicWelroZoHousesDeviceIds = _historyCollectorSettings.DicWelroZoHousesDeviceIds,
+                        DicMTecHousesDeviceIds = _historyCollectorSettings.DicMTecHousesDeviceIds,
                         SiloCapacity = SiloCapacity,
                         OpticFlocValue = this._OpticFlocValue
                     };

@@ -103,9 +103,9 @@ namespace SelleTor.Exporters
                 _objSensorData.Header.ExportDataVersion = _houseInfo["ExportDataVersion"];
                 _objSensorData.Header.DeviceId = _houseInfo["DeviceId"] + _objSensorData.Header.RoomNumber;
 
-                if (_exportParams.DicWelroZoHousesDeviceIds != null && _exportParams.DicWelroZoHousesDeviceIds.ContainsKey(_houseNumber))
+                if (_exportParams.DicMTecHousesDeviceIds != null && _exportParams.DicMTecHousesDeviceIds.ContainsKey(_houseNumber))
                 {                    
-                    _objSensorData.Header.SydaNixDeviceId = _exportParams.DicWelroZoHousesDeviceIds[_houseNumber];
+                    _objSensorData.Header.SydaNixDeviceId = _exportParams.DicMTecHousesDeviceIds[_houseNumber];
                 }
                 else
                 {

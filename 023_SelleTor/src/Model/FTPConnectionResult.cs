@@ -8,10 +8,12 @@ namespace SelleTor.Model
         public string ExceptionMessage { get; set; }
     }
 
+#if REPEAT_OF_DELIVERY_TYPE // a repeat of FTPErrorTypeEnum in Delivery_type.cs, the fuller copy
     public enum FTPErrorTypeEnum
     {
         None,
         WebException,
         Exception
     }
+#endif
 }

@@ -10,6 +10,7 @@ namespace SelleTor.Model
         public string FileName { get; set; }
     }
 
+#if REPEAT_OF_MODEL_COLLECTSTATE // a repeat of CollectStateEnum/CollectTypeEnum in CollectState.cs, the copy in use
     public enum CollectStateEnum
     {
         Start,
@@ -29,5 +30,6 @@ namespace SelleTor.Model
         MmlFeedintCollection = 7,
         FeedCastCollection = 7
     }
+#endif
 
 }

@@ -16,5 +16,16 @@ namespace SelleTor.Properties
                 return defaultInstance;
             }
         }
+
+        // The FTP host a JSON collection goes to when its settings name none; a host's config points it elsewhere.
+        [global::System.Configuration.ApplicationScopedSettingAttribute()]
+        [global::System.Configuration.DefaultSettingValueAttribute("ftp.collector-upload.example")]
+        public string FallbackFtpHostAddress
+        {
+            get
+            {
+                return ((string)(this["FallbackFtpHostAddress"]));
+            }
+        }
     }
 }

@@ -152,6 +152,15 @@ namespace DalraZo.Helpers.MultiLnaguages
             return lResult;
         }
 
+        public string GetLanguageValueByKey(string prmLanguage, string prmKey)
+        {
+            ConcurrentDictionary<string, string> lContentDic = null;
+            string lResult;
+            if (prmKey != null && _dicAllMultiLanguageContent.TryGetValue(prmLanguage, out lContentDic) && lContentDic.TryGetValue(prmKey, out lResult))
+                return lResult;
+            return prmKey;
+        }
+
         public void ParseValidationNotifications(string prmTags, List<clsValidationNotification> prmLstValidations)
         {
             foreach (clsValidationNotification validation in prmLstValidations)

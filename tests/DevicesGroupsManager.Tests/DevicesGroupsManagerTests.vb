@@ -1,0 +1,116 @@
+Public Class DevicesGroupsManagerTests
+
+    <Fact>
+    Public Sub DeviceConnectedToGroupIsCountedAndFoundByChannel()
+        Dim manager As cDevicesGroupsManager = LoadedManager(Relay(TUNNEL_FAN, 2, 7))
+        Dim intID As Integer = manager.ToDeviceID(TUNNEL_FAN, 2, DeviceIOType.OUTPUT)
+
+        Assert.Equal(1S, manager.NumberOfDevicesConnectedInGroup("TunnelFan", TypeOfIO.Output))
+        Assert.Equal(1S, manager.TotalOutputDevicesConnected())
+        Assert.Equal(1S, manager.TotalOutputDevicesConnectedForDisplay())
+        Assert.Equal(1S, manager.NumberOfDevicesConnectedInCardByGroup("TunnelFan", CARD_KIND.OUTPUT_Relay))
+        Assert.True(manager.IsDeviceConnected("TunnelFan", 2, TypeOfIO.Output))
+        Assert.False(manager.IsDeviceConnected("TunnelFan", 1, TypeOfIO.Output))
+        Assert.Equal(intID, manager.GetDeviceIDByChannel(TypeOfIO.Output, CARD_KIND.OUTPUT_Relay, 7))
+        Assert.Equal(7S, manager.RelayNumberByDeviceID(CUInt(intID)))
+        Assert.Equal(New List(Of Integer) From {intID}, manager.GroupDevicesIDs("TunnelFan", TypeOfIO.Output))
+    End Sub
+
+    <Fact>
+    Public Sub DisconnectedDeviceIsNoLongerCountedOrFound()
+        Dim manager As cDevicesGroupsManager = LoadedManager(Relay(TUNNEL_FAN, 2, 7), Relay(TUNNEL_FAN, 3, 8))
+
+        manager.DisconnectDevice("TunnelFan", 2, TypeOfIO.Output)
+
+        Assert.Equal(1S, manager.NumberOfDevicesConnectedInGroup("TunnelFan", TypeOfIO.Output))
+        Assert.False(manager.IsDeviceConnected("TunnelFan", 2, TypeOfIO.Output))
+        Assert.Equal(0, manager.GetDeviceIDByChannel(TypeOfIO.Output, CARD_KIND.OUTPUT_Relay, 7))
+        Assert.NotEqual(0, manager.GetDeviceIDByChannel(TypeOfIO.Output, CARD_KIND.OUTPUT_Relay, 8))
+    End Sub
+
+    <Fact>
+    Public Sub MergedDefinitionIsSavedUnderItsSignatureAndReadBack()
+        Dim house As ControllerInfo = NewHouse()
+        Dim first As cDevicesGroupsManager = NewManager(house, "SIG1")
+        Assert.True(first.NewGroupDefinition)
+        Assert.True(first.LoadDevicesGroupsDefinition(GroupMap(), Names()))
+        Assert.True(first.SaveDeviceDefinition())
+
+        Dim again As cDevicesGroupsManager = NewManager(house, "SIG1")
+        Assert.False(again.NewGroupDefinition)
+        Assert.False(again.SaveDeviceDefinition())
+        Assert.Equal(4S, again.MaxDevicesInGroup("TunnelFan", TypeOfIO.Output))
+        Assert.Equal(2S, again.MaxDevicesInGroup("Temperature", TypeOfIO.Input))
+        ' Groups the controller's map does not hold were dropped from the definition.
+        Assert.False(again.IsGroupExist("Heat", TypeOfIO.Output))
+
+        ' A new signature starts again from the base definition and deletes the older copy.
+        Dim changed As cDevicesGroupsManager = NewManager(house, "SIG2")
+        Assert.True(changed.NewGroupDefinition)
+        Assert.True(changed.IsGroupExist("Heat", TypeOfIO.Output))
+        Assert.Empty(Directory.GetFiles(modConsts.SettingFolder, "*SIG1*", SearchOption.AllDirectories))
+    End Sub
+
+    <Fact>
+    Public Sub MissingDefinitionFileLeavesNoGroups()
+        Dim house As ControllerInfo = NewHouse()
+        File.Delete(modConsts.DBFolder & DB_FILE)
+        Dim manager As cDevicesGroupsManager = NewManager(house, "SIG1")
+
+        Assert.False(manager.LoadIOMap(New IOMap))
+        Assert.Empty(manager.GetAllGroupID())
+    End Sub
+
+    <Fact>
+    Public Sub DeviceIDCarriesGroupNumberAndIOType()
+        Dim manager As cDevicesGroupsManager = LoadedManager()
+        Dim lngID As Long = manager.ToDeviceID("TunnelFan", 3, DeviceIOType.OUTPUT)
+
+        Assert.Equal(TUNNEL_FAN, manager.GroupID(CUInt(lngID)))
+        Assert.Equal(3S, manager.DeviceNumber(CInt(lngID)))
+        Assert.Equal(DeviceIOType.OUTPUT, manager.GroupIOType(CInt(lngID)))
+        ' The slot's own ID carries the same group and number.
+        Assert.Equal(3S, manager.DeviceNumber(CInt(manager.GroupDeviceIDByDeviceNumber("TunnelFan", 3, TypeOfIO.Output))))
+        Assert.Equal(0, manager.GroupIDByDeviceID(CUInt(manager.NONE_DEVICE_ID)))
+    End Sub
+
+    <Fact>
+    Public Sub ActiveStatusIsKeptPerDeviceAndUnknownGroupsAreRefused()
+        Dim manager As cDevicesGroupsManager = LoadedManager(Relay(TUNNEL_FAN, 2, 7))
+
+        Assert.True(manager.UpdateDeviceActiveStatus("TunnelFan", 2, True, TypeOfIO.Output))
+        Assert.True(manager.IsDeviceActive("TunnelFan", 2, TypeOfIO.Output))
+        Assert.False(manager.IsDeviceActive("TunnelFan", 1, TypeOfIO.Output))
+        Assert.True(manager.UpdateDeviceActiveStatus(TUNNEL_FAN, 2, False, TypeOfIO.Output))
+        Assert.False(manager.IsDeviceActive(TUNNEL_FAN, 2, TypeOfIO.Output))
+
+        Assert.False(manager.UpdateDeviceActiveStatus("NoSuchGroup", 1, True, TypeOfIO.Output))
+        Assert.False(manager.IsDeviceConnected("NoSuchGroup", 1, TypeOfIO.Output))
+    End Sub
+
+    <Fact>
+    Public Sub GroupAndZoneNamesFollowTheLanguage()
+        Dim manager As cDevicesGroupsManager = LoadedManager(Relay(TUNNEL_FAN, 1, 3))
+        manager.SetDevicesMultiLanguageNames(Names())
+        Dim intID As Integer = manager.GetDeviceIDByChannel(TypeOfIO.Output, CARD_KIND.OUTPUT_Relay, 3)
+
+        Assert.Equal("Tunnel Fan", manager.GroupNameForDisplay(CUInt(intID)))
+        Assert.Equal("Ventilador de tunel", manager.GroupNameForDisplay(CUInt(intID), Lang.SPANISH))
+        Assert.Equal("", manager.GroupNameForDisplay(CUInt(manager.NONE_DEVICE_ID)))
+        Assert.Equal(New List(Of String) From {"Tunnel Fan"}, manager.GetGroupsNamesByCardKind(TypeOfIO.Output, Lang.ENGLISH, CARD_KIND.OUTPUT_Relay))
+        Assert.Equal("Zona 2", manager.ZoneDisplayName(2, Lang.SPANISH))
+        Assert.Equal("", manager.ZoneDisplayName(3, Lang.SPANISH))
+    End Sub
+
+    <Fact>
+    Public Sub EmergencyCardListsItsRelaysBySlot()
+        Dim manager As cDevicesGroupsManager = LoadedManager(Relay(TUNNEL_FAN, 1, 3), Relay(TUNNEL_FAN, 2, 17, RelayCardType.Emergency_Card, 2))
+
+        Dim emergency As Dictionary(Of Short, EmergencyDevicesData) = manager.EmergencyCardDevices()
+
+        Assert.Equal(New Short() {2}, emergency.Keys.ToArray)
+        Assert.Equal(17S, emergency(2).Channel)
+        Assert.Equal(2S, emergency(2).DeviceNumber)
+        Assert.Equal("TunnelFan", emergency(2).GroupKeyName)
+    End Sub
+End Class

@@ -1,0 +1,97 @@
+using System;
+using System.Diagnostics;
+using System.IO;
+using System.Threading;
+using SelleTor.Exporters;
+using SelleTor.Model;
+using SelleTor.Uploaders;
+using Xunit;
+
+namespace SelleTor.Tests
+{
+    public class UploadTests : IClassFixture<LocalFtpServer>
+    {
+        private readonly LocalFtpServer _ftp;
+
+        public UploadTests(LocalFtpServer ftp)
+        {
+            _ftp = ftp;
+        }
+
+        private CollectorSettings Settings(string localFolder, int? port = null, string password = LocalFtpServer.Password) => new CollectorSettings
+        {
+            FtpHostAddress = "127.0.0.1",
+            FtpPortNumber = port ?? _ftp.Port,
+            FtpTargetFolder = "upload",
+            FtpUserName = LocalFtpServer.User,
+            FtpPassword = password,
+            LocalFolderForSavedFile = localFolder
+        };
+
+        [Fact]
+        public void ExportedFileIsUploadedAndRemovedLocally()
+        {
+            string folder = TestData.NewFolder();
+            string file = new MainScreenTextExporter().Export(TestData.Params(folder, house: 5));
+            string content = File.ReadAllText(file);
+
+            FTPConnectionResult result = new FtpUploader().UploadFile(Settings(folder), file, false);
+
+            Assert.True(result.Success, result.ExceptionMessage);
+            Assert.Equal(content, File.ReadAllText(Path.Combine(_ftp.UploadFolder, Path.GetFileName(file))));
+            Assert.False(File.Exists(file));
+        }
+
+        [Fact]
+        public void FailedUploadKeepsTheFileUntilTheNextUploadResendsTheJsonBacklog()
+        {
+            string folder = TestData.NewFolder();
+            string pendingJson = Path.Combine(folder, "pending-" + Guid.NewGuid().ToString("N") + ".json");
+            File.WriteAllText(pendingJson, "{\"XMLExport\":{}}");
+            string pendingText = Path.Combine(folder, "pending.txt");
+            File.WriteAllText(pendingText, "[HEADER]");
+
+            FTPConnectionResult failed = new FtpUploader().UploadFile(Settings(folder, LocalFtpServer.FreePort()), pendingJson, false);
+
+            Assert.False(failed.Success);
+            Assert.Equal(FTPErrorTypeEnum.WebException, failed.ErrorType);
+            Assert.True(File.Exists(pendingJson));
+
+            string next = new MainScreenTextExporter().Export(TestData.Params(folder, house: 6));
+            Assert.True(new FtpUploader().UploadFile(Settings(folder), next, false).Success);
+
+            string resent = Path.Combine(_ftp.UploadFolder, Path.GetFileName(pendingJson));
+            var watch = Stopwatch.StartNew();
+            while ((!File.Exists(resent) || Directory.GetFiles(folder).Length > 0) && watch.Elapsed < TimeSpan.FromSeconds(20))
+            {
+                Thread.Sleep(100);
+            }
+            Assert.Equal("{\"XMLExport\":{}}", File.ReadAllText(resent));
+            Assert.False(File.Exists(Path.Combine(_ftp.UploadFolder, "pending.txt")));
+            Assert.Empty(Directory.GetFiles(folder));
+        }
+
+        [Fact]
+        public void ConnectionTestUploadsAndDeletesATestFile()
+        {
+            var before = Directory.GetFiles(_ftp.UploadFolder, "*.txt").Length;
+
+            FTPConnectionResult ok = new FtpUploader().TestConnection(Settings(TestData.NewFolder()));
+            FTPConnectionResult refused = new FtpUploader().TestConnection(Settings(TestData.NewFolder(), password: "wrong"));
+
+            Assert.True(ok.Success, ok.ExceptionMessage);
+            Assert.Equal(before, Directory.GetFiles(_ftp.UploadFolder, "*.txt").Length);
+            Assert.False(refused.Success);
+            Assert.Equal(FTPErrorTypeEnum.WebException, refused.ErrorType);
+        }
+
+        [Fact]
+        public void SftpToAHostWithoutServerFailsAsException()
+        {
+            FTPConnectionResult result = new SftpUploader().TestConnection(Settings(TestData.NewFolder(), LocalFtpServer.FreePort()));
+
+            Assert.False(result.Success);
+            Assert.Equal(FTPErrorTypeEnum.Exception, result.ErrorType);
+        }
+    }
+}
