@@ -50,7 +50,7 @@ Partial Public Class clsDeviceGroup
             Return m_listObjDevices.Count
         End Get
     End Property
-    Friend ReadOnly Property Device(ByVal DeviceID As Integer)
+    Friend ReadOnly Property Device(ByVal DeviceID As Integer) As IDevice
         Get
             Return m_listObjDevices(DeviceID)
         End Get

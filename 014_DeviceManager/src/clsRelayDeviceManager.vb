@@ -14,31 +14,30 @@ Friend Class clsRelayDeviceManager
         MyBase.New()
     End Sub
     ''' <summary>
-    ''' Device has no declared type, so the member access here and below is late bound and
-    ''' resolved only at run time.
+    ''' Setting goes through the group's DeviceState, so the active relay list stays in step.
     ''' </summary>
     Friend Property RelayStatus(ByVal DeviceID As Integer) As IO_STATE
         Get
             Return m_listObjGroups(DeviceIDParser(DeviceID).GroupID).Device(DeviceID).IOState
         End Get
         Set(ByVal value As IO_STATE)
-            m_listObjGroups(DeviceIDParser(DeviceID).GroupID).Device(DeviceID).RelayState = value
+            m_listObjGroups(DeviceIDParser(DeviceID).GroupID).DeviceState(DeviceID) = value
         End Set
     End Property
     Friend Property RelayNumber(ByVal DeviceID As Integer) As Integer
         Get
-            Return m_listObjGroups(DeviceIDParser(DeviceID).GroupID).Device(DeviceID).RelayNumber
+            Return m_listObjGroups(DeviceIDParser(DeviceID).GroupID).Device(DeviceID).IONumber
         End Get
         Set(ByVal Value As Integer)
-            m_listObjGroups(DeviceIDParser(DeviceID).GroupID).Device(DeviceID).RelayNumber = Value
+            m_listObjGroups(DeviceIDParser(DeviceID).GroupID).Device(DeviceID).IONumber = Value
         End Set
     End Property
     Friend Property RelayMode(ByVal DeviceID As Integer) As RELAY_MODE
         Get
-            Return m_listObjGroups(DeviceIDParser(DeviceID).GroupID).Device(DeviceID).RelayMode
+            Return m_listObjGroups(DeviceIDParser(DeviceID).GroupID).Device(DeviceID).IOMode
         End Get
         Set(ByVal Value As RELAY_MODE)
-            m_listObjGroups(DeviceIDParser(DeviceID).GroupID).Device(DeviceID).RelayMode = Value
+            m_listObjGroups(DeviceIDParser(DeviceID).GroupID).Device(DeviceID).IOMode = Value
         End Set
     End Property
     Friend ReadOnly Property TotalRelays() As Integer
@@ -65,7 +64,7 @@ Friend Class clsRelayDeviceManager
         m_listObjGroups.Item(DeviceIDParser(DeviceID).GroupID).DeviceState(DeviceID) = RelayState
     End Sub
     Friend Sub UpdateDeviceRelayMode(ByVal DeviceID As Integer, ByVal RelayMode As RELAY_MODE)
-        m_listObjGroups.Item(DeviceIDParser(DeviceID).GroupID).Device(DeviceID).RelayMode = RelayMode
+        m_listObjGroups.Item(DeviceIDParser(DeviceID).GroupID).Device(DeviceID).IOMode = RelayMode
     End Sub
     ''' <summary>
     ''' -1 sums all groups; any other value returns that group's count, or 0 when no group has

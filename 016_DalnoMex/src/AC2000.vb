@@ -199,8 +199,9 @@ Public Enum TableVersion 'Ver 3.0
 	Ver_192 = 192
 	Ver_Dummy = 999
 	' Names that callers in other parts use: an alias stands for the member it means; no source numbers the rest.
-	A = 1000
-	AC = 1001
+	' A, AC and UX300 go over the line as the one-byte message version, so they stay under 256.
+	A = &HA
+	AC = &HAC
 	albelioVer1 = 1002
 	ClassV1 = 1003
 	eVersion2 = 1004
@@ -216,7 +217,7 @@ Public Enum TableVersion 'Ver 3.0
 	ticky_V7 = 1014
 	ticky_V8 = 1015
 	ticky_V9 = 1016
-	UX300 = 1017
+	UX300 = 193
 	v1 = 1018
 	Ver1 = 1019
 	Version1 = 1020

@@ -1231,13 +1231,13 @@ Public Enum DataDirection
     FromTableToStruct = DATA_TO_CONTROLLER
     FromVariableToSendBuffer = DATA_TO_CONTROLLER
     GetData = DATA_TO_PC
-    [In] = DATA_TO_PC
+    [In] = DATA_TO_CONTROLLER
     LoadFromDb = DATA_TO_PC
     MemoryToBuffer = DATA_TO_CONTROLLER
     NET_TO_STRUCTURE = DATA_TO_PC
     OBJECT_TO_BUFFER = DATA_TO_CONTROLLER
     ObjectToBuffer = DATA_TO_CONTROLLER
-    Out = DATA_TO_CONTROLLER
+    Out = DATA_TO_PC
     OutputData = DATA_TO_CONTROLLER
     PCToDevice = DATA_TO_CONTROLLER
     PropertyToController = DATA_TO_CONTROLLER

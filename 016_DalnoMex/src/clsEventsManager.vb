@@ -316,7 +316,7 @@ Public Class clsEventsManager
             Case Is = Events.NetworkFailor
                 RaiseEvent NetworkFailor(EventParam)
 
-            Case Is = Events.DisconnectRequestByUser
+            Case Is = Events.DisconnectRequestByUser, Events.Disconnect
                 RaiseEvent DisconnectRequestByUser()
 
             Case Is = Events.ProtocolError

@@ -380,6 +380,11 @@ Public Class datagridTable
 
     End Sub
 
+    Public Sub AddData(ByVal data As Object, ByVal row As Integer, ByVal column As Integer, ByVal SelectedLanguage As Lang)
+        ' The cell keeps the value as given (a language key stays a key for the display to translate).
+        AddData(data, row, column)
+    End Sub
+
     Public Sub AddData(ByVal data As Object, ByVal row As Integer, ByVal columnname As String)
 
         '

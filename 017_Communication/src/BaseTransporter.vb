@@ -219,7 +219,7 @@ Partial Public MustInherit Class BaseTransport
         End Get
     End Property
 
-    Public Overridable ReadOnly Property PortStatus(ByVal PortName As String) As Integer
+    Default Public Overridable ReadOnly Property PortStatus(ByVal PortName As String) As Integer Implements ITransport.PortStatus
         Get
             ' PortName is not consulted; the base reports 0 for any name.
             Dim status As Port_Status = Port_Status.PORT_OPEN
@@ -498,4 +498,12 @@ Partial Public MustInherit Class BaseTransport
 
         End If
     End Sub
+
+    ''' <summary>
+    ''' True when the same handler is already registered for the same event, so that it is not
+    ''' added twice.
+    ''' </summary>
+    Private Function EventHandlerExist(ByVal ConsumerHandler As ConsumersEventsHandlers) As Boolean
+        Return m_objConsumersEventsHandlers.Exists(Function(item) item.EventRequested = ConsumerHandler.EventRequested AndAlso [Delegate].Equals(item.EventsHandler, ConsumerHandler.EventsHandler))
+    End Function
 End Class

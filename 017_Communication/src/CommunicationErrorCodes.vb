@@ -122,4 +122,7 @@ Public Enum CommunicationErrorCodes
 
     ''' <summary>Internet error parsing ichip data</summary>
     CE_InternetErrorParsingIChipData
+
+    ''' <summary>The name that the engine (029, clsSite.6.vb) uses for CE_None.</summary>
+    NONE = CE_None
 End Enum

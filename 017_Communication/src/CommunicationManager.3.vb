@@ -324,7 +324,7 @@ Partial Public Class CommunicationManager
 
         ' Every recorded error is forwarded as an ERR event, so consumers learn of failures here
         ' rather than from exceptions.
-        m_objExternalEventManager.Raise_Event(clsEventsManager.Events.ERR, m_objCommunicationError)
+        m_objExternalEventManager.Raise_Event(clsEventsManager.Events.ConnectionFailor, m_objCommunicationError)
 
     End Sub
 

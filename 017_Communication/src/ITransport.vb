@@ -96,6 +96,9 @@ Public Interface ITransport
     ''' </summary>
     ReadOnly Property ErrorCode() As Integer
 
+    ''' <summary>The port's Port_Status value; CommunicationManager.PortStatus reads it as the default property.</summary>
+    Default ReadOnly Property PortStatus(ByVal PortName As String) As Integer
+
     ''' <summary>
     ''' Close the transporter port
     ''' </summary>

@@ -205,7 +205,7 @@ Public Class MessageAssembly
     Private Sub ReceiveErrorFromProtocol(objProtocolError As Object)
         ' The error object is passed on first, and then its description is copied to
         ' Utilities.ProtocolError.
-        _EventManager.Raise_Event(clsEventsManager.Events.Event_15, objProtocolError, 0, Nothing, 0, "ReceiveErrorFromProtocol")
+        _EventManager.Raise_Event(clsEventsManager.Events.ProtocolError, objProtocolError, 0, Nothing, 0, "ReceiveErrorFromProtocol")
         Utilities.ProtocolError = objProtocolError.ErrorDescription
 
     End Sub
@@ -245,7 +245,7 @@ Public Class MessageAssembly
             If m_intNofMessageBlocks * m_intCalculatedBlockSize < m_intMessageSize Then m_intNofMessageBlocks += 1
 
             If m_intNofMessageBlocks > 1 Then
-                _EventManager.Raise_Event(clsEventsManager.Events.Event_18, Nothing, 0, Nothing, 0, "CalculateBlockSizeAndByteToRead")
+                _EventManager.Raise_Event(clsEventsManager.Events.DisplayBlocksBar, Nothing, 0, Nothing, 0, "CalculateBlockSizeAndByteToRead")
             End If
 
             ' Size of the last block. Example: 1000 bytes, 240-byte blocks and 5 blocks give 1000
@@ -326,7 +326,7 @@ Public Class MessageAssembly
                 Exit Sub
         End Select
 
-        _EventManager.Raise_Event(clsEventsManager.Events.Event_17, objValue, 0, Nothing, 0, "ProgressBarUpdater")
+        _EventManager.Raise_Event(clsEventsManager.Events.UpdateProgressBar, objValue, 0, Nothing, 0, "ProgressBarUpdater")
 
     End Sub
 
@@ -430,7 +430,7 @@ Public Class MessageAssembly
     End Function
 
     Public Function ReadMessage(ByRef xData As XElement, ByVal ControllerID As Byte, ByVal RoomNumber As Int32, ByVal MessageCommand As Int16, ByVal MessageName As String,
-                            ByVal TotalMessageSize As UInt16, ByVal MessageOffset As UInt16, ByVal MessageVersion As Byte, Optional MessageRecordSize As Int32 = 0, Optional IsReadAlarm As Boolean = False, Optional ReloadProtocolConfig As Boolean = False) As Boolean
+                            Optional ByVal TotalMessageSize As UInt16 = 0, Optional ByVal MessageOffset As UInt16 = 0, Optional ByVal MessageVersion As Byte = 0, Optional MessageRecordSize As Int32 = 0, Optional IsReadAlarm As Boolean = False, Optional ReloadProtocolConfig As Boolean = False) As Boolean
 
 
         SyncLock m_objSyncLock

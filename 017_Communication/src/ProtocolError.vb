@@ -30,4 +30,24 @@ Public Enum ProtocolError
     ''' is buffered in the MODEM.
     ''' </summary>
     SkipNormalRead = 255
+
+    ' Names that the engine (029) uses: an alias stands for the member it means (ERR_NACK is the
+    ' "Nack Range(H75)" that cControl_PlatinumPro logs; ERR_NO_REPLY_RECEIVED is passed on as the
+    ' state READ_ERROR_TIME_OUT, 119); no source numbers the rest, which take the values of the
+    ' MainScreenTableReadProcessStates members they stand for, and the RNP acknowledgement (1) for
+    ' ACK_OFF.
+    NoError = NackNoError
+    NO_ERROR = NackNoError
+    NO_ERRORS = NackNoError
+    NO_ERROR_ACK = NackNoError
+    SUCCEEDED = NackNoError
+    ERR_TIMEOUT = NackTimeout
+    CMD_TIMEOUT = NackTimeout
+    ERR_NO_REPLY_RECEIVED = NackTimeout
+    ERR_NACK = NackRange
+    CMD_NOT_ALLOWED = NackIllegalReq
+    ACK_OFF = 1
+    MainScreenTimeOutError = 140
+    ERR_NO_COMM_AVAILABLE = 142
+    SignatureChanged = 160
 End Enum

@@ -14,5 +14,11 @@ Public Enum Protocols
     GalneNix
     VelvonoNetMultiPortAdapter
     VelvonoNetXMLMultiPortAdapter
+    ' Names that the engine (029) uses: each stands for the member it means (clsSite.6.vb maps
+    ' DirectCommunicationRNP to RNP, DirectCommunicationMultiCom to IDEA, MultiComPortXML to MULTICOMPORT).
+    NOT_DEFINED = NONE
+    RNP = GalneNix
+    IDEA = VelvonoNetMultiPortAdapter
+    MULTICOMPORT = VelvonoNetXMLMultiPortAdapter
 
 End Enum

@@ -245,6 +245,9 @@ ReOpen:
         End Try
     End Function
 
+    ' True under Mono, whose SerialPort does not raise DataReceived.
+    Private Shared ReadOnly m_boolNoDataReceivedEvent As Boolean = Type.GetType("Mono.Runtime") IsNot Nothing
+
     ''' <summary>
     ''' event handler for when data is received by the serial port
     ''' </summary>
@@ -314,15 +317,15 @@ ReOpen:
         m_isTouch = isTouch
         Me.OpenPort(_PortName, _BaudRate)
 
-        ' Success is judged by the port state, not by the OpenPort result. TE_Connect is raised in
+        ' Success is judged by the port state, not by the OpenPort result. ConnectionProcessComplete is raised in
         ' both cases with that result.
         If Me.PortStatus("") = Port_Status.PORT_OPEN Then
-            RaiseTransportEvent(TransportEvents.TE_Connect, True, 0, "", Nothing)
+            RaiseTransportEvent(TransportEvents.ConnectionProcessComplete, True, 0, "", Nothing)
             Return True
         Else
             ' The start log is written only on a failed connect.
             StartLog(_PortName, _BaudRate, "", 0, "")
-            RaiseTransportEvent(TransportEvents.TE_Connect, False, 0, "", Nothing)
+            RaiseTransportEvent(TransportEvents.ConnectionProcessComplete, False, 0, "", Nothing)
             Return False
         End If
 
@@ -340,9 +343,9 @@ ReOpen:
         Dim flag As Boolean = True
         Me.ClosePort()
         ' The result is the closed state after ClosePort, and the same value is sent with
-        ' TE_Disconnect.
+        ' DisonnectionProcessComplete.
         flag = (PortStatus("") = Port_Status.PORT_CLOSE)
-        RaiseTransportEvent(TransportEvents.TE_Disconnect, flag, 0, "", Nothing)
+        RaiseTransportEvent(TransportEvents.DisonnectionProcessComplete, flag, 0, "", Nothing)
         Return flag
     End Function
 
@@ -411,6 +414,9 @@ ReOpen:
         If Device Is Nothing Then
             Return 0
         End If
+        ' Mono's SerialPort raises no DataReceived, so there the driver is read here, as that event
+        ' would read it.
+        If m_boolNoDataReceivedEvent Then Me.ReadDataFromBufer()
         Return Me.m_objFifo.Count
     End Function
 

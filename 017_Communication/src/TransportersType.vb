@@ -14,4 +14,6 @@ Public Enum TransportersType
     Serial
     OffLine
     VelvonoPortComm
+    ' The name that the engine (029) uses for the computer's own serial port.
+    COMPUTER_SERIAL_PORT = Serial
 End Enum

@@ -15,6 +15,34 @@ Public Class cSmartTable
         Dim IOType As DeviceIOType
     End Structure
 
+    ''' <summary>
+    ''' The analog output functions under the names the settings tables test them by.
+    ''' </summary>
+    Public NotInheritable Class eAnalog
+        Public Const eVar_Heat As Analog_Outputs = Analog_Outputs.Heat_Temp_Inputs_Driven_Multi_Step
+        Public Const eFan As Analog_Outputs = Analog_Outputs.Fan_Driven_Multi_Step_Temp_Diff
+    End Class
+
+    ''' <summary>
+    ''' The extended relays (keys of Devices) under the names the settings tables test them by;
+    ''' the seven on/off fans are the regular fans 3 to 9.
+    ''' </summary>
+    Public NotInheritable Class eSX
+        Public Const Floor_Heat As SmartExtendedRelay = SmartExtendedRelay.Floor_Heat_Sable
+        Public Const Room_Heat As SmartExtendedRelay = SmartExtendedRelay.Room_Heat
+        Public Const MV_Fans As SmartExtendedRelay = SmartExtendedRelay.Mech_Vent_1_in_more_Fans
+        Public Const MV_Fans2 As SmartExtendedRelay = SmartExtendedRelay.Mech_Vent_2_in_more_Fans
+        Public Const VentFanOnOff As SmartExtendedRelay = SmartExtendedRelay.Regular_Fan_3
+        Public Const MoveFanOnOff As SmartExtendedRelay = SmartExtendedRelay.Regular_Fan_4
+        Public Const FlowIOFanOnOff As SmartExtendedRelay = SmartExtendedRelay.Regular_Fan_5
+        Public Const PadsFanOnOff As SmartExtendedRelay = SmartExtendedRelay.Regular_Fan_6
+        Public Const ColosFanOnOff As SmartExtendedRelay = SmartExtendedRelay.Regular_Fan_7
+        Public Const NebulaFanOnOff As SmartExtendedRelay = SmartExtendedRelay.Regular_Fan_8
+        Public Const CirculationFanOnOff As SmartExtendedRelay = SmartExtendedRelay.Regular_Fan_9
+        Public Const Cooling As SmartExtendedRelay = SmartExtendedRelay.Air_Conditioning
+        Public Const Winchs As SmartExtendedRelay = SmartExtendedRelay.CurtainControl_No1
+    End Class
+
 #End Region
 #Region "TableCells"
 

@@ -140,11 +140,11 @@ Partial Public MustInherit Class cPlatinumHistoryBaseClass
 
         m_intCalcIndexA += m_intRecordSize
         m_intTotalNofRecordsToComplete -= 1
-        m_objHistoryRecord.GrowthDayColumn = m_intCalcIndexA / m_intRecordSize
+        m_objHistoryRecord.GrowthDay = m_intCalcIndexA / m_intRecordSize
         m_intControllerBufferIndex += m_intRecordSize
-        m_objHistoryRecord.RecordIndex = m_objHistoryRecord.GrowthDayColumn
+        m_objHistoryRecord.RecordIndex = m_objHistoryRecord.GrowthDay
         If m_intTotalNofRecordsToComplete = 0 Then
-            m_intCurrentPCIndex = m_objHistoryRecord.GrowthDayColumn
+            m_intCurrentPCIndex = m_objHistoryRecord.GrowthDay
         End If
         m_objRecordsQueue.Enqueue(m_objHistoryRecord)
         Utilities.DisposeObject(m_objHistoryRecord)
@@ -279,12 +279,12 @@ Public Class SensorHistory
             Me.m_intCalcIndexA += Me.m_intRecordSize
             Me.m_intTotalNofRecordsToComplete -= 1
             ' The growth day is the running byte index divided by the record size.
-            Me.m_objHistoryRecord.GrowthDayColumn = Me.m_intCalcIndexA / Me.m_intRecordSize
+            Me.m_objHistoryRecord.GrowthDay = Me.m_intCalcIndexA / Me.m_intRecordSize
             Me.m_intControllerBufferIndex += Me.m_intRecordSize
-            Me.m_objHistoryRecord.RecordIndex = Me.m_objHistoryRecord.GrowthDayColumn
+            Me.m_objHistoryRecord.RecordIndex = Me.m_objHistoryRecord.GrowthDay
             ' On the last record, the PC index is set to the growth day number.
             If Me.m_intTotalNofRecordsToComplete = 0 Then
-                Me.m_intCurrentPCIndex = Me.m_objHistoryRecord.GrowthDayColumn
+                Me.m_intCurrentPCIndex = Me.m_objHistoryRecord.GrowthDay
             End If
             Me.m_objRecordsQueue.Enqueue(Me.m_objHistoryRecord)
             Utilities.DisposeObject(Me.m_objHistoryRecord)

@@ -210,11 +210,11 @@ Public Class ScaleBaseClass
                 growthinDayIndex += 1
                 ' The fields are always loaded in this order (CV, Uniformity, NumOfWeights,
                 ' StandardDev, Weight), whatever data_direction is.
-                Me.ElementConverterA(conv_buf, m_structScaleHistoryData.CV, DataDirection.LoadFromDb, DateIndex)
-                Me.ElementConverterA(conv_buf, m_structScaleHistoryData.Uniformity, DataDirection.LoadFromDb, DateIndex)
-                Me.ElementConverterA(conv_buf, m_structScaleHistoryData.NumOfWeights, DataDirection.LoadFromDb, DateIndex)
-                Me.ElementConverterA(conv_buf, m_structScaleHistoryData.StandardDev, DataDirection.LoadFromDb, DateIndex)
-                Me.ElementConverterA(conv_buf, m_structScaleHistoryData.Weight, DataDirection.LoadFromDb, DateIndex)
+                ElementConverterA(conv_buf, m_structScaleHistoryData.CV, DataDirection.LoadFromDb, DateIndex)
+                ElementConverterA(conv_buf, m_structScaleHistoryData.Uniformity, DataDirection.LoadFromDb, DateIndex)
+                ElementConverterA(conv_buf, m_structScaleHistoryData.NumOfWeights, DataDirection.LoadFromDb, DateIndex)
+                ElementConverterA(conv_buf, m_structScaleHistoryData.StandardDev, DataDirection.LoadFromDb, DateIndex)
+                ElementConverterA(conv_buf, m_structScaleHistoryData.Weight, DataDirection.LoadFromDb, DateIndex)
 
                 ' A repeated growth day throws here. The error is logged and the remaining records
                 ' of the block are dropped.

@@ -9,7 +9,7 @@ using System.Threading.Tasks;
 using System.Xml.Linq;
 using System.Xml.Serialization;
 using static VelvonoCore.Tools;
-using static VelvonoNetAPI;
+using static RN_MultiCommPortAdapter.VelvonoNetAPI;
 
 namespace RN_MultiCommPortAdapter
 {

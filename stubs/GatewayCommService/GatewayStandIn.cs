@@ -3,6 +3,7 @@
 // controller C is connected when the folder {data}/C exists; its file F is {data}/C/F.bin and keeps what is written to it.
 // A request "PARSER_CLIENT$MESSAGE_ID_{ticks}${type}${ctrl}${file}${offset}${size}" in {name}_InBox is answered with
 // the data in {name}_OutBox and a mark in {name}_Complete, or with "{request}$ERR006" in {name}_Dumped when the controller is not connected.
+// 027's requests ("RNBL$...") in the same folders are served by MultiPortRequests.
 using System;
 using System.IO;
 using System.Linq;
@@ -50,6 +51,11 @@ namespace GatewayCommService
             try
             {
                 var name = Path.GetFileName(path);
+                if (name.StartsWith(MultiPortRequests.Header, StringComparison.Ordinal) && name.EndsWith(".req", StringComparison.Ordinal))
+                {
+                    lock (_sync) MultiPortRequests.Serve(path, _dataFolder, _outBox, _complete, _dumped);
+                    return;
+                }
                 if (!name.StartsWith(Header, StringComparison.Ordinal)) return;
                 var signature = Path.GetFileNameWithoutExtension(name);
                 var parts = signature.Split('$');
