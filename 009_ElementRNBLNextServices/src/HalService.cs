@@ -6,7 +6,6 @@ using System.Threading;
 using System.Threading.Tasks;
 using Base.Extensions;
 using Element.Common.Delegates;
-using Element.Common.Enums;
 using Element.Common.Interfaces;
 using Element.Common.Models;
 using Element.RNBLNext.Extensions;

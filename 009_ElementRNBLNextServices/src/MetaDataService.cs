@@ -1,4 +1,5 @@
 using Element.Common.Interfaces;
+using Element.Common;
 using Element.Common.Models;
 using Element.Common.Std.Models;
 using Element.RNBLNext.Models;

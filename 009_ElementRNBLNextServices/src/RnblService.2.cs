@@ -10,7 +10,7 @@ namespace Element.RNBLNext.Services
 {
     public partial class RnblService : IRnblService
     {
-        private async Task<Dictionary<int, SiteMapItem>> GetSiteMapping()
+        private async Task<Dictionary<int, SiteMapItem>> LoadSiteMapping()
         {
             try
             {

@@ -103,7 +103,7 @@ namespace Element.RNBLNext.Services
 
         public async Task<Dictionary<int, SiteMapItem>> GetSiteMapping()
         {
-            var dict = await _MetaDataService.GetSiteMapping();
+            var dict = await LoadSiteMapping();
 
             return dict;
         }
@@ -167,6 +167,11 @@ namespace Element.RNBLNext.Services
         {
             _Logger.Debug("RNBLNext-RnblService-ScanFarm - houseNumbersToScan:" + formatList(houseNumbersToScan) + " - stacktrace::::" + TeldaRo.cTeldaRo.getStackTrace());
             await ScanFarmInternalAsync(houseNumbersToScan: houseNumbersToScan, resScan: resScan, prmIsAllHousesRescan: prmIsAllHousesRescan);
+        }
+
+        public void SaveFarmHouses(List<int> houseNumbers)
+        {
+            _HouseNumbersToScan = houseNumbers;
         }
 
         public ControllerLayout GetControllerLayout(int houseNum)

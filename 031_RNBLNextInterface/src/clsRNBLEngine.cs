@@ -11,6 +11,7 @@ using Velvono.Interfaces.Models;
 using RNBLNext.Bootstrap;
 using DalnoMex;
 using RNBLNext.Interface.Extensions;
+using HouseScan = Element.Common.Models.HouseScan;
 
 namespace RNBLNext.Interface
 {
@@ -31,6 +32,7 @@ namespace RNBLNext.Interface
         public event OnMenuChangeEventHandler OnMenuChange;
         public event OnSystemNotificationEventHandler OnSystemNotification;
         public event OnTempReminderMsgShowEventHandler OnTempReminderMsgShow;
+        public event OnWarningMsgShowEventHandler OnWarningMsgShow;
         public event OnSystemStateChangedEventHandler OnSystemStateChanged;
         public event OnSiteControllersReadyEventHandler OnSiteControllersReady;
         public event OnScanProgressEventHandler OnScanProgress;
@@ -201,10 +203,10 @@ namespace RNBLNext.Interface
                     args.MenuID = 0;
                 var retArgs = await _RnblService.GetTableAsync(requestId, args.TokenID, args.TargetHouseNumber, args.TargetRoomNumber, args.MenuID, args.ClientLanguageIndex, args.IsIgnoreCache, args.IsForExportData);
                 if (null == retArgs)
-                    args.ResponseCallBack(eRNBLResult.Error, args.TargetHouseNumber, args.TargetRoomNumber, args.MenuID, requestId, null);
+                    args.ResponseCallBack(eRNBLResult.API_ERROR, args.TargetHouseNumber, args.TargetRoomNumber, args.MenuID, requestId, null);
                 else
                 {
-                    var rnblResult = retArgs.Succeeded ? eRNBLResult.Good : eRNBLResult.Error;
+                    var rnblResult = retArgs.Succeeded ? eRNBLResult.API_SUCCESS : eRNBLResult.API_ERROR;
                     var dataset = retArgs.DataSet?.ToInterface();
                     args.ResponseCallBack(rnblResult, args.TargetHouseNumber, args.TargetRoomNumber, args.MenuID, requestId, dataset);
                     dataset?.Dispose();
@@ -229,7 +231,7 @@ namespace RNBLNext.Interface
             var dataSet = res.DataSet.ToInterface();
             var HouseDictionary = res.HouseStatusDictionary.ToInterface();
 
-            arguments.ResponseCallback(eRNBLResult.Good, arguments.RequestID, dataSet, HouseDictionary);
+            arguments.ResponseCallback(eRNBLResult.API_SUCCESS, arguments.RequestID, dataSet, HouseDictionary);
         }
 
         public void InitializeFarm()
@@ -268,13 +270,13 @@ namespace RNBLNext.Interface
         {
             var ctrl = _ControllerManager.GetController(arguments.TargetHouseNumber);
             var res = ctrl.ControllerStatus.ToInterface();
-            arguments.ResponseCallBack(eRNBLResult.Good, arguments.TargetHouseNumber, arguments.TargetRoomNumber, arguments.RequestID, res);
+            arguments.ResponseCallBack(eRNBLResult.API_SUCCESS, arguments.TargetHouseNumber, arguments.TargetRoomNumber, arguments.RequestID, res);
         }
 
         public void GetControllerLayout(GetControllerMenuLayoutCallArguments arguments)
         {
             var layout = _RnblService.GetControllerLayout(arguments.HouseNumber);
-            arguments.ResponseCallback(eRNBLResult.Good, arguments.HouseNumber, arguments.TargetRoomNumber, 
+            arguments.ResponseCallback(eRNBLResult.API_SUCCESS, arguments.HouseNumber, arguments.TargetRoomNumber, 
                 layout.Menu.ToInterface(), arguments.RequestID);
         }
         public async void Save(SaveCallArguments arguments)
@@ -285,9 +287,9 @@ namespace RNBLNext.Interface
             bool res = await _RnblService.SendSetCommandAsync(
                 arguments.RequestID, arguments.TargetHouseNumber, arguments.TargetRoomNumber, 
                 arguments.DataToTransmit.ToRnbl(), arguments.MenuID, arguments.TokenID);
-            var resultStr  = res ? eRNBLResult.Good : default(eRNBLResult);
+            var resultStr  = res ? eRNBLResult.API_SUCCESS : default(eRNBLResult);
             _Logger.Info($"Save MenuId: {arguments.MenuID} Status: {resultStr}");
-            arguments.ResponseCallback(res ? eRNBLResult.Good : default(eRNBLResult), arguments.TargetHouseNumber, arguments.TargetRoomNumber, arguments.MenuID, arguments.RequestID);
+            arguments.ResponseCallback(res ? eRNBLResult.API_SUCCESS : default(eRNBLResult), arguments.TargetHouseNumber, arguments.TargetRoomNumber, arguments.MenuID, arguments.RequestID);
         }
 
         public void SendToAll(SendToAllCallArguments arguments)
@@ -325,7 +327,7 @@ namespace RNBLNext.Interface
 
         public Dictionary<string, int> GetSupportedLanguages()
         {
-            var languages = Enum.GetValues(typeof(Lang)).Cast<Lang>().Except(new List<Lang> { Lang.Unknown, Lang.TotalNum });
+            var languages = Enum.GetValues(typeof(Lang)).Cast<Lang>().Except(new List<Lang> { Lang.KEY, Lang.END_OF_LANGUAGE });
             var dictionary = languages.ToDictionary(l => l.ToString(), l => (int)l);
             return dictionary;
         }
@@ -337,8 +339,8 @@ namespace RNBLNext.Interface
 
         public static List<string> GetAvaliableComPorts()
         {
-            var dvs = new clsDeviceScanner(false, false, "MQM_POTS_WITH_OPEN_FILE_AND_AT_CMD", "PQM_PNP_WITH_OPEN_FILE", 500) { CurrentModemQueryMethod = "PQM_PNP", TransportConnectionStatus = true, TransportPortIsOpen = true, SelectedConnectionType = Utilities.TransportDevices.RS232 };
-            dvs.QuerySystemPortsAndModem(clsDeviceScanner._MODEMS_PORTS_SCAN.SCAN_SERIAL_PORTS_ONLY, "", false);
+            var dvs = new clsDeviceScanner(false, false, "MQM_POTS_WITH_OPEN_FILE_AND_AT_CMD", "PQM_PNP_WITH_OPEN_FILE", 500) { CurrentModemQueryMethod = "PQM_PNP", TransportConnectionStatus = true, TransportPortIsOpen = true, SelectedConnectionType = Utilities.TransportDevices.Serial };
+            dvs.QuerySystemPortsAndModem(clsDeviceScanner._MODEMS_PORTS_SCAN.Port, "", false);
             var l = dvs.PortsList.ToList() ;
             l.Sort();
             return l;
@@ -352,6 +354,14 @@ namespace RNBLNext.Interface
 
         public void ConfirmTempReminder(int houseNumber)
         { }
+
+        public void ConfirmWarning(int houseNumber)
+        { }
+
+        public bool CancelHouseScan()
+        {
+            return false;
+        }
 
         public void LogIn(int houseNumber, string userName, string password)
         { }

@@ -1,6 +1,7 @@
 using System.Collections.Generic;
 using Element.Common.Models;
 using Velvono.Interfaces.Models;
+using AlarmData = Element.Common.Models.AlarmData;
 
 namespace Element.Common.Delegates
 {

@@ -29,5 +29,5 @@ namespace Element.Common.Interfaces
         bool Exists(string fullPath);
     }
 
-    public enum ParserFolderType { Complete, Dumped, Inbox }
+    public enum ParserFolderType { Complete, Dumped, Inbox, CompleteXmlFolder = Complete, DumptedXmlFolder = Dumped }
 }

@@ -62,6 +62,39 @@ namespace Element.Common.Models
         ALARM_IS_NOT_EXISTS = 253,
 
         // no more alarms
-        ALARM_END_OF_ALARMS = 254
+        ALARM_END_OF_ALARMS = 254,
+
+        // the same alarm numbers under the names of the alarm texts (Alarm_List_N is alarm N)
+        Invalid = ALARM_INVALID,
+        Alarm_Bluetooth_Adaptor_Not_Found = 0,
+        Alarm_Compressor_N = 1,
+        Alarm_Pump_N = 2,
+        Sens_Low_Temp_Limit = ALARM_TEMP_SENSOR_LOW,
+        Sens_high_Temp_Limit = ALARM_TEMP_SENSOR_HIGH,
+        IncreaseAmperageAlarm = e_ALARM_LOW_CURRENT_RELAY,
+        DecreaseAmperageAlarm = e_ALARM_HIGE_CURRENT_RELAY,
+        Alarm_Format_USB_Disk = 31,
+        Alarm_Upgrade_Error = 32,
+        Alarm_Feed_Tank_Overflow = ALARM_FEED_OVERFLOW,
+        Alarm_Soft_Germicidal_Purge = 93,
+        Alarm_Water_Tank_Overflow = ALARM_WATER_OVERFLOW,
+        Alarm_Delay_Start = 102,
+        Alarm_System_Initialization_Err = 114,
+        Alarm_Temperature_Sensor_Failure = ALARM_TEMP_SENSOR_FAIL,
+        Alarm_Humidity_Sensor_Failure = ALARM_HUM_SENSOR_FAIL,
+        Alarm_Controller_Initialization = 117,
+        Alarm_Potentiometer_N_Failure = ALARM_POTENTIOMETER_FAIL,
+        Alarm_relay_card_1_failure = ALARM_RELAY_FAIL,
+        Alarm_analog_input_card_1_failure = ALARM_ANALOG_INPUT_CARD_FAIL,
+        Alarm_digital_input_card_1_failure = ALARM_DIGITAL_INPUT_CARD_FAIL,
+        Alarm_analog_output_card_1_failure = ALARM_ANALOG_OUTPUT_CARD_FAIL,
+        Alarm_communication_by_extension_box_n_failure_begins_to_occur = ALARM_EXTENSION_BOX_COM_FAIL,
+        Alarm_auxilary_n_activated = ALARM_AUX_ALARM,
+        Alarm_input_sensor_x_defined_error = ALARM_SENSOR_DEF,
+        Alarm_temperature_sensor_not_defined = ALARM_TEMP_NO_DEF,
+        Pump_anti_stuck_restore_the_shutdown_state = 206,
+        AlarmAirControllerEnabled = e_ALARM_INSUFFICIENT_AIR_SUPPLY,
+        CanbusNotGood = 237,
+        IsNotExists = ALARM_IS_NOT_EXISTS
     }
 }

@@ -15,6 +15,7 @@ namespace Element.Common.Models
         Accordion = 11,
         ToggleSeries,
         MessageControl,
-        SwitchesAndRelays
+        SwitchesAndRelays,
+        Edit
     }
 }

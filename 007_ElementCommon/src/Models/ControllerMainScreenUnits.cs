@@ -7,6 +7,12 @@ namespace Element.Common.Models
         TemperatureUnit, //No.2
         WeightUnit, //No.3
         CapacityUnit, //No.4
-        VolumeUnit //No.5
+        VolumeUnit, //No.5
+        IsLengthMetric,
+        IsPressureMetric,
+        IsTemperatureMetric,
+        IsWeightMetric,
+        IsCapacityMetric,
+        IsVolumeMetric
     }
 }

@@ -7,6 +7,8 @@ namespace Element.Common.Models
     {
         Mortality_InitiateBirds,
         Mortality_Total,
-        Mortality_MortalityPercentage
+        Mortality_MortalityPercentage,
+        Mortality_Catched,
+        Mortality_WeeklyPct
     }    
 }

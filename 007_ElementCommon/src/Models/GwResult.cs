@@ -12,5 +12,13 @@ namespace Element.Common.Models
         GW_BAD_PARAM,			// 7 bad argument was passed
         GW_BUSY,				// 8 resource is busy
         GW_FAIL,				// 9 one or more controls in operation sequence had failed
+        // The results the engine names for a request's outcome.
+        SUCCESS,
+        Timeout,
+        Failed,
+        CTRL,
+        SocketError,
+        InvalidParameter,
+        NotAvailable,
     }
 }

@@ -7,5 +7,7 @@ namespace Element.Common.Models
         SECOND_BROOD,
         THIRD_BROOD,
         EMPTY_HOUSE,
+        Automatic,
+        Debug,
     }
 }

@@ -4,5 +4,8 @@ namespace Element.Common.Models
     {
         Dashboard,
         Common,
+        Data,
+        BackEnd,
+        Front
     }
 }

@@ -13,7 +13,7 @@ namespace RNBLNext.Interface.Converters {
                 ClassName = entityFrom.ClassName,
                 ControllerMemoryVersion = entityFrom.ControllerMemoryVersion,
                 ControllerName = entityFrom.ControllerName,
-                ControllerType = entityFrom.ControllerType,
+                ControllerType = (DalnoMex.ControllerType)entityFrom.ControllerType,
                 ControllerVersionMajor = entityFrom.ControllerVersionMajor,
                 ControllerVersionMinor = entityFrom.ControllerVersionMinor,
                 ControllerVersionRevision = entityFrom.ControllerVersionRevision,

@@ -27,7 +27,7 @@ namespace RNBLNext.Interface.Converters {
                 houseMode = eHouseMode.RemoteDebugging;
 
             return new clsControllerStatus() {
-                SirenStatus = entityFrom.SirenStatus,
+                SirenStatus = (eSirenStatus)entityFrom.SirenStatus,
                 Rooms = rooms,
                 GrowthDay = entityFrom.GrowthDay,
                 ControllerDT = new structDT() {

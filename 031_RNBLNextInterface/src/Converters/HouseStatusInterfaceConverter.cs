@@ -15,9 +15,9 @@ namespace RNBLNext.Interface.Converters {
             });
 
             return new clsHouseStatus() {
-                ConnectionStatus = entityFrom.ConnectionStatus,
+                ConnectionStatus = (eConnectionStatus)entityFrom.ConnectionStatus,
                 HouseNumber = entityFrom.HouseNumber,
-                HouseType = entityFrom.HouseType,
+                HouseType = (eHouseType)entityFrom.HouseType,
                 Rooms = rooms
             };
         }

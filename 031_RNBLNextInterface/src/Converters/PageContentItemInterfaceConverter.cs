@@ -11,7 +11,7 @@ namespace RNBLNext.Interface.Converters {
 
             return new clsPageContentItem() {
                 Param = (Dictionary<string, object>)entityFrom.Param,
-                Type = entityFrom.Type,
+                Type = (eContentType)entityFrom.Type,
                 lsCss = entityFrom.lsCss
             };
         }

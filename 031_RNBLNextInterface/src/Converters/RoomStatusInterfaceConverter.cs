@@ -14,11 +14,11 @@ namespace RNBLNext.Interface.Converters {
                 alarms.Add(new AlarmInterfaceConverter().Convert(a));
             });
 
-            var connectionState = ConnectionStatus.Online;
+            var connectionState = eConnectionStatus.Connected;
             if (entityFrom.ConnectionStatus == DeviceStatus.Offline)
-                connectionState = ConnectionStatus.Offline;
+                connectionState = eConnectionStatus.Offline;
             if (entityFrom.ConnectionStatus == DeviceStatus.Weak)
-                connectionState = ConnectionStatus.Weak;
+                connectionState = eConnectionStatus.Disconnected;
 
             return new clsRoomStatus() {
                 ConnectionStatus = connectionState,
@@ -27,7 +27,7 @@ namespace RNBLNext.Interface.Converters {
                 GrowthDay = entityFrom.GrowthDay,
                 RoomNumber = entityFrom.RoomNumber,
                 RoomStatus = entityFrom.RoomStatusString,
-                SirenStatus = entityFrom.SirenStatus
+                SirenStatus = (eSirenStatus)entityFrom.SirenStatus
             };
         }
     }

@@ -14,9 +14,9 @@ namespace RNBLNext.Interface.Converters {
                 item => item.Key,
                 item => new clsSiteMapItem() {
                     HouseNumber = item.Value.HouseNumber,
-                    HouseType = item.Value.HouseType,
+                    HouseType = (DalnoMex.ControllerType)item.Value.HouseType,
                     RoomNumbers = item.Value.RoomNumbers,
-                    ConnectionStatus = item.Value.deviceStatus == DeviceStatus.Offline ? eConnectionStatus.Offline : eConnectionStatus.Online
+                    ConnectionStatus = item.Value.deviceStatus == DeviceStatus.Offline ? eConnectionStatus.Offline : eConnectionStatus.Connected
                 });
         }
     }

@@ -11,8 +11,8 @@ namespace RNBLNext.Interface.Converters {
          
 
             return new clsSystemNotification() {
-                NotificationType = entityFrom.NotificationType,
-                ErrCode = entityFrom.ErrCode,
+                NotificationType = (Velvono.Interfaces.Enums.eNotificationType)entityFrom.NotificationType,
+                ErrCode = (eSystemError)entityFrom.ErrCode,
                 NotificationMessage = entityFrom.NotificationMessage
                 
             };

@@ -36,13 +36,13 @@ namespace RNBLNext.Interface.Models
         public clsMngIns_UnitConverterSettings()
         {
             TemperatureUnit = eTempUnits.Celsius;
-            WeightUnit = eWeightUnits.KG;
+            WeightUnit = eWeightUnits.Kg;
             PressureUnit = ePressureUnits.Bar;
-            CapacityUnit = eCapacityUnits.m3;
-            LengthUnit = eLengthUnits.Meter;
-            VolumeFluidUnit = eVolumeFluidUnits.Liter;
-            SpeedUnit = eSpeedUnits.Kilo_hours;
-            RainUnit = eRainUnits.mm;
+            CapacityUnit = eCapacityUnits.m3h;
+            LengthUnit = eLengthUnits.METERIC;
+            VolumeFluidUnit = eVolumeFluidUnits.Litter;
+            SpeedUnit = eSpeedUnits.KM_H;
+            RainUnit = eRainUnits.MM;
         }
 
         #endregion
