@@ -9,12 +9,10 @@ using System.Reflection;
 using System.Security.AccessControl;
 using Velvono.Interfaces.Models;
 using System.Runtime.Remoting.Contexts;
-using DalraZo.Resources;
 using System.Web;
 using System.Web.Caching;
 using DalraZo.Contract;
 using DalraZo.Contract.Enums;
-using DalnoMex.Models;
 using DalraZo.Helpers.Enums;
 using DalraZo.Helpers.MultiLnaguages;
 using DalraZo.Helpers.Reflactions;
@@ -135,22 +133,22 @@ namespace DalraZo.Core
             {
                 if (prmUserDataRow.Table.Columns.Contains("ID"))
                 {
-                    ID = prmUserDataRow["ID"].ChkNullInt();
+                    ID = clsHelperMngStat_Convert.ChkNullInt(prmUserDataRow["ID"]);
                 }
 
                 if (prmUserDataRow.Table.Columns.Contains("UserName"))
                 {
-                    UserName = prmUserDataRow["UserName"].ChkNullStr();
+                    UserName = clsHelperMngStat_Convert.ChkNullStr(prmUserDataRow["UserName"]);
                 }
 
                 if (prmUserDataRow.Table.Columns.Contains("Username"))
                 {
-                    UserName = prmUserDataRow["Username"].ChkNullStr();
+                    UserName = clsHelperMngStat_Convert.ChkNullStr(prmUserDataRow["Username"]);
                 }
 
                 if (prmUserDataRow.Table.Columns.Contains("DisplayName"))
                 {
-                    DisplayName = prmUserDataRow["DisplayName"].ChkNullStr();
+                    DisplayName = clsHelperMngStat_Convert.ChkNullStr(prmUserDataRow["DisplayName"]);
                 }
                 if (String.IsNullOrEmpty(DisplayName))
                 {
@@ -159,37 +157,37 @@ namespace DalraZo.Core
 
                 if (prmUserDataRow.Table.Columns.Contains("IsActive"))
                 {
-                    IsActive = prmUserDataRow["IsActive"].ToString() == "1" || prmUserDataRow["IsActive"].ChkNullBool();
+                    IsActive = prmUserDataRow["IsActive"].ToString() == "1" || clsHelperMngStat_Convert.ChkNullBool(prmUserDataRow["IsActive"]);
                 }
 
                 if (prmUserDataRow.Table.Columns.Contains("IsFarmAdmin"))
                 {
-                    IsFarmAdmin = prmUserDataRow["IsFarmAdmin"].ChkNullBool();
+                    IsFarmAdmin = clsHelperMngStat_Convert.ChkNullBool(prmUserDataRow["IsFarmAdmin"]);
                 }
 
                 if (prmUserDataRow.Table.Columns.Contains("LastLoginDT"))
                 {
-                    LastLoginDT = prmUserDataRow["LastLoginDT"].ChkNullDate();
+                    LastLoginDT = clsHelperMngStat_Convert.ChkNullDate(prmUserDataRow["LastLoginDT"]);
                 }
 
                 if (prmUserDataRow.Table.Columns.Contains("DefaultLanguage"))
                 {
-                    Language = prmUserDataRow["DefaultLanguage"].ChkNullStr();
+                    Language = clsHelperMngStat_Convert.ChkNullStr(prmUserDataRow["DefaultLanguage"]);
                 }
 
                 if (prmUserDataRow.Table.Columns.Contains("Language"))
                 {
-                    Language = prmUserDataRow["Language"].ChkNullStr();  
+                    Language = clsHelperMngStat_Convert.ChkNullStr(prmUserDataRow["Language"]);  
                 }
 
                 if (prmUserDataRow.Table.Columns.Contains("PhoneNumber"))
                 {
-                    PhoneNumber = prmUserDataRow["PhoneNumber"].ChkNullStr();
+                    PhoneNumber = clsHelperMngStat_Convert.ChkNullStr(prmUserDataRow["PhoneNumber"]);
                 }
 
                 if (prmUserDataRow.Table.Columns.Contains("Email"))
                 {
-                    EmailAddress = prmUserDataRow["Email"].ChkNullStr();
+                    EmailAddress = clsHelperMngStat_Convert.ChkNullStr(prmUserDataRow["Email"]);
                 }
                                 
                 if (prmUserDataRow.Table.Columns.Contains("IsFeedStandByActive"))
@@ -200,13 +198,13 @@ namespace DalraZo.Core
                     }
                     else
                     {
-                        IsFeedStandByActive = prmUserDataRow["IsFeedStandByActive"].ChkNullBool();
+                        IsFeedStandByActive = clsHelperMngStat_Convert.ChkNullBool(prmUserDataRow["IsFeedStandByActive"]);
                     }
                 }
 
                 if (prmUserDataRow.Table.Columns.Contains("FeedStandByIntervalInMinutes"))
                 {
-                    FeedStandByIntervalInMinutes = prmUserDataRow["FeedStandByIntervalInMinutes"].ChkNullInt();
+                    FeedStandByIntervalInMinutes = clsHelperMngStat_Convert.ChkNullInt(prmUserDataRow["FeedStandByIntervalInMinutes"]);
                 }
                 if (FeedStandByIntervalInMinutes == 0)
                 {
@@ -218,7 +216,7 @@ namespace DalraZo.Core
                 }
                 if (prmGetPassword && prmUserDataRow.Table.Columns.Contains("Password"))
                 {
-                    Password = prmUserDataRow["Password"].ChkNullStr();
+                    Password = clsHelperMngStat_Convert.ChkNullStr(prmUserDataRow["Password"]);
                 }
                 UnitConverterSettings.SetUnits(prmUserDataRow);
             }

@@ -8,6 +8,7 @@ using System.Runtime.Serialization;
 using DalraZo.Core.VelvonoUsers.ServiceContract;
 using DalraZo.Contract.Enums;
 using DalraZo.Core.Collect;
+using DalraZo.Helpers.Enums;
 using DalraZo.Contract;
 using LorviNor.Contract;
 

@@ -13,7 +13,6 @@ using DalraZo.Core.BaseClasses;
 using DalraZo.Helpers.Enums;
 using DalraZo.Contract;
 using DalraZo.Core.Collect;
-using DalraZo.Resources;
 
 
 namespace DalraZo.Core

@@ -1,6 +1,5 @@
 using System;
 using System.Collections.Concurrent;
-using DalraZo.Core.BaseProject.Managers.CommunicationMng;
 using DalraZo.Core.VelvonoUsers.ServiceContract;
 using DalraZo.Contract;
 using Velvono.Interfaces.Models;

@@ -1,7 +1,6 @@
 using System;
 using System.Collections.Generic;
 using Velvono.Interfaces.Models;
-using DalraZo.Resources;
 using DalraZo.Contract;
 
 namespace DalraZo.Core

@@ -36,15 +36,15 @@ namespace DalraZo.Core
         /// <summary>
         /// the key is the user connection ID (guid)
         /// </summary>
-        public ConcurrentDictionary<string, DalraZo.Contract.clsUserConnection> DicOnlineUserConnections_Gateway { get; set; }
+        public ConcurrentDictionary<string, clsUserConnection> DicOnlineUserConnections_Gateway { get; set; }
 
         /// <summary>
         /// the key is the user connection ID (guid)
         /// </summary>
-        public ConcurrentDictionary<string, DalraZo.Contract.clsUserConnection> DicOnlineUserConnections_All { get; set; }
+        public ConcurrentDictionary<string, clsUserConnection> DicOnlineUserConnections_All { get; set; }
         #endregion OnlineUserConnections - Users stuff
 
-        public T.clsGatewayInfo GatewayInfo { get; set; }
+        public clsGatewayInfo GatewayInfo { get; set; }
 
         public static clsMngIns_Log LogManagerObj { get; set; }
         #endregion Collections
@@ -55,8 +55,8 @@ namespace DalraZo.Core
 
         public clsMngIns_CommandHelpers(clsMngIns_Log prmLogManagerObj)
         {
-            this.DicOnlineUserConnections_Gateway = new ConcurrentDictionary<string, T.clsUserConnection>();
-            this.DicOnlineUserConnections_All = new ConcurrentDictionary<string, T.clsUserConnection>();
+            this.DicOnlineUserConnections_Gateway = new ConcurrentDictionary<string, clsUserConnection>();
+            this.DicOnlineUserConnections_All = new ConcurrentDictionary<string, clsUserConnection>();
             this.DicHouseWorkSpaces = new ConcurrentDictionary<int, clsMngIns_HouseWorkSpace>();
         }
 
@@ -169,7 +169,7 @@ namespace DalraZo.Core
             dtExtraData.Columns.Add("MessageKey");
 
             SafeAddTableDataSet(resultObj.dsData, dtExtraData);
-            clsRNBLAPI.AddResultToDataSet(resultObj.dsData, eRNBLResult.SuccessfulOperation);
+            clsRNBLAPI.AddResultToDataSet(resultObj.dsData, eRNBLResult.API_SUCCESS);
 
             if ((prmFarmUser != null && prmFarmUser.IsFarmAdmin) || (T.clsMngStat_AppSettings.RuntimeMode == T.Enums.eRuntimeModes.Gateway && string.IsNullOrEmpty(prmComboxSerialNumber)))
             {
@@ -344,32 +344,32 @@ namespace DalraZo.Core
                     {
                         if (containsHeaderText)
                         {
-                            dr["HeaderText"] = clsFarmUser.MultiLanguageManagerObj.GetLanguageValueByKey(prmLanguage, dr["HeaderText"].ToString());
+                            dr["HeaderText"] = clsFarmUser.MultiLanguageManagerObj.GetValue(prmLanguage, dr["HeaderText"].ToString());
                         }
 
                         if (containsMobileHeaderText)
                         {
-                            dr["MobileHeaderText"] = clsFarmUser.MultiLanguageManagerObj.GetLanguageValueByKey(prmLanguage, dr["MobileHeaderText"].ToString());
+                            dr["MobileHeaderText"] = clsFarmUser.MultiLanguageManagerObj.GetValue(prmLanguage, dr["MobileHeaderText"].ToString());
                         }
 
                         if (containsCaptionText)
                         {
-                            dr["CaptionText"] = clsFarmUser.MultiLanguageManagerObj.GetLanguageValueByKey(prmLanguage, dr["CaptionText"].ToString());
+                            dr["CaptionText"] = clsFarmUser.MultiLanguageManagerObj.GetValue(prmLanguage, dr["CaptionText"].ToString());
                         }
 
                         if (containsMobileCaptionText)
                         {
-                            dr["MobileCaptionText"] = clsFarmUser.MultiLanguageManagerObj.GetLanguageValueByKey(prmLanguage, dr["MobileCaptionText"].ToString());
+                            dr["MobileCaptionText"] = clsFarmUser.MultiLanguageManagerObj.GetValue(prmLanguage, dr["MobileCaptionText"].ToString());
                         }
 
                         if (containsGroupName)
                         {
-                            dr["GroupName"] = clsFarmUser.MultiLanguageManagerObj.GetLanguageValueByKey(prmLanguage, dr["GroupName"].ToString());
+                            dr["GroupName"] = clsFarmUser.MultiLanguageManagerObj.GetValue(prmLanguage, dr["GroupName"].ToString());
                         }
 
                         if (containsMobileGroupName)
                         {
-                            dr["MobileGroupName"] = clsFarmUser.MultiLanguageManagerObj.GetLanguageValueByKey(prmLanguage, dr["MobileGroupName"].ToString());
+                            dr["MobileGroupName"] = clsFarmUser.MultiLanguageManagerObj.GetValue(prmLanguage, dr["MobileGroupName"].ToString());
                         }
 
                         if (containsListOfValues)
@@ -386,7 +386,7 @@ namespace DalraZo.Core
                                         continue;
                                     }
 
-                                    lvItemArray[0] = clsFarmUser.MultiLanguageManagerObj.GetLanguageValueByKey(prmLanguage, lvItemArray[0]);
+                                    lvItemArray[0] = clsFarmUser.MultiLanguageManagerObj.GetValue(prmLanguage, lvItemArray[0]);
                                     lvArray[i] = string.Join(c_listOfValuesTextValueDelimiter, lvItemArray);
                                 }
 
@@ -408,7 +408,7 @@ namespace DalraZo.Core
                                         continue;
                                     }
 
-                                    lvItemArray[0] = clsFarmUser.MultiLanguageManagerObj.GetLanguageValueByKey(prmLanguage, lvItemArray[0]);
+                                    lvItemArray[0] = clsFarmUser.MultiLanguageManagerObj.GetValue(prmLanguage, lvItemArray[0]);
                                     lvArray[i] = string.Join(c_listOfValuesTextValueDelimiter, lvItemArray);
                                 }
 
@@ -541,13 +541,13 @@ namespace DalraZo.Core
                     prmConnectionId = "TouchControllerCache";
                     if (!DicOnlineUserConnections_All.ContainsKey(prmConnectionId))
                     {
-                        DicOnlineUserConnections_All.TryAdd(prmConnectionId, new T.clsUserConnection());
+                        DicOnlineUserConnections_All.TryAdd(prmConnectionId, new clsUserConnection());
                     }
                 }
 
                 if (!string.IsNullOrWhiteSpace(prmConnectionId) && DicOnlineUserConnections_All.ContainsKey(prmConnectionId))
                 {
-                    T.clsUserConnection userConnection = DicOnlineUserConnections_All[prmConnectionId];
+                    clsUserConnection userConnection = DicOnlineUserConnections_All[prmConnectionId];
 
                     //clean the previous data set point screen if needed
                     bool isSettingCommand = false;
@@ -738,7 +738,7 @@ namespace DalraZo.Core
                     //update language values
                     foreach (string colName in lstCategoryFieldNames)
                     {
-                        dataDr[colName] = clsFarmUser.MultiLanguageManagerObj.GetLanguageValueByKey(prmFarmUser.Language, dataDr[colName].ToString());
+                        dataDr[colName] = clsFarmUser.MultiLanguageManagerObj.GetValue(prmFarmUser.Language, dataDr[colName].ToString());
                     }
 
                     //parse dates
@@ -934,7 +934,7 @@ namespace DalraZo.Core
                     }
                 }
 
-                DataTable dtSectionsMDT = dtFinalMdt.ConvertTableToTableDictionary("DicMDTByGroup", "ContainerID", "ContainerID,VisibleIndex");
+                DataTable dtSectionsMDT = clsHelperMngStat_AdoDataSet.ConvertTableToTableDictionary(dtFinalMdt, "DicMDTByGroup", "ContainerID", "ContainerID,VisibleIndex");
 
                 foreach (DataRow drGroupItem in dtSectionsMDT.Rows)
                 {
@@ -1124,7 +1124,7 @@ namespace DalraZo.Core
 
                     // build screen container id, container is defined by tab
                     //try to look for selected tab
-                    clsPageContentItem tabItem = currMenuItemObj.PageObj.lsElement.Find(item => item.Type == eContentType.Tabs && item.Param.ContainsKey("TabsCommands") && item.Param.ContainsKey("TabsContainers"));
+                    clsPageContentItem tabItem = currMenuItemObj.PageObj.lsElement.Find(item => item.Type == eContentType.Tab && item.Param.ContainsKey("TabsCommands") && item.Param.ContainsKey("TabsContainers"));
                     if (tabItem != null)
                     {
                         string[] tabCommandsLsStr = tabItem.Param["TabsCommands"].ToString().Split('#');
@@ -1192,7 +1192,7 @@ namespace DalraZo.Core
 
                                 for (int rowIndex = fromRow; rowIndex <= toRow && rowIndex < dtData.Rows.Count; rowIndex++)
                                 {
-                                    groupName = clsFarmUser.MultiLanguageManagerObj.GetLanguageValueByKey(prmFarmUser.Language, drVisible["GroupName"].ToString());
+                                    groupName = clsFarmUser.MultiLanguageManagerObj.GetValue(prmFarmUser.Language, drVisible["GroupName"].ToString());
 
                                     // each group keeps the index of its first row to keep the sort by rows index
                                     if (!dicGroupsLastValue.ContainsKey(groupName))
@@ -1684,7 +1684,7 @@ namespace DalraZo.Core
                 {
 
                     string originalDeviceName = drData["RelayTest_DeviceName"].ToString();
-                    string translatedDeviceName = clsFarmUser.MultiLanguageManagerObj.GetLanguageValueByKey(prmFarmUser.Language, originalDeviceName);
+                    string translatedDeviceName = clsFarmUser.MultiLanguageManagerObj.GetValue(prmFarmUser.Language, originalDeviceName);
                     drData["RelayTest_DeviceName"] = translatedDeviceName;
 
                     //create or get extension group
@@ -1718,22 +1718,22 @@ namespace DalraZo.Core
                     if (!currentGroup.GroupType.HasValue)
                     {
                         eSwitchCardType type;
-                        if (Enum.IsDefined(typeof(eSwitchCardType), cardType)) { type = (eSwitchCardType)cardType; } else { type = eSwitchCardType.NormallyOpen; }
+                        if (Enum.IsDefined(typeof(eSwitchCardType), cardType)) { type = (eSwitchCardType)cardType; } else { type = eSwitchCardType.NORMALY_OPEN; }
 
                         currentGroup.GroupType = cardType;
                         switch (type)
                         {
-                            case eSwitchCardType.NormallyOpen:
-                            case eSwitchCardType.Unknown:
+                            case eSwitchCardType.NORMALY_OPEN:
+                            case eSwitchCardType.NOT_AVAILABLE:
                             case eSwitchCardType.Digital:
                                 break;
-                            case eSwitchCardType.NormallyClose:
+                            case eSwitchCardType.NORMALY_CLOSE:
                                 currentGroup.GroupText = dicLanguageValues["AP_SwitchesAndRelays_NormallyClose"];
                                 break;
-                            case eSwitchCardType.WinchCard:
+                            case eSwitchCardType.WINTCH:
                                 currentGroup.GroupText = dicLanguageValues["AP_SwitchesAndRelays_WinchCard"];
                                 break;
-                            case eSwitchCardType.Emergency:
+                            case eSwitchCardType.EMERGENCY:
                                 currentGroup.GroupText = dicLanguageValues["AP_SwitchesAndRelays_Emergancy"];
                                 break;
                         }
@@ -1798,12 +1798,12 @@ namespace DalraZo.Core
             {
 
                 workerDr = dtResult.NewRow();
-                workerDr["Category"] = clsFarmUser.MultiLanguageManagerObj.GetLanguageValueByKey(prmFarmUser.Language, dr[prmGroupBy].ToString());
+                workerDr["Category"] = clsFarmUser.MultiLanguageManagerObj.GetValue(prmFarmUser.Language, dr[prmGroupBy].ToString());
                 if (containsPositionColumn)
                 {
                     workerDr["PositionNumber"] = dr["ParameterPosition"];
                 }
-                string valueTxt = clsFarmUser.MultiLanguageManagerObj.GetLanguageValueByKey(prmFarmUser.Language, dr["ParameterValue"].ToString());
+                string valueTxt = clsFarmUser.MultiLanguageManagerObj.GetValue(prmFarmUser.Language, dr["ParameterValue"].ToString());
                 if (containsUnitTypeColumn)
                 {
                     string unitType = dr["ParameterUnitType"].ToString();
@@ -1820,7 +1820,7 @@ namespace DalraZo.Core
                 workerDr["Value"] = valueTxt;
                 dtResult.Rows.Add(workerDr);
             }
-            return dtResult.ConvertTableToTableDictionary("DicAnalogSensors", "Category", prmSortBy);
+            return clsHelperMngStat_AdoDataSet.ConvertTableToTableDictionary(dtResult, "DicAnalogSensors", "Category", prmSortBy);
         }
 
         public static DataTable CreateEmptyAnalogDevicesOutputTable()
@@ -1918,7 +1918,7 @@ namespace DalraZo.Core
                         {
                             if (DicUintsConvesionFieldTypes[unitType] == T.Enums.eUnitType.Pressure)
                             {
-                                if (prmFarmUser.UnitConverterSettings.PressureUnit == ePressureUnits.Inches)
+                                if (prmFarmUser.UnitConverterSettings.PressureUnit == ePressureUnits.INWC)
                                 {
                                     currMdtDr["DisplayFormat"] = "N0";
                                     if (mdtContainsEditFormat) { currMdtDr["EditFormat"] = "N0"; }
@@ -1926,7 +1926,7 @@ namespace DalraZo.Core
                             }
                             else if (DicUintsConvesionFieldTypes[unitType] == T.Enums.eUnitType.WindSpeed)
                             {
-                                if (prmFarmUser.UnitConverterSettings.SpeedUnit == eSpeedUnits.MilePerHour)
+                                if (prmFarmUser.UnitConverterSettings.SpeedUnit == eSpeedUnits.MILE_H)
                                 {
                                     currMdtDr["DisplayFormat"] = "N0";
                                     if (mdtContainsEditFormat) { currMdtDr["EditFormat"] = "N0"; }
@@ -1958,7 +1958,7 @@ namespace DalraZo.Core
 
                     if (devicesTableContainsDisplayNameField)
                     {
-                        dr["ParameterDisplayName"] = clsFarmUser.MultiLanguageManagerObj.GetLanguageValueByKey(prmFarmUser.Language, dr["ParameterDisplayName"].ToString());
+                        dr["ParameterDisplayName"] = clsFarmUser.MultiLanguageManagerObj.GetValue(prmFarmUser.Language, dr["ParameterDisplayName"].ToString());
                     }
 
                     if (!string.IsNullOrWhiteSpace(prefixKeyName))
@@ -2040,7 +2040,7 @@ namespace DalraZo.Core
                         }
                         else
                         {
-                            convVal = clsFarmUser.MultiLanguageManagerObj.GetLanguageValueByKey(prmFarmUser.Language, convVal);
+                            convVal = clsFarmUser.MultiLanguageManagerObj.GetValue(prmFarmUser.Language, convVal);
                         }
 
                         dr[prmValueColumnName] = convVal;
@@ -2085,7 +2085,7 @@ namespace DalraZo.Core
                             //for table of pressure - even controller provided meter - the user wanted that in inches we will set fraction display (only in tables where value is calculated through controller)
                             if (DicUintsConvesionFieldTypes[unitType] == T.Enums.eUnitType.Pressure)
                             {
-                                if (prmFarmUser.UnitConverterSettings.PressureUnit == ePressureUnits.Inches)
+                                if (prmFarmUser.UnitConverterSettings.PressureUnit == ePressureUnits.INWC)
                                 {
                                     currMdtDr["DisplayFormat"] = "N0";
                                     if (mdtContainsEditFormat) { currMdtDr["EditFormat"] = "N0"; }
@@ -2094,7 +2094,7 @@ namespace DalraZo.Core
                             else if (DicUintsConvesionFieldTypes[unitType] == T.Enums.eUnitType.WindSpeed)
                             {
                                 //for table of speed - even controller provided meter format - the user wanted that in mph we will set fraction display (only in tables where value is calculated through controller)
-                                if (prmFarmUser.UnitConverterSettings.SpeedUnit == eSpeedUnits.MilePerHour)
+                                if (prmFarmUser.UnitConverterSettings.SpeedUnit == eSpeedUnits.MILE_H)
                                 {
                                     currMdtDr["DisplayFormat"] = "N0";
                                     if (mdtContainsEditFormat) { currMdtDr["EditFormat"] = "N0"; }
@@ -2211,7 +2211,7 @@ namespace DalraZo.Core
                             }
                             else if (!string.IsNullOrEmpty(convVal) && !rgxStartWithNumbers.IsMatch(convVal))
                             {
-                                convVal = clsFarmUser.MultiLanguageManagerObj.GetLanguageValueByKey(prmFarmUser.Language, convVal);
+                                convVal = clsFarmUser.MultiLanguageManagerObj.GetValue(prmFarmUser.Language, convVal);
                             }
 
                             currDrView[prefixKeyName] = convVal;
@@ -2252,7 +2252,7 @@ namespace DalraZo.Core
                 {
                     foreach (clsPageContentItem pageContentElement in prmPageObj.lsElement)
                     {
-                        if (pageContentElement.Type == eContentType.Tabs && pageContentElement.Param != null && pageContentElement.Param.ContainsKey("TabsCommands"))
+                        if (pageContentElement.Type == eContentType.Tab && pageContentElement.Param != null && pageContentElement.Param.ContainsKey("TabsCommands"))
                         {
                             string[] tabCommands = pageContentElement.Param["TabsCommands"].ToString().Split('#');
                             int cmdValue = 0;
@@ -2957,14 +2957,14 @@ namespace DalraZo.Core
                     {
                         if (DicUintsConvesionFieldTypes[prmFieldMetadata.UnitType] == T.Enums.eUnitType.Pressure)
                         {
-                            if (prmFarmUser.UnitConverterSettings.PressureUnit == ePressureUnits.Inches)
+                            if (prmFarmUser.UnitConverterSettings.PressureUnit == ePressureUnits.INWC)
                             {
                                 prmFieldMetadata.DisplayFormat = "N0";
                             }
                         }
                         else if (DicUintsConvesionFieldTypes[prmFieldMetadata.UnitType] == T.Enums.eUnitType.WindSpeed)
                         {
-                            if (prmFarmUser.UnitConverterSettings.SpeedUnit == eSpeedUnits.MilePerHour)
+                            if (prmFarmUser.UnitConverterSettings.SpeedUnit == eSpeedUnits.MILE_H)
                             {
                                 prmFieldMetadata.DisplayFormat = "N0";
                             }

@@ -1,6 +1,5 @@
 using System.Collections.Generic;
 using DalraZo.Contract;
-using DalraZo.Contract.Object;
 using DalraZo.Core.GatawayDB;
 using DalraZo.Core.GatewayDB;
 using DalraZo.Helpers;

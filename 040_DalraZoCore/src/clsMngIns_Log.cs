@@ -258,7 +258,7 @@ namespace DalraZo.Core
 
         public void AddFullSignalRServerEventMessageToLog(string prmMsg, eLogActionType prmLogActionType, eSignalRClientType prmSignalRClientType, IGatewayRequest prmGatewayRequest, clsGatewayInfo prmGatewayInfo, string prmUserToken, string prmCurrentConnectionId, string prmFarmConnectionToken)
         {            
-            if (clsMngStat_AppSettings.LogDetailsMode.Trim().ToLower() == eLogDetailsMode.FullLog.ToString().Trim().ToLower())
+            if (clsMngStat_AppSettings.LogDetailsMode.Trim().ToLower() == eLogDetailsMode.Full.ToString().Trim().ToLower())
             {
                 AddSignalRServerEventMessageToLog(prmMsg, prmLogActionType, prmSignalRClientType, prmGatewayRequest, prmGatewayInfo, prmUserToken, prmCurrentConnectionId, prmFarmConnectionToken);
             }
@@ -291,7 +291,7 @@ namespace DalraZo.Core
 
         public void AddFullGatewayInfoMessageToLog(string prmMsg, eLogActionType prmLogActionType, clsGatewayInfo prmGatewayInfo, string prmGatewayConnectionId)
         {
-            if (clsMngStat_AppSettings.LogDetailsMode.Trim().ToLower() == eLogDetailsMode.FullLog.ToString().Trim().ToLower())
+            if (clsMngStat_AppSettings.LogDetailsMode.Trim().ToLower() == eLogDetailsMode.Full.ToString().Trim().ToLower())
             {
                 AddGatewayInfoMessageToLog(prmMsg, prmLogActionType, prmGatewayInfo, prmGatewayConnectionId);
             }
@@ -375,7 +375,7 @@ namespace DalraZo.Core
 
         public void AddSignalR_TraceListenerClient_MessageToLog(string prmMsg, eLogActionType prmLogActionType, string prmCurrentConnectionId, string prmErrorStr)
         {
-            if (clsMngStat_AppSettings.LogDetailsMode.Trim().ToLower() == eLogDetailsMode.FullLog.ToString().Trim().ToLower())
+            if (clsMngStat_AppSettings.LogDetailsMode.Trim().ToLower() == eLogDetailsMode.Full.ToString().Trim().ToLower())
             {
                 clsHelper_LogMessage logMessage = this.CreateInfoMessage(prmMsg);
                 addLogActionTypeFields(prmLogActionType, logMessage);
@@ -395,7 +395,7 @@ namespace DalraZo.Core
 
         public void AddSignalR_TraceListenerServer_MessageToLog(string prmMsg, eLogActionType prmLogActionType, string prmCurrentConnectionId, string prmErrorStr)
         {
-            if (clsMngStat_AppSettings.LogDetailsMode.Trim().ToLower() == eLogDetailsMode.FullLog.ToString().Trim().ToLower())
+            if (clsMngStat_AppSettings.LogDetailsMode.Trim().ToLower() == eLogDetailsMode.Full.ToString().Trim().ToLower())
             {
                 clsHelper_LogMessage logMessage = this.CreateInfoMessage(prmMsg);
                 addLogActionTypeFields(prmLogActionType, logMessage);
@@ -421,7 +421,7 @@ namespace DalraZo.Core
 
         public void AddFullRequestInfoMessageToLog(string prmMsg, eLogActionType prmLogActionType, IGatewayRequest prmGatewayRequest)
         {
-            if (clsMngStat_AppSettings.LogDetailsMode.Trim().ToLower() == eLogDetailsMode.FullLog.ToString().Trim().ToLower())
+            if (clsMngStat_AppSettings.LogDetailsMode.Trim().ToLower() == eLogDetailsMode.Full.ToString().Trim().ToLower())
             {
                 AddRequestInfoMessageToLog(prmMsg, prmLogActionType, prmGatewayRequest);
             }
@@ -455,7 +455,7 @@ namespace DalraZo.Core
 
         public void AddFullCommandDataMessageToLog(string prmMsg, eLogActionType prmLogActionType, IGatewayRequest prmGatewayRequest, int? prmHouseNumber = null, int? prmCommandID = null, string prmSender = null)
         {
-            if (clsMngStat_AppSettings.LogDetailsMode.Trim().ToLower() == eLogDetailsMode.FullLog.ToString().Trim().ToLower())
+            if (clsMngStat_AppSettings.LogDetailsMode.Trim().ToLower() == eLogDetailsMode.Full.ToString().Trim().ToLower())
             {
                 AddCommandDataMessageToLog(prmMsg, prmLogActionType, prmGatewayRequest, prmHouseNumber, prmCommandID, prmSender);
             }
@@ -484,7 +484,7 @@ namespace DalraZo.Core
 
         public void AddFullLogDetailsModeInfoMassageToLog(string prmMsg, eLogActionType prmLogActionType, string prmSender)
         {
-            if (clsMngStat_AppSettings.LogDetailsMode.Trim().ToLower() == eLogDetailsMode.FullLog.ToString().Trim().ToLower())
+            if (clsMngStat_AppSettings.LogDetailsMode.Trim().ToLower() == eLogDetailsMode.Full.ToString().Trim().ToLower())
             {
                 AddInfoMessageToLog(prmMsg, prmLogActionType, prmSender);
             }

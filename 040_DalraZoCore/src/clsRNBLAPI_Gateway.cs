@@ -18,6 +18,7 @@ using DalraZo.Contract;
 using DalraZo.Contract.Enums;
 using DalraZo.Core.LittleBird;
 using DalraZo.Helpers;
+using eSaveCommndDataResult = DalraZo.Contract.Enums.eSaveCommndDataResult;
 
 namespace DalraZo.Core
 {
@@ -220,7 +221,7 @@ namespace DalraZo.Core
     /// </summary>
     public static void CheckIsCommunicationServiceRunning()
     {
-      CommunicationServiceStatus = File.Exists(clsMngStat_AppSettings.CommunicatorServiceExeName) ? clsGatewayInfo.eCommunicationServiceStatus.Configured_NotRunning : clsGatewayInfo.eCommunicationServiceStatus.NotConfigured;
+      CommunicationServiceStatus = File.Exists(clsMngStat_AppSettings.CommunicatorServiceExeName) ? clsGatewayInfo.eCommunicationServiceStatus.Configured_NotRunning : clsGatewayInfo.eCommunicationServiceStatus.Not_Configured;
 
       if (CommunicationServiceStatus == clsGatewayInfo.eCommunicationServiceStatus.Configured_NotRunning)
       {
@@ -766,7 +767,7 @@ namespace DalraZo.Core
       DateTime timeoutExpireDT = DateTime.Now;
       clsSiteControllersInfoResponse resultObj = null;
 
-      while (ControllerStatus == eSystemStates.READY && DicActiveGetSiteControllersInfoRequests.TryGetValue(prmRequestID, out resultObj))
+      while (ControllerStatus == eSystemStates.Ready && DicActiveGetSiteControllersInfoRequests.TryGetValue(prmRequestID, out resultObj))
       {
         if (resultObj != null)
         {
@@ -829,7 +830,7 @@ namespace DalraZo.Core
       DateTime timeoutExpireDT = DateTime.Now;
       clsControllerStatusResponse resultObj = null;
 
-      while (ControllerStatus == eSystemStates.READY && DicActiveGetControllerStatusRequests.TryGetValue(prmRequestID, out resultObj))
+      while (ControllerStatus == eSystemStates.Ready && DicActiveGetControllerStatusRequests.TryGetValue(prmRequestID, out resultObj))
       {
         if (resultObj != null)
         {
@@ -941,7 +942,7 @@ namespace DalraZo.Core
       DateTime timeoutExpireDT = DateTime.Now;
       clsMenuItem resultObj = null;
 
-      while (ControllerStatus == eSystemStates.READY && DicActiveGetMenuRequests.TryGetValue(prmRequestID, out resultObj))
+      while (ControllerStatus == eSystemStates.Ready && DicActiveGetMenuRequests.TryGetValue(prmRequestID, out resultObj))
       {
         if (resultObj != null)
         {
@@ -977,7 +978,7 @@ namespace DalraZo.Core
         (prmGetTableCallArguments.MenuID == clsRNBLAPI.C_LocalUsersMenuID && prmGatewayRequest.GatewayRequestMetadata.UserAccessType == DalraZo.Contract.VelvonoUsers.Enums.eAccessType.Admin))
       {
         result = new clsResponseCommandData(prmGetTableCallArguments.TargetHouseNumber, prmGetTableCallArguments.MenuID, null, new DataSet());
-        clsRNBLAPI.AddResultToDataSet(result.dsData, eRNBLResult.Permission_Denied);
+        clsRNBLAPI.AddResultToDataSet(result.dsData, eRNBLResult.API_ACCESS_DENIED);
         return result;
       }
 
@@ -1082,7 +1083,7 @@ namespace DalraZo.Core
       DateTime timeoutExpireDT = DateTime.Now;
       clsResponseCommandData currDataObj = null;
 
-      while (ControllerStatus == eSystemStates.READY && DicActiveGetCommandRequests.TryGetValue(prmRequestID, out currDataObj))
+      while (ControllerStatus == eSystemStates.Ready && DicActiveGetCommandRequests.TryGetValue(prmRequestID, out currDataObj))
       {
         if (currDataObj != null)
         {
@@ -1138,7 +1139,7 @@ namespace DalraZo.Core
         prmGatewayRequest.GatewayRequestMetadata.UserAccessType == DalraZo.Contract.VelvonoUsers.Enums.eAccessType.System ||
         prmGatewayRequest.GatewayRequestMetadata.UserAccessType == DalraZo.Contract.VelvonoUsers.Enums.eAccessType.Displayer)
       {
-        result = new clsResponseSaveData(prmSaveCallArguments.TargetHouseNumber, prmSaveCallArguments.MenuID, null, eSaveCommndDataResult.Failed, (int)eRNBLResult.Permission_Denied);
+        result = new clsResponseSaveData(prmSaveCallArguments.TargetHouseNumber, prmSaveCallArguments.MenuID, null, eSaveCommndDataResult.Failed, (int)eRNBLResult.API_ACCESS_DENIED);
         return result;
       }
 
@@ -1194,7 +1195,7 @@ namespace DalraZo.Core
       if (DicActiveSaveRequests.TryGetValue(prmRequestID, out response))
       {
         eSaveCommndDataResult saveRespons = eSaveCommndDataResult.Failed;
-        if (prmResult == eRNBLResult.Request_Success)
+        if (prmResult == eRNBLResult.API_SUCCESS)
         {
           saveRespons = eSaveCommndDataResult.Success;
         }
@@ -1216,7 +1217,7 @@ namespace DalraZo.Core
       DateTime timeoutExpireDT = DateTime.Now;
       clsResponseSaveData resultObj = null;
 
-      while (ControllerStatus == eSystemStates.READY && DicActiveSaveRequests.TryGetValue(prmRequestID, out resultObj))
+      while (ControllerStatus == eSystemStates.Ready && DicActiveSaveRequests.TryGetValue(prmRequestID, out resultObj))
       {
         if (resultObj != null)
         {
@@ -1252,7 +1253,7 @@ namespace DalraZo.Core
       if (DicActiveSendToAllRequests.TryGetValue(prmRequestID, out response))
       {
         eSaveCommndDataResult saveRespons = eSaveCommndDataResult.Failed;
-        if (prmResult == eRNBLResult.Request_Success)
+        if (prmResult == eRNBLResult.API_SUCCESS)
         {
           saveRespons = eSaveCommndDataResult.Success;
         }
@@ -1274,7 +1275,7 @@ namespace DalraZo.Core
       DateTime timeoutExpireDT = DateTime.Now;
       clsResponseSaveData resultObj = null;
 
-      while (ControllerStatus == eSystemStates.READY && DicActiveSendToAllRequests.TryGetValue(prmRequestID, out resultObj))
+      while (ControllerStatus == eSystemStates.Ready && DicActiveSendToAllRequests.TryGetValue(prmRequestID, out resultObj))
       {
         if (resultObj != null)
         {
@@ -1414,9 +1415,9 @@ namespace DalraZo.Core
           }
 
           //only when gateway is menu let user enter unlock menu because house scan is completed
-          if (ControllerStatus != eSystemStates.READY)
+          if (ControllerStatus != eSystemStates.Ready)
           {
-            ControllerStatus = eSystemStates.READY;
+            ControllerStatus = eSystemStates.Ready;
           }
         }
         else
@@ -1456,7 +1457,7 @@ namespace DalraZo.Core
         // holds true only on one of the following cases 
         // 1. READY - when the engine completed the house scan
         // 2. COMMUNICATION - when unable too connect to controller
-        if (enumNewState == eSystemStates.READY || enumNewState == eSystemStates.COMMUNICATION)
+        if (enumNewState == eSystemStates.Ready || enumNewState == eSystemStates.COMMUNICATION)
         {
           if (DicRNBLEnginesRuntimeInfo != null && DicRNBLEnginesRuntimeInfo.ContainsKey(prmSender))
           {
@@ -1469,7 +1470,7 @@ namespace DalraZo.Core
           }
         }
         // a house scan started - watch its progress
-        else if (enumNewState == eSystemStates.SCANNING && !IsHouseScanInProgress)
+        else if (enumNewState == eSystemStates.Searching && !IsHouseScanInProgress)
         {
           IsHouseScanInProgress = true;
           Task.Factory.StartNew(() =>
@@ -1698,12 +1699,12 @@ namespace DalraZo.Core
     {
       DateTime timeoutExpireDT = DateTime.Now.AddSeconds(clsMngStat_AppSettings.MaxWaitForControllerToGetReadyInSeconds);
 
-      while (ControllerStatus != eSystemStates.READY && ControllerStatus != eSystemStates.ERROR && timeoutExpireDT > DateTime.Now)
+      while (ControllerStatus != eSystemStates.Ready && ControllerStatus != eSystemStates.ERROR && timeoutExpireDT > DateTime.Now)
       {
         Thread.Sleep(clsMngStat_AppSettings.ThreadSleepMilliseconds);
       }
 
-      if (ControllerStatus != eSystemStates.READY && ControllerStatus != eSystemStates.ERROR)
+      if (ControllerStatus != eSystemStates.Ready && ControllerStatus != eSystemStates.ERROR)
       {
         throw new TimeoutException("WaitForControllerToBeReady timeout expired.");
       }
@@ -1758,7 +1759,7 @@ namespace DalraZo.Core
 
           if (DicRNBLEnginesRuntimeInfo.Count > 0)
           {
-            RNBLObj_OnSystemStateChanged(DicRNBLEnginesRuntimeInfo.First().Key, eSystemStates.TIMEOUT);
+            RNBLObj_OnSystemStateChanged(DicRNBLEnginesRuntimeInfo.First().Key, eSystemStates.ScanTimeout);
           }
         }
         else

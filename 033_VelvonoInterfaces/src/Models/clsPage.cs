@@ -13,5 +13,6 @@ namespace Velvono.Interfaces.Models
         public bool IsHistoryTable;
         public string[] AffectedMenus;
         public bool IsSendToAll;
+        public string RowsFilter;
     }
 }

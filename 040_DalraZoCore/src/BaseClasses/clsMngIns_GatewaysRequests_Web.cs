@@ -1,12 +1,5 @@
 using Newtonsoft.Json.Linq;
 using Owin;
-using Velvono.Generic;
-using Velvono.Generic.Event;
-using RNBLNext.Interface.Models;
-using RNBLNext.Interface.Models.CDS.CDS;
-using RNBLNext.Interface.Models.Interface;
-using RNBLNext.Interface.Models.Statistics;
-using RNBLNext.Interface.Models.Waterings;
 using Velvono.Interfaces;
 using Velvono.Interfaces.Models;
 using LorviNor.Contract;
@@ -18,16 +11,11 @@ using System.Web;
 using DalraZo.Contract;
 using DalraZo.Core.Enums;
 using DalraZo.Helpers;
-using DalraZo.Helpers.Extentions;
 using DalraZo.Helpers.MultiLnaguages;
 using DalraZo.Helpers.ScheduledTasks;
 using DalraZo.Helpers.Services;
-using DalraZo.Core.Extentions.CommandConstants;
-using DalraZo.Core.Localization;
-using SPCallOut = RNBLNext.Interface.Models.SPs.SPCallOut;
 using DalraZo.Core.Collect;
 using System.Data.SqlClient;
-using Velvono.Interfaces.Extentions;
 
 namespace DalraZo.Core.BaseClasses
 {

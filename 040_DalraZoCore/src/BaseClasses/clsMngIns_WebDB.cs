@@ -14,8 +14,6 @@ using DalraZo.Contract.VelvonoUsers.Enums;
 using DalraZo.Core.VelvonoUsers.ServiceContract;
 using DalraZo.Helpers.Services;
 using DalraZo.Helpers.Validation;
-using DalraZo.Helpers.Extentions;
-using Velvono.Interfaces.Extentions;
 using DalraZo.Helpers;
 using DalraZo.Core.Enums;
 

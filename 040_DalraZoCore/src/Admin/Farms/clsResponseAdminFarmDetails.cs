@@ -1,5 +1,4 @@
 using System.Collections.Generic;
-using RotFarmService = DalraZo.Core.VelvonoServices.ServiceContractG7_2;
 using RotUsersService = DalraZo.Core.VelvonoUsers.ServiceContract;
 namespace DalraZo.Core.Admin.Farms
 {
