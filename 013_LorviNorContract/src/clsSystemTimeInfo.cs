@@ -1,7 +1,11 @@
+using System;
+
 namespace LorviNor.Contract
 {
-    // The system clock settings passed between the web site and the updater; callers read no member of it.
+    // The system clock settings passed between the web site and the updater.
     public class clsSystemTimeInfo
     {
+        public DateTime SystemDateTime { get; set; }
+        public string TimeZoneId { get; set; }
     }
 }
