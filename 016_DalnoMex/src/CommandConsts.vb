@@ -739,14 +739,14 @@ Public Enum Date_Part
     Day
     All
     ' Names that callers in other parts use: an alias stands for the member it means; no source numbers the rest.
-    DAT = 11
-    Date_ = 12
-    DATE_PART_DATE = 13
-    DateAndTime = 14
-    TIME = 15
-    Time_ = 16
+    DAT = Date_only
+    Date_ = Date_only
+    DATE_PART_DATE = Date_only
+    DateAndTime = Day_Time
+    TIME = Time_Only
+    Time_ = Time_Only
     Time_Of_Day = 17
-    TimeOnly = 18
+    TimeOnly = Time_Only
     VBHour = 19
 End Enum
 
@@ -1185,10 +1185,10 @@ Public Enum DataDirection
     enTableToData = DATA_TO_CONTROLLER
     eReadFromLocalBuffer = DATA_TO_PC
     FROM_METHOD_RETURN = DATA_TO_PC
-    From_Struct_To_UC = DATA_TO_PC
+    From_Struct_To_UC = DATA_TO_CONTROLLER
     from_system_to_array = DATA_TO_PC
     FROM_TABLE_TO_BUFFER = DATA_TO_CONTROLLER
-    From_UC_To_Struct = DATA_TO_CONTROLLER
+    From_UC_To_Struct = DATA_TO_PC
     FromApplicationToController = DATA_TO_CONTROLLER
     FromArrayToData = DATA_TO_PC
     FromBufferToVariable = DATA_TO_PC
@@ -1236,7 +1236,7 @@ Public Enum DataDirection
     MemoryToBuffer = DATA_TO_CONTROLLER
     NET_TO_STRUCTURE = DATA_TO_PC
     OBJECT_TO_BUFFER = DATA_TO_CONTROLLER
-    ObjectToBuffer = DATA_TO_CONTROLLER
+    ObjectToBuffer = DATA_TO_PC
     Out = DATA_TO_PC
     OutputData = DATA_TO_CONTROLLER
     PCToDevice = DATA_TO_CONTROLLER

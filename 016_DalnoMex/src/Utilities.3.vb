@@ -217,9 +217,9 @@ Partial Public Class Utilities
     ''' <summary>
     ''' Builds a message key from an alarm code. The low byte picks the list entry and any higher
     ''' part is appended after DELIM. For example, 773 (0x0305) gives "Alarm_List_5||3", and 0 gives
-    ''' ".....".
+    ''' ".....". Newer controller versions (NewerVersion) use the same key.
     ''' </summary>
-    Public Shared Function GetAlarmMessage(ByVal AlarmCode As Integer)
+    Public Shared Function GetAlarmMessage(ByVal AlarmCode As Integer, Optional ByVal NewerVersion As Boolean = False)
         Dim AlarmStr As String
         If AlarmCode = 0 Then
             AlarmStr = "....."

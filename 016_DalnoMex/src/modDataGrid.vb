@@ -385,6 +385,12 @@ Public Class datagridTable
         AddData(data, row, column)
     End Sub
 
+    Public Sub AddData(ByVal data As Object, ByVal row As Integer, ByVal column As Integer, ByRef NextRow As Integer)
+        ' Fills one row after the other: NextRow is moved on to the row after this one.
+        AddData(data, row, column)
+        NextRow = row + 1
+    End Sub
+
     Public Sub AddData(ByVal data As Object, ByVal row As Integer, ByVal columnname As String)
 
         '

@@ -98,6 +98,24 @@ Public Class ActiveAlarm
         m_listStructActiveAlarm.Clear()
     End Sub
 
+    ''' <summary>
+    ''' Fills the alarm list from the block: one record (Code, State, Day, Time) per alarm slot of the
+    ''' table size; a slot with code 0 holds no alarm.
+    ''' </summary>
+    Public Overrides Sub CopyData(ByVal data_direction As DataDirection)
+        Dim index As Integer = 1
+        m_listStructActiveAlarm.Clear()
+        For i As Integer = 0 To m_intMaxActiveAlarmsParameter - 1
+            Dim objAlarm As New ActiveAlarm_Struct
+            ElementConverterA(conv_buf, objAlarm.Code, data_direction, index)
+            ElementConverterA(conv_buf, objAlarm.State, data_direction, index)
+            ElementConverterA(conv_buf, objAlarm.Day, data_direction, index)
+            ElementConverterA(conv_buf, objAlarm.Time, data_direction, index)
+            If objAlarm.Code <> 0 Then m_listStructActiveAlarm.Add(objAlarm)
+        Next
+        SetRowsAndColsNum()
+    End Sub
+
     ' Set the number of Columns and Rows + ColumCaption
     Public Overrides Sub SetRowsAndColsNum()
         m_intTableTotalColumns = 6

@@ -542,6 +542,17 @@ Public Class DashBoard
         GetCommandSize(m_objEC_PH_Status)
     End Sub
 
+    ''' <summary>
+    ''' Reads the main screen block into conv_buf through the message assembly (offline, from the
+    ''' table's file). Returns 0, the protocol's no-error code, or the error the assembly reports.
+    ''' </summary>
+    Public Function ReadMainScreen(ByVal Primary As Byte, ByVal ReloadProtocolConfig As Boolean) As Integer
+        If WorksOffline Then Return If(ReadData(Primary), 0, -1)
+        If conv_buf Is Nothing OrElse conv_buf.Length <= m_intTotalTableDataSize Then ReDim Preserve conv_buf(m_intTotalTableDataSize)
+        If m_objCommunicationMessageAssembly.ReadMessage(conv_buf, Primary, m_intTableCommandID, CUShort(m_intTotalTableDataSize), 0US, CByte(m_enumTableVersion), 0, False, ReloadProtocolConfig) Then Return 0
+        Return CInt(m_objCommunicationMessageAssembly.GetProtocolError())
+    End Function
+
     Public Overrides Sub CopyData(ByVal data_direction As DataDirection)
 
         ' Reading always starts at offset 1 of the buffer, whatever data_direction is. A

@@ -236,7 +236,7 @@ Public Class HistoryIrrigationLog : Inherits cIrrigationHistoryTable
         ' stored table is filled.
         For i As Integer = 0 To QTY_FERTILIZER - 1
             FertName = String.Format(FertQtyTemplate, (i + 1).ToString)
-            m_objTableRecordToAdd(FertName) = Me.WaterToView(m_objQueueRecord.fert(i))
+            m_objTableRecordToAdd(FertName) = WaterToView(m_objQueueRecord.fert(i))
             FertName = String.Format(FertTimeTemplate, (i + 1).ToString)
             nIndex = i
             m_objTableRecordToAdd(FertName) = FromSecondsToHH99MM59SS(m_objQueueRecord.fert_time(nIndex))

@@ -5,6 +5,9 @@ Public Class HistorySensorsLog : Inherits cIrrigationHistoryTable
 
     Private m_objHistoryViewItemsDefinition As HistoryViewItemsDefinition
     Private m_objPressureConvertFunction As ValueConvertor
+    ' The highest record index read so far, and the records received by index (repeats are skipped).
+    Private Last_Indexes_Counters As ULong
+    Private dicReceivedIndexFromController As New Dictionary(Of ULong, Object)
 
     Sub New()
 
@@ -236,7 +239,7 @@ Public Class HistorySensorsLog : Inherits cIrrigationHistoryTable
 
             Utilities.WriteLoggerFile("HistoryView", "AddReceivedRecordToDB", Me.m_intControllerID, 0, "Save record number = " & Me.m_objQueueRecord.RecordIndex.ToString)
 
-            Dim m_strListDBTableColumnsNames() As String = Me.m_objHistoryViewItemsDefinition.get_SelectedItemsNamseList(False).ToArray
+            Dim m_strListDBTableColumnsNames() As String = Me.m_objHistoryViewItemsDefinition.SelectedItemsNamseList(False).ToArray
 
             Me.m_objTableRecordToAdd = Me.m_dtObjTableDB.NewRow()
 
@@ -286,7 +289,7 @@ Public Class HistorySensorsLog : Inherits cIrrigationHistoryTable
         ' RecordIndex goes first, and the selected item names follow in the same order used when
         ' filling records.
         Me.m_strListDBTableColumnsNames.Add("RecordIndex")
-        Me.m_strListDBTableColumnsNames.AddRange(Me.m_objHistoryViewItemsDefinition.get_SelectedItemsNamseList(False))
+        Me.m_strListDBTableColumnsNames.AddRange(Me.m_objHistoryViewItemsDefinition.SelectedItemsNamseList(False))
 
         CreateHistoryDBTable()
 
@@ -314,7 +317,7 @@ Public Class HistorySensorsLog : Inherits cIrrigationHistoryTable
 
         ' Only counts are compared, not which items are selected; both the saved and the last
         ' collected setup must match the count.
-        If NumberOfSelectedItems = Me.m_objHistoryViewItemsDefinition.get_SelectedItemsNamseList(False).Count Then
+        If NumberOfSelectedItems = Me.m_objHistoryViewItemsDefinition.SelectedItemsNamseList(False).Count Then
             If HistorySetupLastColectData Is Nothing Then
 
                 ' With no last collected setup, verification always fails.
@@ -329,7 +332,7 @@ Public Class HistorySensorsLog : Inherits cIrrigationHistoryTable
                     End If
                 Next
 
-                If NumberOfSelectedItems = Me.m_objHistoryViewItemsDefinition.get_SelectedItemsNamseList(False).Count Then
+                If NumberOfSelectedItems = Me.m_objHistoryViewItemsDefinition.SelectedItemsNamseList(False).Count Then
                     Return True
                 Else
                     Return False

@@ -1,4 +1,5 @@
 Imports SolnoLio
+Imports DalnoMex
 
 ''' <summary>
 ''' Builds tables from keys of the form "[MENU]-&gt;TableName", each mapped to a creator routine.
@@ -15,6 +16,12 @@ Public Class IrrigationTableFactory
     ''' </summary>
     Private m_objTablesMenusFunctions As SortedList(Of String, System.Action)
     Protected m_intMemoryVersion As Int16
+
+    Public Sub New(ByVal MemoryVersion As TableVersion)
+        m_intMemoryVersion = MemoryVersion
+        m_objTablesMenusFunctions = New SortedList(Of String, System.Action)
+        SetTablesMenuFunctionsPointers()
+    End Sub
 
     Public Function CreateTable(ByVal MenuName As String, ByVal TableKeyName As String) As cTable
         ' Only the menu part is upper-cased. For example, "hot key" and "EC_PH_Status" give "[HOT

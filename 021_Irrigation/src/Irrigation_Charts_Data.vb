@@ -30,8 +30,8 @@ Public Class Irrigation_Charts_Data
     Public ReadOnly Property EC_Act_Array() As String
         Get
             Dim converted_array As List(Of String) = New List(Of String)
-            For Each val In ECActualArray
-                converted_array.Add(Utilities.ECPHToView_Int(val, True))
+            For Each val As Integer In ECActualArray
+                converted_array.Add(ECPHToView_Int(val, True))
             Next
 
             Return StringfyArray(converted_array)
@@ -42,8 +42,8 @@ Public Class Irrigation_Charts_Data
     Public ReadOnly Property PH_Act_Array() As String
         Get
             Dim converted_array As List(Of String) = New List(Of String)
-            For Each val In PHActualArray
-                converted_array.Add(Utilities.ECPHToView_Int(val, True))
+            For Each val As Integer In PHActualArray
+                converted_array.Add(ECPHToView_Int(val, True))
             Next
 
             Return StringfyArray(converted_array)
@@ -53,8 +53,8 @@ Public Class Irrigation_Charts_Data
     Public ReadOnly Property EC_Prg_Array() As String
         Get
             Dim converted_array As List(Of String) = New List(Of String)
-            For Each val In ECPrgArray
-                converted_array.Add(Utilities.ECPHToView_Int(val, True))
+            For Each val As Integer In ECPrgArray
+                converted_array.Add(ECPHToView_Int(val, True))
             Next
 
             Return StringfyArray(converted_array)
@@ -65,8 +65,8 @@ Public Class Irrigation_Charts_Data
     Public ReadOnly Property PH_Prg_Array() As String
         Get
             Dim converted_array As List(Of String) = New List(Of String)
-            For Each val In PHPrgArray
-                converted_array.Add(Utilities.ECPHToView_Int(val, True))
+            For Each val As Integer In PHPrgArray
+                converted_array.Add(ECPHToView_Int(val, True))
             Next
 
             Return StringfyArray(converted_array)
@@ -76,8 +76,8 @@ Public Class Irrigation_Charts_Data
     Public ReadOnly Property Flow_Act_Array() As String
         Get
             Dim converted_array As List(Of String) = New List(Of String)
-            For Each val In FlowActualArray
-                converted_array.Add(Utilities.FormattedWaterToView(val, length_unit_type))
+            For Each val As Integer In FlowActualArray
+                converted_array.Add(FormattedWaterToView(val, length_unit_type))
             Next
 
             Return StringfyArray(converted_array)
@@ -87,8 +87,8 @@ Public Class Irrigation_Charts_Data
     Public ReadOnly Property Flow_Prg_Array() As String
         Get
             Dim converted_array As List(Of String) = New List(Of String)
-            For Each val In FlowPrgArray
-                converted_array.Add(Utilities.FormattedWaterToView(val, length_unit_type))
+            For Each val As Integer In FlowPrgArray
+                converted_array.Add(FormattedWaterToView(val, length_unit_type))
             Next
 
             Return StringfyArray(converted_array)

@@ -123,43 +123,43 @@ Public Class ProgDosing
         ' Singles; at natural sizes that is 11 + 16 + 6 + 32 + 44 = 109 bytes.
         For i = 0 To MAX_FERT_PROGRAM - 1
 
-            Utilities.ElementConverter(conv_buf, m_structDosing.Dosing(i).program, data_direction, ln, m_blIsBigEndian)
-            Utilities.ElementConverter(conv_buf, m_structDosing.Dosing(i).EC_pre_ctrl, data_direction, ln, m_blIsBigEndian)
-            Utilities.ElementConverter(conv_buf, m_structDosing.Dosing(i).dsply_ec_pre_cntrl, data_direction, ln, m_blIsBigEndian)
-            Utilities.ElementConverter(conv_buf, m_structDosing.Dosing(i).dsply_ec_trgt, data_direction, ln, m_blIsBigEndian)
-            Utilities.ElementConverter(conv_buf, m_structDosing.Dosing(i).dsply_ph_trgt, data_direction, ln, m_blIsBigEndian)
-            Utilities.ElementConverter(conv_buf, m_structDosing.Dosing(i).dsply_pr_trgt, data_direction, ln, m_blIsBigEndian)
-            Utilities.ElementConverter(conv_buf, m_structDosing.Dosing(i).dsply_ps_mthod, data_direction, ln, m_blIsBigEndian)
-            Utilities.ElementConverter(conv_buf, m_structDosing.Dosing(i).dsply_ec_mthod, data_direction, ln, m_blIsBigEndian)
-            Utilities.ElementConverter(conv_buf, m_structDosing.Dosing(i).dsply_ph_mthod, data_direction, ln, m_blIsBigEndian)
-            Utilities.ElementConverter(conv_buf, m_structDosing.Dosing(i).dsply_NotSet_Acid_Alkali, data_direction, ln, m_blIsBigEndian)
-            Utilities.ElementConverter(conv_buf, m_structDosing.Dosing(i).EC_pre_cntrl_status, data_direction, ln, m_blIsBigEndian)
+            Utilities.ElementConverter(conv_buf, m_structDosing.Dosing(i).program, data_direction, ln, IsBigEndian)
+            Utilities.ElementConverter(conv_buf, m_structDosing.Dosing(i).EC_pre_ctrl, data_direction, ln, IsBigEndian)
+            Utilities.ElementConverter(conv_buf, m_structDosing.Dosing(i).dsply_ec_pre_cntrl, data_direction, ln, IsBigEndian)
+            Utilities.ElementConverter(conv_buf, m_structDosing.Dosing(i).dsply_ec_trgt, data_direction, ln, IsBigEndian)
+            Utilities.ElementConverter(conv_buf, m_structDosing.Dosing(i).dsply_ph_trgt, data_direction, ln, IsBigEndian)
+            Utilities.ElementConverter(conv_buf, m_structDosing.Dosing(i).dsply_pr_trgt, data_direction, ln, IsBigEndian)
+            Utilities.ElementConverter(conv_buf, m_structDosing.Dosing(i).dsply_ps_mthod, data_direction, ln, IsBigEndian)
+            Utilities.ElementConverter(conv_buf, m_structDosing.Dosing(i).dsply_ec_mthod, data_direction, ln, IsBigEndian)
+            Utilities.ElementConverter(conv_buf, m_structDosing.Dosing(i).dsply_ph_mthod, data_direction, ln, IsBigEndian)
+            Utilities.ElementConverter(conv_buf, m_structDosing.Dosing(i).dsply_NotSet_Acid_Alkali, data_direction, ln, IsBigEndian)
+            Utilities.ElementConverter(conv_buf, m_structDosing.Dosing(i).EC_pre_cntrl_status, data_direction, ln, IsBigEndian)
 
             ' Indexes up to QTY_FERTILIZER - 1, so every program's arrays must hold at least 8
             ' entries or this throws.
             For j = 0 To QTY_FERTILIZER - 1
-                Utilities.ElementConverter(conv_buf, m_structDosing.Dosing(i).channel(j), data_direction, ln, m_blIsBigEndian)
+                Utilities.ElementConverter(conv_buf, m_structDosing.Dosing(i).channel(j), data_direction, ln, IsBigEndian)
             Next
             For k = 0 To QTY_FERTILIZER - 1
-                Utilities.ElementConverter(conv_buf, m_structDosing.Dosing(i).type(k), data_direction, ln, m_blIsBigEndian)
+                Utilities.ElementConverter(conv_buf, m_structDosing.Dosing(i).type(k), data_direction, ln, IsBigEndian)
             Next
-            Utilities.ElementConverter(conv_buf, m_structDosing.Dosing(i).EC_method, data_direction, ln, m_blIsBigEndian)
-            Utilities.ElementConverter(conv_buf, m_structDosing.Dosing(i).PH_method, data_direction, ln, m_blIsBigEndian)
-            Utilities.ElementConverter(conv_buf, m_structDosing.Dosing(i).passive_method, data_direction, ln, m_blIsBigEndian)
+            Utilities.ElementConverter(conv_buf, m_structDosing.Dosing(i).EC_method, data_direction, ln, IsBigEndian)
+            Utilities.ElementConverter(conv_buf, m_structDosing.Dosing(i).PH_method, data_direction, ln, IsBigEndian)
+            Utilities.ElementConverter(conv_buf, m_structDosing.Dosing(i).passive_method, data_direction, ln, IsBigEndian)
 
 
             For j = 0 To QTY_FERTILIZER - 1
-                Utilities.ElementConverter(conv_buf, m_structDosing.Dosing(i).fert_Time(j), data_direction, ln, m_blIsBigEndian)
+                Utilities.ElementConverter(conv_buf, m_structDosing.Dosing(i).fert_Time(j), data_direction, ln, IsBigEndian)
             Next
 
             For k = 0 To QTY_FERTILIZER - 1
-                Utilities.ElementConverter(conv_buf, m_structDosing.Dosing(i).fert_qty(k), data_direction, ln, m_blIsBigEndian)
+                Utilities.ElementConverter(conv_buf, m_structDosing.Dosing(i).fert_qty(k), data_direction, ln, IsBigEndian)
             Next
 
 
-            Utilities.ElementConverter(conv_buf, m_structDosing.Dosing(i).EC, data_direction, ln, m_blIsBigEndian)
-            Utilities.ElementConverter(conv_buf, m_structDosing.Dosing(i).PH, data_direction, ln, m_blIsBigEndian)
-            Utilities.ElementConverter(conv_buf, m_structDosing.Dosing(i).EC_pre_target, data_direction, ln, m_blIsBigEndian)
+            Utilities.ElementConverter(conv_buf, m_structDosing.Dosing(i).EC, data_direction, ln, IsBigEndian)
+            Utilities.ElementConverter(conv_buf, m_structDosing.Dosing(i).PH, data_direction, ln, IsBigEndian)
+            Utilities.ElementConverter(conv_buf, m_structDosing.Dosing(i).EC_pre_target, data_direction, ln, IsBigEndian)
 
         Next
 

@@ -131,7 +131,7 @@ Public Class HistoryAlarms
 
     For Each table_row As DataRow In added_data_table.Rows
       ' Message must be filled from Code before the Code column is removed below.
-      table_row.Item("Message") = Utilities.GetAlarmMessage(table_row.Item("Code"), False)
+      table_row.Item("Message") = GetAlarmMessage(table_row.Item("Code"), False)
     Next
     added_data_table.Columns.Remove("Valve_Num")
     added_data_table.Columns.Remove("Code")

@@ -42,7 +42,7 @@ Public Class cIrriProTable
             ' Each step has its own Try, so one failure does not stop the rest. A failing
             ' GetConfiguration leaves that field at its previous value.
             Try
-                m_objProgramSetup = m_objConfigurator.GetConfiguration(ConfigurationType.Setups)
+                m_objProgramSetup = m_objConfigurator.GetConfiguration(ConfigurationType.Program)
             Catch ex As Exception
                 WriteErrorToFile(Me.GetType.Name, "Configurator", m_intControllerID, m_intTableCommandID, "While tring to assign Program Setup:" & vbNewLine & ex.ToString)
 

@@ -134,19 +134,19 @@ Public Class cIrrigationHistoryTable
                 ' Each lookup has its own Try, so one failure does not block the others, and a
                 ' failed lookup leaves its field at its previous value. If value is Nothing,
                 ' all three lookups fail and are logged.
-                m_objProgramSetup = m_objConfigurator.GetConfiguration(ConfigurationType.cpProgramSetup)
+                m_objProgramSetup = m_objConfigurator.GetConfiguration(ConfigurationType.Program)
             Catch ex As Exception
                 WriteErrorToFile(Me.GetType.Name, "Configurator", m_intControllerID, m_intTableCommandID, "While trying to assign Program Setup:" & vbNewLine & ex.ToString)
             End Try
             'get IO map config data object
             Try
-                m_objIOMap = m_objConfigurator.GetConfiguration(ConfigurationType.cIOMap)
+                m_objIOMap = m_objConfigurator.GetConfiguration(ConfigurationType.IOMap)
             Catch ex As Exception
                 WriteErrorToFile(Me.GetType.Name, "Configurator", m_intControllerID, m_intTableCommandID, "While trying to assign IO Map:" & vbNewLine & ex.ToString)
             End Try
             'get hardware config object
             Try
-                m_objHardwareSetup = m_objConfigurator.GetConfiguration(ConfigurationType.cCommTypeMap)
+                m_objHardwareSetup = m_objConfigurator.GetConfiguration(ConfigurationType.Hardware)
             Catch ex As Exception
                 WriteErrorToFile(Me.GetType.Name, "Configurator", m_intControllerID, m_intTableCommandID, "While trying to assign Hardware Setup:" & vbNewLine & ex.ToString)
             End Try

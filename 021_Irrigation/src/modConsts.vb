@@ -1,5 +1,5 @@
 Imports DalnoMex
-Module modConsts
+Public Module modConsts
 
     Enum ModeFloorHeater
         Propotional

@@ -70,6 +70,11 @@ End Structure
 #End Region
 
 Public Module modConst
+' Monitor commands of the Smart controller that have no table of their own; history indexes
+' are read next to the sensors history (15).
+Public Enum COMODO_MONITOR_COMMAND As Short
+    READ_HISTORY_INDEXS = 16
+End Enum
 
 Public Const TOTAL_RELAYS As Short = 10
 ''' <summary>

@@ -8,7 +8,7 @@ Imports SolnoLio.cSmartTable.eDigitalType
 Imports System.Runtime.InteropServices 'For [Optional] 
 
 Partial Public Class Settings
-    Inherits cSmartTable
+    Inherits SolnoLio.cSmartTable
 
 
 #Region "Declarations"

@@ -475,6 +475,7 @@ Public Class SmartCurve
 End Class
 Public Structure SM_VAR_FAN_BY_SPEED
 
+    Dim Diff_On As Single
     Dim Diff As Single
     Dim Band_Width As Single
     Dim MV_Off As Single

@@ -4,7 +4,7 @@ Imports SolnoLio
 ''' <summary>
 ''' Adds nothing to cHistoryTable; it gives Smart history tables their own type.
 ''' </summary>
-Public Class cSmartistoryTable
+Public MustInherit Class cSmartistoryTable
     Inherits cHistoryTable
 
 End Class

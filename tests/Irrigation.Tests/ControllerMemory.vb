@@ -1,0 +1,50 @@
+''' <summary>
+''' Test double of the message assembly that the tables call late bound: it serves reads from, and
+''' keeps writes in, a byte array per command; an unknown command fails like a controller NACK.
+''' </summary>
+Public Class ControllerMemory
+    Public ReadOnly Tables As New Dictionary(Of Short, Byte())
+
+    Public Function ReadMessage(ByRef conv_buf() As Byte, ByVal ControllerID As Byte, ByVal MessageCommand As Short,
+                                ByVal TotalMessageSize As UShort, ByVal MessageOffset As UShort, ByVal MessageVersion As Byte,
+                                Optional ByVal MessageRecordSize As Integer = 0, Optional ByVal IsReadAlarm As Boolean = False,
+                                Optional ByVal ReloadProtocolConfig As Boolean = False) As Boolean
+        If Not Tables.ContainsKey(MessageCommand) Then Return False
+        Array.Copy(Tables(MessageCommand), MessageOffset, conv_buf, 1, Math.Min(CInt(TotalMessageSize), Tables(MessageCommand).Length - MessageOffset))
+        Return True
+    End Function
+
+    Public Function TransmitMessage(ByRef conv_buf() As Byte, ByVal ControllerID As Byte, ByVal MessageCommand As Short,
+                                    ByVal TotalMessageSize As UShort, ByVal MessageOffset As UShort, ByVal MessageVersion As Byte,
+                                    Optional ByVal MessageRecordSize As Integer = 0, Optional ByVal SpecialTableDelay As Integer = 0) As Boolean
+        Dim data(MessageOffset + TotalMessageSize - 1) As Byte
+        Array.Copy(conv_buf, 1, data, MessageOffset, TotalMessageSize)
+        Tables(MessageCommand) = data
+        Return True
+    End Function
+
+    Public Function GetCommandSize(ByRef conv_buf() As Byte, ByVal ControllerID As Byte, ByVal MessageCommand As Short,
+                                   ByVal TotalMessageSize As UShort, ByVal MessageVersion As Byte) As Boolean
+        If Not Tables.ContainsKey(MessageCommand) Then Return False
+        Array.Copy(BitConverter.GetBytes(Tables(MessageCommand).Length), 0, conv_buf, 1, 4)
+        Return True
+    End Function
+
+    Public Function GetProtocolError() As Integer
+        Return &H70
+    End Function
+
+    ''' <summary>
+    ''' The preferences the engine hands every table: this memory as the message assembly, and the
+    ''' controller's command list, which gives each table its protocol version (1 here).
+    ''' </summary>
+    Public Function Preferences() As TablesPreferencesInitiator
+        Dim objPrefs As New TablesPreferencesInitiator(Me)
+        Dim commands As New Xml.Linq.XElement("Commands")
+        For Each cmd As Short In Tables.Keys
+            commands.Add(New Xml.Linq.XElement("Command_" & cmd, New Xml.Linq.XElement("Size", Tables(cmd).Length), New Xml.Linq.XElement("Version", 1)))
+        Next
+        objPrefs.ControllerCommandsSet = commands
+        Return objPrefs
+    End Function
+End Class

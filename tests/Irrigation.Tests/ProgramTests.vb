@@ -1,0 +1,67 @@
+Imports Irrigation
+
+Public Class ProgramTests
+
+    <Fact>
+    Public Sub ProgramTableGoesToJsonAndBackToTheController()
+        Dim objController As New ControllerMemory
+        ' One program record: 4 bytes, then progNumber (UInteger) and so on, 679 bytes in all.
+        Dim raw(678) As Byte
+        raw(0) = 40 ' display_percent
+        raw(4) = 7  ' progNumber, low byte
+        objController.Tables(101) = raw
+        Dim objProgram As New ProgIrrigation
+        objProgram.InitializeTable(objController.Preferences())
+
+        Assert.True(objProgram.ReadData(5))
+        objProgram.CopyData(DataDirection.ReadFromDevice)
+        Dim dg As New datagridTable
+        dg.Initialize(New DataTable)
+        objProgram.SetRowsAndColsNum()
+        objProgram.AddRowsAndColumnsToDatatable(dg)
+        objProgram.ConvertDataFromStructureToDataTable(dg, Lang.ENGLISH)
+
+        Dim json As String = CStr(dg.TheDataTable.Rows(0)(0))
+        Assert.Contains("""display_percent"":40", json)
+        Assert.Contains("""progNumber"":7", json)
+        dg(0, 0) = json.Replace("""display_percent"":40", """display_percent"":55")
+        objProgram.UpdateStruct(dg)
+        objProgram.CopyData(DataDirection.WriteToDevice)
+        Assert.True(objProgram.TransmitData(5))
+
+        Assert.Equal(55, objController.Tables(101)(0))
+        Assert.Equal(7, objController.Tables(101)(4))
+    End Sub
+
+    <Fact>
+    Public Sub WaterRunTimeProgramsAreEditedInTheGrid()
+        Dim objController As New ControllerMemory
+        ' 60 programs of method (byte), water, before, after (Single) and three run times (seconds).
+        Dim raw(60 * 25 - 1) As Byte
+        raw(0) = 1
+        BitConverter.GetBytes(12.5F).CopyTo(raw, 1)
+        BitConverter.GetBytes(3725UI).CopyTo(raw, 13)
+        objController.Tables(23) = raw
+        Dim objTable As New ProgWaterRunTime
+        objTable.InitializeTable(objController.Preferences())
+        Assert.True(objTable.ReadData(5))
+        objTable.CopyData(DataDirection.ReadFromDevice)
+        Dim dg As New datagridTable
+        dg.Initialize(New DataTable)
+        objTable.SetRowsAndColsNum()
+        objTable.AddRowsAndColumnsToDatatable(dg)
+        objTable.ConvertDataFromStructureToDataTable(dg, Lang.ENGLISH)
+        Assert.Equal(12.5.ToString("0.0"), dg(0, 2).ToString)
+        Assert.Equal("01:02:05", dg(0, 5).ToString)
+
+        dg(0, 2) = 20.25.ToString("0.00")
+        objTable.UpdateStruct(dg)
+        objTable.CopyData(DataDirection.WriteToDevice)
+        Assert.True(objTable.TransmitData(5))
+
+        Dim sent As Byte() = objController.Tables(23)
+        Assert.Equal(20.25F, BitConverter.ToSingle(sent, 1))
+        Assert.Equal(3725UI, BitConverter.ToUInt32(sent, 13))
+    End Sub
+
+End Class

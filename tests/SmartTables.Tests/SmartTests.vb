@@ -1,0 +1,75 @@
+Imports System.IO
+Imports Smart_Tables
+
+Public Class SmartTests
+
+    ''' <summary>
+    ''' The main screen block (command 11): alarms, ten relays, readings, then three single bytes.
+    ''' </summary>
+    Private Shared Function MainScreenBlock() As Byte()
+        Using ms As New MemoryStream, w As New BinaryWriter(ms)
+            w.Write(&H100S)                                  ' alarm info: one alarm
+            w.Write(5S) : w.Write(0S) : w.Write(0S) : w.Write(0S) : w.Write(0S)
+            For i As Integer = 0 To 9
+                w.Write(0) : w.Write(0S) : w.Write(0S)       ' device id, IO state, value
+            Next
+            w.Write(120UI) : w.Write(80UI)                   ' water, feed
+            w.Write(0) : w.Write(0)                          ' wind direction, speed
+            w.Write(0S)                                      ' time
+            w.Write(0S) : w.Write(0S) : w.Write(0S) : w.Write(0S) ' cycle
+            w.Write(21S)                                     ' growth day
+            w.Write(655S)                                    ' humidity, tenths
+            w.Write(2350S)                                   ' average temperature, hundredths
+            w.Write(2300S) : w.Write(10000S) : w.Write(2400S) ' sensors 1 to 3 (2: none)
+            w.Write(1500S) : w.Write(2400S) : w.Write(600S)  ' outside, target, target humidity
+            w.Write(New Byte(13) {})                         ' 4 analog outputs, 2 curtains, triac
+            w.Write(CByte(2)) : w.Write(CByte(0)) : w.Write(CByte(1))
+            Return ms.ToArray()
+        End Using
+    End Function
+
+    <Fact>
+    Public Sub MainScreenIsReadAsTheEngineReadsIt()
+        Dim objController As New ControllerMemory
+        objController.Tables(11) = MainScreenBlock()
+        Dim objMainScreen As New MainScreen
+        objMainScreen.InitializeTable(objController.Preferences())
+
+        Assert.Equal(0, objMainScreen.ReadMainScreen(5, True))
+        objMainScreen.CopyData(DataDirection.Read)
+
+        Assert.Equal(21S, objMainScreen.Growth_Day)
+        Assert.Equal(CStr(65.5), objMainScreen.Humidity)
+        Assert.Equal(CStr(23.5), objMainScreen.AverageTemperature)
+        Assert.Equal(CStr(24), objMainScreen.TargetTemperature)
+        Assert.Equal("N/A", objMainScreen.TemperatureSensor(modConst.TemeratureSensors.TemeratureSensor2))
+        Assert.Equal(1, objMainScreen.Net_Alarm.Alarm.Count)
+    End Sub
+
+    <Fact>
+    Public Sub ControlSystemClockIsEditedInTheGridAndSent()
+        Dim objController As New ControllerMemory
+        Dim raw(69) As Byte
+        raw(48) = 13 : raw(49) = 45 : raw(50) = 7   ' clock after 10 relays and 4 curtain values
+        objController.Tables(27) = raw
+        Dim objTable As New ControlSystem
+        objTable.InitializeTable(objController.Preferences())
+        objTable.SmartType = SmartType.Controller_Smart_8C
+        Assert.True(objTable.ReadData(5))
+        objTable.CopyData(DataDirection.ReadFromDevice)
+        Dim dg As New datagridTable
+        dg.Initialize(New DataTable)
+        objTable.SetRowsAndColsNum()
+        objTable.AddRowsAndColumnsToDatatable(dg)
+        objTable.ConvertDataFromStructureToDataTable(dg, Lang.ENGLISH)
+        Assert.Equal("13:45:07", dg(19, 1).ToString)
+
+        dg(19, 1) = "08:30:00"
+        objTable.UpdateStruct(dg)
+        objTable.CopyData(DataDirection.WriteToDevice)
+        Assert.True(objTable.TransmitData(5))
+
+        Assert.Equal(New Byte() {8, 30, 0}, objController.Tables(27).Skip(48).Take(3).ToArray())
+    End Sub
+
+End Class
