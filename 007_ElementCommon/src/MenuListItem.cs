@@ -33,6 +33,10 @@ namespace Element.Common
         public bool IsSendToAll { get; }
         public string RowsFilter { get; }
         public string Comments { get; }
+        /// <summary>The list's line(s) the item was read from.</summary>
+        public string[] Lines { get; }
+        /// <summary>A menu whose data the controller changes by itself, so it is never served from the cache.</summary>
+        public bool IsHotMenu => !CacheAvailability;
 
         public MenuListItem(string line)
         {
@@ -64,6 +68,7 @@ namespace Element.Common
             this.IsBackToMainScreenAfterSPSave = strs[23].ToBool();
             this.RowsFilter = strs[26];
             this.Comments = strs[27];
+            this.Lines = new[] { line };
         }
 
         public override string ToString() => $"Menu {this.MenuId} {this.DisplayText}";

@@ -71,6 +71,20 @@ namespace Element.Net.Services
 
         public uint ConnectionStatusInterval { get => GetConnectionStatusInterval("ConnectionStatusInterval"); }
 
+        // The lowest NET version a controller must have; seconds between two background reads of the open menu;
+        // the active-alarms menu (-1: none); the house and table shown first after a scan.
+        public int MinNetVersion { get { return GetIntValue("MinNetVersion", 0); } }
+        public int BackgroundTimer { get { return GetIntValue("BackgroundTimer", 34); } }
+        public int AlarmMenuID { get { return GetIntValue("AlarmMenuID", -1); } }
+        public int HouseNumDefault { get { return GetIntValue("HouseNumDefault", 1); } }
+        public string TableDefault { get { return GetValue("TableDefault", "DashBoard"); } }
+
+        int GetIntValue(string key, int defaultval)
+        {
+            int value;
+            return int.TryParse(GetValue(key), out value) ? value : defaultval;
+        }
+
         bool GetBoolValue(string key)
         {
             bool value;

@@ -25,6 +25,14 @@ namespace Element.RNBLNext.Services
             return controller;
         }
 
+        public void SetController(int houseNumber, Controller controller)
+        {
+            if (controller == null)
+                Controllers.Remove(houseNumber);
+            else
+                Controllers[houseNumber] = controller;
+        }
+
         public SiteControllerInfoResponse GetSiteControllerInfo()
         {
             SiteControllerInfo siteControllerInfo = new SiteControllerInfo(Controllers);

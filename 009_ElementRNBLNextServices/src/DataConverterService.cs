@@ -33,6 +33,17 @@ namespace Element.RNBLNext.Services
             }
             return null;
         }
+        public Task<HalResponseTable> ConvertRnblToHalDataSet(DataSet dataSet)
+        {
+            var halTable = new HalResponseTable { Name = dataSet.Name };
+            var data = dataSet.FirstOrDefault(t => t.Name == "Data") ?? dataSet.FirstOrDefault();
+            if (data != null)
+                for (var row = 0; row < data.Count; row++)
+                    for (var column = 0; column < data.NumColumns; column++)
+                        halTable.Rows.Add(new HalDataItem(row, data.Columns[column], data[row][column]?.ToString(), null, null, null, column));
+            return Task.FromResult(halTable);
+        }
+
         public RnblData ConvertHalToRnblTableForFlatDashBoard(HalResponseTable halTable)
         {
             var rnblData = new RnblData();

@@ -570,5 +570,49 @@ namespace Element.RNBLNext.Services
             _Queue.IsInitialization = isInitialization;
             _Logger.Debug($"SetInitializationMode {isInitialization}", "SetInitializationMode");
         }
+
+        public async Task<SetResponseEventArgs> SendSetCommandAsync(string requestId, string setCommand, int houseNumber, int roomNumber, string tokenId = "")
+        {
+            var rowsAt = setCommand.IndexOf("_<", StringComparison.Ordinal);
+            var table = new HalTable(setCommand.Substring(0, rowsAt));
+            table.AddRange(System.Xml.Linq.XElement.Parse(setCommand.Substring(rowsAt + 1)).Elements("Row").Select(row =>
+                new HalDataItem((int)row.Attribute("Id"), (string)row.Attribute("Name"), (string)row.Attribute("Value"), null, null, null, 0)));
+            return await SendSetCommandAsync(requestId, houseNumber, roomNumber, table, tokenId);
+        }
+
+        public Task<GetResponseEventArgs> SendNetSearchAsync(string requestId, int numberOfHouses, bool isInitialization) =>
+            SendNetSearchAsync(requestId, address => numberOfHouses-- > 0, isInitialization);
+
+        public Task<GetResponseEventArgs> SendNetSearchAsync(string requestId, List<int> houseNumbers, bool isInitialization) =>
+            SendNetSearchAsync(requestId, houseNumbers.Contains, isInitialization);
+
+        // The gateway searches its network by itself: its virtual table lists the devices it found.
+        private async Task<GetResponseEventArgs> SendNetSearchAsync(string requestId, Func<int, bool> isSearched, bool isInitialization)
+        {
+            SetInitializationMode(isInitialization);
+            try
+            {
+                var vt = await SendVirtualTableAsync(requestId);
+                if (vt == null)
+                    return new GetResponseEventArgs(requestId, null, false, false, GwResult.Timeout);
+                var found = vt.Table?.Rows.Where(r => r.Name == "DeviceAddress" && int.TryParse(r.Value, out var address) && isSearched(address)).Count() ?? 0;
+                if (!vt.Succeeded || found == 0)
+                    return new GetResponseEventArgs(requestId, vt.Table, false, false, GwResult.Failed) { Message = "no house found" };
+                return new GetResponseEventArgs(requestId, vt.Table, true, false, GwResult.SUCCESS) { Message = found + " houses found" };
+            }
+            finally
+            {
+                SetInitializationMode(false);
+            }
+        }
+
+        /// <summary>The language of the texts in the answers that follow.</summary>
+        public int LanguageInx { get; private set; }
+
+        public Task<GetResponseEventArgs> SendLanguageInxCommandAsync(string requestId, int languageInx)
+        {
+            LanguageInx = languageInx;
+            return Task.FromResult(new GetResponseEventArgs(requestId, null, true));
+        }
     }
 }

@@ -62,11 +62,13 @@ namespace Element.RNBLNext.Services
         public Dictionary<string, Dictionary<string, string>> ControllersSetPointAffectedTablesDictionary { get; }
         private readonly IConfigurationService _ConfigurationService;
         private readonly IFileSystemService _FileSystemService;
+        private readonly IControllerManager _ControllerManager;
 
-        public MetaDataService( IConfigurationService configurationService, IFileSystemService fileSystemService)
+        public MetaDataService( IConfigurationService configurationService, IFileSystemService fileSystemService, IControllerManager controllerManager)
         {
             _ConfigurationService = configurationService;
             _FileSystemService = fileSystemService;
+            _ControllerManager = controllerManager;
 
             string key = "";
             MetaDataList = new Dictionary<string, Dictionary<string, TableMetaData>>();
@@ -180,7 +182,7 @@ namespace Element.RNBLNext.Services
                         }
                         break;
                     default:
-                        break;
+                        continue; // a type without metadata of its own (a room unit, a mixed controller) adds no lists
                 }
                 if (controllerType != "SUPERGUARD" && controllerType != "NONE")
                 {
@@ -191,6 +193,18 @@ namespace Element.RNBLNext.Services
                 }
             }
         }
+        public string GetTableNameFromMenuId(int houseNumber, int roomNumber, int menuId)
+        {
+            if (menuId == 0 || menuId == 2)
+                return "DashBoard";
+            // the menu lists of the house's controller type (all types for no house)
+            _ControllerManager.Controllers.TryGetValue(houseNumber, out var controller);
+            var version = controller?.ControllerMDTVersion;
+            return ControllersMenuList.Where(kvp => version == null || version.StartsWith(kvp.Key))
+                .Select(kvp => kvp.Value.TryGetValue(menuId, out var item) ? item.CommandName : null)
+                .FirstOrDefault(name => name != null);
+        }
+
         public HalTable CreateTable(string name, out string message, string ControllerMDTVersion)
         {
             var MetaData = MetaDataList.FirstOrDefault(kvp => kvp.Key.Contains(ControllerMDTVersion)).Value;

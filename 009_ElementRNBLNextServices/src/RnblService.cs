@@ -189,6 +189,7 @@ namespace Element.RNBLNext.Services
             var result = (await _HalService.SendSetCommandAsync(NewId(), setCommand, controller.Id, roomNumber, tokenID));
             if (!result.Succeeded)
                 return false;
+            CacheOf(controller, roomNumber).SetDirty(tableName);
 
 
             var setPointAffectedTables = _MetaDataService.ControllersSetPointAffectedTablesDictionary.FirstOrDefault(kvp => kvp.Key.Contains(controller.ControllerMDTVersion.Substring(0, 4)));
@@ -298,7 +299,7 @@ namespace Element.RNBLNext.Services
                 m_backgroundScanTask = null;
             }
 
-            m_MySystemState = eSystemStates.eReady;
+            m_MySystemState = eSystemStates.Ready;
 
             _Logger.Debug("m_SystemState:" + m_MySystemState.ToString());
 
@@ -358,7 +359,7 @@ namespace Element.RNBLNext.Services
 
 
             }
-            m_MySystemState = eSystemStates.eReady;
+            m_MySystemState = eSystemStates.Ready;
             _Logger.Debug("m_SystemState:" + m_MySystemState.ToString());
             _Logger.Debug("_ControllerManager.Controllers.Count msg4=:"+ _ControllerManager.Controllers.Count);
             _Logger.Debug("_ControllerManager.FailedControllers.Count msg5=:" + _ControllerManager.FailedControllers.Count);
@@ -377,7 +378,7 @@ namespace Element.RNBLNext.Services
                 m_backgroundScanTask = null;
             }
 
-            m_MySystemState = eSystemStates.eReady;
+            m_MySystemState = eSystemStates.Ready;
 
             _Logger.Debug("m_SystemState:" + m_MySystemState.ToString());
 
@@ -440,7 +441,7 @@ namespace Element.RNBLNext.Services
                     ScanUpdateMessage.InitializeNetscan,
                     ((_NumberOfHousesToSearchCount * 100) / _NumberOfHousesToSearch).ToString(), "",status: status));
             }
-            m_MySystemState = eSystemStates.eReady;
+            m_MySystemState = eSystemStates.Ready;
             _Logger.Debug("m_SystemState:" + m_MySystemState.ToString());
 
             _Logger.Debug("prmIsAllHousesRescan msg3=:" + prmIsAllHousesRescan.ToString());
@@ -460,9 +461,13 @@ namespace Element.RNBLNext.Services
 
         private async Task<bool> CheckNetVersion(Controller controller)
         {
-            var netVersion = (await _DataConverterService.ConvertHalToRnblDataSet((await _HalService.SendGetCommandAsync(Guid.NewGuid().ToString(), "iv4_net_version_get", controller.Id, -1, "", true)).Table));
-            int getval;
-            if (int.TryParse(netVersion?.dataSetName, out getval) && getval < _ConfigurationService.MinNetVersion)
+            // the controller's communication version chooses its metadata (a SUPERGUARD, 45, reads a PIGGUARD's, 44)
+            var netVersion = (await _HalService.SendNetVersionAsync(controller.Id, 0))?.Table?.Rows.FirstOrDefault(x => x.Name == "ComVersion");
+            if (!int.TryParse(netVersion?.Value, out var getval))
+                return false;
+            controller.ComVersion = getval;
+            controller.ControllerMDTVersion = "_T" + (controller.DeviceModelType == 45 ? 44 : controller.DeviceModelType) + "_V" + getval;
+            if (getval < _ConfigurationService.MinNetVersion)
             {
                 OnScanProgress?.Invoke(controller.Id, -1,
                     new HouseScan(controller.Id, -1, ScanUpdateType.Scan, ScanUpdateResult.End,
@@ -475,9 +480,7 @@ namespace Element.RNBLNext.Services
         private async Task<bool> SetControllerLayout(Controller controller)
         {
             _ControllerManager.Controllers.Remove(controller.Id);
-            var netVersion = (await _DataConverterService.ConvertHalToRnblDataSet((await _HalService.SendGetCommandAsync(Guid.NewGuid().ToString(), "iv4_net_version_get", controller.Id, -1, "", true)).Table));
-            int getval;
-            if (int.TryParse(netVersion?.dataSetName, out getval) && getval < _ConfigurationService.MinNetVersion)
+            if (!await CheckNetVersion(controller))
                 return false;
             _ControllerManager.Controllers.Add(controller.Id, controller);
 
@@ -997,7 +1000,7 @@ namespace Element.RNBLNext.Services
                                     break;
                                 }
 
-                                if (m_MySystemState == eSystemStates.eReady )
+                                if (m_MySystemState == eSystemStates.Ready )
                                 {
                                     _Logger.Debug("start background scan 4.0 Various. (m_SystemState:" + m_MySystemState.ToString() + ")");
                                     bool userIsInMenu = (_LastMenuRequest != -1);
@@ -1009,7 +1012,7 @@ namespace Element.RNBLNext.Services
                                             controllerLayout = _ControllerManager.ControllerLayoutDict[controller.Id];
                                         else
                                             break;
-                                        if (m_MySystemState != eSystemStates.eReady)
+                                        if (m_MySystemState != eSystemStates.Ready)
                                         {
                                             _Logger.Debug("breaking 4.05 Various. (m_SystemState:" + m_MySystemState.ToString() + ")");
                                             break;
@@ -1021,7 +1024,7 @@ namespace Element.RNBLNext.Services
 
                                         foreach (var arrTable in tables)
                                         {
-                                            if (m_MySystemState != eSystemStates.eReady)
+                                            if (m_MySystemState != eSystemStates.Ready)
                                             {
                                                 _Logger.Debug("breaking 4.1 Various. (m_SystemState:" + m_MySystemState.ToString() + ")");
                                                 break;
@@ -1029,7 +1032,7 @@ namespace Element.RNBLNext.Services
 
                                             var table = arrTable.Split(new[] { ',' })[0];
 
-                                            if (m_MySystemState != eSystemStates.eReady)
+                                            if (m_MySystemState != eSystemStates.Ready)
                                             {
                                                 _Logger.Debug("breaking 4.11 Various. (m_SystemState:" + m_MySystemState.ToString() + ")");
                                                 break;
@@ -1045,13 +1048,13 @@ namespace Element.RNBLNext.Services
                                             }
 
                                             var preValue = controller.Cache[controller.Id][controller.Access].Tables[table].RnblDataSet.DataSetSize;
-                                            if (m_MySystemState != eSystemStates.eReady)
+                                            if (m_MySystemState != eSystemStates.Ready)
                                             {
                                                 _Logger.Debug("breaking 4.111 Various. (m_SystemState:" + m_MySystemState.ToString() + ")");
                                                 break;
                                             }
                                             GetResponseEventArgs getResponse;
-                                            if (m_MySystemState != eSystemStates.eReady)
+                                            if (m_MySystemState != eSystemStates.Ready)
                                             {
                                                 _Logger.Debug("breaking 4.2 Various. (m_SystemState:" + m_MySystemState.ToString() + ")");
                                                 break;
@@ -1144,7 +1147,7 @@ namespace Element.RNBLNext.Services
                 }
             }
             _IsRescanOn = false;
-            m_MySystemState = eSystemStates.eReady;
+            m_MySystemState = eSystemStates.Ready;
             _Logger.Debug("m_SystemState:" + m_MySystemState.ToString());
             backgroundScanOn();
         }

@@ -29,14 +29,15 @@ namespace RNBLNext.Bootstrap
         {
             Container = new UnityContainer()
                 .RegisterTypeAsSingelton<IRnblLoggerService, Logger>()
-                .RegisterTypeAsSingelton<IConfigurationService, ConfigurationService>()
+                .RegisterTypeAsSingelton<Element.Common.Interfaces.IConfigurationService, ConfigurationService>()
                 .RegisterTypeAsSingelton<IConsoleService, ConsoleService>()
                 .RegisterTypeAsSingelton<IDialogService, DialogServiceStub>()
                 .RegisterTypeAsSingelton<IFileSystemService, FileSystemService>()
                 .RegisterTypeAsSingelton<IMetaDataService, MetaDataService>()
                 .RegisterTypeAsSingelton<IHalService, HalService>()
                 .RegisterTypeAsSingelton<IDataConverterService, DataConverterService>()
-                .RegisterTypeAsSingelton<IControllerManager, ControllerManager>();
+                .RegisterTypeAsSingelton<IControllerManager, ControllerManager>()
+                .RegisterTypeAsSingelton<IRnblService, RnblService>();
             RnblServiceLocator.Instance.Locator = this;
         }
 
@@ -46,7 +47,6 @@ namespace RNBLNext.Bootstrap
 
         public IControllerManager ControllerManager => GetInstance<IControllerManager>();
 
-        // RnblService (009) is not in the build yet, so nothing is registered for it: resolving it fails until it is.
         public IRnblService RnblService => GetInstance<IRnblService>();
 
         public IHalService HalService => GetInstance<IHalService>();

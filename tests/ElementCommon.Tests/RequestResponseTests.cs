@@ -87,6 +87,8 @@ namespace Element.Common.Tests
             xml.Add(new XAttribute("Result", "GwResult: GW_TIMEOUT"));
 
             Assert.Equal(GwResult.GW_TIMEOUT, new DumpedHalResponse(xml).GwResult);
+            xml.SetAttributeValue("Result", "GwResult: GW_NOT_CONNECTED Unknown");
+            Assert.Equal(GwResult.GW_NOT_CONNECTED, new DumpedHalResponse(xml).GwResult);
         }
 
         [Fact]

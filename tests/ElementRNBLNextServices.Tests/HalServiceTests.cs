@@ -41,7 +41,7 @@ namespace Element.RNBLNext.Services.Tests
 
             var set = await _farm.Engine.HalService.SendSetCommandAsync(Guid.NewGuid().ToString(), 6, 0, table);
 
-            Assert.True(set.Succeeded);
+            Assert.True(set.Succeeded, set.GwResult.ToString());
             Assert.Equal(new byte[] { 26, 0, 48, 0 }, File.ReadAllBytes(Path.Combine(unit, SetpointsFile + ".bin")));
             var get = await _farm.Engine.HalService.SendGetCommandAsync(Guid.NewGuid().ToString(), "Setpoints", 6, 0);
             Assert.Equal("26", get.Table.Rows.Single(r => r.Name == "TargetTemperature").Value);

@@ -12,6 +12,20 @@ namespace Base.DataStructures
         public DataSet(string name) { Name = name; }
 
         public string Name { get; set; }
+
+        /// <summary>The number of values the set holds.</summary>
+        public int DataSetSize => this.Sum(t => t.Count * t.NumColumns);
+
+        /// <summary>The set's values as bytes, to compare two reads of a table.</summary>
+        public byte[] DataBytesArray => System.Text.Encoding.UTF8.GetBytes(string.Join("\0", this.SelectMany(t => t.SelectMany(r => Enumerable.Range(0, t.NumColumns).Select(i => r[i])))));
+
+        /// <summary>Takes the tables of another set.</summary>
+        public void Align(DataSet other)
+        {
+            Clear();
+            Name = other.Name;
+            AddRange(other);
+        }
     }
 
     public class DataTable : List<DataRow>

@@ -23,5 +23,10 @@ namespace Element.Common.Interfaces
         public GwResult GwResult { get; }
 
         public string RequestId { get; }
+
+        /// <summary>What the gateway said about the request.</summary>
+        public string Message { get; set; }
+
+        public int GwErrorCode => (int)GwResult;
     }
 }

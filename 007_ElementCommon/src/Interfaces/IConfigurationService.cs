@@ -37,5 +37,11 @@ namespace Element.Common.Interfaces
 
 		uint BackgroundScanIntervalms  { get; }
 
+        int MinNetVersion { get; }
+        int BackgroundTimer { get; }
+        int AlarmMenuID { get; }
+        int HouseNumDefault { get; }
+        string TableDefault { get; }
+
     }
 }

@@ -8,6 +8,8 @@ namespace Element.Common.Interfaces
         ControllerDictionary Controllers { get; }
         ControllerDictionary FailedControllers { get; }
         Controller GetController(int houseNumber);
+        /// <summary>Puts a controller at a house number; null removes it.</summary>
+        void SetController(int houseNumber, Controller controller);
         Dictionary<int, ControllerLayout> ControllerLayoutDict { get; }
         SiteControllerInfoResponse GetSiteControllerInfo();
         void Clear();

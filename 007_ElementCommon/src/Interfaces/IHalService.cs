@@ -21,6 +21,18 @@ namespace Element.Common.Interfaces
 
         Task<SetResponseEventArgs> SendSetCommandAsync(string requestId, int houseNumber, int roomNumber, HalTable table, string tokenID = "");
 
+        /// <summary>A set command as text: the table's name, '_', and its rows (HalResponseTable.ToString).</summary>
+        Task<SetResponseEventArgs> SendSetCommandAsync(string requestId, string setCommand, int houseNumber, int roomNumber, string tokenID = "");
+
+        /// <summary>Searches the network for the first houses; succeeds when the gateway knows connected devices.</summary>
+        Task<GetResponseEventArgs> SendNetSearchAsync(string requestId, int numberOfHouses, bool isInitialization);
+
+        /// <summary>Searches the network for the given houses.</summary>
+        Task<GetResponseEventArgs> SendNetSearchAsync(string requestId, List<int> houseNumbers, bool isInitialization);
+
+        /// <summary>Sets the language that the texts of the following answers are in.</summary>
+        Task<GetResponseEventArgs> SendLanguageInxCommandAsync(string requestId, int languageInx);
+
         Task<GetResponseEventArgs> SendNetVersionAsync(int houseNumber, int roomNumber);
 
         Task<GetResponseEventArgs> SendCacheSignatureAsync(string requestId, int houseNumber, int roomNumber, string tokenId = "");

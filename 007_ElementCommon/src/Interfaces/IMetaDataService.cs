@@ -41,6 +41,9 @@ namespace Element.Common.Interfaces
 
         HalTable CreateTable(string name, out string message, string controllerMDTVersion);
 
+        /// <summary>The table (command) that a menu of a house's controller shows, or null.</summary>
+        string GetTableNameFromMenuId(int houseNumber, int roomNumber, int menuId);
+
         Dictionary<AlarmId, string> AlarmEnumToStringDictionary { get; }
     }
 }

@@ -13,5 +13,5 @@ namespace Element.Common.Interfaces
         public TableState TableState { get; set; }
     }
 
-    public enum TableState { Succeeded, Empty }
+    public enum TableState { Succeeded, Empty, Inserted }
 }

@@ -11,12 +11,15 @@ namespace Element.Common.Models
     {
         #region Fields
 
-        private class UpdatableDataSet
+        public class UpdatableDataSet
         {
-            public HalResponseTable OriginalTable { get; set; }
-            public DataSet DataSet { get; set; }
+            public HalResponseTable HalTable { get; set; }
+            public DataSet RnblDataSet { get; set; }
             public bool IsUpdated { get; set; }
             public bool ReturnedEmpty { get; set; }
+            public bool IsPredefinedTable { get; set; }
+            /// <summary>The table's cache signatures (the dashboard's, one per table).</summary>
+            public string[] CacheSigsArray { get; set; }
         }
 
         #endregion
@@ -33,9 +36,9 @@ namespace Element.Common.Models
 
         private readonly object _Sync = new object();
 
-        public DataSet this[string tableName] => GetTable(tableName)?.DataSet;
+        public DataSet this[string tableName] => GetTable(tableName)?.RnblDataSet;
 
-        private Dictionary<string, UpdatableDataSet> Tables { get; } = new Dictionary<string, UpdatableDataSet>();
+        public Dictionary<string, UpdatableDataSet> Tables { get; } = new Dictionary<string, UpdatableDataSet>();
 
         public List<AlarmData> ActiveAlarmsData { get; set; }
 
@@ -54,14 +57,17 @@ namespace Element.Common.Models
             UpdatableDataSet dataSet = GetTable(name);
             if (dataSet != null)
             {
-                dataSet.DataSet = table;
+                dataSet.RnblDataSet = table;
                 dataSet.IsUpdated = true;
-                dataSet.OriginalTable = halTable;
+                dataSet.HalTable = halTable;
                 dataSet.ReturnedEmpty = false;
             }
             else
-                Tables.Add(name, new UpdatableDataSet() { DataSet = table, IsUpdated = true, OriginalTable = halTable, ReturnedEmpty = false });
+                Tables.Add(name, new UpdatableDataSet() { RnblDataSet = table, IsUpdated = true, HalTable = halTable, ReturnedEmpty = false });
         }
+
+        /// <summary>Updates a table's data and keeps the HAL table it was read from.</summary>
+        public void UpdateTable(string name, DataSet table) => UpdateTable(name, table, GetTable(name)?.HalTable);
 
         private UpdatableDataSet GetTable(string tableName)
         {
@@ -84,12 +90,12 @@ namespace Element.Common.Models
             if (dataSet != null)
                 dataSet.ReturnedEmpty = isEmptyTable;
             else
-                Tables.Add(commandName, new UpdatableDataSet() { DataSet = null, IsUpdated = true, OriginalTable = null, ReturnedEmpty = isEmptyTable });
+                Tables.Add(commandName, new UpdatableDataSet() { RnblDataSet = null, IsUpdated = true, HalTable = null, ReturnedEmpty = isEmptyTable });
         }
 
         public HalResponseTable GetOriginalTable(string commandName)
         {
-            var table = GetTable(commandName)?.OriginalTable;
+            var table = GetTable(commandName)?.HalTable;
             if (table != null)
             {
                 return table;

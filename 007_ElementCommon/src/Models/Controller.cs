@@ -1,5 +1,7 @@
 using Element.Common.Models.Enums;
+using System;
 using System.Collections.Generic;
+using Base.DataStructures;
 
 namespace Element.Common.Models
 {
@@ -22,6 +24,17 @@ namespace Element.Common.Models
         public ControllerLayout ControllerLayout { get; set; }
 
         public int RoomNumber { get; set; }
+
+        /// <summary>The room (frame) whose tables are in use.</summary>
+        public int Access { get; set; }
+
+        /// <summary>Tables kept fresh in the background: "name,isPredefined" and the room.</summary>
+        public List<Tuple<string, int>> HotTables { get; } = new List<Tuple<string, int>>();
+
+        public DataSet LoginPreferences { get; set; }
+
+        /// <summary>The dashboard the controller was last seen with.</summary>
+        public DataSet Identifier { get; set; }
 
         public int DeviceModelType { get; set; }
 

@@ -15,6 +15,9 @@ namespace Element.Common.Models
 
 		public MenuItem Menu { get; set; }
 
+		/// <summary>The layout's tables: "name,isPredefined" items separated by ';'.</summary>
+		public string Tables { get; set; }
+
         // set saved then rebuilding menu
         public MenuItem InitializeMenuState { get; private set; }
 

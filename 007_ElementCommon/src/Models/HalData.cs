@@ -97,6 +97,11 @@ namespace Element.Common.Models
         public List<HalDataItem> Rows { get; } = new List<HalDataItem>();
 
         public HalResponseTable() { }
+
+        /// <summary>The rows as the text of a set command ("{table}_{rows}").</summary>
+        public override string ToString() =>
+            new XElement("Rows", Rows.Select(r => new XElement("Row", new XAttribute("Id", r.Id), new XAttribute("Name", r.Name ?? ""), new XAttribute("Value", r.Value ?? "")))).ToString(SaveOptions.DisableFormatting);
+
         public HalResponseTable Clone()
         {
             var table = new HalResponseTable
@@ -154,8 +159,10 @@ namespace Element.Common.Models
         public DumpedHalResponse(XElement xml) : base(xml)
         {
             var resultAttr = xml.Attribute("Result")?.Value;
+            // the parser writes "GwResult: {result}", with " Unknown" (or the whole exception) after it for some results
+            var at = resultAttr?.IndexOf(GW_RESULT_PREFIXX) ?? -1;
             if (resultAttr != null)
-                this.GwResult = resultAttr.Replace(GW_RESULT_PREFIXX, "").Trim().ToGwResult();
+                this.GwResult = (at < 0 ? resultAttr : resultAttr.Substring(at + GW_RESULT_PREFIXX.Length)).Trim().Split(' ')[0].ToGwResult();
         }
 
         public GwResult GwResult { get; }
@@ -166,6 +173,24 @@ namespace Element.Common.Models
         public string Name { get; }
         public HalTable(string name) { this.Name = name; }
         public HalTable() { }
+
+        // The same rows as a response table and back.
+        public static implicit operator HalTable(HalResponseTable table)
+        {
+            if (table == null) return null;
+            var halTable = new HalTable(table.Name);
+            halTable.AddRange(table.Rows);
+            return halTable;
+        }
+
+        public static implicit operator HalResponseTable(HalTable table)
+        {
+            if (table == null) return null;
+            var response = new HalResponseTable { Name = table.Name };
+            response.Rows.AddRange(table);
+            return response;
+        }
+
         public HalTable Clone()
         {
             var table = new HalTable(this.Name);

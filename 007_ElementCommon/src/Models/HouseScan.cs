@@ -22,6 +22,8 @@ namespace Element.Common.Models
         public string strController;
 
         public string strControllerType;
+
+        public HouseScanStatus Status;
         #endregion
 
         #region ctor
@@ -30,8 +32,9 @@ namespace Element.Common.Models
         {
         }
 
-        public HouseScan(int intHouseNumber, int intRoomNumber, ScanUpdateType eScanUpdateType, ScanUpdateResult eScanUpdateResult, ScanUpdateMessage eScanUpdateMessage, string strController, string strControllerType = "")
+        public HouseScan(int intHouseNumber, int intRoomNumber, ScanUpdateType eScanUpdateType, ScanUpdateResult eScanUpdateResult, ScanUpdateMessage eScanUpdateMessage, string strController, string strControllerType = "", HouseScanStatus status = null)
         {
+            this.Status = status;
             this.intHouseNumber = intHouseNumber;
             this.intRoomNumber = intRoomNumber;
             this.ScanUpdateType = eScanUpdateType;
@@ -41,5 +44,15 @@ namespace Element.Common.Models
             this.strControllerType = strControllerType;
         }
         #endregion
+
+        /// <summary>The scan status of a house from its device status (as the virtual table reports it).</summary>
+        public static HouseScanStatus GetStatus(int deviceStatus) => new HouseScanStatus { DeviceStatus = (DeviceStatus)deviceStatus };
+    }
+
+    public class HouseScanStatus
+    {
+        public DeviceStatus DeviceStatus;
+
+        public ScanUpdateMessage MainStatus;
     }
 }

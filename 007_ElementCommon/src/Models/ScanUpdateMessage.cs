@@ -20,5 +20,13 @@ namespace Element.Common.Models
         LOADING_CONTROLLER_DATA_FAILED,                                 //          =   "Loading Controller Data Failed",
         CONTROLLER_NOT_FOUND,                                           //         =   "Controller not found",
         TIMEOUT,                                                        //         =   "Time Out"
+
+        // the same messages under the names the engine uses
+        Success = NONE,
+        CostumeMessage = NONE,
+        Searching = LOADING,
+        InitializeNetscan = LOADING,
+        Failed = CONTROLLER_NOT_FOUND,
+        Timeout = TIMEOUT,
     }
 }

@@ -13,6 +13,15 @@ namespace Element.Common.Models
 
         public DeviceStatus deviceStatus{ get; set; }
 
+        private Controller _Controller;
+
+        /// <summary>The controller at this address, as the virtual table reports it.</summary>
+        public Controller Controller
+        {
+            get => _Controller ?? (_Controller = new Controller { DeviceAddress = HouseNumber, DeviceModelType = (int)HouseType, DeviceStatus = deviceStatus, NumberOfRooms = RoomNumbers?.Count ?? 0 });
+            set => _Controller = value;
+        }
+
         public bool Compare(SiteMapItem comparable)
         {
             if(comparable != null)

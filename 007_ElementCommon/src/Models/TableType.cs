@@ -6,6 +6,7 @@ namespace Element.Common.Models
         Common,
         Data,
         BackEnd,
-        Front
+        Front,
+        UserMenu = Front
     }
 }

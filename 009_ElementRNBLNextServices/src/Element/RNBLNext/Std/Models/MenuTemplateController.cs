@@ -1,0 +1,33 @@
+using Element.Common.Models;
+
+namespace Element.RNBLNext.Std.Models
+{
+    /// <summary>
+    /// The menu the user has open: the table the engine last served to the client
+    /// (the screen that shows it is the web site's; the background scan only needs to know which it is).
+    /// </summary>
+    public static class MenuTemplateController
+    {
+        public static string TableName { get; private set; } = "";
+
+        public static string SelectedMenuItemCommandName => TableName;
+
+        public static SubMenu CurrnetSubMenu { get; } = new SubMenu();
+
+        public static void Show(string tableName, HalResponseTable table)
+        {
+            TableName = tableName ?? "";
+            CurrnetSubMenu.Model.Table = table ?? new HalResponseTable();
+        }
+
+        public class SubMenu
+        {
+            public SubMenuModel Model { get; } = new SubMenuModel();
+        }
+
+        public class SubMenuModel
+        {
+            public HalResponseTable Table { get; set; } = new HalResponseTable();
+        }
+    }
+}

@@ -1,0 +1,127 @@
+using System;
+using System.IO;
+using System.Linq;
+using System.Threading;
+using System.Threading.Tasks;
+using Element.Common.Models;
+using RNBLNext.Interface;
+using Velvono.Interfaces;
+using Velvono.Interfaces.Models;
+using Xunit;
+
+namespace Element.RNBLNext.Services.Tests
+{
+    /// <summary>031's engine over RnblService, as the gateway program drives it, against Element controllers behind the parser and gateway stand-in.</summary>
+    [Collection("Farm")]
+    public class EngineTests
+    {
+        private const uint VirtualTableFile = 2u << 24, NetVersionFile = 1u << 24, SetpointsFile = (3u << 24) + (1u << 16);
+        private const int SetpointsMenu = 10;
+        private static readonly object Sync = new object();
+        private static clsRNBLEngine _Engine;
+        private readonly FarmFixture _farm;
+
+        public EngineTests(FarmFixture farm)
+        {
+            _farm = farm;
+        }
+
+        private static void WaitFor(Func<bool> condition)
+        {
+            for (var i = 0; i < 300 && !condition(); i++) Thread.Sleep(100);
+        }
+
+        // Two Element controllers (type 47, communication version 1) at addresses 11 and 12, and one of version 0 at 13, scanned once.
+        private clsRNBLEngine ScannedFarm()
+        {
+            lock (Sync)
+            {
+                if (_Engine != null) return _Engine;
+                File.WriteAllBytes(Path.Combine(_farm.Unit(0), VirtualTableFile + ".bin"), new byte[] { 47, 11, 3, 0, 1, 0, 0, 0, 47, 12, 3, 0, 2, 0, 0, 0, 47, 13, 3, 0, 3, 0, 0, 0 });
+                foreach (var address in new[] { 11, 12, 13 })
+                {
+                    File.WriteAllBytes(Path.Combine(_farm.Unit(address), NetVersionFile + ".bin"), new byte[] { (byte)(address == 13 ? 0 : 1), 0 });
+                    File.WriteAllBytes(Path.Combine(_farm.Unit(address), SetpointsFile + ".bin"), new byte[] { 22, 0, 50, 0 });
+                }
+                _Engine = new clsRNBLEngine(eInterfaceConfiguration.None, null);
+                _Engine.InitializeFarm(3);
+                var controllers = _farm.Engine.ControllerManager.Controllers;
+                WaitFor(() => new[] { 11, 12 }.All(a => controllers.ContainsKey(a) && controllers[a].ControllerMDTVersion != null)
+                    && _farm.Engine.ControllerManager.FailedControllers.ContainsKey(13));
+                return _Engine;
+            }
+        }
+
+        private static Task<(eRNBLResult result, System.Data.DataSet data)> GetTable(clsRNBLEngine engine, int house, int menu)
+        {
+            var done = new TaskCompletionSource<(eRNBLResult, System.Data.DataSet)>();
+            engine.GetTable(new GetTableCallArguments(Guid.NewGuid().ToString(), "", house, 0, menu, 0,
+                (result, h, r, m, id, data) => done.TrySetResult((result, data?.Copy())), false));
+            return done.Task;
+        }
+
+        [Fact]
+        public async Task InitializeFarmFindsTheElementControllersThroughVirtualTableAndNetVersion()
+        {
+            var engine = ScannedFarm();
+
+            var controller = _farm.Engine.ControllerManager.GetController(11);
+            Assert.Equal((int)ControllerType.ELEMENT, controller.DeviceModelType);
+            Assert.Equal(DeviceStatus.Connected, controller.DeviceStatus);
+            Assert.Equal(1, controller.ComVersion);
+            Assert.Equal("_T47_V1", controller.ControllerMDTVersion);
+            Assert.Equal(new[] { 11, 12, 13 }, (await engine.GetSiteMapping()).Keys.OrderBy(k => k));
+        }
+
+        [Fact]
+        public void AControllerBelowTheLowestNetVersionIsLeftOutAndWatched()
+        {
+            ScannedFarm();
+
+            Assert.False(_farm.Engine.ControllerManager.Controllers.ContainsKey(13));
+            Assert.Equal("_T47_V0", _farm.Engine.ControllerManager.FailedControllers[13].ControllerMDTVersion);
+        }
+
+        [Fact]
+        public async Task GetTableReadsTheMenusTable()
+        {
+            var engine = ScannedFarm();
+
+            var (result, data) = await GetTable(engine, 11, SetpointsMenu);
+
+            Assert.Equal(eRNBLResult.API_SUCCESS, result);
+            Assert.Equal("22", data.Tables["Data"].Rows[0]["TargetTemperature"]);
+            Assert.Equal("50", data.Tables["Data"].Rows[0]["Humidity"]);
+        }
+
+        [Fact]
+        public async Task SaveWritesTheSetPointAndTheTableIsReadAnew()
+        {
+            var engine = ScannedFarm();
+            var (_, data) = await GetTable(engine, 11, SetpointsMenu);
+            data.Tables["Data"].Rows[0]["TargetTemperature"] = "27";
+
+            var saved = new TaskCompletionSource<eRNBLResult>();
+            engine.Save(new SaveCallArguments(Guid.NewGuid().ToString(), "", 11, 0, SetpointsMenu, data, 0, (result, h, r, m, id) => saved.TrySetResult(result)));
+
+            Assert.Equal(eRNBLResult.API_SUCCESS, await saved.Task);
+            Assert.Equal(new byte[] { 27, 0, 50, 0 }, File.ReadAllBytes(Path.Combine(_farm.Unit(11), SetpointsFile + ".bin")));
+            var (_, reread) = await GetTable(engine, 11, SetpointsMenu);
+            Assert.Equal("27", reread.Tables["Data"].Rows[0]["TargetTemperature"]);
+        }
+
+        [Fact]
+        public async Task ADumpedRequestFailsTheReadAndMarksTheControllerDisconnected()
+        {
+            var engine = ScannedFarm();
+            Directory.Delete(_farm.Unit(12), true);
+
+            var (result, data) = await GetTable(engine, 12, SetpointsMenu);
+
+            Assert.Equal(eRNBLResult.API_ERROR, result);
+            Assert.Null(data);
+            Assert.Equal(DeviceStatus.Offline, _farm.Engine.ControllerManager.GetController(12).DeviceStatus);
+            Assert.True(_farm.Engine.ControllerManager.FailedControllers.ContainsKey(12));
+        }
+    }
+}
