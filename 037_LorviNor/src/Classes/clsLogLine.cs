@@ -10,6 +10,8 @@ namespace LorviNor.Classes
         public int StatusVal { get; set; }
         public eLogStatus Status { get; set; }
 
+        public clsLogLine() { }
+
         public clsLogLine(DateTime prmTimestamp, string prmMessage, eLogStatus prmStatus)
         {
             Timestamp = prmTimestamp;

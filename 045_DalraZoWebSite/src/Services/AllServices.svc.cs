@@ -22,7 +22,7 @@ namespace DalraZo.WebSite.Services
 {
     [ServiceContract]
     [AspNetCompatibilityRequirements(RequirementsMode = AspNetCompatibilityRequirementsMode.Required)]
-    public class AllServices
+    public partial class AllServices
     {
         [OperationContract, WebInvoke(Method= "POST", BodyStyle = WebMessageBodyStyle.WrappedRequest)]//KeepAlive
         public clsHelper_ServiceResponse<bool> KeepAlive()

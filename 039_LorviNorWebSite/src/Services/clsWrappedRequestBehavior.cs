@@ -1,0 +1,159 @@
+using System;
+using System.IO;
+using System.Linq;
+using System.Net;
+using System.Runtime.Serialization;
+using System.Runtime.Serialization.Json;
+using System.ServiceModel.Channels;
+using System.ServiceModel.Configuration;
+using System.ServiceModel.Description;
+using System.ServiceModel.Dispatcher;
+using System.ServiceModel.Web;
+using System.Text;
+using System.Web;
+using System.Xml;
+using System.Xml.Linq;
+
+namespace LorviNor.WebSite.Services
+{
+    /// <summary>
+    /// Endpoint behaviour set beside &lt;webHttp/&gt; in Web.config (Mono's WCF, which hosts the site here, needs it):
+    /// Mono reads a wrapped request body once for each parameter, so an operation of two or more parameters fails;
+    /// this reads the body once and hands each parameter its own part. Mono's configuration also refuses
+    /// defaultOutgoingResponseFormat, so the answers are set to JSON here.
+    /// </summary>
+    public class clsWrappedRequestBehavior : IEndpointBehavior
+    {
+        public void AddBindingParameters(ServiceEndpoint endpoint, BindingParameterCollection bindingParameters)
+        {
+            WebHttpBehavior objWebHttp = endpoint.Behaviors.Find<WebHttpBehavior>();
+            if (objWebHttp != null)
+                objWebHttp.DefaultOutgoingResponseFormat = WebMessageFormat.Json;
+        }
+
+        public void ApplyClientBehavior(ServiceEndpoint endpoint, ClientRuntime clientRuntime) { }
+
+        public void ApplyDispatchBehavior(ServiceEndpoint endpoint, EndpointDispatcher endpointDispatcher)
+        {
+            foreach (DispatchOperation objDispatchOperation in endpointDispatcher.DispatchRuntime.Operations)
+            {
+                OperationDescription objOperation = endpoint.Contract.Operations.Find(objDispatchOperation.Name);
+                WebInvokeAttribute objInvoke = objOperation == null ? null : objOperation.Behaviors.Find<WebInvokeAttribute>();
+                bool lbReadsRequest = objInvoke != null && objInvoke.Method != "GET" && objInvoke.UriTemplate == null && objOperation.Messages[0].Body.Parts.Count > 0 &&
+                    (objInvoke.BodyStyle == WebMessageBodyStyle.Wrapped || objInvoke.BodyStyle == WebMessageBodyStyle.WrappedRequest);
+                if (objOperation != null)
+                    objDispatchOperation.Formatter = new clsWrappedRequestFormatter(objOperation, objDispatchOperation.Formatter, lbReadsRequest);
+            }
+        }
+
+        public void Validate(ServiceEndpoint endpoint) { }
+    }
+
+    /// <summary>The Web.config element (behaviorExtensions) of <see cref="clsWrappedRequestBehavior"/>.</summary>
+    public class clsWrappedRequestBehaviorElement : BehaviorExtensionElement
+    {
+        public override Type BehaviorType { get { return typeof(clsWrappedRequestBehavior); } }
+
+        protected override object CreateBehavior() { return new clsWrappedRequestBehavior(); }
+    }
+
+    /// <summary>
+    /// Reads a wrapped request body once (JSON or XML). The reply, made by the formatter it wraps, is written out here, so
+    /// that a value that can't be serialized fails as the operation's fault: Mono would fail it while sending, then fail
+    /// again writing that fault in JSON, on a thread of its own, which ends fastcgi-mono-server4.
+    /// </summary>
+    public class clsWrappedRequestFormatter : IDispatchMessageFormatter
+    {
+        private readonly OperationDescription m_Operation;
+        private readonly IDispatchMessageFormatter m_InnerFormatter;
+        private readonly bool m_ReadsRequest;
+
+        public clsWrappedRequestFormatter(OperationDescription prmOperation, IDispatchMessageFormatter prmInnerFormatter, bool prmReadsRequest)
+        {
+            m_Operation = prmOperation;
+            m_InnerFormatter = prmInnerFormatter;
+            m_ReadsRequest = prmReadsRequest;
+        }
+
+        public void DeserializeRequest(Message message, object[] parameters)
+        {
+            if (!m_ReadsRequest)
+            {
+                m_InnerFormatter.DeserializeRequest(message, parameters);
+                return;
+            }
+            if (message.IsEmpty)
+                return;
+            object objFormat;
+            bool lbIsJson = message.Properties.TryGetValue(WebBodyFormatMessageProperty.Name, out objFormat) &&
+                objFormat is WebBodyFormatMessageProperty && ((WebBodyFormatMessageProperty)objFormat).Format == WebContentFormat.Json;
+            XElement objBody;
+            using (XmlDictionaryReader objReader = message.GetReaderAtBodyContents())
+                objBody = XElement.Load(objReader);
+            for (int i = 0; i < parameters.Length; i++)
+            {
+                MessagePartDescription objPart = m_Operation.Messages[0].Body.Parts[i];
+                XElement objValue = objBody.Elements().FirstOrDefault(e => e.Name.LocalName == objPart.Name);
+                if (objValue == null)
+                    continue;
+                XmlObjectSerializer objSerializer = lbIsJson
+                    ? (XmlObjectSerializer)new DataContractJsonSerializer(objPart.Type, objPart.Name)
+                    : new DataContractSerializer(objPart.Type, objPart.Name, objPart.Namespace);
+                using (XmlDictionaryReader objPartReader = XmlDictionaryReader.CreateDictionaryReader(objValue.CreateReader()))
+                    parameters[i] = objSerializer.ReadObject(objPartReader);
+            }
+        }
+
+        public Message SerializeReply(MessageVersion messageVersion, object[] parameters, object result)
+        {
+            Message objReply = m_InnerFormatter.SerializeReply(messageVersion, parameters, result);
+            if (objReply.IsEmpty)
+                return objReply;
+            MemoryStream objBuffer = new MemoryStream();
+            try
+            {
+                using (XmlDictionaryWriter objWriter = XmlDictionaryWriter.CreateBinaryWriter(objBuffer))
+                    objReply.WriteBodyContents(objWriter);
+            }
+            catch (Exception ex)
+            {
+                // Answered as a JSON string with status 500.
+                Message objError = Message.CreateMessage(messageVersion, null, ex.Message, new DataContractJsonSerializer(typeof(string)));
+                objError.Properties.Add(WebBodyFormatMessageProperty.Name, new WebBodyFormatMessageProperty(WebContentFormat.Json));
+                HttpResponseMessageProperty objResponse = new HttpResponseMessageProperty { StatusCode = HttpStatusCode.InternalServerError };
+                objResponse.Headers[HttpResponseHeader.ContentType] = "application/json; charset=utf-8";
+                objError.Properties.Add(HttpResponseMessageProperty.Name, objResponse);
+                return objError;
+            }
+            XmlDictionaryReader objReader = XmlDictionaryReader.CreateBinaryReader(objBuffer.ToArray(), XmlDictionaryReaderQuotas.Max);
+            objReader.MoveToContent();
+            Message objWritten = Message.CreateMessage(objReply.Version, objReply.Headers.Action, objReader);
+            objWritten.Properties.CopyProperties(objReply.Properties);
+            return objWritten;
+        }
+    }
+
+    /// <summary>
+    /// Mono's WCF channel fails on a service call whose POST body is empty, on a thread of its own, which ends
+    /// fastcgi-mono-server4: such a call is handed an empty JSON object. Set in Web.config's system.web/httpModules.
+    /// </summary>
+    public class clsEmptyRequestBodyModule : IHttpModule
+    {
+        public void Init(HttpApplication context)
+        {
+            context.BeginRequest += (sender, e) =>
+            {
+                HttpRequest objRequest = ((HttpApplication)sender).Request;
+                if (objRequest.HttpMethod == "POST" && objRequest.ContentLength == 0 && objRequest.Path.Contains(".svc/"))
+                {
+                    if (string.IsNullOrEmpty(objRequest.ContentType))
+                        objRequest.ContentType = "application/json";
+                    if (objRequest.Filter != null) // Mono takes a filter only once its own is made
+                        objRequest.Filter = new MemoryStream(Encoding.UTF8.GetBytes("{}"));
+                }
+            };
+        }
+
+        public void Dispose() { }
+    }
+}

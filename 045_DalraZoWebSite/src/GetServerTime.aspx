@@ -1,0 +1,1 @@
+<%@ Page Language="C#" AutoEventWireup="true" CodeBehind="GetServerTime.aspx.cs" Inherits="DalraZo.WebSite.GetServerTime" %>
