@@ -115,9 +115,9 @@ Public Class InitiatePoultry
     End Property
 
     Public overrides Sub CopyData(ByVal data_direction As DataDirection)
-        ' The female count uses the converter's default position and the male count uses position
+        ' The female count uses position 1 and the male count uses position
         ' 5. The same positions serve both directions.
-        Utilities.ElementConverter(conv_buf, m_InitiateFemalePoultry, data_direction, , IsBigEndian)
+        Utilities.ElementConverter(conv_buf, m_InitiateFemalePoultry, data_direction, 1, IsBigEndian)
         Utilities.ElementConverter(conv_buf, m_InitiateMalePoultry, data_direction, 5, IsBigEndian)
     End Sub
 End Class
@@ -338,13 +338,24 @@ Public Class BirdsInventory
 End Class
 
 ''' <summary>
-''' Only the day-of-cycle value is packed, at the converter's default position, so set
+''' Only the day-of-cycle value is packed, at position 1, so set
 ''' m_intDayOfCycle before transmitting.
 ''' </summary>
 Public Class DayCycle
     Inherits cAC2000Table
 
     ' This command is to update the bird ages (new cycle...)
+    Private m_intDayOfCycle As Byte
+
+    Public Property Day_Of_Cycle As Byte
+        Get
+            Return m_intDayOfCycle
+        End Get
+        Set(value As Byte)
+            m_intDayOfCycle = value
+        End Set
+    End Property
+
     Public Sub New()
         m_intTableCommandID = 76
     End Sub
@@ -355,7 +366,7 @@ Public Class DayCycle
     ''' <param name="data_direction"></param>
     ''' <remarks></remarks>
     Public Overrides Sub CopyData(ByVal data_direction As DataDirection)
-        Utilities.ElementConverter(conv_buf, m_intDayOfCycle, data_direction, , IsBigEndian)
+        Utilities.ElementConverter(conv_buf, m_intDayOfCycle, data_direction, 1, IsBigEndian)
     End Sub
 
 

@@ -395,7 +395,7 @@ Public Class NewManagementMortality
 #Region "1. Public"
     Public Overrides Sub InitializeTable(ByVal TablePreferncesSet As Object, Optional ByVal RelatedObjects As List(Of Object) = Nothing)
         MyBase.InitializeTable(TablePreferncesSet, RelatedObjects)
-        Me.m_objMortalityUpdate = CreateObjectReference("MortalityUpdate", True, True)
+        Me.m_objMortalityUpdate = CreateObjectReference("NewMortalityUpdate", True, True)
 
         ' For albelioVer1 the record offset always follows the growth day. For other versions,
         ' day 0 or 1 keeps the offset set by the base class. For example, with a record size of 4
@@ -480,7 +480,7 @@ Public Class NewManagementMortalityVer8_13
 #Region "1. Public"
     Public Overrides Sub InitializeTable(ByVal TablePreferncesSet As Object, Optional ByVal RelatedObjects As List(Of Object) = Nothing)
         MyBase.InitializeTable(TablePreferncesSet, RelatedObjects)
-        Me.m_objMortalityUpdate = CreateObjectReference("MortalityUpdate", True, True)
+        Me.m_objMortalityUpdate = CreateObjectReference("NewMortalityUpdate", True, True)
 
         ' For albelioVer1 the record offset always follows the growth day. For other versions,
         ' day 0 or 1 keeps the offset set by the base class.

@@ -168,7 +168,7 @@ Public Class ControlCooling
         'check if cell is empty
         If value.ToString = "" Then
             m_objCheckValidationResult.ErrorMsg = "LangKey_ErrCheckValidEmptyCell"
-            m_objCheckValidationResult.ErrorCode = ErrCheckValidEmptyCell
+            m_objCheckValidationResult.ErrorCode = CheckValidErrorCodes.EmptyCell
             Return m_objCheckValidationResult
         End If
 

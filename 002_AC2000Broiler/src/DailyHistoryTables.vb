@@ -4,7 +4,7 @@ Imports DalnoMex
 Imports SolnoLio
 
 Public Class HistoryAlarmIndex
-    Inherits HistoryTableIndex
+    Inherits HistoryPropertyBaseTable
     Public Sub New()
         MyBase.New()
         m_intTableCommandID = 88
@@ -26,7 +26,7 @@ Public Class HistoryAlarmIndex
     End Sub
 End Class
 Public Class HistoryLast24Index
-    Inherits DayHistoryTablesIndex
+    Inherits DailyHistoryPropertyTable
 
     Public Sub New()
         MyBase.new()
@@ -66,7 +66,18 @@ Public MustInherit Class HistoryBaseClass
             m_intCurrentPCIndex = Value - m_intRecordSize
         End Set
     End Property
+    ''' <summary>
+    ''' Added for issue 6: when a read starts, the records to read are the days from the one the
+    ''' PC position holds (day 1 when it holds none) up to the controller's day: its index, or the
+    ''' growth day when none was given. CopyData moves the position on by each record it takes.
+    ''' </summary>
     Protected Overrides Sub CalculatedRecords()
+        If m_intTotalNofRecords = 0 AndAlso m_intTotalNofRecordsToComplete = 0 Then
+            If m_intCurrentPCIndex < 0 Then m_intCurrentPCIndex = 0
+            Dim intDay As Long = If(m_intCurrentControllerIndex > 0, m_intCurrentControllerIndex, m_intGrowthDay)
+            m_intTotalNofRecords = CInt(Math.Max(0, intDay - m_intCurrentPCIndex \ m_intRecordSize))
+            m_intTotalNofRecordsToComplete = m_intTotalNofRecords
+        End If
         CalculateOffsetAndByteToRead()
     End Sub
     Protected Overrides Sub AddReceivedRecordToDB()

@@ -276,7 +276,7 @@ Public Class InstVentLevels
 
 
             k = 0
-            dg_table.AddData(i + 1, i)
+            dg_table.AddData(i + 1, i, 0)
             For j = 1 To uint_linear.Length
                 dg_table(i, j) = uint_linear(increase(k))
             Next
@@ -294,11 +294,11 @@ Public Class InstVentLevels
             End If
             dg_table(i, increase(j)) = m_objVentLevelData(i).Vent_Diff
 
-            dg_table(i, increase(j)) = m_objInstCurtainLevel.Vent_Level(i, 0)
-            dg_table(i, increase(j)) = m_objInstCurtainLevel.Vent_Level(i, 1)
-            dg_table(i, increase(j)) = m_objInstCurtainLevel.Vent_Level(i, 2)
-            dg_table(i, increase(j)) = m_objInstCurtainLevel.Vent_Level(i, 3)
-            dg_table(i, increase(j)) = m_objInstCurtainLevel.Vent_Level(i, 4)
+            dg_table(i, increase(j)) = m_objInstCurtainLevel.Curt(i, 0)
+            dg_table(i, increase(j)) = m_objInstCurtainLevel.Curt(i, 1)
+            dg_table(i, increase(j)) = m_objInstCurtainLevel.Curt(i, 2)
+            dg_table(i, increase(j)) = m_objInstCurtainLevel.Curt(i, 3)
+            dg_table(i, increase(j)) = m_objInstCurtainLevel.Curt(i, 4)
 
         Next
 
@@ -354,11 +354,11 @@ Public Class InstVentLevels
 
             m_objVentLevelData(j).Vent_Diff = dg_table(j, increase(s))
 
-            m_objInstCurtainLevel.Vent_Level(j, 0) = CType(dg_table(j, increase(s)), Byte)
-            m_objInstCurtainLevel.Vent_Level(j, 1) = CType(dg_table(j, increase(s)), Byte)
-            m_objInstCurtainLevel.Vent_Level(j, 2) = CType(dg_table(j, increase(s)), Byte)
-            m_objInstCurtainLevel.Vent_Level(j, 3) = CType(dg_table(j, increase(s)), Byte)
-            m_objInstCurtainLevel.Vent_Level(j, 4) = CType(dg_table(j, increase(s)), Byte)
+            m_objInstCurtainLevel.Curt(j, 0) = CType(dg_table(j, increase(s)), Byte)
+            m_objInstCurtainLevel.Curt(j, 1) = CType(dg_table(j, increase(s)), Byte)
+            m_objInstCurtainLevel.Curt(j, 2) = CType(dg_table(j, increase(s)), Byte)
+            m_objInstCurtainLevel.Curt(j, 3) = CType(dg_table(j, increase(s)), Byte)
+            m_objInstCurtainLevel.Curt(j, 4) = CType(dg_table(j, increase(s)), Byte)
 
         Next
     End Sub

@@ -44,6 +44,38 @@ Public Class MainScreen
         End Get
     End Property
 
+    ''' <summary>
+    ''' Added for issue 6: the structure under the name the engine (029) reads it by; the same
+    ''' live object as g.
+    ''' </summary>
+    ReadOnly Property MainScreen() As MainScreen_Struct
+        Get
+            Return main_screen
+        End Get
+    End Property
+
+    ''' <summary>
+    ''' Added for issue 6: VentModeMain at the tunnel level of the controller's preferences, as
+    ''' the engine (029) shows it.
+    ''' </summary>
+    ReadOnly Property VentMode() As Integer
+        Get
+            Dim objPreferences As SolnoLio.AC2000TablesPreferencesInitiatorObj = TryCast(m_objTableInitSet, SolnoLio.AC2000TablesPreferencesInitiatorObj)
+            If objPreferences Is Nothing Then Return VentModeMain(0)
+            Return VentModeMain(CByte(objPreferences.TunnelLevel))
+        End Get
+    End Property
+
+    ''' <summary>
+    ''' Added for issue 6: the engine (029) reads the main screen through this each cycle. The
+    ''' table comes into conv_buf; the result is the message assembly's protocol error, 0
+    ''' (NO_ERROR_ACK) when the table came. ReloadProtocolConfig is the engine's own flag.
+    ''' </summary>
+    Public Function ReadMainScreen(ByVal Primary As Byte, ByVal ReloadProtocolConfig As Boolean) As Integer
+        If ReadData(Primary, 0US) Then Return 0
+        Return CInt(m_objCommunicationMessageAssembly.GetProtocolError())
+    End Function
+
     Public ReadOnly Property AvrageTemperature() As String
         Get
             Return TempToView_Int(main_screen.inside_temp, False)

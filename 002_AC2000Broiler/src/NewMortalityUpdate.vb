@@ -33,8 +33,11 @@ Public Class NewMortalityUpdate
     End Property
 
     Public Overrides Sub CopyData(data_direction As DataDirection)
-        ElementConverter(conv_buf, m_intDailyMortality, data_direction, 1, IsBigEndian)
-        ElementConverter(conv_buf, m_intDailyCulled, data_direction, 1, IsBigEndian)
+        Dim index As Integer = 1
+        ' A write-only table has no buffer from a read (as BroilerManagementVariables does).
+        If conv_buf Is Nothing Then ReDim conv_buf(m_intTotalTableDataSize)
+        ElementConverter(conv_buf, m_intDailyMortality, data_direction, index, IsBigEndian)
+        ElementConverter(conv_buf, m_intDailyCulled, data_direction, index, IsBigEndian)
     End Sub
 
     Public Overrides Sub SetRowsAndColsNum()

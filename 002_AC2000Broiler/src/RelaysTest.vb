@@ -16,8 +16,8 @@ Public Class RelaysTest
 
     Public Sub New()
         ' Both icon files must exist under the skin folder, or construction fails.
-        Dim RelayOn As System.Drawing.Icon = New System.Drawing.Icon(modConsts.SkinFolder & "\CommonIcons\Relay On.ico")
-        Dim RelayOff As System.Drawing.Icon = New System.Drawing.Icon(modConsts.SkinFolder & "\CommonIcons\Relay Off.ico")
+        Dim RelayOn As System.Drawing.Icon = New System.Drawing.Icon(DalnoMex.modConsts.SkinFolder & "\CommonIcons\Relay On.ico")
+        Dim RelayOff As System.Drawing.Icon = New System.Drawing.Icon(DalnoMex.modConsts.SkinFolder & "\CommonIcons\Relay Off.ico")
 
         ' Off is added first (image 0) and On second (image 1), so RelayLight's 0/1 result indexes
         ' the icon directly. Swapping these lines swaps the icons.
@@ -31,14 +31,14 @@ Public Class RelaysTest
     ''' </summary>
     Default Public ReadOnly Property SwitchCardType(ByVal index As Integer) As RelayCardType
         Get
-            SwitchCardType = CType(Me(index - 1).Mode, RelayCardType)
+            SwitchCardType = CType(MyBase.Relay(index - 1).Mode, RelayCardType)
         End Get
     End Property
 
     Public ReadOnly Property RelayMode(ByVal index As Integer) As Byte
         Get
             ' Manual gives 0 and any other mode gives 2.
-            RelayMode = CByte(IIf(Me(index - 1).Mode = Mode.Manual, 0, 2))
+            RelayMode = CByte(IIf(MyBase.Relay(index - 1).Mode = Mode.Manual, 0, 2))
         End Get
     End Property
 
@@ -75,7 +75,7 @@ Public Class RelaysTest
 
     Public ReadOnly Property IsNormallyClosed(ByVal index As Integer) As Byte
         Get
-            IsNormallyClosed = Me(index - 1).Mode
+            IsNormallyClosed = MyBase.Relay(index - 1).Mode
         End Get
     End Property
 
@@ -230,7 +230,7 @@ Public Class RelaysTest
 
                         Continue For
                     Else
-                        my_dgd(jCount, iCount) = my_dgd(jCount, iCount)
+                        my_dgd.Item(jCount, iCount) = my_dgd.Item(jCount, iCount)
                     End If
 
                 Next

@@ -131,7 +131,7 @@ Public Class HistoryAlarmsNew
     End Sub
 
     Protected Overridable Function GetMessage() As String
-        Return Utilities.GetAlarmMessage(m_objQueueRecord.SourceCode, False)
+        Return Utilities.GetAlarmMessage(m_objQueueRecord.SourceCode)
     End Function
 
     Protected Overridable Sub InitNewRecordFields()
@@ -251,7 +251,7 @@ Public Class HistoryAlarmsNewBro
     End Sub
 
     Protected Overridable Function GetMessage() As String
-        Return Utilities.GetAlarmMessage(m_objQueueRecord.SourceCode, False)
+        Return Utilities.GetAlarmMessage(m_objQueueRecord.SourceCode)
     End Function
 
     Protected Overridable Sub InitNewRecordFields()

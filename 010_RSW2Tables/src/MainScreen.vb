@@ -179,6 +179,15 @@ Public Class MainScreen
         End Get
     End Property
 #End Region 'Propreties
+    ''' <summary>
+    ''' Added for issue 6: the engine (029) reads the main screen through this each cycle. The
+    ''' table comes into conv_buf; the result is the message assembly's protocol error, 0
+    ''' (NO_ERROR) when the table came. ReloadProtocolConfig is the engine's own flag.
+    ''' </summary>
+    Public Function ReadMainScreen(ByVal Primary As Byte, ByVal ReloadProtocolConfig As Boolean) As Integer
+        If ReadData(Primary, 0US) Then Return 0
+        Return CInt(m_objCommunicationMessageAssembly.GetProtocolError())
+    End Function
     Overrides Sub InitializeTable(ByVal TablePreferncesSet As Object,
                          Optional ByVal RelatedObjects As List(Of Object) = Nothing)
         MyBase.InitializeTable(TablePreferncesSet, RelatedObjects)

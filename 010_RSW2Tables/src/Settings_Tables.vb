@@ -297,6 +297,18 @@ End Class
 Public Class cRSWHistoryTable
     Inherits cHistoryTable
 
+    ' Added for issue 6: the RSW2 variant, filled from the preferences' RSW2Type as cRSW2Table's.
+    Protected m_enumRSW2Type As DalnoMex.RSW2_TYPES
+
+    Public Property RSW2Type() As DalnoMex.RSW2_TYPES
+        Get
+            Return Me.m_enumRSW2Type
+        End Get
+        Set(ByVal value As DalnoMex.RSW2_TYPES)
+            Me.m_enumRSW2Type = value
+        End Set
+    End Property
+
     Protected Overrides Sub AddReceivedRecordToDB()
     End Sub
 End Class

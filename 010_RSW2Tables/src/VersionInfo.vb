@@ -75,8 +75,8 @@ Public Class VersionInfo
 
         ' For example, major 2, minor 5 and revision 13 give "2.5.13".
         Dim controller_version As String = [String].Format("{0}.{1}.{2}", Me.m_intControllerVersionMajor, Me.m_intControllerVersionMinor, Me.m_intControllerVersionRevision)
-        Dim ui_server_version As Version
-        Dim ui_client_version As Version
+        Dim ui_server_version As System.Version
+        Dim ui_client_version As System.Version
         Dim ui_server_timestamp As Date
         Dim ui_client_timestamp As Date
 

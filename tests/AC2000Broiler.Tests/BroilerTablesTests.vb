@@ -1,0 +1,179 @@
+Imports AC2000_Broiler
+
+Public Class BroilerTablesTests
+
+    Private ReadOnly m_objController As New ControllerMemory
+
+    Private Function Prefs(ByVal ParamArray strCommands() As String) As AC2000TablesPreferencesInitiatorObj
+        Return Bench.Preferences(m_objController, String.Concat(strCommands), GetType(MainScreen).Assembly)
+    End Function
+
+    ''' <summary>
+    ''' Version 4 main screen (44 bytes): vent level at 1, growth day at 6, inside temperature at
+    ''' 12, CO2 at 40; read as the engine does, then copied into the structure.
+    ''' </summary>
+    <Fact>
+    Public Sub TheMainScreenIsReadIntoItsStructureAndAFailedReadGivesTheProtocolError()
+        Dim buf(43) As Byte
+        buf(1) = 5
+        Array.Copy(Bytes(21S), 0, buf, 6, 2)
+        Array.Copy(Bytes(2450S), 0, buf, 12, 2)
+        Array.Copy(Bytes(812S), 0, buf, 40, 2)
+        m_objController.Tables(50) = buf
+        Dim objPrefs = Prefs(Command(50, 44, 4))
+        objPrefs.TunnelLevel = 4
+        Dim objMain As New MainScreen
+        objMain.InitializeTable(objPrefs)
+
+        Assert.Equal(0, objMain.ReadMainScreen(5, False))
+        objMain.CopyData(DataDirection.DATA_TO_PC)
+
+        Assert.Equal(21S, objMain.MainScreen.growth_day)
+        Assert.Equal(2450S, objMain.MainScreen.inside_temp)
+        Assert.Equal(812S, DirectCast(objMain.MainScreen, MainScreen.MainScreen_Version4).CO2Sensor)
+        Assert.Equal(2, objMain.VentMode)
+        objPrefs.TunnelLevel = 6
+        Assert.Equal(1, objMain.VentMode)
+
+        m_objController.Tables.Clear()
+        Assert.Equal(&H77, objMain.ReadMainScreen(5, False))
+    End Sub
+
+    ''' <summary>
+    ''' Ten records of day (UInt16) and vent, heat, cool (Single): read, shown, edited, written.
+    ''' </summary>
+    <Fact>
+    Public Sub TheTemperatureCurveGoesFromBytesToTheGridAndBack()
+        Dim lstBytes As New List(Of Byte)
+        For i As Integer = 0 To 9
+            lstBytes.AddRange(Bytes(CUShort(i * 7), 25.0F - i, 23.0F - i, 27.0F - i))
+        Next
+        ' The last row is empty but for its day.
+        lstBytes.RemoveRange(126 + 2, 12)
+        lstBytes.AddRange(Bytes(0.0F, 0.0F, 0.0F))
+        m_objController.Tables(10) = lstBytes.ToArray()
+        Dim objTable As New ControlTemperature
+        objTable.InitializeTable(Prefs(Command(10, 140)))
+        Assert.True(objTable.ReadData(5))
+        objTable.CopyData(DataDirection.DATA_TO_PC)
+
+        Dim dg = Grid(objTable)
+        Assert.Equal("14", dg(2, 0).ToString)
+        Assert.Equal("23", dg(2, 1).ToString)
+        Assert.Equal("63", dg(9, 0).ToString)
+
+        dg(0, 3) = "29.5"
+        objTable.UpdateStruct(dg)
+        objTable.CopyData(DataDirection.DATA_TO_CONTROLLER)
+        Assert.True(objTable.TransmitData(5))
+
+        Dim written = m_objController.Tables(10)
+        Assert.Equal(29.5F, BitConverter.ToSingle(written, 10))
+        Assert.Equal(22.0F, BitConverter.ToSingle(written, 3 * 14 + 2))
+        ' A row whose temperatures add up to zero is sent as day 0.
+        Assert.Equal(0US, BitConverter.ToUInt16(written, 126))
+    End Sub
+
+    <Fact>
+    Public Sub TemperatureEditsAreBoundedByTheRowAndTheSensorLimit()
+        Dim objTable As New ControlTemperature
+        objTable.InitializeTable(Prefs(Command(10, 140)))
+        Dim dt As New DataTable
+        For c As Integer = 0 To 3 : dt.Columns.Add() : Next
+        dt.Rows.Add("1", "25", "23", "27")
+        objTable.UpdateHelpArray(dt)
+
+        ' Heat may not rise above the row's vent temperature; -10..40 with the default sensors.
+        Dim objHeat = objTable.GetMinMaxValue(0, 2, dt, Nothing)
+        Assert.Equal("25", objHeat.MaxValue.ToString)
+        Dim objVent = objTable.GetMinMaxValue(0, 1, dt, Nothing)
+        Assert.Equal({"-10", "40"}, {objVent.MinValue.ToString, objVent.MaxValue.ToString})
+        objTable.SensorTemperatureLimit = 1
+        Assert.Equal("50", objTable.GetMinMaxValue(0, 1, dt, Nothing).MaxValue.ToString)
+
+        ' Lowering the vent temperature below heat pulls heat down with it, on a copy.
+        Dim objResult = objTable.CheckValidation("20", 0, 1, dt)
+        Assert.Equal({"20", "20", "27"}, {1, 2, 3}.Select(Function(c) objResult.CheckValidationChanges.Rows(0)(c).ToString).ToArray())
+        Assert.Equal("23", dt.Rows(0)(2))
+        Assert.Equal(CheckValidErrorCodes.EmptyCell, objTable.CheckValidation("", 0, 1, dt).ErrorCode)
+    End Sub
+
+    ''' <summary>Temperature history, three Int16 (min, average, max, in 1/100 degrees) a day.</summary>
+    <Fact>
+    Public Sub TheTemperatureHistoryIsReadFromThePCsDayToTheControllersDay()
+        m_objController.Tables(58) = Bytes(2000S, 2150S, 2300S, 2010S, 2160S, 2310S, 2020S, 2170S, 2320S)
+        Dim objHistory As New NewHistoryTemperature
+        objHistory.InitializeTable(Prefs(Command(58, 0)))
+
+        Dim dtAll = ReadHistory(objHistory, 3, 0)
+        Assert.Equal({"1", "2", "3"}, dtAll.AsEnumerable().Select(Function(r) r("GrowthDay").ToString).ToArray())
+        Assert.Equal("21.6", dtAll.Rows(1)("AverageValue").ToString)
+        Assert.Equal("23.2", dtAll.Rows(2)("MaximumValue").ToString)
+
+        ' The PC holds up to day 2 (12 bytes): day 2 is read again, then day 3.
+        Dim objAgain As New NewHistoryTemperature
+        objAgain.InitializeTable(Prefs(Command(58, 0)))
+        Dim dtRest = ReadHistory(objAgain, 3, 12)
+        Assert.Equal({"2", "3"}, dtRest.AsEnumerable().Select(Function(r) r("GrowthDay").ToString).ToArray())
+    End Sub
+
+    ''' <summary>
+    ''' The day's entry goes out through the update table asked for by name: mortality then culled,
+    ''' two UInt16.
+    ''' </summary>
+    <Fact>
+    Public Sub TheDaysMortalityEntryIsSentAsMortalityThenCulled()
+        Dim objTable As New NewManagementMortality
+        objTable.InitializeTable(Prefs(Command(66, 0), Command(68, 4)))
+        Dim dg = Grid(objTable)
+        dg(0, 1) = "3"
+        dg(2, 1) = "2"
+
+        objTable.UpdateStruct(dg)
+        Assert.True(objTable.TransmitData(5, 0))
+
+        Assert.Equal(New Byte() {3, 0, 2, 0}, m_objController.Tables(68))
+    End Sub
+
+    ''' <summary>
+    ''' Relay test: the icons come from the skin folder; relay 1 is bit 27 of the status (56) and
+    ''' relay 28 bit 0; the mode comes from the relay layout (21), two bytes a relay.
+    ''' </summary>
+    <Fact>
+    Public Sub TheRelayTestLightsEachRelayFromTheStatusBitsAndTellsItsMode()
+        DalnoMex.modConsts.SkinFolder = IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Skins")
+        m_objController.Tables(56) = Bytes(&H8000001UI)
+        Dim layout(55) As Byte
+        layout(0) = 3 : layout(1) = 1
+        layout(2) = 4 : layout(3) = 0
+        m_objController.Tables(21) = layout
+        Dim objPrefs = Prefs(Command(21, 56), Command(56, 4))
+        Dim objStatus As New RelaysStatus
+        objStatus.InitializeTable(objPrefs)
+        Dim objTest As New RelaysTest
+        objTest.InitializeTable(objPrefs, New List(Of Object) From {objStatus})
+
+        Assert.True(objTest.ReadRelatedTables())
+        Assert.True(objTest.ReadData(5, 0))
+        objTest.CopyData(DataDirection.DATA_TO_PC)
+
+        Assert.Equal({1, 0, 1}, {objTest.RelayLight(1), objTest.RelayLight(2), objTest.RelayLight(28)}.Select(Function(b) CInt(b)).ToArray())
+        Assert.Equal({2, 0}, {objTest.RelayMode(1), objTest.RelayMode(2)}.Select(Function(b) CInt(b)).ToArray())
+        Assert.Equal(RelayCardType.NORMALY_OPEN, objTest.SwitchCardType(1))
+    End Sub
+
+    ''' <summary>The engine takes the min/max mode, the sensor limit and the subtype from command 49.</summary>
+    <Fact>
+    Public Sub TheCommSettingGivesTheControllersDefaultsAndSubtype()
+        m_objController.Tables(49) = New Byte() {1, 1, 1}
+        Dim objComm As New CommSetting
+        objComm.InitializeTable(Prefs(Command(49, 3, 3)))
+
+        Assert.True(objComm.ReadData(5))
+        objComm.CopyData(DataDirection.DATA_TO_PC)
+
+        Assert.Equal(ACControllerSubType.AC_PULLET, objComm.AC_ControllerType)
+        Assert.Equal(SensorsTemperatureLimits.ST_LIMIT_0_TO_50, objComm.DefSensorTemperatureLimit)
+        Assert.Equal(1, CInt(objComm.DefMinMax))
+    End Sub
+End Class

@@ -1,0 +1,97 @@
+''' <summary>
+''' Test double of the message assembly that the tables call late bound (017's MessageAssembly):
+''' it serves reads from and keeps writes in a byte array per command; a read of a command it
+''' lacks fails, and GetProtocolError then answers a timeout (&amp;H77).
+''' </summary>
+Public Class ControllerMemory
+    Public ReadOnly Tables As New Dictionary(Of Short, Byte())
+    Public Property ProtocolBlockSize As Integer = 255
+    Private m_intError As Integer
+
+    Public Function ReadMessage(ByRef conv_buf() As Byte, ByVal ControllerID As Byte, ByVal MessageCommand As Short,
+                                ByVal TotalMessageSize As UShort, ByVal MessageOffset As UShort, ByVal MessageVersion As Byte) As Boolean
+        m_intError = If(Tables.ContainsKey(MessageCommand), 0, &H77)
+        If m_intError <> 0 Then Return False
+        Array.Copy(Tables(MessageCommand), MessageOffset, conv_buf, 1, TotalMessageSize)
+        Return True
+    End Function
+
+    Public Function ReadHistoryMessage(ByRef conv_buf() As Byte, ByVal ControllerID As Byte, ByVal MessageCommand As Short,
+                                       ByVal MessageBlockSize As UShort, ByVal MessageOffset As UShort, ByVal MessageVersion As Byte,
+                                       Optional ByVal MessageRecordSize As Integer = 0, Optional ByVal MessageTotalSize As Integer = 0) As Boolean
+        Return ReadMessage(conv_buf, ControllerID, MessageCommand, MessageBlockSize, MessageOffset, MessageVersion)
+    End Function
+
+    Public Function TransmitMessage(ByRef conv_buf() As Byte, ByVal ControllerID As Byte, ByVal MessageCommand As Short,
+                                    ByVal TotalMessageSize As UShort, ByVal MessageOffset As UShort, ByVal MessageVersion As Byte,
+                                    Optional ByVal MessageRecordSize As Integer = 0, Optional ByVal SpecialTableDelay As Integer = 0) As Boolean
+        Dim data(MessageOffset + TotalMessageSize - 1) As Byte
+        Array.Copy(conv_buf, 1, data, MessageOffset, TotalMessageSize)
+        Tables(MessageCommand) = data
+        Return True
+    End Function
+
+    Public Function GetProtocolError() As Integer
+        Return m_intError
+    End Function
+End Class
+
+''' <summary>
+''' What the engine (029) hands a table: preferences with the message assembly, the commands'
+''' sizes and versions, and the factory that finds a table class by name in the tables'
+''' assemblies, the first assembly first; and the grid it shows a table in.
+''' </summary>
+Public Module Bench
+    Public Function Preferences(ByVal objController As ControllerMemory, ByVal strCommands As String,
+                                ByVal ParamArray asmTables() As Reflection.Assembly) As AC2000TablesPreferencesInitiatorObj
+        Dim objPrefs As New AC2000TablesPreferencesInitiatorObj(objController)
+        Dim xCommands = XElement.Parse("<Version_1>" & strCommands & "</Version_1>")
+        objPrefs.EventManager = New clsEventsManager
+        objPrefs.ControllerCommandsSet = xCommands
+        objPrefs.FuncCreateReferenceToTableObject =
+            Function(strName) CType(Activator.CreateInstance(asmTables.SelectMany(Function(a) a.GetTypes()).First(Function(t) t.Name = strName)), cTable)
+        objPrefs.GetTableSizeAndVersion =
+            Sub(intCommand As Short, ByRef intVersion As Integer, ByRef intSize As Integer)
+                Dim xCommand = xCommands.Element("Command_" & intCommand)
+                If xCommand Is Nothing Then Return
+                intSize = CInt(xCommand.Element("Size").Value)
+                intVersion = CInt(xCommand.Element("Version").Value)
+            End Sub
+        Return objPrefs
+    End Function
+
+    Public Function Command(ByVal intCommand As Integer, ByVal intSize As Integer, Optional ByVal intVersion As Integer = 1) As String
+        Return String.Format("<Command_{0}><ID>{0}</ID><Size>{1}</Size><Version>{2}</Version></Command_{0}>", intCommand, intSize, intVersion)
+    End Function
+
+    Public Function Grid(ByVal objTable As cTable) As datagridTable
+        Dim dg As New datagridTable
+        dg.Initialize(New DataTable)
+        objTable.SetRowsAndColsNum()
+        objTable.AddRowsAndColumnsToDatatable(dg)
+        objTable.ConvertDataFromStructureToDataTable(dg, Lang.ENGLISH)
+        Return dg
+    End Function
+
+    ''' <summary>Reads a history as the engine's history manager does, and gives the rows saved.</summary>
+    Public Function ReadHistory(ByVal objHistory As cHistoryTable, ByVal ControllerIndex As Long, ByVal PCIndex As Long) As DataTable
+        Dim dtSaved As DataTable = Nothing
+        objHistory.SaveHistoryTableDatabaseFunction = Sub(dt) dtSaved = dt
+        objHistory.PrepareForRead(ControllerIndex, PCIndex)
+        objHistory.StartReadProcess()
+        While Not objHistory.DoneReadProcess()
+            Assert.True(objHistory.ReadData(5))
+            objHistory.ProcessReceivedBlockOfData()
+        End While
+        objHistory.DequeueData()
+        Return dtSaved
+    End Function
+
+    Public Function Bytes(ByVal ParamArray values() As Object) As Byte()
+        Dim lstBytes As New List(Of Byte)
+        For Each value In values
+            If TypeOf value Is Byte Then lstBytes.Add(CByte(value)) Else lstBytes.AddRange(CType(GetType(BitConverter).GetMethod("GetBytes", {value.GetType()}).Invoke(Nothing, {value}), Byte()))
+        Next
+        Return lstBytes.ToArray()
+    End Function
+End Module

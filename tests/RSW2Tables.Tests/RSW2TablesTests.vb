@@ -1,0 +1,71 @@
+Imports RSW2_Tables
+
+Public Class RSW2TablesTests
+
+    Private ReadOnly m_objController As New ControllerMemory
+
+    Private Function Prefs(ByVal ParamArray strCommands() As String) As AC2000TablesPreferencesInitiatorObj
+        Return Bench.Preferences(m_objController, String.Concat(strCommands), GetType(MainScreen).Assembly)
+    End Function
+
+    ''' <summary>
+    ''' Version 4 main screen (32 bytes): alarm info and five alarm codes, flock (Int32), daily
+    ''' feed 1/2, silo 1/2, growth day, then mode, augers, alarm, feed by quantity, feed cycle.
+    ''' </summary>
+    <Fact>
+    Public Sub TheMainScreenIsReadWithItsAlarmsGrowthDayAndFeedMode()
+        Dim buf = Bytes(1S, 12S, 0S, 0S, 0S, 0S, 7I, 0S, 0S, 0S, 0S, 35S, CByte(0), CByte(0), CByte(0), CByte(0), CByte(1), CByte(1))
+        m_objController.Tables(44) = buf
+        Dim objMain As New MainScreen
+        objMain.InitializeTable(Prefs(Command(44, 32, 4)))
+        objMain.RSW2Type = RSW2_TYPES.BROILER
+
+        Assert.Equal(0, objMain.ReadMainScreen(5, False))
+        objMain.CopyData(DataDirection.DATA_TO_PC)
+
+        Assert.Equal("35", objMain.Growth_Day)
+        Assert.True(objMain.Feed_Cycle)
+        Assert.True(objMain.Feed_By_Qty)
+        Assert.Equal(New Short() {12}, objMain.Net_Alarm.Alarm.ToArray())
+        ' The eant model shows no growth day.
+        objMain.RSW2Type = RSW2_TYPES.eant
+        Assert.Equal("", objMain.Growth_Day)
+    End Sub
+
+    ''' <summary>
+    ''' Ten feed times of from/to (minutes, Int16) and on/off (Byte): shown as times, an on time
+    ''' above 99 is refused and the old value kept, and an edit is written back.
+    ''' </summary>
+    <Fact>
+    Public Sub FeedTimesGoToTheGridAreCheckedAndAreWrittenBack()
+        Dim lstBytes As New List(Of Byte)
+        For i As Integer = 0 To 9
+            lstBytes.AddRange(Bytes(CShort(360 + i * 60), CShort(390 + i * 60), CByte(5), CByte(10)))
+        Next
+        m_objController.Tables(56) = lstBytes.ToArray()
+        Dim objTable As New ControlFeedTime
+        objTable.InitializeTable(Prefs(Command(56, 60)))
+        Assert.True(objTable.ReadData(5))
+        objTable.CopyData(DataDirection.DATA_TO_PC)
+
+        Dim dg = Grid(objTable)
+        Assert.Equal(Utilities.FromNumToTime(420).ToString, dg(1, 1).ToString)
+        Assert.Equal("5", dg(1, 3).ToString)
+
+        Dim objRefused = objTable.CheckValidation("100", 1, 3, dg.TheDataTable)
+        Assert.Equal(CheckValidErrorCodes.ERROR_OUT_OF_RANGE, CType(objRefused.ErrorCode, CheckValidErrorCodes))
+        Assert.Equal("5", objRefused.CheckValidationChanges.Rows(1)(3).ToString)
+        Assert.Equal("99", objTable.CheckValidation("99", 1, 3, dg.TheDataTable).CheckValidationChanges.Rows(1)(3).ToString)
+
+        dg(1, 3) = "99"
+        dg(1, 2) = Utilities.FromNumToTime(500).ToString
+        objTable.UpdateStruct(dg)
+        objTable.CopyData(DataDirection.DATA_TO_CONTROLLER)
+        Assert.True(objTable.TransmitData(5))
+
+        Dim written = m_objController.Tables(56)
+        Assert.Equal(500S, BitConverter.ToInt16(written, 6 + 2))
+        Assert.Equal(99, written(6 + 4))
+        Assert.Equal(10, written(6 + 5))
+    End Sub
+End Class
