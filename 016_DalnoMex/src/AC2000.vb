@@ -313,7 +313,7 @@ Public Enum VAR_FAN_BY As Byte
 	Cycle
 	Speed
 	' Names that callers in other parts use: an alias stands for the member it means; no source numbers the rest.
-	[NOTHING] = 2
+	[NOTHING] = Cycle
 End Enum
 
 Public Enum YES_NO As Byte
@@ -352,7 +352,7 @@ Public Enum SmartType As Byte 'Ver 99.0
 	SMART_TWO_STEP_BIN_FRONT = 18
 	SMART_TWO_STEP_BIN_FRONT_FREEZE = 19
 	SMART_TWO_STEP_FREEZE = 20
-	TUNNEL = 21
+	TUNNEL = ChickHouse
 End Enum
 
 Public Enum ZoneInletOperationMode As Byte

@@ -1174,7 +1174,7 @@ Public Enum DataDirection
     DATA_TRANSMITTED = DATA_TO_CONTROLLER
     DataReceived = DATA_TO_PC
     DataTableToBuffer = DATA_TO_CONTROLLER
-    DataToStruct = DATA_TO_CONTROLLER
+    DataToStruct = DATA_TO_PC
     DataTransmit = DATA_TO_CONTROLLER
     DeviceToUILayer = DATA_TO_PC
     DIR_GET = DATA_TO_PC

@@ -8,13 +8,13 @@ Public Enum Analog_Outputs
     VAR_HEATER = 3
     INLET = 4
     ' Names that callers in other parts use: an alias stands for the member it means; no source numbers the rest.
-    AI_Inlet = 5
-    Fan_Driven_Multi_Step_Temp_Diff = 6
-    Heat_Temp_Inputs_Driven_Multi_Step = 7
-    set_Inlet = 8
-    VAR_FAN_BY_SPEED = 9
-    VAR_HEAT = 10
-    Ventilation = 11
+    AI_Inlet = INLET
+    Fan_Driven_Multi_Step_Temp_Diff = VAR_FAN
+    Heat_Temp_Inputs_Driven_Multi_Step = VAR_HEATER
+    set_Inlet = INLET
+    VAR_FAN_BY_SPEED = VAR_FAN
+    VAR_HEAT = VAR_HEATER
+    Ventilation = VAR_FAN
 End Enum
 
 ''' <summary>

@@ -28,6 +28,7 @@ Public Enum SmartExtendedRelay As Byte 'for Production
     TIMER3
     VAR_SPEED_FAN
     ' Names that callers in other parts use: an alias stands for the member it means; no source numbers the rest.
+    ' The settings grid writer and reader test one relay under different names; those names are set equal.
     Air_Conditioning = 25
     Alarm_Low = 26
     Alarm_Low_AL1 = 27
@@ -35,12 +36,12 @@ Public Enum SmartExtendedRelay As Byte 'for Production
     ANALOGInRelay = 29
     AUX1 = 30
     AUX2 = 31
-    Cooling = 32
+    Cooling = Air_Conditioning
     Cooling_1 = 33
     Cooling_2 = 34
     COOLRelay = 35
-    CURTAIN1_FULL = 36
-    CURTAIN2_FULL = 37
+    CURTAIN1_FULL = CurtainControl_No1
+    CURTAIN2_FULL = CurtainControl_No2
     CurtainControl_No1 = 38
     CurtainControl_No2 = 39
     DeadBand = 40
@@ -51,20 +52,20 @@ Public Enum SmartExtendedRelay As Byte 'for Production
     e2_CO2_unit = 45
     e3_CO2_unit = 46
     e403_Fan = 47
-    e404_Curtain = 48
+    e404_Curtain = CurtainControl_No2
     e404_Light = 49
-    e405_lights = 50
+    e405_lights = LIGHT
     e408_alarm = 51
     e4_CO2_unit = 52
-    e5_Timer = 53
-    e6_Timer = 54
-    e7_Timer = 55
+    e5_Timer = Timer_7604
+    e6_Timer = Timer_7605
+    e7_Timer = Timer_7606
     Fan = 56
     Fan_Exhaust = 57
     Fan_Input = 58
     Fan_Tunnel = 59
     FANRelay = 60
-    FLOOR_HEAT = 61
+    FLOOR_HEAT = Floor_Heat_Sable
     Floor_Heat_Sable = 62
     FOGRelay = 63
     FOR2RELAY = 64
@@ -83,9 +84,9 @@ Public Enum SmartExtendedRelay As Byte 'for Production
     OPRelay = 77
     Pad = 78
     PADRelay = 79
-    PULSE_RELAY1 = 80
-    PULSE_RELAY2 = 81
-    PULSE_RELAY3 = 82
+    PULSE_RELAY1 = Timer_7604
+    PULSE_RELAY2 = Timer_7605
+    PULSE_RELAY3 = Timer_7606
     Regular_Fan_3 = 83
     Regular_Fan_4 = 84
     Regular_Fan_5 = 85
@@ -93,13 +94,13 @@ Public Enum SmartExtendedRelay As Byte 'for Production
     Regular_Fan_7 = 87
     Regular_Fan_8 = 88
     Regular_Fan_9 = 89
-    RELAY_FAN1 = 90
-    RELAY_FAN2 = 91
-    RELAY_FAN3 = 92
-    RELAY_FAN4 = 93
-    RELAY_FAN5 = 94
-    RELAY_FAN6 = 95
-    RELAY_FAN7 = 96
+    RELAY_FAN1 = Regular_Fan_3
+    RELAY_FAN2 = Regular_Fan_4
+    RELAY_FAN3 = Regular_Fan_5
+    RELAY_FAN4 = Regular_Fan_6
+    RELAY_FAN5 = Regular_Fan_7
+    RELAY_FAN6 = Regular_Fan_8
+    RELAY_FAN7 = Regular_Fan_9
     RELAY_FAN_1 = 97
     RELAY_FAN_2 = 98
     RELAY_FAN_3 = 99
@@ -125,12 +126,12 @@ Public Enum SmartExtendedRelay As Byte 'for Production
     Set_Point = 119
     Set_Point_Humidity = 120
     Set_Point_Temp = 121
-    SYNC_FAN1 = 122
-    SYNC_FAN2 = 123
+    SYNC_FAN1 = Mech_Vent_1_in_more_Fans
+    SYNC_FAN2 = Mech_Vent_2_in_more_Fans
     Timer_7604 = 124
     Timer_7605 = 125
     Timer_7606 = 126
     Valve = 127
     Valve_Humidity = 128
-    Weekly_Light_Timer = 129
+    Weekly_Light_Timer = LIGHT
 End Enum

@@ -4,11 +4,14 @@
 ''' </summary>
 Public Class ControllerMemory
     Public ReadOnly Tables As New Dictionary(Of Short, Byte())
+    ''' <summary>The message version of the last read, as the table sent it.</summary>
+    Public LastReadVersion As Byte
 
     Public Function ReadMessage(ByRef conv_buf() As Byte, ByVal ControllerID As Byte, ByVal MessageCommand As Short,
                                 ByVal TotalMessageSize As UShort, ByVal MessageOffset As UShort, ByVal MessageVersion As Byte,
                                 Optional ByVal MessageRecordSize As Integer = 0, Optional ByVal IsReadAlarm As Boolean = False,
                                 Optional ByVal ReloadProtocolConfig As Boolean = False) As Boolean
+        LastReadVersion = MessageVersion
         If Not Tables.ContainsKey(MessageCommand) Then Return False
         Array.Copy(Tables(MessageCommand), MessageOffset, conv_buf, 1, Math.Min(CInt(TotalMessageSize), Tables(MessageCommand).Length - MessageOffset))
         Return True

@@ -122,4 +122,37 @@ Public Class StatusTests
         Assert.False(objStatusBar.AlarmFlagHasChange)
     End Sub
 
+    ''' <summary>
+    ''' The engine hands every table the command set that the shipped file holds for the irrigation
+    ''' controller; the EC/pH status table is read with that set's size and one-byte version.
+    ''' </summary>
+    <Fact>
+    Public Sub HotKeyStatusIsReadThroughTheShippedCommandSet()
+        Dim saved As String = DalnoMex.modConsts.DBFolder
+        Try
+            DalnoMex.modConsts.DBFolder = IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Data", "DB") & "/"
+            Dim objController As New ControllerMemory
+            Dim raw(201) As Byte
+            BitConverter.GetBytes(250.0F).CopyTo(raw, 2) ' EC target
+            objController.Tables(60) = raw
+            Dim objPrefs As New TablesPreferencesInitiator(objController)
+            objPrefs.ControllerCommandsSet = Utilities.GetControllerCommandsData(New Xml.Linq.XElement("CommandsSet"), ControllerType.IRRIGATION, 0, 0, 0, 3)
+            Dim objStatus As cTable = New IrrigationTableFactory(TableVersion.Ver_3).CreateTable("HOT KEY", "EC_PH_Status")
+            objStatus.InitializeTable(objPrefs)
+
+            Assert.True(objStatus.ReadData(5))
+            Assert.Equal(1, objController.LastReadVersion)
+            Assert.Equal(202, objStatus.TableSize)
+            objStatus.CopyData(DataDirection.ReadFromDevice)
+            Dim dg As New datagridTable
+            dg.Initialize(New DataTable)
+            objStatus.SetRowsAndColsNum()
+            objStatus.AddRowsAndColumnsToDatatable(dg)
+            objStatus.ConvertDataFromStructureToDataTable(dg, Lang.ENGLISH)
+            Assert.Equal(FormatNumber(2.5, 1), dg(0, 1).ToString)
+        Finally
+            DalnoMex.modConsts.DBFolder = saved
+        End Try
+    End Sub
+
 End Class

@@ -34,4 +34,40 @@ Public Class SettingsTests
         Assert.Equal(12, sent.Max())
     End Sub
 
+    ''' <summary>
+    ''' A variable fan on analog output 1, a floor heater and sync fan 1, listed under the names the
+    ''' grid writer tests: their rows are read back by UpdateStruct, which tests the same outputs and
+    ''' devices under its own names.
+    ''' </summary>
+    <Fact>
+    Public Sub DeviceRowsAreReadBackUnderTheReadersNames()
+        Dim objController As New ControllerMemory
+        objController.Tables(26) = New Byte(599) {}
+        Dim objSettings As New Settings
+        objSettings.InitializeTable(objController.Preferences())
+        objSettings.SmartType = SmartType.Controller_Smart_8C
+        objSettings.Allow_Natural = YES_NO.No
+        objSettings.VarFanBy = VAR_FAN_BY.Speed
+        objSettings.SmartCurve = Smart_Curve.Three_Set_Points_No_KFactor
+        objSettings.AnalogOutputsFunctions = New List(Of Analog_Outputs)({Analog_Outputs.NONE, Analog_Outputs.VAR_FAN_BY_SPEED, Analog_Outputs.NONE, Analog_Outputs.NONE})
+        objSettings.Devices = New SortedList(Of SmartExtendedRelay, Short) From {{SmartExtendedRelay.FLOOR_HEAT, 1}, {SmartExtendedRelay.SYNC_FAN1, 1}}
+        Assert.True(objSettings.ReadData(5))
+        objSettings.CopyData(DataDirection.ReadFromDevice)
+        Dim dg As New datagridTable
+        dg.Initialize(New DataTable)
+        dg.AddColumns(2)
+        objSettings.ConvertDataFromStructureToDataTable(dg, Lang.ENGLISH)
+        ' Variable fan: six values and four min/max pairs; floor heat: three; sync fan: four.
+        Assert.Equal(21, dg.TheDataTable.Rows.Count)
+
+        dg(13, 1) = 5 ' variable fan, last max speed
+        dg(16, 1) = 3 ' floor heat sensor
+        dg(20, 1) = 9 ' sync fan 1 from day
+        objSettings.UpdateStruct(dg)
+        objSettings.CopyData(DataDirection.WriteToDevice)
+        Assert.True(objSettings.TransmitData(5))
+
+        Assert.Equal(New Byte() {3, 5, 9}, objController.Tables(26).Where(Function(b) b <> 0).OrderBy(Function(b) b).ToArray())
+    End Sub
+
 End Class
