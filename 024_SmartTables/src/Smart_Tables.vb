@@ -23,9 +23,10 @@ Public Class ControlTargetHumidity
 
         ' Wire order is Duration, Target, Delay, which differs from the grid order (Target, Delay,
         ' Duration). Reordering these calls changes the binary layout the controller expects.
-        ElementConverter(conv_buf, m_structTargetHum.Duration, data_direction, 1, MyBase.IsBigEndian)
-        ElementConverter(conv_buf, m_structTargetHum.Target, data_direction, 1, MyBase.IsBigEndian)
-        ElementConverter(conv_buf, m_structTargetHum.Delay, data_direction, 1, MyBase.IsBigEndian)
+        Dim index As Integer = 1
+        ElementConverter(conv_buf, m_structTargetHum.Duration, data_direction, index, MyBase.IsBigEndian)
+        ElementConverter(conv_buf, m_structTargetHum.Target, data_direction, index, MyBase.IsBigEndian)
+        ElementConverter(conv_buf, m_structTargetHum.Delay, data_direction, index, MyBase.IsBigEndian)
 
     End Sub
     Public Overrides Function PrepareMDT(ByVal SelectedLanguage As Lang, Optional ByVal isWeb As Boolean = False) As Boolean
@@ -128,14 +129,15 @@ Public Class ControlMinVent
 
         ' Always converts all four On values, then all four Off values, whatever the curve mode,
         ' so the binary layout is a fixed eight Shorts. Index 0 of each array is never sent.
-        ElementConverter(conv_buf, m_structCycle.On_Sec(1), data_direction, 1, MyBase.IsBigEndian)
-        ElementConverter(conv_buf, m_structCycle.On_Sec(2), data_direction, 1, MyBase.IsBigEndian)
-        ElementConverter(conv_buf, m_structCycle.On_Sec(3), data_direction, 1, MyBase.IsBigEndian)
-        ElementConverter(conv_buf, m_structCycle.On_Sec(4), data_direction, 1, MyBase.IsBigEndian)
-        ElementConverter(conv_buf, m_structCycle.Off_Sec(1), data_direction, 1, MyBase.IsBigEndian)
-        ElementConverter(conv_buf, m_structCycle.Off_Sec(2), data_direction, 1, MyBase.IsBigEndian)
-        ElementConverter(conv_buf, m_structCycle.Off_Sec(3), data_direction, 1, MyBase.IsBigEndian)
-        ElementConverter(conv_buf, m_structCycle.Off_Sec(4), data_direction, 1, MyBase.IsBigEndian)
+        Dim index As Integer = 1
+        ElementConverter(conv_buf, m_structCycle.On_Sec(1), data_direction, index, MyBase.IsBigEndian)
+        ElementConverter(conv_buf, m_structCycle.On_Sec(2), data_direction, index, MyBase.IsBigEndian)
+        ElementConverter(conv_buf, m_structCycle.On_Sec(3), data_direction, index, MyBase.IsBigEndian)
+        ElementConverter(conv_buf, m_structCycle.On_Sec(4), data_direction, index, MyBase.IsBigEndian)
+        ElementConverter(conv_buf, m_structCycle.Off_Sec(1), data_direction, index, MyBase.IsBigEndian)
+        ElementConverter(conv_buf, m_structCycle.Off_Sec(2), data_direction, index, MyBase.IsBigEndian)
+        ElementConverter(conv_buf, m_structCycle.Off_Sec(3), data_direction, index, MyBase.IsBigEndian)
+        ElementConverter(conv_buf, m_structCycle.Off_Sec(4), data_direction, index, MyBase.IsBigEndian)
 
     End Sub
     Public Overrides Function PrepareMDT(ByVal SelectedLanguage As Lang, Optional ByVal isWeb As Boolean = False) As Boolean
@@ -295,12 +297,13 @@ Public Class ControlAlarm
 
         ' Wire order is Hi_Temp, Lo_Temp, delay and then one extra Short. The grid shows delay
         ' first.
-        ElementConverter(conv_buf, m_structAlarm.Hi_Temp, data_direction, 1, MyBase.IsBigEndian)
-        ElementConverter(conv_buf, m_structAlarm.Lo_Temp, data_direction, 1, MyBase.IsBigEndian)
-        ElementConverter(conv_buf, m_structAlarm.delay, data_direction, 1, MyBase.IsBigEndian)
+        Dim index As Integer = 1
+        ElementConverter(conv_buf, m_structAlarm.Hi_Temp, data_direction, index, MyBase.IsBigEndian)
+        ElementConverter(conv_buf, m_structAlarm.Lo_Temp, data_direction, index, MyBase.IsBigEndian)
+        ElementConverter(conv_buf, m_structAlarm.delay, data_direction, index, MyBase.IsBigEndian)
         ' Keeps the record length by converting one more Short. A value read here is discarded,
         ' and on send the local's default of 0 goes out.
-        ElementConverter(conv_buf, trash, data_direction, 1, MyBase.IsBigEndian)
+        ElementConverter(conv_buf, trash, data_direction, index, MyBase.IsBigEndian)
 
     End Sub
 
@@ -397,7 +400,8 @@ Public Class ControlGrowthDay
 
     Public Overrides Sub CopyData(ByVal data_direction As DataDirection)
 
-        ElementConverter(conv_buf, Growth_Day, data_direction, 1, MyBase.IsBigEndian)
+        Dim index As Integer = 1
+        ElementConverter(conv_buf, Growth_Day, data_direction, index, MyBase.IsBigEndian)
 
     End Sub
 

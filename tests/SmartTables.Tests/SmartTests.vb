@@ -72,4 +72,25 @@ Public Class SmartTests
         Assert.Equal(New Byte() {8, 30, 0}, objController.Tables(27).Skip(48).Take(3).ToArray())
     End Sub
 
+    ''' <summary>
+    ''' Target humidity (command 19) is three fields in wire order Duration (2 bytes), Target, Delay:
+    ''' each is read from its own place, not all from the first byte.
+    ''' </summary>
+    <Fact>
+    Public Sub TargetHumidityFieldsAreReadFromTheirOwnBytes()
+        Dim objController As New ControllerMemory
+        objController.Tables(19) = New Byte() {30, 0, 70, 5}
+        Dim objTable As New ControlTargetHumidity
+        objTable.InitializeTable(objController.Preferences())
+        Assert.True(objTable.ReadData(5))
+        objTable.CopyData(DataDirection.ReadFromDevice)
+        Dim dg As New datagridTable
+        dg.Initialize(New DataTable)
+        objTable.SetRowsAndColsNum()
+        objTable.AddRowsAndColumnsToDatatable(dg)
+        objTable.ConvertDataFromStructureToDataTable(dg, Lang.ENGLISH)
+        Assert.Equal("70", CStr(dg(0, 1)))
+        Assert.Equal("5", CStr(dg(1, 1)))
+        Assert.Equal("30", CStr(dg(2, 1)))
+    End Sub
 End Class
