@@ -5,13 +5,13 @@ using System.Linq;
 using System.ServiceProcess;
 using CommunicatorII.LineModem;
 using CommunicatorIICommon;
+using SMSEmailSenderCommon;
 using System.Diagnostics;
 using System.Xml.Linq;
 using CommunicatorII.SyncWithPeripheral;
 using Quartz.Impl;
 using System.Threading;
 using System.Windows.Forms;
-using CommunicatorII.WebApp;
 
 namespace CommunicatorII
 {
@@ -33,7 +33,7 @@ namespace CommunicatorII
             ErrorHandler.DebugMessage("Call function CheckDBVersion ");
             alarmsSqliteConnection.CheckDBVersion(Extensions.GetComm2Version());
 
-            String langDataTablePath = @"C:\SystemServices\VelvonoSetup\CommunicatorII\Alarms_LanguageText_export.csv";
+            String langDataTablePath = System.IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Alarms_LanguageText_export.csv");
             LanguageTextDataTable.LoadDataTableFromCsv(langDataTablePath, true);
 
             ISchedulerFactory schedFact = new StdSchedulerFactory();

@@ -18,9 +18,9 @@ namespace CommunicatorII
             {
                 var filename = "Alarms.sdf";
                 var newfilename = "Alarms" + DateTime.Now.ToString("yyyyMMddHHmmssfff") + ".sdf";
-                var Filesource = Path.Combine(@"C:\ProgramData\Velvono\CommunicatorII", filename);
+                var Filesource = AlarmsSqlCompactConnection.DataSource;
 
-                var DBfolder = @"C:\ProgramData\Velvono\CommunicatorII\\DataBaseBackUp";
+                var DBfolder = Path.Combine(Path.GetDirectoryName(Filesource), "DataBaseBackUp");
                 var FileDest = Path.Combine(DBfolder, newfilename);
                 if ( !Directory.Exists(DBfolder) )
                     Directory.CreateDirectory(DBfolder);

@@ -14,6 +14,12 @@ namespace CommunicatorII
             DisabledByOperator = 1,
             DisabledByController = 2,
         }
+        /// <summary>Alarms the service makes itself, that no controller sends.</summary>
+        public enum TypeOfAlarm
+        {
+            ChmodAlarm = 196,
+            CounterRequestSnapshot = 197,
+        }
         [NotNull]
         [PrimaryKey, Unique]
         [AutoIncrement]

@@ -40,7 +40,9 @@ namespace CommunicatorII
         {
             try
             {
-                // Register the URL reservation for the listener
+                // Register the URL reservation for the listener (Windows only: where there is no cmd.exe the host starts without it)
+                try
+                {
                 Process process = Process.Start(Info);
                 if (process == null) throw CmdException;
                 else
@@ -54,6 +56,11 @@ namespace CommunicatorII
                     lcl_Output += process.StandardError.ReadToEnd();
                     ErrorHandler.DebugMessage("Netsh output: " + lcl_Output);
                 } 
+                }
+                catch (Exception ex)
+                {
+                    ErrorHandler.ProcessException(ex);
+                }
                 _host = new WebServiceHost(typeof(DBWebService), new Uri(LocalHost + Container.RESTPort + Slash));
                 ServiceEndpoint ep = _host.AddServiceEndpoint(typeof(IDBWebService), new WebHttpBinding(), String.Empty);
                 ep.Behaviors.Add(new WebHttpBehavior());

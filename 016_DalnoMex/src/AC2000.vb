@@ -206,7 +206,7 @@ Public Enum TableVersion 'Ver 3.0
 	ClassV1 = 1003
 	eVersion2 = 1004
 	MVC311 = 1005
-	None = 1006
+	None = Ver_0
 	ticky_V1 = 1007
 	ticky_V1_BigMemory = 1008
 	ticky_V2 = 1009

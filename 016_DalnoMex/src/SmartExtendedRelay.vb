@@ -29,6 +29,7 @@ Public Enum SmartExtendedRelay As Byte 'for Production
     VAR_SPEED_FAN
     ' Names that callers in other parts use: an alias stands for the member it means; no source numbers the rest.
     ' The settings grid writer and reader test one relay under different names; those names are set equal.
+    ' The one-time read's fan relays 1 to 7 (RELAY_FAN_n) are the same seven on/off fans (RELAY_FANn).
     Air_Conditioning = 25
     Alarm_Low = 26
     Alarm_Low_AL1 = 27
@@ -101,13 +102,13 @@ Public Enum SmartExtendedRelay As Byte 'for Production
     RELAY_FAN5 = Regular_Fan_7
     RELAY_FAN6 = Regular_Fan_8
     RELAY_FAN7 = Regular_Fan_9
-    RELAY_FAN_1 = 97
-    RELAY_FAN_2 = 98
-    RELAY_FAN_3 = 99
-    RELAY_FAN_4 = 100
-    RELAY_FAN_5 = 101
-    RELAY_FAN_6 = 102
-    RELAY_FAN_7 = 103
+    RELAY_FAN_1 = RELAY_FAN1
+    RELAY_FAN_2 = RELAY_FAN2
+    RELAY_FAN_3 = RELAY_FAN3
+    RELAY_FAN_4 = RELAY_FAN4
+    RELAY_FAN_5 = RELAY_FAN5
+    RELAY_FAN_6 = RELAY_FAN6
+    RELAY_FAN_7 = RELAY_FAN7
     RELAY_FOG_1 = 104
     RELAY_FOG_2 = 105
     RELAY_FOG_3 = 106

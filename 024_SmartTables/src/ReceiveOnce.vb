@@ -134,6 +134,40 @@ Public Class ReceiveOnce
     End Sub
 
     ''' <summary>
+    ''' Converts the block field by field in the order structReceiveOnce declares them, one index
+    ''' running through all of them; a read then rebuilds the lists through ParseReceiveOnceData.
+    ''' </summary>
+    Public Overrides Sub CopyData(ByVal data_direction As DataDirection)
+        Dim index As Integer = 1
+        Dim io_type As Byte
+        For i As Integer = 0 To m_structReceiveOnce.RelaysDevicesID.Length - 1
+            ElementConverter(conv_buf, m_structReceiveOnce.RelaysDevicesID(i).GroupID, data_direction, index, MyBase.IsBigEndian)
+            ElementConverter(conv_buf, m_structReceiveOnce.RelaysDevicesID(i).DeviceNumber, data_direction, index, MyBase.IsBigEndian)
+            ' The converter sizes a value by its type, so the IO type enum goes through its Byte.
+            io_type = m_structReceiveOnce.RelaysDevicesID(i).IOType
+            ElementConverter(conv_buf, io_type, data_direction, index, MyBase.IsBigEndian)
+            m_structReceiveOnce.RelaysDevicesID(i).IOType = io_type
+        Next
+        For i As Integer = 0 To m_structReceiveOnce.TotalDevicesInGroup.Length - 1
+            ElementConverter(conv_buf, m_structReceiveOnce.TotalDevicesInGroup(i), data_direction, index, MyBase.IsBigEndian)
+        Next
+        For i As Integer = 0 To m_structReceiveOnce.AnalogOutputFunction.Length - 1
+            ElementConverter(conv_buf, m_structReceiveOnce.AnalogOutputFunction(i), data_direction, index, MyBase.IsBigEndian)
+        Next
+        ElementConverter(conv_buf, m_structReceiveOnce.SmartType, data_direction, index, MyBase.IsBigEndian)
+        ElementConverter(conv_buf, m_structReceiveOnce.SmartCurve, data_direction, index, MyBase.IsBigEndian)
+        ElementConverter(conv_buf, m_structReceiveOnce.VentMode, data_direction, index, MyBase.IsBigEndian)
+        ElementConverter(conv_buf, m_structReceiveOnce.TemperatureSensor3Functionality, data_direction, index, MyBase.IsBigEndian)
+        ElementConverter(conv_buf, m_structReceiveOnce.AllowNatural, data_direction, index, MyBase.IsBigEndian)
+        ElementConverter(conv_buf, m_structReceiveOnce.EmptyHouse, data_direction, index, MyBase.IsBigEndian)
+        ElementConverter(conv_buf, m_structReceiveOnce.IsHumEnable, data_direction, index, MyBase.IsBigEndian)
+        ElementConverter(conv_buf, m_structReceiveOnce.Temp_Unit, data_direction, index, MyBase.IsBigEndian)
+        ElementConverter(conv_buf, m_structReceiveOnce.Var_Fan_By, data_direction, index, MyBase.IsBigEndian)
+
+        If data_direction = DataDirection.DATA_TO_PC Then ParseReceiveOnceData()
+    End Sub
+
+    ''' <summary>
     ''' Copies the received setup into the base-class members and rebuilds the analog-output and
     ''' device lists.
     ''' </summary>
@@ -144,6 +178,7 @@ Public Class ReceiveOnce
         m_enumEmptyHouse = m_structReceiveOnce.EmptyHouse
         temp_unit = m_structReceiveOnce.Temp_Unit
         m_enumVarFanBy = m_structReceiveOnce.Var_Fan_By
+        Temp3Function = m_structReceiveOnce.TemperatureSensor3Functionality
 
         ' Cleared before refilling so that parsing twice does not append duplicates; the structure
         ' always holds four functions.

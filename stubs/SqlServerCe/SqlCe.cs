@@ -74,11 +74,13 @@ namespace System.Data.SqlServerCe
             Connection = connection;
         }
 
-        // SQL Server Compact's @@IDENTITY is SQLite's last_insert_rowid().
+        // SQL Server Compact's @@IDENTITY is SQLite's last_insert_rowid(), and its "select top N ..." is SQLite's "select ... limit N".
+        private static readonly System.Text.RegularExpressions.Regex Top =
+            new System.Text.RegularExpressions.Regex(@"select\s+top\s+(\d+)\s+([^()]*?)\s*(?=\)|$)", System.Text.RegularExpressions.RegexOptions.IgnoreCase);
         public override string CommandText
         {
             get { return Inner.CommandText; }
-            set { Inner.CommandText = (value ?? string.Empty).Replace(Identity, "last_insert_rowid()"); _identity = (value ?? string.Empty).Contains(Identity); }
+            set { Inner.CommandText = Top.Replace((value ?? string.Empty).Replace(Identity, "last_insert_rowid()"), "select $2 limit $1"); _identity = (value ?? string.Empty).Contains(Identity); }
         }
         private bool _identity;
 

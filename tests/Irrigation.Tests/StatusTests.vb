@@ -155,4 +155,33 @@ Public Class StatusTests
         End Try
     End Sub
 
+    ''' <summary>
+    ''' A hot-key program status (178-192) takes its one-byte version from the shipped command set, so the
+    ''' read goes out instead of overflowing on the table's own version name.
+    ''' </summary>
+    <Fact>
+    Public Sub HotKeyProgramStatusIsReadThroughTheShippedCommandSet()
+        Dim saved As String = DalnoMex.modConsts.DBFolder
+        Try
+            DalnoMex.modConsts.DBFolder = IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Data", "DB") & "/"
+            Dim objController As New ControllerMemory
+            Dim raw(37) As Byte
+            raw(0) = 1 : raw(3) = 1                       ' program 1, irrigating
+            BitConverter.GetBytes(4S).CopyTo(raw, 24)     ' total cycles
+            objController.Tables(178) = raw
+            Dim objPrefs As New TablesPreferencesInitiator(objController)
+            objPrefs.ControllerCommandsSet = Utilities.GetControllerCommandsData(New Xml.Linq.XElement("CommandsSet"), ControllerType.IRRIGATION, 0, 0, 0, 3)
+            Dim objStatus As HK_ProgramStatus = CType(New IrrigationTableFactory(TableVersion.Ver_3).CreateTable("HOT KEY", "ProgramStatus"), HK_ProgramStatus)
+            objStatus.InitializeTable(objPrefs)
+
+            Assert.True(objStatus.ReadData(5))
+            Assert.Equal(0, objController.LastReadVersion)
+            objStatus.CopyData(DataDirection.ReadFromDevice)
+            Assert.Equal("LangKey_Irrigation", objStatus.Status)
+            Assert.Equal("4", objStatus.Total_Cycles)
+        Finally
+            DalnoMex.modConsts.DBFolder = saved
+        End Try
+    End Sub
+
 End Class

@@ -93,4 +93,37 @@ Public Class SmartTests
         Assert.Equal("5", CStr(dg(1, 1)))
         Assert.Equal("30", CStr(dg(2, 1)))
     End Sub
+
+    ''' <summary>
+    ''' The one-time read (command 12) as the engine makes it: ten relays (group, device number, IO
+    ''' type), twelve group totals, four analog outputs, then nine single bytes. A fan relay's device
+    ''' number picks the on/off fan that the settings table looks for.
+    ''' </summary>
+    <Fact>
+    Public Sub ReceiveOnceReadFillsTheControllerSetup()
+        Dim objController As New ControllerMemory
+        Using ms As New MemoryStream, w As New BinaryWriter(ms)
+            w.Write(CByte(SmartExtendedRelay.FANRelay)) : w.Write(2S) : w.Write(CByte(1))
+            w.Write(CByte(SmartExtendedRelay.HEATRelay)) : w.Write(1S) : w.Write(CByte(1))
+            w.Write(New Byte(8 * 4 - 1) {})                  ' eight unused relay slots
+            w.Write(3) : w.Write(New Byte(11 * 4 - 1) {})    ' group totals
+            w.Write(CShort(Analog_Outputs.VAR_FAN)) : w.Write(CShort(Analog_Outputs.INLET)) : w.Write(0S) : w.Write(0S)
+            w.Write(New Byte() {CByte(SmartType.Controller_Smart_8C), CByte(Smart_Curve.Curve_3), 0, 1, 0, 0, 0, CByte(TempUnits.F), 0})
+            objController.Tables(12) = ms.ToArray()
+        End Using
+        Dim objTable As New ReceiveOnce
+        objTable.InitializeTable(objController.Preferences())
+        Assert.True(objTable.ReadData(5))
+
+        objTable.CopyData(DataDirection.Read)
+
+        Assert.Equal(SmartType.Controller_Smart_8C, objTable.SmartType)
+        Assert.Equal(Smart_Curve.Curve_3, objTable.SmartCurve)
+        Assert.Equal(TempUnits.F, objTable.TempUnitSetup)
+        Assert.Equal(TemperatureSensor3Function.AsOutTemperatureSensor, objTable.TemperatureSensor3Function)
+        Assert.Equal(3, objTable.TotalDevicesInGroup(0))
+        Assert.Equal({Analog_Outputs.VAR_FAN, Analog_Outputs.INLET, Analog_Outputs.NONE, Analog_Outputs.NONE}, objTable.AnalogOutputsFunctions.ToArray())
+        Assert.Equal({SmartExtendedRelay.HEAT_2, SmartExtendedRelay.RELAY_FAN3}, objTable.Devices.Keys.ToArray())
+        Assert.Equal(2S, objTable.Devices(SmartExtendedRelay.RELAY_FAN3))
+    End Sub
 End Class

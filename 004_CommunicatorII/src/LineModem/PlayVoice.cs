@@ -1,4 +1,3 @@
-using CommunicatorII.Requests;
 using System;
 using System.Linq;
 using System.Threading.Tasks;
@@ -7,11 +6,6 @@ using System.Timers;
 using System.Threading;
 using System.Xml;
 using CommunicatorIICommon;
-using SyncServices;
-using SyncServices.Synchronize;
-using ObjectFactory = CommunicatorII.Objects.ObjectFactory;
-using CommunicatorII.DbServices;
-using AlarmSettings = CommunicatorIICommon.DataObjects.AlarmSettings;
 
 namespace CommunicatorII.LineModem
 {
