@@ -150,8 +150,6 @@ Public Class BirdsDataUpdate
         End If
         ' The value starts at byte 1, as in Curve.
         Dim offset As Integer = 1
-        ' A write-only table has no buffer from a read (as BroilerManagementVariables does).
-        If conv_buf Is Nothing Then ReDim conv_buf(m_intTotalTableDataSize)
         DalnoMex.Utilities.ElementConverter(MyBase.conv_buf, Me.DataToUpdate, data_direction, offset, MyBase.IsBigEndian)
     End Sub
 

@@ -19,9 +19,6 @@ namespace Element.RNBLNext.Services
         {
             Controller controller;
             Controllers.TryGetValue(houseNumber, out controller);
-            if (controller == null)
-                throw new Exception("Error: No Controller found!");
-
             return controller;
         }
 

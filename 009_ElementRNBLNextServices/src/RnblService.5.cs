@@ -3,18 +3,9 @@ using System.Collections.Generic;
 using System.Linq;
 using System.Threading.Tasks;
 using Base.DataStructures;
-using Base.MetaData;
-using Base.Parsing.Xml.Dal.Services;
-using Element.Common.Enums;
-using Element.Common.Exceptions;
 using Element.Common.Interfaces;
 using Element.Common.Models;
-using Element.Common.Parameters;
 using Element.Common.Std.Models;
-using Element.Common.Std.Base;
-using Element.RNBLNext.Services.MenusMetaDataServices;
-using Element.RNBLNext.Services.Runners;
-using Element.Common.Std.Utilities;
 
 namespace Element.RNBLNext.Services
 {
@@ -200,7 +191,7 @@ namespace Element.RNBLNext.Services
         public async Task InitCachedRoomLayout(Controller controller, int houseNum, int roomNum)
         {
             var currentMenuList = this._MetaDataService.ControllersMenuList.FirstOrDefault(kvp => kvp.Key.Contains(controller.ControllerMDTVersion.Substring(0, 4))).Value;
-            var currentSetPointAffectedTablesDictionary = this._MetaDataService.ControllersSetPointAffectedTables.FirstOrDefault(kvp => kvp.Key.Contains(controller.ControllerMDTVersion.Substring(0, 4))).Value;
+            var currentSetPointAffectedTablesDictionary = this._MetaDataService.ControllersSetPointAffectedTablesDictionary.FirstOrDefault(kvp => kvp.Key.Contains(controller.ControllerMDTVersion.Substring(0, 4))).Value;
 
             var cache = _ControllerManager.GetController(houseNum).Cache;
 

@@ -5,6 +5,7 @@ using System.Threading.Tasks;
 using Base.DataStructures;
 using Element.Common.Interfaces;
 using Element.Common.Models;
+using Element.Common.Std;
 using Element.RNBLNext.Std.Models;
 
 namespace Element.RNBLNext.Services
@@ -144,6 +145,55 @@ namespace Element.RNBLNext.Services
                 }
                 backgroundScanOn();
             });
+        }
+
+        /// <summary>Starts, once, the timers that read a house room's dashboard and active alarms every BackgroundTimer seconds.</summary>
+        private void StartTimers(int houseNumber, int roomNumber)
+        {
+            var key = Tuple.Create(houseNumber, roomNumber);
+            var period = TimeSpan.FromSeconds(_ConfigurationService.BackgroundTimer);
+            lock (_Sync)
+            {
+                if (!_DashboardTimers.ContainsKey(key))
+                    _DashboardTimers.Add(key, new DashboardTimer(() => CheckDashboard(houseNumber, roomNumber), period, _Logger));
+                if (!_ActiveAlarmsTimers.ContainsKey(key))
+                    _ActiveAlarmsTimers.Add(key, new ActiveAlarmsTimer(() => CheckActiveAlarms(houseNumber, roomNumber), period, _Logger));
+            }
+        }
+
+        /// <summary>Reads a room's dashboard into its cache ("DashBoard") and tells the client when it changed.</summary>
+        private async Task CheckDashboard(int houseNumber, int roomNumber)
+        {
+            var response = await _HalService.SendDashboardAsync(NewId(), houseNumber, roomNumber);
+            var controller = _ControllerManager.GetController(houseNumber);
+            if (controller == null || response?.Succeeded != true || response.Table == null)
+                return;
+            var cache = CacheOf(controller, roomNumber);
+            var previous = cache.GetOriginalTable("DashBoard");
+            var dataSet = await _DataConverterService.ConvertHalToRnblDataSet(response.Table, false);
+            cache.Dashboard = dataSet;
+            cache.UpdateTable("DashBoard", dataSet, response.Table);
+            if (previous == null || !previous.Rows.Select(r => r.Value).SequenceEqual(response.Table.Rows.Select(r => r.Value)))
+                RaiseOnMenuChange(houseNumber, roomNumber, "DashBoard", response.Table, dataSet);
+        }
+
+        /// <summary>Reads a room's active alarms into its cache and tells the client when they changed.</summary>
+        private async Task CheckActiveAlarms(int houseNumber, int roomNumber)
+        {
+            var response = await _HalService.SendActiveAlarmsAsync(NewId(), houseNumber, roomNumber);
+            var controller = _ControllerManager.GetController(houseNumber);
+            if (controller == null || response?.Succeeded != true || response.Table == null)
+                return;
+            var alarms = response.Table.Rows.GroupBy(r => r.Id).Select(alarm => new AlarmData
+            {
+                m_strAlarmMsg = alarm.FirstOrDefault(r => r.Name == Constants.ACTIVE_ALARMS_FOR_ALARM_RESET_ALARM_CODE)?.Value,
+                m_boolAlarmState = alarm.FirstOrDefault(r => r.Name == Constants.ACTIVE_ALARMS_FOR_ALARM_RESET_ALARM_STATE)?.Value != "0"
+            }).ToList();
+            var cache = CacheOf(controller, roomNumber);
+            if (cache.ActiveAlarmsData != null && cache.ActiveAlarmsData.Select(a => a.m_strAlarmMsg + a.m_boolAlarmState).SequenceEqual(alarms.Select(a => a.m_strAlarmMsg + a.m_boolAlarmState)))
+                return;
+            cache.ActiveAlarmsData = alarms;
+            RaiseOnAlarmChanged(houseNumber, roomNumber, Constants.ACTIVE_ALARMS_FOR_ALARM_RESET);
         }
 
         private void RaiseOnScanProgress(int houseNumber, int roomNumber, HouseScan houseScan) =>

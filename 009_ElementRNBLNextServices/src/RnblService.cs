@@ -484,7 +484,11 @@ namespace Element.RNBLNext.Services
                 return false;
             _ControllerManager.Controllers.Add(controller.Id, controller);
 
-            controller.ControllerLayout = GetControllerLayoutInternal(controller.Id);
+            // the layout: the menus and pages of the controller's menu list and page elements
+            if (!await InitializeRoomMenus(controller))
+                return false;
+            await CheckDashboard(controller.Id, controller.Access);
+            StartTimers(controller.Id, controller.Access);
             return true;
         }
 
@@ -847,7 +851,7 @@ namespace Element.RNBLNext.Services
                     var currentHalDataTable = await _DataConverterService.ConvertRnblToHalDataSet(currentDataSet);
                     controller.Access = controller.Cache[id][controller.Access].Tables["DashBoard"].HalTable.Rows.Where(x => x.Name == "DashBoard_RoomNum").Select(v => Convert.ToInt32(v.Value)).SingleOrDefault();
 
-                    if (controller.Cache[id][controller.Access].Tables["MiscData_LoginPreferences"].RnblDataSet != null)
+                    if (controller.Cache[id][controller.Access].Tables.TryGetValue("MiscData_LoginPreferences", out var loginPreferences) && loginPreferences.RnblDataSet != null)
                     {
                         controller.LoginPreferences = new DataSet();
                         controller.LoginPreferences

@@ -60,7 +60,8 @@ Public Class HistoryFeedSupplyNew
     Public Overrides Sub CopyData(ByVal data_direction As DataDirection)
         Dim in_buffer_offset As Short
 
-        in_buffer_offset = 0
+        ' conv_buf holds the block from index 1 on, as the message assembly fills it.
+        in_buffer_offset = 1
 
         Try
             For intblock As Integer = 0 To (Me.m_intNofRecordsInBlock - 1) 'multiply by how many records there are
@@ -181,7 +182,8 @@ Public Class HistoryFeedSupplyNewBro
     Public Overrides Sub CopyData(ByVal data_direction As DataDirection)
         Dim in_buffer_offset As Short
 
-        in_buffer_offset = 0
+        ' conv_buf holds the block from index 1 on, as the message assembly fills it.
+        in_buffer_offset = 1
 
         Try
             For intblock As Integer = 0 To (Me.m_intNofRecordsInBlock - 1) 'multiply by how many records there are

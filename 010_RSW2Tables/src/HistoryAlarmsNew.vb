@@ -76,7 +76,8 @@ Public Class HistoryAlarmsNew
     ''' AddReceivedRecordToDB. GrowthDay is not read here and stays zero.
     ''' </summary>
     Public Overrides Sub CopyData(ByVal data_direction As DalnoMex.DataDirection)
-        Dim buf_offset As Short = 0
+        ' conv_buf holds the block from index 1 on, as the message assembly fills it.
+        Dim buf_offset As Short = 1
 
         Try
             For i As Integer = 0 To m_intNofRecordsInBlock - 1
@@ -204,7 +205,8 @@ Public Class HistoryAlarmsNewBro
     End Function
 
     Public Overrides Sub CopyData(ByVal data_direction As DalnoMex.DataDirection)
-        Dim buf_offset As Short = 0
+        ' conv_buf holds the block from index 1 on, as the message assembly fills it.
+        Dim buf_offset As Short = 1
 
         Try
             For i As Integer = 0 To m_intNofRecordsInBlock - 1

@@ -66,7 +66,8 @@ Public Class HistoryFeedWaterNew
     ''' <param name="data_direction"></param>
     ''' <remarks> </remarks>
     Public Overrides Sub CopyData(data_direction As DataDirection)
-        Dim k As Int16 = 0
+        ' conv_buf holds the block from index 1 on, as the message assembly fills it.
+        Dim k As Int16 = 1
         Try
             ' A block with zero records runs no iterations, and CShort throws on counts above
             ' 32768.

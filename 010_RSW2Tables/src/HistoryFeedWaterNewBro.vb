@@ -41,7 +41,8 @@ Public Class HistoryFeedWaterNewBro
 
     Public Overrides Sub CopyData(data_direction As DataDirection)
 
-        Dim offset As Short = 0
+        ' conv_buf holds the block from index 1 on, as the message assembly fills it.
+        Dim offset As Short = 1
         Try
 
             For i As Short = 0 To m_intNofRecordsInBlock - 1

@@ -309,6 +309,24 @@ Public Class cRSWHistoryTable
         End Set
     End Property
 
+    ''' <summary>
+    ''' The records still to read run from the PC's record index (0 when it holds none) up to the
+    ''' controller's index; CopyData moves the PC index on by each record it takes.
+    ''' </summary>
+    Protected Overrides Sub CalculatedRecords()
+        If m_intCurrentPCIndex < 0 Then m_intCurrentPCIndex = 0
+        m_intTotalNofRecordsToComplete = CInt(Math.Max(0, m_intCurrentControllerIndex - m_intCurrentPCIndex))
+        If m_intTotalNofRecords = 0 Then m_intTotalNofRecords = m_intTotalNofRecordsToComplete
+        CalculateOffsetAndByteToRead()
+    End Sub
+
+    ''' <summary>
+    ''' The PC index counts records: record n (from 1) starts at byte (n - 1) times the record size.
+    ''' </summary>
+    Protected Overrides Function NextBlockOffset() As Long
+        Return m_intCurrentPCIndex * m_intRecordSize
+    End Function
+
     Protected Overrides Sub AddReceivedRecordToDB()
     End Sub
 End Class

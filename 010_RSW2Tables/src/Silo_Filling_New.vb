@@ -64,7 +64,8 @@ Public Class HistorySiloFillingNew
 
         ' The offset is declared once and never reset inside the loop, so each record's fields are
         ' read on from where the previous record's fields ended in conv_buf.
-        Dim offset As Int16 = 0I
+        ' conv_buf holds the block from index 1 on, as the message assembly fills it.
+        Dim offset As Int16 = 1I
         Dim i As Int16
 
         Try
@@ -183,7 +184,8 @@ Public Class HistorySiloFillingNewBro
     End Sub
     Public Overrides Sub CopyData(ByVal data_direction As DataDirection)
 
-        Dim offset As Int16 = 0I
+        ' conv_buf holds the block from index 1 on, as the message assembly fills it.
+        Dim offset As Int16 = 1I
         Dim i As Int16
 
         Try

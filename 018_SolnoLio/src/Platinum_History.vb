@@ -112,6 +112,13 @@ Partial Public MustInherit Class cPlatinumHistoryBaseClass
         CalculateOffsetAndByteToRead()
     End Sub
 
+    ''' <summary>
+    ''' The PC index stays where the read began; the running position is m_intCalcIndexA.
+    ''' </summary>
+    Protected Overrides Function NextBlockOffset() As Long
+        Return m_intCalcIndexA
+    End Function
+
     Protected Overridable Sub CalcTotalRecordsToRead()
 
         ' Converts the controller index from records to bytes in place, so a second call would

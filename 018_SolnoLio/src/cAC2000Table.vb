@@ -22,4 +22,18 @@ Public Class cAC2000Table
     ''' </summary>
     Protected offset As Integer
 
+    ''' <summary>
+    ''' Sizing the table also makes its buffer (upper bound the size, as cTable.ReadData makes it),
+    ''' so a table written without being read first has one.
+    ''' </summary>
+    Public Overrides Property TableSize As Integer
+        Get
+            Return m_intTotalTableDataSize
+        End Get
+        Set(ByVal value As Integer)
+            m_intTotalTableDataSize = value
+            ReDim conv_buf(m_intTotalTableDataSize)
+        End Set
+    End Property
+
 End Class

@@ -48,6 +48,14 @@ Partial Public MustInherit Class cHistoryTable
     End Sub
 
     ''' <summary>
+    ''' The controller offset, in bytes, of the next block: the PC index, which the AC2000 CopyData
+    ''' moves on by each record it takes. Bases that keep their running position elsewhere override it.
+    ''' </summary>
+    Protected Overridable Function NextBlockOffset() As Long
+        Return m_intCurrentPCIndex
+    End Function
+
+    ''' <summary>
     ''' Reads the next block of records into conv_buf, or, when every record has come, ends the
     ''' read process and returns True. Offline, the whole saved history is read at once.
     ''' </summary>
@@ -58,10 +66,7 @@ Partial Public MustInherit Class cHistoryTable
             Return True
         End If
 
-        ' The block starts after the records already read from the PC's index, which the Platinum
-        ' and irrigation bases keep in bytes.
-        Dim intReceived As Integer = m_intTotalNofRecords - m_intTotalNofRecordsToComplete
-        Dim intOffset As Long = m_intCurrentPCIndex + offset + intReceived * m_intRecordSize
+        Dim intOffset As Long = NextBlockOffset() + offset
         ReDim conv_buf(m_intNofRecordsInBlockSizeInBytes)
         Return m_objCommunicationMessageAssembly.ReadHistoryMessage(conv_buf, Primary, m_intTableCommandID, CUShort(m_intNofRecordsInBlockSizeInBytes),
                                                                     CUShort(intOffset), CByte(m_enumTableVersion), CInt(m_intRecordSize),

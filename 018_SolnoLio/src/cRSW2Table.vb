@@ -77,6 +77,20 @@ Public Class cRSW2Table : Inherits cTable
             Me.m_enumRSW2Type = value
         End Set
     End Property
+
+    ''' <summary>
+    ''' Sizing the table also makes its buffer (upper bound the size, as cTable.ReadData makes it),
+    ''' so a table written without being read first has one.
+    ''' </summary>
+    Public Overrides Property TableSize As Integer
+        Get
+            Return m_intTotalTableDataSize
+        End Get
+        Set(ByVal value As Integer)
+            m_intTotalTableDataSize = value
+            ReDim conv_buf(m_intTotalTableDataSize)
+        End Set
+    End Property
 #End Region
 
     ''' <summary>

@@ -692,10 +692,17 @@ namespace LorviNor
 
                         clsMngStat_FileSystemHelpers.Events.OnFolderRenamed += Events_OnFolderRenamed;
 
+                        // the finished upgrade cleared its list of changed folders: the switches below act only on folders listed there
+                        foreach (string folder in DicExternalParameters.Values.OfType<string>())
+                        {
+                            clsMngStat_FileSystemHelpers.HsChangedFilesAndFolders.Add(clsMngStat_FileSystemHelpers.GetFolderID(folder));
+                        }
+
                         clsMngStat_FileSystemHelpers.SwitchCurrentAndOldFolders(eSystemActionParameter.CurrentVersionPath.ToString(), DicExternalParameters[eSystemActionParameter.CurrentVersionPath].ToString());
 
                         InstalledVersionObj.Rollback(C_DefaultTimeOutInSeconds, DicExternalParameters);
 
+                        clsMngStat_FileSystemHelpers.HsChangedFilesAndFolders.Clear();
                         clsMngStat_FileSystemHelpers.Events.OnFolderRenamed -= Events_OnFolderRenamed;
                     }
                 }

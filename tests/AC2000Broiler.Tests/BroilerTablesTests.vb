@@ -98,23 +98,28 @@ Public Class BroilerTablesTests
         Assert.Equal(CheckValidErrorCodes.EmptyCell, objTable.CheckValidation("", 0, 1, dt).ErrorCode)
     End Sub
 
-    ''' <summary>Temperature history, three Int16 (min, average, max, in 1/100 degrees) a day.</summary>
+    ''' <summary>
+    ''' Temperature history, three Int16 (min, average, max, in 1/100 degrees) a day, read in
+    ''' blocks of two days.
+    ''' </summary>
     <Fact>
     Public Sub TheTemperatureHistoryIsReadFromThePCsDayToTheControllersDay()
-        m_objController.Tables(58) = Bytes(2000S, 2150S, 2300S, 2010S, 2160S, 2310S, 2020S, 2170S, 2320S)
+        m_objController.Tables(58) = Bytes(2000S, 2150S, 2300S, 2010S, 2160S, 2310S, 2020S, 2170S, 2320S, 2030S, 2180S, 2330S, 2040S, 2190S, 2340S)
+        m_objController.ProtocolBlockSize = 12
         Dim objHistory As New NewHistoryTemperature
         objHistory.InitializeTable(Prefs(Command(58, 0)))
 
-        Dim dtAll = ReadHistory(objHistory, 3, 0)
-        Assert.Equal({"1", "2", "3"}, dtAll.AsEnumerable().Select(Function(r) r("GrowthDay").ToString).ToArray())
-        Assert.Equal("21.6", dtAll.Rows(1)("AverageValue").ToString)
-        Assert.Equal("23.2", dtAll.Rows(2)("MaximumValue").ToString)
+        Dim dtAll = ReadHistory(objHistory, 5, 0)
+        Assert.Equal({"1", "2", "3", "4", "5"}, dtAll.AsEnumerable().Select(Function(r) r("GrowthDay").ToString).ToArray())
+        Assert.Equal({"21.5", "21.6", "21.7", "21.8", "21.9"}, dtAll.AsEnumerable().Select(Function(r) r("AverageValue").ToString).ToArray())
+        Assert.Equal("23.4", dtAll.Rows(4)("MaximumValue").ToString)
 
-        ' The PC holds up to day 2 (12 bytes): day 2 is read again, then day 3.
+        ' The PC holds up to day 2 (12 bytes): day 2 is read again, then days 3 to 5.
         Dim objAgain As New NewHistoryTemperature
         objAgain.InitializeTable(Prefs(Command(58, 0)))
-        Dim dtRest = ReadHistory(objAgain, 3, 12)
-        Assert.Equal({"2", "3"}, dtRest.AsEnumerable().Select(Function(r) r("GrowthDay").ToString).ToArray())
+        Dim dtRest = ReadHistory(objAgain, 5, 12)
+        Assert.Equal({"2", "3", "4", "5"}, dtRest.AsEnumerable().Select(Function(r) r("GrowthDay").ToString).ToArray())
+        Assert.Equal({"21.6", "21.7", "21.8", "21.9"}, dtRest.AsEnumerable().Select(Function(r) r("AverageValue").ToString).ToArray())
     End Sub
 
     ''' <summary>

@@ -1,4 +1,5 @@
 using System;
+using System.Collections.Generic;
 using System.IO;
 using System.Linq;
 using System.Threading;
@@ -15,7 +16,8 @@ namespace Element.RNBLNext.Services.Tests
     [Collection("Farm")]
     public class EngineTests
     {
-        private const uint VirtualTableFile = 2u << 24, NetVersionFile = 1u << 24, SetpointsFile = (3u << 24) + (1u << 16);
+        private const uint VirtualTableFile = 2u << 24, NetVersionFile = 1u << 24, SetpointsFile = (3u << 24) + (1u << 16),
+            DashboardFile = (4u << 24) + (1u << 16), ActiveAlarmsFile = (7u << 24) + (1u << 16);
         private const int SetpointsMenu = 10;
         private static readonly object Sync = new object();
         private static clsRNBLEngine _Engine;
@@ -42,6 +44,8 @@ namespace Element.RNBLNext.Services.Tests
                 {
                     File.WriteAllBytes(Path.Combine(_farm.Unit(address), NetVersionFile + ".bin"), new byte[] { (byte)(address == 13 ? 0 : 1), 0 });
                     File.WriteAllBytes(Path.Combine(_farm.Unit(address), SetpointsFile + ".bin"), new byte[] { 22, 0, 50, 0 });
+                    File.WriteAllBytes(Path.Combine(_farm.Unit(address), DashboardFile + ".bin"), new byte[] { 0, 0, 21, 0 });
+                    File.WriteAllBytes(Path.Combine(_farm.Unit(address), ActiveAlarmsFile + ".bin"), new byte[] { 0, 0, 0, 0 });
                 }
                 _Engine = new clsRNBLEngine(eInterfaceConfiguration.None, null);
                 _Engine.InitializeFarm(3);
@@ -108,6 +112,98 @@ namespace Element.RNBLNext.Services.Tests
             Assert.Equal(new byte[] { 27, 0, 50, 0 }, File.ReadAllBytes(Path.Combine(_farm.Unit(11), SetpointsFile + ".bin")));
             var (_, reread) = await GetTable(engine, 11, SetpointsMenu);
             Assert.Equal("27", reread.Tables["Data"].Rows[0]["TargetTemperature"]);
+        }
+
+        [Fact]
+        public void GetControllerLayoutReturnsTheMenusOfTheScannedController()
+        {
+            var engine = ScannedFarm();
+            clsMenuItem layout = null;
+
+            engine.GetControllerLayout(new GetControllerMenuLayoutCallArguments("1", "", 11, 0, (result, house, room, menu, id) => layout = menu));
+
+            var setpoints = Assert.Single(layout.SubMenus);
+            Assert.Equal(SetpointsMenu, setpoints.ID);
+            Assert.Equal("Set points", setpoints.MenuName);
+            Assert.Equal("MainMenu", setpoints.MenuParentName);
+        }
+
+        [Fact]
+        public void GetHouseInfoTellsTheControllersTypeAndRooms()
+        {
+            var engine = ScannedFarm();
+
+            var info = engine.GetHouseInfo(11);
+
+            Assert.Equal("ELEMENT", info["ControllerType"]);
+            Assert.Equal("47", info["ControllerTypeId"]);
+            Assert.Equal("0", info["NumberOfRooms"]);
+        }
+
+        [Fact]
+        public void ReScanFarmFindsAControllerAddedAfterTheFirstScan()
+        {
+            var engine = ScannedFarm();
+            var virtualTable = Path.Combine(_farm.Unit(0), VirtualTableFile + ".bin");
+            var firstFarm = File.ReadAllBytes(virtualTable);
+            File.WriteAllBytes(Path.Combine(_farm.Unit(14), NetVersionFile + ".bin"), new byte[] { 1, 0 });
+            File.WriteAllBytes(virtualTable, firstFarm.Concat(new byte[] { 47, 14, 3, 0, 4, 0, 0, 0 }).ToArray());
+            try
+            {
+                engine.ReScanFarm(4);
+
+                var controllers = _farm.Engine.ControllerManager.Controllers;
+                WaitFor(() => controllers.ContainsKey(14) && controllers[14].ControllerLayout != null);
+                Assert.Equal("_T47_V1", controllers[14].ControllerMDTVersion);
+                Assert.Equal(SetpointsMenu, _farm.Engine.RnblService.GetControllerLayout(14).Menu.SubMenus.Single().ID);
+            }
+            finally
+            {
+                File.WriteAllBytes(virtualTable, firstFarm);
+            }
+        }
+
+        [Fact]
+        public void ADashboardChangeRaisesTheMenuChange()
+        {
+            var engine = ScannedFarm();
+            var changed = new TaskCompletionSource<clsMenuItem>();
+            OnMenuChangeEventHandler handler = (sender, house, room, menu) => { if (house == 11) changed.TrySetResult(menu); };
+            engine.OnMenuChange += handler;
+            try
+            {
+                File.WriteAllBytes(Path.Combine(_farm.Unit(11), DashboardFile + ".bin"), new byte[] { 0, 0, 23, 0 });
+
+                Assert.True(changed.Task.Wait(TimeSpan.FromSeconds(20)));
+                Assert.Equal("DashBoard", changed.Task.Result.MenuName);
+                Assert.Equal("23", _farm.Engine.ControllerManager.GetController(11).Cache[11][0].GetOriginalTable("DashBoard").Rows.Last().Value);
+            }
+            finally
+            {
+                engine.OnMenuChange -= handler;
+            }
+        }
+
+        [Fact]
+        public void ANewActiveAlarmRaisesTheAlarmChange()
+        {
+            var engine = ScannedFarm();
+            var changed = new TaskCompletionSource<List<Velvono.Interfaces.Models.AlarmData>>();
+            OnAlarmChangedEventHandler handler = (sender, house, room, alarms) => { if (house == 11) changed.TrySetResult(alarms); };
+            engine.OnAlarmChanged += handler;
+            try
+            {
+                File.WriteAllBytes(Path.Combine(_farm.Unit(11), ActiveAlarmsFile + ".bin"), new byte[] { 5, 0, 1, 0 });
+
+                Assert.True(changed.Task.Wait(TimeSpan.FromSeconds(20)));
+                var alarm = _farm.Engine.ControllerManager.GetController(11).Cache[11][0].ActiveAlarmsData.Single();
+                Assert.Equal("5", alarm.m_strAlarmMsg);
+                Assert.True(alarm.m_boolAlarmState);
+            }
+            finally
+            {
+                engine.OnAlarmChanged -= handler;
+            }
         }
 
         [Fact]

@@ -100,10 +100,12 @@ namespace LorviNorWebSite.Tests
             Assert.Equal("new site", File.ReadAllText(_root + "\\prod\\WebApps\\DalraZo.WebSite\\index.html"));
             Assert.Equal("1.50.8", clsMngStat_LorviNorAPI.GetLorviNorInfo().CurrentVersion);
 
-            // a rollback with no upgrade left in progress finds the version kept aside and reports its end
+            // a rollback with no upgrade left in progress puts back the version kept aside
             progress = waitForEnd(clsMngStat_LorviNorAPI.StartLorviNor(new clsAvailableUpdate(), true));
             Assert.True(progress.IsRollback);
             Assert.False(progress.IsCriticalError);
+            Assert.Equal("old site", File.ReadAllText(_root + "\\prod\\WebApps\\DalraZo.WebSite\\index.html"));
+            Assert.Equal("1.50.5", clsMngStat_LorviNorAPI.GetLorviNorInfo().CurrentVersion);
         }
 
         [Fact]

@@ -68,4 +68,30 @@ Public Class RSW2TablesTests
         Assert.Equal(99, written(6 + 4))
         Assert.Equal(10, written(6 + 5))
     End Sub
+    ''' <summary>
+    ''' Feed and water history, six UInt16 a record (date, growth day, index, water, feed, water per
+    ''' feed in 1/100), read in blocks of two records up to the controller's index.
+    ''' </summary>
+    <Fact>
+    Public Sub TheFeedAndWaterHistoryIsReadFromThePCsRecordToTheControllersIndex()
+        Dim lstBytes As New List(Of Byte)
+        For n As Integer = 1 To 5
+            lstBytes.AddRange(Bytes(0US, CShort(n), CUShort(n), CUShort(100 * n), 0US, CUShort(150 + n)))
+        Next
+        m_objController.Tables(62) = lstBytes.ToArray()
+        m_objController.ProtocolBlockSize = 24
+        Dim objHistory As New HistoryFeedWaterNew
+        objHistory.InitializeTable(Prefs(Command(62, 0)))
+
+        Dim dtAll = ReadHistory(objHistory, 5, 0)
+        Assert.Equal({"1", "2", "3", "4", "5"}, dtAll.AsEnumerable().Select(Function(r) r("RecordIndex").ToString).ToArray())
+        Assert.Equal({"100", "200", "300", "400", "500"}, dtAll.AsEnumerable().Select(Function(r) r("Water").ToString).ToArray())
+        Assert.Equal("1.55", dtAll.Rows(4)("W/F").ToString)
+
+        ' The PC holds up to record 3: record 3 is read again, then 4 and 5.
+        Dim objAgain As New HistoryFeedWaterNew
+        objAgain.InitializeTable(Prefs(Command(62, 0)))
+        Dim dtRest = ReadHistory(objAgain, 5, 3)
+        Assert.Equal({"3", "4", "5"}, dtRest.AsEnumerable().Select(Function(r) r("RecordIndex").ToString).ToArray())
+    End Sub
 End Class

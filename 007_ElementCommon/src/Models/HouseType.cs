@@ -4,5 +4,6 @@ namespace Element.Common.Models
     {
         Birds,
         Pigs,
+        Room,
     }
 }

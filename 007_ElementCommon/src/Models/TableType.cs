@@ -7,6 +7,7 @@ namespace Element.Common.Models
         Data,
         BackEnd,
         Front,
-        UserMenu = Front
+        UserMenu = Front,
+        RoomMenu
     }
 }

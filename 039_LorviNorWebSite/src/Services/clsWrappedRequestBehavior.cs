@@ -110,6 +110,10 @@ namespace LorviNor.WebSite.Services
             if (objReply.IsEmpty)
                 return objReply;
             MemoryStream objBuffer = new MemoryStream();
+            // Mono's WCF runs the service off the ASP.NET thread: the reply's getters (clsJsGlobals_Results) read the request's headers from HttpContext.Current.
+            HttpContext objPrevContext = HttpContext.Current;
+            if (objPrevContext == null && WebOperationContext.Current != null)
+                HttpContext.Current = new HttpContext(new clsServiceWorkerRequest(WebOperationContext.Current.IncomingRequest.Headers));
             try
             {
                 using (XmlDictionaryWriter objWriter = XmlDictionaryWriter.CreateBinaryWriter(objBuffer))
@@ -125,11 +129,38 @@ namespace LorviNor.WebSite.Services
                 objError.Properties.Add(HttpResponseMessageProperty.Name, objResponse);
                 return objError;
             }
+            finally
+            {
+                HttpContext.Current = objPrevContext;
+            }
             XmlDictionaryReader objReader = XmlDictionaryReader.CreateBinaryReader(objBuffer.ToArray(), XmlDictionaryReaderQuotas.Max);
             objReader.MoveToContent();
             Message objWritten = Message.CreateMessage(objReply.Version, objReply.Headers.Action, objReader);
             objWritten.Properties.CopyProperties(objReply.Properties);
             return objWritten;
+        }
+    }
+
+    /// <summary>
+    /// The service request's headers, as ASP.NET's request reads them.
+    /// </summary>
+    public class clsServiceWorkerRequest : System.Web.Hosting.SimpleWorkerRequest
+    {
+        private readonly WebHeaderCollection m_Headers;
+
+        public clsServiceWorkerRequest(WebHeaderCollection prmHeaders) : base("", "", TextWriter.Null)
+        {
+            m_Headers = prmHeaders;
+        }
+
+        public override string GetKnownRequestHeader(int index)
+        {
+            return m_Headers[GetKnownRequestHeaderName(index)];
+        }
+
+        public override string[][] GetUnknownRequestHeaders()
+        {
+            return m_Headers.AllKeys.Where(k => GetKnownRequestHeaderIndex(k) < 0).Select(k => new[] { k, m_Headers[k] }).ToArray();
         }
     }
 
