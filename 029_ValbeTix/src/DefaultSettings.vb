@@ -6,7 +6,7 @@ Public Class DefaultSettings
     Public Shared Sub DefaultCommSettings()
         config_set.comm_set.baud_rate = 9600
         config_set.comm_set.port_name = ""
-        config_set.comm_set.conn_type = Utilities.TransportDevices.Local
+        config_set.comm_set.conn_type = Utilities.TransportDevices.Serial
         config_set.comm_set.block_size = 256
         ' Local links get the shortest delay, modem links a longer one and internet links longer
         ' still.

@@ -5,7 +5,7 @@ Public Interface IDynamicLayout
     ''' <summary>
     ''' the Data Controller
     ''' </summary>
-    Property API As clsValbeTix
+    Property API As clsRNBLEngine
 
     ''' <summary>
     ''' The event carries only the layout, with no house number. LoadControllerLayout receives both.

@@ -1328,7 +1328,7 @@ Public Class cControl_Irrigation
     End Sub
 
 
-    Protected Overrides Function IsDeviceConnectedByMainScreenParameter(ByVal DeviceGroupName As String, ByVal MainScreenParamter As MainScreenParametersKeys, Optional ByVal _TypeOfIO As TypeOfIO = TypeOfIO.InputDevice, Optional ByVal _DeviceNumber As Short = -1) As Boolean
+    Protected Overrides Function IsDeviceConnectedByMainScreenParameter(ByVal DeviceGroupName As String, ByVal MainScreenParamter As MainScreenParametersKeys, Optional ByVal _TypeOfIO As TypeOfIO = TypeOfIO.DIGITAL, Optional ByVal _DeviceNumber As Short = -1) As Boolean
         Dim Number As Short = GetNumberFromString(MainScreenParamter.ToString)
 
         ' An explicit device number above 0 overrides the one taken from the parameter name;
@@ -1338,7 +1338,7 @@ Public Class cControl_Irrigation
         Return m_objDevicesGroupsManager.IsDeviceConnected(DeviceGroupName, Number, _TypeOfIO)
     End Function
 
-    Protected Overrides Function GetTotalInstalledDevicesForGroup(ByVal DeviceGroupName As String, Optional ByVal _TypeOfIO As TypeOfIO = TypeOfIO.InputDevice) As Integer
+    Protected Overrides Function GetTotalInstalledDevicesForGroup(ByVal DeviceGroupName As String, Optional ByVal _TypeOfIO As TypeOfIO = TypeOfIO.DIGITAL) As Integer
         ' Returns 0 when no device in the group is connected.
         If m_objDevicesGroupsManager.AtLeastOneDeviceInGroupIsConnected(DeviceGroupName, _TypeOfIO) Then
             Return m_objDevicesGroupsManager.NumberOfDevicesConnectedInGroup(DeviceGroupName, _TypeOfIO)

@@ -267,7 +267,7 @@ Partial Class cControl_PlatinumPro
 
 	End Sub
 
-	Protected Overrides Function IsDeviceConnectedByMainScreenParameter(ByVal DeviceGroupName As String, ByVal MainScreenParamter As MainScreenParametersKeys, Optional ByVal _TypeOfIO As TypeOfIO = TypeOfIO.NotSelected, Optional ByVal _DeviceNumber As Short = -1) As Boolean
+	Protected Overrides Function IsDeviceConnectedByMainScreenParameter(ByVal DeviceGroupName As String, ByVal MainScreenParamter As MainScreenParametersKeys, Optional ByVal _TypeOfIO As TypeOfIO = TypeOfIO.DIGITAL, Optional ByVal _DeviceNumber As Short = -1) As Boolean
 		' The device number comes from the key's name. A _DeviceNumber above zero overrides it,
 		' while the default -1 and 0 keep the key's number.
 		Dim deviceNumberFromKey As Short = Utilities.GetNumberFromString(MainScreenParamter.ToString())
@@ -277,7 +277,7 @@ Partial Class cControl_PlatinumPro
 		Return m_objDevicesGroupsManager.IsDeviceConnected(DeviceGroupName, deviceNumberFromKey, _TypeOfIO)
 
 	End Function
-	Protected Overrides Function GetTotalInstalledDevicesForGroup(ByVal DeviceGroupName As String, Optional ByVal _TypeOfIO As TypeOfIO = TypeOfIO.NotSelected) As Integer
+	Protected Overrides Function GetTotalInstalledDevicesForGroup(ByVal DeviceGroupName As String, Optional ByVal _TypeOfIO As TypeOfIO = TypeOfIO.DIGITAL) As Integer
 
 		' Returns 0 when no device in the group is connected or the connected count is not
 		' numeric.

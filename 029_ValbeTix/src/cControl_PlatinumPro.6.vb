@@ -250,7 +250,7 @@ Partial Friend Class cControl_PlatinumPro
 
             Try
 
-                Doc = XElement.Load(modConsts.DBFolder & "PlatinumProHistoryItems.xml")
+                Doc = XElement.Load(DalnoMex.modConsts.DBFolder & "PlatinumProHistoryItems.xml")
                 listMemoryVersions = From element In Doc.Elements("MemoryVersion") Select CInt(element.Attribute("number").Value)
                 If listMemoryVersions IsNot Nothing Then
                     listIntMemVersions = listMemoryVersions.ToList()

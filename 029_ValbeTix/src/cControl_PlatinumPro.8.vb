@@ -248,7 +248,7 @@ Partial Friend Class cControl_PlatinumPro
                 OutTableData.Initialize(New DataTable)
                 ' If a cached table fails to convert, the code falls through to a fresh read from
                 ' the controller.
-                If ConvertTableRawDataToGridView(objTable, False, OutTableData, DalnoMex.Lang.Eng) Then
+                If ConvertTableRawDataToGridView(objTable, False, OutTableData, DalnoMex.Lang.ENGLISH) Then
                     Return objTable
                 End If
             End If
@@ -302,7 +302,7 @@ Partial Friend Class cControl_PlatinumPro
                 End If
             End If
 
-            If Not ConvertTableRawDataToGridView(objTable, , Nothing, DalnoMex.Lang.Eng) Then
+            If Not ConvertTableRawDataToGridView(objTable, , Nothing, DalnoMex.Lang.ENGLISH) Then
                 Return Nothing
             End If
             ' Make a copy, just in case

@@ -219,7 +219,7 @@ Partial Friend Class cControl_PlatinumPro
         m_objDevicesGroupsManager = New DevicesGroupsManager.cDevicesGroupsManager(m_enumControllerType, "", ControllerInfo, DBFolder, "ControllersDevicesGroups.db", Signature)
 
         ' The display language is always English here, whatever language the caller uses.
-        m_objDevicesGroupsManager.SelectedLanguageForDisplay = Lang.Eng
+        m_objDevicesGroupsManager.SelectedLanguageForDisplay = Lang.ENGLISH
         ' The IO map is taken from the stored configuration only when the IO signature is
         ' unchanged. Otherwise the new manager is left without a loaded IO map.
         If Not m_objConfigurator.SignatureHasChanged(SignatureType.IO, "LoadIODevicesDefinition") Then m_objDevicesGroupsManager.LoadIOMap(DirectCast(m_objConfigurator.GetConfiguration(ConfigurationType.IOMap), IOMap))

@@ -96,6 +96,11 @@ Public Class cControl_Smart
         Return ReadWriteTablesStates.Nodata
     End Function
 
+    Public Overrides Function ReadAndDisplayMainScreenData(ByVal TableObj As cTable, SelectedLanguage As Lang) As MainScreenTableReadProcessStates
+        If Not ReadMainScreenTable() Then Return MainScreenTableReadProcessStates.ERROR_IN_READ_MAIN_TABLE
+        Return MainScreenTableReadProcessStates.ReadSucceeded
+    End Function
+
     Public Overrides Function ReadAndDisplayFastMainScreenData(ByVal TableObj As cTable, SelectedLanguage As Lang) As MainScreenTableReadProcessStates
         ' Reports success without reading anything.
         Return MainScreenTableReadProcessStates.ReadSucceeded

@@ -19,7 +19,6 @@ Imports Smart_Tables
 Imports ValbeTix.RNBL
 
 Partial Public MustInherit Class cController
-    Inherits BasePlatinumController
 
 #Region " - Touch Module Tables  -"
 

@@ -120,7 +120,7 @@ Partial Public MustInherit Class cController
         Dim row As DataRow = MainScreenDataSet.Tables(ParameterTableObj.ToString).NewRow()
         row.Item("ParameterRoomNumber") = RoomNumber
         row.Item("ParameterKeyName") = ParameterName
-        row.Item("ParameterDisplayName") = m_objMainScreenParametersManager.GetItemNameByKey(ParameterKey, Lang.Eng)
+        row.Item("ParameterDisplayName") = m_objMainScreenParametersManager.GetItemNameByKey(ParameterKey, Lang.ENGLISH)
         If ParameterKey = MainScreenParametersKeys.Capacity_Unit Then
             row.Item("ParameterDisplayName") = CapacityUnit.ToString
         End If

@@ -145,7 +145,7 @@ Partial Public MustInherit Class cController
         ' This is the one member set through a cast, because AddressOf needs a known delegate type
         ' and cannot go through a late-bound Object. The cast throws if the initiator is not a
         ' TablesPreferencesInitiator.
-        CType(m_objTablesPreferencesInitiator, TablesPreferencesInitiator).GetTableSizeAndVersion = AddressOf GetTableSizeAndVersionNumber
+        CType(m_objTablesPreferencesInitiator, TablesPreferencesInitiator).GetTableSizeAndVersion = AddressOf GetTableSizeAndVersion
     End Sub
     Public Overridable Sub InitiateTablePreferences()
         ' A failure is logged and not rethrown. Any assignment after the failing one is left
@@ -256,7 +256,7 @@ Partial Public MustInherit Class cController
 
     End Function
 
-    Protected Function ConvertTableRawDataToGridView(TableObj As cTable, ByRef ResultDataSet As DataSet, Optional ForNewHistory As Boolean = False, Optional ClientLanguage As Lang = Lang.ENG) As Boolean    'v360  'v380
+    Protected Function ConvertTableRawDataToGridView(TableObj As cTable, ByRef ResultDataSet As DataSet, Optional ForNewHistory As Boolean = False, Optional ClientLanguage As Lang = Lang.ENGLISH) As Boolean    'v360  'v380
 
         Dim tmpTable As New DataTable
         tmpTable.TableName = "Data"
@@ -297,7 +297,7 @@ Partial Public MustInherit Class cController
     ''' <summary>
     ''' convert raw data into Datatable and into Datagrid control
     ''' </summary>
-    Protected Function ConvertTableRawDataToGridView(TableObj As cTable, Optional ForNewHistory As Boolean = False, Optional ByRef DataResultTable As datagridTable = Nothing, Optional ClientLanguage As Lang = Lang.ENG) As Boolean  'v380
+    Protected Function ConvertTableRawDataToGridView(TableObj As cTable, Optional ForNewHistory As Boolean = False, Optional ByRef DataResultTable As datagridTable = Nothing, Optional ClientLanguage As Lang = Lang.ENGLISH) As Boolean  'v380
 
         Dim Res As Boolean = True
 
@@ -349,7 +349,7 @@ Partial Public MustInherit Class cController
                 ' To update the data in the GUI 26.5.11
                 WriteLoggerFile("cController", "ConvertTableRawDataToGridView", 0, 0, "Convert Data From Structure To Data Table", 0, config_set.DebugSet.LogStandardTableRead, True) '4.10.16
 
-                TableObj.ConvertDataFromStructureToDataTable(tmpDatagridTable)  'v370
+                TableObj.ConvertDataFromStructureToDataTable(tmpDatagridTable, ClientLanguage)  'v370
             Catch ex As Exception
                 WriteErrorToFile("cController", "ConvertTableRawDataToGridView", ControlNumber, TableObj.TableCmd, "Failed to convert data from structure to data table: " & ex.ToString)
                 Return False

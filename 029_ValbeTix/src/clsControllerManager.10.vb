@@ -22,7 +22,7 @@ Partial Public Class clsControllerManager
     ''' Friend delegates are visible only inside this assembly; handlers identify the source by
     ''' house and room number.
     ''' </summary>
-    Friend Delegate Sub AlarmsChangedEventHandler(HouseNumber As Integer, RoomNumber As Integer, Alarms As List(Of AlarmData))
+    Public Delegate Sub AlarmsChangedEventHandler(HouseNumber As Integer, RoomNumber As Integer, Alarms As List(Of AlarmData))
     Friend Delegate Sub CheckSignatureAfterSendToAllEventHandler(HouseNumber As Integer, Request As clsRNBLEngine.RNBLRequest)
     Friend Delegate Sub ClearTableFromCacheEventHandler(HouseNumber As Integer, TokenID As String, MenuID As Integer, SavedDataSet As DataSet)
     ''' <summary>
@@ -31,9 +31,9 @@ Partial Public Class clsControllerManager
     ''' </summary>
     Public Delegate Sub ControllerInitializeDoneCallBack(ControllerManager As clsControllerManager, ControllerLoadedSuccessfuly As Boolean)
     Friend Delegate Sub ControllerLockedEventHandler(HouseNumber As Integer, RoomNumber As Integer, Result As Boolean)
-    Public Delegate Sub DashboardLoadCallback(ControllerNumber As Integer, RoomNumber As Integer, drResult As DataRow, Alarms As List(Of clsAlarm), IsSuccessful As Boolean)
-    Friend Delegate Sub MenuUpdatedEventHandler(HouseNumber As Integer, RoomNumber As Integer, Menu As cMenu)
-    Friend Delegate Sub OverviewStatusUpdatedEventHandler(HouseNumber As Integer, RoomNumber As Integer, OverviewStatus As clsOverviewStatus)
+    Friend Delegate Sub DashboardLoadCallback(ControllerNumber As Integer, RoomNumber As Integer, drResult As DataRow, Alarms As List(Of clsAlarm), IsSuccessful As Boolean)
+    Public Delegate Sub MenuUpdatedEventHandler(HouseNumber As Integer, RoomNumber As Integer, Menu As cMenu)
+    Public Delegate Sub OverviewStatusUpdatedEventHandler(HouseNumber As Integer, RoomNumber As Integer, OverviewStatus As clsOverviewStatus)
     Friend Delegate Sub SendToAllStatusEventHandler(HouseNumber As Integer, Result As eRNBLResult, ErrMsg As String)
     Friend Delegate Sub ShowNotificationEventHandler(HouseNumber As Integer, RoomNumber As Integer, TokenID As String, NotificationMessage As String, NotificationType As eNotificationType)
     Friend Delegate Sub SwitchesChangedEventHandler(HouseNumber As Integer, RoomNumber As Integer, Switches As List(Of clsSwitchInfo))
@@ -44,9 +44,9 @@ Partial Public Class clsControllerManager
     ''' HouseNumber as the first argument.
     ''' </summary>
     Friend Delegate Sub TableEditModeEndedEventHandler(ControllerNumber As Integer, RoomNumber As Integer, TokenID As String, TableID As Integer)
-    Friend Delegate Sub TempReminderMessageEventHandler(HouseNumber As Integer, RoomNumber As Integer, OverviewStatus As clsTempReminderStatus)
-    Friend Delegate Sub UnitsChangedEventHandler(HouseNumber As Integer, RoomNumber As Integer, Units As clsUnits)
-    Friend Delegate Sub WarningMessageEventHandler(HouseNumber As Integer, RoomNumber As Integer, OverviewStatus As clsWarningStatus)
+    Public Delegate Sub TempReminderMessageEventHandler(HouseNumber As Integer, RoomNumber As Integer, OverviewStatus As clsTempReminderStatus)
+    Public Delegate Sub UnitsChangedEventHandler(HouseNumber As Integer, RoomNumber As Integer, Units As clsUnits)
+    Public Delegate Sub WarningMessageEventHandler(HouseNumber As Integer, RoomNumber As Integer, OverviewStatus As clsWarningStatus)
 
     ''' <summary>
     ''' IDLE is the first member (value 0), so a field of this type starts in IDLE without an

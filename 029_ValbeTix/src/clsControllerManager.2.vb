@@ -104,11 +104,6 @@ Partial Public Class clsControllerManager : Implements IDisposable
 
 #Region " Properties "
 
-    ''' <summary>
-    ''' WithEvents detaches Handles-based handlers from the old controller when this is reassigned
-    ''' and attaches them to the new one.
-    ''' </summary>
-    Friend WithEvents Controller As cController
 #End Region
 
 #Region " Methods "

@@ -446,7 +446,7 @@ Partial Public Class clsControllerManager
 
         WriteLoggerFile("clsControllerManager", "GetMainScreen", Controller.ControlNumber, 0, "Send Result of Main Screen Request From User", 0, config_set.DebugSet.LogRequestResponse)
 
-        NotifyRequestApplicant(Request, eRNBLResult.OK_Res, mainScreenData:=objMainScreenData)
+        NotifyRequestApplicant(Request, eRNBLResult.OK_Res, MainScreenDataSet:=objMainScreenData)
     End Sub
 
     ''' <summary>
@@ -465,7 +465,7 @@ Partial Public Class clsControllerManager
 
         WriteLoggerFile("clsControllerManager", "GetComparisonScreen", Controller.ControlNumber, 0, "Send Result of Comparison Request From User", 0, config_set.DebugSet.LogRequestResponse)
 
-        NotifyRequestApplicant(Request, eRNBLResult.OK_Res, mainScreenData:=objComparisonData)
+        NotifyRequestApplicant(Request, eRNBLResult.OK_Res, MainScreenDataSet:=objComparisonData)
 
     End Sub
 
@@ -531,7 +531,7 @@ Partial Public Class clsControllerManager
                 dsFastMainScreen = Controller.FastMainScreenData
 
             End SyncLock
-            NotifyRequestApplicant(Request, eRNBLResult.OK_Res, mainScreenData:=dsFastMainScreen)
+            NotifyRequestApplicant(Request, eRNBLResult.OK_Res, MainScreenDataSet:=dsFastMainScreen)
 
         End If
     End Sub

@@ -307,7 +307,7 @@ Partial Public Class clsControllerManager
             ' manager exists. SetConrollerInfo must run before LoadControllerType, which reads
             ' m_objControllerInfo.
             If m_objMainScreenParametersManager Is Nothing Then
-                m_objMainScreenParametersManager = New clsMainScreenParametersManager(modConsts.LanguageFolder & "LanguageMainScreen.CSV", config_set.global_set.languageIndex)
+                m_objMainScreenParametersManager = New clsMainScreenParametersManager(DalnoMex.modConsts.LanguageFolder & "LanguageMainScreen.CSV", config_set.global_set.languageIndex)
 
                 SetConrollerInfo()
                 m_objMainScreenParametersManager.LoadControllerType(m_objControllerInfo)
@@ -482,7 +482,7 @@ Partial Public Class clsControllerManager
                 If listCacheIDs.Contains(listCachableMenuIDs(menuIndex)) Then
                     Continue For
                 End If
-                Dim objTable As TableMenuCache = TableManager.GetCacheMenuTableObjectIfAvailable(listCachableMenuIDs(menuIndex))
+                Dim objTable As cTable = TableManager.GetCacheMenuTableObjectIfAvailable(listCachableMenuIDs(menuIndex))
 
                 If objTable IsNot Nothing Then
                     Continue For

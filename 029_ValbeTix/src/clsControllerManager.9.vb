@@ -389,7 +389,7 @@ Partial Public Class clsControllerManager
         ' If m_cacheCancellationToken is already cancelled at this point, the work cycle never
         ' starts.
         m_objUpdateCacheTask = Task.Factory.StartNew(Sub()
-                                                         UpdateCacheWorkCycle(IsCheckConfiguration, Request)
+                                                         UpdateCache(IsCheckConfiguration, Request)
                                                      End Sub, m_cacheCancellationToken)
     End Sub
 #End Region

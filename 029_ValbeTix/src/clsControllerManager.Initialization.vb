@@ -83,7 +83,7 @@ Partial Public Class clsControllerManager
       ' filled.
       If Utilities.IsACFamily(Controller.ControlType) = True Or Controller.ControlType = ControllerType.Rsw2 Then
         aMainScreenThread = New clsRNBLEngine.RNBLRequest(Guid.NewGuid().ToString, "RNBL", clsRNBLEngine.eRequestKind.Table, clsRNBLEngine.ePriority.Realtime,
-                                            clsRNBLEngine.ePersonality.European, Lang.Eng)
+                                            clsRNBLEngine.ePersonality.European, Lang.ENGLISH)
         Call MainScreenThread(aMainScreenThread, False)
       End If
 
@@ -244,7 +244,7 @@ Partial Public Class clsControllerManager
         If Utilities.IsACFamily(Controller.ControlType) = True Or Controller.ControlType = ControllerType.Rsw2 Then
           Dim aMainScreenThread As clsRNBLEngine.RNBLRequest = New clsRNBLEngine.RNBLRequest(Guid.NewGuid().ToString, "RNBL",
                                                                  clsRNBLEngine.eRequestKind.Table, clsRNBLEngine.ePriority.Realtime,
-                                                                 clsRNBLEngine.ePersonality.European, Lang.Eng)
+                                                                 clsRNBLEngine.ePersonality.European, Lang.ENGLISH)
 
           ' Main screen data is prepared only for VELVONO_NET with an AC family or Rsw2
           ' controller. It is loaded before the request is handled and the thread started.
@@ -429,10 +429,10 @@ Partial Public Class clsControllerManager
 
   Private Sub DoneLoadControllerConfig(ByVal ReloadInitiator As eReloadInitiator)
 
-    ' OTHER leaves the main screen processes untouched. FULL_SCREEN checks the full main screen
+    ' OTHER leaves the main screen processes untouched. MAIN_SCREEN checks the full main screen
     ' read, and any other initiator checks the fast one.
     If ReloadInitiator <> eReloadInitiator.OTHER Then
-      If ReloadInitiator = eReloadInitiator.FULL_SCREEN Then
+      If ReloadInitiator = eReloadInitiator.MAIN_SCREEN Then
         If m_enumMainScreenProcessState = MainScreenTableReadProcessStates.DONE_SUCCESSFULLY Then
           'Meanwhile the controller went off line and then on line
           m_enumLoadControllerConfigState = LoadControllerConfigurationStates.NONE

@@ -238,7 +238,7 @@ Partial Public Class clsControllerManager
     ''' TableID are ignored; otherwise the table is looked up by TokenID, and TableID is used only
     ''' when inserting.
     ''' </summary>
-    Default Private Property TableObj(ByVal TokenID As String, ByVal TableID As Integer, Optional ByVal IsBackground As Boolean = False) As cTable
+    Default Friend Property TableObj(ByVal TokenID As String, ByVal TableID As Integer, Optional ByVal IsBackground As Boolean = False) As cTable
         Get
 
             Dim objTempTable As cTable

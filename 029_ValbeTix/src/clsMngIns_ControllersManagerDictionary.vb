@@ -20,7 +20,7 @@ Public Class clsMngIns_ControllersManagerDictionary
     ''' </summary>
     ''' <param name="prmControllerID"></param>
     ''' <returns></returns>
-    Default Public ReadOnly Property GetManager(ByVal prmControllerID As Integer) As clsControllerManager
+    Default Public ReadOnly Property Item(ByVal prmControllerID As Integer) As clsControllerManager
 
         Get
             ' Returns Nothing for an unknown ID instead of throwing, as the dictionary indexer

@@ -619,7 +619,7 @@ Public Class clsHouseScan
     ''' <summary>
     ''' The controller strings default to empty when a scan update has no controller details.
     ''' </summary>
-    Public Sub New(ByVal intHouseNumber As Integer, ByVal eScanUpdateType As eScanUpdateType, ByVal eScanUpdateResult As eScanUpdateResult, ByVal eScanUpdateMessage As eScanUpdateMessage, Optional ByVal strController As String = "", Optional ByVal strControllerType As String = "")
+    Public Sub New(ByVal intHouseNumber As Integer, ByVal eScanUpdateType As eScanUpdateType, ByVal eScanUpdateResult As eScanUpdateResult, Optional ByVal eScanUpdateMessage As eScanUpdateMessage = 0, Optional ByVal strController As String = "", Optional ByVal strControllerType As String = "")
         Me.intHouseNumber = intHouseNumber
         Me.eScanUpdateType = eScanUpdateType
         Me.eScanUpdateResult = eScanUpdateResult

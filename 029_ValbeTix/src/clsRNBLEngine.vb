@@ -1155,6 +1155,28 @@ Partial Public Class clsRNBLEngine : Implements IDisposable
 	End Function
 
 	''' <summary>
+	''' Connection complete action for COM TEST: reports to the caller's callback whether the port
+	''' opened (OK) or not (COM_ERROR with the communication error), then frees the test manager.
+	''' </summary>
+	Private Sub HandleComTestConnectionProccessComplete(ByVal ConnectResult As Object)
+		Dim objCommunication = m_objComTestCommunication
+		If objCommunication Is Nothing Then Exit Sub
+		If CBool(ConnectResult) Then
+			m_objComTestResult = New clsComTestResult(eComTestResult.OK, objCommunication.CommunicationError, String.Empty)
+		Else
+			m_objComTestResult = New clsComTestResult(eComTestResult.COM_ERROR, objCommunication.CommunicationError, objCommunication.CommunicationError.ErrorCode.ToString())
+		End If
+		m_objComTestCommunication = Nothing
+		Try
+			objCommunication.Disconnect()
+		Catch ex As Exception
+			WriteErrorToFile("clsRNBLEngine", "HandleComTestConnectionProccessComplete", 0, 0, ex.ToString, 0, False)
+		End Try
+		Dim objCallback = TryCast(m_objComTestCallback, ComTestCallback)
+		If objCallback IsNot Nothing Then objCallback(If(CBool(ConnectResult), eRNBLResult.API_SUCCESS, eRNBLResult.API_ERROR), m_intComTestHouseNumber, m_objComTestResult)
+	End Sub
+
+	''' <summary>
 	''' This is the Disconnection complete action for COM TEST .. IT IS NOT USED IN RNBL
 	''' </summary>
 	''' <param name="DisconnectDevice"></param>
@@ -1483,7 +1505,7 @@ Partial Public Class clsRNBLEngine : Implements IDisposable
 		WriteLoggerFile(RNBL_TOKENID, "ConnectRequestResultCallback", 0, 0, "Message: " & Message & " ErrorCode: " & ErrCode.ToString, 0, True, False, "", False, True)
 		If ConnectResultOK = True Then
 			' In design mode one simulated controller is used and no search request is made.
-			If config_set.comm_set.RuntimeMode = Utilities.RuntimeMode.DESIGN_MODE Then
+			If config_set.comm_set.RuntimeMode = Utilities.RuntimeMode.Design Then
 				StartDesignProcess()
 			Else
 				' A missing tables metadata file is reported and stops here even when the

@@ -64,7 +64,7 @@ Partial Friend Class clsSite
     Private m_boolFullRescan As Boolean = True
     Friend m_boolAllowAutoTranslationActions As Boolean
     Private m_boolDoneLoadingControllers As Boolean = False
-    Private m_listRemovedControllers As New List(Of Integer)
+    Friend m_listRemovedControllers As New List(Of Integer)
 
     Private m_boolIsLoadingDashboard As Object = False
 

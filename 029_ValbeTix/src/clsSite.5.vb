@@ -202,7 +202,7 @@ Partial Friend Class clsSite
                 Return StartSearchControllerInSite(Request)
 
             Catch ex As Exception
-                Utilities.WriteErrorToFile("clsSite", "Search", 0, 0, ex.ToString, 0, False, "", m_dtErrorsForGUI, ErrorCodes:=RNBL_ERRORS_CODES.SiteFindFailure)
+                Utilities.WriteErrorToFile("clsSite", "Search", 0, 0, ex.ToString, 0, False, "", m_dtErrorsForGUI, ErrorCode:=RNBL_ERRORS_CODES.SiteFindFailure)
             End Try
 
             Return False
@@ -225,7 +225,7 @@ Partial Friend Class clsSite
             Try
                 Return StartSearchControllerInSite(Request)
             Catch ex As Exception
-                Utilities.WriteErrorToFile("clsSite", "Search", 0, 0, ex.ToString, 0, False, "", m_dtErrorsForGUI, ErrorCodes:=RNBL_ERRORS_CODES.SiteFindFailure)
+                Utilities.WriteErrorToFile("clsSite", "Search", 0, 0, ex.ToString, 0, False, "", m_dtErrorsForGUI, ErrorCode:=RNBL_ERRORS_CODES.SiteFindFailure)
             End Try
 
             Return False
@@ -433,7 +433,7 @@ Partial Friend Class clsSite
         ' exception inside that task is not seen by this method.
         Task.Run(Sub()
 
-                     dicControllerManagers(HouseNumber).GetControllerStatus()
+                     dicControllerManagers(HouseNumber).GetControllerStatus(Request)
 
                  End Sub)
 

@@ -23,7 +23,7 @@ Partial Friend Class clsSite
             ' An open port is closed before the manager is replaced. Reading the port status
             ' requires an existing manager, and any exception leaves this method through the catch
             ' below.
-            If CurrentPortStatus = Port_Status.OPEN Then
+            If CurrentPortStatus = Port_Status.PORT_OPEN Then
                 CloseCommunicationPort()
             End If
 
@@ -75,7 +75,7 @@ Partial Friend Class clsSite
 
     Private Function CommuniationStatus() As Connection_Status
         If m_objCommunication Is Nothing Then
-            Return Connection_Status.NOT_CONNECT
+            Return Connection_Status.DISCONNECTED
         Else
             ' A missing manager counts as not connected.
             Return CType(m_objCommunication.ConnectionStatus, Connection_Status)
@@ -84,7 +84,7 @@ Partial Friend Class clsSite
     End Function
 
     Private Function CommunicationStatusIsConnect() As Boolean
-        If CommuniationStatus() = Connection_Status.CONNECT Then
+        If CommuniationStatus() = Connection_Status.CONNECTED Then
             Return True
         Else
             Return False
@@ -415,7 +415,7 @@ Partial Friend Class clsSite
             NotifyRequestApplicant(Request, eRNBLResult.API_SUCCESS)
 
             ' The history tables manager starts only after a successful search, on its own thread.
-            RunThread(Sub() startControllersHistoryTablesManager())
+            RunThread(Sub(o) startControllersHistoryTablesManager(), Nothing)
 
         Catch ex As Exception
             WriteErrorToFile("clsSite", "DirectCommunicationSearchProcess",
@@ -473,6 +473,22 @@ Partial Friend Class clsSite
         EventManagerObj.Raise_Event(clsEventsManager.Events.AddHouse, New clsHouseScan(Controller.DeviceAddress, eScanUpdateType.PING, eScanUpdateResult.PASSED, eScanUpdateMessage.NONE))
         EventManagerObj.Raise_Event(clsEventsManager.Events.UpdateConnectionMultiMonitor, New List(Of Object)({Controller.DeviceAddress, True, 0}))
 
+    End Sub
+
+    ''' <summary>
+    ''' The loader task of a found controller: initialises the manager that the loading list
+    ''' holds under ControllerNumber, reporting to ControllerDoneInitHandle. The task may start
+    ''' before its container is added, so it waits up to 5 s for it.
+    ''' </summary>
+    Private Sub InitSiteController(ByVal ControllerNumber As Integer)
+        Dim objContainer As ControllerManagerContainer = Nothing
+        SpinWait.SpinUntil(Function()
+                               SyncLock m_listControllersLoading
+                                   Return m_listControllersLoading.TryGetValue(ControllerNumber, objContainer)
+                               End SyncLock
+                           End Function, 5000)
+        If objContainer Is Nothing Then Exit Sub
+        objContainer.Manager.InitializeManager(New clsControllerManager.ControllerInitializeDoneCallBack(AddressOf ControllerDoneInitHandle), m_objGUIConfig.IsOfflineCommunication, config_set.comm_set.IsSaveToOffline)
     End Sub
 
     Private Sub CreateNewFoundRoom(Controller As cXMLController, HostControllerNumber As Integer, RoomNumber As Integer)

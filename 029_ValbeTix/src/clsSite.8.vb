@@ -260,8 +260,8 @@ Partial Friend Class clsSite
         ' The ID is passed as the task state, and the token source is kept with the task so the
         ' load can be cancelled later. The task is already running before Add, and Add throws if
         ' this ID is already in the loading list.
-        Dim tskReadControllersConfigData As Task = Task.Factory.StartNew(AddressOf ControllerMgr.ReadControllerConfigData, m_intPingTargetControllerID.Value, tokenReadControllersConfigData.Token)
-        m_listControllersLoading.Add(m_intPingTargetControllerID.Value, New ControllerManagerContainer(tskReadControllersConfigData, tokenReadControllersConfigData, ControllerMgr.Controller))
+        Dim tskReadControllersConfigData As Task = Task.Factory.StartNew(Sub(o) ControllerMgr.InitializeManager(New clsControllerManager.ControllerInitializeDoneCallBack(AddressOf ControllerDoneInitHandle), m_objGUIConfig.IsOfflineCommunication, config_set.comm_set.IsSaveToOffline), m_intPingTargetControllerID.Value, tokenReadControllersConfigData.Token)
+        m_listControllersLoading.Add(m_intPingTargetControllerID.Value, New ControllerManagerContainer(tskReadControllersConfigData, tokenReadControllersConfigData, ControllerMgr))
 
         ' This count includes simulated controllers.
         m_intHousesFound += 1

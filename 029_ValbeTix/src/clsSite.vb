@@ -33,27 +33,16 @@ Partial Class clsSite
     ''' Dim at class level declares a private field.
     ''' </summary>
     Dim m_structDeviceProtocolInfo As DalnoMex.DeviceProtocolPreferences
-    Private m_boolSearchProcessAborted As Boolean
 
 
     Private m_objCommunication As Communication.CommunicationManager
     Private m_objTestCommunication As Communication.CommunicationManager
 
-    Private m_actionConnectionComplete As Action(Of Object)
-    Private m_actionDisconnectionComplete As Action(Of Object)
-	Private m_actionConnectionShutdown As System.Action(Of Object)
-	Private m_arrayIntDefaultTransporterDelayTime As List(Of Integer)
-	Private m_boolCommunicationTestInProcess As Boolean
 	Public LanguageControl As DalnoMex.MyCol
-	Private m_objSyncLockObject As Object
-	Private m_boolStopSearchProcess As Boolean
-	Private m_boolApplicationEndRequest As Boolean
 	Private m_objThread As Threading.Thread
-	Private m_boolCommunicationDeviceChanged As Boolean
 	Private m_enumInterfaceConfiguration As eInterfaceConfiguration
-	Private m_dtDataForGUI, m_dtErrorsForGUI As DataTable
+	Private m_dtDataForGUI As DataTable
 	Private m_dsDataForGUI As DataSet
-	Private m_listStrReturnErrorTableColumn As List(Of String)
 	Private m_objRequestQueue As clsRequestQueueManager
 	Private m_enumSearchMode As DalnoMex.SearchMode
 	Private m_intHousesFound As Integer
@@ -76,16 +65,12 @@ Partial Class clsSite
 	''' </summary>
 	Dim m_objConnectResultCallback As Action(Of Boolean, String, eSystemError)
 
-	Private m_boolSearchInProcess As Boolean
-	Private m_boolFullRescan As Boolean
 	Private m_objGUIConfig As GUIConfig
 	Private m_mainRequestTask As Task
-	Private m_boolDoneLoadingControllers As Boolean
 	Private m_objWebAppsDataHandler As WebAppsDataHandler
 
 	Private dicControllerManagers As clsMngIns_ControllersManagerDictionary
 
-	Public m_listRemovedControllers As List(Of Integer)
 
 	Private m_backgroundScanThread As Threading.Thread
 	Private m_backgroundScanThreadMethod As ThreadStart
@@ -94,8 +79,6 @@ Partial Class clsSite
 
 #Region "MainScreen Data"
 
-	Private m_boolIsLoadingDashboard As Object
-	Private m_listControllersLoading As Dictionary(Of Integer, ControllerManagerContainer)
 	Private m_listFailedInitControllers As List(Of Integer)
 	''' <summary>
 	''' A plain Dictionary has no thread safety of its own, so writes from more than one thread must
@@ -114,17 +97,13 @@ Partial Class clsSite
 
     Private m_boolIsMainScreenIdle As Boolean
 
-    Private m_objMainScreenRefreshIntervalLock As Object
     Private m_objMainScreenIdleTask As Task
 
     ''' <summary>
     ''' System.Timers.Timer raises Elapsed on thread-pool threads, and a tick can start while the
     ''' previous handler is still running.
     ''' </summary>
-    Private m_objCommandsRequestsWatchDogTimer As Timers.Timer
-    Private m_objCommandsRequestsWatchDogTimerLock As Object
 
-    Private m_disposed As Boolean
 
     ''' <summary>
     ''' A cancelled CancellationTokenSource cannot be reset; restarting requires a new source.

@@ -59,12 +59,12 @@ Imports DalnoMex.Utilities
         Try
             comm_set.copy_exist_set(exist_set.comm_set)
             global_set.copy_exist_set(exist_set.global_set)
-            AutoCollect_set.copy_exist_set(exist_set.AutoCollect_set)
+            AutoCollect_set = exist_set.AutoCollect_set
             SiteHousesImageForLocalConnection_Set.copy_exist_set(exist_set.SiteHousesImageForLocalConnection_Set)
-            DebugSet.copy_exist_set(exist_set.DebugSet)
+            DebugSet = exist_set.DebugSet
             SensorsUpload_Set.copy_exist_set(exist_set.SensorsUpload_Set)
             TouchSet.copy_exist_set(exist_set.TouchSet)
-            DesignSet.copy_exist_set(exist_set.DesignSet)
+            DesignSet = exist_set.DesignSet
         Catch ex As Exception
             WriteErrorToFile("clsXML", "Config - copy_exit_set", 0, 0, ex.ToString, 0, False)
         End Try
@@ -214,7 +214,7 @@ End Structure
         TimeToKeepTableAliveSeconds = 300
         DashboardUpdateDelayTimeSeconds = 120
         DashboardRequestsWindowTimeSeconds = 20
-        RuntimeMode = Utilities.RuntimeMode.Live
+        RuntimeMode = Utilities.RuntimeMode.Normal
         InitializeControllerTimeoutSeconds = 400
         IsSaveToOffline = False
         SiteType = eHouseType.Birds

@@ -2,6 +2,8 @@ Public Enum eCommType
     DirectCommunicationRNP
     DirectCommunicationMultiCom
     MultiComPortXML
+    ' Not chosen by the host: clsSite then opens the multi-COM communication.
+    notDefine = -1
 End Enum
 
 ''' <summary>

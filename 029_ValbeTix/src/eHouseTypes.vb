@@ -9,6 +9,8 @@ Public Enum eHouseBroodingMode
     EMPTY_HOUSE = 4
     NO_HOUSE_MODE = 5
     CATCHING = 6
+    ' What a generic controller reports; it has no brooding modes of its own.
+    BROODER_MODE_GENERAL = 7
 End Enum
 
 Public Enum eHouseType
@@ -20,6 +22,18 @@ End Enum
 Public Enum eInterfaceConfiguration
     TOUCH = 0
     VELVONO_NET = 1
+    ' 2 to 4 carry the numbers of Velvono.Interfaces' None, Unique and Gateway, which 028 copies by number.
+    None = 2
+    RNBL_GATEWAY = 3
+    WEB = 4
+    MODEM = 5
+    Client = 6
+    ROM_BASED_PROTOCOL = 7
+    MODBUS = 8
+    eCommOn = 9
+    ETH = 10
+    USB = 11
+    SerialRTU = 12
 End Enum
 
 Public Enum eContentType

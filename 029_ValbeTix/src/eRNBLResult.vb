@@ -7,6 +7,16 @@ Public Enum eRNBLResult
     API_ERROR = 10
     API_SUCCESS = 20
     API_CANCEL = 25
+    AccessDenied = API_ACCESS_DENIED
+    Failed = API_ERROR
+    OK_Res = API_SUCCESS
+    ErrorInResult = 30
+    FailedGettingStatus = 31
+    MenuNotAvailable = 32
+    GotMainScreen = 33
+    UpdateMainScreen = 34
+    TRANSMIT_DATA_SEND_SUCCESS = 35
+    TRANSMIT_DATA_SEND_FAIL = 36
 End Enum
 
 Public Enum eRequestTypes As Byte

@@ -48,8 +48,9 @@ Module modMain
                 End If
             End If
 
-            If config_set.global_set.languageIndex = Lang.not_initialize Then
-                config_set.global_set.languageIndex = Lang.EN
+            ' A language index never set reads as 0, Lang.KEY, which is no display language.
+            If config_set.global_set.languageIndex = Lang.KEY Then
+                config_set.global_set.languageIndex = Lang.ENGLISH
             End If
 
             config_set.Save()
