@@ -222,8 +222,8 @@ Public Enum TableVersion 'Ver 3.0
 	Ver1 = 1019
 	Version1 = 1020
 	VERSION_0 = 1021
-	Version_1 = 1022
-	Version_2 = 1023
+	Version_1 = Ver_1
+	Version_2 = Ver_2
 	VERSION_20 = 1024
 End Enum
 Public Enum TableInterfaceVersion

@@ -542,7 +542,7 @@ Public Enum AlarmState As Short
     IMMIDIATE
     MSG_ONLY
     ' Names that callers in other parts use: an alias stands for the member it means; no source numbers the rest.
-    ACTIVE = 6
+    ACTIVE = LangKey_Active
     alState_On = 7
     casActive = 8
     casActiveAccepted = 9
@@ -745,7 +745,7 @@ Public Enum Date_Part
     DateAndTime = Day_Time
     TIME = Time_Only
     Time_ = Time_Only
-    Time_Of_Day = 17
+    Time_Of_Day = Time_Only
     TimeOnly = Time_Only
     VBHour = 19
 End Enum

@@ -104,6 +104,24 @@ Public Class ActiveAlarm
         CopyDataForReceive()
     End Sub
 
+    ''' <summary>
+    ''' One record (Code, State, Day, Time) per alarm slot of the table size, from conv_buf(1) on; a
+    ''' slot with code 0 holds no alarm.
+    ''' </summary>
+    Protected Overrides Sub CopyDataForReceive()
+        Dim index As Integer = 1
+        m_listStructActiveAlarm.Clear()
+        For i As Integer = 0 To m_intMaxActiveAlarmsParameter - 1
+            m_objActiveAlarm = New ActiveAlarm_Struct
+            Utilities.ElementConverterA(conv_buf, m_objActiveAlarm.Code, DataDirection.DATA_TO_PC, index)
+            Utilities.ElementConverterA(conv_buf, m_objActiveAlarm.State, DataDirection.DATA_TO_PC, index)
+            Utilities.ElementConverterA(conv_buf, m_objActiveAlarm.Day, DataDirection.DATA_TO_PC, index)
+            Utilities.ElementConverterA(conv_buf, m_objActiveAlarm.Time, DataDirection.DATA_TO_PC, index)
+            If m_objActiveAlarm.Code <> 0 Then m_listStructActiveAlarm.Add(m_objActiveAlarm)
+        Next
+        SetRowsAndColsNum()
+    End Sub
+
 #End Region
 
 

@@ -8,7 +8,7 @@ Imports DalnoMex
 Imports DalnoMex.Utilities
 Imports DevicesGroupsManager
 
-Imports TitleEnums = DalnoMex.modConsts.DEVICE_TITLE
+Imports TitleEnums = PlatinumPro.modConsts.DEVICE_TITLE
 
 #End Region
 

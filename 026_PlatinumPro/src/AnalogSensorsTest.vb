@@ -103,7 +103,7 @@ Public Class AnalogSensorsTest
 
                 ' An empty group name means no device is on the channel. DeviceNumber and
                 ' GroupName then stay Nothing.
-                If m_objDevicesGroupsManager.GetGroupsNamesByChannelNumber(TypeOfIO.AnalogInput, DalnoMex.Lang.LangEn, CARD_KIND.IO, m_StructAnalogVer2.Absolute_Channel) <> "" Then
+                If m_objDevicesGroupsManager.GetGroupsNamesByChannelNumber(TypeOfIO.AnalogInput, DalnoMex.Lang.ENGLISH, CARD_KIND.IO, m_StructAnalogVer2.Absolute_Channel) <> "" Then
                     uintdeviceID.DeviceID = m_objDevicesGroupsManager.GetDeviceIDByChannel(TypeOfIO.AnalogInput, CARD_KIND.IO, m_StructAnalogVer2.Absolute_Channel)
                     m_StructAnalogVer2.DeviceName = m_objDevicesGroupsManager.GroupNameForDisplay(uintdeviceID.DeviceID)
                     m_StructAnalogVer2.DeviceNumber = uintdeviceID.DeviceNumber + 1

@@ -78,15 +78,16 @@ Public Class ReferenceWeight
         End Sub
     End Class
     Public Overrides Sub CopyData(data_direction As DataDirection)
+        Dim index As Integer = 1
         ' Call order fixes the field order in conv_buf, and the same sequence serves both sending
         ' and receiving.
-        ElementConverterA(conv_buf, m_structReference.reference_weight(0), data_direction, 1)
-        ElementConverterA(conv_buf, m_structReference.reference_weight(1), data_direction, 1)
+        ElementConverterA(conv_buf, m_structReference.reference_weight(0), data_direction, index)
+        ElementConverterA(conv_buf, m_structReference.reference_weight(1), data_direction, index)
         ' The second pair is sent only when P_Type is set, so two-weight tables never reach slots
         ' 2 and 3.
         If Table_Version >= 2 And P_Type = True Then
-            ElementConverterA(conv_buf, m_structReference.reference_weight(2), data_direction, 1)
-            ElementConverterA(conv_buf, m_structReference.reference_weight(3), data_direction, 1)
+            ElementConverterA(conv_buf, m_structReference.reference_weight(2), data_direction, index)
+            ElementConverterA(conv_buf, m_structReference.reference_weight(3), data_direction, index)
         End If
     End Sub
 
@@ -169,11 +170,12 @@ Public Class ReferenceWeightNew
     ''' Same field order as ReferenceWeight.CopyData; keep both in step.
     ''' </summary>
     Public Overrides Sub CopyData(data_direction As DataDirection)
-        ElementConverterA(conv_buf, m_structReference.reference_weight(0), data_direction, 1)
-        ElementConverterA(conv_buf, m_structReference.reference_weight(1), data_direction, 1)
+        Dim index As Integer = 1
+        ElementConverterA(conv_buf, m_structReference.reference_weight(0), data_direction, index)
+        ElementConverterA(conv_buf, m_structReference.reference_weight(1), data_direction, index)
         If Table_Version >= 2 And P_Type = True Then
-            ElementConverterA(conv_buf, m_structReference.reference_weight(2), data_direction, 1)
-            ElementConverterA(conv_buf, m_structReference.reference_weight(3), data_direction, 1)
+            ElementConverterA(conv_buf, m_structReference.reference_weight(2), data_direction, index)
+            ElementConverterA(conv_buf, m_structReference.reference_weight(3), data_direction, index)
         End If
 
     End Sub

@@ -13,6 +13,11 @@ Public Class ConfigurationData
         Output
         Input
         GroupDefinition
+        ' Names that the engine (029) asks for: an alias stands for the member it means.
+        OutputDeviceMap = Output
+        InoutDeviceMap = Input
+        DevicesGroup = GroupDefinition
+        InoutDevicesGroup = GroupDefinition
     End Enum
 
     Protected m_intTotalElements As Short

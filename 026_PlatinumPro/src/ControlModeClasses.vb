@@ -54,11 +54,11 @@ Public Class ControlModeBroiler
 
 
         Level_Control.AddRange(New LevelControl() _
-                                   {LevelControl.CM_ByDay,
-                                     LevelControl.CM_ByDayCurve,
-                                     LevelControl.CM_ByTime,
-                                     LevelControl.CM_SoftMin,
-                                      LevelControl.CM_ByWeight})
+                                   {DalnoMex.LevelControl.CM_ByDay,
+                                     DalnoMex.LevelControl.CM_ByDayCurve,
+                                     DalnoMex.LevelControl.CM_ByTime,
+                                     DalnoMex.LevelControl.CM_SoftMin,
+                                      DalnoMex.LevelControl.CM_ByWeight})
 
     End Sub
     ''' <summary>
@@ -67,7 +67,7 @@ Public Class ControlModeBroiler
     ''' </summary>
     Public Overrides Sub SetRowsAndColsNum()
         m_intTableTotalColumns = 2
-        If m_objProgramSetup.VentMode = VentMode.Off Then
+        If m_objProgramSetup.VentMode = DalnoMex.VentMode.Off Then
             ' The version bands break at 11, 27 and 29, the same gates as the buffer transfer,
             ' so a field is shown exactly when it is in the buffer.
             Select Case MemoryVersion
@@ -90,7 +90,7 @@ Public Class ControlModeBroiler
     ''' VarHeatMode comes after Heat_Cycle.
     ''' </summary>
     Public Overrides Sub ConvertDataFromStructureToDataTable(ByRef dg_table As DalnoMex.datagridTable, SelectedLanguage As DalnoMex.Lang)
-        If m_objProgramSetup.VentMode = VentMode.Off Then
+        If m_objProgramSetup.VentMode = DalnoMex.VentMode.Off Then
             Select Case MemoryVersion
                 Case 1 To 10
                     dg_table.AddData(m_structControlMode.House_Mode, 0, 1)
@@ -138,7 +138,7 @@ Public Class ControlModeBroiler
     ''' mode and version.
     ''' </summary>
     Public Overrides Sub UpdateStruct(ByRef dg_table As DalnoMex.datagridTable, Optional ByRef AbortTransmit As Boolean = False)
-        If m_objProgramSetup.VentMode = VentMode.Off Then
+        If m_objProgramSetup.VentMode = DalnoMex.VentMode.Off Then
             Select Case MemoryVersion
                 Case 1 To 10
                     m_structControlMode.House_Mode = dg_table(0, 1)
@@ -214,10 +214,10 @@ Public Class ControlModePigs
                                                "LevelControlByTime",
                                                "LevelControlSoftMin"})
         Level_Control.AddRange(New LevelControl() _
-                                   {LevelControl.CM_ByDay,
-                                   LevelControl.CM_ByDayCurve,
-                                   LevelControl.CM_ByTime,
-                                   LevelControl.CM_SoftMin})
+                                   {DalnoMex.LevelControl.CM_ByDay,
+                                   DalnoMex.LevelControl.CM_ByDayCurve,
+                                   DalnoMex.LevelControl.CM_ByTime,
+                                   DalnoMex.LevelControl.CM_SoftMin})
 
     End Sub
     ''' <summary>

@@ -39,4 +39,24 @@ Public Class ControllerOutputDevicesGroupsDefinition
         End Select
     End Sub
 
+    ''' <summary>
+    ''' Each record holds GroupID, MaxDevicesForGroup and the one device type of the side this table
+    ''' reads (m_intInputOrOutput), hence a record one byte shorter than the structure.
+    ''' </summary>
+    Public Overrides Sub CopyData(data_direction As DataDirection)
+        Dim intIndex As Integer = 1
+        m_listDeviceGroupDefinition.Clear()
+        For i As Integer = 1 To m_intTotalElements
+            m_StructDeviceMap = New DeviceGroupDefinition
+            Utilities.ElementConverterA(conv_buf, m_StructDeviceMap.GroupID, DataDirection.DATA_TO_PC, intIndex)
+            Utilities.ElementConverterA(conv_buf, m_StructDeviceMap.MaxDevicesForGroup, DataDirection.DATA_TO_PC, intIndex)
+            If m_intInputOrOutput = OUTPUT Then
+                Utilities.ElementConverterA(conv_buf, m_StructDeviceMap.DeviceTypeForOutputIs, DataDirection.DATA_TO_PC, intIndex)
+            Else
+                Utilities.ElementConverterA(conv_buf, m_StructDeviceMap.DeviceTypeForInputIs, DataDirection.DATA_TO_PC, intIndex)
+            End If
+            m_listDeviceGroupDefinition.Add(m_StructDeviceMap)
+        Next
+    End Sub
+
 End Class

@@ -189,7 +189,7 @@ Public Class EmergencySetting
                 Try
                     With m_structRowsData
                         m_structRowsData = m_listStructRowsData(i)
-                        Dim CardObject As ModulesInSystem = m_objDevicesGroupsManager.RelayCardTypeByDeviceID(.EmergencyData.mDeviceID)
+                        Dim CardObject As RelayCardType = m_objDevicesGroupsManager.RelayCardTypeByDeviceID(.EmergencyData.mDeviceID)
                         dg_table.AddData(Utilities.SplitStringToWords(.DisplayName), i, DEVICE_NAME_COLUMN)
                         dg_table.AddData(.EmergencyData.mRelayNumber, i, RELAY_COLUMN)
                         ' Diff and day appear only for climate devices. Other and empty rows get

@@ -94,77 +94,78 @@ Public Class FDQProgramTab2
     ''' how it is converted.
     ''' </summary>
     Public Overrides Sub CopyData(ByVal data_direction As DalnoMex.DataDirection)
+        Dim index As Integer = 1
 
         '[Egg]
-        ElementConverterA(conv_buf, m_structProgram.EGGS_COLLECTION.FloorEggs, data_direction, 1)
+        ElementConverterA(conv_buf, m_structProgram.EGGS_COLLECTION.FloorEggs, data_direction, index)
 
-        ElementConverterA(conv_buf, m_structProgram.EGGS_COLLECTION.CrackedEggs, data_direction, 1)
+        ElementConverterA(conv_buf, m_structProgram.EGGS_COLLECTION.CrackedEggs, data_direction, index)
 
-        ElementConverterA(conv_buf, m_structProgram.EGGS_COLLECTION.DoubleYolks, data_direction, 1)
+        ElementConverterA(conv_buf, m_structProgram.EGGS_COLLECTION.DoubleYolks, data_direction, index)
 
-        ElementConverterA(conv_buf, m_structProgram.EGGS_COLLECTION.UnusaableEggs, data_direction, 1)
+        ElementConverterA(conv_buf, m_structProgram.EGGS_COLLECTION.UnusaableEggs, data_direction, index)
 
-        ElementConverterA(conv_buf, m_structProgram.EGGS_COLLECTION.Category1, data_direction, 1)
+        ElementConverterA(conv_buf, m_structProgram.EGGS_COLLECTION.Category1, data_direction, index)
 
-        ElementConverterA(conv_buf, m_structProgram.EGGS_COLLECTION.Category2, data_direction, 1)
+        ElementConverterA(conv_buf, m_structProgram.EGGS_COLLECTION.Category2, data_direction, index)
 
-        ElementConverterA(conv_buf, m_structProgram.EGGS_COLLECTION.Category3, data_direction, 1)
+        ElementConverterA(conv_buf, m_structProgram.EGGS_COLLECTION.Category3, data_direction, index)
 
-        ElementConverterA(conv_buf, m_structProgram.EGGS_COLLECTION.EggWeight, data_direction, 1)
+        ElementConverterA(conv_buf, m_structProgram.EGGS_COLLECTION.EggWeight, data_direction, index)
 
 
         '[Flock]
-        ElementConverterA(conv_buf, m_structProgram.FLOCK_COLLECTION.DeadMales, data_direction, 1)
+        ElementConverterA(conv_buf, m_structProgram.FLOCK_COLLECTION.DeadMales, data_direction, index)
 
-        ElementConverterA(conv_buf, m_structProgram.FLOCK_COLLECTION.MaleCullsLeg, data_direction, 1)
+        ElementConverterA(conv_buf, m_structProgram.FLOCK_COLLECTION.MaleCullsLeg, data_direction, index)
 
-        ElementConverterA(conv_buf, m_structProgram.FLOCK_COLLECTION.MaleCullsOther, data_direction, 1)
+        ElementConverterA(conv_buf, m_structProgram.FLOCK_COLLECTION.MaleCullsOther, data_direction, index)
 
-        ElementConverterA(conv_buf, m_structProgram.FLOCK_COLLECTION.MaleCullsSelection, data_direction, 1)
+        ElementConverterA(conv_buf, m_structProgram.FLOCK_COLLECTION.MaleCullsSelection, data_direction, index)
 
-        ElementConverterA(conv_buf, m_structProgram.FLOCK_COLLECTION.MaleCullsSexError, data_direction, 1)
+        ElementConverterA(conv_buf, m_structProgram.FLOCK_COLLECTION.MaleCullsSexError, data_direction, index)
 
-        ElementConverterA(conv_buf, m_structProgram.FLOCK_COLLECTION.MaleCullsLab, data_direction, 1)
+        ElementConverterA(conv_buf, m_structProgram.FLOCK_COLLECTION.MaleCullsLab, data_direction, index)
 
-        ElementConverterA(conv_buf, m_structProgram.FLOCK_COLLECTION.DeadFemales, data_direction, 1)
+        ElementConverterA(conv_buf, m_structProgram.FLOCK_COLLECTION.DeadFemales, data_direction, index)
 
-        ElementConverterA(conv_buf, m_structProgram.FLOCK_COLLECTION.FemaleCullsLeg, data_direction, 1)
+        ElementConverterA(conv_buf, m_structProgram.FLOCK_COLLECTION.FemaleCullsLeg, data_direction, index)
 
-        ElementConverterA(conv_buf, m_structProgram.FLOCK_COLLECTION.FemaleCullsOther, data_direction, 1)
+        ElementConverterA(conv_buf, m_structProgram.FLOCK_COLLECTION.FemaleCullsOther, data_direction, index)
 
-        ElementConverterA(conv_buf, m_structProgram.FLOCK_COLLECTION.FemaleCullsSelection, data_direction, 1)
+        ElementConverterA(conv_buf, m_structProgram.FLOCK_COLLECTION.FemaleCullsSelection, data_direction, index)
 
-        ElementConverterA(conv_buf, m_structProgram.FLOCK_COLLECTION.FemaleCullsSexError, data_direction, 1)
+        ElementConverterA(conv_buf, m_structProgram.FLOCK_COLLECTION.FemaleCullsSexError, data_direction, index)
 
-        ElementConverterA(conv_buf, m_structProgram.FLOCK_COLLECTION.FemaleCullsLab, data_direction, 1)
+        ElementConverterA(conv_buf, m_structProgram.FLOCK_COLLECTION.FemaleCullsLab, data_direction, index)
 
 
         '[Environmental]
-        ElementConverterA(conv_buf, m_structProgram.ENVIRONMENTAL_COLLECTION.EggRoomTemperatureHigh, data_direction, 1)
+        ElementConverterA(conv_buf, m_structProgram.ENVIRONMENTAL_COLLECTION.EggRoomTemperatureHigh, data_direction, index)
 
-        ElementConverterA(conv_buf, m_structProgram.ENVIRONMENTAL_COLLECTION.EggRoomTemperatureLow, data_direction, 1)
+        ElementConverterA(conv_buf, m_structProgram.ENVIRONMENTAL_COLLECTION.EggRoomTemperatureLow, data_direction, index)
 
-        ElementConverterA(conv_buf, m_structProgram.ENVIRONMENTAL_COLLECTION.MaleFeed, data_direction, 1)
+        ElementConverterA(conv_buf, m_structProgram.ENVIRONMENTAL_COLLECTION.MaleFeed, data_direction, index)
 
-        ElementConverterA(conv_buf, m_structProgram.ENVIRONMENTAL_COLLECTION.FemaleFeed, data_direction, 1)
+        ElementConverterA(conv_buf, m_structProgram.ENVIRONMENTAL_COLLECTION.FemaleFeed, data_direction, index)
 
-        ElementConverterA(conv_buf, m_structProgram.ENVIRONMENTAL_COLLECTION.FemaleWeight, data_direction, 1)
+        ElementConverterA(conv_buf, m_structProgram.ENVIRONMENTAL_COLLECTION.FemaleWeight, data_direction, index)
 
-        ElementConverterA(conv_buf, m_structProgram.ENVIRONMENTAL_COLLECTION.FemaleUniformity, data_direction, 1)
+        ElementConverterA(conv_buf, m_structProgram.ENVIRONMENTAL_COLLECTION.FemaleUniformity, data_direction, index)
 
-        ElementConverterA(conv_buf, m_structProgram.ENVIRONMENTAL_COLLECTION.FemaleCV, data_direction, 1)
+        ElementConverterA(conv_buf, m_structProgram.ENVIRONMENTAL_COLLECTION.FemaleCV, data_direction, index)
 
-        ElementConverterA(conv_buf, m_structProgram.ENVIRONMENTAL_COLLECTION.MaleWeight, data_direction, 1)
+        ElementConverterA(conv_buf, m_structProgram.ENVIRONMENTAL_COLLECTION.MaleWeight, data_direction, index)
 
-        ElementConverterA(conv_buf, m_structProgram.ENVIRONMENTAL_COLLECTION.MaleUniformity, data_direction, 1)
+        ElementConverterA(conv_buf, m_structProgram.ENVIRONMENTAL_COLLECTION.MaleUniformity, data_direction, index)
 
-        ElementConverterA(conv_buf, m_structProgram.ENVIRONMENTAL_COLLECTION.MaleCV, data_direction, 1)
+        ElementConverterA(conv_buf, m_structProgram.ENVIRONMENTAL_COLLECTION.MaleCV, data_direction, index)
 
-        ElementConverterA(conv_buf, m_structProgram.ENVIRONMENTAL_COLLECTION.WaterPh, data_direction, 1)
+        ElementConverterA(conv_buf, m_structProgram.ENVIRONMENTAL_COLLECTION.WaterPh, data_direction, index)
 
-        ElementConverterA(conv_buf, m_structProgram.ENVIRONMENTAL_COLLECTION.GrowthDay, data_direction, 1)
+        ElementConverterA(conv_buf, m_structProgram.ENVIRONMENTAL_COLLECTION.GrowthDay, data_direction, index)
 
-        ElementConverterA(conv_buf, m_structProgram.ENVIRONMENTAL_COLLECTION.FlockNumber, data_direction, 1)
+        ElementConverterA(conv_buf, m_structProgram.ENVIRONMENTAL_COLLECTION.FlockNumber, data_direction, index)
 
     End Sub
 

@@ -48,49 +48,51 @@ Public Class HK_BirdsScales
 
 
     Public Sub CopyDataVer1(ByVal data_direction As DalnoMex.DataDirection)
+        Dim index As Integer = 1
         Dim i As Integer
         Dim Spare As Byte
         ' The order of these calls is the byte layout of the record. Moving, adding or dropping a
         ' call shifts every field after it.
-        DalnoMex.Utilities.ElementConverterA(conv_buf, m_structHK.AllowFeed, data_direction, 1)
+        DalnoMex.Utilities.ElementConverterA(conv_buf, m_structHK.AllowFeed, data_direction, index)
         ' The byte after AllowFeed is read into a local and thrown away. It still has to be
         ' stepped over so that the BirdRef values line up.
-        DalnoMex.Utilities.ElementConverterA(conv_buf, Spare, data_direction, 1)
+        DalnoMex.Utilities.ElementConverterA(conv_buf, Spare, data_direction, index)
         ' Two fixed references, the same as the version 2 layout because version 1 always has two
         ' scales.
         For i = 0 To 1
-            DalnoMex.Utilities.ElementConverterA(conv_buf, m_structHK.BirdRef(i), data_direction, 1)
+            DalnoMex.Utilities.ElementConverterA(conv_buf, m_structHK.BirdRef(i), data_direction, index)
         Next
         ' The loop runs to m_intTotalBirdScales inclusive, one slot beyond the scales, to match
         ' the arrays sized Scales + 1.
         For i = 0 To m_intTotalBirdScales
-            DalnoMex.Utilities.ElementConverterA(conv_buf, m_structHK.BirdAvg(i), data_direction, 1)
+            DalnoMex.Utilities.ElementConverterA(conv_buf, m_structHK.BirdAvg(i), data_direction, index)
         Next i
         For i = 0 To m_intTotalBirdScales
-            DalnoMex.Utilities.ElementConverterA(conv_buf, m_structHK.LastWeight(i), data_direction, 1)
+            DalnoMex.Utilities.ElementConverterA(conv_buf, m_structHK.LastWeight(i), data_direction, index)
         Next i
         For i = 0 To m_intTotalBirdScales
-            DalnoMex.Utilities.ElementConverterA(conv_buf, m_structHK.WeighCount(i), data_direction, 1)
+            DalnoMex.Utilities.ElementConverterA(conv_buf, m_structHK.WeighCount(i), data_direction, index)
         Next i
     End Sub
 
     Public Sub CopyDataVer2(ByVal data_direction As DalnoMex.DataDirection)
+        Dim index As Integer = 1
         Dim i As Integer
         Dim Spare As Byte
-        DalnoMex.Utilities.ElementConverterA(conv_buf, m_structHK.AllowFeed, data_direction, 1)
-        DalnoMex.Utilities.ElementConverterA(conv_buf, Spare, data_direction, 1)
+        DalnoMex.Utilities.ElementConverterA(conv_buf, m_structHK.AllowFeed, data_direction, index)
+        DalnoMex.Utilities.ElementConverterA(conv_buf, Spare, data_direction, index)
         ' References have no extra slot, so this loop stops one short of the loops below.
         For i = 0 To m_intTotalBirdScales - 1
-            DalnoMex.Utilities.ElementConverterA(conv_buf, m_structHK.BirdRef(i), data_direction, 1)
+            DalnoMex.Utilities.ElementConverterA(conv_buf, m_structHK.BirdRef(i), data_direction, index)
         Next
         For i = 0 To m_intTotalBirdScales
-            DalnoMex.Utilities.ElementConverterA(conv_buf, m_structHK.BirdAvg(i), data_direction, 1)
+            DalnoMex.Utilities.ElementConverterA(conv_buf, m_structHK.BirdAvg(i), data_direction, index)
         Next i
         For i = 0 To m_intTotalBirdScales
-            DalnoMex.Utilities.ElementConverterA(conv_buf, m_structHK.LastWeight(i), data_direction, 1)
+            DalnoMex.Utilities.ElementConverterA(conv_buf, m_structHK.LastWeight(i), data_direction, index)
         Next i
         For i = 0 To m_intTotalBirdScales
-            DalnoMex.Utilities.ElementConverterA(conv_buf, m_structHK.WeighCount(i), data_direction, 1)
+            DalnoMex.Utilities.ElementConverterA(conv_buf, m_structHK.WeighCount(i), data_direction, index)
         Next i
     End Sub
 

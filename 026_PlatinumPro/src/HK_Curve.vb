@@ -146,7 +146,7 @@ Public Class HK_Curve
                 ElementConverterA(conv_buf, m_structHK.Precision.MaxLevel, data_direction, index)
                 ' The standard block is converted only in Standard vent mode. In other modes these
                 ' fields are neither read nor written and keep whatever values they held before.
-                If m_enumVentMode = VentMode.Standard Then
+                If m_enumVentMode = DalnoMex.VentMode.Standard Then
                     ElementConverterA(conv_buf, m_structHK.Standard.MinVentOn, data_direction, index)
                     ElementConverterA(conv_buf, m_structHK.Standard.MinVentOff, data_direction, index)
                     ElementConverterA(conv_buf, m_structHK.Standard.CurtainMin, data_direction, index)
@@ -166,7 +166,7 @@ Public Class HK_Curve
                 ElementConverterA(conv_buf, m_structHK.Precision.FloorHeat_2, data_direction, index)
                 ElementConverterA(conv_buf, m_structHK.Precision.MinLevel, data_direction, index)
                 ElementConverterA(conv_buf, m_structHK.Precision.MaxLevel, data_direction, index)
-                If m_enumVentMode = VentMode.Standard Then
+                If m_enumVentMode = DalnoMex.VentMode.Standard Then
                     ElementConverterA(conv_buf, m_structHK.Standard.MinVentOn, data_direction, index)
                     ElementConverterA(conv_buf, m_structHK.Standard.MinVentOff, data_direction, index)
                     ElementConverterA(conv_buf, m_structHK.Standard.CurtainMin, data_direction, index)
@@ -188,7 +188,7 @@ Public Class HK_Curve
                 ElementConverterA(conv_buf, m_structHK_New.Precision.FloorHeat_2, data_direction, index)
                 ElementConverterA(conv_buf, m_structHK_New.Precision.MinLevel, data_direction, index)
                 ElementConverterA(conv_buf, m_structHK_New.Precision.MaxLevel, data_direction, index)
-                If m_enumVentMode = VentMode.Standard Then
+                If m_enumVentMode = DalnoMex.VentMode.Standard Then
                     ElementConverterA(conv_buf, m_structHK_New.Standard.MinVentOn, data_direction, index)
                     ElementConverterA(conv_buf, m_structHK_New.Standard.MinVentOff, data_direction, index)
                     ElementConverterA(conv_buf, m_structHK_New.Standard.CurtainMin, data_direction, index)
@@ -215,7 +215,7 @@ Public Class HK_Curve
                 ElementConverterA(conv_buf, m_structHK_Ver2.Precision.HeatBeforeTHI, data_direction, index)
                 ElementConverterA(conv_buf, m_structHK_Ver2.Precision.LowAlarmBeforeTHI, data_direction, index)
 
-                If m_enumVentMode = VentMode.Standard Then
+                If m_enumVentMode = DalnoMex.VentMode.Standard Then
                     ElementConverterA(conv_buf, m_structHK_Ver2.Standard.MinVentOn, data_direction, index)
                     ElementConverterA(conv_buf, m_structHK_Ver2.Standard.MinVentOff, data_direction, index)
                     ElementConverterA(conv_buf, m_structHK_Ver2.Standard.CurtainMin, data_direction, index)
@@ -232,7 +232,7 @@ Public Class HK_Curve
     ''' </summary>
     Public Overrides Sub SetRowsAndColsNum()
         m_intTableTotalColumns = 2
-        If m_enumVentMode = VentMode.Standard Then
+        If m_enumVentMode = DalnoMex.VentMode.Standard Then
             ' In Standard mode the count depends only on natural ventilation, not on the memory
             ' version.
             m_intTableTotalRows = IIf(m_enumNaturalVentilation = YES_NO.Yes, 10, 8)
@@ -314,7 +314,7 @@ Public Class HK_Curve
     ''' uses the standard layout.
     ''' </summary>
     Public Overrides Sub ConvertDataFromStructureToDataTable(ByRef dg_table As DalnoMex.datagridTable, SelectedLanguage As Lang)
-        If m_enumVentMode = VentMode.Standard Then
+        If m_enumVentMode = DalnoMex.VentMode.Standard Then
             Call ConvertForStandard(dg_table)
         Else
             Select Case m_enumPlatinumType

@@ -47,7 +47,7 @@ Public Class HK_FeedScale
 
         ' Active and Interlock exist only from v2, and Mode only from v3. On older versions
         ' they keep the default 0 of a new instance.
-        If MyBase.Table_Version >= Version.v2 Then
+        If MyBase.Table_Version >= DalnoMex.TableVersion.Ver_2 Then
 
             Utilities.ElementConverterA(conv_buf, m_structHK.Active, data_direction, i)
             Utilities.ElementConverterA(conv_buf, m_structHK.Interlock, data_direction, i)
@@ -55,7 +55,7 @@ Public Class HK_FeedScale
 
         End If
 
-        If MyBase.Table_Version >= Version.v3 Then
+        If MyBase.Table_Version >= DalnoMex.TableVersion.Ver_3 Then
             Utilities.ElementConverterA(conv_buf, m_structHK.Mode, data_direction, i)
 
         End If
@@ -65,7 +65,7 @@ Public Class HK_FeedScale
         m_intTableTotalColumns = 2
         ' v3 adds a Mode row, so it has 13 rows against 12. On v1, rows 10 and 11 are not
         ' filled.
-        If MyBase.Table_Version >= Version.v3 Then
+        If MyBase.Table_Version >= DalnoMex.TableVersion.Ver_3 Then
             m_intTableTotalRows = 13
         Else
             m_intTableTotalRows = 12
@@ -77,7 +77,7 @@ Public Class HK_FeedScale
         'HK_TRANSLATION
         Dim PumpActiveStr As New List(Of String)(New String() {"PP_Open", "PP_Close"})
         Select Case MyBase.Table_Version
-            Case Version.v1, Version.v2
+            Case DalnoMex.TableVersion.Ver_1, DalnoMex.TableVersion.Ver_2
                 With dg_table
                     ' The status number is appended to the key, so status 3 becomes
                     ' "HK_FeedScaleStatus3".
@@ -92,7 +92,7 @@ Public Class HK_FeedScale
                     .Item(8, 1) = PumpActiveStr(m_structHK.Intermediate)
                     .Item(9, 1) = Utilities.LANG_KEY_ON_OFF(m_structHK.Alarm)
 
-                    If MyBase.Table_Version >= Version.v2 Then
+                    If MyBase.Table_Version >= DalnoMex.TableVersion.Ver_2 Then
                         .Item(10, 1) = PumpActiveStr(m_structHK.Active)
                         .Item(11, 1) = Utilities.LANG_KEY_ON_OFF(m_structHK.Interlock)
                     End If

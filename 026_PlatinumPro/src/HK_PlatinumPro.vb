@@ -43,15 +43,16 @@ Public Class HK_Curtains
     ''' length, so the read size matches the record size.
     ''' </summary>
     Public Overrides Sub CopyData(ByVal data_direction As DataDirection)
+        Dim index As Integer = 1
 
         For ind = 0 To m_structHK.VentTarget.Length - 1
-            Utilities.ElementConverterA(conv_buf, m_structHK.VentTarget(ind), data_direction, 1)
+            Utilities.ElementConverterA(conv_buf, m_structHK.VentTarget(ind), data_direction, index)
         Next
         For ind = 0 To m_structHK.VentPosition.Length - 1
-            Utilities.ElementConverterA(conv_buf, m_structHK.VentPosition(ind), data_direction, 1)
+            Utilities.ElementConverterA(conv_buf, m_structHK.VentPosition(ind), data_direction, index)
         Next
         For ind = 0 To m_structHK.StepNo.Length - 1
-            Utilities.ElementConverterA(conv_buf, m_structHK.StepNo(ind), data_direction, 1)
+            Utilities.ElementConverterA(conv_buf, m_structHK.StepNo(ind), data_direction, index)
         Next
  
     End Sub
@@ -200,15 +201,16 @@ Public Class HK_CurtainsNew
         MyBase.InitializeTable(TablePreferncesSet, RelatedObjects)
     End Sub
     Public Overrides Sub CopyData(ByVal data_direction As DataDirection)
+        Dim index As Integer = 1
 
         For ind = 0 To m_structHK.VentTarget.Length - 1
-            Utilities.ElementConverterA(conv_buf, m_structHK.VentTarget(ind), data_direction, 1)
+            Utilities.ElementConverterA(conv_buf, m_structHK.VentTarget(ind), data_direction, index)
         Next
         For ind = 0 To m_structHK.VentPosition.Length - 1
-            Utilities.ElementConverterA(conv_buf, m_structHK.VentPosition(ind), data_direction, 1)
+            Utilities.ElementConverterA(conv_buf, m_structHK.VentPosition(ind), data_direction, index)
         Next
         For ind = 0 To m_structHK.StepNo.Length - 1
-            Utilities.ElementConverterA(conv_buf, m_structHK.StepNo(ind), data_direction, 1)
+            Utilities.ElementConverterA(conv_buf, m_structHK.StepNo(ind), data_direction, index)
         Next
 
     End Sub

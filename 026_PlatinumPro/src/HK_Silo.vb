@@ -65,30 +65,31 @@ Public Class HK_Silo
     ''' not the field order of the structure. Reordering the loops shifts every later field.
     ''' </summary>
     Public Overrides Sub CopyData(ByVal data_direction As DalnoMex.DataDirection)
+        Dim index As Integer = 1
 
         Dim b As Integer
         For b = 0 To m_intNumberOfSilos - 1
-            Utilities.ElementConverterA(conv_buf, m_structHK.CurrentWeight(b), data_direction, 1)
+            Utilities.ElementConverterA(conv_buf, m_structHK.CurrentWeight(b), data_direction, index)
         Next
 
         For b = 0 To m_intNumberOfSilos - 1
-            Utilities.ElementConverterA(conv_buf, m_structHK.SiloWeight(b), data_direction, 1)
+            Utilities.ElementConverterA(conv_buf, m_structHK.SiloWeight(b), data_direction, index)
         Next
 
         For b = 0 To m_intNumberOfSilos - 1
-            Utilities.ElementConverterA(conv_buf, m_structHK.SiloStep(b), data_direction, 1)
+            Utilities.ElementConverterA(conv_buf, m_structHK.SiloStep(b), data_direction, index)
         Next
 
         For b = 0 To m_intNumberOfSilos - 1
-            Utilities.ElementConverterA(conv_buf, m_structHK.SiloA2D(b), data_direction, 1)
+            Utilities.ElementConverterA(conv_buf, m_structHK.SiloA2D(b), data_direction, index)
         Next
 
         For b = 0 To m_intNumberOfSilos - 1
-            Utilities.ElementConverterA(conv_buf, m_structHK.SiloZero(b), data_direction, 1)
+            Utilities.ElementConverterA(conv_buf, m_structHK.SiloZero(b), data_direction, index)
         Next
 
         For b = 0 To m_intNumberOfSilos - 1
-            Utilities.ElementConverterA(conv_buf, m_structHK.SiloStatus(b), data_direction, 1)
+            Utilities.ElementConverterA(conv_buf, m_structHK.SiloStatus(b), data_direction, index)
         Next
     End Sub
 

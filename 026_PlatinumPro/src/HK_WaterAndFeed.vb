@@ -22,7 +22,6 @@ Public Class HK_WaterAndFeed : Inherits cPlatinumProTable
         ''' Each array's length equals its count, so a count of 0 gives an empty array.
         ''' </summary>
         Public Sub New(ByVal TotalWaters As Integer, ByVal TotalFeeds As Integer, ByVal TotalAugers As Integer)
-            Me = New HK_WaterAndFeedStruct
             ReDim WaterRelay(TotalWaters - 1)
             ReDim FeedRelay(TotalFeeds - 1)
             ReDim AugerRelay(TotalAugers - 1)

@@ -28,7 +28,7 @@ Public Class HouseDimensions
 
         m_intTableCommandID = 67
         _ShowColumnsHeader = False
-        lul_pic = modConsts.SkinFolder & "CommonImages\lul.gif"
+        lul_pic = DalnoMex.modConsts.SkinFolder & "CommonImages\lul.gif"
     End Sub
 #End Region
 

@@ -247,7 +247,7 @@ Public Class JalberaDrive
         'The max value it the number of machinues kinds
         Dim max_tunnel_fans_list As Short = 20
         Dim max_exhaust_fans_list As Short
-        If m_enumPlatinumType = PlatinumType.Platinum2000 Then
+        If m_enumPlatinumType = DalnoMex.PlatinumType.Platinum2000 Then
             max_exhaust_fans_list = 20
         Else
             max_exhaust_fans_list = 30
@@ -291,7 +291,7 @@ Public Class JalberaDrive
         Dim max_tunnel_fans_list As Short = 20
         Dim max_exhaust_fans_list As Short
 
-        If m_enumPlatinumType = PlatinumType.Platinum2000 Then
+        If m_enumPlatinumType = DalnoMex.PlatinumType.Platinum2000 Then
             max_exhaust_fans_list = 20
         Else
             max_exhaust_fans_list = 30

@@ -1121,7 +1121,7 @@ Public Class LevelsOfVentilation : Inherits VentilationTable
     End Function
 
     Private Function ByWeight() As Boolean
-        Return m_objProgramSetup.LevelControl = LevelControl.ByWeight
+        Return m_objProgramSetup.LevelControl = DalnoMex.LevelControl.CM_ByWeight
     End Function
     Private Function DeviceIS(Column As Short) As Short
         ' Non-device columns return -1. PaintDevicesColumns only passes mapped columns, so -1

@@ -33,7 +33,7 @@ Public Class MinMaxLevelByTime
 
         ' Each record's min, max and From are converted at positions i, i+1 and i+2, and i then
         ' advances by one record's length.
-        For i = 1 To TotalTableDataSize Step Len(Min_Max_Level(1))
+        For i = 1 To TableSize Step Len(Min_Max_Level(1))
 
             ElementConverter(conv_buf, Min_Max_Level(index).min, data_direction, i)
             ElementConverter(conv_buf, Min_Max_Level(index).max, data_direction, (i + 1))

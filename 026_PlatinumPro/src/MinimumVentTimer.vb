@@ -22,14 +22,15 @@ Public Class MinimumVentTimer : Inherits cPlatinumProTable
     End Sub
 
     Public Overrides Sub CopyData(ByVal data_direction As DalnoMex.DataDirection)
+        Dim index As Integer = 1
         ' Each record moves five fields. The curtain limits are not edited in the grid, so they go
         ' back out as last read.
         For i = 0 To ARRAY_SIZE
-            Utilities.ElementConverter(conv_buf, VentTimer(i).Day, data_direction, 1, IsBigEndian)
-            Utilities.ElementConverter(conv_buf, VentTimer(i).Onn, data_direction, 1, IsBigEndian)
-            Utilities.ElementConverter(conv_buf, VentTimer(i).Off, data_direction, 1, IsBigEndian)
-            Utilities.ElementConverter(conv_buf, VentTimer(i).curtains_min, data_direction, 1, IsBigEndian)
-            Utilities.ElementConverter(conv_buf, VentTimer(i).curtains_max, data_direction, 1, IsBigEndian)
+            Utilities.ElementConverter(conv_buf, VentTimer(i).Day, data_direction, index, IsBigEndian)
+            Utilities.ElementConverter(conv_buf, VentTimer(i).Onn, data_direction, index, IsBigEndian)
+            Utilities.ElementConverter(conv_buf, VentTimer(i).Off, data_direction, index, IsBigEndian)
+            Utilities.ElementConverter(conv_buf, VentTimer(i).curtains_min, data_direction, index, IsBigEndian)
+            Utilities.ElementConverter(conv_buf, VentTimer(i).curtains_max, data_direction, index, IsBigEndian)
 
         Next
     End Sub

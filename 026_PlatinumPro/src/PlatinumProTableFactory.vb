@@ -29,6 +29,13 @@ Public Class PlatinumProTableFactory
     ''' </summary>
     Protected m_intMemoryVersion As Short
 
+    Public Sub New(PlatinumType As ControllerType, MemoryVersion As Short)
+        m_enumPaltinumType = PlatinumType
+        m_intMemoryVersion = MemoryVersion
+        m_objTablesMenusFunctions = New SortedList(Of String, Action)
+        SetTablesMenuFunctionsPointers()
+    End Sub
+
     ''' <summary>
     ''' Builds the lookup key from both names and runs the matching creator. Returns Nothing when no
     ''' creator is registered for the key. Only the menu name is upper-cased, so the screen name

@@ -214,7 +214,7 @@ Public Class RelayLayout
         ' fewer entries than the grid has rows.
         _mListObjRelayDataForTransmit.Clear()
 
-        For RelayIndex = 0 To m_intTableTotalRows - 1
+        For RelayIndex As Integer = 0 To m_intTableTotalRows - 1
             If Not isErrCard(RelayIndex + 1) Then
                 Dim DeviceID As DalnoMex.DeviceID
                 DeviceID.GroupID = dg_table.Item(RelayIndex, 1)

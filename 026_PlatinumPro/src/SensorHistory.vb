@@ -47,7 +47,7 @@ Public Class SensorHistory
         MyBase.InitializeTable(TablePreferncesSet, RelatedObjects)
 
 
-        If Me.MemoryVersion < ControllerVersion.Ver_20 Then
+        If Me.MemoryVersion < Memory_Version.VER20 Then
             m_objHistoryRecord = New SensorHistoryRecordData_Ver1
             ' The fixed 10 matches the five Short fields of the old layout.
             struct_size = 10
@@ -77,7 +77,7 @@ Public Class SensorHistory
         Dim k As Int32 = 0
         For i As Integer = 0 To m_intNofRecordsInBlock - 1
 
-            If Me.MemoryVersion < ControllerVersion.Ver_20 Then
+            If Me.MemoryVersion < Memory_Version.VER20 Then
                 m_objHistoryRecord = New SensorHistoryRecordData_Ver1
             Else
                 m_objHistoryRecord = New SensorHistoryRecordData
@@ -94,7 +94,7 @@ Public Class SensorHistory
 
             ' Only Ver_20 and later records carry these two fields. Converting them on older
             ' memory would read into the next record.
-            If Me.MemoryVersion >= ControllerVersion.Ver_20 Then
+            If Me.MemoryVersion >= Memory_Version.VER20 Then
                 Utilities.ElementConverterA(conv_buf, m_objHistoryRecord.DummyValue, data_direction, k)
                 Utilities.ElementConverterA(conv_buf, m_objHistoryRecord.TimeAndDat, data_direction, k)
             End If

@@ -28,20 +28,21 @@ Public Class StaticPressure_Standard
     ''' field. Both low targets come before both high targets here, unlike the grid rows.
     ''' </summary>
     Public Overrides Sub CopyData(ByVal data_direction As DataDirection)
-        Utilities.ElementConverterA(conv_buf, new_static_pressure_struct.mv_pressure.LowTarget(0), data_direction, 1)
-        Utilities.ElementConverterA(conv_buf, new_static_pressure_struct.mv_pressure.LowTarget(1), data_direction, 1)
-        Utilities.ElementConverterA(conv_buf, new_static_pressure_struct.mv_pressure.HighTarget(0), data_direction, 1)
-        Utilities.ElementConverterA(conv_buf, new_static_pressure_struct.mv_pressure.HighTarget(1), data_direction, 1)
-        Utilities.ElementConverterA(conv_buf, new_static_pressure_struct.mv_pressure.LowAlarm, data_direction, 1)
-        Utilities.ElementConverterA(conv_buf, new_static_pressure_struct.mv_pressure.HighAlarm, data_direction, 1)
+        Dim index As Integer = 1
+        Utilities.ElementConverterA(conv_buf, new_static_pressure_struct.mv_pressure.LowTarget(0), data_direction, index)
+        Utilities.ElementConverterA(conv_buf, new_static_pressure_struct.mv_pressure.LowTarget(1), data_direction, index)
+        Utilities.ElementConverterA(conv_buf, new_static_pressure_struct.mv_pressure.HighTarget(0), data_direction, index)
+        Utilities.ElementConverterA(conv_buf, new_static_pressure_struct.mv_pressure.HighTarget(1), data_direction, index)
+        Utilities.ElementConverterA(conv_buf, new_static_pressure_struct.mv_pressure.LowAlarm, data_direction, index)
+        Utilities.ElementConverterA(conv_buf, new_static_pressure_struct.mv_pressure.HighAlarm, data_direction, index)
 
-        Utilities.ElementConverterA(conv_buf, new_static_pressure_struct.tunnel_pressure.LowTarget, data_direction, 1)
-        Utilities.ElementConverterA(conv_buf, new_static_pressure_struct.tunnel_pressure.HighTarget, data_direction, 1)
-        Utilities.ElementConverterA(conv_buf, new_static_pressure_struct.tunnel_pressure.LowAlarm, data_direction, 1)
-        Utilities.ElementConverterA(conv_buf, new_static_pressure_struct.tunnel_pressure.HighAlarm, data_direction, 1)
+        Utilities.ElementConverterA(conv_buf, new_static_pressure_struct.tunnel_pressure.LowTarget, data_direction, index)
+        Utilities.ElementConverterA(conv_buf, new_static_pressure_struct.tunnel_pressure.HighTarget, data_direction, index)
+        Utilities.ElementConverterA(conv_buf, new_static_pressure_struct.tunnel_pressure.LowAlarm, data_direction, index)
+        Utilities.ElementConverterA(conv_buf, new_static_pressure_struct.tunnel_pressure.HighAlarm, data_direction, index)
 
-        Utilities.ElementConverterA(conv_buf, new_static_pressure_struct.attic_pressure.LowTarget, data_direction, 1)
-        Utilities.ElementConverterA(conv_buf, new_static_pressure_struct.attic_pressure.HighTarget, data_direction, 1)
+        Utilities.ElementConverterA(conv_buf, new_static_pressure_struct.attic_pressure.LowTarget, data_direction, index)
+        Utilities.ElementConverterA(conv_buf, new_static_pressure_struct.attic_pressure.HighTarget, data_direction, index)
     End Sub
 
     Private Function ConvertPressure(ByVal Pressure As Single, Optional ByVal Zero_Press As Single = 0, Optional ByVal convert As Single = 0, Optional ByVal data_direction As DataDirection = CType(0, DataDirection)) As Object

@@ -42,9 +42,10 @@ Public Class Sys_BirdScaleSetting_Broiler
     ''' order.
     ''' </summary>
     Public Overrides Sub CopyData(ByVal data_direction As DataDirection)
+        Dim index As Integer = 1
 
-        Utilities.ElementConverterA(conv_buf, Me.SysSetting.Upper, data_direction, 1)
-        Utilities.ElementConverterA(conv_buf, Me.SysSetting.Lower, data_direction, 1)
+        Utilities.ElementConverterA(conv_buf, Me.SysSetting.Upper, data_direction, index)
+        Utilities.ElementConverterA(conv_buf, Me.SysSetting.Lower, data_direction, index)
 
     End Sub ' CopyData
 

@@ -62,7 +62,7 @@ Public Class Sys_ControlMode
 
             ' In OPEN_LAB_MODE the ventilation row is dropped from the table definition. Any
             ' exception makes this return False instead of propagating.
-            If m_objProgramSetup.VentMode = VentMode.OPEN_LAB_MODE Then
+            If m_objProgramSetup.VentMode = DalnoMex.VentMode.OPEN_LAB_MODE Then
                 RemoveRowMDTByFieldName("SysPar_ControlMode_VentilationLevel")
             End If
             Return True
@@ -80,7 +80,7 @@ Public Class Sys_ControlMode
         m_intTableTotalColumns = 2
 
         ' set number of rows
-        If m_objProgramSetup.VentMode = VentMode.WITH_VENT_MODE Then
+        If m_objProgramSetup.VentMode = DalnoMex.VentMode.WITH_VENT_MODE Then
             ' This row count must agree with the vent-mode guards in
             ' ConvertDataFromStructureToDataTable and UpdateStruct. Row 2 is touched only when
             ' there are 3 rows.
@@ -99,7 +99,7 @@ Public Class Sys_ControlMode
         dg_table(0, 1) = SysSetting.LightIntensity
         dg_table(1, 1) = SysSetting.TempPressureAlarms
         ' Row 2 exists only in this mode; writing it otherwise would index past the grid.
-        If m_objProgramSetup.VentMode = VentMode.WITH_VENT_MODE Then
+        If m_objProgramSetup.VentMode = DalnoMex.VentMode.WITH_VENT_MODE Then
             dg_table(2, 1) = SysSetting.VentilationLevel
         End If
 
@@ -114,7 +114,7 @@ Public Class Sys_ControlMode
         ' update structure from the table
         SysSetting.LightIntensity = dg_table(0, 1)
         SysSetting.TempPressureAlarms = dg_table(1, 1)
-        If m_objProgramSetup.VentMode = VentMode.WITH_VENT_MODE Then
+        If m_objProgramSetup.VentMode = DalnoMex.VentMode.WITH_VENT_MODE Then
             SysSetting.VentilationLevel = dg_table(2, 1)
         End If
     End Sub

@@ -386,7 +386,7 @@ Public Class Sys_CoolPad
 
         ' Each count here must equal the number of rows InsertDataToTableRows adds for the same
         ' version, mode and ramping setting.
-        If m_enumVentMode = VentMode.VENTMODE_MIN Then
+        If m_enumVentMode = DalnoMex.VentMode.VENTMODE_MIN Then
             Select Case Table_Version
                 Case 1
                     m_intTableTotalRows = 6
@@ -448,7 +448,7 @@ Public Class Sys_CoolPad
     End Sub
 
     Private Sub UpdateDataGridVer1(ByRef dg_table As datagridTable)
-        If m_enumVentMode = VentMode.VENTMODE_MIN Then
+        If m_enumVentMode = DalnoMex.VentMode.VENTMODE_MIN Then
             dg_table(0, 0, -1) = "SysPar_CoolPad_TempBand"
             dg_table(1, 0, -1) = "SysPar_CoolPad_HumBand"
             dg_table(2, 0, -1) = "SysPar_CoolPad_FlushCoolPadAt"
@@ -478,7 +478,7 @@ Public Class Sys_CoolPad
     End Sub
 
     Private Sub UpdateDataGridVer2(ByRef dg_table As datagridTable)
-        If m_enumVentMode = VentMode.VENTMODE_MIN Then
+        If m_enumVentMode = DalnoMex.VentMode.VENTMODE_MIN Then
             ' Only values are written here, by position. The labels must already be in these rows
             ' in this order, as InsertDataToTableRows lays them out.
             dg_table.AddData(DiffToView(m_structCoolPad.Cool_Temp_Hyst), 0, 1)
@@ -503,7 +503,7 @@ Public Class Sys_CoolPad
     End Sub
 
     Private Sub UpdateDataGridVer3(ByRef dg_table As datagridTable)
-        If m_enumVentMode = VentMode.VENTMODE_MIN Then
+        If m_enumVentMode = DalnoMex.VentMode.VENTMODE_MIN Then
             dg_table.AddData(DiffToView(m_structCoolPad.Cool_Temp_Hyst), 0, 1)
             dg_table.AddData(m_structCoolPad.Cool_Hum_Hyst, 1, 1)
             dg_table.AddData(DiffToView(m_structCoolPad.Cool_PadDiff), 2, 1)
@@ -528,7 +528,7 @@ Public Class Sys_CoolPad
     End Sub
 
     Private Sub UpdateDataGridVer4(ByRef dg_table As datagridTable)
-        If m_enumVentMode = VentMode.VENTMODE_MIN Then
+        If m_enumVentMode = DalnoMex.VentMode.VENTMODE_MIN Then
             If m_objProgramSetup.CoolRamping = 0 Then
                 dg_table.AddData(DiffToView(m_structCoolPad.Cool_Temp_Hyst), 0, 1)
                 dg_table.AddData(m_structCoolPad.Cool_Hum_Hyst, 1, 1)
@@ -612,7 +612,7 @@ Public Class Sys_CoolPad
     End Sub
 
     Private Sub UpdateStructVer1(dg_table As datagridTable)
-        If m_enumVentMode = VentMode.VENTMODE_MIN Then
+        If m_enumVentMode = DalnoMex.VentMode.VENTMODE_MIN Then
             ' Version 1 reads by row position, not by name. Row 0 must be TempBand, row 1 HumBand
             ' and so on, as laid out by UpdateDataGridVer1.
             m_structCoolPad.Cool_Temp_Hyst = DiffToTransmit(CType(dg_table(0, 1, -1), Single))
@@ -634,7 +634,7 @@ Public Class Sys_CoolPad
     End Sub
 
     Private Sub UpdateStructVer2(dg_table As datagridTable)
-        If m_enumVentMode = VentMode.VENTMODE_MIN Then
+        If m_enumVentMode = DalnoMex.VentMode.VENTMODE_MIN Then
             ' From version 2 onward, minimum-mode values are looked up by row name, so row order
             ' does not matter here.
             m_structCoolPad.Cool_Temp_Hyst = DiffToTransmit(CType(Utilities.GetValueFromGridByName(dg_table, "SysPar_CoolPad_TempBand", 0), Single))
@@ -656,7 +656,7 @@ Public Class Sys_CoolPad
     End Sub
 
     Private Sub UpdateStructVer3(dg_table As datagridTable)
-        If m_enumVentMode = VentMode.VENTMODE_MIN Then
+        If m_enumVentMode = DalnoMex.VentMode.VENTMODE_MIN Then
             m_structCoolPad.Cool_Temp_Hyst = DiffToTransmit(CType(Utilities.GetValueFromGridByName(dg_table, "SysPar_CoolPad_TempBand", 0), Single))
             m_structCoolPad.Cool_Hum_Hyst = CType(Utilities.GetValueFromGridByName(dg_table, "SysPar_CoolPad_HumBand", 0), Single)
             m_structCoolPad.Cool_PadDiff = DiffToTransmit(CType(Utilities.GetValueFromGridByName(dg_table, "SysPar_CoolPad_DifBetCoolPadsStage", 0), Single))
@@ -676,7 +676,7 @@ Public Class Sys_CoolPad
     End Sub
 
     Private Sub UpdateStructVer4(dg_table As datagridTable)
-        If m_enumVentMode = VentMode.VENTMODE_MIN Then
+        If m_enumVentMode = DalnoMex.VentMode.VENTMODE_MIN Then
             If m_objProgramSetup.CoolRamping = 0 Then
                 m_structCoolPad.Cool_Temp_Hyst = DiffToTransmit(CType(Utilities.GetValueFromGridByName(dg_table, "SysPar_CoolPad_TempBand", 0), Single))
                 m_structCoolPad.Cool_Hum_Hyst = CType(Utilities.GetValueFromGridByName(dg_table, "SysPar_CoolPad_HumBand", 0), Single)
@@ -870,7 +870,7 @@ Public Class Sys_CoolPad
                     RemoveRowMDTByFieldName("SysPar_CoolPad_MinLvlEnableOper5")
                     RemoveRowMDTByFieldName("SysPar_CoolPad_MinLvlEnableOper6")
                 Case 4
-                    If m_enumVentMode = VentMode.VENTMODE_MIN Then
+                    If m_enumVentMode = DalnoMex.VentMode.VENTMODE_MIN Then
                         ' With ramping off, the five ramping rows are dropped.
                         If m_objProgramSetup.CoolRamping = 0 Then
                             RemoveRowMDTByFieldName("SysPar_CoolPadRamping_FromTime")
@@ -916,7 +916,7 @@ Public Class Sys_CoolPad
         With dg_table
             Select Case Table_Version
                 Case 1
-                    If m_objProgramSetup.VentMode = VentMode.VENTMODE_MIN Then
+                    If m_objProgramSetup.VentMode = DalnoMex.VentMode.VENTMODE_MIN Then
                         dg_table.AddRow()
                         .Item(row_num, 0) = "SysPar_CoolPad_TempBand"
                         .Item(Utilities.increase(row_num), 1) = DiffToView(CoolTempHyst)
@@ -935,7 +935,7 @@ Public Class Sys_CoolPad
                     .Item(row_num, 0) = "SysPar_CoolPad_CoolPadFlashDur"
                     .Item(Utilities.increase(row_num), 1) = CoolFlushDuration
 
-                    If m_enumVentMode = VentMode.VENTMODE_MIN Then
+                    If m_enumVentMode = DalnoMex.VentMode.VENTMODE_MIN Then
                         dg_table.AddRow()
                         .Item(row_num, 0) = "SysPar_CoolPad_DifBetCoolPadsStage"
                         .Item(Utilities.increase(row_num), 1) = DiffToView(CoolPadDiff)
@@ -947,7 +947,7 @@ Public Class Sys_CoolPad
                         .Item(Utilities.increase(row_num), 1) = CoolMinLevel
                     End If
                 Case 2
-                    If m_objProgramSetup.VentMode = VentMode.VENTMODE_MIN Then
+                    If m_objProgramSetup.VentMode = DalnoMex.VentMode.VENTMODE_MIN Then
                         dg_table.AddRow()
                         .Item(row_num, 0) = "SysPar_CoolPad_TempBand"
                         .Item(Utilities.increase(row_num), 1) = DiffToView(CoolTempHyst)
@@ -987,7 +987,7 @@ Public Class Sys_CoolPad
                         .Item(Utilities.increase(row_num), 1) = CoolFlushDuration
                     End If
                 Case 3
-                    If m_objProgramSetup.VentMode = VentMode.VENTMODE_MIN Then
+                    If m_objProgramSetup.VentMode = DalnoMex.VentMode.VENTMODE_MIN Then
                         dg_table.AddRow()
                         .Item(row_num, 0) = "SysPar_CoolPad_TempBand"
                         .Item(Utilities.increase(row_num), 1) = DiffToView(CoolTempHyst)
@@ -1036,7 +1036,7 @@ Public Class Sys_CoolPad
                     ' The ramping choice is made before the vent mode here. The other methods test
                     ' vent mode first, but they produce the same row sets.
                     If m_objProgramSetup.CoolRamping = 0 Then
-                        If m_objProgramSetup.VentMode = VentMode.VENTMODE_MIN Then
+                        If m_objProgramSetup.VentMode = DalnoMex.VentMode.VENTMODE_MIN Then
                             dg_table.AddRow()
                             .Item(row_num, 0) = "SysPar_CoolPad_TempBand"
                             .Item(Utilities.increase(row_num), 1) = DiffToView(CoolTempHyst)
@@ -1084,7 +1084,7 @@ Public Class Sys_CoolPad
                     Else
                         ' Ramping rows come first, then pad diff, the six pad levels and the flush
                         ' rows. That gives 14 rows, matching UpdateDataGridVer4 by position.
-                        If m_objProgramSetup.VentMode = VentMode.VENTMODE_MIN Then
+                        If m_objProgramSetup.VentMode = DalnoMex.VentMode.VENTMODE_MIN Then
                             dg_table.AddRow()
                             .Item(row_num, 0) = "SysPar_CoolPadRamping_FromTime"
                             .Item(Utilities.increase(row_num), 1) = Utilities.FromNumToTime(RampingFromTime)
@@ -1177,7 +1177,7 @@ Public Class Sys_CoolPad
             Case 2
                 ' Fields read only inside this If keep their previous values in non-minimum mode.
                 ' CopyDataVer2 still packs them.
-                If m_enumVentMode = VentMode.VENTMODE_MIN Then
+                If m_enumVentMode = DalnoMex.VentMode.VENTMODE_MIN Then
                     CoolTempHyst = DiffToTransmit(CType(Utilities.GetValueFromGridByName(dg_table, "SysPar_CoolPad_TempBand", 0), Single))
                     CoolPadDiff = DiffToTransmit(CType(Utilities.GetValueFromGridByName(dg_table, "SysPar_CoolPad_DifBetCoolPadsStage", 0), Single))
                     ' These properties cast to Ver2, so they rely on InitializeTable having
@@ -1191,7 +1191,7 @@ Public Class Sys_CoolPad
                 CoolFlushTime = CType(Utilities.FromTimeToNum(CType(Utilities.GetValueFromGridByName(dg_table, "SysPar_CoolPad_FlushCoolPadAt", 0), String)), Short)
                 CoolFlushDuration = CType(Utilities.GetValueFromGridByName(dg_table, "SysPar_CoolPad_CoolPadFlashDur", 0), Byte)
             Case 3
-                If m_enumVentMode = VentMode.VENTMODE_MIN Then
+                If m_enumVentMode = DalnoMex.VentMode.VENTMODE_MIN Then
                     CoolTempHyst = DiffToTransmit(CType(Utilities.GetValueFromGridByName(dg_table, "SysPar_CoolPad_TempBand", 0), Single))
                     CoolPadDiff = DiffToTransmit(CType(Utilities.GetValueFromGridByName(dg_table, "SysPar_CoolPad_DifBetCoolPadsStage", 0), Single))
                     ' The Ver3 properties cast to Sys_CoolPad_Struct_Ver3, which matches the
@@ -1212,7 +1212,7 @@ Public Class Sys_CoolPad
                 ' Ramping off reads the version-3 field set. Ramping on reads the ramping rows
                 ' instead of TempBand and HumBand, the rows PrepareMDT removes in that mode.
                 If m_objProgramSetup.CoolRamping = 0 Then
-                    If m_enumVentMode = VentMode.VENTMODE_MIN Then
+                    If m_enumVentMode = DalnoMex.VentMode.VENTMODE_MIN Then
                         CoolTempHyst = DiffToTransmit(CType(Utilities.GetValueFromGridByName(dg_table, "SysPar_CoolPad_TempBand", 0), Single))
                         CoolPadDiff = DiffToTransmit(CType(Utilities.GetValueFromGridByName(dg_table, "SysPar_CoolPad_DifBetCoolPadsStage", 0), Single))
                         CoolMinLevelPadVer3_1 = CType(Utilities.GetValueFromGridByName(dg_table, "SysPar_CoolPad_MinLvlEnableOper1", 0), Byte)
@@ -1226,7 +1226,7 @@ Public Class Sys_CoolPad
                     CoolFlushTime = CType(Utilities.FromTimeToNum(CType(Utilities.GetValueFromGridByName(dg_table, "SysPar_CoolPad_FlushCoolPadAt", 0), String)), Short)
                     CoolFlushDuration = CType(Utilities.GetValueFromGridByName(dg_table, "SysPar_CoolPad_CoolPadFlashDur", 0), Byte)
                 Else
-                    If m_enumVentMode = VentMode.VENTMODE_MIN Then
+                    If m_enumVentMode = DalnoMex.VentMode.VENTMODE_MIN Then
                         ' Cool_Temp_Hyst and Cool_Hum_Hyst are not read in ramping mode. They keep
                         ' their old values and are still packed by CopyDataVer4.
                         RampingFromTime = CType(Utilities.FromTimeToNum(CType(Utilities.GetValueFromGridByName(dg_table, "SysPar_CoolPadRamping_FromTime", 0), String)), Short)

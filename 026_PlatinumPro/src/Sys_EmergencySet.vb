@@ -34,14 +34,15 @@ Public Class Sys_EmergencySet
     ''' grid's row order.
     ''' </summary>
     Public Overrides Sub CopyData(data_direction As DalnoMex.DataDirection)
-        Utilities.ElementConverterA(conv_buf, m_structEmergency.Fans_Delay, data_direction, 1)
-        Utilities.ElementConverterA(conv_buf, m_structEmergency.Dummy, data_direction, 1)
-        Utilities.ElementConverterA(conv_buf, m_structEmergency.MV_Day_1_On, data_direction, 1)
-        Utilities.ElementConverterA(conv_buf, m_structEmergency.MV_Day_1_Off, data_direction, 1)
-        Utilities.ElementConverterA(conv_buf, m_structEmergency.MV_Day_50_On, data_direction, 1)
-        Utilities.ElementConverterA(conv_buf, m_structEmergency.MV_Day_50_Off, data_direction, 1)
-        Utilities.ElementConverterA(conv_buf, m_structEmergency.Backup_Low_Diff, data_direction, 1)
-        Utilities.ElementConverterA(conv_buf, m_structEmergency.Back_High_Diff, data_direction, 1)
+        Dim index As Integer = 1
+        Utilities.ElementConverterA(conv_buf, m_structEmergency.Fans_Delay, data_direction, index)
+        Utilities.ElementConverterA(conv_buf, m_structEmergency.Dummy, data_direction, index)
+        Utilities.ElementConverterA(conv_buf, m_structEmergency.MV_Day_1_On, data_direction, index)
+        Utilities.ElementConverterA(conv_buf, m_structEmergency.MV_Day_1_Off, data_direction, index)
+        Utilities.ElementConverterA(conv_buf, m_structEmergency.MV_Day_50_On, data_direction, index)
+        Utilities.ElementConverterA(conv_buf, m_structEmergency.MV_Day_50_Off, data_direction, index)
+        Utilities.ElementConverterA(conv_buf, m_structEmergency.Backup_Low_Diff, data_direction, index)
+        Utilities.ElementConverterA(conv_buf, m_structEmergency.Back_High_Diff, data_direction, index)
 
     End Sub
     Public Overrides Sub SetRowsAndColsNum()

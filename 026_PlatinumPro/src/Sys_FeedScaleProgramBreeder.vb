@@ -72,33 +72,34 @@ Public Class Sys_FeedScaleProgramBreeder
     ''' starts.
     ''' </summary>
     Public Overrides Sub CopyData(ByVal data_direction As DataDirection)
+        Dim index As Integer = 1
         Dim k As Short
 
-        Utilities.ElementConverterA(conv_buf, Me.m_structMixingFilling.MaxPortionWeight, data_direction, 1)
-        Utilities.ElementConverterA(conv_buf, Me.m_structMixingFilling.StopBand, data_direction, 1)
+        Utilities.ElementConverterA(conv_buf, Me.m_structMixingFilling.MaxPortionWeight, data_direction, index)
+        Utilities.ElementConverterA(conv_buf, Me.m_structMixingFilling.StopBand, data_direction, index)
 
         For k = 0 To Me.m_intTotalHopperAuger
-            Utilities.ElementConverterA(conv_buf, Me.m_structMixingFilling.InterHopperAugerFeedRate(k), data_direction, 1)
+            Utilities.ElementConverterA(conv_buf, Me.m_structMixingFilling.InterHopperAugerFeedRate(k), data_direction, index)
         Next
 
-        Utilities.ElementConverterA(conv_buf, Me.m_structMixingFilling.FeedTare, data_direction, 1)
+        Utilities.ElementConverterA(conv_buf, Me.m_structMixingFilling.FeedTare, data_direction, index)
 
         For k = 0 To Me.m_intTotalHopperAuger
-            Utilities.ElementConverterA(conv_buf, Me.m_structMixingFilling.TimeFirstLineHopper(k), data_direction, 1)
-        Next
-
-        For k = 0 To Me.m_intTotalHopperAuger
-            Utilities.ElementConverterA(conv_buf, Me.m_structMixingFilling.TimeLastLineHopper(k), data_direction, 1)
+            Utilities.ElementConverterA(conv_buf, Me.m_structMixingFilling.TimeFirstLineHopper(k), data_direction, index)
         Next
 
         For k = 0 To Me.m_intTotalHopperAuger
-            Utilities.ElementConverterA(conv_buf, Me.m_structMixingFilling.FeedGap(k), data_direction, 1)
+            Utilities.ElementConverterA(conv_buf, Me.m_structMixingFilling.TimeLastLineHopper(k), data_direction, index)
         Next
 
-        Utilities.ElementConverterA(conv_buf, Me.m_structMixingFilling.NotEmptyTime, data_direction, 1)
-        Utilities.ElementConverterA(conv_buf, Me.m_structMixingFilling.ValveCloseTime, data_direction, 1)
-        Utilities.ElementConverterA(conv_buf, Me.m_structMixingFilling.MaxAugerTime, data_direction, 1)
-        Utilities.ElementConverterA(conv_buf, Me.m_structMixingFilling.Optimizer, data_direction, 1)
+        For k = 0 To Me.m_intTotalHopperAuger
+            Utilities.ElementConverterA(conv_buf, Me.m_structMixingFilling.FeedGap(k), data_direction, index)
+        Next
+
+        Utilities.ElementConverterA(conv_buf, Me.m_structMixingFilling.NotEmptyTime, data_direction, index)
+        Utilities.ElementConverterA(conv_buf, Me.m_structMixingFilling.ValveCloseTime, data_direction, index)
+        Utilities.ElementConverterA(conv_buf, Me.m_structMixingFilling.MaxAugerTime, data_direction, index)
+        Utilities.ElementConverterA(conv_buf, Me.m_structMixingFilling.Optimizer, data_direction, index)
     End Sub ' CopyData
 
     ''' <summary>

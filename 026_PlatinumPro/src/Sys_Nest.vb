@@ -40,10 +40,11 @@ Public Class Sys_Nest
     ''' step when adding fields.
     ''' </summary>
     Public Overrides Sub CopyData(ByVal data_direction As DataDirection)
+        Dim index As Integer = 1
 
-        Utilities.ElementConverterA(conv_buf, Me.m_structSysNest.OpenTime, data_direction, 1)
-        Utilities.ElementConverterA(conv_buf, Me.m_structSysNest.CloseTime, data_direction, 1)
-        Utilities.ElementConverterA(conv_buf, Me.m_structSysNest.Mode, data_direction, 1)
+        Utilities.ElementConverterA(conv_buf, Me.m_structSysNest.OpenTime, data_direction, index)
+        Utilities.ElementConverterA(conv_buf, Me.m_structSysNest.CloseTime, data_direction, index)
+        Utilities.ElementConverterA(conv_buf, Me.m_structSysNest.Mode, data_direction, index)
 
     End Sub
 

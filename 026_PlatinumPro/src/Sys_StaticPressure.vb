@@ -102,9 +102,9 @@ Public Class Sys_StaticPressure
 		' Any other Table_Version copies nothing, so the structure keeps its previous values in
 		' both directions.
 		Select Case Table_Version
-			Case VER_1
+			Case DalnoMex.TableVersion.Ver_1
 				CopyDataVer1(data_direction)
-			Case VER_2, VER_66
+			Case DalnoMex.TableVersion.Ver_2, DalnoMex.TableVersion.Ver_66
 				CopyDataVer2(data_direction)
 		End Select
 	End Sub
@@ -200,8 +200,8 @@ Public Class Sys_StaticPressure
 
 		' This raises the stored structure value itself, not only the displayed one. The next
 		' transmit sends FirstTunnelLevel when the device value was lower.
-		If m_structSysPressure.Tunnel_Low_Press < m_objConfigurator.GetConfiguration(ConfigurationType.PROGRAM_SETUP).FirstTunnelLevel Then
-			m_structSysPressure.Tunnel_Low_Press = m_objConfigurator.GetConfiguration(ConfigurationType.PROGRAM_SETUP).FirstTunnelLevel
+		If m_structSysPressure.Tunnel_Low_Press < m_objConfigurator.GetConfiguration(ConfigurationType.Program).FirstTunnelLevel Then
+			m_structSysPressure.Tunnel_Low_Press = m_objConfigurator.GetConfiguration(ConfigurationType.Program).FirstTunnelLevel
 		End If
 
 
@@ -228,7 +228,7 @@ Public Class Sys_StaticPressure
 
 			' LowInTemp and HighInTemp are added only in V mode, at rows 4 and 5. CheckValidation
 			' relies on LowInTemp sitting directly above HighInTemp.
-			If m_objConfigurator.GetConfiguration(ConfigurationType.PROGRAM_SETUP).VentMode = VentMode.VENT_MODE_V Then
+			If m_objConfigurator.GetConfiguration(ConfigurationType.Program).VentMode = DalnoMex.VentMode.VENT_MODE_V Then
 
 				.AddRow()
 				.Item(row_num, 0) = "SysPar_SP_LowInTemp"
@@ -248,7 +248,7 @@ Public Class Sys_StaticPressure
 			.Item(increase(row_num), 1) = m_structSysPressure.EmergecyOpen
 
 
-			If m_objConfigurator.GetConfiguration(ConfigurationType.PROGRAM_SETUP).VentMode = VentMode.VENT_MODE_V Then
+			If m_objConfigurator.GetConfiguration(ConfigurationType.Program).VentMode = DalnoMex.VentMode.VENT_MODE_V Then
 
 
 				.AddRow()
@@ -295,7 +295,7 @@ Public Class Sys_StaticPressure
 		m_intTableTotalRows = 10
 		' V mode needs 12 rows, indices 0 to 11. Other modes get 11, matching rows 0 to 10 written
 		' by ConvertDataFromStructureToDataTableVer1.
-		If m_objConfigurator.GetConfiguration(ConfigurationType.PROGRAM_SETUP).VentMode = VentMode.VENT_MODE_V Then
+		If m_objConfigurator.GetConfiguration(ConfigurationType.Program).VentMode = DalnoMex.VentMode.VENT_MODE_V Then
 			m_intTableTotalRows += 2
 		Else
 			m_intTableTotalRows += 1
@@ -309,7 +309,7 @@ Public Class Sys_StaticPressure
 	''' <remarks></remarks>
 	Public Overrides Function PrepareMDT(ByVal SelectedLanguage As Lang, Optional ByVal isWeb As Boolean = False) As Boolean
 		Try
-			If m_enumVentMode = VentMode.VENT_MODE_STD Then
+			If m_enumVentMode = DalnoMex.VentMode.VENT_MODE_STD Then
 
 				'The field SysPressure_STD_SecondPressureFan includes 2 sub-fields that link to the DevicesGroupsManager.
 				'This message is too long for the screen.  Therefore we will split this field into 2 diferent rows 
@@ -393,9 +393,9 @@ Public Class Sys_StaticPressure
 	Public Overrides Sub ConvertDataFromStructureToDataTable(ByRef dg_table As datagridTable, SelectedLanguage As Lang)
 
 		Select Case Table_Version
-			Case VER_1
+			Case DalnoMex.TableVersion.Ver_1
 				ConvertDataFromStructureToDataTableVer1(dg_table)
-			Case VER_2, VER_66
+			Case DalnoMex.TableVersion.Ver_2, DalnoMex.TableVersion.Ver_66
 				ConvertDataFromStructureToDataTableVer2(dg_table)
 		End Select
 
@@ -403,7 +403,7 @@ Public Class Sys_StaticPressure
 
 	Public Sub ConvertDataFromStructureToDataTableVer1(ByRef dg_table As datagridTable)
 
-		If m_objConfigurator.GetConfiguration(ConfigurationType.PROGRAM_SETUP).VentMode = VentMode.VENT_MODE_V Then
+		If m_objConfigurator.GetConfiguration(ConfigurationType.Program).VentMode = DalnoMex.VentMode.VENT_MODE_V Then
 			dg_table.Item(0, 1) = m_structSysPressure.Wind_Gust
 			dg_table.Item(1, 1) = m_structSysPressure.Tunnel_press
 			dg_table.Item(2, 1) = m_structSysPressure.TransitionTunnel
@@ -442,7 +442,7 @@ Public Class Sys_StaticPressure
 
 	Public Sub ConvertDataFromStructureToDataTableVer2(ByRef dg_table As datagridTable)
 
-		If m_objConfigurator.GetConfiguration(ConfigurationType.PROGRAM_SETUP).VentMode = VentMode.VENT_MODE_V Then
+		If m_objConfigurator.GetConfiguration(ConfigurationType.Program).VentMode = DalnoMex.VentMode.VENT_MODE_V Then
 			dg_table.Item(0, 1) = m_structSysPressure.Wind_Gust
 			dg_table.Item(1, 1) = m_structSysPressure.Tunnel_press
 			dg_table.Item(2, 1) = m_structSysPressure.TransitionTunnel
@@ -453,8 +453,8 @@ Public Class Sys_StaticPressure
 			dg_table.Item(7, 1) = m_structSysPressure.EmergecyOpen
 			dg_table.Item(8, 1) = m_structSysPressure.Min_Level_Low_Press
 			'limit tunnel pressure to firsttunnellevel (MANUAL/AUTO FIRST TUN ONLY)
-			If m_structSysPressure.Tunnel_Low_Press < m_objConfigurator.GetConfiguration(ConfigurationType.PROGRAM_SETUP).FirstTunnelLevel Then
-				m_structSysPressure.Tunnel_Low_Press = m_objConfigurator.GetConfiguration(ConfigurationType.PROGRAM_SETUP).FirstTunnelLevel
+			If m_structSysPressure.Tunnel_Low_Press < m_objConfigurator.GetConfiguration(ConfigurationType.Program).FirstTunnelLevel Then
+				m_structSysPressure.Tunnel_Low_Press = m_objConfigurator.GetConfiguration(ConfigurationType.Program).FirstTunnelLevel
 			End If
 			dg_table.Item(9, 1) = m_structSysPressure.Tunnel_Low_Press
 			dg_table.Item(10, 1) = m_structSysPressure.Press_Produce_Time
@@ -488,7 +488,7 @@ Public Class Sys_StaticPressure
 	Private Sub SetLowSPAlarmTunnel(ByRef dg_table As datagridTable)
 		' This reads m_objProgramSetup, not m_objConfigurator, for VentMode and FirstTunnelLevel.
 		' With FirstTunnelLevel = 0, row 9 is left as already written.
-		If (m_objProgramSetup.VentMode = VentMode.VENT_MODE_V) AndAlso m_objProgramSetup.FirstTunnelLevel > 0 Then
+		If (m_objProgramSetup.VentMode = DalnoMex.VentMode.VENT_MODE_V) AndAlso m_objProgramSetup.FirstTunnelLevel > 0 Then
 			' Row 9 is shown as FirstTunnelLevel when it is lower; otherwise it is rewritten from
 			' Tunnel_Low_Press.
 			If dg_table.Item(9, 1) < Convert.ToInt32(m_objProgramSetup.FirstTunnelLevel) Then
@@ -508,7 +508,7 @@ Public Class Sys_StaticPressure
 	''' <remarks></remarks>
 	Public Overrides Sub UpdateStruct(ByRef dg_table As datagridTable, Optional ByRef AbortTransmit As Boolean = False)
 
-		If (m_objProgramSetup.VentMode = VentMode.VENT_MODE_V) Then
+		If (m_objProgramSetup.VentMode = DalnoMex.VentMode.VENT_MODE_V) Then
 			m_structSysPressure.Wind_Gust = dg_table.Item(0, 1)
 			m_structSysPressure.Tunnel_press = dg_table.Item(1, 1)
 			m_structSysPressure.TransitionTunnel = dg_table.Item(2, 1)
@@ -555,7 +555,7 @@ Public Class Sys_StaticPressure
 	Public Overrides Sub UpdateStructFromDataTable(ByRef dg_table As datagridTable)
 		' Values are looked up by field name, so this path does not depend on row order. The STD
 		' fan choice is still an index into m_listTunnelFan.
-		If (m_objProgramSetup.VentMode = VentMode.VENT_MODE_V) Then
+		If (m_objProgramSetup.VentMode = DalnoMex.VentMode.VENT_MODE_V) Then
 			m_structSysPressure.Wind_Gust = GetValueFromGridByName(dg_table, "SysPar_SP_WindGustTime")
 			m_structSysPressure.Tunnel_press = GetValueFromGridByName(dg_table, "SysPar_SP_SPressureTunnel")
 			m_structSysPressure.TransitionTunnel = GetValueFromGridByName(dg_table, "SysPar_SP_TransitionalTunnel")
@@ -605,7 +605,7 @@ Public Class Sys_StaticPressure
 		' rule. Any row not listed gets MinValue = MaxValue = 0 and an empty message.
 		Dim firstColumn As String = CStr(dt_table.Rows(row_num).Item(0)).ToString.Split(".")(0)
 
-		If m_objConfigurator.GetConfiguration(ConfigurationType.PROGRAM_SETUP).VentMode = VentMode.VENT_MODE_V Then
+		If m_objConfigurator.GetConfiguration(ConfigurationType.Program).VentMode = DalnoMex.VentMode.VENT_MODE_V Then
 
 			Select Case firstColumn
 				Case "SysPar_SP_LowInTemp"
@@ -613,9 +613,9 @@ Public Class Sys_StaticPressure
 				Case "SysPar_SP_HighInTemp"
 					m_objNumricMinMaxValue = GetPressureHighIncomingTempBoundaries()
 				Case "SysPar_SP_LowSPAlarmTun"
-					m_objNumricMinMaxValue = GetLowStaticPressureAlarmMinLevelTunnelBoundaries(m_objConfigurator.GetConfiguration(ConfigurationType.PROGRAM_SETUP).FirstTunnelLevel, dt_table)
+					m_objNumricMinMaxValue = GetLowStaticPressureAlarmMinLevelTunnelBoundaries(m_objConfigurator.GetConfiguration(ConfigurationType.Program).FirstTunnelLevel, dt_table)
 				Case "SysPar_SP_LowSPAlarmMinV"
-					m_objNumricMinMaxValue = GetLowStaticPressureAlarmMinLevelMinVentVBoundaries(dt_table, m_objConfigurator.GetConfiguration(ConfigurationType.PROGRAM_SETUP).FirstTunnelLevel)
+					m_objNumricMinMaxValue = GetLowStaticPressureAlarmMinLevelMinVentVBoundaries(dt_table, m_objConfigurator.GetConfiguration(ConfigurationType.Program).FirstTunnelLevel)
 			End Select
 
 		Else
@@ -671,7 +671,7 @@ Public Class Sys_StaticPressure
 			m_objCheckValidationResult.CheckValidationChanges.Rows(row_num).Item(col_num) = help_array(row_num, col_num)
 		Else
 
-			If m_objConfigurator.GetConfiguration(ConfigurationType.PROGRAM_SETUP).VentMode = VentMode.VENT_MODE_V Then
+			If m_objConfigurator.GetConfiguration(ConfigurationType.Program).VentMode = DalnoMex.VentMode.VENT_MODE_V Then
 
 				Select Case firstColumn
 
@@ -703,12 +703,12 @@ Public Class Sys_StaticPressure
 					Case "SysPar_SP_CurtPosEmergency"
 
 					Case "SysPar_SP_LowSPAlarmMinV"
-						Dim LowStaticPressureAlarmMinLevelMinVentVNumricMinMaxValueObject As NumricMinMaxValueObject = LowStaticPressureAlarmMinLevelMinVentVCheckValidation(TableDataBeforeChange, m_objConfigurator.GetConfiguration(ConfigurationType.PROGRAM_SETUP).FirstTunnelLevel, value)
+						Dim LowStaticPressureAlarmMinLevelMinVentVNumricMinMaxValueObject As NumricMinMaxValueObject = LowStaticPressureAlarmMinLevelMinVentVCheckValidation(TableDataBeforeChange, m_objConfigurator.GetConfiguration(ConfigurationType.Program).FirstTunnelLevel, value)
 						Dim LowStaticPressureAlarmMinLevelMinVentVMaxValue As Single = LowStaticPressureAlarmMinLevelMinVentVNumricMinMaxValueObject.MaxValue
 						Dim LowStaticPressureAlarmMinLevelMinVentVValueMinvalue As Single = LowStaticPressureAlarmMinLevelMinVentVNumricMinMaxValueObject.MinValue
 
 					Case "SysPar_SP_LowSPAlarmTun"
-						Dim LowStaticPressureAlarmMinLevelTunnelNumricMinMaxValueObject As NumricMinMaxValueObject = GetLowStaticPressureAlarmMinLevelTunnelBoundaries(m_objConfigurator.GetConfiguration(ConfigurationType.PROGRAM_SETUP).FirstTunnelLevel, TableDataBeforeChange)
+						Dim LowStaticPressureAlarmMinLevelTunnelNumricMinMaxValueObject As NumricMinMaxValueObject = GetLowStaticPressureAlarmMinLevelTunnelBoundaries(m_objConfigurator.GetConfiguration(ConfigurationType.Program).FirstTunnelLevel, TableDataBeforeChange)
 						Dim LowStaticPressureAlarmMinLevelTunnelMaxValue As Single = LowStaticPressureAlarmMinLevelTunnelNumricMinMaxValueObject.MaxValue
 						Dim LowStaticPressureAlarmMinLevelTunnelMinvalue As Single = LowStaticPressureAlarmMinLevelTunnelNumricMinMaxValueObject.MinValue
 

@@ -220,7 +220,7 @@ Public Class Sys_TempAndTimerSetting
         Dim s As String = CType(m_objCheckValidationResult.CheckValidationChanges.Rows(row_num)(0), String).ToString().Split("."c)(0)
         Select Case s
             Case "Min_Attic_Temp"
-                If m_objProgramSetup.VentMode = VentMode.Open Then
+                If m_objProgramSetup.VentMode = DalnoMex.VentMode.Open Then
                     ' The minimum attic row must sit directly above the maximum attic row. With a
                     ' maximum of 30, the minimum may reach 29.5 in view units.
                     m_objNumricMinMaxValue.MaxValue() = Val(m_objCheckValidationResult.CheckValidationChanges.Rows(row_num + 1)(col_num)) - TempToView(0.5, False)
@@ -232,7 +232,7 @@ Public Class Sys_TempAndTimerSetting
                     m_objNumricMinMaxValue.MinValue() = TempToView(-40, False)
                 End If
             Case "Max_Attic_Temp"
-                If m_objProgramSetup.VentMode = VentMode.Open Then
+                If m_objProgramSetup.VentMode = DalnoMex.VentMode.Open Then
                     m_objNumricMinMaxValue.MaxValue() = TempToView(70, False)
                     ' Mirrors the minimum row: the maximum must be at least the row above plus
                     ' 0.5.

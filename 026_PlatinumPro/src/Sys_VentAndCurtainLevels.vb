@@ -529,7 +529,7 @@ Public Class Sys_VentAndCurtainLevels
         ' UpdateStruct uses the same VentMode test to pick the read-back. The grid layout and the
         ' read-back must use the same mode, because they look rows up by name and, in the standard
         ' layout, by fixed row.
-        If m_enumVentMode = VentMode.precision Then
+        If m_enumVentMode = DalnoMex.VentMode.precision Then
             Me.ConvertDataPrecision(dg_table)
         Else
             Me.ConvertDataStandard(dg_table)
@@ -709,8 +709,8 @@ Public Class Sys_VentAndCurtainLevels
 
                 ' The same PlatinumV4/PlatinumE test guards the zone inlet read-back in
                 ' UpdateTunnelCurtainsStruct, so change both together.
-                If m_enumPlatinumType = PlatinumType.PlatinumV4 Or
-                    m_enumPlatinumType = PlatinumType.PlatinumE Then
+                If m_enumPlatinumType = DalnoMex.PlatinumType.PlatinumV4 Or
+                    m_enumPlatinumType = DalnoMex.PlatinumType.PlatinumE Then
 
                     dg_table.AddRow()
                     dg.Item(utilities.increase(row_num), 1) = ZoneInletOpMode
@@ -765,7 +765,7 @@ Public Class Sys_VentAndCurtainLevels
     End Function
 
     Public Overrides Sub UpdateStruct(ByRef dg_table As datagridTable, Optional ByRef AbortTransmit As Boolean = False)
-        If m_enumVentMode = VentMode.precision Then
+        If m_enumVentMode = DalnoMex.VentMode.precision Then
             UpdateTunnelCurtainsStruct(dg_table)
         Else
             UpdateStructStandard(dg_table)
@@ -789,7 +789,7 @@ Public Class Sys_VentAndCurtainLevels
                 m_structSysCurtain.Max_Temp_For_Attic = MyBase.TempToTransmit(CSng(dg_table.GetValueFromGridByName("SysPar_Att_MaxTempDisAttic", 0)))
             Case Else
 
-                If m_enumVentMode = VentMode.precision Then
+                If m_enumVentMode = DalnoMex.VentMode.precision Then
 
                     ' TR_Curt_Stop_Fan is read only for memory versions below v17, and Temp_Choice
                     ' only from v18.
@@ -858,8 +858,8 @@ Public Class Sys_VentAndCurtainLevels
                 m_structSysCurtain.Attic_To_Time = FromTimeToNum(CStr(dg_table.GetValueFromGridByName("SysPar_AttOperateToTime", 0)))
                 m_structSysCurtain.Attic_Max_Temp = MyBase.TempToTransmit(CSng(dg_table.GetValueFromGridByName("SysPar_Att_MaxTempDisAttic", 0)))
 
-                If m_enumPlatinumType = PlatinumType.PlatinumV4 Or
-                   m_enumPlatinumType = PlatinumType.PlatinumE Then
+                If m_enumPlatinumType = DalnoMex.PlatinumType.PlatinumV4 Or
+                   m_enumPlatinumType = DalnoMex.PlatinumType.PlatinumE Then
 
                     m_structZoneInletSet.Compensation = CByte(dg_table.GetValueFromGridByName("SysPar_ZoneInlet_Compensation", 0))
                     m_structZoneInletSet.CompensationDelay = CByte(dg_table.GetValueFromGridByName("SysPar_ZoneInlet_CompensationDelay", 0))

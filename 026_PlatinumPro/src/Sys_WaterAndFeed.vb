@@ -109,20 +109,21 @@ Public Class Sys_WaterAndFeed
 
 
     Protected Overrides Sub CopyDataForReceive()
+        Dim index As Integer = 1
         Dim x As Object
         ' Wire order is FeedCycle, FeedDays, FeedWeek, Quantity, WaterFrom(0), WaterFrom(1),
         ' WaterTo(0), WaterTo(1). The grid instead shows From0, To0, From1, To1, so the two orders
         ' must not be confused.
-        ElementConverter(conv_buf, m_structWaterAndFeed.FeedCycle, DataDirection.FromByteArrayToElement, 1, MyBase.IsBigEndian)
-        ElementConverter(conv_buf, m_structWaterAndFeed.FeedDays, DataDirection.FromByteArrayToElement, 1, MyBase.IsBigEndian)
-        ElementConverter(conv_buf, m_structWaterAndFeed.FeedWeek, DataDirection.FromByteArrayToElement, 1, MyBase.IsBigEndian)
-        ElementConverter(conv_buf, m_structWaterAndFeed.Quantity, DataDirection.FromByteArrayToElement, 1, MyBase.IsBigEndian)
+        ElementConverter(conv_buf, m_structWaterAndFeed.FeedCycle, DataDirection.FromByteArrayToElement, index, MyBase.IsBigEndian)
+        ElementConverter(conv_buf, m_structWaterAndFeed.FeedDays, DataDirection.FromByteArrayToElement, index, MyBase.IsBigEndian)
+        ElementConverter(conv_buf, m_structWaterAndFeed.FeedWeek, DataDirection.FromByteArrayToElement, index, MyBase.IsBigEndian)
+        ElementConverter(conv_buf, m_structWaterAndFeed.Quantity, DataDirection.FromByteArrayToElement, index, MyBase.IsBigEndian)
 
         For x = 0 To m_structWaterAndFeed.WaterFrom.Length - 1
-            ElementConverter(conv_buf, m_structWaterAndFeed.WaterFrom(x), DataDirection.FromByteArrayToElement, 1, MyBase.IsBigEndian)
+            ElementConverter(conv_buf, m_structWaterAndFeed.WaterFrom(x), DataDirection.FromByteArrayToElement, index, MyBase.IsBigEndian)
         Next
         For x = 0 To m_structWaterAndFeed.WaterTo.Length - 1
-            ElementConverter(conv_buf, m_structWaterAndFeed.WaterTo(x), DataDirection.FromByteArrayToElement, 1, MyBase.IsBigEndian)
+            ElementConverter(conv_buf, m_structWaterAndFeed.WaterTo(x), DataDirection.FromByteArrayToElement, index, MyBase.IsBigEndian)
         Next
 
         ' The day count is FeedCycle + 1. For example, FeedCycle 3 gives 4 days and FeedCycle 6
@@ -146,19 +147,20 @@ Public Class Sys_WaterAndFeed
     End Sub
 
     Protected Overrides Sub CopyDataForTransmit()
+        Dim index As Integer = 1
         Dim x As Object
 
         ' Must write fields in exactly the order CopyDataForReceive reads them, or the device will
         ' misread every field after the first difference.
-        ElementConverter(conv_buf, m_structWaterAndFeed.FeedCycle, DataDirection.FromElementToByteArray, 1, MyBase.IsBigEndian)
-        ElementConverter(conv_buf, m_structWaterAndFeed.FeedDays, DataDirection.FromElementToByteArray, 1, MyBase.IsBigEndian)
-        ElementConverter(conv_buf, m_structWaterAndFeed.FeedWeek, DataDirection.FromElementToByteArray, 1, MyBase.IsBigEndian)
-        ElementConverter(conv_buf, m_structWaterAndFeed.Quantity, DataDirection.FromElementToByteArray, 1, MyBase.IsBigEndian)
+        ElementConverter(conv_buf, m_structWaterAndFeed.FeedCycle, DataDirection.FromElementToByteArray, index, MyBase.IsBigEndian)
+        ElementConverter(conv_buf, m_structWaterAndFeed.FeedDays, DataDirection.FromElementToByteArray, index, MyBase.IsBigEndian)
+        ElementConverter(conv_buf, m_structWaterAndFeed.FeedWeek, DataDirection.FromElementToByteArray, index, MyBase.IsBigEndian)
+        ElementConverter(conv_buf, m_structWaterAndFeed.Quantity, DataDirection.FromElementToByteArray, index, MyBase.IsBigEndian)
         For x = 0 To m_structWaterAndFeed.WaterFrom.Length - 1
-            ElementConverter(conv_buf, m_structWaterAndFeed.WaterFrom(x), DataDirection.FromElementToByteArray, 1, MyBase.IsBigEndian)
+            ElementConverter(conv_buf, m_structWaterAndFeed.WaterFrom(x), DataDirection.FromElementToByteArray, index, MyBase.IsBigEndian)
         Next
         For x = 0 To m_structWaterAndFeed.WaterTo.Length - 1
-            ElementConverter(conv_buf, m_structWaterAndFeed.WaterTo(x), DataDirection.FromElementToByteArray, 1, MyBase.IsBigEndian)
+            ElementConverter(conv_buf, m_structWaterAndFeed.WaterTo(x), DataDirection.FromElementToByteArray, index, MyBase.IsBigEndian)
         Next
         ' Only the derived cycle state is updated. The receive snapshots keep the last received
         ' values.

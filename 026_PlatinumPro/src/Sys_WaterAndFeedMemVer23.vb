@@ -1,5 +1,4 @@
 Imports DalnoMex
-Imports DevicesGroupsManager.Utilities
 Imports ControllerConfiguration
 Imports System.Math
 Imports System.Runtime.InteropServices

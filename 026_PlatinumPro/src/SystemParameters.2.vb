@@ -218,7 +218,7 @@ Partial Public Class SystemParameters
                 With dg_table
                     ' The stop-fan and second-inlet rows appear only in curtain-level vent mode.
                     ' Other modes start directly with calibration.
-                    If m_objProgramSetup.VentMode = VentMode.Curtain_Lvl Then
+                    If m_objProgramSetup.VentMode = DalnoMex.VentMode.Curtain_Lvl Then
                         .AddRow()
                         .item(row_num, enum_table_columns.eName) = "SysPar_Curts_StopFansCurtMove"
                         .item(increase(row_num), enum_table_columns.eValue) = m_objSys_VentAndCurtainLevels.TRCurtStopFan
@@ -237,7 +237,7 @@ Partial Public Class SystemParameters
                     .item(increase(row_num), enum_table_columns.eValue) = TempToView(m_objSys_VentAndCurtainLevels.AtticMinTemp, False)
                     ' Slot two is the attic target level in curtain-level mode and the attic
                     ' maximum temperature otherwise.
-                    If m_objProgramSetup.VentMode = VentMode.Curtain_Lvl Then
+                    If m_objProgramSetup.VentMode = DalnoMex.VentMode.Curtain_Lvl Then
                         .AddRow()
                         .item(row_num, enum_table_columns.eName) = "SysPar_Att_OperateToLevel"
                         .item(increase(row_num), enum_table_columns.eValue) = m_objSys_VentAndCurtainLevels.AtticToLevel
@@ -255,7 +255,7 @@ Partial Public Class SystemParameters
                     .item(increase(row_num), enum_table_columns.eValue) = FromNumToTime(m_objSys_VentAndCurtainLevels.AtticToTime)
                     ' Slot five is the maximum temperature in curtain-level mode and the attic
                     ' stop fan otherwise. Each mode shows the maximum temperature exactly once.
-                    If m_objProgramSetup.VentMode = VentMode.Curtain_Lvl Then
+                    If m_objProgramSetup.VentMode = DalnoMex.VentMode.Curtain_Lvl Then
                         .AddRow()
                         .item(row_num, enum_table_columns.eName) = "SysPar_Att_MaxTempDisAttic"
                         .item(increase(row_num), enum_table_columns.eValue) = TempToView(m_objSys_VentAndCurtainLevels.AtticMaxTemp, False)
@@ -274,7 +274,7 @@ Partial Public Class SystemParameters
             Case 17 To 23
                 With dg_table
                     UpdateCurtainCalibrationSetInGrid(dg_table, row_num, combo_row_index, header_row_index, Decimal_row_index)
-                    If m_objProgramSetup.VentMode = VentMode.Temperature Then
+                    If m_objProgramSetup.VentMode = DalnoMex.VentMode.Temperature Then
                         UpdateCurtainTempSetInGrid(dg_table, row_num, combo_row_index, header_row_index, Decimal_row_index)
                     End If
 
@@ -307,7 +307,7 @@ Partial Public Class SystemParameters
             Case Else
                 With dg_table
                     UpdateCurtainCalibrationSetInGrid(dg_table, row_num, combo_row_index, header_row_index, Decimal_row_index)
-                    If m_objProgramSetup.VentMode = VentMode.Temperature Then
+                    If m_objProgramSetup.VentMode = DalnoMex.VentMode.Temperature Then
                         UpdateCurtainTempSetInGrid(dg_table, row_num, combo_row_index, header_row_index, Decimal_row_index)
                     End If
 

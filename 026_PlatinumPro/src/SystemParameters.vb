@@ -155,15 +155,15 @@ Partial Public Class SystemParameters
 
         ' Only By Weight and Soft level control get a min/max level table. Any other setting
         ' leaves both Nothing, and the grid skips them.
-        If m_objProgramSetup.LevelControl = LevelControl.ByByWeight Then
+        If m_objProgramSetup.LevelControl = DalnoMex.LevelControl.CM_ByWeight Then
             m_objSys_WeightMinMaxLevel = Me.CreateObjectReference(GetType(Sys_ByWeightMinMaxLevel).Name, True, True)
-        ElseIf m_objProgramSetup.LevelControl = LevelControl.Soft Then
+        ElseIf m_objProgramSetup.LevelControl = DalnoMex.LevelControl.CM_SoftMin Then
             m_objSys_SoftMinMaxLevel = Me.CreateObjectReference(GetType(Sys_SoftMinMaxLevel).Name, True, True)
 
         End If
 
 
-        If m_objProgramSetup.VentMode = VentMode.Precision Then
+        If m_objProgramSetup.VentMode = DalnoMex.VentMode.Precision Then
             m_objSys_Humidity = Me.CreateObjectReference(GetType(Sys_Humidity).Name, True, False)
             m_objSys_Foggers = Me.CreateObjectReference(GetType(Sys_Foggers).Name, True, True)
         Else
@@ -174,7 +174,7 @@ Partial Public Class SystemParameters
 
         End If
 
-        If m_objProgramSetup.VentMode = VentMode.Precision Then
+        If m_objProgramSetup.VentMode = DalnoMex.VentMode.Precision Then
             If m_intMemoryVersion >= 23 Then
                 ' From memory version 23 this field holds the Ver2 ammonia table. Below 18 it
                 ' stays Nothing, matching the version check in the precision grid.
@@ -190,7 +190,7 @@ Partial Public Class SystemParameters
         ' The standard ammonia and CO2 treatment tables need both Standard mode and memory version
         ' 19 or higher.
         If m_intMemoryVersion >= 19 Then
-            If m_objProgramSetup.VentMode = VentMode.Standard Then
+            If m_objProgramSetup.VentMode = DalnoMex.VentMode.Standard Then
                 m_objSys_AmmoniaTreatmentStandard = Me.CreateObjectReference(GetType(Sys_AmmoniaTreatmentStandard).Name, True, True)
                 m_objSys_CO2TreatmentStandard = Me.CreateObjectReference(GetType(Sys_CO2TreatmentStandard).Name, True, True)
             End If
@@ -330,7 +330,7 @@ Partial Public Class SystemParameters
     ''' </summary>
     Public Overrides Sub ConvertDataFromStructureToDataTable(ByRef dg_table As datagridTable, ByVal SelectedLanguage As Lang)
 
-        If MyBase.VentMode = VentMode.Precision Then ' Precision
+        If MyBase.VentMode = DalnoMex.VentMode.Precision Then ' Precision
             UpdateDataGridPrecision(dg_table)
         Else ' Standard
             UpdateDataGridVerStandard(dg_table)
@@ -378,9 +378,9 @@ Partial Public Class SystemParameters
         End If
         m_objSys_StaticPressure.InsertDataToTableRows(dg_table, RowNum, ComboRowIndex, HeaderRowIndex, DecimalRowIndex, Nothing)
         m_objSys_VentilationLevels.InsertDataToTableRows(dg_table, RowNum, ComboRowIndex, HeaderRowIndex, DecimalRowIndex, Nothing)
-        If m_objProgramSetup.LevelControl = LevelControl.ByByWeight Then
+        If m_objProgramSetup.LevelControl = DalnoMex.LevelControl.CM_ByWeight Then
             m_objSys_WeightMinMaxLevel.InsertDataToTableRows(dg_table, RowNum, ComboRowIndex, HeaderRowIndex, DecimalRowIndex, Nothing)
-        ElseIf m_objProgramSetup.LevelControl = LevelControl.Soft Then
+        ElseIf m_objProgramSetup.LevelControl = DalnoMex.LevelControl.CM_SoftMin Then
             m_objSys_SoftMinMaxLevel.InsertDataToTableRows(dg_table, RowNum, ComboRowIndex, HeaderRowIndex, DecimalRowIndex, Nothing)
         End If
 

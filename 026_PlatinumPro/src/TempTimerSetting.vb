@@ -165,7 +165,7 @@ Public Class TempTimerSetting
                         Me.m_ObjTempTimer.CheckBox2 = False
                         Me.m_ObjTempTimer.ComboBox = False
                         Me.m_ObjTempTimer.DeviceName_Num = $"LangKey_ParametersOnly_3{"||"}* {"||"}${group_key_name}{"||"}{Me.m_objDevicesGroupsManager.DeviceNumber(dwTemp)}"
-                        If Me.m_objDevicesGroupsManager.GetLanguageForDisplay = Lang.KOR Then
+                        If Me.m_objDevicesGroupsManager.GetLanguageForDisplay = Lang.KOREAN Then
                             If Me.m_ObjTempTimer.DeviceName_Num.Contains("Low") Then
                                 Me.m_ObjTempTimer.DeviceName_Num = Replace(Me.m_ObjTempTimer.DeviceName_Num, "Low ", "")
                             End If

@@ -463,7 +463,7 @@ Public Class TemperatureCurve
     ''' <param name="UserUnitSettings">=> me.m_objProgramSetup.UserUnitsSettings</param>
     ''' <returns>NumricMinMaxValueObject</returns>
     ''' <remarks></remarks>
-    Public Overrides Function GetMinMaxValue(ByVal row_num As Integer, ByVal col_num As Integer, dt_table As DataTable, ByVal UserUnitSettings) As DalnoMex.NumricMinMaxValueObject
+    Public Overrides Function GetMinMaxValue(ByVal row_num As Integer, ByVal col_num As Integer, dt_table As DataTable, ByVal UserUnitSettings As Object) As DalnoMex.NumricMinMaxValueObject
 
         ' The result object is reused between calls. Resetting it here makes a column with no
         ' matching case return a 0 to 0 range with no message.

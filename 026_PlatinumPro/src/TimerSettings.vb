@@ -20,9 +20,10 @@ Public Class TimerSettings : Inherits cPlatinumProTable
 
     Public Overrides Sub CopyData(ByVal data_direction As DataDirection)
         ' Off precedes Onn in the buffer, while the grid shows Onn before Off.
+        Dim index As Integer = 1
         For i = 0 To 4
-            Utilities.ElementConverter(conv_buf, timer_set(i).Off, data_direction, 1, IsBigEndian)
-            Utilities.ElementConverter(conv_buf, timer_set(i).Onn, data_direction, 1, IsBigEndian)
+            Utilities.ElementConverter(conv_buf, timer_set(i).Off, data_direction, index, IsBigEndian)
+            Utilities.ElementConverter(conv_buf, timer_set(i).Onn, data_direction, index, IsBigEndian)
         Next
     End Sub
 

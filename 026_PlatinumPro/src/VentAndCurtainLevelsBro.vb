@@ -181,7 +181,7 @@ Public Class VentAndCurtainLevelsBro
     Protected Overrides Sub SetDevicesColumnIndex()
         ' The Layers_400 models use the layout with zone inlet columns; every other type uses the
         ' Bro layout.
-        If (m_enumPlatinumType = PlatinumType.Layers_400Digital) Or (m_enumPlatinumType = PlatinumType.Layers_400Mini) Then
+        If (m_enumPlatinumType = DalnoMex.PlatinumType.Layers_400Digital) Or (m_enumPlatinumType = DalnoMex.PlatinumType.Layers_400Mini) Then
             SetDevicesColumnIndexLayers()
         Else
             SetDevicesColumnIndexBro()

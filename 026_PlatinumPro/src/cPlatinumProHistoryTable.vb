@@ -17,6 +17,19 @@ Public Class cPlatinumProHistoryTable
     Protected m_enumPlatinumType As ControllerType
     Protected m_listStrHistoryViewItems As List(Of String)
     Protected m_objPropertyTable As HistoryPropertyBaseTable
+    ''' <summary>
+    ''' Which scale records the breeder-as-broiler history shows; handed on by name through the
+    ''' preferences.
+    ''' </summary>
+    Protected m_enumAsBroBre As BroAsBre
+    Public Overridable Property AsBroBre As BroAsBre
+        Get
+            Return m_enumAsBroBre
+        End Get
+        Set(value As BroAsBre)
+            m_enumAsBroBre = value
+        End Set
+    End Property
     ReadOnly Property PropertyTable
         Get
             Return m_objPropertyTable
@@ -65,7 +78,7 @@ Public Class cPlatinumProHistoryTable
             ' With Nothing, every GetConfiguration call throws and is logged, and the parts keep
             ' their previous values.
             Try
-                m_objProgramSetup = m_objConfigurator.GetConfiguration(ConfigurationType.ProgramSetup)
+                m_objProgramSetup = m_objConfigurator.GetConfiguration(ConfigurationType.Program)
             Catch ex As Exception
                 WriteErrorToFile(Me.GetType().Name, "Configurator", m_intControllerID, m_intTableCommandID, "While trying to assign Program Setup:" & vbCrLf & ex.ToString, 0)
             End Try
@@ -75,7 +88,7 @@ Public Class cPlatinumProHistoryTable
                 WriteErrorToFile(Me.GetType().Name, "Configurator", m_intControllerID, m_intTableCommandID, "While trying to assign IO Map:" & vbCrLf & ex.ToString, 0)
             End Try
             Try
-                m_objHardwareSetup = m_objConfigurator.GetConfiguration(ConfigurationType.HardwareSetup)
+                m_objHardwareSetup = m_objConfigurator.GetConfiguration(ConfigurationType.Hardware)
             Catch ex As Exception
                 WriteErrorToFile(Me.GetType().Name, "Configurator", m_intControllerID, m_intTableCommandID, "While trying to assign Hardware Setup:" & vbCrLf & ex.ToString, 0)
             End Try

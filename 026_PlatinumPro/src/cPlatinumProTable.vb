@@ -44,7 +44,7 @@ Public Class cPlatinumProTable
             End Try
 
             Try
-                m_objHardwareSetup = m_objConfigurator.GetConfiguration(ConfigurationType.System)
+                m_objHardwareSetup = m_objConfigurator.GetConfiguration(ConfigurationType.Hardware)
             Catch ex As Exception
                 WriteErrorToFile(Me.GetType.Name, "Configurator", m_intControllerID, m_intTableCommandID, "While tring to assign Hardware Setup:" & vbNewLine & ex.ToString)
             End Try
@@ -69,6 +69,30 @@ Public Class cPlatinumProTable
         Get
             Return m_enumZoneInletOpMode
         End Get
+    End Property
+
+    ''' <summary>
+    ''' Working fields that the scale tables read. The engine hands AsBroBre and ScaleModeBro on by
+    ''' name through the preferences, and ProgramConfig sets them from the installation data.
+    ''' </summary>
+    Protected m_enumAsBroBre As BroAsBre
+    Protected m_enumScaleModeBro As ScaleModeBro
+    Protected m_enumCurveSelectorBre As CurveSelectorBre
+    Public Property AsBroBre As BroAsBre
+        Get
+            Return m_enumAsBroBre
+        End Get
+        Set(value As BroAsBre)
+            m_enumAsBroBre = value
+        End Set
+    End Property
+    Public Property ScaleModeBro As ScaleModeBro
+        Get
+            Return m_enumScaleModeBro
+        End Get
+        Set(value As ScaleModeBro)
+            m_enumScaleModeBro = value
+        End Set
     End Property
 
     Public Overrides Property TableSize As Integer

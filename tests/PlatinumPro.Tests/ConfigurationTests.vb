@@ -1,0 +1,35 @@
+''' <summary>
+''' Hands a received buffer to the group-definition tables as ReadData leaves it (from index 1 on):
+''' the read itself waits for 016's TableVersion.Version_1/Version_2 to carry the numbers 1 and 2.
+''' </summary>
+Public Class ReceivedGroups(Of T As {ControllerOutputDevicesGroupsDefinition, New})
+    Public Shared Function Read(data As Byte()) As List(Of DeviceGroupDefinition)
+        Dim objTable As New T
+        objTable.TableSize = data.Length
+        Dim objField = GetType(cTable).GetField("conv_buf", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
+        objField.SetValue(objTable, New Byte() {0}.Concat(data).ToArray())
+        objTable.CopyData(DataDirection.DATA_TO_PC)
+        Return CType(objTable.GetConfiguration(ConfigurationData.ConfigurationType.DevicesGroup), List(Of DeviceGroupDefinition))
+    End Function
+End Class
+
+Public Class ConfigurationTests
+
+    ''' <summary>
+    ''' Two records: group 3 with 8 devices, group 12 with 2 devices; the last byte of each is the
+    ''' device type of the side the table reads.
+    ''' </summary>
+    Private Shared ReadOnly Records As Byte() = {3, 0, 8, 0, 2, 12, 0, 2, 0, 3}
+
+    <Fact>
+    Public Sub TheDeviceGroupsAreReadWithTheTypeOfTheirSide()
+        Dim lstOutput = ReceivedGroups(Of ControllerOutputDevicesGroupsDefinition).Read(Records)
+        Assert.Equal(New Short() {3, 12}, lstOutput.Select(Function(g) g.GroupID).ToArray())
+        Assert.Equal(New Short() {8, 2}, lstOutput.Select(Function(g) g.MaxDevicesForGroup).ToArray())
+        Assert.Equal({OutputDeviceTypeIs.IS_RELAY, OutputDeviceTypeIs.IS_ANALOG_OUT}, lstOutput.Select(Function(g) g.DeviceTypeForOutputIs).ToArray())
+
+        Dim lstInput = ReceivedGroups(Of ControllerInputDevicesGroupsDefinition).Read(Records)
+        Assert.Equal({InputDeviceTypeIs.IS_ANALOG_IN, InputDeviceTypeIs.IS_SCALE}, lstInput.Select(Function(g) g.DeviceTypeForInputIs).ToArray())
+        Assert.All(lstInput, Sub(g) Assert.Equal(OutputDeviceTypeIs.NONE, g.DeviceTypeForOutputIs))
+    End Sub
+End Class

@@ -1,0 +1,80 @@
+''' <summary>
+''' Test double of the message assembly that the tables call late bound (017's MessageAssembly):
+''' it serves reads from and keeps writes in a byte array per command. An unknown command fails
+''' like a controller NACK.
+''' </summary>
+Public Class ControllerMemory
+    Public ReadOnly Tables As New Dictionary(Of Short, Byte())
+    Public Property ProtocolBlockSize As Integer = 255
+
+    Public Function ReadMessage(ByRef conv_buf() As Byte, ByVal ControllerID As Byte, ByVal MessageCommand As Short,
+                                ByVal TotalMessageSize As UShort, ByVal MessageOffset As UShort, ByVal MessageVersion As Byte) As Boolean
+        If Not Tables.ContainsKey(MessageCommand) Then Return False
+        Array.Copy(Tables(MessageCommand), MessageOffset, conv_buf, 1, TotalMessageSize)
+        Return True
+    End Function
+
+    Public Function TransmitMessage(ByRef conv_buf() As Byte, ByVal ControllerID As Byte, ByVal MessageCommand As Short,
+                                    ByVal TotalMessageSize As UShort, ByVal MessageOffset As UShort, ByVal MessageVersion As Byte,
+                                    Optional ByVal MessageRecordSize As Integer = 0, Optional ByVal SpecialTableDelay As Integer = 0) As Boolean
+        Dim data(MessageOffset + TotalMessageSize - 1) As Byte
+        Array.Copy(conv_buf, 1, data, MessageOffset, TotalMessageSize)
+        Tables(MessageCommand) = data
+        Return True
+    End Function
+End Class
+
+''' <summary>
+''' The tables keep their folders and logger in shared state, so the tests run one at a time
+''' against one temporary root.
+''' </summary>
+Public Module TestFolders
+    Public ReadOnly Root As String = Path.Combine(Path.GetTempPath(), "PlatinumProTests_" & Guid.NewGuid().ToString("N"))
+    Private m_boolReady As Boolean
+
+    Public Sub Init()
+        If m_boolReady Then Return
+        DalnoMex.modConsts.LogsFolder = Path.Combine(Root, "Logs") & "/"
+        DalnoMex.modConsts.DBFolder = Path.Combine(Root, "DB") & "/"
+        Directory.CreateDirectory(DalnoMex.modConsts.LogsFolder)
+        Directory.CreateDirectory(DalnoMex.modConsts.DBFolder)
+        Utilities.InitLogger("PlatinumProTests", "1.0", 30)
+        m_boolReady = True
+    End Sub
+
+    ''' <summary>
+    ''' Preferences as the engine hands them to a table: the controller, the command's size and
+    ''' version, and the metadata rows of the table (FieldName in VisibleIndex order).
+    ''' </summary>
+    Public Function Preferences(objController As ControllerMemory, strTableName As String, intCommand As Short, intSize As Integer, ParamArray strFields() As String) As TablesPreferencesInitiator
+        Init()
+        Dim dt As New DataTable
+        For i As Integer = 0 To MDT_COLUMNS.Filters
+            Select Case i
+                Case MDT_COLUMNS.COMMAND_NAME : dt.Columns.Add("CommandName")
+                Case MDT_COLUMNS.COMMAND_ID : dt.Columns.Add("CommandID")
+                Case MDT_COLUMNS.LEVEL_CONTROL : dt.Columns.Add("LevelControl")
+                Case MDT_COLUMNS.SCALE_MODE : dt.Columns.Add("ScaleMode")
+                Case MDT_COLUMNS.FIELD_NAME : dt.Columns.Add("FieldName")
+                Case MDT_COLUMNS.VISIBLE_INDEX : dt.Columns.Add("VisibleIndex")
+                Case Else : dt.Columns.Add("C" & i)
+            End Select
+        Next
+        For i As Integer = 0 To strFields.Length - 1
+            Dim dr As DataRow = dt.NewRow
+            dr("CommandName") = strTableName
+            dr("CommandID") = intCommand.ToString
+            dr("LevelControl") = "0"
+            dr("ScaleMode") = "0"
+            dr("VisibleIndex") = i.ToString
+            dr("FieldName") = strFields(i)
+            dr(MDT_COLUMNS.ScreenTamplate) = MDT_ScreenTemplate.ST_MenuTable.ToString
+            dt.Rows.Add(dr)
+        Next
+        Dim objPrefs As New TablesPreferencesInitiator(objController)
+        objPrefs.EventManager = New clsEventsManager
+        objPrefs.AllTablesMetadata = dt
+        objPrefs.ControllerCommandsSet = XElement.Parse(String.Format("<Version_1><Command_{0}><ID>{0}</ID><Size>{1}</Size><Version>1</Version></Command_{0}></Version_1>", intCommand, intSize))
+        Return objPrefs
+    End Function
+End Module
