@@ -38,11 +38,6 @@ namespace Element.RNBLNext.Services.Tests
                 File.ReadAllText(Path.Combine(output, ConfigContainer.FileName0)).Replace("/tmp/velvono", root));
             foreach (var file in Directory.GetFiles(Path.Combine(output, "mdt")))
                 File.Copy(file, Path.Combine(mdtFolder, Path.GetFileName(file)));
-            // the parser learns the Element's dashboard and active alarms tables from the engine's own metadata
-            var parserMetaData = XDocument.Load(Path.Combine(mdtFolder, "MetaData.xml"));
-            parserMetaData.Root.Add(XDocument.Load(Path.Combine(output, "Data", "MDT", "_T47_V1.xml")).Root.Elements("Table")
-                .Where(t => new[] { "DashBoard", "ActiveAlarms" }.Contains((string)t.Element("Property").Attribute("Name"))));
-            parserMetaData.Save(Path.Combine(mdtFolder, "MetaData.xml"));
             File.WriteAllText(Path.Combine(gwcmFolder, GatewayStandIn.ConfigFileName),
                 "<gwcm_config><Directories><GWCM_Directories>" + gwcmFolder + "</GWCM_Directories><InboxDir>" +
                 Path.Combine(gwcmFolder, "parser_InBox") + "</InboxDir></Directories></gwcm_config>");
