@@ -124,7 +124,8 @@ Public Class HistoryIrrigationLog : Inherits cIrrigationHistoryTable
     End Sub
 
     Public Overrides Sub CopyData(ByVal data_direction As DataDirection)
-        Dim data_index As Integer = 0
+        ' conv_buf holds the block from index 1 on, as the message assembly fills it.
+        Dim data_index As Integer = 1
 
 
         ' Fields are read in a fixed order with data_index moving through conv_buf. Reordering,

@@ -65,7 +65,8 @@ Public Class HistorySensorsLog : Inherits cIrrigationHistoryTable
         ' Static keeps its value between CopyData calls on this instance, so it holds the last
         ' index from the previous block.
         Static last_recieved_index As ULong = 0
-        Dim item_value As Integer = 0
+        ' conv_buf holds the block from index 1 on, as the message assembly fills it.
+        Dim item_value As Integer = 1
         For record_index As Integer = 0 To Me.m_intNofRecordsInBlock - 1
             Try
                 Me.m_objHistoryRecord = New HistoryViewRecordData(0)
@@ -115,9 +116,8 @@ Public Class HistorySensorsLog : Inherits cIrrigationHistoryTable
                     Me.dicReceivedIndexFromController.Add(last_recieved_index, Me.m_objHistoryRecord)
                 Else
                     last_recieved_index = Me.m_objHistoryRecord.RecordIndex
-                    ' A repeat record still advances item_value by two per selected item, e.g. 5
-                    ' selected items add 10.
-                    item_value += Me.m_objHistoryViewItemsDefinition.SelectedItemsDefinitionList.Count * 2
+                    ' A repeat record still advances item_value past its items, four bytes each.
+                    item_value += Me.m_objHistoryViewItemsDefinition.SelectedItemsDefinitionList.Count * 4
                 End If
 
             Catch ex As Exception

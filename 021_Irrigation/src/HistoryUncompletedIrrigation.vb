@@ -113,7 +113,8 @@ Public Class HistoryUncompletedIrrigation
     End Sub
 
     Public Overrides Sub CopyData(ByVal data_direction As DataDirection)
-        Dim i As Integer
+        ' conv_buf holds the block from index 1 on, as the message assembly fills it.
+        Dim i As Integer = 1
 
         ' i is never reset inside the loop, so each record continues from where the previous one
         ' ended in conv_buf.

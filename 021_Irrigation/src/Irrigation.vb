@@ -310,6 +310,13 @@ Public Class HistoryViewItemsDefinition
     End Property
 
 
+    ''' <summary>
+    ''' The item definitions are one setup record, read whole like a plain table, not block by block.
+    ''' </summary>
+    Public Overrides Function ReadData(ByVal Primary As Byte, ByVal offset As UShort) As Boolean
+        Return ReadData(conv_buf, Primary, m_intTableCommandID, CUShort(m_intTotalTableDataSize), offset, m_enumTableVersion)
+    End Function
+
     Public Overrides Sub InitializeTable(ByVal TablePreferncesSet As Object, Optional RelatedObjects As List(Of Object) = Nothing)
         MyBase.InitializeTable(TablePreferncesSet, RelatedObjects)
         MyBase.IsHistoryTable = False

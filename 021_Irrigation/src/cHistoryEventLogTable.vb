@@ -63,7 +63,8 @@ Public Class HistoryAlarms
 
 #Region " Copy Data "
   Public Overrides Sub CopyData(ByVal data_direction As DalnoMex.DataDirection)
-    Dim i As Integer = 0
+    ' conv_buf holds the block from index 1 on, as the message assembly fills it.
+    Dim i As Integer = 1
     ' Fields are read in the structure's declared order, so this order must match the controller's
     ' record layout.
     For indx As Integer = 0 To Me.m_intNofRecordsInBlock - 1

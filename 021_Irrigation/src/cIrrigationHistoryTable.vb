@@ -172,6 +172,22 @@ Public Class cIrrigationHistoryTable
     Protected Overrides Sub AddReceivedRecordToDB()
     End Sub
     ''' <summary>
+    ''' The records still to read run from the PC's record index (0 when it holds none) up to the
+    ''' index the property table gives; CopyData moves the PC index on to each record it takes.
+    ''' </summary>
+    Protected Overrides Sub CalculatedRecords()
+        If m_intCurrentPCIndex < 0 Then m_intCurrentPCIndex = 0
+        m_intTotalNofRecordsToComplete = CInt(Math.Max(0, m_intCurrentControllerIndex - m_intCurrentPCIndex))
+        If m_intTotalNofRecords = 0 Then m_intTotalNofRecords = m_intTotalNofRecordsToComplete
+        CalculateOffsetAndByteToRead()
+    End Sub
+    ''' <summary>
+    ''' Record n (from 1) starts at byte (n - 1) times the record size.
+    ''' </summary>
+    Protected Overrides Function NextBlockOffset() As Long
+        Return m_intCurrentPCIndex * m_intRecordSize
+    End Function
+    ''' <summary>
     ''' add rows to metadata table, for each history device in history view
     ''' </summary>
     Protected Overridable Function AddHistoryDevicesRowsToMDT(ByVal numberOfDevices As Integer, ByVal historyDeviceName As String, Optional ByVal headerIndexes As List(Of Integer) = Nothing) As Boolean

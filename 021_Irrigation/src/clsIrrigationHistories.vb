@@ -113,7 +113,8 @@ Public Class HistorySystemLog
     ''' </summary>
     Public Overrides Sub CopyData(ByVal data_direction As DataDirection)
 
-        Dim int_record_a_index As Integer = 0
+        ' conv_buf holds the block from index 1 on, as the message assembly fills it.
+        Dim int_record_a_index As Integer = 1
 
         For i As Integer = 0 To m_intNofRecordsInBlock - 1
 
@@ -344,7 +345,8 @@ Public Class HistoryEventsLog
     ''' </summary>
     Public Overrides Sub CopyData(ByVal data_direction As DataDirection)
 
-        Dim int_record_a_index As Integer = 0
+        ' conv_buf holds the block from index 1 on, as the message assembly fills it.
+        Dim int_record_a_index As Integer = 1
 
         For i As Integer = 0 To m_intNofRecordsInBlock - 1
 

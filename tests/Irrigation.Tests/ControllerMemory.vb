@@ -6,6 +6,10 @@ Public Class ControllerMemory
     Public ReadOnly Tables As New Dictionary(Of Short, Byte())
     ''' <summary>The message version of the last read, as the table sent it.</summary>
     Public LastReadVersion As Byte
+    ''' <summary>The bytes a history read takes at most, as the message assembly tells it.</summary>
+    Public Property ProtocolBlockSize As Integer = 255
+    ''' <summary>The history reads asked for, as "command size@offset".</summary>
+    Public ReadOnly Requests As New List(Of String)
 
     Public Function ReadMessage(ByRef conv_buf() As Byte, ByVal ControllerID As Byte, ByVal MessageCommand As Short,
                                 ByVal TotalMessageSize As UShort, ByVal MessageOffset As UShort, ByVal MessageVersion As Byte,
@@ -15,6 +19,13 @@ Public Class ControllerMemory
         If Not Tables.ContainsKey(MessageCommand) Then Return False
         Array.Copy(Tables(MessageCommand), MessageOffset, conv_buf, 1, Math.Min(CInt(TotalMessageSize), Tables(MessageCommand).Length - MessageOffset))
         Return True
+    End Function
+
+    Public Function ReadHistoryMessage(ByRef conv_buf() As Byte, ByVal ControllerID As Byte, ByVal MessageCommand As Short,
+                                       ByVal MessageBlockSize As UShort, ByVal MessageOffset As UShort, ByVal MessageVersion As Byte,
+                                       Optional ByVal MessageRecordSize As Integer = 0, Optional ByVal MessageTotalSize As Integer = 0) As Boolean
+        Requests.Add(String.Format("{0} {1}@{2}", MessageCommand, MessageBlockSize, MessageOffset))
+        Return ReadMessage(conv_buf, ControllerID, MessageCommand, MessageBlockSize, MessageOffset, MessageVersion)
     End Function
 
     Public Function TransmitMessage(ByRef conv_buf() As Byte, ByVal ControllerID As Byte, ByVal MessageCommand As Short,
@@ -41,8 +52,8 @@ Public Class ControllerMemory
     ''' The preferences the engine hands every table: this memory as the message assembly, and the
     ''' controller's command list, which gives each table its protocol version (1 here).
     ''' </summary>
-    Public Function Preferences() As TablesPreferencesInitiator
-        Dim objPrefs As New TablesPreferencesInitiator(Me)
+    Public Function Preferences(Optional ByVal objPrefs As TablesPreferencesInitiator = Nothing) As TablesPreferencesInitiator
+        If objPrefs Is Nothing Then objPrefs = New TablesPreferencesInitiator(Me)
         Dim commands As New Xml.Linq.XElement("Commands")
         For Each cmd As Short In Tables.Keys
             commands.Add(New Xml.Linq.XElement("Command_" & cmd, New Xml.Linq.XElement("Size", Tables(cmd).Length), New Xml.Linq.XElement("Version", 1)))
