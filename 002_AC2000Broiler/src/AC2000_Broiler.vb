@@ -22,6 +22,8 @@ End Enum
 Public Enum SensorsTemperatureLimits
     ST_LIMIT_MINUS_10_TO_40
     ST_LIMIT_0_TO_50
+    ' The fixed limit of controllers from major version 8 on; the tables treat it as any limit but 0.
+    TwoToThirtyC
 End Enum
 
 Public Enum Vent_Mode

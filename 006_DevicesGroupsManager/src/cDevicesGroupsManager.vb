@@ -732,6 +732,19 @@ Public Class cDevicesGroupsManager
         Return m_objDeviceIDParser.DeviceID
     End Function
 
+    ''' <summary>
+    ''' By name and one-based number alone: the ID of that device in the first list that holds the
+    ''' group, inputs before outputs, with the IO type the device map gave it; 0 when neither does.
+    ''' </summary>
+    Public Function ToDeviceID(DeviceGroupName As String, DeviceNumber As Short) As Long
+        For Each IOType As TypeOfIO In {TypeOfIO.Input, TypeOfIO.Output}
+            If m_arrayObjDeviceGroupLists(IOType) IsNot Nothing AndAlso m_arrayObjDeviceGroupLists(IOType).ContainsGroup(DeviceGroupName) Then
+                Return m_arrayObjDeviceGroupLists(IOType).Item(DeviceGroupName).DeviceID(CUShort(DeviceNumber - 1))
+            End If
+        Next
+        Return 0
+    End Function
+
     Public Sub SetDevicesMultiLanguageNames(ByVal DevicesMultiLanguageNames As List(Of List(Of String)))
         Try
             '
@@ -1070,6 +1083,39 @@ Public Class cDevicesGroupsManager
         Else
             Return m_objWorkingList.Item(GroupName).GroupMaxDevices
         End If
+    End Function
+    ''' <summary>
+    ''' By name alone: the group's maximum in the first list that holds it, inputs before outputs;
+    ''' 0 when neither does.
+    ''' </summary>
+    Public Function MaxDevicesInGroup(ByVal GroupName As String) As Short
+        For Each IOType As TypeOfIO In {TypeOfIO.Input, TypeOfIO.Output}
+            If m_arrayObjDeviceGroupLists(IOType) IsNot Nothing AndAlso m_arrayObjDeviceGroupLists(IOType).ContainsGroup(GroupName) Then
+                Return MaxDevicesInGroup(GroupName, IOType)
+            End If
+        Next
+        Return 0
+    End Function
+    ''' <summary>
+    ''' The Platinum tables pass the list as a plain number (0 inputs, 1 outputs).
+    ''' </summary>
+    Public Function MaxDevicesInGroup(ByVal GroupName As String, ByVal IOType As Integer) As Short
+        Return MaxDevicesInGroup(GroupName, CType(IOType, TypeOfIO))
+    End Function
+    Public Function AtLeastOneDeviceInGroupIsConnected(ByVal DeviceGroupName As String, ByVal IOType As Integer) As Boolean
+        Return AtLeastOneDeviceInGroupIsConnected(DeviceGroupName, CType(IOType, TypeOfIO))
+    End Function
+    ''' <summary>
+    ''' By name alone: whether the first list that holds the group, inputs before outputs, has a
+    ''' connected device in it.
+    ''' </summary>
+    Public Function AtLeastOneDeviceInGroupIsConnected(ByVal DeviceGroupName As String) As Boolean
+        For Each IOType As TypeOfIO In {TypeOfIO.Input, TypeOfIO.Output}
+            If m_arrayObjDeviceGroupLists(IOType) IsNot Nothing AndAlso m_arrayObjDeviceGroupLists(IOType).ContainsGroup(DeviceGroupName) Then
+                Return AtLeastOneDeviceInGroupIsConnected(DeviceGroupName, IOType)
+            End If
+        Next
+        Return False
     End Function
     Public Function MaxDevicesInGroup(DeviceGroupID As Short, TypeOfIO As TypeOfIO) As Short
         SetWorkingList(TypeOfIO)

@@ -41,6 +41,14 @@ Public Enum CurveSelectorBre As Byte
     RegimeGraph = 14
 End Enum
 
+''' <summary>
+''' The controller's THI (temperature-humidity index) setting: off, or THI 1000.
+''' </summary>
+Public Enum THI_Mode As Byte
+    NoTHI = 0
+    THI1000 = 1
+End Enum
+
 Public Enum BroAsBre As Byte
     AsBro = 0
     AsBre = 1

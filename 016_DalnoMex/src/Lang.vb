@@ -14,4 +14,10 @@ Public Enum Lang As Integer
     KOREAN
     ROMANIAN
     END_OF_LANGUAGE
+    ' Named by the engine after END_OF_LANGUAGE, so no language column moves: FRA for the
+    ' requests it makes itself, Basque left out of its supported list, NotSet for no display
+    ' language (a devices group then shows its key name).
+    FRA
+    Basque
+    NotSet
 End Enum

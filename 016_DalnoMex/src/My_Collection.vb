@@ -23,6 +23,7 @@ Partial Public Class Utilities
     Public Enum RuntimeMode As Integer
         Normal = 0
         Design = 1
+        OffLine = 2
     End Enum
 
     Public Enum SettingAttribute As Integer
@@ -46,6 +47,11 @@ Partial Public Class Utilities
         OffLine = 5
         ' The name that callers in other parts use for the network transport.
         LAN = Internet
+        ' The engine's names: its direct link to the controllers' RS bus is the serial one, and
+        ' the farm name it shows is the one kept for that link; it lists ports as a network station.
+        RS_Bus_Controller_Modem = Serial
+        BC_Gateway = Serial
+        NETWORK_STATION = Internet
     End Enum
 #End Region
 

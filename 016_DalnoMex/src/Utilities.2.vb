@@ -228,12 +228,12 @@ Partial Public Class Utilities
     ''' Initializes the logger.
     ''' </summary>
     ''' <remarks></remarks>
-    Public Shared Sub InitLogger(ByVal ForApp As String, ByVal RNBLVersion As String, ByVal DaysToArchiveLogs As Integer)
+    Public Shared Sub InitLogger(ByVal ForApp As String, ByVal RNBLVersion As String, ByVal DaysToArchiveLogs As Integer, Optional ByVal ActivateLogger As Boolean = True)
         Try
             ' Only the first call creates the logger; later calls with other arguments have no
-            ' effect. If construction throws, LogObj stays Nothing and every writer that checks it
-            ' silently drops output.
-            If LogObj Is Nothing Then
+            ' effect. If construction throws, or the logger is not activated, LogObj stays Nothing
+            ' and every writer that checks it silently drops output.
+            If LogObj Is Nothing AndAlso ActivateLogger Then
                 LogObj = New TeldaRo.cTeldaRo(ForApp & ".Log", LogsFolder, LogsFolder + "Archive", DBFolder, RNBLVersion, DaysToArchiveLogs, MAX_LOG_FILE_SIZE)
             End If
         Catch ex As Exception
@@ -244,7 +244,9 @@ Partial Public Class Utilities
     Public Shared Sub WriteErrorToFile(Optional ByVal module_nm As String = "", Optional ByVal func_nm As String = "", Optional ByVal control_num As Byte = 0,
                                        Optional ByVal table_number As Integer = 0, Optional ByVal log_str As String = "", Optional ByVal attempt As Integer = 0, Optional ShowMiliSec As Boolean = False,
                                        Optional ByVal debugModule As String = "", Optional ByRef ErrTable As System.Data.DataTable = Nothing, Optional ByVal ErrorCode As RNBL_ERRORS_CODES = RNBL_ERRORS_CODES.ERROR_GENERAL_PROGRAM,
-                                       Optional Language As LanguageCollection = Nothing)
+                                       Optional Language As LanguageCollection = Nothing, Optional ByVal isLogEvent As Boolean = False)
+        ' With isLogEvent the error is also written to the log as an event.
+        If isLogEvent Then WriteLoggerFile(module_nm, func_nm, control_num, table_number, log_str, attempt, True)
 
         Dim s_out As String = ""
         Dim msDiff As String = ""
@@ -358,7 +360,11 @@ Partial Public Class Utilities
     Public Shared Sub WriteLoggerFile(Optional ByVal module_nm As String = "", Optional ByVal func_nm As String = "", Optional ByVal control_num As Byte = 0, Optional ByVal table_number As Integer = 0, _
                                       Optional ByVal log_str As String = "", Optional ByVal attempt As Integer = 0, Optional ByVal write_anyway As Boolean = False, Optional ShowMiliSec As Boolean = False, _
                                       Optional ByVal debugModule As String = "", Optional ByVal WriteToDebugModuleOnly As Boolean = False, Optional ByVal EmphasisMsg As Boolean = False,
-                                      Optional ByVal controllerTime As String = "", Optional ByVal LogProcess As Boolean = False)
+                                      Optional ByVal controllerTime As String = "", Optional ByVal LogProcess As Boolean = False,
+                                      Optional ByVal description As String = Nothing, Optional ByVal isImportantMessage As Boolean = False)
+        ' The engine names the text description and the write switch isImportantMessage.
+        If description IsNot Nothing Then log_str = description
+        If isImportantMessage Then write_anyway = True
         ' Callers in other parts pass their process's log switch as LogProcess, and only ever set
         ' it together with write_anyway, which alone decides whether the line is written.
 

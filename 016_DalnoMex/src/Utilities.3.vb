@@ -203,10 +203,10 @@ Partial Public Class Utilities
             FoundFields = New List(Of String)
             arrFields = currentLine.Split(vbTab)
 
-            ' The upper bound is inclusive and equals the number of Lang values, so every line
-            ' needs at least that many columns plus one. A shorter line throws out of this method,
-            ' leaving Result with only the lines before it.
-            For index = FirstIndex To System.Enum.GetValues(GetType(Lang)).Length
+            ' The upper bound is inclusive and equals the number of Lang values up to
+            ' END_OF_LANGUAGE, so every line needs at least that many columns plus one. A shorter
+            ' line throws out of this method, leaving Result with only the lines before it.
+            For index = FirstIndex To CInt(Lang.END_OF_LANGUAGE) + 1
                 FoundFields.Add(arrFields(index))
             Next
             Result.Add(FoundFields)
@@ -473,6 +473,26 @@ Partial Public Class Utilities
             WriteErrorToFile("Utilities", "ElementConverterA", 0, _
                              0, ex.ToString)
         End Try
+    End Sub
+
+    Private Shared m_objRunningBuffer() As Byte
+    Private Shared m_intRunningIndex As Integer
+
+    ''' <summary>
+    ''' Converts the tables' fields one after another without an index of their own: the first
+    ''' field of a buffer sits at 1, after the command byte, and each call moves on by the field's
+    ''' width. A new buffer, or a field that would run past its end, starts again at 1.
+    ''' </summary>
+    Public Shared Sub ElementConverterA(ByRef Buff() As Byte, ByRef Data_Type As Object, ByVal ConvertDirection As DataDirection)
+        Dim width As Integer = 0
+        ElementConverterB(Data_Type, width)
+        If Data_Type IsNot Nothing AndAlso Data_Type.GetType().IsEnum Then width = Len(Data_Type)
+        If width = 0 Then width = 1
+        If Buff IsNot m_objRunningBuffer OrElse m_intRunningIndex + width > Buff.Length Then
+            m_objRunningBuffer = Buff
+            m_intRunningIndex = 1
+        End If
+        ElementConverterA(Buff, Data_Type, ConvertDirection, m_intRunningIndex)
     End Sub
 
     ''' <summary>

@@ -7,6 +7,12 @@ Public Class cProgramConfigData
     ''' Scratch value that each size getter overwrites. It holds only the last computed size.
     ''' </summary>
     Private m_intDataSize As Short
+    ''' <summary>
+    ''' SwitchChangeFlag and TempReminderFlag count the controller's changes; None (0) means none.
+    ''' </summary>
+    Public Enum GlobalSwitchChangeFlag As Byte
+        None = 0
+    End Enum
 #Region "Structures"
     ''' <summary>
     ''' Setup table fields. The measured size of this object is the base of
@@ -68,6 +74,13 @@ Public Class cProgramConfigData
         Public m_enumWindChillFlag As Boolean
         Public m_enumFeedAreaFlag As YES_NO
         Public m_boolAdvanceFeed As Boolean
+        ' Read from memory version 24 on (breeder curves, broiler scale) and 29 on (THI, as-broiler).
+        Public m_enumScaleModeBro As ScaleModeBro
+        Public m_enumCurveSelectorBre As CurveSelectorBre
+        Public m_enumThiMode As THI_Mode
+        Public m_enumAsBroBre As BroAsBre
+        ' Read from memory version 29 on, after AsBroBre (cool pad ramping on or off).
+        Public m_intCoolRamping As Byte
 
 
     End Class
@@ -531,6 +544,47 @@ Public Class cProgramConfigData
         End Get
         Set(ByVal Value As Byte)
             Me.m_stuctConfigData.m_intSwitchChangeFlag = Value
+        End Set
+    End Property
+
+    Property ScaleModeBro As ScaleModeBro
+        Get
+            Return m_stuctConfigData.m_enumScaleModeBro
+        End Get
+        Set(value As ScaleModeBro)
+            m_stuctConfigData.m_enumScaleModeBro = value
+        End Set
+    End Property
+    Property CurveSelectorBre As CurveSelectorBre
+        Get
+            Return m_stuctConfigData.m_enumCurveSelectorBre
+        End Get
+        Set(value As CurveSelectorBre)
+            m_stuctConfigData.m_enumCurveSelectorBre = value
+        End Set
+    End Property
+    Property ThiMode As THI_Mode
+        Get
+            Return m_stuctConfigData.m_enumThiMode
+        End Get
+        Set(value As THI_Mode)
+            m_stuctConfigData.m_enumThiMode = value
+        End Set
+    End Property
+    Property AsBroBre As BroAsBre
+        Get
+            Return m_stuctConfigData.m_enumAsBroBre
+        End Get
+        Set(value As BroAsBre)
+            m_stuctConfigData.m_enumAsBroBre = value
+        End Set
+    End Property
+    Property CoolRamping As Byte
+        Get
+            Return m_stuctConfigData.m_intCoolRamping
+        End Get
+        Set(value As Byte)
+            m_stuctConfigData.m_intCoolRamping = value
         End Set
     End Property
 

@@ -125,9 +125,41 @@ Public Class clsEventsManager
         COLD_START_NOTIFICATION
         DISCONNECTION_COMPLETE_NOTIFICATION
         SITE_CONTROLLERS_INFO_PROGRESS
+        ' Raised when a controller's history tables are all updated; EventParam is its number.
+        SetHistoryTable
+        ' No listener in this program: raised values that are dropped.
+        AbortSearchingTimerReset
+        CancelSiteCommandsRequests
+        OnRNBLReportError
+        UpdateConnectionMultiMonitor
+        UpdateSystemLoadingFinishState
         ' Names that callers in other parts use for the cold start they request.
         CombinedRawDataEvent = COLD_START_NOTIFICATION
         ReloadController_Event = COLD_START_NOTIFICATION
+        COLD_START = COLD_START_NOTIFICATION
+        ' A factory-defaults change is a cold start of that controller.
+        RestartAllFansTimers = COLD_START_NOTIFICATION
+        ' Names the engine raises for the event it means (payloads as that event takes them).
+        Alarm = ShowAlarm
+        History_Table_Read_Finished = DoneReadingHistoryTable
+        FORM_PING_SUCCESS = PingOK
+        OnHouseScanDone = PingOK
+        FORM_PING_FAILED = PingFailed
+        PING_CONTROLLERS_IDLE = PingToAllControllersFinished
+        Notify_Gateway_Controller_Is_Ready = LoadControllerDoneOK
+        FAILED_TO_LOAD_CONTROLLER = LoadControllerFailed
+        FINISH_INITIALIZE_COMPONENTS = LoadControllersProcessDone
+        INITIALIZING_CLEAR_THINGS = BEFORE_PING_PROCESS_STARTS
+        INIT_CACHE_PERCENT_CHANGED = AFTER_CACHING_TABLE
+        ' A clsHouseScan progress report.
+        AllControllersScanProgress = SCAN_PROGRESS
+        Update_ScanProgress = SCAN_PROGRESS
+        CONTROLLER_SCAN_UPDATE = SCAN_PROGRESS
+        DEVICE_SCAN_UPDATE_STATUS = SCAN_PROGRESS
+        HOUSE_SCAN = SCAN_PROGRESS
+        PING_UPDATE_EVENT = SCAN_PROGRESS
+        OnHouseScan = SCAN_PROGRESS
+        AddHouse = SCAN_PROGRESS
     End Enum
 
     Public Event AbortControllerTableReading()
@@ -168,7 +200,8 @@ Public Class clsEventsManager
     Public Event ShowAlarm()
     Public Event FreezeCollectProgressbarUpdate()
     Public Event ResumeCollectProgressbarUpdate()
-    Public Event DoneReadingHistoryTable()
+    Public Event DoneReadingHistoryTable(ControllerNumber As Integer)
+    Public Event DoneUpdatingControllerHistoryTables(ControllerNumber As Integer)
     ' SAVE OR LOAD EVENTS
     '=======================
     Public Event SL_ProcessStart()
@@ -300,6 +333,8 @@ Public Class clsEventsManager
                 RaiseDisconnectionCompleteNotificationEvent(EventParam)
             Case Events.SITE_CONTROLLERS_INFO_PROGRESS
                 RaiseSiteControllersInfoProgressEvent(EventParam)
+            Case Events.SetHistoryTable
+                RaiseEvent DoneUpdatingControllerHistoryTables(EventParam)
         End Select
 
     End Sub
@@ -413,7 +448,8 @@ Public Class clsEventsManager
                 RaiseEvent ResumeCollectProgressbarUpdate()
 
             Case Is = Events.DoneReadingHistoryTable
-                RaiseEvent DoneReadingHistoryTable()
+                ' EventParam is the controller's number; Nothing arrives as 0.
+                RaiseEvent DoneReadingHistoryTable(EventParam)
 
         End Select
     End Sub

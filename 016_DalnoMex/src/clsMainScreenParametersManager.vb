@@ -97,7 +97,8 @@ Public Class clsMainScreenParametersManager
 
         Dim ParamType As ParameterType = ParameterType.Status
 
-        Dim AllLanguages() As Lang = DirectCast([Enum].GetValues(GetType(Lang)), Lang())
+        ' The language columns: the values up to END_OF_LANGUAGE.
+        Dim AllLanguages() As Lang = DirectCast([Enum].GetValues(GetType(Lang)), Lang()).Where(Function(l) l <= Lang.END_OF_LANGUAGE).ToArray()
         Dim Col As Integer
 
         Dim SearchForName As Boolean = False

@@ -328,6 +328,22 @@ Public Class datagridTable
 
     End Property
 
+    ''' <summary>
+    ''' Which of a grid's tables a cell is in; this grid holds the details table alone.
+    ''' </summary>
+    Public Enum enDataTableType
+        dtDetails
+    End Enum
+
+    Default Public Property Item(ByVal rownum As Integer, ByVal colnum As Integer, ByVal TableType As enDataTableType) As Object
+        Get
+            Return Item(rownum, colnum)
+        End Get
+        Set(ByVal value As Object)
+            Item(rownum, colnum) = value
+        End Set
+    End Property
+
     Default Public Property Item(ByVal rownum As Integer, ByVal colname As String, Optional ByVal InsertPos As Integer = -1) As Object
         Get
             Return dt.Rows(rownum)(colname)

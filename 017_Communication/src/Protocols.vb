@@ -20,5 +20,8 @@ Public Enum Protocols
     RNP = GalneNix
     IDEA = VelvonoNetMultiPortAdapter
     MULTICOMPORT = VelvonoNetXMLMultiPortAdapter
+    ' The communication test speaks to the controller through the protocol's own object (clsRNP)
+    ' on a local port, not through an adapter's folders.
+    ProtocolObject = GalneNix
 
 End Enum

@@ -16,4 +16,6 @@ Public Enum TransportersType
     VelvonoPortComm
     ' The name that the engine (029) uses for the computer's own serial port.
     COMPUTER_SERIAL_PORT = Serial
+    ' The communication test opens the local COM port that it is given.
+    LOCAL_COM_TEST = Serial
 End Enum

@@ -18,6 +18,11 @@ Public Class cPlatinumTable
     '===============================================--- Fields ---===============================================
 #Region " Fields "
 
+    ''' <summary>
+    ''' Whether the house keeps females and males apart; the dashboard read sets it, the bird scale
+    ''' tables read it.
+    ''' </summary>
+    Public Shared Property SeparateFemaleMale As Boolean
     Protected m_objDtForDownGrid As DataTable
     Protected m_enumVentMode As DalnoMex.VentMode
     Protected m_intSetTemperature As Single

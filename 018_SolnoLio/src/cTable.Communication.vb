@@ -42,6 +42,13 @@ Partial Public MustInherit Class cTable
     End Function
 
     ''' <summary>
+    ''' Converts what the last read left in conv_buf into the table's fields.
+    ''' </summary>
+    Public Sub CopyData()
+        CopyData(DataDirection.DATA_TO_PC)
+    End Sub
+
+    ''' <summary>
     ''' Reads the whole table into conv_buf.
     ''' </summary>
     Public Overridable Function ReadData(ByVal Primary As Byte, ByVal offset As UShort) As Boolean

@@ -331,6 +331,14 @@ Public Class cUnits
             Return dummy
         End If
     End Function
+    ''' <summary>
+    ''' TempToView_Int shown with one decimal; the missing and undefined marks pass as they are.
+    ''' </summary>
+    Public Function TempToView_Int_N1(ByVal temp As Object, Optional ByVal NoStringReturn As Boolean = False) As String
+        Dim strValue As String = TempToView_Int(temp, NoStringReturn)
+        If IsNumeric(strValue) Then Return String.Format("{0:0.0}", CSng(strValue))
+        Return strValue
+    End Function
     Public Function ACTempToView(ByVal temp As Single, Optional ByVal ShowZero As Boolean = False) As String
         Dim zeroValue As Int16 = 32
 
@@ -707,6 +715,25 @@ Public Class cUnits
                 End If
         End Select
     End Function
+    ''' <summary>
+    ''' A water quantity the caller has already scaled, shown with one decimal as
+    ''' Utilities.FormattedWaterToView shows it.
+    ''' </summary>
+    Public Function WaterToView(ByVal Water As Object) As String
+        Return DalnoMex.Utilities.FormattedWaterToView(CSng(Water))
+    End Function
+
+    Public Function WaterToViewWithDecimal(ByVal Water As Object) As String
+        Return DalnoMex.Utilities.FormattedWaterToView(CSng(Water))
+    End Function
+
+    ''' <summary>
+    ''' The grid text of a water quantity back to the value sent to the controller.
+    ''' </summary>
+    Public Function WaterToTransmit(ByVal Water As Object) As Single
+        Return CSng(Water)
+    End Function
+
     Public Function WeightToView(ByVal weight As Single, Optional ByVal CompleteNumber As Boolean = False) As String
 
         Dim format As String = "{0:0.000}"
@@ -990,7 +1017,7 @@ Public Class cUnits
     ''' This adds half a unit of the last kept digit in the direction of the sign but does not cut
     ''' the extra digits. For example, 1.234 with Fraction 2 gives 1.239.
     ''' </summary>
-    Protected Function RoundNumber(ByVal InputNumber As Double, ByVal Fraction As Integer) As Double
+    Protected Function RoundNumber(ByVal InputNumber As Double, Optional ByVal Fraction As Integer = 0) As Double
         Dim dummy As Double = InputNumber
         If dummy < 0 Then dummy *= -1
 

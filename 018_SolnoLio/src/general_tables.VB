@@ -281,6 +281,20 @@ Public Class NetAlarm
             End If
         End Get
     End Property
+    ''' <summary>
+    ''' The alarms that CopyData last filled.
+    ''' </summary>
+    Public ReadOnly Property NetAlarm As cNetAlarm
+        Get
+            Return m_objAlarms
+        End Get
+    End Property
+    ''' <summary>
+    ''' Reads the alarm table of controller ControllerNumber into conv_buf; CopyData converts it.
+    ''' </summary>
+    Public Function ReadAlarm(ByVal ControllerNumber As Integer) As Boolean
+        Return ReadData(CByte(ControllerNumber))
+    End Function
     Public Overrides Sub InitializeTable(TablePreferncesSet As Object, Optional RelatedObjects As List(Of Object) = Nothing)
         MyBase.InitializeTable(TablePreferncesSet, RelatedObjects)
         m_objAlarms = New cNetAlarm

@@ -322,6 +322,11 @@ Public Class ConfigurationData : Inherits cEmptyTable
         Output = 1
         Input = 2
         GroupDefinition = 3
+        ' The names the engine asks for each list by.
+        SystemData = System
+        OutputDevices = Output
+        InputDevices = Input
+        AnalogOutputs = Output
     End Enum
 
     Protected m_intTotalElements As Short

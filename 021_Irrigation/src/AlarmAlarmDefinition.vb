@@ -146,7 +146,7 @@ Public Class AlarmAlarmDefinition
             ' Water, time and pressure values are shown through view converters. UpdateStruct
             ' applies the matching transmit converters, so each pair must stay inverse or values
             ' drift on every save.
-            dg_table.AddData(WaterToView(m_objStructData.water_leak_imp), 1, 1)
+            dg_table.AddData(IrrigationViewConverters.WaterToView(m_objStructData.water_leak_imp), 1, 1)
             dg_table.AddData(Utilities.FromSecondsToHHMM(m_objStructData.water_leak_time), 2, 1)
             dg_table.AddData(m_objStructData.identify_negative_leak, 3, 1)
             dg_table.AddData(m_objStructData.stabilization_f_m, 4, 1)
@@ -175,7 +175,7 @@ Public Class AlarmAlarmDefinition
             ' already updated and the fields after it keep their old values; the error is only
             ' logged.
             m_objStructData.water_fillup = dg_table.Item(0, 1)
-            m_objStructData.water_leak_imp = WaterToTransmit(dg_table.Item(1, 1))
+            m_objStructData.water_leak_imp = IrrigationViewConverters.WaterToTransmit(dg_table.Item(1, 1))
             m_objStructData.water_leak_time = FromTimeHHMMToNum(dg_table.Item(2, 1))
             m_objStructData.identify_negative_leak = dg_table.Item(3, 1)
             m_objStructData.stabilization_f_m = dg_table.Item(4, 1)

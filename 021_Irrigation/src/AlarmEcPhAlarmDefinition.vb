@@ -111,7 +111,7 @@ Public Class AlarmEcPhAlarmDefinition
             m_objStructData.ec_low = dg_table.Item(0, 1)
             ' ec_high is passed through WaterToTransmit before it is stored. The other rows are
             ' stored as entered.
-            m_objStructData.ec_high = WaterToTransmit(CSng(dg_table.Item(1, 1)))
+            m_objStructData.ec_high = IrrigationViewConverters.WaterToTransmit(CSng(dg_table.Item(1, 1)))
             m_objStructData.ph_low = dg_table.Item(2, 1)
             m_objStructData.ph_high = dg_table.Item(3, 1)
             m_objStructData.ec_pre_low = dg_table.Item(4, 1)

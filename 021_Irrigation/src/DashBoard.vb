@@ -349,13 +349,13 @@ Public Class DashBoard
 
     Public ReadOnly Property Outside_Temperature() As String
         Get
-            Return TempToView_Int_N1(m_structDashBoard.m_objDashBoardStatusAndInfoData.Outside_Temperature)
+            Return IrrigationViewConverters.TempToView_Int_N1(m_structDashBoard.m_objDashBoardStatusAndInfoData.Outside_Temperature)
         End Get
     End Property
 
     Public ReadOnly Property Avg_Temp() As String
         Get
-            Return TempToView_Int_N1(m_structDashBoard.m_objDashBoardStatusAndInfoData.Avg_Temp)
+            Return IrrigationViewConverters.TempToView_Int_N1(m_structDashBoard.m_objDashBoardStatusAndInfoData.Avg_Temp)
         End Get
     End Property
 

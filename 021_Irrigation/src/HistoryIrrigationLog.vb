@@ -217,7 +217,7 @@ Public Class HistoryIrrigationLog : Inherits cIrrigationHistoryTable
         ' The numeric code is stored. It becomes a language key only in the display copy, so the
         ' stored table keeps codes.
         m_objTableRecordToAdd(Reason) = m_objQueueRecord.reason
-        m_objTableRecordToAdd(Water) = WaterToView(m_objQueueRecord.water)
+        m_objTableRecordToAdd(Water) = IrrigationViewConverters.WaterToView(m_objQueueRecord.water)
         m_objTableRecordToAdd(Duration) = FromSecondsToHH99MM59SS(m_objQueueRecord.irrig_time)
         m_objTableRecordToAdd(Flow) = FormattedWaterToView(m_objQueueRecord.flow)
         m_objTableRecordToAdd(EC_Low) = ECPHToView_Int(m_objQueueRecord.ec_low)
@@ -237,7 +237,7 @@ Public Class HistoryIrrigationLog : Inherits cIrrigationHistoryTable
         ' stored table is filled.
         For i As Integer = 0 To QTY_FERTILIZER - 1
             FertName = String.Format(FertQtyTemplate, (i + 1).ToString)
-            m_objTableRecordToAdd(FertName) = WaterToView(m_objQueueRecord.fert(i))
+            m_objTableRecordToAdd(FertName) = IrrigationViewConverters.WaterToView(m_objQueueRecord.fert(i))
             FertName = String.Format(FertTimeTemplate, (i + 1).ToString)
             nIndex = i
             m_objTableRecordToAdd(FertName) = FromSecondsToHH99MM59SS(m_objQueueRecord.fert_time(nIndex))

@@ -92,9 +92,9 @@ Public Class ProgWaterRunTime : Inherits cIrriProTable
                 ' The first column shows the program number counting from 1, so row 0 shows 1.
                 dg_table.AddData(i + 1, i, ROW_NUM_COL)
                 dg_table.AddData(m_structWaterRunTime.method(i), i, METHOD_COL)
-                dg_table.AddData(WaterToView(m_structWaterRunTime.water(i)), i, WATER_COL)
-                dg_table.AddData(WaterToView(m_structWaterRunTime.before(i)), i, BEFORE_COL)
-                dg_table.AddData(WaterToView(m_structWaterRunTime.after(i)), i, AFTER_COL)
+                dg_table.AddData(IrrigationViewConverters.WaterToView(m_structWaterRunTime.water(i)), i, WATER_COL)
+                dg_table.AddData(IrrigationViewConverters.WaterToView(m_structWaterRunTime.before(i)), i, BEFORE_COL)
+                dg_table.AddData(IrrigationViewConverters.WaterToView(m_structWaterRunTime.after(i)), i, AFTER_COL)
                 ' Run times are stored as seconds and shown in time form. UpdateStruct converts
                 ' them back.
                 dg_table.AddData(FromSecondsToHH99MM59SS(m_structWaterRunTime.water_time(i)), i, WATER_TIME_COL)
@@ -115,9 +115,9 @@ Public Class ProgWaterRunTime : Inherits cIrriProTable
                 ' new values and later ones keep their old values.
                 m_structWaterRunTime.method(i) = CInt(dg_table.Item(i, METHOD_COL))
                 ' WaterToTransmit reverses WaterToView, which is used when loading the grid.
-                m_structWaterRunTime.water(i) = WaterToTransmit(dg_table.Item(i, WATER_COL))
-                m_structWaterRunTime.before(i) = WaterToTransmit(dg_table.Item(i, BEFORE_COL))
-                m_structWaterRunTime.after(i) = WaterToTransmit(dg_table.Item(i, AFTER_COL))
+                m_structWaterRunTime.water(i) = IrrigationViewConverters.WaterToTransmit(dg_table.Item(i, WATER_COL))
+                m_structWaterRunTime.before(i) = IrrigationViewConverters.WaterToTransmit(dg_table.Item(i, BEFORE_COL))
+                m_structWaterRunTime.after(i) = IrrigationViewConverters.WaterToTransmit(dg_table.Item(i, AFTER_COL))
                 m_structWaterRunTime.water_time(i) = FromTimeHHMMSS_ToNumNew(dg_table.Item(i, WATER_TIME_COL))
                 m_structWaterRunTime.before_time(i) = FromTimeHHMMSS_ToNumNew(dg_table.Item(i, BEFORE_TIME_COL))
                 m_structWaterRunTime.after_time(i) = FromTimeHHMMSS_ToNumNew(dg_table.Item(i, AFTER_TIME_COL))

@@ -361,6 +361,14 @@ Public Class MainScreenStatuses
         m_enumTableVersion = TableVersion.VERSION_0
     End Sub
 
+    ''' <summary>
+    ''' Reads the statuses table of controller Primary the way the main screen is read; True when
+    ''' the controller answered, and CopyData then converts it.
+    ''' </summary>
+    Public Function ReadMainScreenStatuses(ByVal Primary As Integer) As Boolean
+        Return ReadMainScreen(CByte(Primary), False) = 0
+    End Function
+
 
 
     Public Overrides Sub CopyData(ByVal data_direction As DataDirection)

@@ -66,7 +66,8 @@ Public Class HistoryDosing
 
     End Sub
     Public Overrides Sub CopyData(ByVal data_direction As DataDirection)
-        Dim index As Integer = 0
+        ' conv_buf holds the block from index 1 on, as the message assembly fills it.
+        Dim index As Integer = 1
         ' index keeps running across the block, so each record starts where the previous one
         ' ended. Fields are read per pump in this order, not array by array.
         For i As Integer = 0 To m_intNofRecordsInBlock - 1

@@ -64,7 +64,8 @@ Public Class HistoryEggBelt
     End Sub
 
     Public Overrides Sub CopyData(ByVal data_direction As DataDirection)
-        Dim int_buffer_offset As Integer = 0
+        ' conv_buf holds the block from index 1 on, as the message assembly fills it.
+        Dim int_buffer_offset As Integer = 1
 
         For i As Integer = 0 To m_intNofRecordsInBlock - 1
             ' creating a new instance of the structure

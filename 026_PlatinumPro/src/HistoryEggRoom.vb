@@ -51,7 +51,8 @@ Public Class HistoryEggRoom
     End Sub
 
     Public Overrides Sub CopyData(ByVal data_direction As DataDirection)
-        Dim int_buffer_offset As Integer = 0
+        ' conv_buf holds the block from index 1 on, as the message assembly fills it.
+        Dim int_buffer_offset As Integer = 1
 
         ' The offset is declared outside the loop and never reset, so the records of a block are
         ' read back to back from conv_buf.

@@ -59,7 +59,8 @@ Public Class HistoryFeed
 		CreateHistoryDBTable()
 	End Sub
 	Public Overrides Sub CopyData(data_direction As DataDirection)
-		Dim intCounter As Integer = 0
+		' conv_buf holds the block from index 1 on, as the message assembly fills it.
+		Dim intCounter As Integer = 1
 		Dim intTotalLoops As Integer = m_intNofRecordsInBlock - 1
 		' The order of the calls below must match the order of the fields in each record in
 		' controller memory. Moving a call shifts every later field.

@@ -63,7 +63,8 @@ Public Class HistoryHeaters
     End Sub
 
     Public Overrides Sub CopyData(ByVal data_direction As DataDirection)
-        Dim i As Integer = 0
+        ' conv_buf holds the block from index 1 on, as the message assembly fills it.
+        Dim i As Integer = 1
 
 
         For ii As Integer = 0 To m_intNofRecordsInBlock - 1

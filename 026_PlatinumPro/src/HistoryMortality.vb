@@ -49,7 +49,8 @@ Public Class HistoryMortality
     End Sub
 
     Public Overrides Sub CopyData(ByVal data_direction As DataDirection)
-        Dim buffer_index As Integer = 0
+        ' conv_buf holds the block from index 1 on, as the message assembly fills it.
+        Dim buffer_index As Integer = 1
         For index = 0 To m_intNofRecordsInBlock - 1
             m_objHistoryRecord = New MortalityHistoryRecordData()
             ' Fields are read in buffer order: counts, updates, growth day, index, then percents.

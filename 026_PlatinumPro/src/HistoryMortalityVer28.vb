@@ -54,7 +54,8 @@ Public Class HistoryMortalityVer28
     End Sub
 
     Public Overrides Sub CopyData(data_direction As DalnoMex.DataDirection)
-        Dim hist_idx = 0
+        ' conv_buf holds the block from index 1 on, as the message assembly fills it.
+        Dim hist_idx = 1
         For m_group_index = 0 To Me.m_intNofRecordsInBlock - 1
             Me.m_objHistoryRecord = New MortalityHistoryRecordData
 

@@ -46,7 +46,8 @@ Public Class HistoryPowerConsumption
     ''' <param name="data_direction">direction of copy data from data_structure to class variables, or from class variables to data_structure</param>
     ''' <remarks></remarks>
     Public Overrides Sub CopyData(ByVal data_direction As DataDirection)
-        Dim index As Integer = 0
+        ' conv_buf holds the block from index 1 on, as the message assembly fills it.
+        Dim index As Integer = 1
         For i As Integer = 0 To m_intNofRecordsInBlock - 1
             m_objHistoryRecord = New PowerConsumptionRecordData
             ' The read order must match the controller's record layout. The index keeps advancing

@@ -39,7 +39,8 @@ Public Class HistoryPowerConsumptionVer27
 
 
     Public Overrides Sub CopyData(data_direction As DataDirection)
-        Dim buff_index As Integer = 0
+        ' conv_buf holds the block from index 1 on, as the message assembly fills it.
+        Dim buff_index As Integer = 1
         For i As Integer = 0 To Me.m_intNofRecordsInBlock - 1
             Me.m_objHistoryRecord = New PowerConsumptionRecordData
             ' Fields are read in the structure's declared order and buff_index advances after each

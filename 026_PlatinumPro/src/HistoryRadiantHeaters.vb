@@ -33,7 +33,8 @@ Public Class HistoryRadiantHeaters
     CreateHistoryDBTable()
   End Sub
   Public Overrides Sub CopyData(data_direction As DataDirection)
-    Dim index As Integer = 0
+    ' conv_buf holds the block from index 1 on, as the message assembly fills it.
+    Dim index As Integer = 1
     For j As Integer = 0 To m_intNofRecordsInBlock - 1
       ' A new record on each pass gives every queued entry its own Low and High arrays.
       m_objHistoryRecord = New RadiantHeatersHistoryRecordData(TOTAL_RADIANT_HEATERS - 1)

@@ -68,7 +68,8 @@ Public Class HistoryRadiantHeatersVer30
 
     Public Overrides Sub CopyData(ByVal data_direction As DalnoMex.DataDirection)
         'conversion of the record structure to the dynamic structure that include all the data block records
-        Dim bufferPosition As Integer = 0
+        ' conv_buf holds the block from index 1 on, as the message assembly fills it.
+        Dim bufferPosition As Integer = 1
 
         For i As Integer = 0 To m_intNofRecordsInBlock - 1
 

@@ -175,7 +175,8 @@ Public Class HistoryScales
 
     Public Sub CopyData_1(ByVal data_direction As DataDirection)
 
-        Dim startIndex As Integer = 0
+        ' conv_buf holds the block from index 1 on, as the message assembly fills it.
+        Dim startIndex As Integer = 1
         Dim ControllerScale As ScalesTypes
 
         ' startIndex carries the buffer offset from field to field and from record to record. Each
@@ -234,7 +235,8 @@ Public Class HistoryScales
 
     Public Sub CopyData_2(ByVal data_direction As DataDirection)
 
-        Dim startIndex As Integer = 0
+        ' conv_buf holds the block from index 1 on, as the message assembly fills it.
+        Dim startIndex As Integer = 1
         Dim ControllerScaleNew As ScalesTypesNew
         Dim ControllerFemaleMale As FemaleMaleTypes
 

@@ -165,7 +165,8 @@ Public Class HistoryScalesBreNew
         CreateHistoryDBTable()
     End Sub
     Public Overrides Sub CopyData(ByVal data_direction As DataDirection)
-        Dim intIndex As Integer = 0
+        ' conv_buf holds the block from index 1 on, as the message assembly fills it.
+        Dim intIndex As Integer = 1
 
         ' intIndex is not reset per record, so the records in a block are read back to back from
         ' conv_buf.

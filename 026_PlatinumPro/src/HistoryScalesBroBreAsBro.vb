@@ -209,7 +209,8 @@ Public Class HistoryScalesBroBreAsBro
     Public Overrides Sub CopyData(ByVal data_direction As DataDirection)
         ' Declared outside the loop so each record continues at the offset where the previous one
         ' ended. The block is read as one contiguous run.
-        Dim int_index As Integer = 0
+        ' conv_buf holds the block from index 1 on, as the message assembly fills it.
+        Dim int_index As Integer = 1
         ' With zero records in the block nothing is enqueued and m_intCurrentPCIndex is left
         ' unchanged.
         For i As Integer = 0 To m_intNofRecordsInBlock - 1
@@ -294,10 +295,10 @@ Public Class HistoryScalesBroBreAsBro
     ''' </summary>
     Private Sub GetScaleData(ByRef OutputRecordData As ControllerScaleHistoryData, ByRef index As Integer)
         Try
-            Utilities.ElementConverterA(conv_buf, OutputRecordData.Uniformity, , index)
-            Utilities.ElementConverterA(conv_buf, OutputRecordData.NumOfWeights, , index)
-            Utilities.ElementConverterA(conv_buf, OutputRecordData.Weight, , index)
-            Utilities.ElementConverterA(conv_buf, OutputRecordData.DailyGain, , index)
+            Utilities.ElementConverterA(conv_buf, OutputRecordData.Uniformity, DataDirection.DATA_TO_PC, index)
+            Utilities.ElementConverterA(conv_buf, OutputRecordData.NumOfWeights, DataDirection.DATA_TO_PC, index)
+            Utilities.ElementConverterA(conv_buf, OutputRecordData.Weight, DataDirection.DATA_TO_PC, index)
+            Utilities.ElementConverterA(conv_buf, OutputRecordData.DailyGain, DataDirection.DATA_TO_PC, index)
         Catch ex As Exception
             Utilities.WriteErrorToFile("HistoryScale", "GetScaleData",
                                           m_intControllerID, m_intTableCommandID, ex.ToString, 0)

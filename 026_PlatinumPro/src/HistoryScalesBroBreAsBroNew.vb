@@ -278,7 +278,8 @@ Public  Class HistoryScalesBroBreAsBroNew
     ''' InitializeTable sets.
     ''' </summary>
     Public Overrides Sub CopyData(ByVal data_direction As DataDirection)
-        Dim ArrIndex As Integer = 0
+        ' conv_buf holds the block from index 1 on, as the message assembly fills it.
+        Dim ArrIndex As Integer = 1
         For i As Integer = 0 To Me.m_intNofRecordsInBlock - 1
             Try
 

@@ -53,9 +53,8 @@ Public Class HistoryScalesBroBreAsBroNewVer33
 		''' New(2) gives indexes 0 to 2.
 		''' </summary>
 		Public Sub New(ByVal NofScales As Integer)
-			' Starts from default values, so GrowthDay and RecordIndex stay zero until they
-			' are read.
-			Me = New ScaleHistoryRecordData()
+			' A structure starts from default values, so GrowthDay and RecordIndex stay zero
+			' until they are read.
 			ReDim Me.ControllerScaleDataBro(NofScales)
 			ReDim Me.ControllerScaleDataBre(NofScales)
 		End Sub
@@ -316,7 +315,8 @@ Public Class HistoryScalesBroBreAsBroNewVer33
 	''' every later field.
 	''' </summary>
 	Public Overrides Sub CopyData(ByVal data_direction As DalnoMex.DataDirection)
-		Dim index As Integer = 0
+		' conv_buf holds the block from index 1 on, as the message assembly fills it.
+		Dim index As Integer = 1
 
 		For i = 0 To m_intNofRecordsInBlock - 1
 			Try

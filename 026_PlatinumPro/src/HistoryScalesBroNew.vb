@@ -133,6 +133,8 @@ Public Class HistoryScalesBroNew
             ' ParamIndex has no initializer, so VB does not reset it on each pass; it keeps
             ' advancing through the buffer across every record of the block.
             Dim ParamIndex As Integer
+            ' conv_buf holds the block from index 1 on, as the message assembly fills it.
+            If z = 0 Then ParamIndex = 1
             Try
 
 

@@ -57,7 +57,8 @@ Public Class HistoryVariableHeaters
         CreateHistoryDBTable()
     End Sub
     Public Overrides Sub CopyData(data_direction As DataDirection)
-        Dim index As Integer
+        ' conv_buf holds the block from index 1 on, as the message assembly fills it.
+        Dim index As Integer = 1
 
         For i = 0 To m_intNofRecordsInBlock - 1
             ' A fresh record each pass keeps queued records from sharing one Heaters array.

@@ -69,7 +69,8 @@ Public Class HistoryWater
 
 
     Public Overrides Sub CopyData(data_direction As DataDirection)
-        Dim k As Integer = 0
+        ' conv_buf holds the block from index 1 on, as the message assembly fills it.
+        Dim k As Integer = 1
         Dim current_value_change As Short
         Dim current_value_water As UInt32
         For j = 0 To Me.m_intNofRecordsInBlock - 1

@@ -82,7 +82,8 @@ Public Class HistoryWaterVer28
     End Sub 'SetDBTablesColumnsNames
 
     Public Overrides Sub CopyData(data_direction As DataDirection)
-        Dim buffer_index As Integer = 0
+        ' conv_buf holds the block from index 1 on, as the message assembly fills it.
+        Dim buffer_index As Integer = 1
         Dim waterChangeItem As Short
         Dim waterItem As UInt32
         For index As Integer = 0 To m_intNofRecordsInBlock - 1

@@ -74,7 +74,8 @@ Public Class HistoryWaterVer33
 #End Region
 #Region "Convert Table history"
     Public Overrides Sub CopyData(ByVal data_direction As DataDirection)
-        Dim int_index As Integer = 0
+        ' conv_buf holds the block from index 1 on, as the message assembly fills it.
+        Dim int_index As Integer = 1
         Dim short_water_change_val As Short
         Dim uint_water_val As UInteger
         For record_index = 0 To m_intNofRecordsInBlock - 1

@@ -82,11 +82,11 @@ Public Class HumidityTreatment
     End Sub
 
     ''' <summary>
-    ''' Returns the message key unless ThiMode is CO_Disable, in which case it returns an empty
+    ''' Returns the message key unless THI is off (NoTHI), in which case it returns an empty
     ''' string.
     ''' </summary>
     Public Overrides Function TableMenuCanBeDisplay() As String
-        If m_objProgramSetup.ThiMode <> modConsts.ThiMode.CO_Disable Then
+        If m_objProgramSetup.ThiMode <> THI_Mode.NoTHI Then
             Return "Humidity_Treatment_Define_Msg"
         End If
         Return String.Empty

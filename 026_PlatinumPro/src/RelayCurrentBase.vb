@@ -279,7 +279,7 @@ Public Class RelayCurrentBase
             Dim channelIndex As Integer = 0
             Dim LetterAttach As String
 
-            m_objSecondaryMDTTable.Reset()
+            m_dtSecondaryMDTTable.Reset()
 
 
             CleanSecondaryMDTTable()

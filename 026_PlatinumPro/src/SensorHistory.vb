@@ -74,7 +74,8 @@ Public Class SensorHistory
 
     Public Overrides Sub CopyData(ByVal data_direction As DataDirection)
 
-        Dim k As Int32 = 0
+        ' conv_buf holds the block from index 1 on, as the message assembly fills it.
+        Dim k As Int32 = 1
         For i As Integer = 0 To m_intNofRecordsInBlock - 1
 
             If Me.MemoryVersion < Memory_Version.VER20 Then

@@ -111,6 +111,22 @@ Public Class cPlatinumProHistoryTable
 
     End Sub
     ''' <summary>
+    ''' The records still to read run from the PC's last record index up to the controller's; the
+    ''' tables' CopyData moves the PC index on to the last record of each block. A PC that holds
+    ''' nothing (index 0) reads from the first record.
+    ''' </summary>
+    Protected Overrides Sub CalculatedRecords()
+        m_intTotalNofRecordsToComplete = CInt(Math.Max(0L, m_intCurrentControllerIndex - Math.Max(0L, m_intCurrentPCIndex)))
+        If m_intTotalNofRecords <= 0 Then m_intTotalNofRecords = m_intTotalNofRecordsToComplete
+        CalculateOffsetAndByteToRead()
+    End Sub
+    ''' <summary>
+    ''' Record n of the controller's table starts at byte (n - 1) * record size.
+    ''' </summary>
+    Protected Overrides Function NextBlockOffset() As Long
+        Return Math.Max(0L, m_intCurrentPCIndex) * m_intRecordSize
+    End Function
+    ''' <summary>
     ''' Replaces each metadata row whose FieldName holds Device with numberOfDevices single-column
     ''' copies, suffixed 1 to n or by the matching headerIndexes entry. E.g. H_DeviceFan with 3
     ''' devices becomes H_DeviceFan_1, _2 and _3 with headers 1 to 3. With zero devices the row is

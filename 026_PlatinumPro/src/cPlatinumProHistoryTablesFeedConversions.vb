@@ -46,7 +46,8 @@ Public Class FeedConversion : Inherits cPlatinumProHistoryTable
 #Region "protected Methods"
 
     Public Overrides Sub CopyData(data_direction As DataDirection)
-        Dim index As Integer = 0
+        ' conv_buf holds the block from index 1 on, as the message assembly fills it.
+        Dim index As Integer = 1
 
 
         For count_msgs = 0 To m_intNofRecordsInBlock - 1
@@ -195,7 +196,8 @@ Public Class HistoryAlarms : Inherits cPlatinumProHistoryTable
     End Sub
 
     Public Overrides Sub CopyData(data_direction As DataDirection)
-        Dim index As Integer = 0
+        ' conv_buf holds the block from index 1 on, as the message assembly fills it.
+        Dim index As Integer = 1
 
         For count_msgs = 0 To m_intNofRecordsInBlock - 1
 

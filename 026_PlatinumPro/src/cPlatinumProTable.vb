@@ -78,6 +78,17 @@ Public Class cPlatinumProTable
     Protected m_enumAsBroBre As BroAsBre
     Protected m_enumScaleModeBro As ScaleModeBro
     Protected m_enumCurveSelectorBre As CurveSelectorBre
+    ''' <summary>
+    ''' A trace line for the debugger's output window.
+    ''' </summary>
+    Protected Sub DebugPrint(ByVal Source As String, ByVal Message As String)
+        Debug.WriteLine(Source & ": " & Message)
+    End Sub
+    ' The rest of the installation data that ProgramConfig copies out.
+    Protected m_enumFeedByQuantity As Byte
+    Protected m_enumTHI As THI_Mode
+    Protected m_enumCoolRamping As Byte
+    Protected m_enumLengthUnit As LengthUnits
     Public Property AsBroBre As BroAsBre
         Get
             Return m_enumAsBroBre

@@ -168,8 +168,8 @@ Public Class cPlatinumTableCreator
         For Each textString As DataRow In DirectCast(m_objActiveObject, SolnoLio.cTable).MetadataTable.Rows
             ' TextsList holds entries separated by ";", each a tag followed by its text, for
             ' example "<HeaderText>Temp".
-            Dim listOfLanguangeAndDefaultIndexes As IList(Of String) = textString(DalnoMex.MDT_Field.TextsList).ToString.Split(";"c)
-            Dim listOfLanguangeAndDefaultIndexes_mobile As IList(Of String) = textString(DalnoMex.MDT_Field.TextsList_Mobile).ToString.Split(";"c)
+            Dim listOfLanguangeAndDefaultIndexes As IList(Of String) = textString(DalnoMex.MDT_COLUMNS.LANGKEY).ToString.Split(";"c)
+            Dim listOfLanguangeAndDefaultIndexes_mobile As IList(Of String) = textString(DalnoMex.MDT_COLUMNS.MOBILE_LANGKEY).ToString.Split(";"c)
 
             For Each textIndex As String In listOfLanguangeAndDefaultIndexes
                 ' If there is no ">", IndexOf gives -1, so FieldName is empty and matches no case.
@@ -181,15 +181,15 @@ Public Class cPlatinumTableCreator
 
                     Select Case FieldName
                         Case "<HeaderText>"
-                            textString(DalnoMex.MDT_Field.HeaderText) = FieldValue
+                            textString(DalnoMex.MDT_COLUMNS.HEADER_TEXT) = FieldValue
                         Case "<CaptionText>"
-                            textString(DalnoMex.MDT_Field.CaptionText) = FieldValue
+                            textString(DalnoMex.MDT_COLUMNS.CAPTION_TEXT) = FieldValue
                         Case "<ListOfValues>"
                             ' The last argument selects the desktop list (True) or the mobile list
                             ' (False).
                             SetCurrentLangStrInListOfValue(textString, FieldValue, True)
                         Case "<GroupName>"
-                            textString(DalnoMex.MDT_Field.GroupNo) = FieldValue
+                            textString(DalnoMex.MDT_COLUMNS.GROUP_NAME) = FieldValue
                     End Select
                 End If
             Next
@@ -201,9 +201,9 @@ Public Class cPlatinumTableCreator
 
                     Select Case FieldName
                         Case "<MobileHeaderText>"
-                            textString(DalnoMex.MDT_Field.HeaderText_mobile) = FieldValue
+                            textString(DalnoMex.MDT_COLUMNS.MOBILE_HEADER_TEXT) = FieldValue
                         Case "<MobileCaptionText>"
-                            textString(DalnoMex.MDT_Field.CaptionText_mobile) = FieldValue
+                            textString(DalnoMex.MDT_COLUMNS.MOBILE_CAPTION_TEXT) = FieldValue
                         Case "<MobileListOfValues>"
                             SetCurrentLangStrInListOfValue(textString, FieldValue, False)
                         Case "<MobileGroupName>"
@@ -217,17 +217,17 @@ Public Class cPlatinumTableCreator
         Try
             ' The layout of the whole table is decided by the ScreenTemplate of the first metadata
             ' row. An empty MetadataTable throws here and the method returns False.
-            If CInt([Enum].Parse(GetType(DalnoMex.MDT_ScreenTemplate), Me.MetadataTable.Rows(0).Item(DalnoMex.MDT_Field.ScreenTemplate))) = DalnoMex.MDT_ScreenTemplate.Horizontal Then
+            If CInt([Enum].Parse(GetType(DalnoMex.MDT_ScreenTemplate), Me.MetadataTable.Rows(0).Item(DalnoMex.MDT_COLUMNS.ScreenTamplate))) = DalnoMex.MDT_ScreenTemplate.Horizontal Then
                 ' Horizontal layout takes one metadata row per grid column. Otherwise it takes one
                 ' metadata row per grid row.
                 For j As Integer = 0 To TableTotalColumns - 1
-                    dg_table.set_ColumnName(j, CType(Me.MetadataTable.Rows(j).Item(DalnoMex.MDT_Field.CaptionText), String))
+                    dg_table.ColumnName(j) = CType(Me.MetadataTable.Rows(j).Item(DalnoMex.MDT_COLUMNS.CAPTION_TEXT), String)
                 Next
             Else
                 For j As Integer = 0 To TableTotalRows - 1
                     ' Title rows keep their own text and get no caption.
                     If Not m_listIntTitleRows.Contains(J) Then
-                        dg_table.Item(j, -1) = Me.MetadataTable.Rows(j).Item(DalnoMex.MDT_Field.CaptionText)
+                        dg_table.Item(j, -1) = Me.MetadataTable.Rows(j).Item(DalnoMex.MDT_COLUMNS.CAPTION_TEXT)
                     End If
                     ' The rename happens at most once. After it, the first column is no longer
                     ' "Column1".

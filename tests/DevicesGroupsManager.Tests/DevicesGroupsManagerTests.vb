@@ -52,6 +52,16 @@ Public Class DevicesGroupsManagerTests
     End Sub
 
     <Fact>
+    Public Sub MaximumByGroupNameAloneLooksInInputsThenOutputs()
+        Dim manager As cDevicesGroupsManager = NewManager(NewHouse(), "SIG1")
+        Assert.True(manager.LoadDevicesGroupsDefinition(GroupMap(), Names()))
+
+        Assert.Equal(4S, manager.MaxDevicesInGroup("TunnelFan"))
+        Assert.Equal(2S, manager.MaxDevicesInGroup("Temperature"))
+        Assert.Equal(0S, manager.MaxDevicesInGroup("NoSuchGroup"))
+    End Sub
+
+    <Fact>
     Public Sub MissingDefinitionFileLeavesNoGroups()
         Dim house As ControllerInfo = NewHouse()
         File.Delete(modConsts.DBFolder & DB_FILE)

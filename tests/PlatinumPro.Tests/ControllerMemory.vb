@@ -6,12 +6,20 @@
 Public Class ControllerMemory
     Public ReadOnly Tables As New Dictionary(Of Short, Byte())
     Public Property ProtocolBlockSize As Integer = 255
+    Public ReadOnly Requests As New List(Of String)
 
     Public Function ReadMessage(ByRef conv_buf() As Byte, ByVal ControllerID As Byte, ByVal MessageCommand As Short,
                                 ByVal TotalMessageSize As UShort, ByVal MessageOffset As UShort, ByVal MessageVersion As Byte) As Boolean
+        Requests.Add(String.Format("read {0} {1}@{2}", MessageCommand, TotalMessageSize, MessageOffset))
         If Not Tables.ContainsKey(MessageCommand) Then Return False
         Array.Copy(Tables(MessageCommand), MessageOffset, conv_buf, 1, TotalMessageSize)
         Return True
+    End Function
+
+    Public Function ReadHistoryMessage(ByRef conv_buf() As Byte, ByVal ControllerID As Byte, ByVal MessageCommand As Short,
+                                       ByVal MessageBlockSize As UShort, ByVal MessageOffset As UShort, ByVal MessageVersion As Byte,
+                                       Optional ByVal MessageRecordSize As Integer = 0, Optional ByVal MessageTotalSize As Integer = 0) As Boolean
+        Return ReadMessage(conv_buf, ControllerID, MessageCommand, MessageBlockSize, MessageOffset, MessageVersion)
     End Function
 
     Public Function TransmitMessage(ByRef conv_buf() As Byte, ByVal ControllerID As Byte, ByVal MessageCommand As Short,

@@ -35,4 +35,25 @@ Public Class AlarmTests
         Assert.Empty(objAlarms.AlarmsIDs)
     End Sub
 
+    <Fact>
+    Public Sub TheAlarmTableIsReadFromTheControllerIntoItsAlarms()
+        Dim objController As New ControllerMemory
+        objController.Tables(2) = New Byte() {1, 2, 5, 1, 7, 0, 0, 0, 0, 0, 0, 0}
+        Dim objPrefs As New TablesPreferencesInitiator(objController)
+        objPrefs.EventManager = New clsEventsManager
+        Dim objTable As New NetAlarm
+        objTable.InitializeTable(objPrefs)
+
+        Assert.True(objTable.ReadAlarm(5))
+        objTable.CopyData(DataDirection.ReadFromDevice)
+
+        Assert.Equal(2, objTable.NetAlarm.AlarmCount)
+        Assert.Equal(5, objTable.NetAlarm.AlarmCode(0))
+        Assert.Equal(7, objTable.NetAlarm.AlarmCode(1))
+        Assert.Equal(objTable.AlarmCount, objTable.NetAlarm.AlarmCount)
+        ' A controller that does not answer gives no read.
+        objController.Tables.Remove(2)
+        Assert.False(objTable.ReadAlarm(5))
+    End Sub
+
 End Class

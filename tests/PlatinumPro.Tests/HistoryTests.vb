@@ -1,0 +1,37 @@
+Public Class HistoryTests
+
+    <Fact>
+    Public Sub ATemperatureHistoryIsReadOverTwoBlocks()
+        ' Three 10-byte records (growth day, index, average, minimum, maximum), two to a 20-byte
+        ' block; record n has growth day n, index n, average 100 * n.
+        Dim objController As New ControllerMemory With {.ProtocolBlockSize = 20}
+        Dim lstBytes As New List(Of Byte)
+        For n As Short = 1 To 3
+            For Each v As Short In {n, n, CShort(100 * n), CShort(90 * n), CShort(110 * n)}
+                lstBytes.AddRange(BitConverter.GetBytes(v))
+            Next
+        Next
+        objController.Tables(83) = lstBytes.ToArray()
+        Dim objHistory As New HistoryTemperature()
+        Dim dtSaved As DataTable = Nothing
+        objHistory.InitializeTable(Preferences(objController, "Temperature", 83, 30))
+        objHistory.SaveHistoryTableDatabaseFunction = Sub(dt) dtSaved = dt
+        objHistory.PrepareForRead(3, 1)
+        objHistory.StartReadProcess()
+
+        Dim intBlocks As Integer = 0
+        While Not objHistory.DoneReadProcess()
+            Assert.True(objHistory.ReadData(5))
+            objHistory.ProcessReceivedBlockOfData()
+            intBlocks += 1
+        End While
+        objHistory.DequeueData()
+
+        Assert.Equal(3, intBlocks)
+        Assert.NotNull(dtSaved)
+        Assert.Equal(New String() {"1", "2", "3"}, dtSaved.AsEnumerable().Select(Function(r) r("GrowthDay").ToString).ToArray())
+        Assert.Equal(New String() {"1", "2", "3"}, dtSaved.AsEnumerable().Select(Function(r) r("RecordIndex").ToString).ToArray())
+        Assert.Equal(New String() {"read 83 20@0", "read 83 10@20"}, objController.Requests.ToArray())
+    End Sub
+
+End Class
