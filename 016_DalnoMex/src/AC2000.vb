@@ -563,9 +563,9 @@ Public Enum TypeOfIO As Byte
 	Defined = 12
 	Digital = 13
 	Digital_Device = 14
-	DIGITAL_INPUT = 15
-	DIGITAL_OUT = 16
-	Digital_Output = 17
+	DIGITAL_INPUT = Input
+	DIGITAL_OUT = Output
+	Digital_Output = Output
 	[DO] = 18
 	Dosing = 19
 	enumInput = Input
@@ -587,7 +587,7 @@ Public Enum TypeOfIO As Byte
 	NotSelected = NONE
 	Numbers = 32
 	Output_Device = Output
-	Output_Digital = 33
+	Output_Digital = Output
 	Output_IO = 34
 	Outputs = Output
 	Physical = 35
