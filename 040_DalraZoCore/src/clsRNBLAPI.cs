@@ -1,0 +1,117 @@
+using System;
+using System.Collections.Generic;
+using System.Data;
+using DalnoMex;
+using DalraZo.Contract;
+using DalraZo.Contract.Enums;
+using Velvono.Interfaces;
+using Velvono.Interfaces.Models;
+
+namespace DalraZo.Core
+{
+    /// <summary>
+    /// The engines' menu IDs and table names and the shared helpers that the gateway and the command helpers use.
+    /// Table names are DalnoMex.ParameterTable's; main-screen IDs are those the classic engine requests (0 main, 1 fast main).
+    /// </summary>
+    public static class clsRNBLAPI
+    {
+        public const int C_MainTable = 0;
+        public const int C_FastMainTable = 1;
+        public const int C_MainTableForComparison = 2;
+        // "Silo" in the engine's shipped menu list (Data/Setting/Metadata/PlatinumPro_MenuList.json)
+        public const int C_Silo = 24;
+
+        public const string C_GeneralTableName = nameof(ParameterTable.General);
+        public const string C_TempSensorTableName = nameof(ParameterTable.TempSensor);
+        public const string C_ConsumptionTableName = nameof(ParameterTable.Consumption);
+        public const string C_AverageWeightTableName = nameof(ParameterTable.AvgWeight);
+        public const string C_FeedInvTableName = nameof(ParameterTable.FeedInv);
+        public const string C_DigitalDevicesTableName = nameof(ParameterTable.DigitalOut);
+        public const string C_AnalogDevicesTableName = nameof(ParameterTable.AnalogOut);
+        public const string C_HistoryTempTableName = nameof(ParameterTable.HistoryTemp);
+        public const string C_HistoryWeightTableName = nameof(ParameterTable.HistoryWeight);
+        public const string C_Silo1TableName = nameof(ParameterTable.Silo1);
+        public const string C_Silo2TableName = nameof(ParameterTable.Silo2);
+
+        public const string C_ResultTableName = "Result";
+
+        public static Dictionary<string, clsLanguage> DicSupportedLanguages { get; set; }
+        public static DataTable MainScreenMDT { get; set; }
+
+        /// <summary>Puts the request's result in the data set's "Result" table (one row), replacing an earlier one.</summary>
+        public static void AddResultToDataSet(DataSet prmdsData, eRNBLResult prmResult)
+        {
+            if (prmdsData == null)
+                return;
+            if (prmdsData.Tables.Contains(C_ResultTableName))
+                prmdsData.Tables.Remove(C_ResultTableName);
+            DataTable dtResult = new DataTable(C_ResultTableName);
+            dtResult.Columns.Add("Result");
+            dtResult.Rows.Add(prmResult.ToString());
+            prmdsData.Tables.Add(dtResult);
+        }
+
+        /// <summary>The engine's languages (name to index), keyed by upper-case name.</summary>
+        public static Dictionary<string, clsLanguage> GetSupportedLanguages(IRNBLEngine prmSender)
+        {
+            Dictionary<string, clsLanguage> result = new Dictionary<string, clsLanguage>(StringComparer.OrdinalIgnoreCase);
+            Dictionary<string, int> dicEngineLanguages = prmSender == null ? null : prmSender.GetSupportedLanguages();
+            if (dicEngineLanguages == null)
+                return result;
+            foreach (KeyValuePair<string, int> item in dicEngineLanguages)
+            {
+                string name = item.Key.ToUpper();
+                string displayText;
+                result[name] = new clsLanguage
+                {
+                    LanguageIndex = item.Value,
+                    LanguageName = name,
+                    DisplayText = clsLanguage.DicLanguagesDispalyTexts.TryGetValue(name, out displayText) ? displayText : item.Key,
+                    IsRightToLeft = clsLanguage.RightToLeftLanguages.Contains(name)
+                };
+            }
+            return result;
+        }
+
+        public static int GetLanguageIdByLanguageName(string prmLanguageName)
+        {
+            clsLanguage language;
+            if (DicSupportedLanguages != null && !string.IsNullOrEmpty(prmLanguageName) && DicSupportedLanguages.TryGetValue(prmLanguageName.ToUpper(), out language))
+                return language.LanguageIndex;
+            return 0;
+        }
+
+        /// <summary>The main screen's fields ("MDT": FieldName, UnitType, DisplayFormat) from DalnoMex's main-screen parameter file.</summary>
+        public static DataTable GetMainScreenMDT()
+        {
+            DataTable dtMDT = new DataTable("MDT");
+            dtMDT.Columns.Add("FieldName");
+            dtMDT.Columns.Add("UnitType");
+            dtMDT.Columns.Add(Utilities.MDT_DISPLAY_FORMAT);
+            clsMainScreenParametersManager manager = new clsMainScreenParametersManager(modConsts.LanguageFolder + "LanguageMainScreen.CSV", Lang.ENGLISH);
+            foreach (MainScreenParametersKeys key in Enum.GetValues(typeof(MainScreenParametersKeys)))
+            {
+                string unitType = manager.GetItemUnitTypeByKey(key);
+                if (!string.IsNullOrEmpty(unitType))
+                    dtMDT.Rows.Add(key.ToString(), unitType, string.Empty);
+            }
+            return dtMDT;
+        }
+
+        public static clsControllerTypeInfo GetControllerTypeInfo(clsControllerInfo prmControllerInfo)
+        {
+            return new clsControllerTypeInfo(prmControllerInfo)
+            {
+                ControllerName = prmControllerInfo.ControllerName,
+                ControllerMemoryVersion = prmControllerInfo.ControllerMemoryVersion,
+                ControllerVersionMajor = prmControllerInfo.ControllerVersionMajor,
+                ControllerVersionMinor = prmControllerInfo.ControllerVersionMinor,
+                ControllerVersionRevision = prmControllerInfo.ControllerVersionRevision,
+                MainScreenIndex = prmControllerInfo.MainScreenIndex,
+                ClassName = prmControllerInfo.ClassName,
+                ControllerTypeStr = prmControllerInfo.ControllerType.ToString(),
+                Mode = prmControllerInfo.ControllerType.ToString().Contains("PIG") ? eHouseControllerMode.Pigs : eHouseControllerMode.Unknown
+            };
+        }
+    }
+}
