@@ -28,7 +28,6 @@ using DalraZo.Helpers.Security;
 using DalraZo.Helpers.Services;
 using DalraZo.Helpers.Validation;
 using DalraZo.WebAppBL.VelvonoUsers.ManageUsers;
-using DalraZo.WebAppBL.DalraZo.Contract;
 using UnitConverter.Contract;
 
 namespace DalraZo.WebAppBL
@@ -1709,12 +1708,12 @@ namespace DalraZo.WebAppBL
             {
                 var lstParams = new Dictionary<string, object>() 
                     {
-                        {"@GatewayCode",prmDicLicenseParams[eLicenseParams.gatewaySerial]},
-                        {"@EffectiveDT",prmDicLicenseParams[eLicenseParams.issueDate]},
-                        {"@ExpirationDT",prmDicLicenseParams[eLicenseParams.expirationDate]},
+                        {"@GatewayCode",prmDicLicenseParams[eLicenseParams.GatewayCode]},
+                        {"@EffectiveDT",prmDicLicenseParams[eLicenseParams.EffectiveDT]},
+                        {"@ExpirationDT",prmDicLicenseParams[eLicenseParams.ExpirationDT]},
                         {"@IsActive",true},
-                        {"@MacAddress",prmDicLicenseParams[eLicenseParams.macAddress]},
-                        {"@LicenseKey",prmDicLicenseParams[eLicenseParams.licenseKey]},
+                        {"@MacAddress",prmDicLicenseParams[eLicenseParams.MacAddress]},
+                        {"@LicenseKey",prmDicLicenseParams[eLicenseParams.LicenseKey]},
                     };
                 adoContext.ExecuteSp("[VelvonoWeb].[AddGatewayLicense]", lstParams);
 

@@ -37,16 +37,43 @@ CREATE TABLE VelvonoWeb.tb_Log (
     "StepNumber" int
 );
 
--- The gateways registered at the web server (044 reads GatewayCode; RegisterCombox adds by serial number).
+-- The gateways registered at the web server (044 reads GatewayCode; RegisterCombox adds by serial number, which is the
+-- gateway's code). Columns unquoted: 044 names them in plain SQL text.
 DROP TABLE IF EXISTS VelvonoWeb.tb_RegisteredGateways CASCADE;
 CREATE TABLE VelvonoWeb.tb_RegisteredGateways (
-    "GatewayID" serial PRIMARY KEY,
-    "GatewayCode" varchar(50) NOT NULL,
-    "SerialNumber" varchar(50)
+    ID serial PRIMARY KEY,
+    GatewayCode varchar(50) NOT NULL,
+    SerialNumber varchar(50),
+    GatewayAliasName varchar(100),
+    RegisterDT timestamp DEFAULT now(),
+    LastConnectedDT timestamp,
+    LastDisconnectedDT timestamp,
+    LastAliasNameChangeDT timestamp,
+    VersionNumber varchar(50),
+    RnblVersion varchar(50),
+    GatewayType int,
+    ActivationDT timestamp,
+    Comments varchar(500),
+    RegisteredByUserID int,
+    IsActive boolean DEFAULT true,
+    IsConnectedToWeb boolean,
+    IsScanningFarmHouses boolean,
+    IsHasTouch boolean,
+    RegionCode varchar(50),
+    RegionUrl varchar(200),
+    ConnectedFromCountry varchar(100),
+    TeamViewerID varchar(50),
+    ConnectedUsersCount int,
+    HousesCount int,
+    DealerID int,
+    ContactEmailAddress varchar(200),
+    ContactPhoneNumber varchar(50),
+    ContactAddress varchar(500)
 );
 
--- VelvonoWeb.CheckIfGatewayIsRegistered: the registered gateways of a serial number (none: it may register).
+-- VelvonoWeb.CheckIfGatewayIsRegistered: the registered gateways of a serial number, which is also the gateway's code (none: it may register).
 CREATE OR REPLACE FUNCTION VelvonoWeb.CheckIfGatewayIsRegistered(prmSerialNumber varchar)
 RETURNS TABLE ("GatewayID" int, "GatewayCode" varchar) LANGUAGE sql AS $$
-    SELECT g."GatewayID", g."GatewayCode" FROM VelvonoWeb.tb_RegisteredGateways g WHERE g."SerialNumber" = prmSerialNumber;
+    SELECT g.ID, g.GatewayCode FROM VelvonoWeb.tb_RegisteredGateways g
+    WHERE g.SerialNumber = prmSerialNumber OR g.GatewayCode = prmSerialNumber;
 $$;

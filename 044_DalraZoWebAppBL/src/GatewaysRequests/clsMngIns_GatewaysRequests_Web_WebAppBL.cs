@@ -890,7 +890,7 @@ namespace DalraZo.WebAppBL.GatewaysRequests
             base.RaiseOnWarningMsgShowEvent(prmHouseNumber, prmRoomNumber, prmWarningMsg, prmCommandHelpers);
         }
 
-        public override void RaiseOnSendToAllStatusEvent(int prmHouseNumber, ePELTELINResult prmResult, string prmErrMsg, clsMngIns_CommandHelpers prmCommandHelpers)
+        public override void RaiseOnSendToAllStatusEvent(int prmHouseNumber, eRNBLResult prmResult, string prmErrMsg, clsMngIns_CommandHelpers prmCommandHelpers)
         {
             base.RaiseOnSendToAllStatusEvent(prmHouseNumber, prmResult, prmErrMsg, prmCommandHelpers);
         }

@@ -1,0 +1,5 @@
+// Namespaces that files of this part import but whose types they don't use (the UI components and unit converter
+// libraries are not in this repository; 011 holds no LorviNor messages): declared here so that the imports resolve.
+namespace DalraZo.Contract.LorviNorMessages { }
+namespace DalraZo.Components.UIComponents.Masters.BaseClasses.Factories { }
+namespace UnitConverter.Contract { }
