@@ -438,6 +438,23 @@ Friend Class cControl_Generic
 
 
     ''' <summary>
+    ''' Reads this room's main screen, the XML request named by comm_set.XMLDashboardRequestName,
+    ''' as the rooms manager reads the active alarms (from the saved file when offline), and keeps
+    ''' it for CreateMainScreenTable. False, with the protocol error kept, when the read fails.
+    ''' </summary>
+    Protected Overridable Function ReadMainScreenTable() As Boolean
+        Dim xMainScreen As New XElement("XMLRequest")
+        If IsOfflineMode Then
+            xMainScreen = XElement.Load($"{XMLFolder}{m_intControllerNumber}\{RoomNumber}\{config_set.comm_set.XMLDashboardRequestName}.xml")
+        ElseIf Not CType(m_objCommincationMessageAssembly, Communication.MessageAssembly).ReadMessage(xMainScreen, CByte(m_intControllerNumber), RoomNumber, 0, config_set.comm_set.XMLDashboardRequestName) Then
+            m_enumMainScreenReadResult = CType(m_objCommincationMessageAssembly, Communication.MessageAssembly).GetProtocolError()
+            Return False
+        End If
+        m_dicRoomsMainScreenElements(CShort(RoomNumber)) = xMainScreen
+        Return True
+    End Function
+
+    ''' <summary>
     ''' True when another block follows the current one. Example: with 3 blocks, index 1 gives True
     ''' and index 2 gives False.
     ''' </summary>

@@ -151,10 +151,10 @@ Partial Class cControl_PlatinumPro
 
     Friend Overrides Sub InitMainScreenTableData()
         m_objMain_Screen.InitializeTable(m_objTablesPreferencesInitiator)
-        ' For memory version Version_11 and later, br is set as the pressure function. The cast
+        ' For memory version Version_11 and later, the main screen's PressureToView is set as the pressure function. The cast
         ' throws if the initiator is not a PP_ProTablesPreferencesInitiatorObj.
-        If (ValbeTix.ControllerInfo.ControllerMemoryVersion >= [Enum].Parse(GetType(DalnoMex.Memory_Version), "Version_11")) Then
-            CType(m_objTablesPreferencesInitiator, PP_ProTablesPreferencesInitiatorObj).PressureToViewFunction = AddressOf br
+        If (Me.ControllerInfo.ControllerMemoryVersion >= [Enum].Parse(GetType(DalnoMex.Memory_Version), "Version_11")) Then
+            CType(m_objTablesPreferencesInitiator, PP_ProTablesPreferencesInitiatorObj).PressureToViewFunction = AddressOf m_objMain_Screen.PressureToView
         End If
 
         ' Runs after InitializeTable, so the logged TableSize comes from the table just set up.

@@ -480,7 +480,7 @@ Partial Friend Class cControl_PlatinumPro
                 '# Begin 01/08/2010
                 'To hold the value of 'HouseMode as true just for the Bud5 file above v1.07.4, we need
                 'to hold until replace the bug source will be found.
-                Dim objControlMode As ControlModeBroiler = CType(Me.GetTableByClassType(GetType(ControlModeBroiler)), ControlModeBroiler)
+                Dim objControlMode As ControlModeBroiler = CType(Me.GetTableByClassType(GetType(ControlModeBroiler), False), ControlModeBroiler)
                 '# End 01/08/2010
                 ProgramConfigTable.ConfigData.BroodinZone = objControlMode.HouseMode
 

@@ -18,7 +18,7 @@ Partial Class cControl_PlatinumPro
 		m_objTablesPreferencesInitiator.FuncCreateReferenceToTableObject = m_objFuncCreateReferenceToTableObject
 		' The delegate is set through the concrete TablesPreferencesInitiator type, so this cast
 		' throws if the initiator is of another type.
-		CType(m_objTablesPreferencesInitiator, TablesPreferencesInitiator).GetTableSizeAndVersion = AddressOf GetTableCurrentMemoryLocationAndSize
+		CType(m_objTablesPreferencesInitiator, TablesPreferencesInitiator).GetTableSizeAndVersion = AddressOf GetTableSizeAndVersion
 		m_objTablesPreferencesInitiator.AllTablesMetadata = MDTTable
 
 	End Sub

@@ -467,10 +467,10 @@ Partial Public MustInherit Class cController
 
                 Dim ItemParamEnum = CType([Enum].Parse(GetType(MainScreenParametersKeys), ItemTempSensor), MainScreenParametersKeys)
 
-                ' Only sensors passing ItemRelevant1 are rebuilt. The list is filtered before
+                ' Only sensors passing ItemRelevant are rebuilt. The list is filtered before
                 ' the tables are cleared, so a failing parse here is not caught by the
                 ' per-item Try.
-                If m_objMainScreenParametersManager.ItemRelevant1(ItemParamEnum) Then
+                If m_objMainScreenParametersManager.ItemRelevant(ItemParamEnum) Then
                     lstAvaibleTempSensors.Add(ItemTempSensor)
                 End If
 

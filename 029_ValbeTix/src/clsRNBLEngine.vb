@@ -77,7 +77,7 @@ Partial Public Class clsRNBLEngine : Implements IDisposable
 	''' ReScanFarm clears this so the main-screen manager is started again after a rescan.
 	''' </summary>
 	Private m_boolisMainScreenProcessRunning As Boolean = False
-	Private m_objKeepAliveTimer As Timers.Timer
+	Private m_objKeepAliveTimer As System.Timers.Timer
 
 	Private Const MAIN_SCREEN_REQUEST As Byte = 0
 	Private Const FAST_MAIN_SCREEN_REQUEST As Byte = 1

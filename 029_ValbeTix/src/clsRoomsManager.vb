@@ -83,7 +83,7 @@ Public Class clsRoomsManager
                    Rooms(RoomNumber).Controller.IsOnMainScreen = True
                    Rooms(RoomNumber).Controller.UpdateConnectionStatusValue(Status.ConnectionStatus)
                    Dim XMLResponse As DataSet = Rooms(RoomNumber).Controller.MainScreenData
-                   NotifyRequestApplicant(Request, eRNBLResult.GotMainScreen, XMLResponse:=XMLResponse)
+                   NotifyRequestApplicant(Request, eRNBLResult.GotMainScreen, MainScreenDataSet:=XMLResponse)
                Else
                    ' For an unknown room, the error is only logged and the requester gets no
                    ' notification.

@@ -38,7 +38,7 @@ Partial Friend Class clsSite
 #Region "Fields"
     Private m_dtErrorsForGUI As DataTable
     Private m_objCommandsRequestsWatchDogTimerLock As Object
-    Private m_objCommandsRequestsWatchDogTimer As Timers.Timer
+    Private m_objCommandsRequestsWatchDogTimer As System.Timers.Timer
     Private m_boolSearchProcessAborted As Boolean = False
 
     ''' <summary>
@@ -156,7 +156,7 @@ Partial Friend Class clsSite
             ' be positive, because System.Timers.Timer rejects an interval of zero or less. This
             ' reads the values clamped by SetScreensInterval, so it must run after the
             ' constructor.
-            m_objCommandsRequestsWatchDogTimer = New Timers.Timer(IdleMainScreenRefreshIntervalInMs *
+            m_objCommandsRequestsWatchDogTimer = New System.Timers.Timer(IdleMainScreenRefreshIntervalInMs *
                                                                   RNblControllerWatchDogMultiplier)
             AddHandler m_objCommandsRequestsWatchDogTimer.Elapsed, Sub() RaiseColdStartEventDueNoNewCommands()
             ' AutoReset keeps the timer firing every period until it is stopped.

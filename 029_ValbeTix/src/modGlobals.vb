@@ -11,6 +11,8 @@ Friend Module modGlobals
     Public Const FAILED As Boolean = False
     Public Const YES As Boolean = True
     Public Const NO As Boolean = False
+    ''' <summary>Passed where a log line takes a controller number: error lines are logged under 0.</summary>
+    Public Const LOG_LEVEL_ERROR As Byte = 0
 
     Public WithEvents EventManagerObj As clsEventsManager
 
