@@ -1291,8 +1291,15 @@ Public Structure DeviceID
     <FieldOffset(1)> Public DeviceNumber As Short
     <FieldOffset(3)> Public IOType As DeviceIOType
     <FieldOffset(0)> Public v As Integer
-    ' The same four bytes as v, under the name that 006, 014, 024 and 026 read.
-    <FieldOffset(0)> Public DeviceID As Integer
+    ' The same four bytes as v, under the name that 006, 014, 024 and 026 read (a property, so that sizeof counts them once).
+    Public Property DeviceID As Integer
+        Get
+            Return v
+        End Get
+        Set(value As Integer)
+            v = value
+        End Set
+    End Property
 End Structure
 
 Public Structure DeviceGroupDefinition

@@ -17,6 +17,7 @@ Public Class ConfigurationData
         OutputDeviceMap = Output
         InoutDeviceMap = Input
         DevicesGroup = GroupDefinition
+        SystemConfig = System
         InoutDevicesGroup = GroupDefinition
     End Enum
 

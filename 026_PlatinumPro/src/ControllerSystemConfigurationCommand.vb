@@ -44,4 +44,33 @@ Partial Public Class ControllerSystemConfigurationCommand
 
     End Sub
 
+    ''' <summary>
+    ''' Version 2 records are CardAttribute: its fields in declared order, one record after the
+    ''' other from index 1.
+    ''' </summary>
+    Private Sub CopyDataVer2(data_direction As DataDirection)
+        Dim intIndex As Integer = 1
+        m_listObjSystemConfigData = New CardsConfigData()
+        For i As Integer = 1 To m_intTotalElements
+            m_structCardConfigData = New CardAttribute
+            Utilities.ElementConverterA(conv_buf, m_structCardConfigData.CardFirstAbsChannel, DataDirection.DATA_TO_PC, intIndex)
+            Utilities.ElementConverterA(conv_buf, m_structCardConfigData.CardKind, DataDirection.DATA_TO_PC, intIndex)
+            Utilities.ElementConverterA(conv_buf, m_structCardConfigData.CardEnumNum, DataDirection.DATA_TO_PC, intIndex)
+            Utilities.ElementConverterA(conv_buf, m_structCardConfigData.CardBox, DataDirection.DATA_TO_PC, intIndex)
+            Utilities.ElementConverterA(conv_buf, m_structCardConfigData.CardSlotNumber, DataDirection.DATA_TO_PC, intIndex)
+            Utilities.ElementConverterA(conv_buf, m_structCardConfigData.CardTotalChannels, DataDirection.DATA_TO_PC, intIndex)
+            Utilities.ElementConverterA(conv_buf, m_structCardConfigData.CardSubType, DataDirection.DATA_TO_PC, intIndex)
+            Utilities.ElementConverterA(conv_buf, m_structCardConfigData.CardError, DataDirection.DATA_TO_PC, intIndex)
+            m_listObjSystemConfigData.Add(m_structCardConfigData)
+        Next
+    End Sub
+
+    ''' <summary>
+    ''' The 4-byte version 1 card record (memory versions 0 to 7) is declared by no file, so it
+    ''' is not read.
+    ''' </summary>
+    Private Sub CopyDataVer1(data_direction As DataDirection)
+        Throw New NotSupportedException("The version 1 card record layout is not declared.")
+    End Sub
+
 End Class

@@ -1049,6 +1049,16 @@ Public Class DashBoard
         MyBase.InitializeTable(TablePreferncesSet, RelatedObjects)
     End Sub
     ''' <summary>
+    ''' Reads the dashboard block into conv_buf through the message assembly (offline, from the
+    ''' table's file). Returns 0, the protocol's no-error code, or the error the assembly reports.
+    ''' </summary>
+    Public Function ReadMainScreen(ByVal Primary As Byte, Optional ByVal ReloadProtocolConfig As Boolean = False) As Integer
+        If WorksOffline Then Return If(ReadData(Primary), 0, -1)
+        If conv_buf Is Nothing OrElse conv_buf.Length <= m_intTotalTableDataSize Then ReDim Preserve conv_buf(m_intTotalTableDataSize)
+        If m_objCommunicationMessageAssembly.ReadMessage(conv_buf, Primary, m_intTableCommandID, CUShort(m_intTotalTableDataSize), 0US, CByte(m_enumTableVersion), 0, False, ReloadProtocolConfig) Then Return 0
+        Return CInt(m_objCommunicationMessageAssembly.GetProtocolError())
+    End Function
+    ''' <summary>
     ''' Status and info data are always read first. Device and silo records follow in the same block
     ''' only while the signature matches the saved reference. The index is shared by reference
     ''' across all readers, so it stays at the right place between sections.

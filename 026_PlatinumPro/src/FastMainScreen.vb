@@ -189,6 +189,13 @@ Public Class FastMainScreen
     End Sub
 
     ''' <summary>
+    ''' Reads the fast status block; True when the controller answered without error.
+    ''' </summary>
+    Public Function ReadFastMainScreen(ByVal Primary As Byte) As Boolean
+        Return ReadMainScreen(Primary) = 0
+    End Function
+
+    ''' <summary>
     ''' Copies the data read from controller to the data class 
     ''' </summary>
     Public Overrides Sub CopyData(data_direction As DataDirection)

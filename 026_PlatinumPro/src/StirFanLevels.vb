@@ -279,7 +279,7 @@ Public Class StirFanLevels
 
             m_objDevicesList = m_objDevicesGroupsManager.GroupDevicesIDs(GroupName, TypeOfIO.Digital_Device, True)
             intC = 0
-            For Each objDevice.DeviceID In m_objDevicesList
+            For Each objDevice.v In m_objDevicesList
 
                 CurrDeviceRowColNum = increase(FromCol)
 
@@ -320,7 +320,7 @@ Public Class StirFanLevels
             ' counted as analog in version 2.
             m_objDevicesList = m_objDevicesGroupsManager.GroupDevicesIDs("StirFan", CARD_KIND.V_22DI_22RO, True)
             intC = 0
-            For Each objDevice.DeviceID In m_objDevicesList
+            For Each objDevice.v In m_objDevicesList
 
                 CurrDeviceRowColNum = increase(FromCol)
 

@@ -33,3 +33,31 @@ Public Class ConfigurationTests
         Assert.All(lstInput, Sub(g) Assert.Equal(OutputDeviceTypeIs.NONE, g.DeviceTypeForOutputIs))
     End Sub
 End Class
+
+Public Class SystemConfigurationTests
+
+    ''' <summary>
+    ''' A memory version after 7 reads CardAttribute records: a relay card of 32 channels from
+    ''' channel 0 in slot 2, then an analog input card of 16 channels from channel 32 in slot 3.
+    ''' </summary>
+    <Fact>
+    Public Sub TheCardsAreReadInTheirDeclaredOrder()
+        Dim objTable As New ControllerSystemConfigurationCommand
+        objTable.MemoryVersion = 14
+        objTable.InitializeTable(Preferences(New ControllerMemory, "SystemConfiguration", 14, 22))
+        Assert.Equal(2, objTable.Table_Version)
+        Dim data As Byte() = {0, 0, 0, 0, CARD_KIND.RELAY_CARD, 1, 0, 2, 32, 0, 0,
+                              32, 0, 0, 0, CARD_KIND.ANALOG_IN_CARD, 1, 0, 3, 16, 0, 1}
+        objTable.TableSize = data.Length
+        GetType(cTable).GetField("conv_buf", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).SetValue(objTable, New Byte() {0}.Concat(data).ToArray())
+        objTable.CopyData(DataDirection.DATA_TO_PC)
+
+        Dim objCards = CType(objTable.GetConfiguration(ConfigurationData.ConfigurationType.SystemConfig), CardsConfigData)
+        Assert.Equal(1, objCards.TotalCards)
+        Assert.Equal(32, objCards.GetCardAttribute(CARD_KIND.RELAY_CARD).CardTotalChannels)
+        Dim objInputs = objCards.GetCardAttribute(CARD_KIND.ANALOG_IN_CARD)
+        Assert.Equal(32, objInputs.CardFirstAbsChannel)
+        Assert.Equal(CByte(3), objInputs.CardSlotNumber)
+        Assert.Equal(CByte(1), objInputs.CardError)
+    End Sub
+End Class
