@@ -128,9 +128,9 @@ Public Enum ControllerType
     AC2000_PLUS = 6016
     AC2000_PLUS_FE = 6017
     AC2000_PLUS_FEP = 6018
-    AC2000Breeder = 6019
+    AC2000Breeder = AC2000_BREEDER
     AC2000BreederOne = 6020
-    AC2000Broiler = 6021
+    AC2000Broiler = AC2000_BROILER
     ADAC = 6022
     ADAC_Breeder = 6023
     ADAC_Layer = 6024
@@ -189,7 +189,7 @@ Public Enum ControllerType
     Dairy_Rack = 6077
     DEMO_MULTI_STAGE = 6078
     DemoRTC = 6079
-    Designer = 6080
+    Designer = DESIGN_CONTROLLER
     DIFFCON_2000 = 6081
     DynabilV = 6082
     EA10_ECI = 6083
@@ -337,7 +337,7 @@ Public Enum ControllerType
     PlatinumPlusMini = 6225
     PlatinumPlusSuperNova = 6226
     PlatinumPlusSuperStorm = 6227
-    PlatinumPro = 6228
+    PlatinumPro = PLATINUM_PRO
     PlatinumPro_10_Layers = 6229
     PlatinumPro_12_8DR5 = 6230
     PlatinumPro_12Base = 6231
@@ -365,7 +365,7 @@ Public Enum ControllerType
     PlatinumProT5 = 6253
     PlatinumProT5Upgrade = 6254
     PlatinumProTE = 6255
-    PlatinumSmart = 6256
+    PlatinumSmart = SMART
     PM_022 = 6257
     PM_050 = 6258
     PM_052 = 6259
@@ -440,6 +440,10 @@ Public Enum ControllerType
     WSC = 6328
     WSC_Max = 6329
     X_088 = 6330
+    Breedicor = 6331
+    BreedicorEnviILC = 6332
+    BreedicorEnviILCNMF = 6333
+    BreedicorPelleraPacific = 6334
 End Enum
 
 ''' <summary>

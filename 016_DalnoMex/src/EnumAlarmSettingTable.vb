@@ -174,6 +174,36 @@ Public Enum EnumAlarmSettingTableVer6
     CO2Setpoint = 69
     PSH = 70
     PSL = 71
+    ' The dosing-scale items that 026's AlarmSettingNew version 6 grid names; no source numbers them, so they follow PSL.
+    Alternate_Discharge
+    AntiIceStartForHydro_Temp
+    Ballance_Error_Delay
+    CloseCorrectionDigitalInputLoadCell_Weight
+    CloseCorrectionDigitalInput_Weight
+    CollingOffset_Weight
+    Compare_Alarm_Delay
+    Compare_Alarm_Setting
+    Donnor_Time_Out
+    Fix_Inpulse_Count
+    Gate_Sensor_Stuck_Time_Out
+    InitBoard
+    InitialCorrectionCloseNumOfInpulse
+    Lag_Time
+    Long_Dosing_TimeOut
+    Max_Batch_Time
+    Max_Input_Pressure
+    Min_Input_Pressure
+    NoDosingWeight_Weight
+    OpenCorrectionDigitalInputLoadCell_Weight
+    OpenCorrectionDigitalInput_Weight
+    PreTareMainHopper_Weight
+    Recipe_Dry_Material_Dosing_Time_Out
+    Recipe_Weight_Compare_Inpulse
+    SetTime
+    Short_Dosing_TimeOut
+    Silo_Name
+    TicketAndLabelSetup
+    WIM_Offset
 End Enum
 
 ''' <summary>

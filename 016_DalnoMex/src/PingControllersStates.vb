@@ -9,16 +9,17 @@ Public Enum PingControllersStates As Integer
     PING_CONTROLLER_OK
     PING_CONTROLLER_FAILED
     DONE
-    ' Names that callers in other parts use: an alias stands for the member it means; no source numbers the rest.
-    CONTROLLER_FOUND = 7
-    CONTROLLER_NOT_FOUND = 8
-    NOT_IN_USE = 9
+    ' The engine's (029) names for these steps: the next house is set (again after each answer),
+    ' pinged, found or not found, until done; idle (not in use) ends the ping loop.
+    CONTROLLER_FOUND = PING_CONTROLLER_OK
+    CONTROLLER_NOT_FOUND = PING_CONTROLLER_FAILED
+    NOT_IN_USE = IDLE
     PING_CONTROLLERS_DONE = DONE
-    PING_CONTROLLERS_FOUND = 10
+    PING_CONTROLLERS_FOUND = PING_CONTROLLER_OK
     PING_CONTROLLERS_IDLE = IDLE
-    PING_CONTROLLERS_IN_PROCESS = 11
-    PING_CONTROLLERS_NOT_FOUND = 12
-    PING_CONTROLLERS_SEARCH = 13
-    SET_NEXT_CONTROLLER_ID = 14
-    WORK_DONE = 15
+    PING_CONTROLLERS_IN_PROCESS = SET_NEXT_CONTROLER_PING_TARGET
+    PING_CONTROLLERS_NOT_FOUND = PING_CONTROLLER_FAILED
+    PING_CONTROLLERS_SEARCH = PING_CONTROLLER
+    SET_NEXT_CONTROLLER_ID = SET_NEXT_CONTROLER_PING_TARGET
+    WORK_DONE = DONE
 End Enum

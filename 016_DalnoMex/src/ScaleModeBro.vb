@@ -10,4 +10,6 @@ Public Enum ScaleModeBro As Byte
     Ross708 = 5
     ' Names that callers in other parts use: an alias stands for the member it means; no source numbers the rest.
     None = 6
+    CURVE_MODE = Custom
+    Off = None
 End Enum

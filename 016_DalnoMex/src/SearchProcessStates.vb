@@ -7,13 +7,14 @@ Public Enum SearchProcessStates As Integer
     PING_CONTROLLERS_PROCESS
     OFFLINE_SIMULATE_CONTROLLERS
     WAIT_FOR_CONTROLLERS_TO_LOAD
-    ' Names that callers in other parts use: an alias stands for the member it means; no source numbers the rest.
-    ENDED = 5
-    Initializing = 6
-    Initiating = 7
-    NotActive = 8
-    OfflinePing = 9
-    Pinging = 10
-    PREPEARE = 11
-    READY = 12
+    ' The engine's (029) names for these steps: prepared, it starts; the ping ended, it waits for the
+    ' found controllers to load; ready, the search is idle again.
+    ENDED = WAIT_FOR_CONTROLLERS_TO_LOAD
+    Initializing = WAIT_FOR_CONTROLLERS_TO_LOAD
+    Initiating = START
+    NotActive = IDLE
+    OfflinePing = OFFLINE_SIMULATE_CONTROLLERS
+    Pinging = PING_CONTROLLERS_PROCESS
+    PREPEARE = START
+    READY = IDLE
 End Enum

@@ -46,6 +46,10 @@ Public Enum LevelControl As Short
   CM_NONE
   ' Names that callers in other parts use: an alias stands for the member it means; no source numbers the rest.
   Level5 = 6
+  by_Soft = CM_SoftMin
+  by_weight = CM_ByWeight
+  MINMAX_SET_POINT_BASE = 7
+  MINMAX_BY_WEIGHT = 8
 End Enum
 
 Public Enum FAN_PRESSURE As Byte

@@ -584,11 +584,17 @@ Partial Public Class Utilities
                 End If
             End If
 
+            ' A value with two names (SMART and PlatinumSmart) is keyed under the one the file holds.
+            Dim strTypeName As String = ControlType.ToString
+            For Each strName In [Enum].GetNames(GetType(ControllerType))
+                If xdoc.Element(strName) IsNot Nothing AndAlso [Enum].Parse(GetType(ControllerType), strName) = ControlType Then strTypeName = strName
+            Next
+
             ' Element names under the controller node become numbers by dropping "Version_" and
             ' the dots, so "Version_03.02.05" gives 30205. A name that does not parse this way
             ' throws and is logged below.
-            versions = xdoc.Elements(ControlType.ToString).Elements().Select(Function(el) CInt(el.Name.ToString.Replace("Version_", "").Replace(".", ""))).ToList
-            versionsString = xdoc.Elements(ControlType.ToString).Elements().Select(Function(el) el.Name.ToString).ToList
+            versions = xdoc.Elements(strTypeName).Elements().Select(Function(el) CInt(el.Name.ToString.Replace("Version_", "").Replace(".", ""))).ToList
+            versionsString = xdoc.Elements(strTypeName).Elements().Select(Function(el) el.Name.ToString).ToList
             versions.Sort()
             If memoryVersion < 1 Then
                 ' The requested version is two digits each for major, minor and revision, so 3, 2,
@@ -610,7 +616,7 @@ Partial Public Class Utilities
                     End If
                 Next
 
-                matchVersions = From el In xdoc.Elements(ControlType.ToString).Elements()
+                matchVersions = From el In xdoc.Elements(strTypeName).Elements()
                        Where (el.Name = versionToLoad)
                         Select el
             Else
@@ -618,7 +624,7 @@ Partial Public Class Utilities
                 ' to 0. Setting index to 0 ends the loop after the current pass.
                 For index = memoryVersion To 0 Step -1
                     versionToLoad = "Version_" & index
-                    matchVersions = From el In xdoc.Elements(ControlType.ToString).Elements()
+                    matchVersions = From el In xdoc.Elements(strTypeName).Elements()
                            Where (el.Name = versionToLoad)
                             Select el
                     If matchVersions.Any() Then

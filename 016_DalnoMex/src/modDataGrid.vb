@@ -328,6 +328,16 @@ Public Class datagridTable
 
     End Property
 
+    ' A row's value: the grid's value column 1, which the alarm tables also read as Item(row, 1).
+    Default Public Property Item(ByVal rownum As Integer) As Object
+        Get
+            Return Item(rownum, 1)
+        End Get
+        Set(ByVal value As Object)
+            Item(rownum, 1) = value
+        End Set
+    End Property
+
     ''' <summary>
     ''' Which of a grid's tables a cell is in; this grid holds the details table alone.
     ''' </summary>

@@ -1117,7 +1117,7 @@ FinalLine:
     ''' <remarks>
     ''' From and To row parameters need to be number if numeric field and null in other options
     ''' </remarks>
-    Protected Sub AddRowToSecondaryMDTTable(ByVal FromRow As Integer, ByVal ToRow As Integer, ByVal GroupName As String, Optional ByVal GroupData As String = "",
+    Protected Sub AddRowToSecondaryMDTTable(ByVal FromRow As Integer, ByVal ToRow As Integer, Optional ByVal GroupName As String = "", Optional ByVal GroupData As String = "",
                                             Optional ByVal ContainerID As String = "", Optional ByVal ReadonlyColumnName As String = "",
                                             Optional ByVal DisplayFormatColumnName As String = "", Optional ByVal DisplayFormat As String = "",
                                             Optional ByVal IsGroupReadOnly As Boolean = False)

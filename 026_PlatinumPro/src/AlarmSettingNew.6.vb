@@ -36,22 +36,22 @@ Partial Public Class AlarmSettingNew
 
                                 Select Case MListStructAlarmSetting(j).Type
                                     Case EnumAlarmSettingTableVer7_Layers.Sprinkler, EnumAlarmSettingTableVer7_Layers.FMSensorOffset
-                                        .Item(rowIndex, 1, , ) = WeightToView(MListStructAlarmSetting(j).Value, True)
+                                        .Item(rowIndex, 1) = WeightToView(MListStructAlarmSetting(j).Value, True)
 
                                     Case EnumAlarmSettingTableVer7_Layers.DelayHeating
-                                        .Item(rowIndex, 1, , ) = String.Format(MListStructAlarmSetting(j).Value, "0")
+                                        .Item(rowIndex, 1) = String.Format(MListStructAlarmSetting(j).Value, "0")
                                     Case EnumAlarmSettingTableVer7_Layers.ManualStep,
                                         EnumAlarmSettingTableVer7_Layers.HighPresCutIn,
                                         EnumAlarmSettingTableVer7_Layers.HighPresCutOut,
                                         EnumAlarmSettingTableVer7_Layers.LowPresCutIn,
                                         EnumAlarmSettingTableVer7_Layers.LowPresCutOut
-                                        .Item(rowIndex, 1, , ) = String.Format(MListStructAlarmSetting(j).Value, "0:0.0")
+                                        .Item(rowIndex, 1) = String.Format(MListStructAlarmSetting(j).Value, "0:0.0")
 
                                     Case EnumAlarmSettingTableVer7_Layers.SHDelta,
                                         EnumAlarmSettingTableVer7_Layers.VanHexValue
-                                        .Item(rowIndex, 1, , ) = PsiToView(MListStructAlarmSetting(j).Value)
+                                        .Item(rowIndex, 1) = PsiToView(MListStructAlarmSetting(j).Value)
                                     Case Else
-                                        .Item(rowIndex, 1, , ) = String.Format(MListStructAlarmSetting(j).Value, "0")
+                                        .Item(rowIndex, 1) = String.Format(MListStructAlarmSetting(j).Value, "0")
                                 End Select
 
                             Case DEVICE_TITLE.HEADER
@@ -68,23 +68,23 @@ Partial Public Class AlarmSettingNew
                                 ' here leaves the cell unwritten but still takes a row.
                                 Select Case _mObjAlarmSettingParameters.Type
                                     Case EnumAlarmSettingTableVer7_Layers.Yearly, EnumAlarmSettingTableVer7.DeviceOptions
-                                        .Item(rowIndex, 1, , ) = _mObjAlarmSettingParameters.Value
+                                        .Item(rowIndex, 1) = _mObjAlarmSettingParameters.Value
 
                                     Case EnumAlarmSettingTableVer7_Layers.MultiDevice, EnumAlarmSettingTableVer7_Layers.ShHarfDay
-                                        .Item(rowIndex, 1, , ) = _mObjAlarmSettingParameters.Value
+                                        .Item(rowIndex, 1) = _mObjAlarmSettingParameters.Value
 
                                     Case EnumAlarmSettingTableVer7_Layers.Daily, EnumAlarmSettingTableVer7_Layers.LocalBackLightDay, EnumAlarmSettingTableVer7_Layers.RegulationValveSetStep
-                                        .Item(rowIndex, 1, , ) = _mObjAlarmSettingParameters.Value
+                                        .Item(rowIndex, 1) = _mObjAlarmSettingParameters.Value
 
                                     Case EnumAlarmSettingTableVer7_Layers.HighPresEnabling
-                                        .Item(rowIndex, 1, , ) = _mObjAlarmSettingParameters.Value
+                                        .Item(rowIndex, 1) = _mObjAlarmSettingParameters.Value
                                 End Select
                             Case DEVICE_TITLE.TIME
-                                .Item(rowIndex, 1, , ) = FromNumToTime(MListStructAlarmSetting(j).Value)
+                                .Item(rowIndex, 1) = FromNumToTime(MListStructAlarmSetting(j).Value)
                             Case DEVICE_TITLE.TEMP
-                                .Item(rowIndex, 1, , ) = TempToView(MListStructAlarmSetting(j).Value, False)
+                                .Item(rowIndex, 1) = TempToView(MListStructAlarmSetting(j).Value, False)
                             Case DEVICE_TITLE.DIFF
-                                .Item(rowIndex, 1, , ) = DiffToView(MListStructAlarmSetting(j).Value)
+                                .Item(rowIndex, 1) = DiffToView(MListStructAlarmSetting(j).Value)
                         End Select
 
                         ' A title that matches no case above still takes a row, with its cell left

@@ -299,4 +299,62 @@ Partial Public Class AlarmSettingNew
         End Try
     End Sub
 
+    ' The grid's value column, as the version 4 and 5 layer routines write it.
+    Private Const CONST_COLUMN_ONE As Integer = 1
+
+    ' The plain (not layer) versions 5, 7 and 11 fill the grid as the other versions do, with the
+    ' same types converted as weights and pressures as their UpdateStructVer5/Ver7/Ver11 read back.
+    Public Sub ConvertDataFromStructureToDataTableVer5(ByRef dg_table As datagridTable, ByVal SelectedLanguage As Lang)
+        ConvertDataFromStructureToDataTableByTypes(dg_table, {EnumAlarmSettingTableVer5.CO2Setpoint}, {EnumAlarmSettingTableVer5.PSH, EnumAlarmSettingTableVer5.PSL})
+    End Sub
+
+    Public Sub ConvertDataFromStructureToDataTableVer7(ByRef dg_table As datagridTable, ByVal SelectedLanguage As Lang)
+        ConvertDataFromStructureToDataTableByTypes(dg_table, {EnumAlarmSettingTableVer7.CO2Setpoint, EnumAlarmSettingTableVer7.BreathAccBridgeDuty}, {EnumAlarmSettingTableVer7.PSH, EnumAlarmSettingTableVer7.PSL})
+    End Sub
+
+    Public Sub ConvertDataFromStructureToDataTableVer11(ByRef dg_table As datagridTable, ByVal SelectedLanguage As Lang)
+        ConvertDataFromStructureToDataTableByTypes(dg_table, {EnumAlarmSettingTableVer11.ASPIRATION_LIMIT, EnumAlarmSettingTableVer11.DISPENCE_LIMIT}, {EnumAlarmSettingTableVer11.NOZZLE_CLEAN_FIRST_PRESSURE, EnumAlarmSettingTableVer11.NOZZLE_CLEAN_SECOND_PRESSURE})
+    End Sub
+
+    Private Sub ConvertDataFromStructureToDataTableByTypes(ByRef dg_table As datagridTable, ByVal WeightTypes As IEnumerable, ByVal PsiTypes As IEnumerable)
+        Dim intRowIndex As Integer = 0
+        Try
+            For i As Integer = 0 To MListStructAlarmSetting.Count - 1
+                _mObjAlarmSettingParameters = MListStructAlarmSetting(i)
+                If _mObjAlarmSettingParameters.IsDisplay = 1 Then
+                    Dim intType As Integer = CInt(_mObjAlarmSettingParameters.Type)
+                    Select Case _mObjAlarmSettingParameters.Title
+                        Case modConsts.DEVICE_TITLE.TYPE
+                            If WeightTypes.Cast(Of Object).Any(Function(t) CInt(t) = intType) Then
+                                dg_table.Item(intRowIndex, CONST_COLUMN_ONE) = WeightToView(_mObjAlarmSettingParameters.Value, True)
+                            ElseIf PsiTypes.Cast(Of Object).Any(Function(t) CInt(t) = intType) Then
+                                dg_table.Item(intRowIndex, CONST_COLUMN_ONE) = PsiToView(_mObjAlarmSettingParameters.Value)
+                            Else
+                                dg_table.Item(intRowIndex, CONST_COLUMN_ONE) = String.Format(_mObjAlarmSettingParameters.Value, "0")
+                            End If
+                        Case modConsts.DEVICE_TITLE.HEADER
+                            _headerRowsList.Insert(Utilities.increase(_mIntRowIndexForHeader), intRowIndex)
+                        Case modConsts.DEVICE_TITLE.COMBO
+                            dg_table.Item(intRowIndex, CONST_COLUMN_ONE) = _mObjAlarmSettingParameters.Value
+                        Case modConsts.DEVICE_TITLE.TIME
+                            dg_table.Item(intRowIndex, CONST_COLUMN_ONE) = CObj(FromNumToTime(_mObjAlarmSettingParameters.Value))
+                        Case modConsts.DEVICE_TITLE.TEMP
+                            dg_table.Item(intRowIndex, CONST_COLUMN_ONE) = TempToView(_mObjAlarmSettingParameters.Value, False)
+                        Case modConsts.DEVICE_TITLE.DIFF
+                            dg_table.Item(intRowIndex, CONST_COLUMN_ONE) = DiffToView(_mObjAlarmSettingParameters.Value)
+                    End Select
+                    ' A header takes no row of its own: the next shown item lands on its index.
+                    If _mObjAlarmSettingParameters.Title <> modConsts.DEVICE_TITLE.HEADER Then
+                        _mObjAlarmSettingParameters.row = intRowIndex
+                        intRowIndex += 1
+                    End If
+                    MListStructAlarmSetting(i) = _mObjAlarmSettingParameters
+                End If
+            Next
+            UpdateHelpArray(dg_table)
+        Catch ex As Exception
+            WriteErrorToFile("NewAlaramSetting", "ConvertDataFromStructureToDataTable", m_intControllerID, 0, ex.ToString, 0)
+        End Try
+    End Sub
+
 End Class

@@ -236,7 +236,7 @@ Public Class AnalogOutput
         Catch ex As InvalidOperationException
             ' The exception is ignored only when there are no generic cards; otherwise it is
             ' thrown again.
-            If m_objConfigurator.TotalCards(DevicesGroupsManager.clsDevicesGroupsManager.GenericsCardKind) = 0 Then
+            If m_objConfigurator.TotalCards(GenericsCardKind) = 0 Then
                 Return
             Else
                 Throw ex

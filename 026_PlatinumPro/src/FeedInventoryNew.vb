@@ -223,16 +223,16 @@ Public Class FeedInventoryNew
             For day = 1 To 99
                 If IsValidDateValue(DateValue, day) Then
                     DateValue = Utilities.FromIntToDate_DosFormat(m_objArrayFeedInv(day).D_Date)
-                    dg_table.Item((day - 1), 0, True) = Date.Parse(DateValue, Globalization.CultureInfo.CurrentCulture)
+                    dg_table.Item((day - 1), 0) = Date.Parse(DateValue, Globalization.CultureInfo.CurrentCulture)
                 Else
                     dg_table.AddData(Nothing, day - 1, 0)
                     ' CheckValidation looks for this exact text to detect a row without a date.
-                    dg_table.Item(CInt(day - 1), 0, True) = "-   -"
+                    dg_table.Item(CInt(day - 1), 0) = "-   -"
                 End If
 
                 For j = 1 To m_intNumberOfSilos
                     temp_value = Me.WeightToView(m_objArrayFeedInv(source_record_num - 1).Feed_Silo(j - 1))
-                    dg_table.Item(CInt(day - 1), j, True) = temp_value
+                    dg_table.Item(CInt(day - 1), j) = temp_value
                 Next
                 source_record_num = source_record_num + 1
             Next

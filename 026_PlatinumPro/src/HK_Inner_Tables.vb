@@ -346,6 +346,11 @@ End Class
 Public Class HK_PowerMeter
     Inherits cPlatinumProTable
 
+    ' Consumption shows whole units with the fraction dropped, as HistoryPowerConsumption shows it.
+    Private Function ConsumptionToView(ByVal Consumption As Single) As String
+        Return Math.Truncate(Consumption).ToString()
+    End Function
+
     Private m_structHK As HK_PowerMeter_Struct
     Private Const POWER_METER_TOTAL_CARDS As Integer = 5
 

@@ -7,6 +7,11 @@ Imports SolnoLio
 Public Class HistoryDosing
     Inherits cPlatinumProHistoryTable
 
+    ' An additive's name is the language key that HK_DosingPump shows for its number.
+    Private Function AdditiveName(ByVal AdditiveID As Object) As String
+        Return "AdditiveName" & CStr(AdditiveID)
+    End Function
+
     Private TOTAL_DOSING_PUMP As Integer
     Private m_intMaxTableTotalColumns As Integer = 0
 

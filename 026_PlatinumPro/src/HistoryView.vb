@@ -15,6 +15,9 @@ Public Class HistoryView
 #Region "Members"
     Private m_objHistoryViewItemsDefinition As HistoryViewItemsDefinition
     Private m_objPressureConvertFunction As modConsts.ValueConvertor
+    ' The highest record index read so far and the records read by index, as the irrigation sensors log keeps them.
+    Private Last_Indexes_Counters As ULong
+    Private dicReceivedIndexFromController As New Dictionary(Of ULong, Object)
 #End Region
 
 #Region "Properties"

@@ -235,6 +235,10 @@ Public Class LevelsOfVentilation : Inherits VentilationTable
 #End Region
 
     Public Sub New()
+        ' No source gives the four fan mode images: blank placeholders, one per FanCycleState in enum order.
+        For intState As Integer = FanCycleState.None To FanCycleState.Rotate
+            FanModeImages.Images.Add(New Bitmap(16, 16))
+        Next
         MyBase._ShowColumnsHeader = True
         MyBase.enable_send_to = True
         MyBase.m_intRecordSize = 16

@@ -316,7 +316,7 @@ Public Class ScaleCalibration
             objFactor = m_structScaleCalibrationData.Factor
             ' The lbs conversion is applied only to the displayed value; the struct keeps the
             ' factor as received.
-            If m_enumWeightUnit = WeightUnits.Lbs Then
+            If weight_unit = WeightUnits.Lbs Then
                 objFactor = objFactor / CNVERT_KG_TO_LBS
 
             End If

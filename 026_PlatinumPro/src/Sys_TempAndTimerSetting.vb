@@ -207,8 +207,8 @@ Public Class Sys_TempAndTimerSetting
     ''' than limits left from an earlier call.
     ''' </summary>
     Public Overrides Function GetMinMaxValue(ByVal row_num As Integer, ByVal col_num As Integer, ByVal dt_table As DataTable, ByVal UserUnitSettings As Object) As NumricMinMaxValueObject
-        m_objNumricMinMaxValue.MaxValue() = 0
-        m_objNumricMinMaxValue.MinValue() = 0
+        m_objNumricMinMaxValue.MaxValue = 0
+        m_objNumricMinMaxValue.MinValue = 0
         m_objNumricMinMaxValue.Message = ""
         ' Rows are read from a copy of the table, and the copy is kept on the validation result.
         m_objCheckValidationResult.CheckValidationChanges = dt_table.Copy()
@@ -223,30 +223,30 @@ Public Class Sys_TempAndTimerSetting
                 If m_objProgramSetup.VentMode = DalnoMex.VentMode.Open Then
                     ' The minimum attic row must sit directly above the maximum attic row. With a
                     ' maximum of 30, the minimum may reach 29.5 in view units.
-                    m_objNumricMinMaxValue.MaxValue() = Val(m_objCheckValidationResult.CheckValidationChanges.Rows(row_num + 1)(col_num)) - TempToView(0.5, False)
-                    m_objNumricMinMaxValue.MinValue() = TempToView(0, False)
+                    m_objNumricMinMaxValue.MaxValue = Val(m_objCheckValidationResult.CheckValidationChanges.Rows(row_num + 1)(col_num)) - TempToView(0.5, False)
+                    m_objNumricMinMaxValue.MinValue = TempToView(0, False)
                 Else
                     ' Outside Open vent mode, the 0.5 margin is converted with DiffToView rather
                     ' than TempToView, and the lower bound is -40 instead of 0.
-                    m_objNumricMinMaxValue.MaxValue() = Val(m_objCheckValidationResult.CheckValidationChanges.Rows(row_num + 1)(col_num)) - DiffToView(0.5)
-                    m_objNumricMinMaxValue.MinValue() = TempToView(-40, False)
+                    m_objNumricMinMaxValue.MaxValue = Val(m_objCheckValidationResult.CheckValidationChanges.Rows(row_num + 1)(col_num)) - DiffToView(0.5)
+                    m_objNumricMinMaxValue.MinValue = TempToView(-40, False)
                 End If
             Case "Max_Attic_Temp"
                 If m_objProgramSetup.VentMode = DalnoMex.VentMode.Open Then
-                    m_objNumricMinMaxValue.MaxValue() = TempToView(70, False)
+                    m_objNumricMinMaxValue.MaxValue = TempToView(70, False)
                     ' Mirrors the minimum row: the maximum must be at least the row above plus
                     ' 0.5.
-                    m_objNumricMinMaxValue.MinValue() = Val(m_objCheckValidationResult.CheckValidationChanges.Rows(row_num - 1)(col_num)) + TempToView(0.5, False)
+                    m_objNumricMinMaxValue.MinValue = Val(m_objCheckValidationResult.CheckValidationChanges.Rows(row_num - 1)(col_num)) + TempToView(0.5, False)
                 Else
-                    m_objNumricMinMaxValue.MaxValue() = TempToView(70, False)
-                    m_objNumricMinMaxValue.MinValue() = Val(m_objCheckValidationResult.CheckValidationChanges.Rows(row_num - 1)(col_num)) + DiffToView(0.5)
+                    m_objNumricMinMaxValue.MaxValue = TempToView(70, False)
+                    m_objNumricMinMaxValue.MinValue = Val(m_objCheckValidationResult.CheckValidationChanges.Rows(row_num - 1)(col_num)) + DiffToView(0.5)
                 End If
             Case "Non_Brood_Area_Diff"
-                m_objNumricMinMaxValue.MaxValue() = DiffToView(10)
-                m_objNumricMinMaxValue.MinValue() = DiffToView(-55.5)
+                m_objNumricMinMaxValue.MaxValue = DiffToView(10)
+                m_objNumricMinMaxValue.MinValue = DiffToView(-55.5)
             Case "Rad_Heater_High_Diff"
-                m_objNumricMinMaxValue.MaxValue() = DiffToView(10)
-                m_objNumricMinMaxValue.MinValue() = DiffToView(0)
+                m_objNumricMinMaxValue.MaxValue = DiffToView(10)
+                m_objNumricMinMaxValue.MinValue = DiffToView(0)
         End Select
 
         Return m_objNumricMinMaxValue

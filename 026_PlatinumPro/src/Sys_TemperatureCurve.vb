@@ -69,6 +69,11 @@ Public Class Sys_TemperatureCurve
     ''' offset. The first failure or exception stops the loop and returns False, so later tables are
     ''' not sent.
     ''' </summary>
+    ' The temperature and timer settings screen sends the curve as TransmitData does.
+    Public Function TransmitDataForTempTimerSettings(ByVal Primery As Byte, ByVal offset As UInt16) As Boolean
+        Return TransmitData(Primery, offset)
+    End Function
+
     Overrides Function TransmitData(ByVal Primery As Byte, ByVal offset As UInt16) As Boolean
         If MyBase.TransmitData(Primery, 0) Then
             For Each objTable As SolnoLio.cTable In _RelatedObjects

@@ -162,7 +162,7 @@ Partial Public Class SystemParameters
                     ' From version 5 the feed quantities are read 1-based through Item and
                     ' converted by WeightToViewNoFormat. The older layout reads a 0-based array
                     ' with no weight conversion.
-                    .Item(DalnoMex.Utilities.increase(row_num), 1) = String.Format("{0:0}", WeightToViewNoFormat(m_objFeedQuantity.Item(intCounter + 1)))
+                    .Item(DalnoMex.Utilities.increase(row_num), 1) = String.Format("{0:0}", WeightToViewNoFormat(m_objFeedQuantity(intCounter + 1)))
                 Next
                 .AddRow()
                 .Item(row_num, 0) = "Sys_NewFeedInventory_Active_Silo"

@@ -19,12 +19,12 @@ Partial Public Class SystemParameters
         Try
             '*************************  system parameters  ****************************
             m_objSys_Temp_Curve.UpdateStructFromDataTable(dg_table)
-            m_objSys_Humidity_STD.UpdateStructVariablesFromPresentationLayer(dg_table)
+            m_objSys_Humidity_STD.UpdateStructFromDataTable(dg_table)
 
             m_objSys_AmmoniaTreatmentStandard.UpdateStructFromDataTable(dg_table)
             m_objSys_CO2TreatmentStandard.UpdateStructFromDataTable(dg_table)
 
-            m_objSys_StaticPressure.UpdateStructVariablesFromPresentationLayer(dg_table)
+            m_objSys_StaticPressure.UpdateStructFromDataTable(dg_table)
 
             m_objSys_Temp_Curve.m_structSysTempCurve.Min_Tun_Fan_On = Utilities.GetValueFromGridByName(dg_table, "SysPar_TimeTemp_MinTunFanOn", 0)
             m_objSys_VentilationLevels.TunnelExitDelay = Utilities.GetValueFromGridByName(dg_table, "SysPar_TimeTemp_TunExitDelay", 0)
@@ -36,7 +36,7 @@ Partial Public Class SystemParameters
             m_objSys_StirFan.m_structSetStirFan.Output = Utilities.GetValueFromGridByName(dg_table, "SysPar_StirFan_VarStirOutput", 0)
 
             m_objSys_RadiantHeaters.UpdateStructFromDataTable(dg_table)
-            m_objSys_CoolPad.UpdateStructVariablesFromPresentationLayer(dg_table)
+            m_objSys_CoolPad.UpdateStructFromDataTable(dg_table)
 
             ' Memory versions 0 to 10 hold the Inlet2 and power-up calibration values as separate
             ' fields; later versions fill the calibration structure instead.

@@ -23,6 +23,10 @@ Public Class WaterFeedLightBaseClassNew
         LIGHT = 3
         SILO = 4
         LIGHT_DIMMER = 5
+        ' Column types that WaterFeedLightSharedNew adds: negative, as the other column types.
+        TEXT = -4
+        TITLE = -5
+        TIME = -6
     End Enum
 
 

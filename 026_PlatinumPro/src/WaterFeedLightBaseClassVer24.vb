@@ -84,6 +84,9 @@ Public Class WaterFeedLightBaseClassVer24
         FROM_TIME = -3
         TO_TIME = -2
         LUX = -1
+        ' The breeder table's names for the start and end time columns.
+        START_TIME = FROM_TIME
+        END_TIME = TO_TIME
         ''groups
         WATER = 0
         FEED

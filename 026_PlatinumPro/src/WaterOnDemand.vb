@@ -200,7 +200,7 @@ Partial Public Class WaterOnDemand : Inherits cPlatinumProTable
           End If
 
           ' Run after the removals above so the remaining metadata rows are reorganised.
-          ReorganiseMDT()
+          ReorganiseMDT(MDT_ScreenTemplate.Default)
       End Select
       Return True
     Catch ex As Exception
@@ -405,6 +405,11 @@ Partial Public Class WaterOnDemand : Inherits cPlatinumProTable
       Case Else
         Return CheckValidationVer3(value, row_num, col_num, TableDataBeforeChange)
     End Select
+  End Function
+
+  ' Versions 1 and 2 have no pressure column, so only the default check of CheckValidationVer3 applies.
+  Function CheckValidationVer1(ByVal value As String, ByVal row_num As Integer, ByVal col_num As Integer, TableDataBeforeChange As DataTable) As CheckValidationResult
+    Return CheckValidationVer3(value, row_num, col_num, TableDataBeforeChange)
   End Function
 
   Function CheckValidationVer3(ByVal value As String, ByVal row_num As Integer, ByVal col_num As Integer, TableDataBeforeChange As DataTable) As CheckValidationResult

@@ -105,6 +105,15 @@ Public Class cPlatinumProTable
             m_enumScaleModeBro = value
         End Set
     End Property
+    ' The breeder curve selection, which the bird weight tables read as CurveSelectorBre.
+    Public Property CurveSelectorBre As CurveSelectorBre
+        Get
+            Return m_enumCurveSelectorBre
+        End Get
+        Set(value As CurveSelectorBre)
+            m_enumCurveSelectorBre = value
+        End Set
+    End Property
 
     Public Overrides Property TableSize As Integer
         Get

@@ -62,6 +62,9 @@ Public Module modConsts
         WATER
         FEED
         WOD = 19
+        ' The soil sensors' groups, which no source numbers: they follow WOD.
+        SOIL_MOISTURE = 20
+        SOIL_TEMERATURE = 21
 
     End Enum
     Public Enum CARD_STATUS
@@ -172,7 +175,19 @@ Public Module modConsts
     Public Enum SIDE_VENT
         Vent
         Tunnel_Curtain
+        ' Names that the curtain tables use. YES is a side vent as YES_NO.Yes (1); no source gives the other two codes.
+        YES = 1
+        NO_SIDE_VENT = 2
+        SIDE_VENT_COMMON_WITH_INLET = 4
     End Enum
+
+    ' Kilograms to pounds, the factor cUnits uses.
+    Friend Const CNVERT_KG_TO_LBS As Single = 2.2026F
+
+    ' A table's first data byte in conv_buf, after the command byte.
+    Friend Const DATA_POS As Integer = 1
+    ' The set point tables start reading at TableShowOrderStartNum - 1, which is DATA_POS.
+    Friend Const TableShowOrderStartNum As Integer = DATA_POS + 1
 
     ''' <summary>
     ''' Emptying follows as 5.

@@ -61,3 +61,35 @@ Public Class SystemConfigurationTests
         Assert.Equal(CByte(1), objInputs.CardError)
     End Sub
 End Class
+
+Public Class DeviceMapTests
+
+    ''' <summary>
+    ''' Memory version 14 reads version 2 output records of 23 bytes: device ID, channel, card slot,
+    ''' card and box, relay card type, normally-closed flag, card kind, then the analog volts.
+    ''' </summary>
+    <Fact>
+    Public Sub TheOutputMapIsReadRecordByRecord()
+        Dim objTable As New ControllerOutputDeviceMap
+        objTable.MemoryVersion = 14
+        objTable.InitializeTable(Preferences(New ControllerMemory, "OutputDeviceMap", 28, 46))
+        Dim lstBytes As New List(Of Byte)
+        For Each rec In {New Object() {&H1020304, 5S, 2S, 1S, 0S, CByte(1), CByte(0), CByte(CARD_KIND.RELAY_CARD), 0.0F, 0.0F},
+                         New Object() {&H2000001, 3S, 4S, 2S, 1S, CByte(0), CByte(1), CByte(CARD_KIND.ANALOG_OUT_CARD), 1.5F, 9.0F}}
+            lstBytes.AddRange(BitConverter.GetBytes(CInt(rec(0))))
+            For i As Integer = 1 To 4 : lstBytes.AddRange(BitConverter.GetBytes(CShort(rec(i)))) : Next
+            lstBytes.AddRange({CByte(rec(5)), CByte(rec(6)), CByte(rec(7))})
+            lstBytes.AddRange(BitConverter.GetBytes(CSng(rec(8))).Concat(BitConverter.GetBytes(CSng(rec(9)))))
+        Next
+        objTable.TableSize = lstBytes.Count
+        GetType(cTable).GetField("conv_buf", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).SetValue(objTable, New Byte() {0}.Concat(lstBytes).ToArray())
+        objTable.CopyData(DataDirection.DATA_TO_PC)
+
+        Dim lstMap = CType(objTable.GetConfiguration(ConfigurationData.ConfigurationType.OutputDeviceMap), List(Of DeviceConfigData))
+        Assert.Equal(New Short() {5, 3}, lstMap.Select(Function(d) d.AbsChannel).ToArray())
+        Assert.Equal(&H2000001, lstMap(1).DeviceID.v)
+        Assert.Equal(CByte(1), lstMap(1).NormalyClose)
+        Assert.Equal(TypeOfIO.Output, lstMap(1).InputOrOutput)
+        Assert.Equal(9.0F, lstMap(1).MaximumVolt_Out)
+    End Sub
+End Class
