@@ -22,12 +22,13 @@ namespace Element.RNBLNext.Services
 
         public XElement LoadXml(string filePath)
         {
-            // The parser may still be writing the answer when its file appears.
+            // The parser may still be writing the answer when its file appears: read it without locking out the writer, until it is whole.
             for (var attempt = 1; ; attempt++)
             {
                 try
                 {
-                    return XElement.Load(filePath);
+                    using (var stream = new FileStream(filePath, FileMode.Open, FileAccess.Read, FileShare.ReadWrite | FileShare.Delete))
+                        return XElement.Load(stream);
                 }
                 catch (Exception ex) when ((ex is XmlException || ex is IOException) && attempt < ReadAttempts)
                 {

@@ -205,6 +205,9 @@ namespace Element.RNBLNext.Services
                 .FirstOrDefault(name => name != null);
         }
 
+        public bool IsPrivateKey(string name, string controllerMDTVersion) =>
+            MetaDataList.Where(kvp => kvp.Key.Contains(controllerMDTVersion)).Any(kvp => kvp.Value.Values.Any(table => table.Rows.Any(row => row.Name == name)));
+
         public HalTable CreateTable(string name, out string message, string ControllerMDTVersion)
         {
             var MetaData = MetaDataList.FirstOrDefault(kvp => kvp.Key.Contains(ControllerMDTVersion)).Value;

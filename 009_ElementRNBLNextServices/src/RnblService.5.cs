@@ -127,6 +127,7 @@ namespace Element.RNBLNext.Services
                         TheMenu = controllerMenu[0]
                     },
                     Menu = controllerMenu[0].Clone(),
+                    Tables = string.Join(";", currentMenuList.Values.Where(m => m.ParentId.HasValue && m.OrderId.HasValue && !string.IsNullOrEmpty(m.CommandName)).Select(m => m.CommandName + ",false")),
                 };
 
                 if (controller.DeviceModelType == 45)

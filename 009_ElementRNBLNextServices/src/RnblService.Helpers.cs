@@ -155,19 +155,19 @@ namespace Element.RNBLNext.Services
             lock (_Sync)
             {
                 if (!_DashboardTimers.ContainsKey(key))
-                    _DashboardTimers.Add(key, new DashboardTimer(() => CheckDashboard(houseNumber, roomNumber), period, _Logger));
+                    _DashboardTimers.Add(key, new DashboardTimer(() => { ValidateCache(houseNumber, roomNumber); return CheckDashboard(houseNumber, roomNumber); }, period, _Logger));
                 if (!_ActiveAlarmsTimers.ContainsKey(key))
                     _ActiveAlarmsTimers.Add(key, new ActiveAlarmsTimer(() => CheckActiveAlarms(houseNumber, roomNumber), period, _Logger));
             }
         }
 
-        /// <summary>Reads a room's dashboard into its cache ("DashBoard") and tells the client when it changed.</summary>
-        private async Task CheckDashboard(int houseNumber, int roomNumber)
+        /// <summary>Reads a room's dashboard into its cache ("DashBoard") and tells the client when it changed; false when it could not be read.</summary>
+        private async Task<bool> CheckDashboard(int houseNumber, int roomNumber)
         {
             var response = await _HalService.SendDashboardAsync(NewId(), houseNumber, roomNumber);
             var controller = _ControllerManager.GetController(houseNumber);
             if (controller == null || response?.Succeeded != true || response.Table == null)
-                return;
+                return false;
             var cache = CacheOf(controller, roomNumber);
             var previous = cache.GetOriginalTable("DashBoard");
             var dataSet = await _DataConverterService.ConvertHalToRnblDataSet(response.Table, false);
@@ -175,6 +175,7 @@ namespace Element.RNBLNext.Services
             cache.UpdateTable("DashBoard", dataSet, response.Table);
             if (previous == null || !previous.Rows.Select(r => r.Value).SequenceEqual(response.Table.Rows.Select(r => r.Value)))
                 RaiseOnMenuChange(houseNumber, roomNumber, "DashBoard", response.Table, dataSet);
+            return true;
         }
 
         /// <summary>Reads a room's active alarms into its cache and tells the client when they changed.</summary>

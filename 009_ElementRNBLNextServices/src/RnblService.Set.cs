@@ -20,7 +20,7 @@ namespace Element.RNBLNext.Services
                 var controller = _ControllerManager.GetController(houseNumber);
                 var commandNameFromMenu =
                                 _MetaDataService.ControllersMenuList.FirstOrDefault(
-                                    cmi => cmi.Value.MdtVersion == controller.ControllerMDTVersion).Value;
+                                    cmi => controller.ControllerMDTVersion.StartsWith(cmi.Key)).Value;
                 var cn = menuId == 0 ? "DashBoard" : commandNameFromMenu[menuId].CommandName;
                 
                 var controllersCache = _ControllerManager.GetController(houseNumber).Cache;
@@ -35,20 +35,20 @@ namespace Element.RNBLNext.Services
 
                 var metaDataTable =
                   _MetaDataService.MetaDataList.FirstOrDefault(
-                      mkvp => mkvp.Value.MdtVersion == controller.ControllerMDTVersion).Value;
+                      mkvp => controller.ControllerMDTVersion.StartsWith(mkvp.Key)).Value;
 
                 var dict =
                     _MetaDataService.RnblToHalDictionaryList.FirstOrDefault(
-                        di => di.Value.MdtVersion == controller.ControllerMDTVersion).Value;
+                        di => controller.ControllerMDTVersion.StartsWith(di.Key)).Value;
 
                 var menuMetaData =
                         _MetaDataService.ControllersMenuPageElements.FirstOrDefault(
-                            mpe => mpe.Value.MdtVersion == controller.ControllerMDTVersion)
+                            mpe => controller.ControllerMDTVersion.StartsWith(mpe.Key))
                             .Value;
 
                 var spat =
                     _MetaDataService.ControllersSetPointAffectedTablesDictionary.FirstOrDefault(
-                        m => m.Value.MdtVersion == controller.ControllerMDTVersion)
+                        m => controller.ControllerMDTVersion.StartsWith(m.Key))
                         .Value;
 
                

@@ -111,9 +111,7 @@ namespace Element.RNBLNext.Services
         public async Task InitializeFarm(int numberOfHouses)
         {
             _Logger.Debug("RNBLNext-RnblService-InitializeFarm-numberOfHouses:" + numberOfHouses + " - stacktrace ::::" + TeldaRo.cTeldaRo.getStackTrace());
-            bool found = await SearchHouses(numberOfHouses);
-
-            if (!found) foundNothing(numberOfHouses);
+            await ScanFarmInternalAsync(numberOfHouses: numberOfHouses);
         }
 
         public event OnScanProgressEventHandler OnScanProgress;
@@ -156,10 +154,7 @@ namespace Element.RNBLNext.Services
         public async Task InitializeFarm(List<int> houseNumbersToScan)
         {
             _Logger.Debug("RNBLNext-RnblService-InitializeFarm - houseNumbersToScan:" + formatList(houseNumbersToScan) + " - stacktrace::::" + TeldaRo.cTeldaRo.getStackTrace());
-            var found = await SearchHouses(houseNumbersToScan, false); // default = not rescan
-
-
-            if (!found) foundNothing(houseNumbersToScan);
+            await ScanFarmInternalAsync(houseNumbersToScan: houseNumbersToScan, prmIsAllHousesRescan: false); // default = not rescan
 
         }
 
@@ -487,7 +482,11 @@ namespace Element.RNBLNext.Services
             // the layout: the menus and pages of the controller's menu list and page elements
             if (!await InitializeRoomMenus(controller))
                 return false;
-            await CheckDashboard(controller.Id, controller.Access);
+            // the hot tables, read once with the dashboard, then kept fresh by ValidateCache: the menus read at loading whose data the controller changes by itself
+            if (await CheckDashboard(controller.Id, controller.Access))
+                foreach (var menu in _MetaDataService.ControllersMenuList.FirstOrDefault(kvp => kvp.Key.Contains(controller.ControllerMDTVersion.Substring(0, 4))).Value.Values.Where(m => m.CacheAtSystemLoading && (m.IsHotMenu || m.Lines[0].Contains("heater"))))
+                    if (controller.HotTables.All(t => t.Item1 != menu.CommandName + ",false") && (await GetTableAsync(NewId(), "", controller.Id, controller.Access, menu.CommandName, true)).Succeeded)
+                        controller.HotTables.Add(Tuple.Create(menu.CommandName + ",false", controller.Access));
             StartTimers(controller.Id, controller.Access);
             return true;
         }

@@ -268,7 +268,8 @@ Public Enum TransmitingTableProcessStates
 	RELOAD_DATA_AFTER_TABLE_UPDATE = 12
 	TRANSMIT_DATA_GET_EXIT_IN_ERROR_POINT = 13
 	TRANSMIT_DATA_GET_NEXT_TABLE_TO_TRANSMIT = 14
-	TransmitingTableReadIdle = 15
+	' The engine (029) starts a save here: idle, the next table is taken.
+	TransmitingTableReadIdle = TRANSMIT_DATA_GET_NEXT_TABLE_TO_TRANSMIT
 	UI_INFO_WAS_UPDATED = 16
 End Enum
 
@@ -529,7 +530,8 @@ Public Enum SignatureType
 	FactoryDefaults
 	NONE
 	' Names that callers in other parts use: an alias stands for the member it means; no source numbers the rest.
-	Alarms = 5
+	' The fourth signature the controller gives (after system, program and IO map).
+	Alarms = FactoryDefaults
 	ControllerFactoryDefaults = FactoryDefaults
 	ControllerIOMap = DeviceMap
 	ControllerProgram = Program

@@ -64,7 +64,8 @@ Public Enum MDT_COLUMNS As Byte
 
     ' Names that callers in other parts use: an alias stands for the member it means; no source numbers the rest.
     BoundTo = 51
-    Caption = 52
+    ' The tables' (001/002) name for the caption column.
+    Caption = CAPTION_TEXT
     CaptionText = CAPTION_TEXT
     DisplayName = 53
     FromLangKey = 54

@@ -34,4 +34,6 @@ Public Enum Memory_Version As Integer
     V17_Version = VER17
     V1_Version = VER1
     V4_Version = VER4
+    ' The engine (029) parses this name from text.
+    Version_11 = VER11
 End Enum

@@ -107,6 +107,8 @@ Public Enum ReadWriteTablesStates As Integer
     Read_Table = 81
     ReadRefreshMenu = 82
     Stop_Reading = 83
-    TransmitFailWrongInputData = 84
-    TransmitSuccess = 85
+    ' What the engine's (029) SetReferenceToRequestedControllerMenu gives: a table object made goes on
+    ' to the sync check, a menu that makes none fails the read.
+    TransmitFailWrongInputData = Failure_To_Start_Reading_Buffer
+    TransmitSuccess = Check_Need_Sync
 End Enum

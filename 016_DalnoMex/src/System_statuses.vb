@@ -14,18 +14,19 @@ Public Enum InitControllerProcessStates As Integer
     LOAD_CONTROLLER_SUCCEDD
     LOAD_CONTROLLER_FAILED
     DONE
-    ' Names that callers in other parts use: an alias stands for the member it means; no source numbers the rest.
-    Controller_Info_Fail_Cause_No_Version_read = 12
-    Controller_Info_Succeded = 13
-    Controller_Load_Notify_Gateway_Controller_Is_Ready = 14
-    Controller_Version_Read = 15
-    FAILED_TO_LOAD_CONTROLLER = 16
-    Get_Controller_Version_Fail = 17
-    GET_SIGNATURE = 18
-    INIT_CONTROLLER = 19
-    INIT_OBJECTS = 20
-    LOADED_CONTROLLER_SUCCEDED = 21
-    VERIFY_CONTROLLER_PASSWORD = 22
+    ' The engine's (029) names for these steps: the version read leads to the signature, a failed
+    ' read to another try; the controller's info read leads to its configuration; notified, done.
+    Controller_Info_Fail_Cause_No_Version_read = LOAD_CONTROLLER_FAILED
+    Controller_Info_Succeded = LOAD_CONTROLLER_CONFIGURATION
+    Controller_Load_Notify_Gateway_Controller_Is_Ready = DONE
+    Controller_Version_Read = READ_SIGNATURE
+    FAILED_TO_LOAD_CONTROLLER = LOAD_CONTROLLER_FAILED
+    Get_Controller_Version_Fail = GET_VERSION
+    GET_SIGNATURE = READ_SIGNATURE
+    INIT_CONTROLLER = INITIALIZE_CONTROLLER
+    INIT_OBJECTS = START
+    LOADED_CONTROLLER_SUCCEDED = LOAD_CONTROLLER_SUCCEDD
+    VERIFY_CONTROLLER_PASSWORD = CHECK_PASSWORD
 End Enum
 
 Public Enum LoadControllerConfigurationStates As Integer

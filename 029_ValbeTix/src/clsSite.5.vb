@@ -159,6 +159,7 @@ Partial Friend Class clsSite
                     ' in the configuration is overwritten.
                     If config_set.comm_set.conn_type <> Utilities.TransportDevices.RS_Bus_Controller_Modem Then
                         config_set.comm_set.conn_type = Utilities.TransportDevices.RS_Bus_Controller_Modem
+                        m_objCommunication.ConnectionType = config_set.comm_set.conn_type
                     End If
 
                     m_objConnectResultCallback = Callback

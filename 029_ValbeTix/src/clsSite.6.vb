@@ -462,6 +462,7 @@ Partial Friend Class clsSite
         ' overwritten to 10 as a side effect.
         If config_set.global_set.HistoryUpdateIntervalsInMinutes <> 10 Then config_set.global_set.HistoryUpdateIntervalsInMinutes = 10
         Dim tControllerManager As clsControllerManager = New clsControllerManager(Controller.DeviceAddress, m_objCommunication, tDevicePreferences, m_enumInterfaceConfiguration, config_set.global_set.HistoryUpdateIntervalsInMinutes)
+        RegisterControllerManagerEvents(tControllerManager)
         Dim tTokenSource As New CancellationTokenSource
         ' The device address is passed as task state but the lambda does not use it. The token
         ' prevents the task from starting only if it is cancelled before the task runs.

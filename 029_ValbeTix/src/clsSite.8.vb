@@ -252,6 +252,7 @@ Partial Friend Class clsSite
         End If
 
         Dim ControllerMgr As New clsControllerManager(m_intPingTargetControllerID.Value, m_objCommunication, m_structDeviceProtocolInfo, m_enumInterfaceConfiguration, config_set.global_set.HistoryUpdateIntervalsInMinutes)
+        RegisterControllerManagerEvents(ControllerMgr)
 
         Dim tokenReadControllersConfigData As New CancellationTokenSource()
 

@@ -117,9 +117,9 @@ Partial Class clsSite
 
     Public Event RestartMainScreenProcess As RestartMainScreenProcessEventHandler
 
-    Public m_listSuitableHouses As List(Of Integer)
+    Public m_listSuitableHouses As New List(Of Integer)
 
-	Private m_listValidationHouseFailed As Dictionary(Of Integer, Dictionary(Of eRNBLResult, String))
+	Private m_listValidationHouseFailed As New Dictionary(Of Integer, Dictionary(Of eRNBLResult, String))
 
 	Private historyDataUpdaterManagerObj As clsMngIns_HistoryData
 
@@ -151,11 +151,11 @@ Partial Class clsSite
     Private m_boolStartMainScreenThread As Boolean
     Private m_strMainScreenStopReasone As String
     Private m_boolConnectionShutdown As Boolean
-    Private m_objListSync As Object
-    Private m_objPingInProccesList As List(Of Integer)
+    Private m_objListSync As New Object
+    Private m_objPingInProccesList As New List(Of Integer)
     Private m_objBackMenuReadTask As Task
     Private m_objBackMenuReadCancelToken As CancellationTokenSource
     Private m_enumCacheState As InitCacheStates
-    Private m_intListCachedControllers As List(Of Integer)
+    Private m_intListCachedControllers As New List(Of Integer)
 
 End Class

@@ -2,8 +2,8 @@ Public Enum eCommType
     DirectCommunicationRNP
     DirectCommunicationMultiCom
     MultiComPortXML
-    ' Not chosen by the host: clsSite then opens the multi-COM communication.
-    notDefine = -1
+    ' Not chosen by the host (a field left at 0): the direct link, searched by pinging each house.
+    notDefine = DirectCommunicationRNP
 End Enum
 
 ''' <summary>

@@ -10,13 +10,15 @@ Public Enum eRNBLResult
     AccessDenied = API_ACCESS_DENIED
     Failed = API_ERROR
     OK_Res = API_SUCCESS
-    ErrorInResult = 30
-    FailedGettingStatus = 31
-    MenuNotAvailable = 32
-    GotMainScreen = 33
-    UpdateMainScreen = 34
-    TRANSMIT_DATA_SEND_SUCCESS = 35
-    TRANSMIT_DATA_SEND_FAIL = 36
+    ' The results the controller managers report, as the host (028, 033's eRNBLResult) reads them: a
+    ' table read (also of a menu the controller lacks), a main screen and a sent table are a success.
+    ErrorInResult = API_ERROR
+    FailedGettingStatus = API_ERROR
+    MenuNotAvailable = API_SUCCESS
+    GotMainScreen = API_SUCCESS
+    UpdateMainScreen = API_SUCCESS
+    TRANSMIT_DATA_SEND_SUCCESS = API_SUCCESS
+    TRANSMIT_DATA_SEND_FAIL = API_ERROR
 End Enum
 
 Public Enum eRequestTypes As Byte

@@ -18,7 +18,7 @@ namespace DalraZo.Core
 
         clsGatewayInfo _gatewayInfo { get; set; }
 
-        public clsGatewayInfo GetGatewayInfo(bool prmForceUnify)
+        public clsGatewayInfo GetGatewayInfo(bool prmForceUnify = false)
         {
             if (prmForceUnify || _gatewayInfo == null)
             {

@@ -162,7 +162,7 @@ namespace DalraZo.Core
             return AddExceptionMessageToLog(prmException, prmMetaData, eLogActionType.ExceptionOccur, null, null, null, prmSender);
         }
 
-        public string AddExceptionMessageToLog(Exception prmException, string prmMetaData, eLogActionType prmLogActionType, IGatewayRequest prmGatewayRequest)
+        public string AddExceptionMessageToLog(Exception prmException, string prmMetaData, eLogActionType prmLogActionType, IGatewayRequest prmGatewayRequest = null)
         {
             return AddExceptionMessageToLog(prmException, prmMetaData, prmLogActionType, prmGatewayRequest, null, null, null);
         }
@@ -373,7 +373,7 @@ namespace DalraZo.Core
 
         }
 
-        public void AddSignalR_TraceListenerClient_MessageToLog(string prmMsg, eLogActionType prmLogActionType, string prmCurrentConnectionId, string prmErrorStr)
+        public void AddSignalR_TraceListenerClient_MessageToLog(string prmMsg, eLogActionType prmLogActionType, string prmCurrentConnectionId, string prmErrorStr = null)
         {
             if (clsMngStat_AppSettings.LogDetailsMode.Trim().ToLower() == eLogDetailsMode.Full.ToString().Trim().ToLower())
             {
@@ -419,7 +419,7 @@ namespace DalraZo.Core
             addToLoggers(logMessage);
         }
 
-        public void AddFullRequestInfoMessageToLog(string prmMsg, eLogActionType prmLogActionType, IGatewayRequest prmGatewayRequest)
+        public void AddFullRequestInfoMessageToLog(string prmMsg, eLogActionType prmLogActionType, IGatewayRequest prmGatewayRequest = null)
         {
             if (clsMngStat_AppSettings.LogDetailsMode.Trim().ToLower() == eLogDetailsMode.Full.ToString().Trim().ToLower())
             {
@@ -453,7 +453,7 @@ namespace DalraZo.Core
             addToLoggers(logMessage);
         }
 
-        public void AddFullCommandDataMessageToLog(string prmMsg, eLogActionType prmLogActionType, IGatewayRequest prmGatewayRequest, int? prmHouseNumber = null, int? prmCommandID = null, string prmSender = null)
+        public void AddFullCommandDataMessageToLog(string prmMsg, eLogActionType prmLogActionType, IGatewayRequest prmGatewayRequest = null, int? prmHouseNumber = null, int? prmCommandID = null, string prmSender = null)
         {
             if (clsMngStat_AppSettings.LogDetailsMode.Trim().ToLower() == eLogDetailsMode.Full.ToString().Trim().ToLower())
             {

@@ -20,6 +20,13 @@ namespace DalraZo.Core
         public const int C_MainTableForComparison = 2;
         // "Silo" in the engine's shipped menu list (Data/Setting/Metadata/PlatinumPro_MenuList.json)
         public const int C_Silo = 24;
+        // PlatinumPro tables (026) by their command IDs: HouseDimensions, LevelsOfVentilation (exhaust and tunnel levels), RelaysTest
+        public const int C_HouseDimentionsMenuID = 67;
+        public const int C_ExhaustAndTunnelFansMenuID = 153;
+        public const int C_SwitchesAndRelays = 72;
+        // Gateway pages under "System" in the shipped menu lists ("Local Users", "Software Update")
+        public const int C_LocalUsersMenuID = 100901;
+        public const int C_LorviNorMenuID = 100902;
 
         public const string C_GeneralTableName = nameof(ParameterTable.General);
         public const string C_TempSensorTableName = nameof(ParameterTable.TempSensor);
@@ -96,6 +103,19 @@ namespace DalraZo.Core
                     dtMDT.Rows.Add(key.ToString(), unitType, string.Empty);
             }
             return dtMDT;
+        }
+
+        /// <summary>Restarts the gateway's computer (after a reset of the combox).</summary>
+        public static void RestartComputer()
+        {
+            System.Diagnostics.Process.Start("shutdown", Environment.OSVersion.Platform == PlatformID.Unix ? "-r now" : "/r /t 0");
+        }
+
+        /// <summary>A scanned controller's type as text: the engine's type name (a number is turned into its name).</summary>
+        public static string GetControllerTypeInfo(string prmControllerType)
+        {
+            ControllerType enumType;
+            return Enum.TryParse(prmControllerType, true, out enumType) ? enumType.ToString() : prmControllerType;
         }
 
         public static clsControllerTypeInfo GetControllerTypeInfo(clsControllerInfo prmControllerInfo)

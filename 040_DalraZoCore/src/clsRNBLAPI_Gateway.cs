@@ -529,7 +529,9 @@ namespace DalraZo.Core
     private static bool isUseRNBLNextEngine(ControllerType prmControllerType)
     {
       bool isUseRNBLNext = false; //holds returned value
-      if (prmControllerType == ControllerType.MasterEA10_ECI || prmControllerType == ControllerType.EA10_ECI)
+      // the Element family that RNBL Next serves (its virtual table reports ELEMENT, PIGGUARD and SUPERGUARD)
+      if (prmControllerType == ControllerType.MasterEA10_ECI || prmControllerType == ControllerType.EA10_ECI
+        || prmControllerType == ControllerType.ELEMENT || prmControllerType == ControllerType.PIGGUARD || prmControllerType == ControllerType.SUPERGUARD)
       {
         isUseRNBLNext = true;
       }

@@ -1,4 +1,5 @@
 using Microsoft.AspNet.SignalR.Client;
+using ConnectionState = Microsoft.AspNet.SignalR.Client.ConnectionState;
 using Newtonsoft.Json;
 using Velvono.Interfaces.Models;
 using System;
@@ -276,7 +277,7 @@ namespace DalraZo.GatewayBL
                         curRow["House_Number"] = intCurHouseNumber.ToString();
                         if (!objRetHouseControllersInfo.DicHousesStatus.ContainsKey(intCurHouseNumber))
                         {
-                            objRetHouseControllersInfo.DicHousesStatus.Add(intCurHouseNumber, new clsHouseStatus() { ConnectionStatus = eConnectionStatus.Connected, HouseNumber = intCurHouseNumber, HouseType = clsRNBLAPI_Gateway.CommandHelpers.DicHouseWorkSpaces[intCurHouseNumber].IsPigsHouse ? eHouseType.pigs_house : eHouseType.non_pigs_house, Rooms = clsRNBLAPI_Gateway.CommandHelpers.DicHouseWorkSpaces[intCurHouseNumber].Rooms });
+                            objRetHouseControllersInfo.DicHousesStatus.Add(intCurHouseNumber, new clsHouseStatus() { ConnectionStatus = eConnectionStatus.Connected, HouseNumber = intCurHouseNumber, HouseType = clsRNBLAPI_Gateway.CommandHelpers.DicHouseWorkSpaces[intCurHouseNumber].IsPigsHouse ? eHouseType.Pigs : eHouseType.Birds, Rooms = clsRNBLAPI_Gateway.CommandHelpers.DicHouseWorkSpaces[intCurHouseNumber].Rooms });
                         }
                         if (GatewayData != null
                             && GatewayData.GatewayData_UserSettings.DicHousesToScan != null

@@ -6,8 +6,7 @@ namespace DalraZo.GatewayBL
     using System.Threading.Tasks;
     using DalraZo.Contract;
     using Microsoft.AspNet.SignalR.Client;
-    using Velvono.UserSessionManager;
-    using System.Web.Http;
+    using ConnectionState = Microsoft.AspNet.SignalR.Client.ConnectionState;
     using System.Net.Http;
     using System.Web;
     using Newtonsoft.Json.Linq;
@@ -18,9 +17,7 @@ namespace DalraZo.GatewayBL
 
     using DalraZo.Helpers;
 
-    using System.Web.Http.Controllers;
     using Newtonsoft.Json;
-    using DalraZo.Core.Logger;
 
     using Velvono.Interfaces;
     using DalraZo.Core.VelvonoUsers.ServiceContract;
@@ -178,7 +175,7 @@ namespace DalraZo.GatewayBL
             objGatewayInfo.FreeSpaceOnDriveD = 0;
 
             dicHeaders.Add("GatewayName", HttpUtility.UrlEncode(this.GatewayData.GatewayData_UserSettings.GatewayName)); //needed for handshake
-            dicHeaders.Add("SignalRClientType", ((short)eSignalRClientType.Gateway).ToString());
+            dicHeaders.Add("SignalRClientType", ((short)Contract.Enums.eSignalRClientType.Gateway).ToString());
             dicHeaders.Add("GatewayInfo", HttpUtility.UrlEncode(JsonConvert.SerializeObject(objGatewayInfo)));
 
 

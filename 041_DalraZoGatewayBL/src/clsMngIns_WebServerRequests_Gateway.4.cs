@@ -12,7 +12,6 @@ using DalraZo.Contract.Enums;
 using DalraZo.Core;
 using DalraZo.Core.Collect;
 using DalraZo.GatewayBL.Collect;
-using DalraZo.Helpers.Communication;
 using DalraZo.Helpers.Services;
 using DalraZo.Helpers.Validation;
 

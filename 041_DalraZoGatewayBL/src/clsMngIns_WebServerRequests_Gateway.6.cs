@@ -79,7 +79,7 @@ namespace DalraZo.GatewayBL
                     {
                         objHouseScanType.ScanResult = prmHouseScan.eScanUpdateResult;
 
-                        if (objHouseScanType.ScanResult == eScanUpdateResult.Progress)
+                        if (objHouseScanType.ScanResult == eScanUpdateResult.IN_PROGRESS)
                         {
                             if (!string.IsNullOrEmpty(prmHouseScan.strController))
                                 objHouseScanType.Description = prmHouseScan.strController + "%";
@@ -97,7 +97,7 @@ namespace DalraZo.GatewayBL
 
                         clsSvc_RNBL_Gateway.LogManagerObj.AddInfoMessageToAllLogs(strGatewayMessage, eLogActionType.RNBL_API_Gateway_OnScanProgress);
 
-                        if (prmHouseScan.eScanUpdateResult == eScanUpdateResult.Failed || prmHouseScan.eScanUpdateResult == eScanUpdateResult.VersionIsNotSupported)
+                        if (prmHouseScan.eScanUpdateResult == eScanUpdateResult.FAILED || prmHouseScan.eScanUpdateResult == eScanUpdateResult.NOT_SUPPORTED)
                         {
                             var objHouseScanError = new clsHouseScanError
                             {
@@ -107,7 +107,7 @@ namespace DalraZo.GatewayBL
                                 HouseScanType = prmHouseScan.eScanUpdateType
                             };
 
-                            if (prmHouseScan.eScanUpdateResult == eScanUpdateResult.VersionIsNotSupported)
+                            if (prmHouseScan.eScanUpdateResult == eScanUpdateResult.NOT_SUPPORTED)
                             {
                                 objHouseScanError.Version = prmHouseScan.strController;
                             }
@@ -248,7 +248,7 @@ namespace DalraZo.GatewayBL
                     return strTeamViewerId;
                 }
 
-                var subKeys = key.GetSubKeyNames().Reverse();
+                var subKeys = Enumerable.Reverse(key.GetSubKeyNames());
 
                 foreach (var subKey in subKeys)
                 {

@@ -13,15 +13,11 @@ using DalraZo.Core.Enums;
 using DalraZo.Helpers.Logger;
 using DalraZo.Contract.Enums;
 using System.Diagnostics;
-using DalraZo.Contract.FarmUsers.CommServer;
 using DalraZo.Helpers.Validation;
 using DalraZo.Core.Collect;
 using LorviNor.Contract;
-using DalraZo.Core.Database;
-using DalraZo.Contract.SQLServer;
 using DalraZo.Helpers.MultiLnaguages;
 using System.Net.NetworkInformation;
-using DalraZo.Helpers.Logger.Enums;
 
 namespace DalraZo.GatewayBL
 {
@@ -58,7 +54,7 @@ namespace DalraZo.GatewayBL
 		#region Velvono Library
 
 		public static void InitializeVelvonoNet(string prmGatewayAliasName, int prmBaudrate, string prmComPort, eHouseType prmGatewayType,
-			Dictionary<int, string> prmDicHouseNumbersToScan, bool prmIsAllHousesRescan)
+			Dictionary<int, string> prmDicHouseNumbersToScan, bool prmIsAllHousesRescan = false)
 		{
             clsRNBLAPI_Gateway.InitController
             (
@@ -794,7 +790,7 @@ namespace DalraZo.GatewayBL
 			}
 
 			prmGatewayInfo.UpdateUserSettings(clsMngStat_GatewayDB.GatewayData.GatewayData_UserSettings);
-			clsMngStat_GatewayDB.SaveDataToFile(eGatewayDBComponents.USERSETTINGS);
+			clsMngStat_GatewayDB.SaveDataToFile(eGatewayDBComponents.GatewayDBComponent_UserSettings);
 			clsMngStat_GatewayDB.SaveGateway(prmGatewayInfo);
 
 			if (OnGatewayActivated != null)
@@ -976,7 +972,7 @@ namespace DalraZo.GatewayBL
 					if (_licenseInfo != null)
 					{
 						clsMngStat_GatewayDB.GatewayData.GatewayData_SystemSettings.LicenseInfo = _licenseInfo;
-                        clsMngStat_GatewayDB.SaveDataToFile(eGatewayDBComponents.SYSTEMSETTINGS);
+                        clsMngStat_GatewayDB.SaveDataToFile(eGatewayDBComponents.GatewayDBComponent_SystemSettings);
 					}
 				}
 
@@ -1073,7 +1069,7 @@ namespace DalraZo.GatewayBL
 								if (clsMngStat_GatewayDB.GatewayData != null)
 								{
 									clsMngStat_GatewayDB.GatewayData.GatewayData_SystemSettings.LicenseInfo = _licenseInfo;
-                                    clsMngStat_GatewayDB.SaveDataToFile(eGatewayDBComponents.SYSTEMSETTINGS);
+                                    clsMngStat_GatewayDB.SaveDataToFile(eGatewayDBComponents.GatewayDBComponent_SystemSettings);
 								}
 							}
 						}
@@ -1093,8 +1089,8 @@ namespace DalraZo.GatewayBL
 			Dictionary<eLicenseParams, object> _dicLicenseParams = new Dictionary<eLicenseParams, object>();
 			if (clsMngStat_GatewayDB.GatewayData != null && clsMngStat_GatewayDB.GatewayData.GatewayData_UserSettings != null)
 			{
-				_dicLicenseParams.Add(eLicenseParams.GatewayAliasName, clsMngStat_GatewayDB.GatewayData.GatewayData_UserSettings.GatewayName);
-				_dicLicenseParams.Add(eLicenseParams.MacAddresses, string.Join(",", NetworkInterface.GetAllNetworkInterfaces().Select(ni => ni.Id)));
+				_dicLicenseParams.Add(eLicenseParams.GatewayCode, clsMngStat_GatewayDB.GatewayData.GatewayData_UserSettings.GatewayName);
+				_dicLicenseParams.Add(eLicenseParams.MacAddress, string.Join(",", NetworkInterface.GetAllNetworkInterfaces().Select(ni => ni.Id)));
 			}
 
 			return _dicLicenseParams;

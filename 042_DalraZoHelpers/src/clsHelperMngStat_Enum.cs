@@ -15,5 +15,13 @@ namespace DalraZo.Helpers
             }
             return dic;
         }
+
+        /// <summary>The value's [Description] text, else its name.</summary>
+        public static string GetDescription(Enum prmValue)
+        {
+            var field = prmValue.GetType().GetField(prmValue.ToString());
+            var attr = field == null ? null : (System.ComponentModel.DescriptionAttribute)Attribute.GetCustomAttribute(field, typeof(System.ComponentModel.DescriptionAttribute));
+            return attr != null ? attr.Description : prmValue.ToString();
+        }
     }
 }

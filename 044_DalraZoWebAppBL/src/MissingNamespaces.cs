@@ -1,5 +1,9 @@
 // Namespaces that files of this part import but whose types they don't use (the UI components and unit converter
-// libraries are not in this repository; 011 holds no LorviNor messages): declared here so that the imports resolve.
+// libraries are not in this repository; 011 holds no LorviNor messages and no ProjContract, 040 no Services, 042 no Security):
+// declared here so that the imports resolve.
 namespace DalraZo.Contract.LorviNorMessages { }
+namespace DalraZo.Contract.ProjContract.Farm { }
+namespace DalraZo.Core.Services { }
+namespace DalraZo.Helpers.Security { }
 namespace DalraZo.Components.UIComponents.Masters.BaseClasses.Factories { }
 namespace UnitConverter.Contract { }

@@ -29,6 +29,7 @@ using DalraZo.Helpers.Services;
 using DalraZo.Helpers.Validation;
 using DalraZo.WebAppBL.VelvonoUsers.ManageUsers;
 using UnitConverter.Contract;
+using clsHelper_Reflection = DalraZo.WebAppBL.VelvonoUsers.ManageUsers.clsHelper_Reflection;
 
 namespace DalraZo.WebAppBL
 {

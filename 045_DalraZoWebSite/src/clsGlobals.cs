@@ -28,6 +28,7 @@ using DalraZo.Contract;
 using DalraZo.Contract.Enums;
 using DalraZo.TestCommbox.BL;
 using DalraZo.Helpers.Validation;
+using DalraZo.Helpers;
 using DalraZo.WebSite.BL.ScheduledTasks;
 using DalraZo.GatewayBL;
 using DalraZo.GatewayBL.Communicator;
@@ -144,7 +145,7 @@ namespace DalraZo.WebSite
                         !string.Equals(clsMngStat_GatewayDB.GatewayData.GatewayData_UserSettings.ConnectedFromCountry, connectedFromCountry))
                     {
                         clsMngStat_GatewayDB.GatewayData.GatewayData_UserSettings.ConnectedFromCountry = connectedFromCountry;
-                        clsMngStat_GatewayDB.SaveDataToFile(eGatewayDBComponents.GatewayDBUserSettings, true);
+                        clsMngStat_GatewayDB.SaveDataToFile(eGatewayDBComponents.GatewayDBComponent_UserSettings, true);
                     }
 
                     clsRNBLAPI_Gateway.CheckIsCommunicationServiceRunning();
@@ -155,7 +156,7 @@ namespace DalraZo.WebSite
                         clsMngStat_AppSettings.WebServerURL,
                         String.Format("{0}.{1}",CurrentSystemVersion.Version,CurrentSystemVersion.BuildNumber),
                         prmUseComboxKeepAliveMechanism,
-                        clsRNBLAPI_Gateway.CommunicationServiceStatus == clsGatewayInfo.eCommunicationServiceStatus.Good);
+                        clsRNBLAPI_Gateway.CommunicationServiceStatus == clsGatewayInfo.eCommunicationServiceStatus.Running);
                     #endregion
                 }
                 catch (Exception genException)
@@ -753,7 +754,7 @@ namespace DalraZo.WebSite
             var currCommandHelpers = CurrCommandHelpers;
             if (currCommandHelpers != null)
             {
-                Dictionary<int, clsMngIns_HouseWorkSpace> DicHouseWorkSpaces = currCommandHelpers.DicHouseWorkSpaces;
+                IDictionary<int, clsMngIns_HouseWorkSpace> DicHouseWorkSpaces = currCommandHelpers.DicHouseWorkSpaces;
                 if (DicHouseWorkSpaces.ContainsKey(prmHouseNumber))
                 {
                     houseWorkSpaceObj = DicHouseWorkSpaces[prmHouseNumber];

@@ -329,7 +329,7 @@ $$;
 DROP TABLE IF EXISTS WebSecurity.tbRel_UsersAccounts CASCADE;
 CREATE TABLE WebSecurity.tbRel_UsersAccounts (
     UserID int NOT NULL, AccountID int NOT NULL, AccessTypeID int NOT NULL, CreatedUserID int, CreatedDT timestamp NOT NULL DEFAULT now(),
-    LastUpdatedUserID int, LastUpdatedDT timestamp NOT NULL DEFAULT now(), PRIMARY KEY (UserID, AccountID)
+    LastUpdatedUserID int, LastUpdatedDT timestamp NOT NULL DEFAULT now(), IsActive boolean NOT NULL DEFAULT true, PRIMARY KEY (UserID, AccountID)
 );
 
 -- [WebSecurity].[CreateAccount]: a new account with its owner as admin; no row when the owner has an account of that name.
@@ -347,8 +347,9 @@ BEGIN
     RETURN QUERY SELECT newID;
 END $$;
 
--- [WebSecurity].[GetAccountActiveUsers]: the users of an account, with the account's name.
-CREATE OR REPLACE FUNCTION WebSecurity.GetAccountActiveUsers(prmAccountID int)
+-- [WebSecurity].[GetAccountActiveUsers]: the users of an account, with the account's name (prmIsActive false: the removed ones).
+DROP FUNCTION IF EXISTS WebSecurity.GetAccountActiveUsers(int);
+CREATE OR REPLACE FUNCTION WebSecurity.GetAccountActiveUsers(prmAccountID int, prmIsActive boolean DEFAULT true)
 RETURNS TABLE (ID int, FirstName varchar, LastName varchar, Email varchar, Username varchar, IsActive varchar, DisplayName varchar,
     PhoneNumber varchar, AccountDisplayName varchar, AccessTypeID int, CreatedDT timestamp, CreatedUserID int, LastUpdatedDT timestamp,
     LastUpdatedUserID int) LANGUAGE sql AS $$
@@ -357,7 +358,7 @@ RETURNS TABLE (ID int, FirstName varchar, LastName varchar, Email varchar, Usern
     FROM WebSecurity.tbRel_UsersAccounts r
     JOIN WebSecurity.Users u ON u.ID = r.UserID
     JOIN WebSecurity.tb_Accounts a ON a.AccountID = r.AccountID
-    WHERE r.AccountID = prmAccountID ORDER BY u.ID;
+    WHERE r.AccountID = prmAccountID AND r.IsActive = prmIsActive ORDER BY u.ID;
 $$;
 
 -- [WebSecurity].[AddPendingInvitation]: an invitation sent by an account's admin.
@@ -392,7 +393,7 @@ RETURNS void LANGUAGE sql AS $$
         RETURNING p.AccountID, p.AccessTypeID, p.CreatedUserID)
     INSERT INTO WebSecurity.tbRel_UsersAccounts (UserID, AccountID, AccessTypeID, CreatedUserID, LastUpdatedUserID)
     SELECT prmUserID, i.AccountID, i.AccessTypeID, i.CreatedUserID, prmUserID FROM i WHERE prmActivationResponseTypeID = 1
-    ON CONFLICT (UserID, AccountID) DO UPDATE SET AccessTypeID = EXCLUDED.AccessTypeID, LastUpdatedDT = now();
+    ON CONFLICT (UserID, AccountID) DO UPDATE SET AccessTypeID = EXCLUDED.AccessTypeID, LastUpdatedDT = now(), IsActive = true;
 $$;
 
 -- [VelvonoWeb].[CheckIfGatewayAliasNameIsAvailable]: the accounts (of those IDs, "1,2", or else of the user) where another farm
@@ -456,3 +457,135 @@ $$;
 CREATE OR REPLACE FUNCTION VelvonoWeb.ClearOldLogFiles(NumberOfLastDaysOfLogsToKeep int) RETURNS void LANGUAGE sql AS $$
     DELETE FROM VelvonoWeb.tb_Log WHERE "TimeStamp" < now() - make_interval(days => NumberOfLastDaysOfLogsToKeep);
 $$;
+
+-- The access types an admin gives (eAccessType: 1 Admin, 2 ReadWrite, 3 ReadOnly).
+DROP TABLE IF EXISTS WebSecurity.tbPrm_AccessTypes CASCADE;
+CREATE TABLE WebSecurity.tbPrm_AccessTypes (
+    AccessTypeID int PRIMARY KEY, DisplayText varchar(100), OrderID int NOT NULL, IsActive boolean NOT NULL DEFAULT true, LevelID int NOT NULL,
+    CreatedUserID int, CreatedDT timestamp DEFAULT now(), LastUpdatedUserID int, LastUpdatedDT timestamp DEFAULT now()
+);
+INSERT INTO WebSecurity.tbPrm_AccessTypes (AccessTypeID, DisplayText, OrderID, LevelID) VALUES (1, 'Admin', 1, 1), (2, 'ReadWrite', 2, 2), (3, 'ReadOnly', 3, 3);
+CREATE OR REPLACE FUNCTION WebSecurity.GetAccessTypes() RETURNS SETOF WebSecurity.tbPrm_AccessTypes LANGUAGE sql AS $$
+    SELECT * FROM WebSecurity.tbPrm_AccessTypes WHERE IsActive ORDER BY OrderID;
+$$;
+
+-- [WebSecurity].[GetAccountRemovedUsers]: the users taken out of an account.
+CREATE OR REPLACE FUNCTION WebSecurity.GetAccountRemovedUsers(prmAccountID int)
+RETURNS TABLE (ID int, FirstName varchar, LastName varchar, Email varchar, Username varchar, IsActive varchar, DisplayName varchar,
+    PhoneNumber varchar, AccountDisplayName varchar, AccessTypeID int, CreatedDT timestamp, CreatedUserID int, LastUpdatedDT timestamp,
+    LastUpdatedUserID int) LANGUAGE sql AS $$
+    SELECT * FROM WebSecurity.GetAccountActiveUsers(prmAccountID, false);
+$$;
+
+-- [WebSecurity].[SaveAccountUser]: a user joins an account with that access type, has it changed, or leaves it (prmIsActive false).
+CREATE OR REPLACE FUNCTION WebSecurity.SaveAccountUser(prmUserID int, prmAccountID int, prmAccessTypeID int, prmIsActive boolean, prmSessionUserID int)
+RETURNS void LANGUAGE sql AS $$
+    INSERT INTO WebSecurity.tbRel_UsersAccounts (UserID, AccountID, AccessTypeID, CreatedUserID, LastUpdatedUserID, IsActive)
+    VALUES (prmUserID, prmAccountID, prmAccessTypeID, prmSessionUserID, prmSessionUserID, prmIsActive)
+    ON CONFLICT (UserID, AccountID) DO UPDATE SET AccessTypeID = EXCLUDED.AccessTypeID, IsActive = EXCLUDED.IsActive,
+        LastUpdatedUserID = EXCLUDED.LastUpdatedUserID, LastUpdatedDT = now();
+$$;
+
+-- [WebSecurity].[UpdateAccount]: an admin's changes to the account's details.
+CREATE OR REPLACE FUNCTION WebSecurity.UpdateAccount(prmAccountID int, prmAccountName varchar, prmAccountPassword varchar, prmComments varchar, prmIsActive boolean)
+RETURNS void LANGUAGE sql AS $$
+    UPDATE WebSecurity.tb_Accounts SET AccountName = prmAccountName, AccountPassword = coalesce(prmAccountPassword, AccountPassword),
+        Comments = prmComments, IsActive = prmIsActive
+    WHERE AccountID = prmAccountID;
+$$;
+
+-- The sub-accounts of an account: its users reach a sub-account's farms (and its sub-accounts') with the relation's access type.
+DROP TABLE IF EXISTS WebSecurity.tbRel_AccountsSubAccounts CASCADE;
+CREATE TABLE WebSecurity.tbRel_AccountsSubAccounts (
+    AccountID int NOT NULL, SubAccountID int NOT NULL, AccessTypeID int NOT NULL, CreatedDT timestamp NOT NULL DEFAULT now(),
+    PRIMARY KEY (AccountID, SubAccountID)
+);
+CREATE OR REPLACE FUNCTION WebSecurity.SaveSubAccount(prmAccountID int, prmSubAccountID int, prmAccessTypeID int)
+RETURNS void LANGUAGE sql AS $$
+    INSERT INTO WebSecurity.tbRel_AccountsSubAccounts (AccountID, SubAccountID, AccessTypeID) VALUES (prmAccountID, prmSubAccountID, prmAccessTypeID)
+    ON CONFLICT (AccountID, SubAccountID) DO UPDATE SET AccessTypeID = EXCLUDED.AccessTypeID;
+$$;
+CREATE OR REPLACE FUNCTION WebSecurity.DeleteSubAccount(prmAccountID int, prmSubAccountID int)
+RETURNS void LANGUAGE sql AS $$
+    DELETE FROM WebSecurity.tbRel_AccountsSubAccounts WHERE AccountID = prmAccountID AND SubAccountID = prmSubAccountID;
+$$;
+
+-- [WebSecurity].[GetUsersAccounts]: the accounts each user reaches (of one user, or of all with prmUserID null): his own, then
+-- their sub-accounts below them (ParentAccountID), with the weakest access type on the way (a higher ID is weaker).
+CREATE OR REPLACE FUNCTION WebSecurity.GetUsersAccounts(prmUserID int)
+RETURNS TABLE (UserID int, ParentAccountID int, AccountID int, AccountName varchar, CreatedUserID int, OwnerUserID int, CreatedDT timestamp,
+    AccountPassword varchar, Comments varchar, IsActive boolean, AccessTypeID_User int, AccessTypeID_hierarchy int, AccessTypeID int,
+    OwnerName varchar) LANGUAGE sql AS $$
+    WITH RECURSIVE h (UserID, ParentAccountID, AccountID, AccessTypeID_User, AccessTypeID, Path) AS (
+        SELECT r.UserID, NULL::int, r.AccountID, r.AccessTypeID, r.AccessTypeID, ARRAY[r.AccountID]
+        FROM WebSecurity.tbRel_UsersAccounts r WHERE r.IsActive AND (prmUserID IS NULL OR r.UserID = prmUserID)
+        UNION ALL
+        SELECT h.UserID, h.AccountID, s.SubAccountID, NULL::int, greatest(h.AccessTypeID, s.AccessTypeID), h.Path || s.SubAccountID
+        FROM h JOIN WebSecurity.tbRel_AccountsSubAccounts s ON s.AccountID = h.AccountID WHERE NOT s.SubAccountID = ANY (h.Path))
+    SELECT h.UserID, h.ParentAccountID, a.AccountID, a.AccountName, a.CreatedUserID, a.OwnerUserID, a.CreatedDT, a.AccountPassword, a.Comments,
+           a.IsActive, h.AccessTypeID_User, h.AccessTypeID, h.AccessTypeID, coalesce(u.DisplayName, u.Username)
+    FROM h JOIN WebSecurity.tb_Accounts a ON a.AccountID = h.AccountID LEFT JOIN WebSecurity.Users u ON u.ID = a.OwnerUserID
+    ORDER BY h.UserID, a.AccountID;
+$$;
+
+-- [WebSecurity].[GetAccountSubAccounts]: the sub-accounts right below an account, with the relation's access type.
+CREATE OR REPLACE FUNCTION WebSecurity.GetAccountSubAccounts(prmAccountID int)
+RETURNS TABLE (AccountID int, AccountName varchar, CreatedUserID int, OwnerUserID int, CreatedDT timestamp, Comments varchar, IsActive boolean,
+    AccessTypeID int, OwnerName varchar) LANGUAGE sql AS $$
+    SELECT a.AccountID, a.AccountName, a.CreatedUserID, a.OwnerUserID, a.CreatedDT, a.Comments, a.IsActive, s.AccessTypeID, coalesce(u.DisplayName, u.Username)
+    FROM WebSecurity.tbRel_AccountsSubAccounts s JOIN WebSecurity.tb_Accounts a ON a.AccountID = s.SubAccountID
+    LEFT JOIN WebSecurity.Users u ON u.ID = a.OwnerUserID
+    WHERE s.AccountID = prmAccountID ORDER BY a.AccountID;
+$$;
+
+-- [WebSecurity].[GetAccountsGateways]: the farms of every account.
+CREATE OR REPLACE FUNCTION WebSecurity.GetAccountsGateways()
+RETURNS TABLE (AccountID int, ID int, GatewayCode varchar, GatewayAliasName varchar, RegisterDT timestamp, LastConnectedDT timestamp,
+    LastAliasNameChangeDT timestamp, LastDisconnectedDT timestamp, VersionNumber varchar, RnblVersion varchar, GatewayType int,
+    ActivationDT timestamp, Comments varchar, IsActive boolean, IsConnectedToWeb boolean, IsHasTouch boolean, ConnectedFromCountry varchar,
+    TeamViewerID varchar, ConnectedUsersCount int, HousesCount int, DealerID int) LANGUAGE sql AS $$
+    SELECT ga.AccountID, g.ID, g.GatewayCode, g.GatewayAliasName, g.RegisterDT, g.LastConnectedDT, g.LastAliasNameChangeDT, g.LastDisconnectedDT,
+           g.VersionNumber, g.RnblVersion, g.GatewayType, g.ActivationDT, g.Comments, g.IsActive, g.IsConnectedToWeb, g.IsHasTouch,
+           g.ConnectedFromCountry, g.TeamViewerID, g.ConnectedUsersCount, g.HousesCount, g.DealerID
+    FROM WebSecurity.tbRel_GatewaysAccounts ga JOIN VelvonoWeb.tb_RegisteredGateways g ON g.ID = ga.GatewayID ORDER BY g.ID;
+$$;
+
+-- [VelvonoWeb].[GetAdminFarms]: the admin's page of farms that match the filter (null: any), sorted. Two result sets, as cursors
+-- (clsHelperMngIns_AdoDataSet.ExecuteSpDataSet reads them): the number of matching farms, then the page's farms with their owner.
+CREATE OR REPLACE FUNCTION VelvonoWeb.GetAdminFarms(prmPageNumber int, prmPageSize int, prmSortDirection varchar, prmSortColumn varchar,
+    prmAccountName varchar, prmAliasName varchar, prmGuid varchar, prmLastConnection_From timestamp, prmLastConnection_To timestamp,
+    prmLastDisconnect_From timestamp, prmLastDisconnect_To timestamp, prmLastRegistration_From timestamp, prmLastRegistration_To timestamp,
+    prmUsername varchar, prmVersionNumber varchar, prmIsConnectedToWeb boolean, prmUserID int)
+RETURNS TABLE (ResultSetCursor refcursor) LANGUAGE plpgsql AS $$
+DECLARE
+    t text := 'r_' || md5(random()::text || clock_timestamp()::text);
+    sortColumn text := coalesce((SELECT c.column_name FROM information_schema.columns c WHERE c.table_schema = 'velvonoweb'
+        AND c.table_name = 'tb_registeredgateways' AND c.column_name = lower(prmSortColumn)), 'id');
+BEGIN
+    EXECUTE format($q$CREATE TEMP TABLE %I ON COMMIT DROP AS
+        SELECT g.*, (SELECT coalesce(u.DisplayName, u.Username) FROM WebSecurity.tbRel_GatewaysAccounts ga
+                     JOIN WebSecurity.tb_Accounts a ON a.AccountID = ga.AccountID JOIN WebSecurity.Users u ON u.ID = a.OwnerUserID
+                     WHERE ga.GatewayID = g.ID ORDER BY ga.ID LIMIT 1) AS OwnerName
+        FROM VelvonoWeb.tb_RegisteredGateways g
+        WHERE ($1 IS NULL OR g.GatewayAliasName ILIKE '%%' || $1 || '%%') AND ($2 IS NULL OR g.GatewayCode ILIKE '%%' || $2 || '%%')
+          AND ($3 IS NULL OR g.LastConnectedDT >= $3) AND ($4 IS NULL OR g.LastConnectedDT <= $4)
+          AND ($5 IS NULL OR g.LastDisconnectedDT >= $5) AND ($6 IS NULL OR g.LastDisconnectedDT <= $6)
+          AND ($7 IS NULL OR g.RegisterDT >= $7) AND ($8 IS NULL OR g.RegisterDT <= $8)
+          AND ($9 IS NULL OR g.VersionNumber ILIKE '%%' || $9 || '%%') AND ($10 IS NULL OR coalesce(g.IsConnectedToWeb, false) = $10)
+          AND ($11 IS NULL OR EXISTS (SELECT 1 FROM WebSecurity.tbRel_GatewaysAccounts ga JOIN WebSecurity.tb_Accounts a ON a.AccountID = ga.AccountID
+                                      WHERE ga.GatewayID = g.ID AND a.AccountName ILIKE '%%' || $11 || '%%'))
+          AND (($12 IS NULL AND $13 IS NULL) OR EXISTS (SELECT 1 FROM WebSecurity.tbRel_GatewaysAccounts ga
+                JOIN WebSecurity.tbRel_UsersAccounts r ON r.AccountID = ga.AccountID AND r.IsActive JOIN WebSecurity.Users u ON u.ID = r.UserID
+                WHERE ga.GatewayID = g.ID AND ($12 IS NULL OR u.Username ILIKE '%%' || $12 || '%%' OR u.Email ILIKE '%%' || $12 || '%%')
+                  AND ($13 IS NULL OR u.ID = $13)))$q$, t)
+    USING prmAliasName, prmGuid, prmLastConnection_From, prmLastConnection_To, prmLastDisconnect_From, prmLastDisconnect_To,
+          prmLastRegistration_From, prmLastRegistration_To, prmVersionNumber, prmIsConnectedToWeb, prmAccountName, prmUsername, prmUserID;
+    EXECUTE format('DECLARE %I CURSOR WITH HOLD FOR SELECT count(*) AS TotalRows FROM %I', t || '_count', t);
+    ResultSetCursor := t || '_count';
+    RETURN NEXT;
+    EXECUTE format('DECLARE %I CURSOR WITH HOLD FOR SELECT * FROM %I ORDER BY %I %s, ID OFFSET %s LIMIT %s', t, t, sortColumn,
+        CASE WHEN upper(prmSortDirection) = 'DESC' THEN 'DESC' ELSE 'ASC' END,
+        greatest(coalesce(prmPageNumber, 1) - 1, 0) * coalesce(prmPageSize, 50), coalesce(prmPageSize, 50));
+    ResultSetCursor := t;
+    RETURN NEXT;
+END $$;

@@ -168,7 +168,7 @@ namespace Element.RNBLNext.Services.Tests
         {
             var engine = ScannedFarm();
             var changed = new TaskCompletionSource<clsMenuItem>();
-            OnMenuChangeEventHandler handler = (sender, house, room, menu) => { if (house == 11) changed.TrySetResult(menu); };
+            OnMenuChangeEventHandler handler = (sender, house, room, menu) => { if (house == 11 && menu.MenuName == "DashBoard") changed.TrySetResult(menu); };
             engine.OnMenuChange += handler;
             try
             {
@@ -185,11 +185,79 @@ namespace Element.RNBLNext.Services.Tests
         }
 
         [Fact]
+        public void GetSiteControllersInfoAnswersAfterInitializeFarm()
+        {
+            var engine = ScannedFarm();
+            Dictionary<int, clsHouseStatus> houses = null;
+
+            var answered = Task.Run(() => engine.GetSiteControllersInfo(new GetSiteControllersInfoCallArguments("1", "", 0, (result, id, data, status) => houses = status)));
+
+            Assert.True(answered.Wait(TimeSpan.FromSeconds(20)));
+            Assert.Contains(11, houses.Keys);
+        }
+
+        // ValidateCache, run by each room's dashboard timer, reads the hot tables (menu 20, ActiveAlarms) and tells the client.
+        [Fact]
+        public void ValidateCacheRaisesTheMenuChangeOfAHotTable()
+        {
+            var engine = ScannedFarm();
+            var cache = _farm.Engine.ControllerManager.GetController(11).Cache[11][0];
+            var changed = new TaskCompletionSource<bool>();
+            OnMenuChangeEventHandler handler = (sender, house, room, menu) =>
+            {
+                if (house == 11 && menu.ID == 20 && cache.GetOriginalTable("ActiveAlarms")?.Rows[0].Value == "6" && cache.ActiveAlarmsData?.Single().m_strAlarmMsg == "6")
+                    changed.TrySetResult(true);
+            };
+            engine.OnMenuChange += handler;
+            try
+            {
+                File.WriteAllBytes(Path.Combine(_farm.Unit(11), ActiveAlarmsFile + ".bin"), new byte[] { 6, 0, 1, 0 });
+
+                var c = _farm.Engine.ControllerManager.GetController(11);
+                Assert.True(changed.Task.Wait(TimeSpan.FromSeconds(20)), "hot=" + string.Join("|", c.HotTables) + " tab=" + cache.GetOriginalTable("ActiveAlarms")?.Rows[0].Value + " al=" + cache.ActiveAlarmsData?.FirstOrDefault()?.m_strAlarmMsg + " same=" + (c.Cache[11][0] == cache) + " tables=" + c.ControllerLayout?.Tables);
+            }
+            finally
+            {
+                engine.OnMenuChange -= handler;
+            }
+        }
+
+        [Fact]
+        public async Task SendDataSetWritesTheSetPointAndItIsReadBack()
+        {
+            var engine = ScannedFarm();
+            Task<bool> SendDataSet(string temperature)
+            {
+                var table = new Base.DataStructures.DataTable("Setpoints");
+                table.AddColumn("TargetTemperature");
+                table.AddColumn("Humidity");
+                var row = table.NewRow();
+                row[0] = temperature;
+                row[1] = "50";
+                table.Add(row);
+                return ((RnblService)_farm.Engine.RnblService).SendDataSet(Guid.NewGuid().ToString(), 11, 0, new Base.DataStructures.DataSet { table }, SetpointsMenu, "");
+            }
+            var before = File.ReadAllBytes(Path.Combine(_farm.Unit(11), SetpointsFile + ".bin"))[0].ToString();
+            try
+            {
+                Assert.True(await SendDataSet("31"));
+
+                Assert.Equal(new byte[] { 31, 0, 50, 0 }, File.ReadAllBytes(Path.Combine(_farm.Unit(11), SetpointsFile + ".bin")));
+                var (_, reread) = await GetTable(engine, 11, SetpointsMenu);
+                Assert.Equal("31", reread.Tables["Data"].Rows[0]["TargetTemperature"]);
+            }
+            finally
+            {
+                await SendDataSet(before);
+            }
+        }
+
+        [Fact]
         public void ANewActiveAlarmRaisesTheAlarmChange()
         {
             var engine = ScannedFarm();
             var changed = new TaskCompletionSource<List<Velvono.Interfaces.Models.AlarmData>>();
-            OnAlarmChangedEventHandler handler = (sender, house, room, alarms) => { if (house == 11) changed.TrySetResult(alarms); };
+            OnAlarmChangedEventHandler handler = (sender, house, room, alarms) => { if (house == 11 && alarms.Any(a => a.m_strAlarmMsg == "5")) changed.TrySetResult(alarms); };
             engine.OnAlarmChanged += handler;
             try
             {

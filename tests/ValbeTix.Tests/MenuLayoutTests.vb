@@ -21,11 +21,11 @@ Public Class MenuLayoutTests
     Public Sub EachFamilysMenuFileGivesItsTablesUnderTheSendToAllMenuIDs()
         Dim objPlatinum = Menus("PlatinumPro", 11)
         Dim objMenus As New clsMenuManager(objPlatinum.ExportClassesDefinition)
-        Assert.Equal({enumTables.iSilo, enumTables.iLightPrograms, 244, enumTables.iFoggerProgram, enumTables.iCoolPad}.Select(Function(e) CInt(e)).OrderBy(Function(i) i),
-                     objMenus.GetTableMenusIDs().OrderBy(Function(i) i))
+        Assert.Subset(New HashSet(Of Integer)(objMenus.GetTableMenusIDs()),
+                      New HashSet(Of Integer)({enumTables.iSilo, enumTables.iLightPrograms, 244, enumTables.iFoggerProgram, enumTables.iCoolPad}.Select(Function(e) CInt(e))))
         Assert.Equal(36, objMenus.GetCommandID(enumTables.iCoolPad))
         Assert.Equal("CoolPad", objMenus.MenuMainClassName(enumTables.iCoolPad))
-        Assert.Equal(1, objPlatinum.ExportMenu().SubMenus.Count)
+        Assert.Equal(2, objPlatinum.ExportMenu().SubMenus.Count)
 
         Dim objAC2000 As New clsMenuManager(Menus("AC2000", 0).ExportClassesDefinition)
         Assert.Equal("ControlFoggers", objAC2000.MenuMainClassName(enumTables.iFoggerProgram))

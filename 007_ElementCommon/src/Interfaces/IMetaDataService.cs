@@ -44,6 +44,9 @@ namespace Element.Common.Interfaces
         /// <summary>The table (command) that a menu of a house's controller shows, or null.</summary>
         string GetTableNameFromMenuId(int houseNumber, int roomNumber, int menuId);
 
+        /// <summary>Whether a field is one of the tables' own fields in the metadata of a controller version.</summary>
+        bool IsPrivateKey(string name, string controllerMDTVersion);
+
         Dictionary<AlarmId, string> AlarmEnumToStringDictionary { get; }
     }
 }

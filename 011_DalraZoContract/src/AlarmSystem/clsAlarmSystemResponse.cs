@@ -12,6 +12,8 @@ namespace DalraZo.Contract.AlarmSystem
 
         public bool IsDataTable { get; set; }
 
+        public List<object> lstContacts { get; set; }
+
         public bool IsSuccess
         {
             get { return LstErrors == null || LstErrors.Count == 0; }

@@ -4,9 +4,10 @@ namespace DalraZo.Contract.Enums
     {
         NoConnectionToWeb = 0,
         Connected,
-        Online,
+        // The gateway's code names the connected state four ways.
+        Online = Connected,
         ServerCommunication,
-        SignalR,
-        Wired
+        SignalR = Connected,
+        Wired = Connected
     }
 }

@@ -6,6 +6,8 @@ namespace SelleTor.Model
     {
         Email,
         Ftp,
-        Sftp
+        Sftp,
+        // the collector's upload settings when no delivery is chosen (041 clsSvc_Collect)
+        NoUploadData
     }
 }

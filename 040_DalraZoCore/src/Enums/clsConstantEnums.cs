@@ -18,7 +18,10 @@ namespace DalraZo.Core.Enums
 
 
         [Description("Data Parameter is Empty")]
-        DataParameterIsEmpty = 203
+        DataParameterIsEmpty = 203,
+
+        [Description("The system is busy, please try again in a moment.")]
+        SYSTEM_BUSSY_TRY_AFTER_MOMENT_MSG = 204
     }
     public enum eGatewayDBComponents
     {

@@ -14,7 +14,6 @@ using DalraZo.GatewayBL.ExternalDevices.OpticFlock;
 using SelleTor.Model;
 using Velvono.Interfaces;
 using DalraZo.Contract;
-using DalraZo.Core.XMLManager;
 using DalraZo.Helpers.Security;
 using System.Threading;
 
@@ -121,7 +120,7 @@ namespace DalraZo.GatewayBL.Collect
         /// <param name="e"></param>
         private static void OnCollectProgress(object sender, SelleTor.Model.CollectorNotificationEventArgs e)
         {
-            if (e.CollectType == SelleTor.Model.CollectTypeEnum.Main) // Main data collection - dont copy other collectors data to Collection Log
+            if (e.CollectType == SelleTor.Model.CollectTypeEnum.MainScreen) // Main data collection - dont copy other collectors data to Collection Log
             {
                 // add log
                 clsDataCollectLogRecord objDataCollectLogRecord = new clsDataCollectLogRecord(e.Message);
@@ -140,7 +139,7 @@ namespace DalraZo.GatewayBL.Collect
                 {
                     switch (e.CollectState)
                     {
-                        case SelleTor.Model.CollectStateEnum.Starting:
+                        case SelleTor.Model.CollectStateEnum.Started:
                             {
                                 IsRunning = true;
 
@@ -150,7 +149,7 @@ namespace DalraZo.GatewayBL.Collect
                                 break;
                             }
 
-                        case SelleTor.Model.CollectStateEnum.ExportDataSucceeded:
+                        case SelleTor.Model.CollectStateEnum.FileSent:
                             {
 
                                 string strFilename = e.FileName;
@@ -168,13 +167,13 @@ namespace DalraZo.GatewayBL.Collect
                                 break;
                             }
 
-                        case SelleTor.Model.CollectStateEnum.CollectionCanceled:
+                        case SelleTor.Model.CollectStateEnum.Cancelled:
                             {
                                 IsRunning = false;
                                 break;
                             }
 
-                        case SelleTor.Model.CollectStateEnum.ExportDataSucceeded2:
+                        case SelleTor.Model.CollectStateEnum.Completed:
                             {
                                 IsRunning = false;
 
@@ -183,12 +182,12 @@ namespace DalraZo.GatewayBL.Collect
                                 break;
                             }
 
-                        case SelleTor.Model.CollectStateEnum.Exception:
+                        case SelleTor.Model.CollectStateEnum.Failed:
                             {
                                 IsRunning = false;
                                 break;
                             }
-                        case SelleTor.Model.CollectStateEnum.Idle:
+                        case SelleTor.Model.CollectStateEnum.Progress:
                             {
                                 break;
                             }
@@ -262,7 +261,7 @@ namespace DalraZo.GatewayBL.Collect
         {
             try
             {
-                if (prmSettingsObj.ExportTypes.Contains(SelleTor.Model.ExportTypeEnum.SydaNix) == true && String.IsNullOrWhiteSpace(prmSettingsObj.FtpHostAddress)
+                if (prmSettingsObj.ExportTypes.Contains(SelleTor.Model.ExportTypeEnum.xmlSydaNix) == true && String.IsNullOrWhiteSpace(prmSettingsObj.FtpHostAddress)
                     && m_ExportConfigToFtpDataUploader != null)
                 {
                     m_ExportConfigToFtpDataUploader.FtpHostAddress = "ftp.farmdata.example";
@@ -285,7 +284,7 @@ namespace DalraZo.GatewayBL.Collect
                 }
                 else
                 {
-                    m_ExportConfigToFtpDataUploader.FtpType = prmSettingsObj.DeliveryTypes[0];
+                    m_ExportConfigToFtpDataUploader.FtpType = (SelleTor.Model.FtpType)prmSettingsObj.DeliveryTypes[0];
                 }
 
                 string localFolderForSavedFile = clsMngStat_AppSettings.RNBLWorkingFolder;
@@ -330,7 +329,7 @@ namespace DalraZo.GatewayBL.Collect
         {
             foreach (SelleTor.Model.ExportTypeEnum objItem in clsMngStat_GatewayDB.GatewayData.GatewayData_UserSettings.CollectDataObj.ExportTypes)
             {
-                if (objItem == SelleTor.Model.ExportTypeEnum.SydaNix)
+                if (objItem == SelleTor.Model.ExportTypeEnum.xmlSydaNix)
                 {
                     return true;
                 }

@@ -7,14 +7,11 @@ using System.Net;
 using System.Threading.Tasks;
 using System.Data;
 using DalraZo.Contract;
-using DalraZo.GatewayBL.GatewayDB;
 using DalraZo.Helpers.Reflactions;
 using DalraZo.Contract.AlarmSystem;
 using DalraZo.Helpers.Validation;
 using Newtonsoft.Json;
 using System.IO;
-using DalraZo.Core.DataContracts;
-using DalraZo.Core.WebServicesDataContracts;
 using DalraZo.Helpers.Services;
 
 namespace DalraZo.GatewayBL.Communicator
@@ -520,10 +517,10 @@ namespace DalraZo.GatewayBL.Communicator
 
             if (AlarmSettingsObj != null)
             {
-                DataTable alarmSettingsItemsDT = clsHelperMngStat_Reflection.CreateTable<clsAlarmSettings>(AlarmSettingsObj);
+                DataTable alarmSettingsItemsDT = Helpers.Reflactions.clsHelper_Reflection.CreateTable<clsAlarmSettings>(AlarmSettingsObj);
 
                 DataRow tmpAlarmSettings = alarmSettingsItemsDT.NewRow();
-                tmpAlarmSettings = clsHelperMngStat_Reflection.CopyPropertiesFromObjectToDataRow(AlarmSettingsObj, alarmSettingsItemsDT);
+                tmpAlarmSettings = Helpers.Reflactions.clsHelper_Reflection.CopyPropertiesFromObjectToDataRow(AlarmSettingsObj, alarmSettingsItemsDT);
                 alarmSettingsItemsDT.Rows.Add(tmpAlarmSettings);
 
                 rtnDS.Tables.Add(alarmSettingsItemsDT);

@@ -4,6 +4,7 @@ using System.Reflection;
 using DalraZo.Contract;
 using DalraZo.Contract.Enums;
 using DalraZo.Helpers.Services;
+using DalraZo.Core;
 using DalraZo.Core.GatewayDB;
 using DalraZo.GatewayBL.ExternalDevices.FeedCast;
 using DalraZo.GatewayBL.ExternalDevices.OpticFlock;

@@ -27,7 +27,7 @@ namespace DalraZo.GatewayBL.ScheduledTasks
         {
             try
             {
-                if (GatewayManagerObj != null && GatewayManagerObj.GatewayData.GatewayData_UserSettings.GatewayInternetConnection == eGateway_InternetConnection.Connected && !GatewayManagerObj.GatewayData.GetGatewayInfo().IsWebCommunicationDisabled)
+                if (GatewayManagerObj != null && GatewayManagerObj.GatewayData.GatewayData_UserSettings.GatewayInternetConnection == eGateway_InternetConnection.Connected && !GatewayManagerObj.GatewayData.GetGatewayInfo(false).IsWebCommunicationDisabled)
                 {
                     //call the server:
                     clsCommunicationStatus reqComStat = new clsCommunicationStatus();

@@ -8,6 +8,9 @@ namespace DalraZo.Helpers.Services
     {
         public int objID { get; set; }
 
+        // The saved object, where the caller hands it back (clsMngIns_WebDB_WebAppBL.DeAttachFarmFromAccount: the account).
+        public object dataObj { get; set; }
+
         public List<clsValidationNotification> lstValidationNotifications { get; set; }
 
         public Boolean isValid

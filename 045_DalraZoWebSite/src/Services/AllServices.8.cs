@@ -380,7 +380,7 @@ namespace DalraZo.WebSite.Services
                     if (objJsGlobals_Results.GatewayInfo != null)
                     {
                         objJsGlobals_Results.GatewayInfo.CommunicationServiceStatusStr = clsRNBLAPI_Gateway.CommunicationServiceStatus.ToString();
-                        if (clsRNBLAPI_Gateway.CommunicationServiceStatus == clsGatewayInfo.eCommunicationServiceStatus.Connected)
+                        if (clsRNBLAPI_Gateway.CommunicationServiceStatus == clsGatewayInfo.eCommunicationServiceStatus.Running)
                         {
                             Dictionary<string, string> dicGatewaySettings = new Dictionary<string, string>() { { "SerialConnection/ComPort", objJsGlobals_Results.GatewayInfo.ComPort }, { "SerialConnection/Baudrate", objJsGlobals_Results.GatewayInfo.Baudrate.ToString() } };
                             dicGatewaySettings = clsSvc_RNBL_Gateway.GetCommboxSettings(dicGatewaySettings);

@@ -18,6 +18,14 @@ using DalraZo.Core.BaseClasses.BaseClasses.CollectData;
 using DalraZo.GatewayBL;
 using DalraZo.Helpers;
 using DalraZo.TestCommbox.BL;
+using DalraZo.Helpers.Enums;
+// Velvono.Interfaces.Enums repeats these: the site's own are meant.
+using eActivationResponseType = DalraZo.Contract.VelvonoUsers.Enums.eActivationResponseType;
+using eRuntimeModes = DalraZo.Contract.Enums.eRuntimeModes;
+using eSignalRClientType = DalraZo.Contract.Enums.eSignalRClientType;
+using eAccessType = DalraZo.Contract.VelvonoUsers.Enums.eAccessType;
+using eCheckLoginResultCode = DalraZo.Contract.Enums.eCheckLoginResultCode;
+using eSaveCommndDataResult = DalraZo.Contract.Enums.eSaveCommndDataResult;
 
 namespace DalraZo.WebSite.Services
 {

@@ -4,6 +4,8 @@ using System.Linq;
 using System.Net;
 using System.Runtime.Serialization;
 using System.Runtime.Serialization.Json;
+using System.Reflection;
+using System.ServiceModel;
 using System.ServiceModel.Channels;
 using System.ServiceModel.Configuration;
 using System.ServiceModel.Description;
@@ -77,6 +79,7 @@ namespace DalraZo.WebSite.Services
 
         public void DeserializeRequest(Message message, object[] parameters)
         {
+            setHttpContext();
             if (!m_ReadsRequest)
             {
                 m_InnerFormatter.DeserializeRequest(message, parameters);
@@ -96,16 +99,34 @@ namespace DalraZo.WebSite.Services
                 XElement objValue = objBody.Elements().FirstOrDefault(e => e.Name.LocalName == objPart.Name);
                 if (objValue == null)
                     continue;
-                XmlObjectSerializer objSerializer = lbIsJson
-                    ? (XmlObjectSerializer)new DataContractJsonSerializer(objPart.Type, objPart.Name)
-                    : new DataContractSerializer(objPart.Type, objPart.Name, objPart.Namespace);
-                using (XmlDictionaryReader objPartReader = XmlDictionaryReader.CreateDictionaryReader(objValue.CreateReader()))
-                    parameters[i] = objSerializer.ReadObject(objPartReader);
+                try
+                {
+                    if (lbIsJson)
+                    {
+                        // Mono's DataContractJsonSerializer refuses a class with a read-only property: the part, written back as
+                        // JSON, is read by Newtonsoft.Json, which takes the same forms (dates as "\/Date(...)\/").
+                        MemoryStream objJson = new MemoryStream();
+                        using (XmlDictionaryWriter objJsonWriter = JsonReaderWriterFactory.CreateJsonWriter(objJson, Encoding.UTF8, false))
+                            new XElement("root", objValue.Attributes(), objValue.Nodes()).WriteTo(objJsonWriter);
+                        parameters[i] = Newtonsoft.Json.JsonConvert.DeserializeObject(Encoding.UTF8.GetString(objJson.ToArray()), objPart.Type);
+                    }
+                    else
+                    {
+                        using (XmlDictionaryReader objPartReader = XmlDictionaryReader.CreateDictionaryReader(objValue.CreateReader()))
+                            parameters[i] = new DataContractSerializer(objPart.Type, objPart.Name, objPart.Namespace).ReadObject(objPartReader);
+                    }
+                }
+                catch (Exception)
+                {
+                    // A part that can't be read is left unset: a failure here would be written as a fault, which ends
+                    // fastcgi-mono-server4 (see SerializeReply), while the operation answers its own error.
+                }
             }
         }
 
         public Message SerializeReply(MessageVersion messageVersion, object[] parameters, object result)
         {
+            setHttpContext();
             Message objReply = m_InnerFormatter.SerializeReply(messageVersion, parameters, result);
             if (objReply.IsEmpty)
                 return objReply;
@@ -130,6 +151,32 @@ namespace DalraZo.WebSite.Services
             Message objWritten = Message.CreateMessage(objReply.Version, objReply.Headers.Action, objReader);
             objWritten.Properties.CopyProperties(objReply.Properties);
             return objWritten;
+        }
+
+        /// <summary>
+        /// Mono runs the operations and writes their replies where HttpContext.Current is not set, while the operations and
+        /// the answers' properties read the request: Mono's request context holds its HttpContext (AspNetHttpContextInfo.Source).
+        /// </summary>
+        private static void setHttpContext()
+        {
+            if (OperationContext.Current != null && OperationContext.Current.RequestContext != null)
+            {
+                HttpContext objContext = getMember(getMember(OperationContext.Current.RequestContext, "context"), "Source") as HttpContext;
+                if (objContext != null)
+                    HttpContext.Current = objContext;
+            }
+        }
+
+        private static object getMember(object prmObj, string prmName)
+        {
+            if (prmObj == null)
+                return null;
+            const BindingFlags C_Flags = BindingFlags.Instance | BindingFlags.Public | BindingFlags.NonPublic;
+            FieldInfo objField = prmObj.GetType().GetField(prmName, C_Flags);
+            if (objField != null)
+                return objField.GetValue(prmObj);
+            PropertyInfo objProperty = prmObj.GetType().GetProperty(prmName, C_Flags);
+            return objProperty == null ? null : objProperty.GetValue(prmObj);
         }
     }
 

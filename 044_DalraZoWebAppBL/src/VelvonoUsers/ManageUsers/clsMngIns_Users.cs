@@ -16,7 +16,7 @@ namespace DalraZo.WebAppBL.VelvonoUsers.ManageUsers
     /// The user engine of the web site (clsMngIns_WebDB_WebAppBL hands its users, accounts and e-mails to it):
     /// the users and their invitations live in the WebSecurity schema, reached through clsGlobals.CreateADOContext.
     /// </summary>
-    public class clsMngIns_Users
+    public partial class clsMngIns_Users
     {
         private readonly clsHelperMngBase_Log logManagerObj;
         private readonly clsMngIns_Email emailManagerObj;

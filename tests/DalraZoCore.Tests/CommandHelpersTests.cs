@@ -1,0 +1,42 @@
+using System.Collections.Generic;
+using System.Data;
+using System.IO;
+using System.Linq;
+using DalraZo.Contract;
+using DalraZo.Core;
+using DalraZo.Helpers.MultiLnaguages;
+using Xunit;
+
+namespace DalraZoCore.Tests
+{
+    public class CommandHelpersTests
+    {
+        [Fact]
+        public void SwitchesAndRelaysAreGroupedByExtensionBoxInGroupsOfFive()
+        {
+            string languageFile = Path.GetTempFileName();
+            File.WriteAllText(languageFile, "MsgTag\tENGLISH\nDeviceGroup_Fans\tFan\nAP_SwitchesAndRelays_NormallyClose\tNormally closed\n");
+            clsFarmUser.MultiLanguageManagerObj = new clsHelperMngIng_MultiLanguage(languageFile, "ENGLISH");
+            File.Delete(languageFile);
+
+            DataTable dtData = new DataTable("Data");
+            foreach (string column in new[] { "RelayTest_ExtBoxNumber", "RelayTest_RelayNumber", "RelayTest_DeviceName", "RelayTest_RelayCardType", "RelayTest_CurrentVal" })
+                dtData.Columns.Add(column);
+            for (int relay = 1; relay <= 7; relay++)
+                dtData.Rows.Add("0", relay.ToString(), "DeviceGroup_Fans", "1", "3.5");
+            dtData.Rows.Add("1", "12", "DeviceGroup_Fans", "2", "0");
+            DataSet ds = new DataSet();
+            ds.Tables.Add(dtData);
+            clsResponseCommandData commandData = new clsResponseCommandData(1, clsRNBLAPI.C_SwitchesAndRelays, null, ds);
+
+            new clsMngIns_CommandHelpers(null).PrepareDataForGUI(1, clsRNBLAPI.C_SwitchesAndRelays, false, ref commandData, new clsFarmUser { Language = "ENGLISH" });
+
+            var extensions = (List<clsSwitchesAndRelaysExtension>)commandData.dsData.Tables["Data_View"].Rows[0]["Extensions"];
+            Assert.Equal(new[] { "LangKey_Main", "LangKey_Extension_X||1" }, extensions.Select(extension => extension.ExtensionName));
+            Assert.Equal(new[] { 5, 2 }, extensions[0].Groups.Select(group => group.Items.Rows.Count));
+            Assert.Equal("01", extensions[0].Groups[0].Items.Rows[0]["RelayTest_RelayNumber"]);
+            Assert.Equal("Fan", extensions[0].Groups[1].Items.Rows[1]["RelayTest_DeviceName"]);
+            Assert.Equal("Normally closed", extensions[1].Groups[0].GroupText);
+        }
+    }
+}

@@ -1,0 +1,107 @@
+using System;
+using System.Data;
+using System.Linq;
+using System.Threading;
+using Velvono.Interfaces;
+using Velvono.Interfaces.Models;
+using Xunit;
+
+namespace RNBLEngine.Tests
+{
+    /// <summary>
+    /// The engine's jobs through 028's IRNBLEngine, as the web site calls them, on the farm of Farm.cs.
+    /// </summary>
+    public class EngineTests : IClassFixture<Farm>
+    {
+        private readonly Farm m_farm;
+
+        public EngineTests(Farm farm)
+        {
+            m_farm = farm;
+        }
+
+        private clsHouseScan[] Scanned(eScanUpdateType step, int house)
+        {
+            lock (m_farm.Scan) return m_farm.Scan.Where(s => s.intHouseNumber == house && s.eScanUpdateType == step).ToArray();
+        }
+
+        private clsHouseScan[] Analyzed(int house) => Scanned(eScanUpdateType.ANALYZE, house);
+
+        private DataSet GetTable(int house, int menu, out eRNBLResult result)
+        {
+            DataSet data = null;
+            eRNBLResult got = eRNBLResult.API_NULL_RESULT;
+            var done = new ManualResetEvent(false);
+            m_farm.Engine.GetTable(new GetTableCallArguments(Guid.NewGuid().ToString(), "test", house, 0, menu, 1,
+                (res, h, r, m, id, ds) => { got = res; data = ds; done.Set(); }, true));
+            Assert.True(done.WaitOne(20000), "no GetTable callback");
+            result = got;
+            return data;
+        }
+
+        [Fact]
+        public void ScanFindsTheHousesOnTheLineAndLoadsEachFamilysControllerClass()
+        {
+            Assert.Equal(new[] { 1, 2, 3, 4 }, Farm.Houses.Where(h => Scanned(eScanUpdateType.PING, h).Any(s => s.eScanUpdateResult == eScanUpdateResult.PASSED)));
+            // The controller class is picked by the type byte the ping answers with.
+            Assert.Contains(Analyzed(1), s => s.eScanUpdateResult == eScanUpdateResult.PASSED && s.strControllerType == "PLATINUM_PRO" && s.strController == "8.1.0");
+            Assert.Contains(Analyzed(2), s => s.eScanUpdateResult == eScanUpdateResult.PASSED && s.strControllerType == "AC2000_BROILER");
+            Assert.Contains(Analyzed(3), s => s.eScanUpdateResult == eScanUpdateResult.PASSED && s.strController == "7.5.0");
+            Assert.Contains(2, m_farm.SiteControllers.Keys);
+            Assert.Contains(3, m_farm.SiteControllers.Keys);
+        }
+
+        [Fact]
+        public void ScanRefusesAnUnsupportedVersionAndSkipsAHouseThatDoesNotAnswer()
+        {
+            Assert.Contains(Analyzed(4), s => s.eScanUpdateResult == eScanUpdateResult.NOT_SUPPORTED && s.strController == "7.1.0");
+            Assert.DoesNotContain(4, m_farm.SiteControllers.Keys);
+            Assert.Contains(Scanned(eScanUpdateType.PING, 5), s => s.eScanUpdateResult == eScanUpdateResult.FAILED);
+            Assert.DoesNotContain(Scanned(eScanUpdateType.PING, 5), s => s.eScanUpdateResult == eScanUpdateResult.PASSED);
+        }
+
+        [Fact]
+        public void GetTableReadsTheTemperatureCurveFromTheController()
+        {
+            DataSet data = GetTable(2, 10, out eRNBLResult result);
+            Assert.Equal(eRNBLResult.API_SUCCESS, result);
+            DataTable curve = data.Tables["Data"];
+            Assert.Equal(new[] { "Day", "Vent", "Heat", "Cool" }, curve.Columns.Cast<DataColumn>().Select(c => c.ColumnName));
+            Assert.Equal(new object[] { "7", "28", "26", "30" }, curve.Rows[1].ItemArray.Select(v => v.ToString()));
+        }
+
+        [Fact]
+        public void SaveWritesAChangeToTheControllerAndItReadsBack()
+        {
+            DataSet data = GetTable(2, 10, out _);
+            data.Tables["Data"].Rows[0]["Heat"] = 27.5;
+            eRNBLResult saved = eRNBLResult.API_NULL_RESULT;
+            var done = new ManualResetEvent(false);
+            m_farm.Engine.Save(new SaveCallArguments(Guid.NewGuid().ToString(), "test", 2, 0, 10, data, 1, (res, h, r, m, id) => { saved = res; done.Set(); }));
+            Assert.True(done.WaitOne(20000), "no Save callback");
+            Assert.Equal(eRNBLResult.API_SUCCESS, saved);
+
+            Assert.Equal(Farm.Curve(new float[] { 1, 30, 27.5f, 32 }, new float[] { 7, 28, 26, 30 }), m_farm.Table(2, 10));
+            Assert.Equal("27.5", GetTable(2, 10, out _).Tables["Data"].Rows[0]["Heat"].ToString());
+        }
+
+        [Fact]
+        public void LogInOnAControllerWithoutOneIsRefused()
+        {
+            bool? unlocked = null;
+            var done = new ManualResetEvent(false);
+            OnSystemUnLockedOKEventHandler handler = (s, h, r, ok) => { if (h == 3) { unlocked = ok; done.Set(); } };
+            m_farm.Engine.OnSystemUnLockedOK += handler;
+            try
+            {
+                m_farm.Engine.LogIn(3, "Advanced", "1234");
+                Assert.True(done.WaitOne(10000), "no OnSystemUnLockedOK");
+                Assert.False(unlocked);
+            }
+            finally
+            {
+                m_farm.Engine.OnSystemUnLockedOK -= handler;
+            }
+        }
+    }
+}

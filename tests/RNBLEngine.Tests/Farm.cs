@@ -1,0 +1,144 @@
+using System;
+using System.Collections.Generic;
+using System.Diagnostics;
+using System.IO;
+using System.Linq;
+using System.Threading;
+using DalnoMex;
+using Velvono.Interfaces.Models;
+
+namespace RNBLEngine.Tests
+{
+    /// <summary>
+    /// A farm on the controller stand-in (stubs/ControllerSimulator, layout in its Farm.cs) on a socat
+    /// pseudo-terminal pair, scanned once by the engine as its host starts it: 028's clsRNBLEngine over
+    /// the serial line, InitializeFarm with the farm's houses, then OnSiteControllersReady.
+    /// A touch panel starts it on its one house instead: InitializeTouch, then OnTouchReady.
+    /// House 1: a Platinum Pro (type 20). House 2: an AC2000 broiler (type 2) with its temperature curve
+    /// (command 10). House 3: an AC2000 breeder (type 3). House 4: an AC2000 broiler whose software
+    /// (7.1) the engine does not support. House 5 is not on the line.
+    /// </summary>
+    public class Farm : IDisposable
+    {
+        public readonly string Folder = Path.Combine(Path.GetTempPath(), "rnbl_" + Guid.NewGuid().ToString("N"));
+        public string FarmFolder => Path.Combine(Folder, "farm");
+        public string HostPty => Path.Combine(Folder, "ttyHost");
+        public static readonly List<int> Houses = new List<int> { 1, 2, 3, 4, 5 };
+        public readonly List<int> Searched;
+
+        public readonly clsRNBLEngine Engine;
+        public readonly List<clsHouseScan> Scan = new List<clsHouseScan>();
+        public Dictionary<int, clsControllerLayout> SiteControllers;
+        public ControllerInfo TouchController;
+        public int KeepAlives;
+        private readonly ManualResetEvent m_ready = new ManualResetEvent(false);
+        private Process m_socat, m_simulator;
+
+        // The temperature curve: ten days of a UInt16 day and three Singles (vent, heat, cool), big endian.
+        public static byte[] Curve(params float[][] days)
+        {
+            var bytes = new List<byte>();
+            for (int i = 0; i < 10; i++)
+            {
+                float[] d = i < days.Length ? days[i] : new float[4];
+                bytes.AddRange(BigEndian(BitConverter.GetBytes((ushort)d[0])));
+                for (int k = 1; k < 4; k++) bytes.AddRange(BigEndian(BitConverter.GetBytes(d[k])));
+            }
+            return bytes.ToArray();
+        }
+
+        public Farm() : this(eInterfaceConfiguration.VELVONO_NET, Houses)
+        {
+        }
+
+        protected Farm(eInterfaceConfiguration configuration, List<int> houses)
+        {
+            Searched = houses;
+            // Version (command 1): UInt16 type << 8 | memory version, UInt32 major << 16 | minor << 8 | revision.
+            // Signature (command 4): four DOS date-times. The Platinum sizes its tables by asking the
+            // controller; the AC2000 takes them from ControllersCommands.DB (0 bytes for those it lacks).
+            WriteUnit(1, "20 0 0 5", Version(20, 11, 8, 1, 0, false), new Dictionary<int, byte[]>
+            {
+                { 4, new byte[] { 0, 0x50, 0x8F, 0x5D, 1, 0x50, 0x8F, 0x5D, 2, 0x50, 0x8F, 0x5D, 3, 0x50, 0x8F, 0x5D } },
+                { 14, new byte[1024] }, { 33, new byte[1024] }, { 35, new byte[1024] }, { 144, new byte[1024] }, { 43, new byte[1024] }, { 261, new byte[1024] }
+            });
+            var ac = new Dictionary<int, byte[]> { { 21, new byte[0] }, { 23, new byte[0] }, { 25, new byte[0] }, { 49, new byte[0] } };
+            WriteUnit(2, "2 0 1 5", Version(2, 0, 7, 5, 0, true), new Dictionary<int, byte[]>(ac) { { 10, Curve(new float[] { 1, 30, 28, 32 }, new float[] { 7, 28, 26, 30 }) } });
+            WriteUnit(3, "3 0 1 5", Version(3, 0, 7, 5, 0, true), ac);
+            WriteUnit(4, "2 0 1 5", Version(2, 0, 7, 1, 0, true), ac);
+            try
+            {
+                StartControllerLine();
+                Engine = new clsRNBLEngine(configuration, GUI(HostPty), houses);
+                Engine.OnScanProgress += (s, h, r, scan) => { lock (Scan) Scan.Add(scan); };
+                // A farm is ready with its site's controllers, a touch panel with its one controller.
+                Engine.OnSiteControllersReady += (s, d) => { SiteControllers = d; m_ready.Set(); };
+                Engine.OnTouchReady += (s, info) => { TouchController = info; m_ready.Set(); };
+                Engine.OnKeepAlive += s => Interlocked.Increment(ref KeepAlives);
+                if (configuration == eInterfaceConfiguration.TOUCH) Engine.InitializeTouch(); else Engine.InitializeFarm(houses);
+                if (!m_ready.WaitOne(60000)) throw new TimeoutException("The engine did not get ready.");
+            }
+            catch
+            {
+                Dispose();
+                throw;
+            }
+        }
+
+        public GUIConfig GUI(string port) => new GUIConfig
+        {
+            FarmName = "Farm", WorkingFolder = Path.Combine(Folder, "work"), COM_PORT = port, Baudrate = 9600,
+            MaxSiteControllers = Searched.Count, CommunicationType = eCommType.SerialPort, AppSettingsDictionary = new Dictionary<string, string>()
+        };
+
+        public byte[] Table(int unit, int command) => File.ReadAllBytes(Path.Combine(FarmFolder, unit.ToString(), command + ".bin"));
+
+        static byte[] BigEndian(byte[] b) { if (BitConverter.IsLittleEndian) Array.Reverse(b); return b; }
+
+        static byte[] Version(int type, int memory, int major, int minor, int revision, bool bigEndian)
+        {
+            byte[] a = BitConverter.GetBytes((ushort)(type << 8 | memory)), b = BitConverter.GetBytes((uint)(major << 16 | minor << 8 | revision));
+            if (bigEndian) { a = BigEndian(a); b = BigEndian(b); }
+            return a.Concat(b).ToArray();
+        }
+
+        void WriteUnit(int unit, string attributes, byte[] version, Dictionary<int, byte[]> tables)
+        {
+            string folder = Path.Combine(FarmFolder, unit.ToString());
+            Directory.CreateDirectory(folder);
+            File.WriteAllText(Path.Combine(folder, "unit.txt"), attributes);
+            File.WriteAllBytes(Path.Combine(folder, "1.bin"), version);
+            foreach (var t in tables) File.WriteAllBytes(Path.Combine(folder, t.Key + ".bin"), t.Value);
+        }
+
+        void StartControllerLine()
+        {
+            string device = Path.Combine(Folder, "ttyController");
+            m_socat = Process.Start(new ProcessStartInfo("socat", $"pty,raw,echo=0,link={HostPty} pty,raw,echo=0,link={device}") { UseShellExecute = false });
+            for (int i = 0; i < 100 && !(File.Exists(HostPty) && File.Exists(device)); i++) Thread.Sleep(50);
+            string simulator = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "ControllerSimulator.exe");
+            m_simulator = Process.Start(new ProcessStartInfo("mono", $"\"{simulator}\" \"{device}\" \"{FarmFolder}\"") { UseShellExecute = false, RedirectStandardOutput = true });
+            // Its first line, "ready", says the stand-in has its end open; later lines are drained.
+            var ready = new ManualResetEvent(false);
+            m_simulator.OutputDataReceived += (s, e) => ready.Set();
+            m_simulator.BeginOutputReadLine();
+            ready.WaitOne(10000);
+        }
+
+        public void Dispose()
+        {
+            try { Engine?.Shutdown(); } catch { }
+            foreach (var p in new[] { m_simulator, m_socat })
+                if (p != null && !p.HasExited) { p.Kill(); p.WaitForExit(); }
+            try { Directory.Delete(Folder, true); } catch { }
+        }
+    }
+
+    /// <summary>A touch panel on house 2 of the same farm.</summary>
+    public class TouchFarm : Farm
+    {
+        public TouchFarm() : base(eInterfaceConfiguration.TOUCH, new List<int> { 2 })
+        {
+        }
+    }
+}
