@@ -5,7 +5,8 @@ namespace Velvono.Interfaces.Models
         TOUCH = 0,
         VELVONO_NET,
         None = 2,
-        Unique,
-        Gateway
+        // The gateway's farm engine (040): a Velvono.NET site, the configuration the engine readies a farm for.
+        Unique = VELVONO_NET,
+        Gateway = 4
     }
 }
