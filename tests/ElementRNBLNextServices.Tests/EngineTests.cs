@@ -213,8 +213,7 @@ namespace Element.RNBLNext.Services.Tests
             {
                 File.WriteAllBytes(Path.Combine(_farm.Unit(11), ActiveAlarmsFile + ".bin"), new byte[] { 6, 0, 1, 0 });
 
-                var c = _farm.Engine.ControllerManager.GetController(11);
-                Assert.True(changed.Task.Wait(TimeSpan.FromSeconds(20)), "hot=" + string.Join("|", c.HotTables) + " tab=" + cache.GetOriginalTable("ActiveAlarms")?.Rows[0].Value + " al=" + cache.ActiveAlarmsData?.FirstOrDefault()?.m_strAlarmMsg + " same=" + (c.Cache[11][0] == cache) + " tables=" + c.ControllerLayout?.Tables);
+                Assert.True(changed.Task.Wait(TimeSpan.FromSeconds(20)));
             }
             finally
             {
