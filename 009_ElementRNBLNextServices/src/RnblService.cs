@@ -482,6 +482,10 @@ namespace Element.RNBLNext.Services
             // the layout: the menus and pages of the controller's menu list and page elements
             if (!await InitializeRoomMenus(controller))
                 return false;
+            LoadControllerConfig(controller.Id);
+            // the tables read at loading, the dashboard and the cache signatures, once per controller (LoadController's isCacheLoaded)
+            if (!controller.Cache.ContainsKey(controller.Id))
+                LoadControllerDataAsync(controller.Id, controller.Access);
             // the hot tables, read once with the dashboard, then kept fresh by ValidateCache: the menus read at loading whose data the controller changes by itself
             if (await CheckDashboard(controller.Id, controller.Access))
                 foreach (var menu in _MetaDataService.ControllersMenuList.FirstOrDefault(kvp => kvp.Key.Contains(controller.ControllerMDTVersion.Substring(0, 4))).Value.Values.Where(m => m.CacheAtSystemLoading && (m.IsHotMenu || m.Lines[0].Contains("heater"))))
@@ -845,7 +849,7 @@ namespace Element.RNBLNext.Services
 
                 if (controller.Cache[id].ContainsKey(controller.Access))
                 {
-                    var cacheSignature = controller.Cache[id][controller.Access].Tables["DashBoard"].CacheSigsArray;
+                    var cacheSignature = controller.Cache[id][controller.Access].SecondaryCacheSignature;
                     var currentDataSet = controller.Cache[id][controller.Access].Tables["DashBoard"].RnblDataSet;
                     var currentHalDataTable = await _DataConverterService.ConvertRnblToHalDataSet(currentDataSet);
                     controller.Access = controller.Cache[id][controller.Access].Tables["DashBoard"].HalTable.Rows.Where(x => x.Name == "DashBoard_RoomNum").Select(v => Convert.ToInt32(v.Value)).SingleOrDefault();
@@ -1051,6 +1055,7 @@ namespace Element.RNBLNext.Services
                                             }
 
                                             var preValue = controller.Cache[controller.Id][controller.Access].Tables[table].RnblDataSet.DataSetSize;
+                                            var preBytes = controller.Cache[controller.Id][controller.Access].Tables[table].RnblDataSet.DataBytesArray;
                                             if (m_MySystemState != eSystemStates.Ready)
                                             {
                                                 _Logger.Debug("breaking 4.111 Various. (m_SystemState:" + m_MySystemState.ToString() + ")");
@@ -1105,7 +1110,7 @@ namespace Element.RNBLNext.Services
                                                 {
                                                     for (var i = 0; i < currentDataSet.DataBytesArray.Length; i++)
                                                     {
-                                                        if (currentData.RnblDataSet.DataBytesArray[i] != currentDataSet.DataBytesArray[i])
+                                                        if (preBytes[i] != currentDataSet.DataBytesArray[i])
                                                         {
                                                             RaiseOnMenuChange(controller.Id, controller.Access, table,
                                                                 getResponse.Table, currentDataSet);

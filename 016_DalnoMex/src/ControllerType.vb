@@ -104,10 +104,9 @@ Public Enum ControllerType
     ''' </summary>
     ALL = 1127
 
-    ' Bounds of the third-party device types that GetControllerCommandsData maps to PLATINUM_PRO;
-    ' no source gives their numbers, so they sit apart above the pig codes.
-    BER_CHINA_PLE_1100 = 5000
-    YORK_VSD_CHILLER_MTHQ_ALL = 5999
+    ' Bounds of the virtual Platinum types that GetControllerCommandsData maps to PLATINUM_PRO.
+    BER_CHINA_PLE_1100 = VIRTUAL_PLATINUM_CONTROLS_START
+    YORK_VSD_CHILLER_MTHQ_ALL = VIRTUAL_PLATINUM_CONTROLS_END
     ' Names that callers in other parts use: an alias stands for the member it means; no source numbers the rest.
     _1104 = 6000
     _1107 = 6001

@@ -809,7 +809,7 @@ Partial Public MustInherit Class cController
 
         ' For these two types the reported sub type selects a more specific controller type
         ' numbered above 1100.
-        If m_enumControllerType = ControllerType.DynabilV Or m_enumControllerType = ControllerType.RSW2 Then
+        If m_enumControllerType = ControllerType.PLATINUM_PRO Or m_enumControllerType = ControllerType.RSW2 Then
             'If we are testing against version 3 of the rswdynamic we check the sub type with the correct ranges
             If (1100 + ControllerSubType > 1100) And (1100 + ControllerSubType < 1121) Then
                 m_enumControllerType = CType((1100 + ControllerSubType), ControllerType)

@@ -297,6 +297,11 @@ namespace DalraZo.Core
             }
         }
 
+        public void AddGatewayInfoMessageToLog(string prmMsg, eLogActionType prmLogActionType, clsGatewayInfo prmGatewayInfo)
+        {
+            AddGatewayInfoMessageToLog(prmMsg, prmLogActionType, prmGatewayInfo, (string)null);
+        }
+
         public void AddGatewayInfoMessageToLog(string prmMsg, eLogActionType prmLogActionType, clsGatewayInfo prmGatewayInfo, string prmGatewayConnectionId)
         {
             clsHelper_LogMessage logMessage = this.CreateInfoMessage(prmMsg);

@@ -40,6 +40,9 @@ namespace DalraZo.Core
 
     public static int C_SpecialDeviceType_CriticalError = 99;
 
+    // Explicit, so that the paths above are set when the class is first used (after the settings are read), not earlier.
+    static clsMngStat_LorviNor() { }
+
     public static string C_VersionInfoFilename = "VersionInfo.json";
     public static string C_LorviNorFilename = "LorviNorVersion.json";
 

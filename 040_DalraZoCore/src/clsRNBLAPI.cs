@@ -133,5 +133,120 @@ namespace DalraZo.Core
                 Mode = prmControllerInfo.ControllerType.ToString().Contains("PIG") ? eHouseControllerMode.Pigs : eHouseControllerMode.Unknown
             };
         }
+            #region Touch mode: one controller on a serial port through the classic engine (the gateway's jobs for a farm are clsRNBLAPI_Gateway's)
+
+        public static IRNBLEngine RNBLObj = null;
+        public static clsMngIns_Log LogManagerObj;
+        public static clsMngIns_CommandHelpers CommandHelpers { get; set; }
+        public static clsFarmUser TouchUser { get; set; }
+        public static eSystemStates ControllerStatus { get; set; }
+        public static bool IsControllerLocked { get; set; }
+        public static bool? IsPasswordProtected { get; set; }
+        public static List<clsTouchUser> LstControllerUsers { get; set; } = new List<clsTouchUser>();
+        public static int SelectedHouseNumber { get; set; }
+        public static clsSwitchesChangedResponse SwitchesChangedResponse { get; set; }
+        public static clsHouseScanResults HouseScanResults { get; set; }
+
+        public static event Action<List<AlarmData>> OnAlarmChanged;
+        public static event Action<clsOverviewStatus> OnControllerDTChanged;
+        public static event Action<clsMenuItem> OnMenuChange;
+        public static event Action<List<clsSystemNotification>> OnSystemNotification;
+        public static event Action<eSystemStates> OnSystemStateChanged;
+        public static event Action<clsTempReminderStatus> OnTempReminderMsgShow;
+        public static event Action<clsWarningStatus> OnWarningMsgShow;
+        public static event Action<clsSwitchesChangedResponse> OnSwitchesChanged;
+        public static event Action<bool> OnSystemLockedOK;
+        public static event Action<bool> OnSystemUnLockedOK;
+        public static event Action<Dictionary<string, string>> OnUnitsChanged;
+        public static event Action<clsHouseScanResults> OnScanProgress;
+
+        /// <summary>Starts the engine on the controller's serial port (touch configuration); the controller is ready when the engine says so.</summary>
+        public static void InitController(string prmComPort, string prmRNBLWorkingFolder, string prmProtocolInboxFolder, string prmProtocolOutboxFolder,
+            string prmProtocolErrorFolder, string prmProtocolCompleteFolder, int prmBaudrate, bool prmIsOfflineCommunication, Dictionary<string, string> prmDicRNBLAppSettings)
+        {
+            CommandHelpers = CommandHelpers ?? new clsMngIns_CommandHelpers(LogManagerObj);
+            CommandHelpers.DicHouseWorkSpaces = CommandHelpers.DicHouseWorkSpaces ?? new System.Collections.Concurrent.ConcurrentDictionary<int, clsMngIns_HouseWorkSpace>();
+            TouchUser = TouchUser ?? new clsFarmUser { UserName = "controller" };
+            MainScreenMDT = GetMainScreenMDT();
+            ControllerStatus = eSystemStates.Connecting;
+            GUIConfig guiObj = new GUIConfig
+            {
+                COM_PORT = prmComPort, WorkingFolder = prmRNBLWorkingFolder, Baudrate = prmBaudrate, AppSettingsDictionary = prmDicRNBLAppSettings,
+                ProtocolInboxFolder = prmProtocolInboxFolder, ProtocolOutboxFolder = prmProtocolOutboxFolder, ProtocolErrorFolder = prmProtocolErrorFolder,
+                ProtocolCompleteFolder = prmProtocolCompleteFolder, IsOfflineCommunication = prmIsOfflineCommunication, CommunicationType = eCommType.SerialPort
+            };
+            // the panel's one controller, at the line's first address
+            RNBLObj = new RNBLEngine.clsRNBLEngine(eInterfaceConfiguration.TOUCH, guiObj, new List<int> { 1 });
+            RNBLObj.OnTouchReady += (s, info) =>
+            {
+                SelectedHouseNumber = info.ControllerID;
+                DicSupportedLanguages = GetSupportedLanguages(s);
+                CommandHelpers.DicHouseWorkSpaces[info.ControllerID] = new clsMngIns_HouseWorkSpace { HouseNumber = info.ControllerID, DicSupportedLanguages = DicSupportedLanguages };
+                setControllerStatus(eSystemStates.Ready);
+            };
+            RNBLObj.OnSystemStateChanged += (s, state) => { if (state != eSystemStates.Ready || CommandHelpers.DicHouseWorkSpaces.ContainsKey(SelectedHouseNumber)) setControllerStatus(state); };
+            RNBLObj.OnAlarmChanged += (s, h, r, lst) => OnAlarmChanged?.Invoke(lst);
+            RNBLObj.OnControllerDTChanged += (s, h, r, status) => OnControllerDTChanged?.Invoke(status);
+            RNBLObj.OnControllerLockChanged += (s, h, r, isLocked) => IsControllerLocked = isLocked;
+            RNBLObj.OnMenuChange += (s, h, r, menu) => OnMenuChange?.Invoke(menu);
+            RNBLObj.OnSystemNotification += (s, h, r, token, lst) => OnSystemNotification?.Invoke(lst);
+            RNBLObj.OnTempReminderMsgShow += (s, h, r, msg) => OnTempReminderMsgShow?.Invoke(msg);
+            RNBLObj.OnWarningMsgShow += (s, h, r, msg) => OnWarningMsgShow?.Invoke(msg);
+            RNBLObj.OnSystemLockedOK += (s, h, r, ok) => { IsControllerLocked = ok; OnSystemLockedOK?.Invoke(ok); };
+            RNBLObj.OnSystemUnLockedOK += (s, h, r, ok) => { IsControllerLocked = !ok; OnSystemUnLockedOK?.Invoke(ok); };
+            RNBLObj.OnSwitchesChanged += (s, h, r, switches) =>
+            {
+                SwitchesChangedResponse = new clsSwitchesChangedResponse { SwitchesGroups = new List<List<clsSwitchInfo>> { switches } };
+                OnSwitchesChanged?.Invoke(SwitchesChangedResponse);
+            };
+            RNBLObj.OnUnitsChanged += (s, h, r, units) =>
+            {
+                Dictionary<string, string> dicUnits = new Dictionary<string, string>();
+                foreach (var property in typeof(clsUnits).GetProperties()) dicUnits[property.Name] = Convert.ToString(property.GetValue(units));
+                OnUnitsChanged?.Invoke(dicUnits);
+            };
+            RNBLObj.OnScanProgress += (s, h, r, scan) =>
+            {
+                HouseScanResults = HouseScanResults ?? new clsHouseScanResults(h);
+                HouseScanResults.RoomNumber = r;
+                HouseScanResults.Description = scan.strController;
+                HouseScanResults.Type = scan.strControllerType;
+                OnScanProgress?.Invoke(HouseScanResults);
+            };
+            RNBLObj.InitializeTouch();
+        }
+
+        private static void setControllerStatus(eSystemStates prmState)
+        {
+            ControllerStatus = prmState;
+            OnSystemStateChanged?.Invoke(prmState);
+        }
+
+        /// <summary>Simulation: no controller, the site is ready at once.</summary>
+        public static void SetControllerToReadyState()
+        {
+            CommandHelpers = CommandHelpers ?? new clsMngIns_CommandHelpers(LogManagerObj);
+            TouchUser = TouchUser ?? new clsFarmUser { UserName = "controller" };
+            setControllerStatus(eSystemStates.Ready);
+        }
+
+        /// <summary>The first browser that connects gets the controller's state.</summary>
+        public static void HandleFirstSignalrUserConnected()
+        {
+            OnSystemStateChanged?.Invoke(ControllerStatus);
+        }
+
+        public static void Shutdown()
+        {
+            if (RNBLObj != null)
+            {
+                RNBLObj.Shutdown();
+                RNBLObj.Dispose();
+                RNBLObj = null;
+            }
+            ControllerStatus = eSystemStates.Shutdown;
+        }
+
+        #endregion
     }
 }

@@ -82,7 +82,7 @@ namespace DalraZo.GatewayBL
                     }
                     clsSvc_RNBL_Gateway.LogManagerObj.AddFullLogDetailsModeInfoMassageToLog(string.Format("--- clsMngIns_WebServerRequests_Gateway.syncUnifiedDashboardData( bForce:{0})" + " -> before", bForce));
                     if (bForce || ((
-                        clsRNBLAPI_Gateway.ControllerStatus == eSystemStates.OPERATIONAL || clsRNBLAPI_Gateway.ControllerStatus == eSystemStates.HOLDING)
+                        clsRNBLAPI_Gateway.ControllerStatus == eSystemStates.Ready)
                         && clsRNBLAPI_Gateway.CommandHelpers != null
                         && clsRNBLAPI_Gateway.CommandHelpers.DicHouseWorkSpaces != null
                         && clsRNBLAPI_Gateway.CommandHelpers.DicHouseWorkSpaces.Count > 0))

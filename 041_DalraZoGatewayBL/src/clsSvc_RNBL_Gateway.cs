@@ -139,7 +139,7 @@ namespace DalraZo.GatewayBL
 
 			clsRNBLAPI_Gateway.WaitForControllerToBeReady();
 			
-			if (clsRNBLAPI_Gateway.ControllerStatus == eSystemStates.IDLE11 || clsRNBLAPI_Gateway.ControllerStatus == eSystemStates.IDLE16)
+			if (clsRNBLAPI_Gateway.ControllerStatus == eSystemStates.Ready)
 			{
 				if (prmIsSendToAll && prmDicGridDataChanges == null)
 				{
@@ -260,7 +260,7 @@ namespace DalraZo.GatewayBL
 				{
 					clsRNBLAPI_Gateway.WaitForControllerToBeReady();
 
-					if (clsRNBLAPI_Gateway.ControllerStatus == eSystemStates.IDLE11 || clsRNBLAPI_Gateway.ControllerStatus == eSystemStates.IDLE16)
+					if (clsRNBLAPI_Gateway.ControllerStatus == eSystemStates.Ready)
 					{
 						_responseCommandData = clsRNBLAPI_Gateway.GetCommandData(prmGetTableCallArguments, prmGatewayRequest);
 					}

@@ -3,6 +3,7 @@
 // controller C is connected when the folder {data}/C exists; its file F is {data}/C/F.bin and keeps what is written to it.
 // A request "PARSER_CLIENT$MESSAGE_ID_{ticks}${type}${ctrl}${file}${offset}${size}" in {name}_InBox is answered with
 // the data in {name}_OutBox and a mark in {name}_Complete, or with "{request}$ERR006" in {name}_Dumped when the controller is not connected.
+// The controller's cache signatures (command 17) are worked out from its files: for each command below 17, a checksum of its files' bytes.
 // 027's requests ("RNBL$...") in the same folders are served by MultiPortRequests.
 using System;
 using System.IO;
@@ -19,6 +20,7 @@ namespace GatewayCommService
         private const int ErrNotConnected = 6;
         private const int FileAttributesSize = 16;
         private const int AnswerToCompleteMilliseconds = 250;
+        private const uint CacheSignatureCommand = 17;
 
         private readonly string _dataFolder;
         private readonly string _inBox, _outBox, _complete, _dumped;
@@ -89,6 +91,15 @@ namespace GatewayCommService
                         case "ATTRIBUTE":
                             answer = new byte[FileAttributesSize];
                             Buffer.BlockCopy(BitConverter.GetBytes((uint)stored.Length), 0, answer, 0, 4);
+                            break;
+                        case "GET" when fileId >> 24 == CacheSignatureCommand:
+                            answer = new byte[size];
+                            for (var command = 0; command < CacheSignatureCommand && command * 2 + 1 < size; command++)
+                            {
+                                var files = Directory.GetFiles(controllerFolder, "*.bin").Where(f => uint.TryParse(Path.GetFileNameWithoutExtension(f), out var id) && id >> 24 == command);
+                                var checksum = files.OrderBy(f => f).SelectMany(File.ReadAllBytes).Aggregate(0, (sum, b) => (sum * 31 + b) & 0xFFFF);
+                                Buffer.BlockCopy(BitConverter.GetBytes((ushort)checksum), 0, answer, command * 2, 2);
+                            }
                             break;
                         default: // GET, MDT, TYPE
                             answer = new byte[size];

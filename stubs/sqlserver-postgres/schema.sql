@@ -77,3 +77,62 @@ RETURNS TABLE ("GatewayID" int, "GatewayCode" varchar) LANGUAGE sql AS $$
     SELECT g.ID, g.GatewayCode FROM VelvonoWeb.tb_RegisteredGateways g
     WHERE g.SerialNumber = prmSerialNumber OR g.GatewayCode = prmSerialNumber;
 $$;
+
+-- The event log ([VelvonoWeb].[tb_LogEvents]): the rows of the log's DB writer (clsMngIns_Log on the server, clsHelper_LogWriterDb),
+-- one column per log field that the pages read or filter by; fields without a column are not kept.
+DROP TABLE IF EXISTS VelvonoWeb.tb_LogEvents CASCADE;
+CREATE TABLE VelvonoWeb.tb_LogEvents (
+    LogID serial PRIMARY KEY,
+    TimeStamp timestamp,
+    CreatedTimeStamp timestamp,
+    ElapsedTimeInMilliseconds float8,
+    MessageType varchar(50),
+    ProcessName varchar(200),
+    RuntimeMode varchar(100),
+    LogMessage text,
+    LogActionID int,
+    LogActionType varchar(200),
+    GatewayName varchar(50),
+    UserName varchar(100),
+    CommandID varchar(50),
+    HouseNumber varchar(20),
+    SpecificGatewayRequestID varchar(100),
+    ExceptionAllString text,
+    ExceptionMetaData text
+);
+
+-- [VelvonoWeb].[GetLogEvents]: a page of the event log (040 clsMngStat_GatewayDB.GetLogEvents, 044 GetLogEvents), as two
+-- result sets: the number of matching rows, then the page's rows. LowLevelEventTypeIDs is the XML list of the log actions to
+-- show (<Root><Item LowLevelEventTypeID="n"/></Root>); an empty text filter or date is no filter; a date comes as a
+-- timestamp or as an empty text, hence its polymorphic type.
+CREATE OR REPLACE FUNCTION VelvonoWeb.GetLogEvents(PageSize int, PageNumber int, SortDirection varchar, SortColumn varchar,
+    GatewayName varchar, TimeStampFrom anyelement, TimeStampTo anycompatible, UserName varchar, CommandID varchar, LowLevelEventTypeIDs text)
+RETURNS TABLE (ResultSetCursor refcursor) LANGUAGE plpgsql AS $$
+DECLARE
+    t text := 'r_' || md5(random()::text || clock_timestamp()::text);
+    sortColumn text := coalesce((SELECT c.column_name FROM information_schema.columns c WHERE c.table_schema = 'velvonoweb'
+        AND c.table_name = 'tb_logevents' AND c.column_name = lower(SortColumn)), 'timestamp');
+BEGIN
+    EXECUTE format($q$CREATE TEMP TABLE %I ON COMMIT DROP AS
+        SELECT l.* FROM VelvonoWeb.tb_LogEvents l
+        WHERE l.LogActionID = ANY($1)
+          AND ($2 IS NULL OR l.GatewayName = $2) AND ($3 IS NULL OR l.UserName = $3) AND ($4 IS NULL OR l.CommandID = $4)
+          AND ($5 IS NULL OR l.TimeStamp >= $5) AND ($6 IS NULL OR l.TimeStamp <= $6)$q$, t)
+    USING (SELECT array_agg(x::text::int) FROM unnest(xpath('/Root/Item/@LowLevelEventTypeID', LowLevelEventTypeIDs::xml)) x),
+          NULLIF(GatewayName, ''), NULLIF(UserName, ''), NULLIF(CommandID, ''),
+          NULLIF(TimeStampFrom::text, '')::timestamp, NULLIF(TimeStampTo::text, '')::timestamp;
+    EXECUTE format('DECLARE %I CURSOR WITH HOLD FOR SELECT count(*) AS TotalRows FROM %I', t || '_count', t);
+    ResultSetCursor := t || '_count';
+    RETURN NEXT;
+    EXECUTE format('DECLARE %I CURSOR WITH HOLD FOR SELECT * FROM %I ORDER BY %I %s, LogID OFFSET %s LIMIT %s', t, t, sortColumn,
+        CASE WHEN upper(SortDirection) = 'ASC' THEN 'ASC' ELSE 'DESC' END,
+        greatest(coalesce(PageNumber, 1) - 1, 0) * coalesce(PageSize, 50), coalesce(PageSize, 50));
+    ResultSetCursor := t;
+    RETURN NEXT;
+END $$;
+
+-- [VelvonoWeb].[GetSpecificRequestEventLogs]: the log rows of one request from the central site (040 clsMngStat_GatewayDB).
+CREATE OR REPLACE FUNCTION VelvonoWeb.GetSpecificRequestEventLogs(SignalR_Request_RequestID varchar)
+RETURNS SETOF VelvonoWeb.tb_LogEvents LANGUAGE sql AS $$
+    SELECT * FROM VelvonoWeb.tb_LogEvents l WHERE l.SpecificGatewayRequestID = SignalR_Request_RequestID ORDER BY l.TimeStamp, l.LogID;
+$$;

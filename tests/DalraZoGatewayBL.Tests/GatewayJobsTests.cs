@@ -41,6 +41,7 @@ namespace DalraZo.GatewayBL.Tests
                 if (path.EndsWith("/GetGatewayAccounts")) return "[{\"AccountID\":5,\"AccountName\":\"North farm\"}]";
                 if (path.EndsWith("/GetServerDate")) return DateTime.Now.AddHours(1).Ticks.ToString();
                 if (path.EndsWith("/SetAlarmSystemNotification")) return "{\"LstErrors\":[]}";
+                if (path.EndsWith("/GetAvailableLorviNors")) return "{\"reponseObj\":{\"IsNewVersionAvailable\":" + body.Contains("\"prmProductTypeID\":2").ToString().ToLower() + "}}";
                 if (path.EndsWith("/LorviNor_SetMachineName")) return "{\"reponseObj\":" + body.Contains("FARM-2").ToString().ToLower() + "}";
                 return "";
             });
@@ -50,6 +51,7 @@ namespace DalraZo.GatewayBL.Tests
             clsMngStat_AppSettings.IsConnectToWeb = true;
             clsMngStat_AppSettings.AlarmSystemURL = webSite.BaseUrl + "AlarmSystem";
             clsMngStat_AppSettings.LorviNorServiceURL = webSite.BaseUrl + "LorviNor/Services/AllServices.svc";
+            clsMngStat_AppSettings.LorviNorPath = Path.GetTempPath();
             clsMngStat_AppSettings.AlarmSystemSetAlarmSystemNotificationFunctionName = "SetAlarmSystemNotification";
             clsMngStat_AppSettings.AlarmSystemSetAlarmSystemNotificationRequestedType = "RequestedType";
             clsMngStat_AppSettings.AlarmSystemSetAlarmSystemNotificationMyDataSet = "MyDataSet";
@@ -89,6 +91,27 @@ namespace DalraZo.GatewayBL.Tests
             Assert.True(clsSvc_RNBL_Gateway.SetMachineName("FARM-2"));
             Assert.Contains(webSite.Requests, e => e.Key == "/LorviNor/Services/AllServices.svc/LorviNor_SetMachineName" && e.Value.Contains("\"prmNewMachineName\":\"FARM-2\""));
             Assert.False(clsSvc_RNBL_Gateway.SetMachineName("OTHER"));
+        }
+
+        [Fact]
+        public void TheGatewayAsksTheCentralSiteForANewerVersion()
+        {
+            var gateway = new clsMngIns_WebServerRequests_Gateway("1.0.0.0", clsSvc_RNBL_Gateway.LogManagerObj, null, null, new Dictionary<string, string>());
+            bool? isNewVersionAvailable = null;
+            clsMngIns_WebServerRequests_Gateway.OnGatewayNewVersionAvailableEventHandler handler = e => isNewVersionAvailable = e;
+            clsMngIns_WebServerRequests_Gateway.OnGatewayNewVersionAvailable += handler;
+            try
+            {
+                gateway.CheckNewVersionAvailable();
+            }
+            finally
+            {
+                clsMngIns_WebServerRequests_Gateway.OnGatewayNewVersionAvailable -= handler;
+            }
+
+            Assert.True(isNewVersionAvailable);
+            Assert.Contains(paths, e => e == "/Latest/Services/AllServices.svc/GetAvailableLorviNors");
+            Assert.True(clsMngStat_GatewayDB.GatewayData.GatewayData_RuntimeData.AvailableLorviNors.IsNewVersionAvailable);
         }
 
         [Fact]
@@ -163,6 +186,7 @@ namespace DalraZo.GatewayBL.Tests
         {
             clsMngStat_AppSettings.IsUsingSimulation = true;
             clsMngStat_AppSettings.SimulationsPath = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Simulations") + Path.DirectorySeparatorChar;
+            clsMngIns_CommandHelpers scannedHouses = clsRNBLAPI_Gateway.CommandHelpers;
             try
             {
                 clsRNBLAPI_Gateway.CommandHelpers = new clsMngIns_CommandHelpers(clsSvc_RNBL_Gateway.LogManagerObj);
@@ -182,6 +206,7 @@ namespace DalraZo.GatewayBL.Tests
             finally
             {
                 clsMngStat_AppSettings.IsUsingSimulation = false;
+                clsRNBLAPI_Gateway.CommandHelpers = scannedHouses;
             }
         }
 

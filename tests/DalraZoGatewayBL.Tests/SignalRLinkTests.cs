@@ -22,6 +22,8 @@ namespace DalraZo.GatewayBL.Tests
     {
         public static readonly ConcurrentDictionary<string, string> Gateways = new ConcurrentDictionary<string, string>();
         public static readonly BlockingCollection<JObject> FarmUsersResponses = new BlockingCollection<JObject>();
+        public static readonly BlockingCollection<JObject> HouseDashboardResponses = new BlockingCollection<JObject>();
+        public static readonly BlockingCollection<KeyValuePair<string, JObject>> ScanEvents = new BlockingCollection<KeyValuePair<string, JObject>>();
 
         public override System.Threading.Tasks.Task OnConnected()
         {
@@ -32,6 +34,26 @@ namespace DalraZo.GatewayBL.Tests
         public void SetGetFarmUsersReponse(JObject prmResponseObj)
         {
             FarmUsersResponses.Add(prmResponseObj);
+        }
+
+        public void SetOnHouseDashboardDataChangedReponse(JObject prmResponseObj)
+        {
+            HouseDashboardResponses.Add(prmResponseObj);
+        }
+
+        public void SetInitializeVelvonoNetReponse(JObject prmResponseObj)
+        {
+            ScanEvents.Add(new KeyValuePair<string, JObject>("SetInitializeVelvonoNetReponse", prmResponseObj));
+        }
+
+        public void SetSystemStateReponse(JObject prmResponseObj)
+        {
+            ScanEvents.Add(new KeyValuePair<string, JObject>("SetSystemStateReponse", prmResponseObj));
+        }
+
+        public void SetOnUnifiedDashboardDataChangedReponse(JObject prmResponseObj)
+        {
+            ScanEvents.Add(new KeyValuePair<string, JObject>("SetOnUnifiedDashboardDataChangedReponse", prmResponseObj));
         }
     }
 
@@ -49,52 +71,62 @@ namespace DalraZo.GatewayBL.Tests
         }
     }
 
-    public class SignalRLinkTests
+    /// <summary>The central site, started once for the test run: SignalR's shared resolver does not outlive a stopped host.</summary>
+    public static class CentralSite
     {
-        [Fact]
-        public void TheGatewayConnectsToTheCentralHubAndAnswersItsRequests()
+        public static readonly string Url = start();
+
+        private static string start()
         {
             var probe = new TcpListener(IPAddress.Loopback, 0);
             probe.Start();
             string url = "http://127.0.0.1:" + ((IPEndPoint)probe.LocalEndpoint).Port + "/";
             probe.Stop();
-            using (WebApp.Start<CentralSiteStartup>(url))
-            {
-                string folder = Path.Combine(Path.GetTempPath(), "h041-" + Guid.NewGuid().ToString("N"));
-                clsMngStat_AppSettings.RuntimeMode = eRuntimeModes.Gateway;
-                clsMngStat_AppSettings.IsConnectToWeb = true;
-                clsMngStat_AppSettings.LatestWebServerURLSuffix = "Latest";
-                clsMngStat_AppSettings.GatewayDBFolder = folder;
-                clsMngStat_AppSettings.LogFileName = Path.Combine(folder, "gateway.txt");
-                clsMngStat_AppSettings.MaxLogFileSizeInMegabytes = 5;
-                clsMngStat_AppSettings.LogDetailsMode = "Normal";
-                var log = new clsMngIns_Log();
-                log.Init();
-                log.SetMainLogger();
-                clsMngStat_GatewayDB.LoadDB();
-                clsMngStat_GatewayDB.SaveFarmUser(new clsFarmUser() { UserName = "farmer", Password = "pw", IsActive = true });
-                var gateway = new clsMngIns_WebServerRequests_Gateway("1.0.0.0", log, null, null, new Dictionary<string, string>());
-                gateway.GatewayData = clsMngStat_GatewayDB.GatewayData;
-                gateway.GatewayData.GatewayData_UserSettings.GatewayName = "ABCDEF123456";
-                gateway.GatewayData.GatewayData_UserSettings.WebServerUrl = url;
-                gateway.GatewayData.GatewayData_UserSettings.GatewayInternetConnection = eGateway_InternetConnection.Connected;
+            WebApp.Start<CentralSiteStartup>(url);
+            return url;
+        }
+    }
 
-                gateway.ReolveConnectGatewayToWeb();
+    public class SignalRLinkTests
+    {
+        [Fact]
+        public void TheGatewayConnectsToTheCentralHubAndAnswersItsRequests()
+        {
+            string url = CentralSite.Url;
+            string folder = Path.Combine(Path.GetTempPath(), "h041-" + Guid.NewGuid().ToString("N"));
+            clsMngStat_AppSettings.RuntimeMode = eRuntimeModes.Gateway;
+            clsMngStat_AppSettings.IsConnectToWeb = true;
+            clsMngStat_AppSettings.LatestWebServerURLSuffix = "Latest";
+            clsMngStat_AppSettings.GatewayDBFolder = folder;
+            clsMngStat_AppSettings.LogFileName = Path.Combine(folder, "gateway.txt");
+            clsMngStat_AppSettings.MaxLogFileSizeInMegabytes = 5;
+            clsMngStat_AppSettings.LogDetailsMode = "Normal";
+            var log = new clsMngIns_Log();
+            log.Init();
+            log.SetMainLogger();
+            clsMngStat_GatewayDB.LoadDB();
+            clsMngStat_GatewayDB.SaveFarmUser(new clsFarmUser() { UserName = "farmer", Password = "pw", IsActive = true });
+            var gateway = new clsMngIns_WebServerRequests_Gateway("1.0.0.0", log, null, null, new Dictionary<string, string>());
+            gateway.GatewayData = clsMngStat_GatewayDB.GatewayData;
+            gateway.GatewayData.GatewayData_UserSettings.GatewayName = "ABCDEF123456";
+            gateway.GatewayData.GatewayData_UserSettings.WebServerUrl = url;
+            gateway.GatewayData.GatewayData_UserSettings.GatewayInternetConnection = eGateway_InternetConnection.Connected;
 
-                string connectionId = null;
-                for (int i = 0; i < 100 && !GatewaysRequestsHub.Gateways.TryGetValue("ABCDEF123456", out connectionId); i++)
-                    Thread.Sleep(100);
-                Assert.NotNull(connectionId);
+            gateway.ReolveConnectGatewayToWeb();
 
-                var request = new { GatewayRequestMetadata = new { SpecificGatewayRequestID = "r-1" }, ParamsObj = (object)null };
-                GlobalHost.ConnectionManager.GetHubContext<GatewaysRequestsHub>().Clients.Client(connectionId).GetFarmUsers(request);
+            string connectionId = null;
+            for (int i = 0; i < 100 && !GatewaysRequestsHub.Gateways.TryGetValue("ABCDEF123456", out connectionId); i++)
+                Thread.Sleep(100);
+            Assert.NotNull(connectionId);
 
-                JObject response;
-                Assert.True(GatewaysRequestsHub.FarmUsersResponses.TryTake(out response, 10000));
-                Assert.Equal("r-1", (string)response["GatewayRequestMetadata"]["SpecificGatewayRequestID"]);
-                Assert.Contains(response["ResultsObj"], e => (string)e["UserName"] == "farmer");
-                gateway.CloseSignalRConnection();
-            }
+            var request = new { GatewayRequestMetadata = new { SpecificGatewayRequestID = "r-1" }, ParamsObj = (object)null };
+            GlobalHost.ConnectionManager.GetHubContext<GatewaysRequestsHub>().Clients.Client(connectionId).GetFarmUsers(request);
+
+            JObject response;
+            Assert.True(GatewaysRequestsHub.FarmUsersResponses.TryTake(out response, 10000));
+            Assert.Equal("r-1", (string)response["GatewayRequestMetadata"]["SpecificGatewayRequestID"]);
+            Assert.Contains(response["ResultsObj"], e => (string)e["UserName"] == "farmer");
+            gateway.CloseSignalRConnection();
         }
     }
 }

@@ -114,7 +114,8 @@ namespace DalraZoWebAppBL.Tests
             Assert.True(_webDB.TryGetGatewayConnectionObj(code, out gatewayObj));
 
             var request = gatewayObj.CreateNewWebRequestObj("GetFarmInfo", code);
-            clsMngIns_GatewaysRequests_Web.Instace.GetConnectedGatewayClient(gatewayObj).GetFarmInfo(request);
+            dynamic gatewayClient = clsMngIns_GatewaysRequests_Web.Instace.GetConnectedGatewayClient(gatewayObj);
+            gatewayClient.GetFarmInfo(request);
             Task.Run(() => hubOf(code, "c-" + code).SetGetFarmInfoReponse(new clsGatewayResponse<clsGatewayInfo>
             {
                 GatewayRequestMetadata = request.GatewayRequestMetadata,

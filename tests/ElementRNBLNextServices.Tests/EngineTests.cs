@@ -56,11 +56,11 @@ namespace Element.RNBLNext.Services.Tests
             }
         }
 
-        private static Task<(eRNBLResult result, System.Data.DataSet data)> GetTable(clsRNBLEngine engine, int house, int menu)
+        private static Task<(eRNBLResult result, System.Data.DataSet data)> GetTable(clsRNBLEngine engine, int house, int menu, bool ignoreCache = false)
         {
             var done = new TaskCompletionSource<(eRNBLResult, System.Data.DataSet)>();
             engine.GetTable(new GetTableCallArguments(Guid.NewGuid().ToString(), "", house, 0, menu, 0,
-                (result, h, r, m, id, data) => done.TrySetResult((result, data?.Copy())), false));
+                (result, h, r, m, id, data) => done.TrySetResult((result, data?.Copy())), ignoreCache));
             return done.Task;
         }
 
@@ -221,6 +221,34 @@ namespace Element.RNBLNext.Services.Tests
             }
         }
 
+        // The background menu task, started by the scan once a controller's 17 cache signatures are in, re-reads the menu the user has open and tells the client of its change.
+        [Fact]
+        public async Task TheBackgroundTaskRaisesTheMenuChangeOfTheOpenMenu()
+        {
+            var engine = ScannedFarm();
+            var setpoints = Path.Combine(_farm.Unit(11), SetpointsFile + ".bin");
+            var before = File.ReadAllBytes(setpoints);
+            var changed = new TaskCompletionSource<bool>();
+            OnMenuChangeEventHandler handler = (sender, house, room, menu) =>
+            {
+                if (house == 11 && menu.ID == SetpointsMenu && _farm.Engine.ControllerManager.GetController(11).Cache[11][0].GetOriginalTable("Setpoints").Rows[0].Value == "29")
+                    changed.TrySetResult(true);
+            };
+            await GetTable(engine, 11, SetpointsMenu, true);
+            engine.OnMenuChange += handler;
+            try
+            {
+                File.WriteAllBytes(setpoints, new byte[] { 29, 0, before[2], before[3] });
+
+                Assert.True(changed.Task.Wait(TimeSpan.FromSeconds(40)));
+            }
+            finally
+            {
+                engine.OnMenuChange -= handler;
+                File.WriteAllBytes(setpoints, before);
+            }
+        }
+
         [Fact]
         public async Task SendDataSetWritesTheSetPointAndItIsReadBack()
         {
@@ -279,7 +307,7 @@ namespace Element.RNBLNext.Services.Tests
             var engine = ScannedFarm();
             Directory.Delete(_farm.Unit(12), true);
 
-            var (result, data) = await GetTable(engine, 12, SetpointsMenu);
+            var (result, data) = await GetTable(engine, 12, SetpointsMenu, true);
 
             Assert.Equal(eRNBLResult.API_ERROR, result);
             Assert.Null(data);

@@ -44,11 +44,54 @@ namespace RNBLEngine.Tests
         {
             Assert.Equal(new[] { 1, 2, 3, 4 }, Farm.Houses.Where(h => Scanned(eScanUpdateType.PING, h).Any(s => s.eScanUpdateResult == eScanUpdateResult.PASSED)));
             // The controller class is picked by the type byte the ping answers with.
-            Assert.Contains(Analyzed(1), s => s.eScanUpdateResult == eScanUpdateResult.PASSED && s.strControllerType == "PLATINUM_PRO" && s.strController == "8.1.0");
+            // A Platinum takes its virtual type from the sub type its version names (1100 + 4).
+            Assert.Contains(Analyzed(1), s => s.eScanUpdateResult == eScanUpdateResult.PASSED && s.strControllerType == "PLATINUM_PLUS_PRO_BROILER_PRECISION" && s.strController == "8.1.0");
             Assert.Contains(Analyzed(2), s => s.eScanUpdateResult == eScanUpdateResult.PASSED && s.strControllerType == "AC2000_BROILER");
             Assert.Contains(Analyzed(3), s => s.eScanUpdateResult == eScanUpdateResult.PASSED && s.strController == "7.5.0");
-            Assert.Contains(2, m_farm.SiteControllers.Keys);
-            Assert.Contains(3, m_farm.SiteControllers.Keys);
+            // The farm is made as the gateway makes it (Unique), and its controllers get ready.
+            Assert.Equal(new[] { 1, 2, 3 }, m_farm.SiteControllers.Keys.OrderBy(k => k));
+        }
+
+        [Fact]
+        public void ThePlatinumGivesItsMenusAndReadsATimerTable()
+        {
+            clsMenuItem menu = null;
+            var done = new ManualResetEvent(false);
+            m_farm.Engine.GetControllerLayout(new GetControllerMenuLayoutCallArguments(Guid.NewGuid().ToString(), "test", 1, 1, (res, h, r, m, id) => { menu = m; done.Set(); }));
+            Assert.True(done.WaitOne(20000), "no GetControllerLayout callback");
+            Assert.Contains(menu.SubMenus.SelectMany(m => m.SubMenus), m => m.ID == 244 && m.MenuName == "Timer Settings");
+
+            DataSet data = GetTable(1, 244, out eRNBLResult result);
+            Assert.Equal(eRNBLResult.API_SUCCESS, result);
+            DataTable timers = data.Tables["Data"];
+            Assert.Equal(new[] { "Timer", "On", "Off" }, timers.Columns.Cast<DataColumn>().Select(c => c.ColumnName));
+            Assert.Equal(new object[] { "2", "20", "40" }, timers.Rows[1].ItemArray.Select(v => v.ToString()));
+        }
+
+        [Fact]
+        public void LogInOnThePlatinumChecksItsPasswordTable()
+        {
+            bool? unlocked = null;
+            var done = new AutoResetEvent(false);
+            OnSystemUnLockedOKEventHandler handler = (s, h, r, ok) => { if (h == 1) { unlocked = ok; done.Set(); } };
+            m_farm.Engine.OnSystemUnLockedOK += handler;
+            try
+            {
+                m_farm.Engine.LogIn(1, "USER 1", "1111");
+                Assert.True(done.WaitOne(20000), "no OnSystemUnLockedOK");
+                Assert.False(unlocked);
+                Assert.Equal(0, m_farm.Table(1, 266)[0]);
+
+                // The controller is told who logged in (PasswordAuthentication.USER1).
+                m_farm.Engine.LogIn(1, "USER 1", "1234");
+                Assert.True(done.WaitOne(20000), "no OnSystemUnLockedOK");
+                Assert.True(unlocked);
+                Assert.Equal((byte)DalnoMex.PasswordAuthentication.USER1, m_farm.Table(1, 266)[0]);
+            }
+            finally
+            {
+                m_farm.Engine.OnSystemUnLockedOK -= handler;
+            }
         }
 
         [Fact]

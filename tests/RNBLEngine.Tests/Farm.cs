@@ -14,7 +14,7 @@ namespace RNBLEngine.Tests
     /// pseudo-terminal pair, scanned once by the engine as its host starts it: 028's clsRNBLEngine over
     /// the serial line, InitializeFarm with the farm's houses, then OnSiteControllersReady.
     /// A touch panel starts it on its one house instead: InitializeTouch, then OnTouchReady.
-    /// House 1: a Platinum Pro (type 20). House 2: an AC2000 broiler (type 2) with its temperature curve
+    /// House 1: a Platinum Pro (type 20) whose version names its sub type 4, virtual type 1104. House 2: an AC2000 broiler (type 2) with its temperature curve
     /// (command 10). House 3: an AC2000 breeder (type 3). House 4: an AC2000 broiler whose software
     /// (7.1) the engine does not support. House 5 is not on the line.
     /// </summary>
@@ -47,7 +47,8 @@ namespace RNBLEngine.Tests
             return bytes.ToArray();
         }
 
-        public Farm() : this(eInterfaceConfiguration.VELVONO_NET, Houses)
+        // Made as the gateway (040's clsRNBLAPI_Gateway) makes it.
+        public Farm() : this(eInterfaceConfiguration.Unique, Houses)
         {
         }
 
@@ -57,10 +58,14 @@ namespace RNBLEngine.Tests
             // Version (command 1): UInt16 type << 8 | memory version, UInt32 major << 16 | minor << 8 | revision.
             // Signature (command 4): four DOS date-times. The Platinum sizes its tables by asking the
             // controller; the AC2000 takes them from ControllersCommands.DB (0 bytes for those it lacks).
-            WriteUnit(1, "20 0 0 5", Version(20, 11, 8, 1, 0, false), new Dictionary<int, byte[]>
+            WriteUnit(1, "20 0 0 5", Version(4, 11, 8, 1, 0, false), new Dictionary<int, byte[]>
             {
                 { 4, new byte[] { 0, 0x50, 0x8F, 0x5D, 1, 0x50, 0x8F, 0x5D, 2, 0x50, 0x8F, 0x5D, 3, 0x50, 0x8F, 0x5D } },
-                { 14, new byte[1024] }, { 33, new byte[1024] }, { 35, new byte[1024] }, { 144, new byte[1024] }, { 43, new byte[1024] }, { 261, new byte[1024] }
+                { 14, new byte[1024] }, { 33, new byte[1024] }, { 35, new byte[1024] }, { 144, new byte[1024] }, { 43, new byte[1024] }, { 261, new byte[1024] },
+                // Passwords (command 18): owner 1111, user 1 1234, the others none; the security user (266) it logs in as.
+                { 18, new byte[] { 0x57, 4, 0xD2, 4, 0, 0, 0, 0, 0, 0, 0, 0, 0, 0, 0, 0 } }, { 266, new byte[16] },
+                // Timer settings (244): five Int16 pairs (off, on); the grid shows the last four.
+                { 244, new byte[] { 0, 0, 0, 0, 30, 0, 10, 0, 40, 0, 20, 0, 0, 0, 0, 0, 0, 0, 0, 0 } }
             });
             var ac = new Dictionary<int, byte[]> { { 21, new byte[0] }, { 23, new byte[0] }, { 25, new byte[0] }, { 49, new byte[0] } };
             WriteUnit(2, "2 0 1 5", Version(2, 0, 7, 5, 0, true), new Dictionary<int, byte[]>(ac) { { 10, Curve(new float[] { 1, 30, 28, 32 }, new float[] { 7, 28, 26, 30 }) } });

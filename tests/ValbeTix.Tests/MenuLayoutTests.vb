@@ -19,7 +19,7 @@ Public Class MenuLayoutTests
     ''' </summary>
     <Fact>
     Public Sub EachFamilysMenuFileGivesItsTablesUnderTheSendToAllMenuIDs()
-        Dim objPlatinum = Menus("PlatinumPro", 11)
+        Dim objPlatinum = Menus("BC_3010", 11)
         Dim objMenus As New clsMenuManager(objPlatinum.ExportClassesDefinition)
         Assert.Subset(New HashSet(Of Integer)(objMenus.GetTableMenusIDs()),
                       New HashSet(Of Integer)({enumTables.iSilo, enumTables.iLightPrograms, 244, enumTables.iFoggerProgram, enumTables.iCoolPad}.Select(Function(e) CInt(e))))

@@ -18,8 +18,6 @@ namespace Element.Common.Models
             public bool IsUpdated { get; set; }
             public bool ReturnedEmpty { get; set; }
             public bool IsPredefinedTable { get; set; }
-            /// <summary>The table's cache signatures (the dashboard's, one per table).</summary>
-            public string[] CacheSigsArray { get; set; }
         }
 
         #endregion

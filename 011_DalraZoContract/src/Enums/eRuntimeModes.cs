@@ -6,11 +6,9 @@ namespace DalraZo.Contract.Enums
         TouchController = 1,
         Gateway = 2,
         Web = 3,
-        AgroApp, AgroAppNative, App, Application, CS, CentralWeb, Central_Farm_Web, Controller,
-        DoubleServiceAPI_ClassicManager, GatewayRealHardware, GatewayRequestsManager, GatewaySimulation, GatewayWebFarm,
-        HardwareSimulation, HardwareTest, IN_GateWayService, IN_WebServices, IsGateway, IsWeb, Main, PIH3,
-        RN_OnGateway_DB, RemoteGateway, RuntimeGatewayMode, RuntimeTouchMode, RuntimeWebAppMode, Server,
-        ShareData_InCloud_WebServices, Simulator, Simulators, Timmy, Touch, TripleService_WebData,
-        VelvonoServiceBusiness, WCF_Customer, WCF_Gateway_BL_Simulation, WCF_Jenkin, WCF_Local, WCF_SQL, WebSite, Web_VS, WinForms
+        AgroAppNative, App, Application, CentralWeb, Controller, GatewayRealHardware, GatewaySimulation, HardwareSimulation, PIH3, Server, Simulators, Timmy, WCF_Customer, WCF_Jenkin, WCF_SQL, Web_VS, WinForms,
+        Main = TouchController, CS = TouchController, Simulator = TouchController, VelvonoServiceBusiness = TouchController, RuntimeTouchMode = TouchController, Touch = TouchController, HardwareTest = TouchController,
+        WCF_Gateway_BL_Simulation = Gateway, RemoteGateway = Gateway, IsGateway = Gateway, RN_OnGateway_DB = Gateway, DoubleServiceAPI_ClassicManager = Gateway, GatewayRequestsManager = Gateway, IN_GateWayService = Gateway, RuntimeGatewayMode = Gateway, AgroApp = Gateway,
+        RuntimeWebAppMode = Web, WCF_Local = Web, IsWeb = Web, IN_WebServices = Web, ShareData_InCloud_WebServices = Web, TripleService_WebData = Web, GatewayWebFarm = Web, Central_Farm_Web = Web, WebSite = Web
     }
 }

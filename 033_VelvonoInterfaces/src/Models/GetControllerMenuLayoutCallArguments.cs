@@ -11,7 +11,7 @@ namespace Velvono.Interfaces.Models
         public GetControllerMenuAndLayoutCallback ResponseCallback;
 
         public GetControllerMenuLayoutCallArguments(string RequestID, string TokenID, int HouseNumber,
-            int ClientLanguageIndex, GetControllerMenuAndLayoutCallback ResponseCallback)
+            int ClientLanguageIndex, GetControllerMenuAndLayoutCallback ResponseCallback = null)
         {
             this.RequestID = RequestID;
             this.TokenID = TokenID;

@@ -14,7 +14,7 @@ namespace Velvono.Interfaces.Models
         [System.NonSerialized] // the engine wrapper copies these arguments by JSON and keeps the callback itself
         public SaveCallback ResponseCallback;
 
-        public SaveCallArguments(string RequestID, string TokenID, int TargetHouseNumber, int TargetRoomNumber, int MenuID, DataSet DataToTransmit, int ClientLanguageIndex, SaveCallback ResponseCallback)
+        public SaveCallArguments(string RequestID, string TokenID, int TargetHouseNumber, int TargetRoomNumber, int MenuID, DataSet DataToTransmit, int ClientLanguageIndex, SaveCallback ResponseCallback = null)
         {
             this.RequestID = RequestID;
             this.TokenID = TokenID;

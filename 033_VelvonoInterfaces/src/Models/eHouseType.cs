@@ -4,6 +4,7 @@ namespace Velvono.Interfaces.Models
     {
         Birds=0,
         Pigs,
+        PigsHouses = Pigs,
         Unknwon = 3,
         PEG,
         Family

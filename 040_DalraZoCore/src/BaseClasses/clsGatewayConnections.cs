@@ -85,6 +85,11 @@ namespace DalraZo.Core.BaseClasses
             return null;
         }
 
+        public clsGatewayRequest<TParams> CreateNewWebRequestObj<TParams>(string prmMethodName)
+        {
+            return CreateNewWebRequestObj<TParams>(prmMethodName, default(TParams));
+        }
+
         public virtual void EndRequest(string prmSpecificGatewayRequestID)
         {
 

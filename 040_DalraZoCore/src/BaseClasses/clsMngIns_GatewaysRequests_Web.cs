@@ -66,7 +66,7 @@ namespace DalraZo.Core.BaseClasses
 
         public virtual clsFarmUser CurrUser { get { return null; } }
         public virtual clsGatewayConnections CurrUser_ConnectedGatewayObj { get { return null; } }
-        public virtual object CurrUser_ConnectedGatewayClient { get { return null; } }
+        public virtual dynamic CurrUser_ConnectedGatewayClient { get { return null; } }
 
         public virtual void CleanOldGatewayRequests()
         {
@@ -99,12 +99,12 @@ namespace DalraZo.Core.BaseClasses
             return null;
         }
 
-        public virtual clsHelper_ServiceSaveReponse SaveGatewayInfo(clsGatewayInfo prmGatewayInfo, string prmGatewayCodeToRepalce, int prmUserID, List<int> prmLstAccountIDs, bool prmIsOnlyCheckIfGatewayAliasNameIsAvailable = false)
+        public virtual clsHelper_ServiceSaveReponse SaveGatewayInfo(clsGatewayInfo prmGatewayInfo, string prmGatewayCodeToRepalce, int prmUserID, List<int> prmLstAccountIDs = null, bool prmIsOnlyCheckIfGatewayAliasNameIsAvailable = false)
         {
             return null;
         }
 
-        public virtual clsHelper_ServiceSaveReponse SaveAlarmSettings(clsAlarmSettings prmAlarmSettingsObj, string prmGatewayCodeToRepalce, int prmUserID, List<int> prmLstAccountIDs, bool prmIsOnlyCheckIfGatewayAliasNameIsAvailable = false)
+        public virtual clsHelper_ServiceSaveReponse SaveAlarmSettings(clsAlarmSettings prmAlarmSettingsObj, string prmGatewayCodeToRepalce, int prmUserID, List<int> prmLstAccountIDs = null, bool prmIsOnlyCheckIfGatewayAliasNameIsAvailable = false)
         {
             return null;
         }

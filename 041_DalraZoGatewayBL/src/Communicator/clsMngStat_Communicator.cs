@@ -208,22 +208,22 @@ namespace DalraZo.GatewayBL.Communicator
         /// <summary>
         /// GetDataEncryptedForComm
         /// </summary>
-        /// <param name="prmAlarmSytemDataType"></param>
-        /// <param name="data">dataFrom Gateway to Web</param>
+        /// <param name="prmAlarmSystemDataType"></param>
+        /// <param name="prmStateObj">dataFrom Gateway to Web</param>
         /// <returns>string</returns>
-        public static string GetDataEncryptedForComm(DalraZo.Contract.AlarmSystem.Enums.eAlarmSystemDataTypes prmAlarmSytemDataType, object data = null)
+        public static string GetDataEncryptedForComm(DalraZo.Contract.AlarmSystem.Enums.eAlarmSystemDataTypes prmAlarmSystemDataType, object prmStateObj = null)
         {
             string encryptedDataStr = null;
             DataSet rtnDS = null;
 
-            switch (prmAlarmSytemDataType)
+            switch (prmAlarmSystemDataType)
             {
                 case eAlarmSystemDataTypes.GatewayUser:
-                    rtnDS = ExportUsersToDataSet((clsFarmUser)data);
+                    rtnDS = ExportUsersToDataSet((clsFarmUser)prmStateObj);
                     break;
 
                 case eAlarmSystemDataTypes.GatewayAlarmSetting:
-                    rtnDS = ExportAlarmSettingsToDataSet((clsAlarmSettings)data);
+                    rtnDS = ExportAlarmSettingsToDataSet((clsAlarmSettings)prmStateObj);
                     break;
                 case eAlarmSystemDataTypes.GatewayStartUp:
                     rtnDS = ExportStartupTablesToDataSet();

@@ -12,6 +12,8 @@ namespace DalraZo.TestCommbox.BL.TestTypes
     /// </summary>
     public class TestComConnection : clsTestAbstract
     {
+        public TestComConnection() : base(0, null, null) { }
+
         #region Fields ----------------------------------------------------------------
         /// <summary>
         /// פורט התקשורת לבדיקה

@@ -10,6 +10,8 @@ namespace DalraZo.TestCommbox.BL.TestTypes
     /// </summary>
     public class TestInternetConnection : clsTestAbstract
     {
+        public TestInternetConnection() : base(0, null, null) { }
+
         #region Properties ------------------------------------------------------------
         
         /// <summary>

@@ -18,6 +18,8 @@ namespace DalraZo.TestCommbox.BL.TestTypes
     /// </summary>
     public class TestIsLastVersion : clsTestAbstract
     {
+        public TestIsLastVersion() : base(0, null, null) { }
+
         #region Fields ----------------------------------------------------------------
         /// <summary>
         /// מספר הגרסה הנוכחית

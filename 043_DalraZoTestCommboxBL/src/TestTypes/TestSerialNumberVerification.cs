@@ -13,6 +13,8 @@ namespace DalraZo.TestCommbox.BL.TestTypes
     /// </summary>
     public class TestSerialNumberVerification : clsTestAbstract
     {
+        public TestSerialNumberVerification() : base(0, null, null) { }
+
         #region Constructor -----------------------------------------------------------
         public TestSerialNumberVerification(int prmTestID, string prmTestName, TestableGroup prmTestGroupObj)
             : base(prmTestID, prmTestName, prmTestGroupObj)

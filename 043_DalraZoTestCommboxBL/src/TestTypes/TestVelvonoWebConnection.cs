@@ -12,6 +12,8 @@ namespace DalraZo.TestCommbox.BL.TestTypes
     /// </summary>
     public class TestVelvonoWebConnection : clsTestAbstract
     {
+        public TestVelvonoWebConnection() : base(0, null, null) { }
+
         public string RotemwebUrl { get; set; }
 
         #region Constructor -----------------------------------------------------------

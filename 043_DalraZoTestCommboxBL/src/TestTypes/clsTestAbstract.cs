@@ -8,6 +8,7 @@ namespace DalraZo.TestCommbox.BL.TestTypes
     /// <summary>
     /// טיפוס מעטפת להבדקה
     /// </summary>
+    [System.Runtime.Serialization.KnownType(typeof(TestComConnection)), System.Runtime.Serialization.KnownType(typeof(TestInternetConnection)), System.Runtime.Serialization.KnownType(typeof(TestIsLastVersion)), System.Runtime.Serialization.KnownType(typeof(TestSerialNumberVerification)), System.Runtime.Serialization.KnownType(typeof(TestVelvonoWebConnection))]
     public abstract class clsTestAbstract : ITestable
     {
         #region Properties ------------------------------------------------------------
@@ -25,6 +26,7 @@ namespace DalraZo.TestCommbox.BL.TestTypes
         /// <summary>
         /// טיפוס הקבוצה
         /// </summary>
+        [System.Runtime.Serialization.IgnoreDataMember]
         public TestableGroup TestGroupObj { get; set; }
 
         /// <summary>
@@ -100,6 +102,7 @@ namespace DalraZo.TestCommbox.BL.TestTypes
 
 
         #region Constructor -----------------------------------------------------------
+        public clsTestAbstract() { }
         public clsTestAbstract(int prmTestID, string prmTestName, TestableGroup prmTestGroupObj)
         {
             this.TestID = prmTestID;

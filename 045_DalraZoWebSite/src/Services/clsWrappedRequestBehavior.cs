@@ -138,6 +138,27 @@ namespace DalraZo.WebSite.Services
             }
             catch (Exception ex)
             {
+                // What the data contract serializer can't write (a data set's unnamed tables, a class without a parameterless
+                // constructor) is written by Newtonsoft.Json, dates in the same form.
+                if (result != null)
+                {
+                    try
+                    {
+                        string strJson = Newtonsoft.Json.JsonConvert.SerializeObject(result, new Newtonsoft.Json.JsonSerializerSettings
+                        {
+                            DateFormatHandling = Newtonsoft.Json.DateFormatHandling.MicrosoftDateFormat,
+                            ReferenceLoopHandling = Newtonsoft.Json.ReferenceLoopHandling.Ignore
+                        });
+                        XmlDictionaryReader objJsonReader = JsonReaderWriterFactory.CreateJsonReader(Encoding.UTF8.GetBytes(strJson), XmlDictionaryReaderQuotas.Max);
+                        objJsonReader.MoveToContent();
+                        Message objJsonReply = Message.CreateMessage(objReply.Version, objReply.Headers.Action, objJsonReader);
+                        objJsonReply.Properties.CopyProperties(objReply.Properties);
+                        return objJsonReply;
+                    }
+                    catch (Exception)
+                    {
+                    }
+                }
                 // Answered as a JSON string with status 500.
                 Message objError = Message.CreateMessage(messageVersion, null, ex.Message, new DataContractJsonSerializer(typeof(string)));
                 objError.Properties.Add(WebBodyFormatMessageProperty.Name, new WebBodyFormatMessageProperty(WebContentFormat.Json));
@@ -181,7 +202,7 @@ namespace DalraZo.WebSite.Services
     }
 
     /// <summary>
-    /// Mono's WCF channel fails on a service call whose POST body is empty, on a thread of its own, which ends
+    /// Mono's WCF channel fails on a service call whose POST body is empty or typed "text/json", on a thread of its own, which ends
     /// fastcgi-mono-server4: such a call is handed an empty JSON object. Set in Web.config's system.web/httpModules.
     /// </summary>
     public class clsEmptyRequestBodyModule : IHttpModule
@@ -191,6 +212,9 @@ namespace DalraZo.WebSite.Services
             context.BeginRequest += (sender, e) =>
             {
                 HttpRequest objRequest = ((HttpApplication)sender).Request;
+                // The gateway posts its calls to the central site as "text/json", which Mono's WCF reads as XML (and ends the server on).
+                if (objRequest.HttpMethod == "POST" && objRequest.Path.Contains(".svc/") && objRequest.ContentType != null && objRequest.ContentType.StartsWith("text/json"))
+                    objRequest.ContentType = "application/json";
                 if (objRequest.HttpMethod == "POST" && objRequest.ContentLength == 0 && objRequest.Path.Contains(".svc/"))
                 {
                     if (string.IsNullOrEmpty(objRequest.ContentType))

@@ -17,7 +17,9 @@ namespace Element.RNBLNext.Std.Models
         public static void Show(string tableName, HalResponseTable table)
         {
             TableName = tableName ?? "";
-            CurrnetSubMenu.Model.Table = table ?? new HalResponseTable();
+            // the page's model: the table shown and the frame (room) it shows, "{table}_FrameNum"
+            CurrnetSubMenu.Model.Table = table?.Clone() ?? new HalResponseTable();
+            CurrnetSubMenu.Model.Table.Rows.Add(new HalDataItem(0, TableName + "_FrameNum", CurrnetSubMenu.Model.Table.RoomNumber.ToString(), null, null, null, 0));
         }
 
         public class SubMenu
