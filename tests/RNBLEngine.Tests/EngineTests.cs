@@ -69,6 +69,14 @@ namespace RNBLEngine.Tests
         }
 
         [Fact]
+        public void GetHistoryTablesListsEachControllersHistoryMenus()
+        {
+            var history = m_farm.Engine.GetHistoryTables(new GetHistoryTablesCallArguments("test"));
+            Assert.Equal("Humidity History", history[1][84]);
+            Assert.Empty(history[2]);
+        }
+
+        [Fact]
         public void LogInOnThePlatinumChecksItsPasswordTable()
         {
             bool? unlocked = null;
