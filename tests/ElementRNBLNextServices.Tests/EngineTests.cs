@@ -223,7 +223,7 @@ namespace Element.RNBLNext.Services.Tests
 
         // The background menu task, started by the scan once a controller's 17 cache signatures are in, re-reads the menu the user has open and tells the client of its change.
         [Fact]
-        public async Task TheBackgroundTaskRaisesTheMenuChangeOfTheOpenMenu()
+        public void TheBackgroundTaskRaisesTheMenuChangeOfTheOpenMenu()
         {
             var engine = ScannedFarm();
             var setpoints = Path.Combine(_farm.Unit(11), SetpointsFile + ".bin");
@@ -234,7 +234,7 @@ namespace Element.RNBLNext.Services.Tests
                 if (house == 11 && menu.ID == SetpointsMenu && _farm.Engine.ControllerManager.GetController(11).Cache[11][0].GetOriginalTable("Setpoints").Rows[0].Value == "29")
                     changed.TrySetResult(true);
             };
-            await GetTable(engine, 11, SetpointsMenu, true);
+            Assert.True(GetTable(engine, 11, SetpointsMenu, true).Wait(TimeSpan.FromSeconds(20)));
             engine.OnMenuChange += handler;
             try
             {
