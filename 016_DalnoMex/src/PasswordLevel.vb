@@ -12,6 +12,5 @@ Public Enum PasswordLevel As Byte
     VISITOR
     ' Names that callers in other parts use: an alias stands for the member it means; no source numbers the rest.
     Hidden_mode = 7
-    Owner_level = 8
     User = 9
 End Enum

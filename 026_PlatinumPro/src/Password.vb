@@ -95,6 +95,12 @@ Public Class Password
         m_objMetadataCopy = New DataTable
     End Sub
 
+    Public Overrides Sub InitializeTable(TablePreferncesSet As Object, Optional RelatedObjects As List(Of Object) = Nothing)
+        MyBase.InitializeTable(TablePreferncesSet, RelatedObjects)
+        ' The level of the user logged in on the controller, as the engine keeps it in the preferences.
+        cm_enumCrrentUserPasswordLevel = TablePreferncesSet.CurrentUserPassword
+    End Sub
+
     ''' <summary>
     ''' Owner mode is determine by his length is 7, it means "OwnerPassword" is on and all 6 passwords related under 24HRelayPassword.MDT.
     '''  Owner mode - if user type owner password are available to see (active double click) on all user's passwords.
@@ -157,7 +163,7 @@ Public Class Password
         m_intTableTotalColumns = 2
         ' The owner gets all seven rows; every other level gets a single row holding its own
         ' password.
-        If cm_enumCrrentUserPasswordLevel = PasswordLevel.Owner_level Then
+        If cm_enumCrrentUserPasswordLevel = PasswordLevel.OWNER Then
             m_intTableTotalRows = 7
         Else
             m_intTableTotalRows = 1
@@ -180,7 +186,7 @@ Public Class Password
 
             ' For user levels the numeric value of the level minus 1 picks the slot, so the levels
             ' must be 1 to 5 for this index to be valid. The user sees the plain number.
-            If Not fullMode And Not cm_enumCrrentUserPasswordLevel = PasswordLevel.Owner_level And Not cm_enumCrrentUserPasswordLevel = PasswordLevel.Hidden_mode Then
+            If Not fullMode And Not cm_enumCrrentUserPasswordLevel = PasswordLevel.OWNER And Not cm_enumCrrentUserPasswordLevel = PasswordLevel.Hidden_mode Then
                 ' User.
                 dg_table(0, 1) = m_listIntUsersPaswwords(cm_enumCrrentUserPasswordLevel - 1)
                 fullMode = True
@@ -188,7 +194,7 @@ Public Class Password
 
             ' Real values are written first and recorded by UpdateHelpArray before they are
             ' replaced by masks. CheckValidation restores rejected edits from that record.
-            If Not fullMode And cm_enumCrrentUserPasswordLevel = PasswordLevel.Owner_level Then
+            If Not fullMode And cm_enumCrrentUserPasswordLevel = PasswordLevel.OWNER Then
                 ' Owner mode
                 dg_table(0, 1) = m_intOwnerPassword
 
@@ -310,7 +316,7 @@ Public Class Password
         MyBase.m_objNumricMinMaxValue.MinValue = 0
         MyBase.m_objNumricMinMaxValue.Message = ""
         ' This gives the owner a range of 0 to 9999 and other levels a range of 1 to 9999.
-        If Not cm_enumCrrentUserPasswordLevel = PasswordLevel.Owner_level Then
+        If Not cm_enumCrrentUserPasswordLevel = PasswordLevel.OWNER Then
             MyBase.m_objNumricMinMaxValue.MinValue = 1
         End If
 
@@ -337,7 +343,7 @@ Public Class Password
         ' The owner may enter 0 or 1000 to 9999, while other levels may enter 1 to 9999. For
         ' example, 500 is rejected for the owner but accepted for a user.
         minValue = 1000
-        If Not cm_enumCrrentUserPasswordLevel = PasswordLevel.Owner_level Then
+        If Not cm_enumCrrentUserPasswordLevel = PasswordLevel.OWNER Then
             minValue = 1
         End If
         maxValue = 9999
@@ -360,7 +366,7 @@ Public Class Password
 
             ' In owner mode the accepted number is kept in help_array while the cell shows only a
             ' mask or dashes.
-            If cm_enumCrrentUserPasswordLevel = PasswordLevel.Owner_level Then
+            If cm_enumCrrentUserPasswordLevel = PasswordLevel.OWNER Then
                 If Not MyBase.m_objCheckValidationResult.CheckValidationChanges.Rows(row_num)(col_num) = NO_PASSROWD Then
                     If (value = 0) Then
                         help_array(row_num, col_num) = MyBase.m_objCheckValidationResult.CheckValidationChanges.Rows(row_num)(col_num)

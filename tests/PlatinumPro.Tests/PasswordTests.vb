@@ -38,7 +38,7 @@ Public Class PasswordTests
 
     <Fact>
     Public Sub TheOwnerSeesEveryPasswordMaskedAndAUserOnlyHisOwn()
-        Dim objOwner = ReadPasswords(PasswordLevel.Owner_level)
+        Dim objOwner = ReadPasswords(PasswordLevel.OWNER)
         Assert.Equal(1234S, objOwner.MasterPassword)
         Assert.Equal(5555S, objOwner.UserPassword(5))
 
@@ -57,7 +57,7 @@ Public Class PasswordTests
 
     <Fact>
     Public Sub AMaskedCellIsSentBackUnchangedDashesClearAndATypedNumberReplaces()
-        Dim objTable = ReadPasswords(PasswordLevel.Owner_level)
+        Dim objTable = ReadPasswords(PasswordLevel.OWNER)
         Dim dg = Grid(objTable)
         dg(2, 1) = "2222"
         dg(3, 1) = "- - - - - - - - - -"
@@ -71,7 +71,7 @@ Public Class PasswordTests
 
     <Fact>
     Public Sub TheOwnerMayNotEnterAShortPasswordButAUserMay()
-        Dim objOwner = ReadPasswords(PasswordLevel.Owner_level)
+        Dim objOwner = ReadPasswords(PasswordLevel.OWNER)
         Dim dgOwner = Grid(objOwner)
         Dim objRejected = objOwner.CheckValidation("500", 1, 1, dgOwner.TheDataTable)
         Assert.Equal(CheckValidErrorCodes.Check_Valid_ERR_22_MinMax, objRejected.ErrorCode)

@@ -1,0 +1,101 @@
+Imports System.Threading
+Imports Velvono.Interfaces
+
+''' <summary>
+''' The Platinum Pro's tables through the engine as the web site calls it (GetTable / Save by menu id,
+''' the menus of the BC_3010 files), on the controller stand-in of Farm.vb.
+''' </summary>
+Public Class EngineTests
+    Implements IClassFixture(Of Farm)
+
+    Private ReadOnly m_farm As Farm
+
+    Public Sub New(farm As Farm)
+        m_farm = farm
+    End Sub
+
+    Private Function Read(menu As Integer) As DataTable
+        Dim result As eRNBLResult
+        Dim data As DataSet = m_farm.GetTable(menu, result)
+        Assert.Equal(eRNBLResult.API_SUCCESS, result)
+        Return data.Tables("Data")
+    End Function
+
+    Private Shared Function Row(table As DataTable, index As Integer) As String()
+        Return table.Rows(index).ItemArray.Select(Function(v) v.ToString).ToArray()
+    End Function
+
+    <Fact>
+    Public Sub TheScanKeepsTheCardsTheSystemConfigurationNames()
+        ' The engine reads command 14 as it loads the controller and keeps its cards in the house's CardsMap file.
+        Dim map As String = Directory.GetFiles(Path.Combine(m_farm.Folder, "work", "Setting"), "CardsMap_*.xml", SearchOption.AllDirectories).Single()
+        Dim relay As XElement = XDocument.Load(map).Descendants("CardAttribute").Single(Function(c) c.Element("CardKind").Value = "RELAY_CARD")
+        Assert.Equal("32", relay.Element("CardTotalChannels").Value)
+        Assert.Equal("2", relay.Element("CardSlotNumber").Value)
+    End Sub
+
+    <Fact>
+    Public Sub TheActiveAlarmsAreListedAndAnAlarmResetIsSent()
+        Dim alarms As DataTable = Read(7)
+        Assert.Equal(New String() {"Number", "Alarm", "Day", "Time", "State", "Code"}, alarms.Columns.Cast(Of DataColumn).Select(Function(c) c.ColumnName).ToArray())
+        ' Alarm 12 on day 5 at 14:05; the empty slot is not shown.
+        Assert.Equal(1, alarms.Rows.Count)
+        Assert.Equal(New String() {"1", "Alarm_List_12", "5", "14:05:00"}, Row(alarms, 0).Take(4).ToArray())
+
+        Dim data As DataSet = m_farm.GetTable(3, Nothing)
+        Assert.Equal("0", data.Tables("Data").Rows(0)("Reset").ToString)
+        data.Tables("Data").Rows(0)("Reset") = 1
+        Assert.Equal(eRNBLResult.API_SUCCESS, m_farm.Save(3, data))
+        Assert.Equal(1, m_farm.Table(3)(0))
+    End Sub
+
+    <Fact>
+    Public Sub TheHouseDimensionsAreSavedAndTheAreaFollows()
+        Dim result As eRNBLResult
+        Dim data As DataSet = m_farm.GetTable(67, result)
+        Assert.Equal(New String() {"100", "80", "12", "1080"}, data.Tables("Data").Rows.Cast(Of DataRow).Select(Function(r) r("Value").ToString).ToArray())
+        data.Tables("Data").Rows(2)("Value") = "10"
+        Assert.Equal(eRNBLResult.API_SUCCESS, m_farm.Save(67, data))
+        Assert.Equal(10.0F, BitConverter.ToSingle(m_farm.Table(67), 8))
+        Assert.Equal("900", Read(67).Rows(3)("Value").ToString)
+    End Sub
+
+    <Fact>
+    Public Sub ASetPointIsSavedAndReadBack()
+        Dim result As eRNBLResult
+        Dim data As DataSet = m_farm.GetTable(158, result)
+        Assert.Equal("2.5", data.Tables("Data").Rows(0)("Value").ToString)
+        data.Tables("Data").Rows(0)("Value") = "4.5"
+        Assert.Equal(eRNBLResult.API_SUCCESS, m_farm.Save(158, data))
+        Assert.Equal(4.5F, BitConverter.ToSingle(m_farm.Table(158), 0))
+        Assert.Equal("4.5", Read(158).Rows(0)("Value").ToString)
+    End Sub
+
+    <Fact>
+    Public Sub AUserLoggedInSeesOnlyHisOwnPassword()
+        Dim done As New AutoResetEvent(False)
+        Dim handler As OnSystemUnLockedOKEventHandler = Sub(s, h, r, ok) done.Set()
+        AddHandler m_farm.Engine.OnSystemUnLockedOK, handler
+        Try
+            m_farm.Engine.LogIn(1, "USER 1", "1234")
+            Assert.True(done.WaitOne(20000), "no OnSystemUnLockedOK")
+        Finally
+            RemoveHandler m_farm.Engine.OnSystemUnLockedOK, handler
+        End Try
+        Dim passwords As DataTable = Read(18)
+        Assert.Equal(1, passwords.Rows.Count)
+        Assert.Equal("1234", passwords.Rows(0)(1).ToString)
+    End Sub
+
+    <Fact>
+    Public Sub TheSystemMessagesTheLoggerWroteAreListed()
+        ' The engine's DB folder is where its logger keeps SystemMessage.xml.
+        Dim file As String = Path.Combine(DalnoMex.modConsts.DBFolder, "SystemMessage.xml")
+        If IO.File.Exists(file) Then IO.File.Delete(file)
+        Dim logger As New TeldaRo.cTeldaRo("platinum.log", DalnoMex.modConsts.LogsFolder, DalnoMex.modConsts.LogsFolder, DalnoMex.modConsts.DBFolder, "1.0", 30)
+        logger.WriteErrorToSystemMessageFile("TableName_Setup", "Setup read", "timeout", 12, 1)
+        Dim messages As DataTable = Read(253)
+        Assert.Equal(1, messages.Rows.Count)
+        Assert.Equal(New String() {"12", "1", "TableName_Setup", "Setup read", "timeout"}, Row(messages, 0).Skip(2).ToArray())
+    End Sub
+End Class

@@ -1,0 +1,124 @@
+Imports System.Diagnostics
+Imports System.Threading
+Imports RNBLEngine
+
+''' <summary>
+''' One Platinum Pro (house 1, type 20, sub type 4 in its version: virtual type 1104) on the controller
+''' stand-in (stubs/ControllerSimulator, one folder a unit, one file a command) over a socat
+''' pseudo-terminal pair, scanned by 028's engine as its host starts it. Its folder and pty names are
+''' its own, so that it does not meet the engine tests' farm.
+''' </summary>
+Public Class Farm
+    Implements IDisposable
+
+    Public ReadOnly Folder As String = Path.Combine(Path.GetTempPath(), "platinum_" & Guid.NewGuid().ToString("N"))
+    Public ReadOnly Engine As clsRNBLEngine
+    Private ReadOnly m_ready As New ManualResetEvent(False)
+    Private m_socat, m_simulator As Process
+
+    ' The system configuration (14) names one card: a relay card of 32 channels in slot 2. Passwords (18):
+    ' owner 1111, user 1 1234, the others none; the security user (266) it logs in as. House dimensions
+    ' (67): three lengths and the area, Singles. The foggers' humidity band (158), a Single. The active
+    ' alarms (7): alarm 12 on day 5 at 14:05, then an empty slot.
+    ' The tables the controller holds (command, bytes); a table's length is its command size, and the
+    ' engine moves a small table as one 16-byte block.
+    Public Shared Function Tables() As Dictionary(Of Integer, Byte())
+        Return New Dictionary(Of Integer, Byte()) From {
+            {4, New Byte() {0, &H50, &H8F, &H5D, 1, &H50, &H8F, &H5D, 2, &H50, &H8F, &H5D, 3, &H50, &H8F, &H5D}},
+            {14, New Byte() {0, 0, 0, 0, CARD_KIND.RELAY_CARD, 1, 0, 2, 32, 0, 0}.Concat(New Byte(1012) {}).ToArray()}, {33, New Byte(1023) {}}, {35, New Byte(1023) {}}, {144, New Byte(1023) {}}, {43, New Byte(1023) {}},
+            {261, New Byte(1023) {}},
+            {18, New Byte() {&H57, 4, &HD2, 4, 0, 0, 0, 0, 0, 0, 0, 0, 0, 0, 0, 0}}, {266, New Byte(15) {}},
+            {3, New Byte(15) {}},
+            {67, {100.0F, 80.0F, 12.0F, 0.0F}.SelectMany(Function(v) BitConverter.GetBytes(v)).ToArray()},
+            {158, BitConverter.GetBytes(2.5F).Concat(New Byte(11) {}).ToArray()},
+            {7, New Short() {12, 1, 5, (14 << 11) Or (5 << 5), 0, 0, 0, 0}.SelectMany(Function(v) BitConverter.GetBytes(v)).ToArray()}}
+    End Function
+
+    Public ReadOnly Property Unit As String
+        Get
+            Return Path.Combine(Folder, "farm", "1")
+        End Get
+    End Property
+
+    Public Sub New()
+        Directory.CreateDirectory(Unit)
+        File.WriteAllText(Path.Combine(Unit, "unit.txt"), "20 0 0 5")
+        ' Version (command 1): UInt16 sub type << 8 | memory version (4, 11), UInt32 major << 16 | minor << 8 | revision (8.1.0).
+        File.WriteAllBytes(Path.Combine(Unit, "1.bin"), BitConverter.GetBytes(CUShort(4 << 8 Or 11)).Concat(BitConverter.GetBytes(CUInt(8 << 16 Or 1 << 8))).ToArray())
+        For Each t In Tables()
+            File.WriteAllBytes(Path.Combine(Unit, t.Key & ".bin"), t.Value)
+        Next
+        Try
+            Dim host As String = Path.Combine(Folder, "ttyPlatinumHost"), device As String = Path.Combine(Folder, "ttyPlatinum")
+            m_socat = Process.Start(New ProcessStartInfo("socat", $"pty,raw,echo=0,link={host} pty,raw,echo=0,link={device}") With {.UseShellExecute = False})
+            For i = 1 To 100
+                If File.Exists(host) AndAlso File.Exists(device) Then Exit For
+                Thread.Sleep(50)
+            Next
+            Dim simulator As String = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "ControllerSimulator.exe")
+            m_simulator = Process.Start(New ProcessStartInfo("mono", $"""{simulator}"" ""{device}"" ""{Path.Combine(Folder, "farm")}""") With {.UseShellExecute = False, .RedirectStandardOutput = True})
+            Dim started As New ManualResetEvent(False)
+            AddHandler m_simulator.OutputDataReceived, Sub(s, e) started.Set()
+            m_simulator.BeginOutputReadLine()
+            started.WaitOne(10000)
+
+            Dim gui As New GUIConfig With {.FarmName = "Farm", .WorkingFolder = Path.Combine(Folder, "work"), .COM_PORT = host, .Baudrate = 9600,
+                .MaxSiteControllers = 1, .CommunicationType = eCommType.SerialPort, .AppSettingsDictionary = New Dictionary(Of String, String)}
+            Engine = New clsRNBLEngine(eInterfaceConfiguration.Unique, gui, New List(Of Integer) From {1})
+            AddHandler Engine.OnSiteControllersReady, Sub(s, d) m_ready.Set()
+            Engine.InitializeFarm(New List(Of Integer) From {1})
+            If Not m_ready.WaitOne(60000) Then Throw New TimeoutException("The engine did not get ready.")
+        Catch
+            Dispose()
+            Throw
+        End Try
+    End Sub
+
+    Public Function Table(command As Integer) As Byte()
+        Return File.ReadAllBytes(Path.Combine(Unit, command & ".bin"))
+    End Function
+
+    ' GetTable by menu id, as the web site calls it; Nothing when no answer came.
+    Public Function GetTable(menu As Integer, ByRef result As eRNBLResult) As DataSet
+        Dim data As DataSet = Nothing, got As eRNBLResult = eRNBLResult.API_NULL_RESULT
+        Dim done As New ManualResetEvent(False)
+        Engine.GetTable(New GetTableCallArguments(Guid.NewGuid().ToString(), "test", 1, 0, menu, 1,
+            Sub(res, h, r, m, id, ds)
+                got = res
+                data = ds
+                done.Set()
+            End Sub, True))
+        Assert.True(done.WaitOne(20000), "no GetTable callback for " & menu)
+        result = got
+        Return data
+    End Function
+
+    Public Function Save(menu As Integer, data As DataSet) As eRNBLResult
+        Dim saved As eRNBLResult = eRNBLResult.API_NULL_RESULT
+        Dim done As New ManualResetEvent(False)
+        Engine.Save(New SaveCallArguments(Guid.NewGuid().ToString(), "test", 1, 0, menu, data, 1,
+            Sub(res, h, r, m, id)
+                saved = res
+                done.Set()
+            End Sub))
+        Assert.True(done.WaitOne(20000), "no Save callback for " & menu)
+        Return saved
+    End Function
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        Try
+            Engine?.Shutdown()
+        Catch
+        End Try
+        For Each p In {m_simulator, m_socat}
+            If p IsNot Nothing AndAlso Not p.HasExited Then
+                p.Kill()
+                p.WaitForExit()
+            End If
+        Next
+        Try
+            Directory.Delete(Folder, True)
+        Catch
+        End Try
+    End Sub
+End Class
