@@ -200,7 +200,7 @@ Friend Class clsRequestQueueManager
                 Case eRequestKind.SiteControllersInfo
                     Dim lstStruct As String = $"{JsonConvert.SerializeObject(Parameters(1))}"
                     Dim strHousesStatus = $"{JsonConvert.SerializeObject(Parameters(2))}"
-                    WriteLoggerFile("clsRequestQueueManager", "FireRNBLCallback", CByte(Status), iTableNumber, $"{Date.Now.ToString("HH:mm:ss.fff")} - Sending SiteControllersInfo Callback with the following params: Identifier = {Status} | Result = {Result} |  Data = {lstStruct} | Houses Status = {strHousesStatus}", 0, config_set.DebugSet.LogRequestResponse, True, "RequestLog", True, True)
+                    WriteLoggerFile("clsRequestQueueManager", "FireRNBLCallback", 0, 0, $"{Date.Now.ToString("HH:mm:ss.fff")} - Sending SiteControllersInfo Callback with the following params: Identifier = {Status} | Result = {Result} |  Data = {lstStruct} | Houses Status = {strHousesStatus}", 0, config_set.DebugSet.LogRequestResponse, True, "RequestLog", True, True)
 
                     Callback.invoke(Result, Status, Parameters(1), Parameters(2))
                 Case eRequestKind.SendToAll

@@ -122,6 +122,9 @@ Partial Friend Class clsSite
             Case clsRNBLEngine.eRequestKind.ControllersMenuLayout
                 RunThread(AddressOf HandleRequestForControllersMenuLayout, Request)
 
+            Case clsRNBLEngine.eRequestKind.SiteControllersInfo
+                RunThread(AddressOf HandleRequestForSiteControllersInfo, Request)
+
         End Select
     End Sub
 
@@ -559,6 +562,48 @@ Partial Friend Class clsSite
 
         Catch ex As Exception
             Utilities.WriteErrorToFile("clsSite", "HandleRequestForControllersMenuLayout", 0, 0, "Error getting site's controllers menu layouts: " & ex.Message, 0, False, "")
+            NotifyRequestApplicant(Request, eRNBLResult.API_ERROR)
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' The site's web dashboard: each controller manager fills its house row and alarms
+    ''' (LoadDashboard), and the tables go back in the request's value.
+    ''' </summary>
+    Private Sub HandleRequestForSiteControllersInfo(ByVal Request As clsRNBLEngine.RNBLRequest)
+        Try
+            PrepareWebDashboardTables()
+            InitializeUnitTypesTable()
+            m_objWebAppsDataHandler.dtUnitTypes = m_dtUnitTypes
+            Dim objData As WebAppsDataHandler = m_objWebAppsDataHandler
+            Using pending As New System.Threading.CountdownEvent(1)
+                For Each mngr As clsControllerManager In dicControllerManagers.LstManagers.ToList()
+                    Dim drHouse As DataRow
+                    SyncLock objData
+                        drHouse = objData.dtHousesData.NewRow()
+                    End SyncLock
+                    drHouse(WEBDASH_HOUSENUMBER_FIELD) = mngr.ControllerNumber
+                    drHouse(WEBDASH_ROOMNUMBER_FIELD) = mngr.RoomNumber
+                    pending.AddCount()
+                    mngr.LoadDashboard(drHouse, objData.lstHousesColumns,
+                        Sub(ControllerNumber As Integer, RoomNumber As Integer, drResult As DataRow, Alarms As List(Of clsAlarm), IsSuccessful As Boolean)
+                            SyncLock objData
+                                If drResult IsNot Nothing Then objData.dtHousesData.Rows.Add(drResult)
+                                For Each objAlarm As clsAlarm In If(Alarms, New List(Of clsAlarm))
+                                    objData.dtAlarms.Rows.Add(objAlarm.HouseNumber, RoomNumber, objAlarm.Day, objAlarm.AlarmTime?.ToString(), objAlarm.Message, objAlarm.IsActive)
+                                Next
+                            End SyncLock
+                            pending.Signal()
+                        End Sub, objData.UnitsHolder)
+                Next
+                pending.Signal()
+                pending.Wait()
+            End Using
+            Request.Properties.First.Value = objData.ExportToDataSet()
+            m_dtErrorsForGUI.Clear()
+            NotifyRequestApplicant(Request, eRNBLResult.API_SUCCESS)
+        Catch ex As Exception
+            Utilities.WriteErrorToFile("clsSite", "HandleRequestForSiteControllersInfo", 0, 0, "Error getting site's controllers info: " & ex.Message, 0, False, "")
             NotifyRequestApplicant(Request, eRNBLResult.API_ERROR)
         End Try
     End Sub

@@ -8,8 +8,8 @@ using Xunit;
 namespace RNBLEngine.Tests
 {
     /// <summary>
-    /// The communication test as the gateway runs it (040's RunComTest): an engine of its own on the
-    /// port to check, whose callback tells whether the port opens.
+    /// The communication test as the gateway runs it (040's RunComTest): one engine of its own, kept for
+    /// every test, on the port to check, whose callback tells whether the port opens.
     /// </summary>
     public class ComTestTests : IDisposable
     {
@@ -25,12 +25,8 @@ namespace RNBLEngine.Tests
 
         private string Port => Path.Combine(m_folder, "ttyHost");
 
-        private (eRNBLResult, clsComTestResult) RunComTest(string port)
+        private (eRNBLResult, clsComTestResult) RunComTest(clsRNBLEngine engine, string port)
         {
-            var engine = new clsRNBLEngine(eInterfaceConfiguration.Gateway, new GUIConfig
-            {
-                COM_PORT = port, Baudrate = 9600, CommunicationType = eCommType.SerialPort, WorkingFolder = Path.Combine(m_folder, "work")
-            });
             eRNBLResult result = eRNBLResult.API_NULL_RESULT;
             clsComTestResult comTest = null;
             var done = new ManualResetEvent(false);
@@ -42,11 +38,16 @@ namespace RNBLEngine.Tests
         [Fact]
         public void ComTestOpensTheGivenPortAndReportsAMissingOne()
         {
-            var (result, comTest) = RunComTest(Port);
+            var engine = new clsRNBLEngine(eInterfaceConfiguration.Gateway, new GUIConfig
+            {
+                COM_PORT = Port, Baudrate = 9600, CommunicationType = eCommType.SerialPort, WorkingFolder = Path.Combine(m_folder, "work")
+            });
+            var (result, comTest) = RunComTest(engine, Port);
             Assert.Equal(eRNBLResult.API_SUCCESS, result);
             Assert.Equal(eComTestResult.OK, comTest.ComTestResult);
 
-            (result, comTest) = RunComTest(Path.Combine(m_folder, "ttyMissing"));
+            // The same engine runs a second test once the first has answered.
+            (result, comTest) = RunComTest(engine, Path.Combine(m_folder, "ttyMissing"));
             Assert.Equal(eRNBLResult.API_ERROR, result);
             Assert.Equal(eComTestResult.COM_ERROR, comTest.ComTestResult);
         }

@@ -137,6 +137,49 @@ namespace RNBLEngine.Tests
         }
 
         [Fact]
+        public void GetSiteControllersInfoGivesEachHousesDashboardRow()
+        {
+            DataSet data = null;
+            System.Collections.Generic.Dictionary<int, clsHouseStatus> statuses = null;
+            eRNBLResult result = eRNBLResult.API_NULL_RESULT;
+            var done = new ManualResetEvent(false);
+            m_farm.Engine.GetSiteControllersInfo(new GetSiteControllersInfoCallArguments(Guid.NewGuid().ToString(), "test", 0,
+                (res, id, ds, houses) => { result = res; data = ds; statuses = houses; done.Set(); }));
+            Assert.True(done.WaitOne(30000), "no GetSiteControllersInfo callback");
+            Assert.Equal(eRNBLResult.API_SUCCESS, result);
+            Assert.Equal(new[] { 1, 2, 3 }, statuses.Keys.OrderBy(k => k));
+            DataTable houses = data.Tables["Houses"];
+            Assert.Equal(new[] { "1", "2", "3" }, houses.Rows.Cast<DataRow>().Select(r => r["House_Number"].ToString()).OrderBy(h => h));
+            // Each controller fills the dashboard fields of its own family.
+            DataRow platinum = houses.Select("House_Number = '1'")[0], broiler = houses.Select("House_Number = '2'")[0];
+            Assert.Equal("0", platinum["GrowthDay"].ToString());
+            Assert.Equal(DBNull.Value, platinum["Heat_Status"]);
+            Assert.Equal("LangKey_Off", broiler["Heat_Status"]);
+            Assert.Equal(DBNull.Value, broiler["GrowthDay"]);
+            Assert.Contains(data.Tables["UnitTypes"].Rows.Cast<DataRow>(), r => r["TableName"].ToString() == "Houses");
+            Assert.NotNull(data.Tables["Alarms"].Columns["Alarm_Message"]);
+        }
+
+        [Fact]
+        public void GetControllerStatusAnswersOnlyOffTheMainScreen()
+        {
+            eRNBLResult result = eRNBLResult.API_NULL_RESULT;
+            clsControllerStatus status = null;
+            var done = new AutoResetEvent(false);
+            GetControllerStatusCallback callback = (res, h, r, id, s) => { result = res; status = s; done.Set(); };
+            // On its main screen the breeder's status comes with the main screen, not as a reply.
+            m_farm.Engine.GetControllerStatus(new GetControllerStatusCallArguments(Guid.NewGuid().ToString(), "test", 3, 0, callback));
+            Assert.False(done.WaitOne(3000), "a status reply on the main screen");
+            // A table read takes it off the main screen; the status is read from the controller.
+            GetTable(3, 10, out _);
+            m_farm.Engine.GetControllerStatus(new GetControllerStatusCallArguments(Guid.NewGuid().ToString(), "test", 3, 0, callback));
+            Assert.True(done.WaitOne(20000), "no GetControllerStatus callback");
+            Assert.Equal(eRNBLResult.API_SUCCESS, result);
+            Assert.Empty(status.Users);
+            Assert.False(status.IsLocked);
+        }
+
+        [Fact]
         public void LogInOnAControllerWithoutOneIsRefused()
         {
             bool? unlocked = null;

@@ -31,6 +31,8 @@ namespace RNBLEngine.Tests
         public Dictionary<int, clsControllerLayout> SiteControllers;
         public ControllerInfo TouchController;
         public int KeepAlives;
+        // The stand-in's line per request it answers: "unit U command C type T direction D address A block B".
+        public readonly List<string> Requests = new List<string>();
         private readonly ManualResetEvent m_ready = new ManualResetEvent(false);
         private Process m_socat, m_simulator;
 
@@ -65,7 +67,9 @@ namespace RNBLEngine.Tests
                 // Passwords (command 18): owner 1111, user 1 1234, the others none; the security user (266) it logs in as.
                 { 18, new byte[] { 0x57, 4, 0xD2, 4, 0, 0, 0, 0, 0, 0, 0, 0, 0, 0, 0, 0 } }, { 266, new byte[16] },
                 // Timer settings (244): five Int16 pairs (off, on); the grid shows the last four.
-                { 244, new byte[] { 0, 0, 0, 0, 30, 0, 10, 0, 40, 0, 20, 0, 0, 0, 0, 0, 0, 0, 0, 0 } }
+                { 244, new byte[] { 0, 0, 0, 0, 30, 0, 10, 0, 40, 0, 20, 0, 0, 0, 0, 0, 0, 0, 0, 0 } },
+                // What the operator confirms: the switch changes (262), the temperature reminder (265), the warning (319).
+                { 262, new byte[16] }, { 265, new byte[10] }, { 319, new byte[2] }
             });
             var ac = new Dictionary<int, byte[]> { { 21, new byte[0] }, { 23, new byte[0] }, { 25, new byte[0] }, { 49, new byte[0] } };
             WriteUnit(2, "2 0 1 5", Version(2, 0, 7, 5, 0, true), new Dictionary<int, byte[]>(ac) { { 10, Curve(new float[] { 1, 30, 28, 32 }, new float[] { 7, 28, 26, 30 }) } });
@@ -96,6 +100,8 @@ namespace RNBLEngine.Tests
             MaxSiteControllers = Searched.Count, CommunicationType = eCommType.SerialPort, AppSettingsDictionary = new Dictionary<string, string>()
         };
 
+        public string[] RequestsFor(int unit, int command) { lock (Requests) return Requests.Where(r => r.StartsWith($"unit {unit} command {command} ")).ToArray(); }
+
         public byte[] Table(int unit, int command) => File.ReadAllBytes(Path.Combine(FarmFolder, unit.ToString(), command + ".bin"));
 
         static byte[] BigEndian(byte[] b) { if (BitConverter.IsLittleEndian) Array.Reverse(b); return b; }
@@ -123,9 +129,9 @@ namespace RNBLEngine.Tests
             for (int i = 0; i < 100 && !(File.Exists(HostPty) && File.Exists(device)); i++) Thread.Sleep(50);
             string simulator = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "ControllerSimulator.exe");
             m_simulator = Process.Start(new ProcessStartInfo("mono", $"\"{simulator}\" \"{device}\" \"{FarmFolder}\"") { UseShellExecute = false, RedirectStandardOutput = true });
-            // Its first line, "ready", says the stand-in has its end open; later lines are drained.
+            // Its first line, "ready", says the stand-in has its end open; later lines are the requests.
             var ready = new ManualResetEvent(false);
-            m_simulator.OutputDataReceived += (s, e) => ready.Set();
+            m_simulator.OutputDataReceived += (s, e) => { ready.Set(); if (e.Data != null) lock (Requests) Requests.Add(e.Data); };
             m_simulator.BeginOutputReadLine();
             ready.WaitOne(10000);
         }
