@@ -55,7 +55,7 @@ namespace DalraZoWebAppBL.Tests
         }
 
         /// <summary>The hub as SignalR calls it for a gateway of that code on that connection.</summary>
-        private static clsGatewaysRequestsHub hubOf(string prmGatewayCode, string prmConnectionId)
+        internal static clsGatewaysRequestsHub hubOf(string prmGatewayCode, string prmConnectionId)
         {
             return new clsGatewaysRequestsHub
             {
