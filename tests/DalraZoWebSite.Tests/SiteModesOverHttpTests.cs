@@ -55,10 +55,11 @@ namespace DalraZoWebSite.Tests
             }
         }
 
-        private static Process start(string prmFile, string prmArgs)
+        private static Process start(string prmFile, string prmArgs, string prmPreload = null)
         {
             var info = new ProcessStartInfo(prmFile, prmArgs) { UseShellExecute = false, RedirectStandardOutput = true, RedirectStandardError = true };
             info.EnvironmentVariables["MONO_IOMAP"] = "all";
+            if (prmPreload != null) info.EnvironmentVariables["LD_PRELOAD"] = prmPreload;
             Process p = Process.Start(info);
             p.OutputDataReceived += (s, e) => { };
             p.ErrorDataReceived += (s, e) => { };
@@ -67,17 +68,18 @@ namespace DalraZoWebSite.Tests
             return p;
         }
 
-        private static JObject post(string prmUrl, string prmJson)
+        private static JObject post(string prmUrl, string prmJson, string prmUserToken = null)
         {
             using (var client = new WebClient())
             {
                 client.Headers[HttpRequestHeader.ContentType] = "application/json";
+                if (prmUserToken != null) client.Headers["userToken"] = prmUserToken;
                 return JObject.Parse(client.UploadString(prmUrl, prmJson));
             }
         }
 
         /// <summary>Lays the site as its start command does (README), with the mode's folders under this test's root; returns the services' URL.</summary>
-        private string startSite(string prmModeConfig, string prmModeFolder, string prmConnectionString = null)
+        private string startSite(string prmModeConfig, string prmModeFolder, string prmConnectionString = null, string prmComPort = null)
         {
             string source = AppDomain.CurrentDomain.BaseDirectory;
             while (!Directory.Exists(Path.Combine(source, "045_DalraZoWebSite"))) source = Path.GetDirectoryName(source.TrimEnd('/'));
@@ -91,7 +93,10 @@ namespace DalraZoWebSite.Tests
             int webPort = freePort(), fastCgiPort = freePort();
             string modeConfig = File.ReadAllText(Path.Combine(source, "src", "RuntimeModes", prmModeConfig))
                 .Replace("\\var\\lib\\dalrazo\\" + prmModeFolder + "\\", _root.Replace('/', '\\') + "\\")
-                .Replace("http://127.0.0.1:8081/", "http://127.0.0.1:" + webPort + "/");
+                // the central site is this site in web mode; a gateway's central site is a port where nothing answers (a call to itself would wait on itself)
+                .Replace("http://127.0.0.1:8081/", "http://127.0.0.1:" + (prmModeFolder == "web" ? webPort : freePort()) + "/");
+            if (prmComPort != null)
+                modeConfig = modeConfig.Replace("/tmp/farm/ttyHost", prmComPort);
             if (prmConnectionString != null)
                 modeConfig = modeConfig.Replace("Provider=Npgsql;Host=127.0.0.1;Port=5432;Database=farm;Username=farm;Password=farm", prmConnectionString);
             File.WriteAllText(Path.Combine(site, "RuntimeMode.config"), modeConfig);
@@ -103,7 +108,8 @@ namespace DalraZoWebSite.Tests
                 .Replace("listen 127.0.0.1:8080;", "listen 127.0.0.1:" + freePort() + ";").Replace("listen 127.0.0.1:8082;", "listen 127.0.0.1:" + freePort() + ";"));
             _nginxArgs = $"-p {_root}/nginx -c {_root}/nginx/nginx.conf";
             _nginx = start(FindTool("nginx"), _nginxArgs + " -g \"daemon off;\"");
-            _fastCgi = start(FindTool("fastcgi-mono-server4"), $"/applications=/:{site} /socket=tcp:127.0.0.1:{fastCgiPort}");
+            // the engine opens the controller stand-in's pseudo-terminal as a serial port (README)
+            _fastCgi = start(FindTool("fastcgi-mono-server4"), $"/applications=/:{site} /socket=tcp:127.0.0.1:{fastCgiPort}", Path.Combine(site, "bin", "libptymodemlines.so"));
             return $"http://127.0.0.1:{webPort}/Services/AllServices.svc/";
         }
 
@@ -114,6 +120,18 @@ namespace DalraZoWebSite.Tests
             {
                 try { return post(prmServices + "JsGlobals_GetJsGlobals", "{}"); }
                 catch (WebException) { Thread.Sleep(500); }
+            }
+            return null;
+        }
+
+        /// <summary>The controller's menu, once the engine has found it on the line.</summary>
+        private static JToken waitForMenu(string prmServices, int prmHouseNumber, string prmUserToken = null)
+        {
+            for (int i = 0; i < 120; i++)
+            {
+                JToken menu = post(prmServices + "RNBL_GetMenu", new JObject { ["prmGetMenuParams"] = new JObject { ["HouseNumber"] = prmHouseNumber, ["RoomNumber"] = 0, ["ClientLanguageIndex"] = 1 } }.ToString(), prmUserToken)["reponseObj"];
+                if (menu != null && menu.Type != JTokenType.Null) return menu;
+                Thread.Sleep(500);
             }
             return null;
         }
@@ -172,18 +190,114 @@ namespace DalraZoWebSite.Tests
         }
 
         [FactWhenSiteRuns]
-        public void GatewayMode_StartsItsEngineAndSuspendsRepeatedFailedLogins_OverHttp()
+        public void GatewayMode_ScansItsFarmReadsAControllerAndSuspendsRepeatedFailedLogins_OverHttp()
         {
-            string services = startSite("Gateway.config", "gateway");
-            JObject globals = waitForJsGlobals(services);
-            Assert.NotNull(globals);
-            // InitGatewayMode ends by asking the engine for the serial line's baud rates
-            Assert.Contains("9600", globals["reponseObj"]["Baudrates"].Select(b => (string)b));
+            using (var line = new ControllerLine(2))
+            {
+                string services = startSite("Gateway.config", "gateway");
+                JObject globals = waitForJsGlobals(services);
+                Assert.NotNull(globals);
+                // InitGatewayMode ends by asking the engine for the serial line's baud rates
+                Assert.Contains("9600", globals["reponseObj"]["Baudrates"].Select(b => (string)b));
 
-            // an unknown user is refused, and after ten refusals within minutes suspended (clsFailedLoginAttemptManager)
-            Assert.Equal(1, (int)login(services, "nobody", "wrong")["reponseObj"]["ResultCode"]);
-            for (int i = 0; i < 9; i++) login(services, "nobody", "wrong");
-            Assert.Equal(2, (int)login(services, "nobody", "wrong")["reponseObj"]["ResultCode"]);
+                // activation: the farm's settings, then the scan of house 2 on the line; the farm's admin is logged in
+                JObject activated = post(services + "ActivateGateway", new JObject { ["prmGatewayInfo"] = new JObject
+                {
+                    ["GatewayAliasName"] = "Farm", ["ComPort"] = line.HostPty, ["Baudrate"] = 9600, ["MaxHousesToScan"] = 2, ["DicHousesToScan"] = new JObject { ["2"] = "" }
+                } }.ToString());
+                string token = (string)activated["reponseObj"]["FarmUser"]["UserToken"];
+                Assert.Contains("Temperature", waitForMenu(services, 2, token).ToString());
+                JObject data = post(services + "RNBL_GetCommandData", new JObject { ["prmGetCommandDataParams"] = new JObject
+                {
+                    ["HouseNumber"] = 2, ["RoomNumber"] = 0, ["CommandID"] = 10, ["ClientLanguageIndex"] = 1, ["PageNumber"] = 0
+                } }.ToString(), token);
+                // the temperature curve's first day as the stand-in holds it
+                Assert.Equal("30", (string)data["reponseObj"]["dsData"]["Data"][0]["Vent"]);
+
+                // the admin sets a password and logs in with it
+                post(services + "SaveFarmUser", new JObject { ["prmFarmUser"] = new JObject
+                {
+                    ["ID"] = activated["reponseObj"]["FarmUser"]["ID"], ["UserToken"] = token, ["UserName"] = "admin", ["Password"] = "Secret-1", ["IsActive"] = true, ["IsFarmAdmin"] = true
+                }, ["prmIsSaveCommunicatorContacts"] = false }.ToString(), token);
+                Assert.Equal(0, (int)login(services, "admin", "Secret-1")["reponseObj"]["ResultCode"]);
+
+                // an unknown user is refused, and after ten refusals within minutes suspended (clsFailedLoginAttemptManager)
+                Assert.Equal(1, (int)login(services, "nobody", "wrong")["reponseObj"]["ResultCode"]);
+                for (int i = 0; i < 9; i++) login(services, "nobody", "wrong");
+                Assert.Equal(2, (int)login(services, "nobody", "wrong")["reponseObj"]["ResultCode"]);
+            }
+        }
+
+        [FactWhenSiteRuns]
+        public void TouchMode_ReadsItsControllersMenuAndReadsAndSavesAValueOverTheLine_OverHttp()
+        {
+            // the panel's controller at the line's first address
+            using (var line = new ControllerLine(1))
+            {
+                string services = startSite("Touch.config", "touch", prmComPort: line.HostPty);
+                Assert.NotNull(waitForJsGlobals(services));
+                Assert.Contains("Temperature", waitForMenu(services, 1).ToString());
+
+                // the temperature curve's first day, then its vent changed to 31 and read again from the controller
+                JObject getParams = new JObject { ["HouseNumber"] = 1, ["RoomNumber"] = 0, ["CommandID"] = 10, ["ClientLanguageIndex"] = 1, ["PageNumber"] = 0, ["IsIgnoreCache"] = true };
+                JObject data = post(services + "RNBL_GetCommandData", new JObject { ["prmGetCommandDataParams"] = getParams }.ToString());
+                Assert.Equal("30", (string)data["reponseObj"]["dsData"]["Data"][0]["Vent"]);
+                JObject saved = post(services + "RNBL_SaveCommandData", new JObject { ["prmSaveCommandDataParams"] = new JObject
+                {
+                    ["HouseNumber"] = 1, ["RoomNumber"] = 0, ["CommandID"] = 10, ["ClientLanguageIndex"] = 1,
+                    ["DicGridDataChanges"] = new JObject { ["0"] = new JObject { ["RowNum"] = 0, ["FieldName"] = "Vent", ["FieldValue"] = "31" } }
+                } }.ToString());
+                Assert.True((bool)saved["reponseObj"]["IsSucceed"], saved.ToString());
+                data = post(services + "RNBL_GetCommandData", new JObject { ["prmGetCommandDataParams"] = getParams }.ToString());
+                Assert.Equal("31", (string)data["reponseObj"]["dsData"]["Data"][0]["Vent"]);
+                // the stand-in keeps it: day 1's vent, after the day number, as a big-endian float
+                Assert.Equal(31f, BitConverter.ToSingle(File.ReadAllBytes(Path.Combine(line.Folder, "farm", "1", "10.bin")).Skip(2).Take(4).Reverse().ToArray(), 0));
+            }
+        }
+    }
+
+    /// <summary>
+    /// The controller stand-in (stubs/ControllerSimulator) on a socat pseudo-terminal pair: one AC2000 broiler (type 2, version 7.5.0)
+    /// at the given address, with its temperature curve (command 10: day 1 vent 30, heat 28, cool 32).
+    /// </summary>
+    public sealed class ControllerLine : IDisposable
+    {
+        public readonly string Folder = Path.Combine(Path.GetTempPath(), "dalrazo_site_line_" + Guid.NewGuid().ToString("N"));
+        public readonly string HostPty;
+        private readonly Process _socat, _simulator;
+
+        public ControllerLine(int prmAddress)
+        {
+            string unit = Path.Combine(Folder, "farm", prmAddress.ToString());
+            Directory.CreateDirectory(unit);
+            File.WriteAllText(Path.Combine(unit, "unit.txt"), "2 0 1 5");
+            File.WriteAllBytes(Path.Combine(unit, "1.bin"), new byte[] { 2, 0, 0, 7, 5, 0 });
+            foreach (int table in new[] { 21, 23, 25, 49 }) File.WriteAllBytes(Path.Combine(unit, table + ".bin"), new byte[0]);
+            var curve = new System.Collections.Generic.List<byte>();
+            foreach (float[] day in new[] { new float[] { 1, 30, 28, 32 } }.Concat(Enumerable.Repeat(new float[4], 9)))
+            {
+                curve.AddRange(Enumerable.Reverse(BitConverter.GetBytes((ushort)day[0])));
+                for (int k = 1; k < 4; k++) curve.AddRange(Enumerable.Reverse(BitConverter.GetBytes(day[k])));
+            }
+            File.WriteAllBytes(Path.Combine(unit, "10.bin"), curve.ToArray());
+            HostPty = Path.Combine(Folder, "ttyHost");
+            string device = Path.Combine(Folder, "ttyController");
+            _socat = Process.Start(new ProcessStartInfo("socat", $"pty,raw,echo=0,link={HostPty} pty,raw,echo=0,link={device}") { UseShellExecute = false });
+            for (int i = 0; i < 100 && !(File.Exists(HostPty) && File.Exists(device)); i++) Thread.Sleep(50);
+            string simulator = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "ControllerSimulator.exe");
+            _simulator = Process.Start(new ProcessStartInfo("mono", $"\"{simulator}\" \"{device}\" \"{Path.Combine(Folder, "farm")}\"") { UseShellExecute = false, RedirectStandardOutput = true });
+            // its first line, "ready", says the stand-in has its end open
+            var ready = new ManualResetEvent(false);
+            _simulator.OutputDataReceived += (s, e) => ready.Set();
+            _simulator.BeginOutputReadLine();
+            ready.WaitOne(10000);
+        }
+
+        public void Dispose()
+        {
+            foreach (Process started in new[] { _simulator, _socat })
+                if (!started.HasExited) { started.Kill(); started.WaitForExit(); }
+            try { Directory.Delete(Folder, true); } catch (IOException) { }
         }
     }
 }

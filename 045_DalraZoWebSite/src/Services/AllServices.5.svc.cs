@@ -31,7 +31,7 @@ namespace DalraZo.WebSite.Services
             {
                 switch (clsMngStat_AppSettings.RuntimeMode)
                 {
-                    case eRuntimeModes.AgroAppNative:
+                    case eRuntimeModes.Web:
 
                         if (clsMngIns_GatewaysRequests_Web.Instace.CurrUser != null)
                         {
@@ -42,7 +42,7 @@ namespace DalraZo.WebSite.Services
                         }
                         break;
 
-                    case eRuntimeModes.Web:
+                    case eRuntimeModes.TouchController:
                         break;
 
                     case eRuntimeModes.AgroApp:
@@ -83,7 +83,7 @@ namespace DalraZo.WebSite.Services
             {
                 switch (clsMngStat_AppSettings.RuntimeMode)
                 {
-                    case eRuntimeModes.AgroAppNative:
+                    case eRuntimeModes.Web:
                         if (clsMngIns_GatewaysRequests_Web.Instace.CurrUser != null)
                         {
                             tmpCurrUser = clsMngIns_GatewaysRequests_Web.Instace.CurrUser;                           
@@ -93,7 +93,7 @@ namespace DalraZo.WebSite.Services
                         }
                         break;
 
-                    case eRuntimeModes.Web:
+                    case eRuntimeModes.TouchController:
                         break;
 
                     case eRuntimeModes.AgroApp:
@@ -132,7 +132,7 @@ namespace DalraZo.WebSite.Services
             {
                 switch (clsMngStat_AppSettings.RuntimeMode)
                 {
-                    case eRuntimeModes.AgroAppNative:
+                    case eRuntimeModes.Web:
                         //======================================================
                         //I did not use NEW object because the main Issue that need to be handled, is
                         //  to be able to see the Sub Account.
@@ -141,7 +141,7 @@ namespace DalraZo.WebSite.Services
                         results = new clsHelper_ServiceSaveReponse(0, lstValidationsCode);
                         break;
 
-                    case eRuntimeModes.Web:
+                    case eRuntimeModes.TouchController:
                         break;
 
                     case eRuntimeModes.AgroApp:
@@ -173,7 +173,7 @@ namespace DalraZo.WebSite.Services
             {
                 switch (clsMngStat_AppSettings.RuntimeMode)
                 {
-                    case eRuntimeModes.AgroAppNative:
+                    case eRuntimeModes.Web:
                         //======================================================
                         //I did not use NEW object because the main Issue that need to be handled, is
                         //  to be able to see the Sub Account.
@@ -182,7 +182,7 @@ namespace DalraZo.WebSite.Services
                         results = new clsHelper_ServiceSaveReponse(0, lstValidationsCode);
                         break;
 
-                    case eRuntimeModes.Web:
+                    case eRuntimeModes.TouchController:
                         break;
 
                     case eRuntimeModes.AgroApp:
@@ -213,11 +213,11 @@ namespace DalraZo.WebSite.Services
             {
                 switch (clsMngStat_AppSettings.RuntimeMode)
                 {
-                    case eRuntimeModes.AgroAppNative:
+                    case eRuntimeModes.Web:
                         results = clsGlobals.WebDBObj.GetUserByEmail(prmUserEmail);
                         break;
 
-                    case eRuntimeModes.Web:
+                    case eRuntimeModes.TouchController:
                         break;
 
                     case eRuntimeModes.AgroApp:
@@ -257,11 +257,11 @@ namespace DalraZo.WebSite.Services
                         isNativeAppUser = clsSvc_RNBL_Gateway.IsNativeAppUser(prmUserEmail);
                         break;
 
-                    case eRuntimeModes.AgroAppNative:
+                    case eRuntimeModes.Web:
                         isNativeAppUser = clsGlobals.WebDBObj.IsNativeAppUser(prmUserEmail);
                         break;
 
-                    case eRuntimeModes.Web:
+                    case eRuntimeModes.TouchController:
                         break;
 
                     default:
@@ -294,7 +294,7 @@ namespace DalraZo.WebSite.Services
             {
                 switch (clsMngStat_AppSettings.RuntimeMode)
                 {
-                    case eRuntimeModes.AgroAppNative:
+                    case eRuntimeModes.Web:
                         {
                             if (clsMngIns_GatewaysRequests_Web.Instace.CurrUser != null)
                             {
@@ -304,7 +304,7 @@ namespace DalraZo.WebSite.Services
                         }
                         break;
 
-                    case eRuntimeModes.Web:
+                    case eRuntimeModes.TouchController:
                         break;
                     case eRuntimeModes.AgroApp:
                         break;
@@ -337,7 +337,7 @@ namespace DalraZo.WebSite.Services
             {
                 switch (clsMngStat_AppSettings.RuntimeMode)
                 {
-                    case eRuntimeModes.AgroAppNative:
+                    case eRuntimeModes.Web:
                         clsFarmUser tmpCurrUser = clsMngIns_GatewaysRequests_Web.Instace.CurrUser;
 
                         if (tmpCurrUser != null)
@@ -349,7 +349,7 @@ namespace DalraZo.WebSite.Services
                         }
                         break;
 
-                    case eRuntimeModes.Web:
+                    case eRuntimeModes.TouchController:
                         break;
                     case eRuntimeModes.AgroApp:
                         break;
@@ -385,14 +385,14 @@ namespace DalraZo.WebSite.Services
             {
                 switch (clsMngStat_AppSettings.RuntimeMode)
                 {
-                    case eRuntimeModes.Web:
+                    case eRuntimeModes.TouchController:
                         clsSvc_RNBL.InitializeController(clsGlobals.DicRNBLAppSettings);
                         break;
 
                     case eRuntimeModes.AgroApp:
                         break;
 
-                    case eRuntimeModes.AgroAppNative:
+                    case eRuntimeModes.Web:
                         break;
 
                     default:
@@ -447,7 +447,7 @@ namespace DalraZo.WebSite.Services
                 
                 switch (clsMngStat_AppSettings.RuntimeMode)
                 {
-                    case eRuntimeModes.Web:
+                    case eRuntimeModes.TouchController:
                         getCmdArgs.ClientLanguageIndex = clsGlobals.ClientLanguageIndex; //Set Language for Command HTML text
                         clsRNBLAPI.TouchUser.Language = clsGlobals.ClientLanguageName;
                         
@@ -485,7 +485,7 @@ namespace DalraZo.WebSite.Services
                         }
                         break;
 
-                    case eRuntimeModes.AgroAppNative:
+                    case eRuntimeModes.Web:
                         if (clsMngIns_GatewaysRequests_Web.Instace.CurrUser != null)
                         {
                             currUser = clsMngIns_GatewaysRequests_Web.Instace.CurrUser;
@@ -532,10 +532,10 @@ namespace DalraZo.WebSite.Services
                         break;
                 }
 
-                if (clsMngStat_AppSettings.RuntimeMode == eRuntimeModes.Web || currUser != null)
+                if (clsMngStat_AppSettings.RuntimeMode == eRuntimeModes.TouchController || currUser != null)
                 {
                     //Separated logic by Runtime Mode
-                    if (clsMngStat_AppSettings.RuntimeMode != eRuntimeModes.Web)
+                    if (clsMngStat_AppSettings.RuntimeMode != eRuntimeModes.TouchController)
                     {
                         //Additional security measure
                         if (clsGlobals.CurrCommandHelpers != null)
