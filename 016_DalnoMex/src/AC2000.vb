@@ -512,7 +512,8 @@ Public Enum VolumeUnits As Byte
 	GL
 	' Names that callers in other parts use: an alias stands for the member it means; no source numbers the rest.
 	Liter = LT
-	LiterPerHour = 2
+	' The web dashboard's metric volume unit.
+	LiterPerHour = LT
 End Enum
 
 #Region "Programming"

@@ -21,7 +21,8 @@ Public Enum PressureUnits As Byte
     KG = 7
     KgCm2 = 8
     kP = 9
-    Kpa = 10
+    ' The engine's default unit for Platinum tables, which keep pressures in pascals.
+    Kpa = PASCAL
     mbar = MILIBAR
     MM_WATER = MMWC
     mmHg = 11

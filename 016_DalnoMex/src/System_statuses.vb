@@ -90,9 +90,10 @@ Public Enum FastMainScreenTableReadProcessStates As Integer
     DONE_SUCCESSFULLY = 27
     eIdle = IDLE
     ERROR_DONE = 28
-    MainTableReadIdle = IDLE
     PREPARE_TO_READ_ALARM = 29
     PREPARE_TO_READ_FAST_MAIN_SCREEN_TABLE = 30
+    ' The state a fast main-screen request starts its read loop in.
+    MainTableReadIdle = PREPARE_TO_READ_FAST_MAIN_SCREEN_TABLE
     READ_ALARM_OK = 31
     READ_FAST_MAIN_SCREEN_TABLE_DONE = 32
     READ_MAIN_SCREEN_TABLE_DONE = 33

@@ -177,7 +177,7 @@ Partial Class cControl_PlatinumPro
 
             Utilities.WriteLoggerFile("PlatinumPro", "ShowStatusParametersValuesInFastMainScreen", description:=String.Format("Time Read From Controller: {0}", objCurTime), isImportantMessage:=config_set.DebugSet.LogMainScreenThread)
 
-            m_objMainScreenParametersManager.UpdateItemValueByKey(MainScreenParametersKeys.TimeItem, objCurTime, m_intControllerNumber)
+            m_objMainScreenParametersManager.UpdateItemValueByKey(MainScreenParametersKeys.Time, objCurTime, m_intControllerNumber)
             m_objMainScreenParametersManager.UpdateItemValueByKey(MainScreenParametersKeys.IS_SIREN, m_objFastMain_Screen.IsSiren, m_intControllerNumber)
 
             m_objMainScreenParametersManager.UpdateItemValueByKey(MainScreenParametersKeys.IS_LOCKED, m_objFastMain_Screen.IsControllerLocked, m_intControllerNumber)
@@ -196,7 +196,7 @@ Partial Class cControl_PlatinumPro
     Protected Sub ShowStatusParametersValuesInMainScreen(ByVal SelectedLanguage As Lang)
         Try
             'Growth Day
-            m_objMainScreenParametersManager.UpdateItemValueByKey(MainScreenParametersKeys.GrowthDayItem, m_objMain_Screen.Day, m_intControllerNumber)
+            m_objMainScreenParametersManager.UpdateItemValueByKey(MainScreenParametersKeys.Growth_Day, m_objMain_Screen.Day, m_intControllerNumber)
 
             m_intGrowthDay = m_objMain_Screen.Day
 
@@ -212,7 +212,7 @@ Partial Class cControl_PlatinumPro
             End If
 
             Utilities.WriteLoggerFile("PlatinumPro", "ShowStatusParametersValuesInMainScreen", m_intControllerNumber, 0, String.Format("Controller Time: {0}", objCurTime), 0, config_set.DebugSet.LogMainScreenThread)
-            m_objMainScreenParametersManager.UpdateItemValueByKey(MainScreenParametersKeys.TimeItem, objCurTime, m_intControllerNumber)
+            m_objMainScreenParametersManager.UpdateItemValueByKey(MainScreenParametersKeys.Time, objCurTime, m_intControllerNumber)
 
             m_objMainScreenParametersManager.UpdateItemValueByKey(MainScreenParametersKeys.TemperatureCurve, m_objMain_Screen.TemperatureCurve, m_intControllerNumber)
             m_objMainScreenParametersManager.UpdateItemValueByKey(MainScreenParametersKeys.IsHouseInBrooding, HouseBroodingMode, m_intControllerNumber)
@@ -238,7 +238,7 @@ Partial Class cControl_PlatinumPro
             m_objMainScreenParametersManager.UpdateItemValueByKey(MainScreenParametersKeys.VentMax, m_objMain_Screen.MaxVentLevel, m_intControllerNumber)
 
             'Temperature
-            m_objMainScreenParametersManager.UpdateItemValueByKey(MainScreenParametersKeys.TemperatureItem, m_objMain_Screen.Set_Temperature, m_intControllerNumber)
+            m_objMainScreenParametersManager.UpdateItemValueByKey(MainScreenParametersKeys.Set_Temperature, m_objMain_Screen.Set_Temperature, m_intControllerNumber)
             m_intControllerCurrentSetTemperature = m_objMain_Screen.Set_Temperature
 
             ' Feed rate and daily male/female counts are sent only for Version_33 and later. This
@@ -263,7 +263,7 @@ Partial Class cControl_PlatinumPro
             m_floatTargetPressure = CSng(m_objMain_Screen.Target_Pressure)
             ' The raw target pressure is kept in m_floatTargetPressure. The dashboard gets the
             ' value converted with the configured ZeroPressure.
-            m_objMainScreenParametersManager.UpdateItemValueByKey(MainScreenParametersKeys.TargetPressureItem, m_objMain_Screen.TargetPressureConverted(m_objProgramConfigData.ZeroPressure), m_intControllerNumber)
+            m_objMainScreenParametersManager.UpdateItemValueByKey(MainScreenParametersKeys.Target_Pressure, m_objMain_Screen.TargetPressureConverted(m_objProgramConfigData.ZeroPressure), m_intControllerNumber)
 
             'Status flags
             ParseMainScreenStatusFlags()

@@ -352,7 +352,7 @@ Partial Class clsSite
         ' Web dashboard values use these fixed metric units regardless of controller settings.
         m_objWebAppsDataHandler.UnitsHolder = New UnitsHolder(LengthUnits.Milimeter, PressureUnits.mBar,
                                                               TempUnits.Celsius, WeightUnits.Kilogram,
-                                                              CapcityUnits.Percentage, VolumeUnits.LiterPerHour)
+                                                              CapcityUnits.M3H, VolumeUnits.LiterPerHour)
 
         ' preparing fields from the house table
         For Each element In m_objWebAppsDataHandler.lstHousesColumns

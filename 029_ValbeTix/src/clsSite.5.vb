@@ -599,6 +599,7 @@ Partial Friend Class clsSite
                 pending.Signal()
                 pending.Wait()
             End Using
+            FillGlobalDashboard()
             Request.Properties.First.Value = objData.ExportToDataSet()
             m_dtErrorsForGUI.Clear()
             NotifyRequestApplicant(Request, eRNBLResult.API_SUCCESS)

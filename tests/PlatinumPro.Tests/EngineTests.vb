@@ -98,4 +98,46 @@ Public Class EngineTests
         Assert.Equal(1, messages.Rows.Count)
         Assert.Equal(New String() {"12", "1", "TableName_Setup", "Setup read", "timeout"}, Row(messages, 0).Skip(2).ToArray())
     End Sub
+
+    <Fact>
+    Public Sub TheHumidityHistoryRecordsAreReadIntoTheHousesHistoryDatabase()
+        ' The history manager reads the daily property (339) for the controller's last record
+        ' index, then the humidity records (84) up to it, and keeps them in the house's history file.
+        m_farm.GetTable(84, Nothing)
+        Dim file As String = Directory.GetFiles(Path.Combine(m_farm.Folder, "global", "History"), "*.dat", SearchOption.AllDirectories).Single(Function(f) Path.GetFileName(f) <> "MasterSignature.dat")
+        Dim records As New DataTable
+        records.ReadXml(file)
+        Assert.Equal(New String() {"1", "2", "3"}, records.AsEnumerable().Select(Function(r) r("RecordIndex").ToString).ToArray())
+        Assert.Equal(New String() {"51", "52", "53"}, records.AsEnumerable().Select(Function(r) r("AverageValue").ToString).ToArray())
+    End Sub
+End Class
+
+''' <summary>
+''' The main screen on a farm of its own: menu 0 starts the engine's background main-screen reads,
+''' which the other tests' reads after a save would meet.
+''' </summary>
+Public Class MainScreenTests
+    Implements IClassFixture(Of Farm)
+
+    Private ReadOnly m_farm As Farm
+
+    Public Sub New(farm As Farm)
+        m_farm = farm
+    End Sub
+
+    <Fact>
+    Public Sub TheMainScreenShowsTheDashBoardsGrowthDay()
+        ' Menu 0 answers with the last main screen and starts the background reads of the
+        ' dashboard (261), whose growth day is 42.
+        Dim day As String = ""
+        For i = 1 To 20
+            Dim result As eRNBLResult
+            Dim data As DataSet = m_farm.GetTable(0, result)
+            Assert.Equal(eRNBLResult.API_SUCCESS, result)
+            day = data.Tables("General").Select("ParameterKeyName = 'Growth_Day'").Single()("ParameterValue").ToString
+            If day = "42" Then Exit For
+            Threading.Thread.Sleep(500)
+        Next
+        Assert.Equal("42", day)
+    End Sub
 End Class

@@ -18,20 +18,24 @@ Public Class Farm
 
     ' The system configuration (14) names one card: a relay card of 32 channels in slot 2. Passwords (18):
     ' owner 1111, user 1 1234, the others none; the security user (266) it logs in as. House dimensions
-    ' (67): three lengths and the area, Singles. The foggers' humidity band (158), a Single. The active
-    ' alarms (7): alarm 12 on day 5 at 14:05, then an empty slot.
+    ' (67): three lengths and the area, Singles. The menus' signatures (267), read before the web cache. The foggers' humidity band (158), a Single. The active
+    ' alarms (7): alarm 12 on day 5 at 14:05, then an empty slot. The daily history property (339):
+    ' database and table signatures, then the last record index, 3; the humidity history (84) holds
+    ' records 1 to 3 (growth day, index, average, minimum, maximum in tenths of a percent).
     ' The tables the controller holds (command, bytes); a table's length is its command size, and the
     ' engine moves a small table as one 16-byte block.
     Public Shared Function Tables() As Dictionary(Of Integer, Byte())
         Return New Dictionary(Of Integer, Byte()) From {
             {4, New Byte() {0, &H50, &H8F, &H5D, 1, &H50, &H8F, &H5D, 2, &H50, &H8F, &H5D, 3, &H50, &H8F, &H5D}},
             {14, New Byte() {0, 0, 0, 0, CARD_KIND.RELAY_CARD, 1, 0, 2, 32, 0, 0}.Concat(New Byte(1012) {}).ToArray()}, {33, New Byte(1023) {}}, {35, New Byte(1023) {}}, {144, New Byte(1023) {}}, {43, New Byte(1023) {}},
-            {261, New Byte(1023) {}},
+            {261, New Byte(47) {}.Concat(BitConverter.GetBytes(CShort(42))).Concat(New Byte(973) {}).ToArray()}, {267, New Byte(1023) {}},
             {18, New Byte() {&H57, 4, &HD2, 4, 0, 0, 0, 0, 0, 0, 0, 0, 0, 0, 0, 0}}, {266, New Byte(15) {}},
             {3, New Byte(15) {}},
             {67, {100.0F, 80.0F, 12.0F, 0.0F}.SelectMany(Function(v) BitConverter.GetBytes(v)).ToArray()},
             {158, BitConverter.GetBytes(2.5F).Concat(New Byte(11) {}).ToArray()},
-            {7, New Short() {12, 1, 5, (14 << 11) Or (5 << 5), 0, 0, 0, 0}.SelectMany(Function(v) BitConverter.GetBytes(v)).ToArray()}}
+            {7, New Short() {12, 1, 5, (14 << 11) Or (5 << 5), 0, 0, 0, 0}.SelectMany(Function(v) BitConverter.GetBytes(v)).ToArray()},
+            {339, New Integer() {&H5D8F5000, &H5D8F5100, 3}.SelectMany(Function(v) BitConverter.GetBytes(v)).ToArray()},
+            {84, Enumerable.Range(1, 3).SelectMany(Function(n) New Short() {CShort(n), CShort(n), CShort(500 + 10 * n), CShort(400), CShort(600)}).SelectMany(Function(v) BitConverter.GetBytes(v)).ToArray()}}
     End Function
 
     Public ReadOnly Property Unit As String
@@ -63,7 +67,8 @@ Public Class Farm
             started.WaitOne(10000)
 
             Dim gui As New GUIConfig With {.FarmName = "Farm", .WorkingFolder = Path.Combine(Folder, "work"), .COM_PORT = host, .Baudrate = 9600,
-                .MaxSiteControllers = 1, .CommunicationType = eCommType.SerialPort, .AppSettingsDictionary = New Dictionary(Of String, String)}
+                .MaxSiteControllers = 1, .CommunicationType = eCommType.SerialPort, .AppSettingsDictionary = New Dictionary(Of String, String),
+                .GlobalFolderAvailbleForWritingFiles = Path.Combine(Folder, "global")}
             Engine = New clsRNBLEngine(eInterfaceConfiguration.Unique, gui, New List(Of Integer) From {1})
             AddHandler Engine.OnSiteControllersReady, Sub(s, d) m_ready.Set()
             Engine.InitializeFarm(New List(Of Integer) From {1})

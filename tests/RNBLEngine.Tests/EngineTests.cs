@@ -158,6 +158,11 @@ namespace RNBLEngine.Tests
             Assert.Equal(DBNull.Value, broiler["GrowthDay"]);
             Assert.Contains(data.Tables["UnitTypes"].Rows.Cast<DataRow>(), r => r["TableName"].ToString() == "Houses");
             Assert.NotNull(data.Tables["Alarms"].Columns["Alarm_Message"]);
+            // The site's row: the controllers of all houses, in the dashboard's fixed metric units.
+            DataRow site = data.Tables["Global"].Rows.Cast<DataRow>().Single();
+            Assert.Equal("LangKey_M3H", site["CAPACITY_UNIT"]);
+            Assert.Equal("AP_VolumeFluidUnits_Litter_Sign", site["VOLUME_RESULT_UNIT"]);
+            Assert.Equal("0", site["NUMBER_CONTROLLERS_IN_ALARM"].ToString());
         }
 
         [Fact]
