@@ -185,7 +185,7 @@ Public Class HardwareChecklist
             If CardData.CardSubType = RelayCardType.NO_Ven Then
                 ConvertDataFromCardAttributeToDataTable("N.O.Vent", dg_table, CardData, row)
             End If
-            If CardData.CardSubType = RelayCardType.NO_Curr Then
+            If CardData.CardSubType = RelayCardType.CARD_W_CURRENT Then
                 ConvertDataFromCardAttributeToDataTable("WINCH CURR", dg_table, CardData, row)
             End If
 

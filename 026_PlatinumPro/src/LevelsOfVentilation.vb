@@ -253,9 +253,9 @@ Public Class LevelsOfVentilation : Inherits VentilationTable
     ''' returns the message key.
     ''' </summary>
     Public Overrides Function TableMenuCanBeDisplay() As String
-        If m_objDevicesGroupsManager.AtLeastOneDeviceInGroupIsConnected("TunnelFan", TypeOfIO.Input) Then
+        If m_objDevicesGroupsManager.AtLeastOneDeviceInGroupIsConnected("TunnelFan", TypeOfIO.Output) Then
             Return String.Empty
-        ElseIf m_objDevicesGroupsManager.AtLeastOneDeviceInGroupIsConnected("ExhaustFan", TypeOfIO.Input) Then
+        ElseIf m_objDevicesGroupsManager.AtLeastOneDeviceInGroupIsConnected("ExhaustFan", TypeOfIO.Output) Then
             Return String.Empty
         Else
             Return "PP_Message_Levels_JoinString"
@@ -266,7 +266,7 @@ Public Class LevelsOfVentilation : Inherits VentilationTable
         m_objSysVentilationLevels = CType(MyBase.CreateObjectReference("Sys_VentilationLevels", True, True), Sys_VentilationLevels)
         ' The drive and speed-level objects exist only when a fan sits on a Butterfly card, and
         ' CalculateDeviceAirCapacity reads them only for such fans.
-        If m_objDevicesGroupsManager.AtLeastOneDeviceInGroupIsConnected("TunnelFan", TypeOfIO.Input, CARD_KIND.ButterflyController) OrElse m_objDevicesGroupsManager.AtLeastOneDeviceInGroupIsConnected("ExhaustFan", TypeOfIO.Input, CARD_KIND.ButterflyController) Then
+        If m_objDevicesGroupsManager.AtLeastOneDeviceInGroupIsConnected("TunnelFan", TypeOfIO.Output, CARD_KIND.ButterflyController) OrElse m_objDevicesGroupsManager.AtLeastOneDeviceInGroupIsConnected("ExhaustFan", TypeOfIO.Output, CARD_KIND.ButterflyController) Then
             m_objJalberaDrive = MyBase.CreateObjectReference("JalberaDrive", True, True)
             m_objSpeedFanLevels = MyBase.CreateObjectReference("SpeedFanLevels", True, True)
         End If
@@ -274,8 +274,8 @@ Public Class LevelsOfVentilation : Inherits VentilationTable
         ' order and the column-to-device map built in SetRowsAndColsNum.
         m_listIntDevicesID.Clear()
         m_objListAllLevelsData.Clear()
-        m_listIntDevicesID.AddRange(m_objDevicesGroupsManager.GroupDevicesIDs("ExhaustFan", TypeOfIO.Input, True))
-        m_listIntDevicesID.AddRange(m_objDevicesGroupsManager.GroupDevicesIDs("TunnelFan", TypeOfIO.Input, True))
+        m_listIntDevicesID.AddRange(m_objDevicesGroupsManager.GroupDevicesIDs("ExhaustFan", TypeOfIO.Output, True))
+        m_listIntDevicesID.AddRange(m_objDevicesGroupsManager.GroupDevicesIDs("TunnelFan", TypeOfIO.Output, True))
         m_structLevelCompleteInfo = New structLevelData(m_listIntDevicesID)
         m_intTotalTableDataSize = Utilities.sizeof(m_intCycleTime)
         m_intTotalTableDataSize += Utilities.sizeof(m_sngHouseDimention)
@@ -453,7 +453,7 @@ Public Class LevelsOfVentilation : Inherits VentilationTable
     Public Overrides Function PrepareMDT(SelectedLanguage As DalnoMex.Lang, Optional isWeb As Boolean = False) As Boolean
         Try
             Dim _IsAction As Boolean = False
-            AddDevicesRowsToMDT(TypeOfIO.Input)
+            AddDevicesRowsToMDT(TypeOfIO.Output)
             ' Hidden rows must match the column layout chosen in SetRowsAndColsNum. Control by
             ' weight has no on/off columns, and a nonzero cycle time drops the off column.
             If ByWeight() Then
@@ -475,8 +475,8 @@ Public Class LevelsOfVentilation : Inherits VentilationTable
         End Try
     End Function
     Public Overrides Sub SetRowsAndColsNum()
-        Dim ExhFanNum As Short = m_objDevicesGroupsManager.NumberOfDevicesConnectedInGroup("ExhaustFan", TypeOfIO.Input)
-        Dim TunnelFanNum As Short = m_objDevicesGroupsManager.NumberOfDevicesConnectedInGroup("TunnelFan", TypeOfIO.Input)
+        Dim ExhFanNum As Short = m_objDevicesGroupsManager.NumberOfDevicesConnectedInGroup("ExhaustFan", TypeOfIO.Output)
+        Dim TunnelFanNum As Short = m_objDevicesGroupsManager.NumberOfDevicesConnectedInGroup("TunnelFan", TypeOfIO.Output)
         m_intTableTotalRows = 30
         ' The full layout is level, on, off, capacity, difference, tunnel flag, then one column
         ' per fan. For example, 4 exhaust and 2 tunnel fans give 12 columns with fans in columns 6
@@ -521,7 +521,7 @@ Public Class LevelsOfVentilation : Inherits VentilationTable
         Next
         ' First fan column in the data table. Fans always occupy the last columns, so this is the
         ' column count minus the fan count.
-        m_devicesStartingColumn = m_intTableTotalColumns - (m_objDevicesGroupsManager.NumberOfDevicesConnectedInGroup("ExhaustFan", TypeOfIO.Input) + m_objDevicesGroupsManager.NumberOfDevicesConnectedInGroup("TunnelFan", TypeOfIO.Input))
+        m_devicesStartingColumn = m_intTableTotalColumns - (m_objDevicesGroupsManager.NumberOfDevicesConnectedInGroup("ExhaustFan", TypeOfIO.Output) + m_objDevicesGroupsManager.NumberOfDevicesConnectedInGroup("TunnelFan", TypeOfIO.Output))
     End Sub
     Public Overrides Sub ConvertDataFromStructureToDataTable(ByRef dg_table As DalnoMex.datagridTable, SelectedLanguage As DalnoMex.Lang)
         VentilationTable.LevelsCFMdictionary = New Dictionary(Of Integer, Integer)

@@ -54,19 +54,19 @@ Public Class EmergencyStatus
 
     End Sub
     ''' <summary>
-    ''' Byte offsets are fixed: each battery takes one byte, each cycle time two, and the set point
-    ''' and each temperature four, so temp(0) starts at 6 + 4 = 10. Changing one field's width
-    ''' shifts every later offset.
+    ''' Byte offsets are fixed, from 1 where the data starts after the command byte: each battery
+    ''' takes one byte, each cycle time two, and the set point and each temperature four, so temp(0)
+    ''' starts at 7 + 4 = 11. Changing one field's width shifts every later offset.
     ''' </summary>
     Private Sub CopyDataVer1(ByVal data_direction As DataDirection)
 
-        ElementConverter(conv_buf, emerg.Battery(0), data_direction, 0)
-        ElementConverter(conv_buf, emerg.Battery(1), data_direction, 1)
-        ElementConverter(conv_buf, emerg.Cycle_On, data_direction, 2)
-        ElementConverter(conv_buf, emerg.Cycle_Off, data_direction, 4)
-        ElementConverter(conv_buf, emerg.P_Set, data_direction, 6)
-        ElementConverter(conv_buf, emerg.temp(0), data_direction, 10)
-        ElementConverter(conv_buf, emerg.temp(1), data_direction, 14)
+        ElementConverter(conv_buf, emerg.Battery(0), data_direction, 1)
+        ElementConverter(conv_buf, emerg.Battery(1), data_direction, 2)
+        ElementConverter(conv_buf, emerg.Cycle_On, data_direction, 3)
+        ElementConverter(conv_buf, emerg.Cycle_Off, data_direction, 5)
+        ElementConverter(conv_buf, emerg.P_Set, data_direction, 7)
+        ElementConverter(conv_buf, emerg.temp(0), data_direction, 11)
+        ElementConverter(conv_buf, emerg.temp(1), data_direction, 15)
     End Sub
 
     Public Overrides Sub SetRowsAndColsNum()

@@ -153,7 +153,7 @@ Public Class ScaleTest
             Case 1 To 14
                 ' Memory versions 1 to 14 send records without Weight and scaleStatus, so each
                 ' channel's size is the record size less those two fields.
-                m_intTotalTableDataSize = m_objConfigurator.TotalCardChannels(CARD_KIND.SCALE_CARD) * (m_intRecordSize - sizeof(m_structScaleTest.Weight) - sizeof(m_structScaleTest.scaleStatus))
+                m_intTotalTableDataSize = m_objConfigurator.TotalCardChannels(CARD_KIND.SCALE_CARD) * (sizeof(m_structScaleTest) - sizeof(m_structScaleTest.Weight) - sizeof(m_structScaleTest.scaleStatus))
             Case 15 To 22
                 m_intTotalTableDataSize = m_objConfigurator.TotalCardChannels(CARD_KIND.SCALE_CARD) * sizeof(m_structScaleTest)
             Case Else

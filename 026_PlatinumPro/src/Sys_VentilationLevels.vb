@@ -301,20 +301,21 @@ Public Class Sys_VentilationLevels
 
         Else
 
-            Me.Maxlevels = CByte(dg_table(0, 1))
-            Me.CycleTimeSec = CShort(dg_table(1, 1))
-            Me.HighLevelDelay = CShort(dg_table(2, 1))
-            Me.LowLevelDelay = CShort(dg_table(3, 1))
-            Me.FirstTunnelLevel = CByte(dg_table(4, 1))
-            Me.MaxFanToTunnel = CByte(dg_table(5, 1))
-            Me.m_intTunnelExitDelay = CShort(dg_table(6, 1))
-            Me.DiffToExitTunnel = DiffToTransmit(CSng(dg_table(7, 1)))
-            Me.TOutToExitTunnel = DiffToTransmit(CSng(dg_table(8, 1)))
+            ' Rows 0 and 5 head the groups, as ConvertDataFromStructureToDataTable shows them.
+            Me.Maxlevels = CByte(dg_table(1, 1))
+            Me.CycleTimeSec = CShort(dg_table(2, 1))
+            Me.HighLevelDelay = CShort(dg_table(3, 1))
+            Me.LowLevelDelay = CShort(dg_table(4, 1))
+            Me.FirstTunnelLevel = CByte(dg_table(6, 1))
+            Me.MaxFanToTunnel = CByte(dg_table(7, 1))
+            Me.m_intTunnelExitDelay = CShort(dg_table(8, 1))
+            Me.DiffToExitTunnel = DiffToTransmit(CSng(dg_table(9, 1)))
+            Me.TOutToExitTunnel = DiffToTransmit(CSng(dg_table(10, 1)))
 
             'Ver2
-            Me.EnableWindChill = CByte(dg_table(9, 1))
-            Me.WindChillLimit = DiffToTransmit(CSng(dg_table(10, 1)))
-            Me.RHEffect = DiffToTransmit(CSng(dg_table(11, 1)))
+            Me.EnableWindChill = CByte(dg_table(11, 1))
+            Me.WindChillLimit = DiffToTransmit(CSng(dg_table(12, 1)))
+            Me.RHEffect = DiffToTransmit(CSng(dg_table(13, 1)))
 
 
         End If

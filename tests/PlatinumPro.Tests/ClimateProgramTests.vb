@@ -1,0 +1,109 @@
+''' <summary>
+''' Set points and climate programs (the Sys_* tables, the levels of ventilation, the system
+''' parameters) read, shown, edited and sent back as the engine drives a table, on ControllerMemory.
+''' </summary>
+Public Class ClimateProgramTests
+
+    ''' <summary>
+    ''' Initializes a table on one command of the given bytes and version, reads it and fills the grid.
+    ''' </summary>
+    Friend Shared Function Open(objTable As cTable, intCommand As Short, data As Byte(), intVersion As Integer, Optional intMemoryVersion As Short = 0) As ControllerMemory
+        Dim objController As New ControllerMemory
+        objController.Tables(intCommand) = data
+        Dim objPrefs = Preferences(objController, objTable.GetType.Name, intCommand, data.Length)
+        objPrefs.ControllerCommandsSet = XElement.Parse(String.Format("<Version_1><Command_{0}><ID>{0}</ID><Size>{1}</Size><Version>{2}</Version></Command_{0}></Version_1>", intCommand, data.Length, intVersion))
+        If intMemoryVersion > 0 Then objTable.MemoryVersion = intMemoryVersion
+        objTable.InitializeTable(objPrefs)
+        Assert.True(objTable.ReadData(5))
+        objTable.CopyData(DataDirection.DATA_TO_PC)
+        Return objController
+    End Function
+
+    Friend Shared Function Grid(objTable As cTable) As datagridTable
+        Dim dg As New datagridTable
+        dg.Initialize(New DataTable)
+        objTable.SetRowsAndColsNum()
+        objTable.AddRowsAndColumnsToDatatable(dg)
+        objTable.ConvertDataFromStructureToDataTable(dg, Lang.ENGLISH)
+        Return dg
+    End Function
+
+    Friend Shared Sub Send(objTable As cTable, dg As datagridTable)
+        objTable.UpdateStruct(dg)
+        objTable.CopyData(DataDirection.DATA_TO_CONTROLLER)
+        Assert.True(objTable.TransmitData(5))
+    End Sub
+
+    Private Shared Function Bytes(ParamArray values() As Object) As Byte()
+        Return values.SelectMany(Function(v) As Byte()
+                                     Select Case True
+                                         Case TypeOf v Is Byte : Return {CByte(v)}
+                                         Case TypeOf v Is Short : Return BitConverter.GetBytes(CShort(v))
+                                         Case TypeOf v Is Single : Return BitConverter.GetBytes(CSng(v))
+                                         Case Else : Return BitConverter.GetBytes(CInt(v))
+                                     End Select
+                                 End Function).ToArray()
+    End Function
+
+    <Fact>
+    Public Sub TheVentilationLevelParametersOfVersion2AreSavedFromTheRowsTheyAreShownIn()
+        ' Max levels 10, first tunnel level 6, fans to tunnel 4, wind chill on; delays 30, 40; cycle
+        ' 300; tunnel exit delay 60; then the four Single differences.
+        Dim data As Byte() = Bytes(CByte(10), CByte(6), CByte(4), CByte(1), 30S, 40S, 300S, 60S, 2.0F, 3.0F, 5.0F, 0.5F)
+        Dim objTable As New Sys_VentilationLevels
+        Dim objController = Open(objTable, 103, data, 2)
+        Dim dg = Grid(objTable)
+        ' Rows 0 and 5 head the level and tunnel groups.
+        Assert.Equal(New String() {"", "10", "300", "30", "40", "", "6", "4", "60", "2", "3", "1", "5", "0.5"},
+                     Enumerable.Range(0, 14).Select(Function(r) CStr(dg(r, 1))).ToArray())
+
+        dg(2, 1) = "320"
+        dg(6, 1) = "7"
+        Send(objTable, dg)
+        Assert.Equal(Bytes(CByte(10), CByte(7), CByte(4), CByte(1), 30S, 40S, 320S, 60S, 2.0F, 3.0F, 5.0F, 0.5F), objController.Tables(103))
+    End Sub
+
+    <Fact>
+    Public Sub TheLevelsOfVentilationShowTheFansStatesAndAirCapacityAndSendTheEditedLevels()
+        ' Two exhaust fans (group 6) and one tunnel fan (group 5) on relays, of 1000, 1000 and 5000;
+        ' the tunnel starts at level 3.
+        Dim lstFans = {New DeviceID With {.GroupID = 6, .DeviceNumber = 0, .IOType = DeviceIOType.Relay},
+                       New DeviceID With {.GroupID = 6, .DeviceNumber = 1, .IOType = DeviceIOType.Relay},
+                       New DeviceID With {.GroupID = 5, .DeviceNumber = 0, .IOType = DeviceIOType.Relay}}
+        Dim objDevices = InstallationTests.Devices(New Dictionary(Of Short, Short) From {{5, 2}, {6, 4}}, lstFans)
+        Dim objProgram As New cProgramConfigData(11) With {.FirstTunnelLevel = 3}
+        objProgram.FansCapacity = lstFans.Zip({1000.0F, 1000.0F, 5000.0F}, Function(f, c) New ControllerFanAirCapacityData With {.DeviceID = f.v, .AirCapacity = c}).ToList()
+
+        ' Version 2: cycle time, house dimension and tunnel temperature, then 30 levels of difference,
+        ' on and off seconds and, for each fan, its ID, state and percentage.
+        Dim states As Byte(,) = {{1, 0, 0}, {1, 1, 0}, {0, 0, 1}}
+        Dim level = Function(i As Integer, diff As Single, onSec As Short, offSec As Short) Bytes(diff, onSec, offSec).Concat(
+            Enumerable.Range(0, 3).SelectMany(Function(k) Bytes(lstFans(k).v, If(i < 3, states(i, k), CByte(0)), CByte(0)))).ToArray()
+        Dim data As Byte() = Bytes(0, 0.0F, 28.5F).Concat(level(0, 1.0F, 60S, 240S)).Concat(level(1, 2.0F, 0S, 0S)).Concat(
+            Enumerable.Range(2, 28).SelectMany(Function(i) level(i, 0.0F, 0S, 0S))).ToArray()
+        Dim objController As New ControllerMemory
+        objController.Tables(153) = data
+        Dim objTable As New LevelsOfVentilation
+        objTable.InitializeTable(InstallationTests.Installed(objTable, objController, 153, data.Length, 2, objProgram, objDevices))
+        Assert.Equal(data.Length, objTable.TableSize)
+        Assert.True(objTable.ReadData(5))
+        objTable.CopyData(DataDirection.DATA_TO_PC)
+        Dim dg = Grid(objTable)
+        ' Level, on, off, air capacity, difference, tunnel flag, then the two exhaust fans and the tunnel fan.
+        Assert.Equal({"1 60 240 1000 1 0 1 0 0", "2 0 0 2000 2 0 1 1 0", "3 0 0 5000 28.5 1 0 0 1"},
+                     Enumerable.Range(0, 3).Select(Function(r) String.Join(" ", Enumerable.Range(0, 9).Select(Function(c) dg(r, c)))).ToArray())
+
+        ' The columns take the metadata names as the engine sets them.
+        dg.ColumnName(1) = "LevelCompleteInfo_LevelOnSeconds"
+        dg.ColumnName(2) = "LevelCompleteInfo_LevelOffSeconds"
+        dg.ColumnName(4) = "LevelCompleteInfo_LevelDiffTemperature"
+        dg(0, 1) = "90"
+        dg(1, 7) = "0"
+        Send(objTable, dg)
+        Dim sent As Byte() = objController.Tables(153)
+        Assert.Equal(90S, BitConverter.ToInt16(sent, 12 + 4))
+        ' Level 2's second exhaust fan: after the level's 8 bytes and the first fan's 6.
+        Assert.Equal(0, sent(12 + 26 + 8 + 6 + 4))
+        Assert.Equal(data.Skip(12 + 26 * 3).ToArray(), sent.Skip(12 + 26 * 3).ToArray())
+    End Sub
+End Class
