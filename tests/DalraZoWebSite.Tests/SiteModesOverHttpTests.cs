@@ -5,6 +5,7 @@ using System.Linq;
 using System.Net;
 using System.Net.Sockets;
 using System.Threading;
+using Microsoft.AspNet.SignalR.Client;
 using Newtonsoft.Json.Linq;
 using Npgsql;
 using Xunit;
@@ -23,13 +24,13 @@ namespace DalraZoWebSite.Tests
         }
     }
 
-    // One site of the given mode from its start, under fastcgi-mono-server4 behind nginx on free local ports, its folders made here.
+    // Sites of the given modes from their start, each under fastcgi-mono-server4 behind its nginx on free local ports, their folders made here.
     public class SiteModesOverHttpTests : IDisposable
     {
         private readonly string _root = Path.Combine(Path.GetTempPath(), "dalrazohttp_" + Guid.NewGuid().ToString("N"));
-        private Process _fastCgi;
-        private Process _nginx;
-        private string _nginxArgs;
+        private readonly System.Collections.Generic.List<Process> _fastCgis = new System.Collections.Generic.List<Process>();
+        private readonly System.Collections.Generic.List<Process> _nginxes = new System.Collections.Generic.List<Process>();
+        private readonly System.Collections.Generic.List<string> _nginxArgs = new System.Collections.Generic.List<string>();
 
         public static string FindTool(string prmName)
         {
@@ -68,48 +69,50 @@ namespace DalraZoWebSite.Tests
             return p;
         }
 
-        private static JObject post(string prmUrl, string prmJson, string prmUserToken = null)
+        private static JObject post(string prmUrl, string prmJson, string prmUserToken = null, string prmFarmConnectionToken = null)
         {
             using (var client = new WebClient())
             {
                 client.Headers[HttpRequestHeader.ContentType] = "application/json";
                 if (prmUserToken != null) client.Headers["userToken"] = prmUserToken;
+                if (prmFarmConnectionToken != null) client.Headers["farmConnectionToken"] = prmFarmConnectionToken;
                 return JObject.Parse(client.UploadString(prmUrl, prmJson));
             }
         }
 
         /// <summary>Lays the site as its start command does (README), with the mode's folders under this test's root; returns the services' URL.</summary>
-        private string startSite(string prmModeConfig, string prmModeFolder, string prmConnectionString = null, string prmComPort = null)
+        private string startSite(string prmModeConfig, string prmModeFolder, string prmConnectionString = null, string prmComPort = null, string prmCentralSite = null)
         {
+            string root = Path.Combine(_root, prmModeFolder);
             string source = AppDomain.CurrentDomain.BaseDirectory;
             while (!Directory.Exists(Path.Combine(source, "045_DalraZoWebSite"))) source = Path.GetDirectoryName(source.TrimEnd('/'));
             source = Path.Combine(source, "045_DalraZoWebSite");
-            string site = Path.Combine(_root, "site");
-            foreach (string folder in new[] { "bin", "GeneralResources" }) copyFolder(Path.Combine(source, "src", folder), Path.Combine(site, folder));
+            string site = Path.Combine(root, "site");
+            foreach (string folder in new[] { "bin", "GeneralResources", "HtmlEmailsTemplates" }) copyFolder(Path.Combine(source, "src", folder), Path.Combine(site, folder));
             Directory.CreateDirectory(Path.Combine(site, "Services"));
             foreach (string file in new[] { "Global.asax", "Web.config", "Services/AllServices.svc", "Services/InternalServices.svc" })
                 File.Copy(Path.Combine(source, "src", file), Path.Combine(site, file));
 
             int webPort = freePort(), fastCgiPort = freePort();
             string modeConfig = File.ReadAllText(Path.Combine(source, "src", "RuntimeModes", prmModeConfig))
-                .Replace("\\var\\lib\\dalrazo\\" + prmModeFolder + "\\", _root.Replace('/', '\\') + "\\")
-                // the central site is this site in web mode; a gateway's central site is a port where nothing answers (a call to itself would wait on itself)
-                .Replace("http://127.0.0.1:8081/", "http://127.0.0.1:" + (prmModeFolder == "web" ? webPort : freePort()) + "/");
+                .Replace("\\var\\lib\\dalrazo\\" + prmModeFolder + "\\", root.Replace('/', '\\') + "\\")
+                // the central site is this site in web mode; a gateway's central site is the one given, else a port where nothing answers (a call to itself would wait on itself)
+                .Replace("http://127.0.0.1:8081/", prmModeFolder == "web" ? "http://127.0.0.1:" + webPort + "/" : prmCentralSite ?? "http://127.0.0.1:" + freePort() + "/");
             if (prmComPort != null)
                 modeConfig = modeConfig.Replace("/tmp/farm/ttyHost", prmComPort);
             if (prmConnectionString != null)
                 modeConfig = modeConfig.Replace("Provider=Npgsql;Host=127.0.0.1;Port=5432;Database=farm;Username=farm;Password=farm", prmConnectionString);
             File.WriteAllText(Path.Combine(site, "RuntimeMode.config"), modeConfig);
-            Directory.CreateDirectory(Path.Combine(_root, "ServiceActivator"));
+            Directory.CreateDirectory(Path.Combine(root, "ServiceActivator"));
 
-            Directory.CreateDirectory(Path.Combine(_root, "nginx"));
-            File.WriteAllText(Path.Combine(_root, "nginx", "nginx.conf"), File.ReadAllText(Path.Combine(source, "nginx-dalrazo.conf"))
+            Directory.CreateDirectory(Path.Combine(root, "nginx"));
+            File.WriteAllText(Path.Combine(root, "nginx", "nginx.conf"), File.ReadAllText(Path.Combine(source, "nginx-dalrazo.conf"))
                 .Replace("127.0.0.1:8081;", "127.0.0.1:" + webPort + ";").Replace("127.0.0.1:9081;", "127.0.0.1:" + fastCgiPort + ";")
                 .Replace("listen 127.0.0.1:8080;", "listen 127.0.0.1:" + freePort() + ";").Replace("listen 127.0.0.1:8082;", "listen 127.0.0.1:" + freePort() + ";"));
-            _nginxArgs = $"-p {_root}/nginx -c {_root}/nginx/nginx.conf";
-            _nginx = start(FindTool("nginx"), _nginxArgs + " -g \"daemon off;\"");
+            _nginxArgs.Add($"-p {root}/nginx -c {root}/nginx/nginx.conf");
+            _nginxes.Add(start(FindTool("nginx"), _nginxArgs.Last() + " -g \"daemon off;\""));
             // the engine opens the controller stand-in's pseudo-terminal as a serial port (README)
-            _fastCgi = start(FindTool("fastcgi-mono-server4"), $"/applications=/:{site} /socket=tcp:127.0.0.1:{fastCgiPort}", Path.Combine(site, "bin", "libptymodemlines.so"));
+            _fastCgis.Add(start(FindTool("fastcgi-mono-server4"), $"/applications=/:{site} /socket=tcp:127.0.0.1:{fastCgiPort}", Path.Combine(site, "bin", "libptymodemlines.so")));
             return $"http://127.0.0.1:{webPort}/Services/AllServices.svc/";
         }
 
@@ -143,23 +146,22 @@ namespace DalraZoWebSite.Tests
 
         public void Dispose()
         {
-            if (_nginx != null)
+            for (int i = 0; i < _nginxes.Count; i++)
             {
-                Process.Start(FindTool("nginx"), _nginxArgs + " -s stop").WaitForExit(10000);
-                if (!_nginx.WaitForExit(10000)) _nginx.Kill();
+                Process.Start(FindTool("nginx"), _nginxArgs[i] + " -s stop").WaitForExit(10000);
+                if (!_nginxes[i].WaitForExit(10000)) _nginxes[i].Kill();
             }
-            if (_fastCgi != null && !_fastCgi.HasExited)
+            foreach (Process fastCgi in _fastCgis.Where(p => !p.HasExited))
             {
-                _fastCgi.Kill();
-                _fastCgi.WaitForExit(10000);
+                fastCgi.Kill();
+                fastCgi.WaitForExit(10000);
             }
             try { Directory.Delete(_root, true); } catch (IOException) { }
         }
 
-        [FactWhenSiteRuns]
-        public void WebMode_SignupLoginAndFailedLogin_OverHttp()
+        /// <summary>The central site's own database on the PostgreSQL stand-in, laid anew; returns its connection string.</summary>
+        private static string layCentralDatabase()
         {
-            // the central site's own database on the PostgreSQL stand-in, laid anew
             string connectionString = Environment.GetEnvironmentVariable("FARM_WEBSITE_DB_CONNECTION")
                 ?? "Provider=Npgsql;Host=127.0.0.1;Port=5432;Database=farm_website;Username=farm;Password=farm";
             string stubs = AppDomain.CurrentDomain.BaseDirectory;
@@ -171,8 +173,13 @@ namespace DalraZoWebSite.Tests
                     using (var cmd = new NpgsqlCommand(File.ReadAllText(Path.Combine(stubs, "stubs", "sqlserver-postgres", file)), conn))
                         cmd.ExecuteNonQuery();
             }
+            return connectionString;
+        }
 
-            string services = startSite("CentralWeb.config", "web", connectionString);
+        [FactWhenSiteRuns]
+        public void WebMode_SignupLoginAndFailedLogin_OverHttp()
+        {
+            string services = startSite("CentralWeb.config", "web", layCentralDatabase());
             JObject globals = waitForJsGlobals(services);
             Assert.NotNull(globals);
             Assert.Contains("ENGLISH", globals["reponseObj"]["Languages"].Select(l => (string)l["LanguageName"]));
@@ -187,6 +194,72 @@ namespace DalraZoWebSite.Tests
             JObject failed = login(services, "farmer@example.com", "wrong");
             Assert.NotEqual(0, (int)failed["reponseObj"]["ResultCode"]);
             Assert.Equal(JTokenType.Null, failed["reponseObj"]["FarmUser"].Type);
+        }
+
+        [FactWhenSiteRuns]
+        public void CentralSiteAndGateway_AUserJoinsTheGatewayAndReadsItsControllerThroughTheCentralSite_OverHttp()
+        {
+            using (var line = new ControllerLine(2))
+            {
+                string central = startSite("CentralWeb.config", "web", layCentralDatabase());
+                Assert.NotNull(waitForJsGlobals(central));
+                string centralSite = central.Substring(0, central.IndexOf("Services/"));
+                // the farmer's account on the central site; the gateway's combox registered there at the factory, its serial number on the gateway
+                post(central + "Signup", new JObject { ["prmUserName"] = "Farmer", ["prmUserEmail"] = "farmer@example.com", ["prmPassword"] = "Secret-1" }.ToString());
+                string userToken = (string)login(central, "farmer@example.com", "Secret-1")["reponseObj"]["FarmUser"]["UserToken"];
+                post(central + "CreateAccount", new JObject { ["prmAccountName"] = "Farms", ["prmAccountPassword"] = "pw" }.ToString(), userToken);
+                int accountID = (int)post(central + "GetUserAccountsHierarchy", new JObject { ["prmIsActive"] = true }.ToString(), userToken)["reponseObj"][0]["AccountID"];
+                string serial = "GW" + Guid.NewGuid().ToString("N").Substring(0, 10);
+                post(central + "TestRunner_RegisterCombox", new JObject { ["prmComments"] = "factory", ["prmSerialNumber"] = serial, ["prmVersionNumber"] = "5.1" }.ToString(), userToken);
+                Directory.CreateDirectory(Path.Combine(_root, "gateway", "DB"));
+                File.WriteAllText(Path.Combine(_root, "gateway", "DB", "ComboxSerialNumber.txt"), serial);
+
+                string gateway = startSite("Gateway.config", "gateway", prmCentralSite: centralSite);
+                Assert.NotNull(waitForJsGlobals(gateway));
+                // the gateway's activation form: the farm's settings, then (below) the accounts it joins on the central site
+                var farm = new JObject { ["GatewayAliasName"] = "North", ["ComPort"] = line.HostPty, ["Baudrate"] = 9600, ["MaxHousesToScan"] = 2, ["DicHousesToScan"] = new JObject { ["2"] = "" } };
+                JObject activated = post(gateway + "ActivateGateway", new JObject { ["prmGatewayInfo"] = farm }.ToString());
+                string adminToken = (string)activated["reponseObj"]["FarmUser"]["UserToken"];
+                Assert.Contains("Temperature", waitForMenu(gateway, 2, adminToken).ToString());
+
+                // the gateway is joined to the farmer's account on the central site, and links to its hub
+                farm["GatewayName"] = serial;
+                farm["RegionUrl"] = centralSite;
+                JObject joined = post(gateway + "SaveGatewayAccounts", new JObject
+                {
+                    ["prmGatewayInfo"] = farm,
+                    ["prmActivationUserToken"] = userToken, ["prmLstAccountIDs"] = new JArray(accountID), ["prmGatewayCodeToRepalce"] = null
+                }.ToString(), adminToken);
+                Assert.Equal(0, (int)joined["reponseObj"]["ResultCode"]);
+
+                JObject connected = null;
+                for (int i = 0; i < 120 && (connected == null || (int)connected["reponseObj"]["ResultCode"] != 0); i++, Thread.Sleep(500))
+                    connected = post(central + "ConnectToGateway", new JObject { ["prmGatewayCode"] = serial, ["prmGatewayAliasName"] = "North" }.ToString(), userToken);
+                Assert.Equal(0, (int)connected["reponseObj"]["ResultCode"]);
+                string farmConnectionToken = (string)connected["reponseObj"]["FarmConnectionInfo"]["ConnectionToken"];
+
+                // the temperature curve's first day, read through the central site from the gateway's controller
+                JObject data = post(central + "RNBL_GetCommandData", new JObject { ["prmGetCommandDataParams"] = new JObject
+                {
+                    ["HouseNumber"] = 2, ["RoomNumber"] = 0, ["CommandID"] = 10, ["ClientLanguageIndex"] = 1, ["PageNumber"] = 0
+                } }.ToString(), userToken, farmConnectionToken);
+                Assert.Equal("30", (string)data["reponseObj"]["dsData"]["Data"][0]["Vent"]);
+
+                // the user's page on the farm's dashboard (no house) links to the central site's push hub, and the houses' dashboards come live
+                var dashboard = new System.Threading.Tasks.TaskCompletionSource<JToken[]>();
+                using (var push = new HubConnection(centralSite,
+                    new System.Collections.Generic.Dictionary<string, string> { ["userToken"] = userToken, ["farmConnectionToken"] = farmConnectionToken, ["houseNumber"] = "-1" }))
+                {
+                    push.CreateHubProxy("notificationsServices").On<JToken, JToken>("onHouseDashboardDataChanged", (farmData, gatewayInfo) =>
+                    {
+                        if (farmData?["FarmHouses"] is JArray houses && houses.Count > 0) dashboard.TrySetResult(new[] { houses[0], gatewayInfo });
+                    });
+                    push.Start().Wait(30000);
+                    Assert.True(dashboard.Task.Wait(60000), "no dashboard pushed to the web user");
+                    Assert.Equal(serial, (string)dashboard.Task.Result[1]["GatewayName"]);
+                    Assert.Equal(2, (int)dashboard.Task.Result[0]["HouseNumber"]);
+                }
+            }
         }
 
         [FactWhenSiteRuns]

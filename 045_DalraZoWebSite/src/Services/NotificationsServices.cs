@@ -62,7 +62,7 @@ namespace DalraZo.WebSite.Services
 
         private void addUserConnection()
         {
-            if (clsMngStat_AppSettings.RuntimeMode != eRuntimeModes.WebSite)
+            if (clsMngStat_AppSettings.RuntimeMode != eRuntimeModes.TouchController)
             {
                 if (String.IsNullOrWhiteSpace(Context.QueryString["userToken"]) == false)
                 {
@@ -102,7 +102,7 @@ namespace DalraZo.WebSite.Services
                     }
 
                     //2. Insert connection to Gateway connection
-                    if (clsMngStat_AppSettings.RuntimeMode == eRuntimeModes.CentralWeb)
+                    if (clsMngStat_AppSettings.RuntimeMode == eRuntimeModes.Web)
                     {
                         if (clsGlobals.WebDBObj.IsLoadAllUserAccountsComplete == true)
                         {
@@ -170,7 +170,7 @@ namespace DalraZo.WebSite.Services
         /// </summary>
         private void removeUserConnection()
         {
-            if (clsMngStat_AppSettings.RuntimeMode != eRuntimeModes.WebSite)
+            if (clsMngStat_AppSettings.RuntimeMode != eRuntimeModes.TouchController)
             {
                 String sUserToken = Context.QueryString["userToken"];
                 String sFarmConnectionToken = Context.QueryString["farmConnectionToken"];
@@ -199,7 +199,7 @@ namespace DalraZo.WebSite.Services
                 var objFarmUser = HttpRuntime.Cache[sUserToken] as clsFarmUser;
 
                 ///2. Remove Gateway Connection
-                if (clsMngStat_AppSettings.RuntimeMode == eRuntimeModes.CentralWeb)
+                if (clsMngStat_AppSettings.RuntimeMode == eRuntimeModes.Web)
                 {
                     if (clsGlobals.WebDBObj.IsLoadAllUserAccountsComplete == true)
                     {
