@@ -67,7 +67,8 @@ Public Enum MDT_COLUMNS As Byte
     ' The tables' (001/002) name for the caption column.
     Caption = CAPTION_TEXT
     CaptionText = CAPTION_TEXT
-    DisplayName = 53
+    ' The history tables' name for the column header they show.
+    DisplayName = HEADER_TEXT
     FromLangKey = 54
     HeaderText = HEADER_TEXT
     LeftMenuItem = 55

@@ -34,6 +34,7 @@ Public Enum Memory_Version As Integer
     V17_Version = VER17
     V1_Version = VER1
     V4_Version = VER4
-    ' The engine (029) parses this name from text.
+    ' The engine (029) parses these names from text.
     Version_11 = VER11
+    Version_33 = 33
 End Enum

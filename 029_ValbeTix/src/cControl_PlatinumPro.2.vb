@@ -244,7 +244,7 @@ Partial Class cControl_PlatinumPro
             ' Feed rate and daily male/female counts are sent only for Version_33 and later. This
             ' uses the initiator's MemoryVersion, not ControllerInfo as in
             ' InitMainScreenTableData.
-            If m_objTablesPreferencesInitiator.MemoryVersion >= [Enum].Parse(m_objTablesPreferencesInitiator.MemoryVersion.GetType(), "Version_33") Then
+            If m_objTablesPreferencesInitiator.MemoryVersion >= [Enum].Parse(GetType(DalnoMex.Memory_Version), "Version_33") Then
                 m_objMainScreenParametersManager.UpdateItemValueByKey(MainScreenParametersKeys.Daily_DayFeedRate, MainScreen.Daily_WaterFeedRate, m_intControllerNumber)
 
                 m_objMainScreenParametersManager.UpdateItemValueByKey(MainScreenParametersKeys.TOTAL_MALE_MORTALITY, MainScreen.TotalDailyMaleMortality, m_intControllerNumber)

@@ -136,7 +136,8 @@ Partial Friend Class cControl_PlatinumPro
     Public Overrides Function LoadIOMap() As Boolean
         Me.m_boolLoadConfigProcessSucceded = True
         'Performance optimization
-        If Me.m_objConfigurator.SignatureHasChanged(SignatureType.IO Or SignatureType.Program, "LoadIOMap") Then
+        ' The configurator keeps one flag a signature; the IO map is read when either changed.
+        If (Me.m_objConfigurator.SignatureHasChanged(SignatureType.IO, "LoadIOMap") Or Me.m_objConfigurator.SignatureHasChanged(SignatureType.Program, "LoadIOMap")) Then
 
             'Get last io map from configurator object
             Dim objIOMap As New IOMap
@@ -157,7 +158,8 @@ Partial Friend Class cControl_PlatinumPro
             Me.m_objDevicesGroupsManager.LoadIOMap(CType(Me.m_objConfigurator.GetConfiguration(ConfigurationType.IOMap), IOMap))
             '# End 20/01/2011
 
-            Me.m_objConfigurator.SaveSignature(SignatureType.IO Or SignatureType.Program)
+            Me.m_objConfigurator.SaveSignature(SignatureType.IO)
+            Me.m_objConfigurator.SaveSignature(SignatureType.Program)
         End If
 
         ' The result is True in every case. Read failures show only in
@@ -167,7 +169,7 @@ Partial Friend Class cControl_PlatinumPro
 
 
     Public Overrides Function LoadOutputDevicesMap(ByRef IOMap As IOMap) As Boolean
-        If Me.m_objConfigurator.SignatureHasChanged(SignatureType.IO Or SignatureType.Program, "LoadOutputDevicesMap") = True Then
+        If (Me.m_objConfigurator.SignatureHasChanged(SignatureType.IO, "LoadOutputDevicesMap") Or Me.m_objConfigurator.SignatureHasChanged(SignatureType.Program, "LoadOutputDevicesMap")) = True Then
 
             Dim objFreeControllerMap As New ControllerOutputDeviceMap
             Me.ReadControllerDeviceMapFromController(objFreeControllerMap)
@@ -218,7 +220,7 @@ Partial Friend Class cControl_PlatinumPro
 
     Public Overrides Function LoadInputDevicesMap(ByRef IOMap As IOMap) As Boolean
 
-        If Me.m_objConfigurator.SignatureHasChanged(SignatureType.IO Or SignatureType.Program, "LoadInputDevicesMap") = True Then
+        If (Me.m_objConfigurator.SignatureHasChanged(SignatureType.IO, "LoadInputDevicesMap") Or Me.m_objConfigurator.SignatureHasChanged(SignatureType.Program, "LoadInputDevicesMap")) = True Then
 
             Dim objSensorMap As New ControllerInputDevicesMap
             Call ReadControllerSensorsMap(objSensorMap)

@@ -201,10 +201,15 @@ Partial Friend Class cControl_PlatinumPro
                 ' set ControllerDT
                 Dim dt As New structDT
                 ' The date comes from the PC clock and only hour and minute come from the
-                ' controller. An empty hour or minute stays at the structure's default of 0.
+                ' controller: from the fast main screen where it is read, else from its time table (93).
                 dt.Year = Date.Today.Year
                 dt.Month = Date.Today.Month
                 dt.Day = Date.Today.Day
+                If Me.m_objFastMain_Screen.Hour = String.Empty Then
+                    UpdateOverviewStatusData()
+                    dt.Hour = Me.m_controllerTime.Hour
+                    dt.Minute = Me.m_controllerTime.Minute
+                End If
                 If Me.m_objFastMain_Screen.Hour <> String.Empty Then
                     dt.Hour = CInt(Me.m_objFastMain_Screen.Hour)
                 End If
@@ -214,7 +219,8 @@ Partial Friend Class cControl_PlatinumPro
 
                 objStatus.ControllerDT = dt
                 objStatus.HouseBoordingStatus = Me.HouseBroodingMode
-                If Me.m_objFastMain_Screen.Time <> String.Empty Then
+                ' An unread fast main screen has no hour, and its Time would read as midnight.
+                If Me.m_objFastMain_Screen.Hour <> String.Empty Then
                     ' CDate throws on unparsable text. The Catch then returns objStatus with only
                     ' the fields set so far.
                     Me.m_controllerTime = CDate(Me.m_objFastMain_Screen.Time)

@@ -349,7 +349,7 @@ Partial Public MustInherit Class cController
             ' Only the first table is searched, and only the first row with this key name is
             ' changed.
             Dim connectionStatusValue = (From rowMainScreen In m_dsMainScreenTouchData.Tables(0).Rows() _
-                                    Where rowMainScreen.ParameterKeyName = "House_Connection_Status").FirstOrDefault()
+                                    Where rowMainScreen("ParameterKeyName") = "House_Connection_Status").FirstOrDefault()
             If connectionStatusValue IsNot Nothing Then
                 ' The status is stored as its integer enum value, not its name.
                 connectionStatusValue("ParameterValue") = CInt([Enum].Parse(GetType(eConnectionStatus), connectionStatus))

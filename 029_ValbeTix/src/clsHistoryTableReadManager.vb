@@ -219,9 +219,8 @@ Public Class clsHistoryTableReadManager
     End Property
 
     Public Sub SetTable(ByRef HistoryTableObject As SolnoLio.cTable, ByVal prmHistoryTableName As String, ByVal HistoryLangaugeTable As String)
-        ' The mutex is released in SaveHistoryDB, reached through END_OF_PROCESS, so it is
-        ' held for the whole read. A Mutex must be released by the thread that acquired it, so
-        ' SetTable, LoadHistoryTable and the final SaveHistoryDB have to run on one thread.
+        ' The mutex is released in EndOfProccess, so it is held for the whole read; SetTable and
+        ' LoadHistoryTable have to run on one thread.
         mutexObj.WaitOne()
         Utilities.WriteLoggerFile("HistoryTableManager", "SetTable", controllerNumber, 0, vbTab & vbTab & "START THE PROCESS Of LOADING TABLE " & prmHistoryTableName, 0, m_boolLogProcess, False, "", False, False, "", m_boolLogProcess)
         m_boolAbortProcess = False
@@ -295,10 +294,6 @@ Public Class clsHistoryTableReadManager
                 Utilities.WriteErrorToFile("HistoryTableManager", "SaveHistoryDB", controllerNumber, 0, ex.ToString, 0, False)
             End Try
         End If
-        ' Releases the mutex taken in SetTable, also when the controller has no history
-        ' database. Called on a thread that does not own the mutex, ReleaseMutex throws
-        ' ApplicationException.
-        mutexObj.ReleaseMutex()
     End Sub
 
     Private Sub ResetDBAfterSignatureChangeDetected()
@@ -652,6 +647,8 @@ Public Class clsHistoryTableReadManager
 
     Protected Overridable Sub EndOfProccess()
         SaveHistoryDB(DirectCast(m_objTable, SolnoLio.cHistoryTable).TableDB)
+        ' Releases the mutex taken in SetTable on the thread that took it (the dequeue thread saves too).
+        mutexObj.ReleaseMutex()
         EventManagerObj.Raise_Event(clsEventsManager.Events.History_Table_Read_Finished)
         _IDLE_STATE()
     End Sub

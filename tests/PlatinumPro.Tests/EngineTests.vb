@@ -35,6 +35,16 @@ Public Class EngineTests
     End Sub
 
     <Fact>
+    Public Sub TheScanReadsTheOutputMapIntoTheHousesIOMap()
+        ' With the IO map's signature new, the engine reads command 28 as it loads the controller; the
+        ' configurator keeps the map (the house's IOMap file) and hands it to the devices manager.
+        Dim map As String = Directory.GetFiles(Path.Combine(m_farm.Folder, "work", "Setting"), "IOMap_*.xml", SearchOption.AllDirectories).Single()
+        Dim device As XElement = XDocument.Load(map).Descendants("OutputDevicesMap").Elements("DeviceConfigData").Single()
+        Assert.Equal(New String() {"3", "1", "5", "2", "RELAY_CARD"}, {device.Element("DeviceID").Element("GroupID"), device.Element("DeviceID").Element("DeviceNumber"),
+            device.Element("AbsChannel"), device.Element("CardSlotNumber"), device.Element("CardKind")}.Select(Function(e) e.Value).ToArray())
+    End Sub
+
+    <Fact>
     Public Sub TheActiveAlarmsAreListedAndAnAlarmResetIsSent()
         Dim alarms As DataTable = Read(7)
         Assert.Equal(New String() {"Number", "Alarm", "Day", "Time", "State", "Code"}, alarms.Columns.Cast(Of DataColumn).Select(Function(c) c.ColumnName).ToArray())
@@ -100,10 +110,13 @@ Public Class EngineTests
     End Sub
 
     <Fact>
-    Public Sub TheHumidityHistoryRecordsAreReadIntoTheHousesHistoryDatabase()
+    Public Sub TheHumidityHistoryRecordsAreReadIntoTheHousesHistoryDatabaseAndShown()
         ' The history manager reads the daily property (339) for the controller's last record
-        ' index, then the humidity records (84) up to it, and keeps them in the house's history file.
-        m_farm.GetTable(84, Nothing)
+        ' index, then the humidity records (84) up to it, and keeps them in the house's history file;
+        ' the table shows them a row each in percent, by the grid metadata's field names.
+        Dim shown As DataTable = Read(84)
+        Assert.Equal(New String() {"QueueRecord_GrowthDay", "QueueRecord_MinimumValue", "QueueRecord_AverageValue", "QueueRecord_MaximumValue"}, shown.Columns.Cast(Of DataColumn).Select(Function(c) c.ColumnName).ToArray())
+        Assert.Equal(New String() {"1|40|51|60", "2|40|52|60", "3|40|53|60"}, shown.AsEnumerable().Select(Function(r) String.Join("|", r.ItemArray)).ToArray())
         Dim file As String = Directory.GetFiles(Path.Combine(m_farm.Folder, "global", "History"), "*.dat", SearchOption.AllDirectories).Single(Function(f) Path.GetFileName(f) <> "MasterSignature.dat")
         Dim records As New DataTable
         records.ReadXml(file)
@@ -139,5 +152,26 @@ Public Class MainScreenTests
             Threading.Thread.Sleep(500)
         Next
         Assert.Equal("42", day)
+    End Sub
+
+    <Fact>
+    Public Sub TheMainScreenReadSendsTheControllersTimeAndGrowthDay()
+        ' After a main-screen read the engine raises the house's status: the growth day from the
+        ' dashboard and, as the Pro reads no fast main screen, the time from its time table (93).
+        Dim statuses As New Concurrent.BlockingCollection(Of clsOverviewStatus)
+        Dim handler As OnControllerDTChangedEventHandler = Sub(s, h, r, status) statuses.Add(status)
+        AddHandler m_farm.Engine.OnControllerDTChanged, handler
+        Try
+            m_farm.GetTable(0, Nothing)
+            Dim status As clsOverviewStatus = Nothing
+            For i = 1 To 20
+                Assert.True(statuses.TryTake(status, 20000), "no OnControllerDTChanged")
+                If status.GrowthDay = 42 Then Exit For
+            Next
+            Assert.Equal(42, status.GrowthDay)
+            Assert.Equal({14, 35}, {status.ControllerDT.Hour, status.ControllerDT.Minute})
+        Finally
+            RemoveHandler m_farm.Engine.OnControllerDTChanged, handler
+        End Try
     End Sub
 End Class

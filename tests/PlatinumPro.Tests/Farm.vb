@@ -18,10 +18,14 @@ Public Class Farm
 
     ' The system configuration (14) names one card: a relay card of 32 channels in slot 2. Passwords (18):
     ' owner 1111, user 1 1234, the others none; the security user (266) it logs in as. House dimensions
-    ' (67): three lengths and the area, Singles. The menus' signatures (267), read before the web cache. The foggers' humidity band (158), a Single. The active
+    ' (67): three lengths and the area, Singles. The time (93): minutes since midnight, a Single (14:35),
+    ' and the tables read with it: the date (92: day, month, year - 2000, day of week), growth day 42 (11),
+    ' flock number (13) and new-flock flag (94). The menus' signatures (267), read before the web cache. The
+    ' foggers' humidity band (158), a Single. The active
     ' alarms (7): alarm 12 on day 5 at 14:05, then an empty slot. The daily history property (339):
     ' database and table signatures, then the last record index, 3; the humidity history (84) holds
     ' records 1 to 3 (growth day, index, average, minimum, maximum in tenths of a percent).
+    ' The output map (28): device 1 of group 3 on channel 5 of the relay card in slot 2, a 23-byte record.
     ' The tables the controller holds (command, bytes); a table's length is its command size, and the
     ' engine moves a small table as one 16-byte block.
     Public Shared Function Tables() As Dictionary(Of Integer, Byte())
@@ -33,6 +37,8 @@ Public Class Farm
             {3, New Byte(15) {}},
             {67, {100.0F, 80.0F, 12.0F, 0.0F}.SelectMany(Function(v) BitConverter.GetBytes(v)).ToArray()},
             {158, BitConverter.GetBytes(2.5F).Concat(New Byte(11) {}).ToArray()},
+            {28, BitConverter.GetBytes(3 Or 1 << 8).Concat(New Short() {5, 2, 0, 0}.SelectMany(Function(v) BitConverter.GetBytes(v))).Concat(New Byte() {0, 0, CARD_KIND.RELAY_CARD}).Concat(New Byte(7) {}).ToArray()},
+            {93, BitConverter.GetBytes(CSng(14 * 60 + 35)).Concat(New Byte(11) {}).ToArray()}, {92, New Byte() {15, 12, 26, 2}.Concat(New Byte(11) {}).ToArray()}, {11, New Byte() {42, 0}.Concat(New Byte(13) {}).ToArray()}, {13, New Byte(15) {}}, {94, New Byte(15) {}},
             {7, New Short() {12, 1, 5, (14 << 11) Or (5 << 5), 0, 0, 0, 0}.SelectMany(Function(v) BitConverter.GetBytes(v)).ToArray()},
             {339, New Integer() {&H5D8F5000, &H5D8F5100, 3}.SelectMany(Function(v) BitConverter.GetBytes(v)).ToArray()},
             {84, Enumerable.Range(1, 3).SelectMany(Function(n) New Short() {CShort(n), CShort(n), CShort(500 + 10 * n), CShort(400), CShort(600)}).SelectMany(Function(v) BitConverter.GetBytes(v)).ToArray()}}

@@ -63,7 +63,7 @@ namespace RNBLEngine.Tests
             WriteUnit(1, "20 0 0 5", Version(4, 11, 8, 1, 0, false), new Dictionary<int, byte[]>
             {
                 { 4, new byte[] { 0, 0x50, 0x8F, 0x5D, 1, 0x50, 0x8F, 0x5D, 2, 0x50, 0x8F, 0x5D, 3, 0x50, 0x8F, 0x5D } },
-                { 14, new byte[1024] }, { 33, new byte[1024] }, { 35, new byte[1024] }, { 144, new byte[1024] }, { 43, new byte[1024] }, { 261, new byte[1024] },
+                { 14, new byte[1024] }, { 28, new byte[1024] }, { 33, new byte[1024] }, { 35, new byte[1024] }, { 144, new byte[1024] }, { 43, new byte[1024] }, { 261, new byte[1024] },
                 // Passwords (command 18): owner 1111, user 1 1234, the others none; the security user (266) it logs in as.
                 { 18, new byte[] { 0x57, 4, 0xD2, 4, 0, 0, 0, 0, 0, 0, 0, 0, 0, 0, 0, 0 } }, { 266, new byte[16] },
                 // Timer settings (244): five Int16 pairs (off, on); the grid shows the last four.
