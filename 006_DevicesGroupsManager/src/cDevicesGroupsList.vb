@@ -57,9 +57,10 @@ Public Class cDevicesGroupsList
 		End Get
 	End Property
 
+	''' <summary>The group at a one-based position in group ID order.</summary>
 	Friend ReadOnly Property DeviceByIndex(ByVal Deviceindex As Int32) As cDeviceGroup
 		Get
-			Return m_objListDevicesGroupsByID.Item(Deviceindex)
+			Return m_objListDevicesGroupsByID.Values(Deviceindex - 1)
 		End Get
 	End Property
 

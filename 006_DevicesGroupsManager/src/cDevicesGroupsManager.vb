@@ -294,6 +294,16 @@ Public Class cDevicesGroupsManager
         m_objWorkingList = m_arrayObjDeviceGroupLists(IOType)
     End Sub
 
+    ''' <summary>
+    ''' NONE names no list: the group is then looked for by its name, among the outputs first.
+    ''' </summary>
+    Private Sub SetWorkingList(ByVal GroupName As String, ByVal IOType As TypeOfIO)
+        If IOType = TypeOfIO.NONE Then
+            IOType = If(m_arrayObjDeviceGroupLists(TypeOfIO.Output) IsNot Nothing AndAlso m_arrayObjDeviceGroupLists(TypeOfIO.Output).ContainsGroup(GroupName), TypeOfIO.Output, TypeOfIO.Input)
+        End If
+        SetWorkingList(IOType)
+    End Sub
+
     Private Sub SetWorkingList(ByVal CardKind As CARD_KIND)
         Dim TypeOfIOForWork As TypeOfIO
         TypeOfIOForWork = GetTypeOfIOFromCardKind(CardKind)
@@ -1039,7 +1049,7 @@ Public Class cDevicesGroupsManager
         '
         Try
             '
-            SetWorkingList(TypeOfIO)
+            SetWorkingList(DeviceGroupName, TypeOfIO)
             If m_objWorkingList.ContainsGroup(DeviceGroupName) = False Then
                 Return False
             End If
@@ -1052,7 +1062,7 @@ Public Class cDevicesGroupsManager
     Public Function AtLeastOneDeviceInGroupIsConnected(ByVal DeviceGroupName As String, TypeOfIO As TypeOfIO) As Boolean
         Try
             '
-            SetWorkingList(TypeOfIO)
+            SetWorkingList(DeviceGroupName, TypeOfIO)
             If m_objWorkingList.ContainsGroup(DeviceGroupName) = False Then
                 Return False
             End If
@@ -1077,7 +1087,7 @@ Public Class cDevicesGroupsManager
     End Function
     Public Function MaxDevicesInGroup(ByVal GroupName As String, TypeOfIO As TypeOfIO) As Short
         '
-        SetWorkingList(TypeOfIO)
+        SetWorkingList(GroupName, TypeOfIO)
         If m_objWorkingList.ContainsGroup(GroupName) = False Then
             Return 0
         Else
@@ -1148,7 +1158,7 @@ Public Class cDevicesGroupsManager
     End Function
     Public Function NumberOfDevicesConnectedInGroup(ByVal GroupName As String, TypeOfIO As TypeOfIO) As Short
         Try
-            SetWorkingList(TypeOfIO)
+            SetWorkingList(GroupName, TypeOfIO)
             Return (m_objWorkingList.Item(GroupName).TotalConnectedDevices)
 
         Catch ex As Exception

@@ -12,7 +12,8 @@ Public Enum OutputDeviceTypeIs As Byte
     IS_ANALOG_OUT_OR_COMM
     IS_RELAY_ANALOG_OUT_OR_COMM
     ' Names that callers in other parts use: an alias stands for the member it means; no source numbers the rest.
-    ODC = 8
-    ODT = 9
-    OHT = 10
+    ' The device types a relay can serve, as the relay layout lists its groups.
+    ODC = IS_RELAY_ANALOG_OUT_OR_COMM
+    ODT = IS_RELAY
+    OHT = IS_RELAY_OR_ANALOG_OUT
 End Enum

@@ -27,7 +27,7 @@ Public Enum RelayCardType As Byte
     LoadCell = 110
     NC = NORMALY_CLOSE
     NO = NORMALY_OPEN
-    NO_Curr = 111
+    NO_Curr = CARD_N_O_CURRENT
     NO_Emer = 112
     NO_Ven = 113
     None = NOT_AVAILABLE

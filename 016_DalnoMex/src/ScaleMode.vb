@@ -17,10 +17,10 @@ Public Enum ScaleMode As Byte
     MamMaleMode = 11
     Mix = MIXED
     MixedMode = MIXED
-    Mode1 = 12
-    Mode2 = 13
-    Mode3 = 14
-    Mode4 = 15
+    Mode1 = SEXED
+    Mode2 = MIXED
+    Mode3 = FEMALE
+    Mode4 = MALE
     None = UN_KNOWN
     One_Scale_8_Weights = 16
     SexedMode = SEXED

@@ -14,12 +14,14 @@ Public Enum InputDeviceTypeIs As Byte
   IS_ANALOG_IN
   IS_SCALE
   ' Names that callers in other parts use: an alias stands for the member it means; no source numbers the rest.
-  GCA = 4
-  GCH = 5
-  ILC = 6
-  ILT = 7
-  MAM = 8
-  PIT = 9
+  ' The device types the devices manager lists for a card kind, where a number on the output side
+  ' reads as an OutputDeviceTypeIs.
+  GCA = OutputDeviceTypeIs.IS_RELAY_OR_ANALOG_OUT
+  GCH = OutputDeviceTypeIs.IS_ANALOG_OUT_OR_COMM
+  ILC = IS_DIGITAL_IN
+  ILT = IS_ANALOG_IN
+  MAM = OutputDeviceTypeIs.IS_RELAY_ANALOG_OUT_OR_COMM
+  PIT = OutputDeviceTypeIs.IS_ANALOG_OUT
 End Enum
 
 Public Enum LengthUnits As Byte

@@ -20,8 +20,22 @@ Partial Public MustInherit Class cHistoryTable
         m_intTotalNofRecordsToComplete = 0
         m_intTotalNofRecords = 0
         m_intCurrentControllerIndex = 0
+        m_intListAddedIndexes.Clear()
         PCTableIndex = PCIndex
         CurrentControllerTableIndex = ControllerIndex
+    End Sub
+
+    ''' <summary>
+    ''' The adjusting that the records' AddedIndexes are kept for: a read starts at the last record
+    ''' the PC holds, so that record comes again; the row held before is dropped and the row just
+    ''' read (one of the last AddedIndexes.Count rows) stays.
+    ''' </summary>
+    Protected Sub RemoveRowsReadAgain()
+        If m_dtObjTableDB Is Nothing OrElse Not m_dtObjTableDB.Columns.Contains(RecordIndex) Then Return
+        Dim setAdded As New HashSet(Of Double)(m_intListAddedIndexes.Select(Function(i) Val(i)))
+        For i As Integer = m_dtObjTableDB.Rows.Count - m_intListAddedIndexes.Count - 1 To 0 Step -1
+            If setAdded.Contains(Val(m_dtObjTableDB.Rows(i)(RecordIndex))) Then m_dtObjTableDB.Rows.RemoveAt(i)
+        Next
     End Sub
 
     ''' <summary>

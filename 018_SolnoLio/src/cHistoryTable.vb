@@ -477,6 +477,7 @@ Partial Public MustInherit Class cHistoryTable
                     System.Threading.Thread.Sleep(1)
                 End While
                 ' The table is saved once, only after the queue has drained.
+                RemoveRowsReadAgain()
                 SaveHistoryTableDatabase()
 
                 m_boolDequeueThreadIsRunning = False

@@ -312,8 +312,8 @@ Public Class clsRNP
 
             _IsHistoryRequest = False
 
-            ' A non-zero offset marks a history request. Each block is then copied to the start of
-            ' _conv_buf instead of at its offset.
+            ' A non-zero offset marks a history request. Its blocks then fill _conv_buf from the
+            ' start instead of at their offsets.
             If MessageOffset <> 0 Then
                 _IsHistoryRequest = True
             End If
@@ -744,10 +744,13 @@ Public Class clsRNP
                         If DataChecksum(_InBuffer, _BlockSize, _InBuffer(_BlockSize), DATA_CHECK) Then
 
                             Try
-                                ' DB and history blocks go to the start of _conv_buf; other reads
-                                ' place each block at its running address.
-                                If _RequestType = Request_Type.ReqDbFile OrElse _IsHistoryRequest = True Then
+                                ' DB blocks go to the start of _conv_buf, history blocks after the
+                                ' bytes of the read before them; other reads place each block at its
+                                ' running address.
+                                If _RequestType = Request_Type.ReqDbFile Then
                                     Array.Copy(_InBuffer, 0, _conv_buf, 0, _BlockSize)
+                                ElseIf _IsHistoryRequest = True Then
+                                    Array.Copy(_InBuffer, 0, _conv_buf, _conv_buf.Length - 1 - CLng(_MessageSize), _BlockSize)
                                 Else
                                     Array.Copy(_InBuffer, 0, _conv_buf, CLng(_DataAddress), _BlockSize)
                                 End If

@@ -81,7 +81,12 @@ Partial Public Class ControllerOutputDeviceMap
                     Utilities.ElementConverterA(conv_buf, m_structDeviceMap.MaximumVolt_Out, DataDirection.DATA_TO_PC, intIndex)
                 End If
             End If
-            listDevices.Add(m_structDeviceMap)
+            ' From memory version 8 on, the map holds the input devices too, told apart by their card kind.
+            If m_boolForOutput AndAlso m_intMemoryVersion >= 8 AndAlso m_structDeviceMap.InputOrOutput = TypeOfIO.Input Then
+                m_listObjInputConfigData.Add(m_structDeviceMap)
+            Else
+                listDevices.Add(m_structDeviceMap)
+            End If
         Next
     End Sub
 

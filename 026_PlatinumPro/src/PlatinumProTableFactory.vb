@@ -599,6 +599,7 @@ Public Class PlatinumProTableFactory
             Case ControllerType.cLayer208
 
         End Select
+        m_objTable = New VersionInfo
     End Sub
 
 #End Region

@@ -123,4 +123,21 @@ Public Class DevicesGroupsManagerTests
         Assert.Equal(2S, emergency(2).DeviceNumber)
         Assert.Equal("TunnelFan", emergency(2).GroupKeyName)
     End Sub
+
+    <Fact>
+    Public Sub AGroupAskedForWithNoListIsFoundByItsNameInEitherList()
+        ' The tables ask with TypeOfIO.NONE for groups that may sit on either side.
+        Dim manager As cDevicesGroupsManager = LoadedManager(Relay(TUNNEL_FAN, 2, 7))
+        Assert.Equal(4S, manager.MaxDevicesInGroup("TunnelFan", TypeOfIO.NONE))
+        Assert.Equal(2S, manager.MaxDevicesInGroup("Temperature", TypeOfIO.NONE))
+        Assert.Equal(1S, manager.NumberOfDevicesConnectedInGroup("TunnelFan", TypeOfIO.NONE))
+        Assert.True(manager.AtLeastOneDeviceInGroupIsConnected("TunnelFan", TypeOfIO.NONE))
+    End Sub
+
+    <Fact>
+    Public Sub TheRelayLayoutListsTheRelayGroupsLeftByTheControllersDefinition()
+        ' After the controller's definition only tunnel fans (a relay group) and temperature remain.
+        Dim manager As cDevicesGroupsManager = LoadedManager()
+        Assert.Equal({New KeyValuePair(Of String, Byte)("Tunnel Fan", TUNNEL_FAN)}, manager.GetGroupIDsGroupNamesForRelay())
+    End Sub
 End Class

@@ -34,6 +34,14 @@ Public Class clsRNPTests
     End Sub
 
     <Fact>
+    Public Sub ReadMessage_AtAnOffsetBelowItsSizeKeepsBothBlocksInOrder()
+        ' A history read of 20 bytes at 10 comes in two blocks (10 at 10, then 10 at 20).
+        Dim buffer(20) As Byte
+        Assert.True(m_rnp.ReadMessage(buffer, 1, 5, 20, 10, 1))
+        Assert.Equal(ControllerLine.Command5.Skip(10).Take(20).ToArray(), buffer.Take(20).ToArray())
+    End Sub
+
+    <Fact>
     Public Sub TransmitMessage_IsKeptAndReadBack()
         Dim data As Byte() = Enumerable.Range(0, 200).Select(Function(i) CByte(255 - i)).ToArray()
         Assert.True(m_rnp.TransmitMessage(data, 1, 6, 200, 0, 1, True, 0))

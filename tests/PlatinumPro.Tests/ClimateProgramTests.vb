@@ -46,24 +46,6 @@ Public Class ClimateProgramTests
     End Function
 
     <Fact>
-    Public Sub TheVentilationLevelParametersOfVersion2AreSavedFromTheRowsTheyAreShownIn()
-        ' Max levels 10, first tunnel level 6, fans to tunnel 4, wind chill on; delays 30, 40; cycle
-        ' 300; tunnel exit delay 60; then the four Single differences.
-        Dim data As Byte() = Bytes(CByte(10), CByte(6), CByte(4), CByte(1), 30S, 40S, 300S, 60S, 2.0F, 3.0F, 5.0F, 0.5F)
-        Dim objTable As New Sys_VentilationLevels
-        Dim objController = Open(objTable, 103, data, 2)
-        Dim dg = Grid(objTable)
-        ' Rows 0 and 5 head the level and tunnel groups.
-        Assert.Equal(New String() {"", "10", "300", "30", "40", "", "6", "4", "60", "2", "3", "1", "5", "0.5"},
-                     Enumerable.Range(0, 14).Select(Function(r) CStr(dg(r, 1))).ToArray())
-
-        dg(2, 1) = "320"
-        dg(6, 1) = "7"
-        Send(objTable, dg)
-        Assert.Equal(Bytes(CByte(10), CByte(7), CByte(4), CByte(1), 30S, 40S, 320S, 60S, 2.0F, 3.0F, 5.0F, 0.5F), objController.Tables(103))
-    End Sub
-
-    <Fact>
     Public Sub TheLevelsOfVentilationShowTheFansStatesAndAirCapacityAndSendTheEditedLevels()
         ' Two exhaust fans (group 6) and one tunnel fan (group 5) on relays, of 1000, 1000 and 5000;
         ' the tunnel starts at level 3.

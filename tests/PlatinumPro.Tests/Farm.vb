@@ -16,7 +16,7 @@ Public Class Farm
     Private ReadOnly m_ready As New ManualResetEvent(False)
     Private m_socat, m_simulator As Process
 
-    ' The system configuration (14) names one card: a relay card of 32 channels in slot 2. Passwords (18):
+    ' Passwords (18):
     ' owner 1111, user 1 1234, the others none; the security user (266) it logs in as. House dimensions
     ' (67): three lengths and the area, Singles. The time (93): minutes since midnight, a Single (14:35),
     ' and the tables read with it: the date (92: day, month, year - 2000, day of week), growth day 42 (11),
@@ -25,23 +25,45 @@ Public Class Farm
     ' alarms (7): alarm 12 on day 5 at 14:05, then an empty slot. The daily history property (339):
     ' database and table signatures, then the last record index, 3; the humidity history (84) holds
     ' records 1 to 3 (growth day, index, average, minimum, maximum in tenths of a percent).
-    ' The output map (28): device 1 of group 3 on channel 5 of the relay card in slot 2, a 23-byte record.
+    ' The device groups (records of group ID, most devices and device type): outputs (33) radiant
+    ' high 3 (2 relays), tunnel fans 5 (2 relays), curtain open 11 and close 12 (1 relay each), light
+    ' dimmer 50 (1 analog output); inputs (35) temperature 53 (2 analog inputs), potentiometer 62 (1)
+    ' and silo 70 (4 scales). The system configuration (14) names the relay card and an analog input
+    ' card of 16 channels from channel 32 in slot 3.
+    ' The IO map (28, 23-byte records): group 3's device numbered 1 (a relay) on channel 5 of the
+    ' relay card in slot 2; temperature sensors 1 and 2 on channels 32 and 33 of the analog input
+    ' card.
     ' The tables the controller holds (command, bytes); a table's length is its command size, and the
     ' engine moves a small table as one 16-byte block.
     Public Shared Function Tables() As Dictionary(Of Integer, Byte())
         Return New Dictionary(Of Integer, Byte()) From {
             {4, New Byte() {0, &H50, &H8F, &H5D, 1, &H50, &H8F, &H5D, 2, &H50, &H8F, &H5D, 3, &H50, &H8F, &H5D}},
-            {14, New Byte() {0, 0, 0, 0, CARD_KIND.RELAY_CARD, 1, 0, 2, 32, 0, 0}.Concat(New Byte(1012) {}).ToArray()}, {33, New Byte(1023) {}}, {35, New Byte(1023) {}}, {144, New Byte(1023) {}}, {43, New Byte(1023) {}},
+            {14, New Byte() {0, 0, 0, 0, CARD_KIND.RELAY_CARD, 1, 0, 2, 32, 0, 0, 32, 0, 0, 0, CARD_KIND.ANALOG_IN_CARD, 1, 0, 3, 16, 0, 0}.Concat(New Byte(1001) {}).ToArray()},
+            {33, Groups({3, 2, OutputDeviceTypeIs.IS_RELAY}, {5, 2, OutputDeviceTypeIs.IS_RELAY}, {11, 1, OutputDeviceTypeIs.IS_RELAY}, {12, 1, OutputDeviceTypeIs.IS_RELAY}, {50, 1, OutputDeviceTypeIs.IS_ANALOG_OUT})},
+            {35, Groups({53, 2, InputDeviceTypeIs.IS_ANALOG_IN}, {62, 1, InputDeviceTypeIs.IS_ANALOG_IN}, {70, 4, InputDeviceTypeIs.IS_SCALE})}, {144, New Byte(1023) {}}, {43, New Byte(1023) {}},
             {261, New Byte(47) {}.Concat(BitConverter.GetBytes(CShort(42))).Concat(New Byte(973) {}).ToArray()}, {267, New Byte(1023) {}},
             {18, New Byte() {&H57, 4, &HD2, 4, 0, 0, 0, 0, 0, 0, 0, 0, 0, 0, 0, 0}}, {266, New Byte(15) {}},
             {3, New Byte(15) {}},
             {67, {100.0F, 80.0F, 12.0F, 0.0F}.SelectMany(Function(v) BitConverter.GetBytes(v)).ToArray()},
             {158, BitConverter.GetBytes(2.5F).Concat(New Byte(11) {}).ToArray()},
-            {28, BitConverter.GetBytes(3 Or 1 << 8).Concat(New Short() {5, 2, 0, 0}.SelectMany(Function(v) BitConverter.GetBytes(v))).Concat(New Byte() {0, 0, CARD_KIND.RELAY_CARD}).Concat(New Byte(7) {}).ToArray()},
+            {28, Device(New DeviceID With {.GroupID = 3, .DeviceNumber = 1, .IOType = DeviceIOType.Relay}, 5, 2, CARD_KIND.RELAY_CARD).Concat(
+                 Device(New DeviceID With {.GroupID = 53, .IOType = DeviceIOType.AnalogInput}, 32, 3, CARD_KIND.ANALOG_IN_CARD)).Concat(
+                 Device(New DeviceID With {.GroupID = 53, .DeviceNumber = 1, .IOType = DeviceIOType.AnalogInput}, 33, 3, CARD_KIND.ANALOG_IN_CARD)).ToArray()},
             {93, BitConverter.GetBytes(CSng(14 * 60 + 35)).Concat(New Byte(11) {}).ToArray()}, {92, New Byte() {15, 12, 26, 2}.Concat(New Byte(11) {}).ToArray()}, {11, New Byte() {42, 0}.Concat(New Byte(13) {}).ToArray()}, {13, New Byte(15) {}}, {94, New Byte(15) {}},
             {7, New Short() {12, 1, 5, (14 << 11) Or (5 << 5), 0, 0, 0, 0}.SelectMany(Function(v) BitConverter.GetBytes(v)).ToArray()},
             {339, New Integer() {&H5D8F5000, &H5D8F5100, 3}.SelectMany(Function(v) BitConverter.GetBytes(v)).ToArray()},
             {84, Enumerable.Range(1, 3).SelectMany(Function(n) New Short() {CShort(n), CShort(n), CShort(500 + 10 * n), CShort(400), CShort(600)}).SelectMany(Function(v) BitConverter.GetBytes(v)).ToArray()}}
+    End Function
+
+    ' A group definitions table: 5-byte records, then empty ones up to 1 KB.
+    Private Shared Function Groups(ParamArray records()() As Integer) As Byte()
+        Return records.SelectMany(Function(r) BitConverter.GetBytes(CShort(r(0))).Concat(BitConverter.GetBytes(CShort(r(1)))).Concat({CByte(r(2))})).Concat(New Byte(1023 - 5 * records.Length) {}).ToArray()
+    End Function
+
+    ' An IO map record: the device, its channel and card slot, card and box 0, then the relay card
+    ' type, normally-closed flag, card kind and the analog output's volts, all 0 but the kind.
+    Private Shared Function Device(id As DeviceID, channel As Short, slot As Short, kind As CARD_KIND) As Byte()
+        Return BitConverter.GetBytes(id.v).Concat(New Short() {channel, slot, 0, 0}.SelectMany(Function(v) BitConverter.GetBytes(v))).Concat(New Byte() {0, 0, kind}).Concat(New Byte(7) {}).ToArray()
     End Function
 
     Public ReadOnly Property Unit As String
@@ -51,11 +73,16 @@ Public Class Farm
     End Property
 
     Public Sub New()
+        Me.New(Nothing)
+    End Sub
+
+    ' A farm whose controller holds the given tables besides (or instead of) the common ones.
+    Protected Sub New(tables As Dictionary(Of Integer, Byte()))
         Directory.CreateDirectory(Unit)
         File.WriteAllText(Path.Combine(Unit, "unit.txt"), "20 0 0 5")
         ' Version (command 1): UInt16 sub type << 8 | memory version (4, 11), UInt32 major << 16 | minor << 8 | revision (8.1.0).
         File.WriteAllBytes(Path.Combine(Unit, "1.bin"), BitConverter.GetBytes(CUShort(4 << 8 Or 11)).Concat(BitConverter.GetBytes(CUInt(8 << 16 Or 1 << 8))).ToArray())
-        For Each t In Tables()
+        For Each t In Farm.Tables().Concat(If(tables, New Dictionary(Of Integer, Byte())))
             File.WriteAllBytes(Path.Combine(Unit, t.Key & ".bin"), t.Value)
         Next
         Try

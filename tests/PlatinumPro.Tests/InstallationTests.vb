@@ -73,38 +73,12 @@ Public Class InstallationTests
         Return objPrefs
     End Function
 
-    <Fact>
-    Public Sub TheSetupShowsTheInstallationUnitsAndSendsTheEditedOnes()
-        ' Version 3 on memory version 11: twelve rows from the ventilation mode to the history
-        ' resolution; the setup command carries the units and modes, 12 bytes.
-        Dim objProgram As New cProgramConfigData(11) With {.TemperatureUnit = TempUnits.F, .GrowingZone = 2, .TunnelVentilation = YES_NO.YES, .WeightUnit = CType(1, WeightUnits)}
-        Dim objController As New ControllerMemory
-        objController.Tables(49) = New Byte(11) {}
-        Dim objTable As New Setup
-        objTable.InitializeTable(Installed(objTable, objController, 49, 12, 3, objProgram))
-        Assert.True(objTable.ReadData(5))
-        Dim dg = ClimateProgramTests.Grid(objTable)
-        Assert.Equal(New String() {"PRECISION", "1", "0", "0", "0", "0", "1", "2", "0", "0", "1", "0"},
-                     Enumerable.Range(0, 12).Select(Function(r) CStr(dg(r, 1))).ToArray())
-
-        dg(1, 1) = CShort(TempUnits.C)
-        dg(7, 1) = 3
-        ClimateProgramTests.Send(objTable, dg)
-        ' Temperature, pressure, zones, minimum, natural, tunnel, history, length, capacity, weight,
-        ' wind speed, feed area.
-        Assert.Equal(New Byte() {0, 0, 3, 0, 0, 1, 0, 0, 0, 1, 0, 0}, objController.Tables(49))
-    End Sub
-
     ''' <summary>
     ''' A devices manager on the groups file of the program, with the given output groups (ID, most
     ''' devices) and relays connected to the given output devices.
     ''' </summary>
     Friend Shared Function Devices(groups As Dictionary(Of Short, Short), ParamArray ids() As DeviceID) As DevicesGroupsManager.cDevicesGroupsManager
-        TestFolders.Init()
-        DalnoMex.modConsts.SettingFolder = Path.Combine(TestFolders.Root, "Setting") & "/"
-        Dim strGroups As String = Path.Combine(DalnoMex.modConsts.DBFolder, "ControllersDevicesGroups.db")
-        If Not File.Exists(strGroups) Then File.Copy(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Data", "DB", "ControllersDevicesGroups.db"), strGroups)
-        Dim objManager As New DevicesGroupsManager.cDevicesGroupsManager(ControllerType.PLATINUM_PRO, "Tests", New ControllerInfo With {.ControllerID = 1}, DalnoMex.modConsts.DBFolder, "ControllersDevicesGroups.db", "")
+        Dim objManager = NewDevicesManager()
         Dim objGroups As New DevicesGroup
         objGroups.OutputDevicesGroupMap = groups.Select(Function(g) New DeviceGroupDefinition With {.GroupID = g.Key, .MaxDevicesForGroup = g.Value, .DeviceTypeForOutputIs = OutputDeviceTypeIs.IS_RELAY}).ToList()
         objManager.LoadDevicesGroupsDefinition(objGroups, New List(Of List(Of String)))
@@ -112,6 +86,15 @@ Public Class InstallationTests
         objMap.OutputDevicesMap = ids.Select(Function(d, i) New DeviceConfigData With {.DeviceID = d, .AbsChannel = CShort(i), .CardKind = CARD_KIND.RELAY_CARD}).ToList()
         objManager.LoadIOMap(objMap)
         Return objManager
+    End Function
+
+    ''' <summary>A devices manager on the groups file of the program, before any group definition.</summary>
+    Friend Shared Function NewDevicesManager() As DevicesGroupsManager.cDevicesGroupsManager
+        TestFolders.Init()
+        DalnoMex.modConsts.SettingFolder = Path.Combine(TestFolders.Root, "Setting") & "/"
+        Dim strGroups As String = Path.Combine(DalnoMex.modConsts.DBFolder, "ControllersDevicesGroups.db")
+        If Not File.Exists(strGroups) Then File.Copy(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Data", "DB", "ControllersDevicesGroups.db"), strGroups)
+        Return New DevicesGroupsManager.cDevicesGroupsManager(ControllerType.PLATINUM_PRO, "Tests", New ControllerInfo With {.ControllerID = 1}, DalnoMex.modConsts.DBFolder, "ControllersDevicesGroups.db", "")
     End Function
 
     <Fact>

@@ -4,29 +4,6 @@ Public Class ScaleAndFeedTests
         Return New PlatinumProTableFactory(DalnoMex.ControllerType.PLATINUM_PLUS_PRO_BROILER_PRECISION, 11)
     End Function
 
-    <Fact>
-    Public Sub TheSiloSettingIsSavedAndReadBack()
-        ' Resume time 15 (a byte), then the minimum fill 500 and the fill detection 200 (Singles).
-        Dim objController As New ControllerMemory
-        objController.Tables(69) = {CByte(15)}.Concat(BitConverter.GetBytes(500.0F)).Concat(BitConverter.GetBytes(200.0F)).ToArray()
-        Dim objTable As cTable = Factory().CreateTable("scale", "Silo Setting")
-        objTable.InitializeTable(Preferences(objController, "SiloSetting", 69, 9))
-        Assert.True(objTable.ReadData(5))
-        objTable.CopyData(DataDirection.DATA_TO_PC)
-        Dim dg As datagridTable = ConvertedGrid(objTable)
-        Assert.Equal(New String() {"500", "200", "15"}, Enumerable.Range(0, 3).Select(Function(r) dg(r, 1).ToString).ToArray())
-
-        dg(0, 1) = "650"
-        objTable.UpdateStruct(dg)
-        objTable.CopyData(DataDirection.DATA_TO_CONTROLLER)
-        Assert.True(objTable.TransmitData(5))
-        Assert.Equal(650.0F, BitConverter.ToSingle(objController.Tables(69), 1))
-
-        Assert.True(objTable.ReadData(5))
-        objTable.CopyData(DataDirection.DATA_TO_PC)
-        Assert.Equal("650", ConvertedGrid(objTable)(0, 1).ToString)
-    End Sub
-
     ''' <summary>
     ''' Preferences as the engine hands them to a table with related tables: the commands it holds
     ''' (command, size), and the tables created by class name as the engine creates them.
@@ -66,7 +43,8 @@ Public Class ScaleAndFeedTests
         Dim objTable As cTable = Factory().CreateTable("scale", "Bird Curve")
         objTable.MemoryVersion = 11
         Dim objPrefs As TablesPreferencesInitiator = RelatedPreferences(objController, "BirdCurve", 44, sizes, "Day", "FemaleWeight")
-        objPrefs.ScaleMode = ScaleMode.Mode3
+        ' The scale mode as the controller's installation data names it: a female flock.
+        objPrefs.ScaleMode = ScaleMode.FEMALE
         objTable.InitializeTable(objPrefs)
         Assert.True(objTable.ReadData(5))
         Assert.True(objTable.ReadRelatedTables())

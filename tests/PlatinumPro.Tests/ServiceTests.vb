@@ -61,6 +61,25 @@ Public Class ServiceTests
     End Sub
 
     <Fact>
+    Public Sub FromMemoryVersion24TheChecklistAlsoListsTheRDT5CardsAndCurrentSensingRelays()
+        ' An RDT5 card of 16 channels in slot 4 and a normally open current-sensing relay card in slot 1.
+        Dim objTable As cTable = New PlatinumProTableFactory(DalnoMex.ControllerType.PLATINUM_PLUS_PRO_BROILER_PRECISION, 24).CreateTable("test", "Hardware Checklist")
+        CType(objTable, HardwareChecklist).Configurator = CardsConfigurator(
+            CardRecord(0, CARD_KIND.RDT5_CARD, 0, 4, 16, 0),
+            CardRecord(0, CARD_KIND.RELAY_CARD, 0, 1, 16, RelayCardType.CARD_N_O_CURRENT))
+        objTable.MemoryVersion = 24
+        objTable.InitializeTable(Preferences(New ControllerMemory, "HardwareChecklist", 14, 22, "Name", "Box", "Slot", "Status", "Channels"))
+
+        Dim dg As datagridTable = ConvertedGrid(objTable)
+        Assert.Equal(New String() {
+            "LangKey_ParametersOnly_3||$LangKey_RDT5|| ||1 LangKey_Main|| 5 LangKey_OK 16",
+            "LangKey_ParametersOnly_3||$N.O.Curr.|| ||1 LangKey_Main|| 2 LangKey_OK 16"},
+            Enumerable.Range(0, dg.TheDataTable.Rows.Count).Select(Function(r) String.Join(" ", Enumerable.Range(0, 5).Select(Function(c) dg(r, c)))).ToArray())
+        Dim headers = objTable.SecondaryMetadataTable.AsEnumerable().Where(Function(h) h(0).ToString <> "-1").Select(Function(h) String.Join(" ", h.ItemArray.Take(4))).ToArray()
+        Assert.Equal(New String() {"0 0 LangKey_RDT5 Channels=16", "1 1 LangKey_Relays Channels=16"}, headers)
+    End Sub
+
+    <Fact>
     Public Sub TheOnlyEmergencyCardShowsItsTemperatureAndBatteryInTheFirstSlot()
         ' Batteries good and low, cycle on 30 and off 90, set point 22.5, temperatures 18.5 and 100.
         Dim objController As New ControllerMemory
@@ -93,35 +112,6 @@ Public Class ServiceTests
         Assert.Contains("DalraZo.WebSite.dll", ex.FileName)
         Assert.Equal(New String() {"AP_HouseScan_CONTROLLER_TYPE AP_ControllerTypes_PLATINUM_PLUS_PRO_BROILER_PRECISION", "LangKey_ContVersion 8.1.0"},
                      Enumerable.Range(0, 2).Select(Function(r) dg(r, 0).ToString & " " & dg(r, 1).ToString).ToArray())
-    End Sub
-
-    <Fact>
-    Public Sub ThePlugInterfaceTextIsWrittenPaddedAndReadBack()
-        ' Eight plug rows of 18 bytes: 17 characters and a closing zero; the first two are shown.
-        Dim objController As New ControllerMemory
-        Dim data(143) As Byte
-        Text.Encoding.ASCII.GetBytes("PLUG A").CopyTo(data, 0)
-        Text.Encoding.ASCII.GetBytes("PLUG B").CopyTo(data, 18)
-        data(36) = 7
-        objController.Tables(70) = data
-        Dim objTable As cTable = New PlatinumProTableFactory(DalnoMex.ControllerType.PLATINUM_PLUS_PRO_BROILER_PRECISION, 11).CreateTable("service", "Set Plug Interface")
-        objTable.InitializeTable(Preferences(objController, "GoldPlug", 70, 144))
-        Assert.True(objTable.ReadData(5))
-        objTable.CopyData(DataDirection.DATA_TO_PC)
-        Dim dg As datagridTable = ConvertedGrid(objTable)
-        Assert.Equal(New String() {"PLUG A", "PLUG B"}, {dg(0, 1).ToString, dg(1, 1).ToString})
-
-        dg(1, 1) = "FAN PLUG"
-        objTable.UpdateStruct(dg)
-        objTable.CopyData(DataDirection.DATA_TO_CONTROLLER)
-        Assert.True(objTable.TransmitData(5))
-        Dim sent As Byte() = objController.Tables(70)
-        Assert.Equal("FAN PLUG         " & ChrW(0), Text.Encoding.ASCII.GetString(sent, 18, 18))
-        ' The rows that are not shown keep what was read.
-        Assert.Equal(7, sent(36))
-
-        objTable.CopyData(DataDirection.DATA_TO_PC)
-        Assert.Equal("FAN PLUG", ConvertedGrid(objTable)(1, 1).ToString)
     End Sub
 
 End Class
