@@ -72,13 +72,10 @@ Public Class DeviceTablesTests
     End Function
 
     <Fact>
-    Public Sub TheRelayAndAnalogSensorLayoutsShowTheIOMapsDevicesOnTheirChannels()
+    Public Sub TheRelayLayoutShowsTheIOMapsDevicesOnTheirChannels()
         ' Relay 5 holds group 3's device numbered 1 (shown as 2); relay 6 is free.
         Dim dg = Layout(New RelayLayout, 50, 32 * 7)
         Assert.Equal({"5 3 2 0", "6 0 0 0"}, Enumerable.Range(4, 2).Select(Function(r) String.Join(" ", Enumerable.Range(0, 4).Select(Function(c) CStr(dg(r, c))))).ToArray())
-        ' Channels 32 and 33 of the analog input card hold temperature sensors 1 and 2.
-        dg = Layout(New AnalogSensors, 51, 16 * 6)
-        Assert.Equal({"32 53 1", "33 53 2", "34 0 0"}, Enumerable.Range(0, 3).Select(Function(r) String.Join(" ", Enumerable.Range(0, 3).Select(Function(c) CStr(dg(r, c))))).ToArray())
     End Sub
 
     <Fact>

@@ -74,6 +74,21 @@ Public Class MenuTablesTests
     End Sub
 
     <Fact>
+    Public Sub TheAnalogSensorsShowTheIOMapsSensorsOnTheirChannels()
+        ' Channels 32 and 33 of the analog input card hold temperature sensors 1 and 2 (IO map 28).
+        Write(51, New Byte(16 * 6 - 1) {})
+        Dim data As DataSet = Read(51)
+        Assert.Equal({"32 53 1", "33 53 2", "34 0 0"}, data.Tables("Data").Rows.Cast(Of DataRow).Take(3).Select(Function(r) r(0) & " " & r(1) & " " & r(2)).ToArray())
+    End Sub
+
+    <Fact>
+    Public Sub TheSiloHotKeyShowsTheFourSilos()
+        ' Four silos of 15 bytes (296); the control menu's Silo (24) reads them.
+        Write(296, New Byte(59) {})
+        Assert.Equal(4, Read(24).Tables("Data").Rows.Count)
+    End Sub
+
+    <Fact>
     Public Sub TheHardwareChecklistCountsTheScannedRelayCardsChannels()
         ' The scan's system configuration (14) holds a relay card of 32 channels in slot 2.
         Dim data As DataSet = Read(14)

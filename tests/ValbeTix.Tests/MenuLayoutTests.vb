@@ -25,7 +25,7 @@ Public Class MenuLayoutTests
                       New HashSet(Of Integer)({enumTables.iSilo, enumTables.iLightPrograms, 244, enumTables.iFoggerProgram, enumTables.iCoolPad}.Select(Function(e) CInt(e))))
         Assert.Equal(36, objMenus.GetCommandID(enumTables.iCoolPad))
         Assert.Equal("CoolPad", objMenus.MenuMainClassName(enumTables.iCoolPad))
-        Assert.Equal(5, objPlatinum.ExportMenu().SubMenus.Count)
+        Assert.Equal(8, objPlatinum.ExportMenu().SubMenus.Count)
 
         Dim objAC2000 As New clsMenuManager(Menus("AC2000", 0).ExportClassesDefinition)
         Assert.Equal("ControlFoggers", objAC2000.MenuMainClassName(enumTables.iFoggerProgram))
