@@ -122,6 +122,8 @@ Public Class EngineTests
         records.ReadXml(file)
         Assert.Equal(New String() {"1", "2", "3"}, records.AsEnumerable().Select(Function(r) r("RecordIndex").ToString).ToArray())
         Assert.Equal(New String() {"51", "52", "53"}, records.AsEnumerable().Select(Function(r) r("AverageValue").ToString).ToArray())
+        ' Opened again, the engine reads on from the last record the PC holds: the same three rows.
+        Assert.Equal(New String() {"1|40|51|60", "2|40|52|60", "3|40|53|60"}, Read(84).AsEnumerable().Select(Function(r) String.Join("|", r.ItemArray)).ToArray())
     End Sub
 End Class
 
