@@ -443,11 +443,10 @@ Public Class cDevicesGroupsManager
                         Dim GroupNames = (From name In GroupsMultiLangaugeNames Where name.Item(0) = "DeviceGroup_" & m_objWorkingList(el.GroupID).KeyName).FirstOrDefault
                         '
 
-                        If Not GroupNames Is Nothing Then
-                            m_objWorkingList(el.GroupID).SetMuliLangNames(GroupNames)
-                        Else
+                        If GroupNames Is Nothing Then
                             GroupNames = New List(Of String) From {m_objWorkingList(el.GroupID).KeyName, m_objWorkingList(el.GroupID).KeyName}
                         End If
+                        m_objWorkingList(el.GroupID).SetMuliLangNames(GroupNames)
 
                         '
                         '
@@ -499,11 +498,10 @@ Public Class cDevicesGroupsManager
 
                         Dim GroupNames = (From name In GroupsMultiLangaugeNames Where name.Item(0) = "DeviceGroup_" & m_objWorkingList(el.GroupID).KeyName).FirstOrDefault
 
-                        If Not GroupNames Is Nothing Then
-                            m_objWorkingList(el.GroupID).SetMuliLangNames(GroupNames)
-                        Else
+                        If GroupNames Is Nothing Then
                             GroupNames = New List(Of String) From {m_objWorkingList(el.GroupID).KeyName, m_objWorkingList(el.GroupID).KeyName}
                         End If
+                        m_objWorkingList(el.GroupID).SetMuliLangNames(GroupNames)
 
                         ' Updtae group definition 
                         '

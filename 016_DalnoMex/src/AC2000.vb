@@ -555,14 +555,14 @@ Public Enum TypeOfIO As Byte
 	NONE
 	' Names that callers in other parts use: an alias stands for the member it means; no source numbers the rest.
 	Analog = Input
-	Analog_Input = 4
+	Analog_Input = Input
 	analog_io = 5
-	Analog_OUT = 6
-	Analog_Output = 7
-	AnalogInput = 8
-	Any = 9
+	Analog_OUT = Output
+	Analog_Output = Output
+	AnalogInput = Input
+	Any = NONE
 	AO = NONE
-	Command = 11
+	Command = Output
 	Defined = 12
 	Digital = Output
 	Digital_Device = Output
@@ -575,7 +575,7 @@ Public Enum TypeOfIO As Byte
 	eOutput = Output
 	eTOI_AI = Input
 	eTOI_OUT = Output
-	iduDo = 22
+	iduDo = Output
 	IN_OUT = Input
 	Input_Device = Input
 	InputDevice = Input
@@ -599,7 +599,7 @@ Public Enum TypeOfIO As Byte
 	TCP_IP = Output
 	TYPE_OUT = Output
 	UNDEFINED = NONE
-	Virtual = 39
+	Virtual = Output
 End Enum
 
 Public Enum TreatmentExhaustFan As Byte

@@ -623,7 +623,7 @@ Public Enum CARD_KIND As Byte
     IBTS = 34
     INPUT_CRH = ANALOG_OUT_CARD
     INPUT_Pressure = PRESSURE_CARD
-    IO = 36
+    IO = ANALOG_IN_CARD
     L_DIMMER_CONTROL = 37
     MAX733 = 38
     MC23 = 39
@@ -673,7 +673,7 @@ Public Enum CapcityUnits As Byte
     CFM
     ' Names that callers in other parts use: an alias stands for the member it means; no source numbers the rest.
     Cubic = M3H
-    Liter = 2
+    Liter = M3H
     M3 = M3H
     Metric = M3H
     Percentage = 3
@@ -1187,7 +1187,7 @@ Public Enum DataDirection
     FROM_METHOD_RETURN = DATA_TO_PC
     From_Struct_To_UC = DATA_TO_CONTROLLER
     from_system_to_array = DATA_TO_PC
-    FROM_TABLE_TO_BUFFER = DATA_TO_CONTROLLER
+    FROM_TABLE_TO_BUFFER = DATA_TO_PC
     From_UC_To_Struct = DATA_TO_PC
     FromApplicationToController = DATA_TO_CONTROLLER
     FromArrayToData = DATA_TO_PC
@@ -1223,7 +1223,7 @@ Public Enum DataDirection
     FromPCToController = DATA_TO_CONTROLLER
     FromPCToDevice = DATA_TO_CONTROLLER
     FromProcessToTable = DATA_TO_PC
-    fromRAMtoClass = DATA_TO_PC
+    fromRAMtoClass = DATA_TO_CONTROLLER
     FromReceivedBufferToVariable = DATA_TO_PC
     FromTable = DATA_TO_CONTROLLER
     FromTableToClass = DATA_TO_CONTROLLER

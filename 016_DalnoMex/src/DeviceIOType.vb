@@ -32,13 +32,13 @@ Public Enum DeviceIOType As Byte
     EMPTY = None
     Input = 12
     IO_Temp = 13
-    LightDimmer = 14
+    LightDimmer = AnalogOutput
     MDIRelay = 15
     Mega_Output = 16
-    Other = 17
+    Other = LightDimmer
     OUTPUT = 18
     OUTPUT_DEVICE = 19
-    OutputDevice = 20
+    OutputDevice = Relay
     Parameterized = 21
     VIRTUAL = 22
 End Enum

@@ -191,7 +191,7 @@ Public Class DigitalSensorsTest
         Dim box_name As String
         Dim box_number As String
         CleanSecondaryMDTTable()
-        For i = 0 To m_objConfigurator.TotalDigitalInChannels
+        For i = 0 To m_objConfigurator.TotalDigitalInChannels - 1
             cardData = m_objConfigurator.GetCardAttributeByChannel(CARD_KIND.DigitalInputs, i + 1)
             ' lastcardEnumNum holds CardEnumNum + 1, so its starting 0 never matches and the first
             ' card always gets a row.

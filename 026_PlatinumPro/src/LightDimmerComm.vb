@@ -112,7 +112,7 @@ Public Class LightDimmerComm
         Dim help_index As Integer = 1
 
         For i = 0 To 9
-            If data_direction = DataDirection.ControllerToPc Then
+            If data_direction = DataDirection.SendToController Then
 
                 intCurtainID = m_listIntLightDimmerID(i)
                 Utilities.ElementConverterA(conv_buf, m_listIntLightDimmerID(i), data_direction, help_index)

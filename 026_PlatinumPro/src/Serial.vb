@@ -49,11 +49,11 @@ Public Class Serial
 
             m_listIntLightDimmerID.Clear()
 
-            Dim MaxDeviceNumber As Integer = m_objDevicesGroupsManager.MaxDevicesInGroup("LightDimmer", TypeOfIO.Input)
+            Dim MaxDeviceNumber As Integer = m_objDevicesGroupsManager.MaxDevicesInGroup("LightDimmer", TypeOfIO.Output)
 
             For i As Integer = 1 To MaxDeviceNumber
                 Dim ldd As DalnoMex.DeviceID
-                ldd.GroupID = CByte(m_objDevicesGroupsManager.GetGroupID("LightDimmer", TypeOfIO.Input))
+                ldd.GroupID = CByte(m_objDevicesGroupsManager.GetGroupID("LightDimmer", TypeOfIO.Output))
                 ' DeviceNumber is zero-based while the shown number is one-based. For example,
                 ' i = 1 gives device number 0, shown as "1".
                 ldd.DeviceNumber = CShort(i - 1)

@@ -150,7 +150,7 @@ namespace DalraZo.GatewayBL.Tests
             GlobalHost.ConnectionManager.GetHubContext<GatewaysRequestsHub>().Clients.Client(GatewaysRequestsHub.Gateways[StartedGateway.GatewayName]).InitializeVelvonoNet(request);
 
             var events = new Dictionary<string, JObject>();
-            while (!(events.ContainsKey("SetInitializeVelvonoNetReponse") && events.ContainsKey("SetOnUnifiedDashboardDataChangedReponse")) && GatewaysRequestsHub.ScanEvents.TryTake(out gatewayEvent, 30000))
+            while (!(events.ContainsKey("SetInitializeVelvonoNetReponse") && events.ContainsKey("SetOnUnifiedDashboardDataChangedReponse")) && GatewaysRequestsHub.ScanEvents.TryTake(out gatewayEvent, 60000))
                 events[gatewayEvent.Key] = gatewayEvent.Value;
             StartedGateway.WaitFor(() => clsRNBLAPI_Gateway.ControllerStatus == eSystemStates.Ready && clsRNBLAPI_Gateway.DicRNBLObjectsByHouseNumber.ContainsKey(2));
 

@@ -56,13 +56,13 @@ Public Class Farm
     End Function
 
     ' A group definitions table: 5-byte records, then empty ones up to 1 KB.
-    Private Shared Function Groups(ParamArray records()() As Integer) As Byte()
+    Protected Shared Function Groups(ParamArray records()() As Integer) As Byte()
         Return records.SelectMany(Function(r) BitConverter.GetBytes(CShort(r(0))).Concat(BitConverter.GetBytes(CShort(r(1)))).Concat({CByte(r(2))})).Concat(New Byte(1023 - 5 * records.Length) {}).ToArray()
     End Function
 
     ' An IO map record: the device, its channel and card slot, card and box 0, then the relay card
     ' type, normally-closed flag, card kind and the analog output's volts, all 0 but the kind.
-    Private Shared Function Device(id As DeviceID, channel As Short, slot As Short, kind As CARD_KIND) As Byte()
+    Protected Shared Function Device(id As DeviceID, channel As Short, slot As Short, kind As CARD_KIND) As Byte()
         Return BitConverter.GetBytes(id.v).Concat(New Short() {channel, slot, 0, 0}.SelectMany(Function(v) BitConverter.GetBytes(v))).Concat(New Byte() {0, 0, kind}).Concat(New Byte(7) {}).ToArray()
     End Function
 

@@ -125,15 +125,3 @@ Public Class MenuTablesTests
         Assert.Equal("FAN PLUG", Values(Read(70), 1)(1))
     End Sub
 End Class
-
-''' <summary>
-''' The version table (254) loads the site's assemblies from the folder PlatinumPro.dll is in, so it
-''' runs only in the site's bin; here the test menu's key is seen to give it.
-''' </summary>
-Public Class VersionMenuTests
-    <Fact>
-    Public Sub TheTestMenusVersionKeyGivesTheVersionTable()
-        TestFolders.Init()
-        Assert.IsType(Of VersionInfo)(New PlatinumProTableFactory(DalnoMex.ControllerType.PLATINUM_PLUS_PRO_BROILER_PRECISION, 11).CreateTable("test", "Version"))
-    End Sub
-End Class

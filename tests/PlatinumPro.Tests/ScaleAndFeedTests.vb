@@ -1,81 +1,144 @@
+''' <summary>
+''' Farm.vb's controller with a scale card besides (system configuration 14): two channels from
+''' channel 48 in slot 4.
+''' </summary>
+Public Class ScaleFarm
+    Inherits Farm
+
+    Public Sub New()
+        MyBase.New(New Dictionary(Of Integer, Byte()) From {
+            {14, Farm.Tables()(14).Take(22).Concat(CardRecord(48, CARD_KIND.SCALE_CARD, 1, 4, 2, 0)).Concat(New Byte(1023 - 33) {}).ToArray()}})
+    End Sub
+End Class
+
+''' <summary>
+''' The scale and feed tables through the engine by their menus (BC_3010_MenuList.json), grid rows
+''' and command sizes, on the controller stand-in.
+''' </summary>
 Public Class ScaleAndFeedTests
+    Implements IClassFixture(Of ScaleFarm)
 
-    Private Shared Function Factory() As PlatinumProTableFactory
-        Return New PlatinumProTableFactory(DalnoMex.ControllerType.PLATINUM_PLUS_PRO_BROILER_PRECISION, 11)
+    Private ReadOnly m_farm As Farm
+
+    Public Sub New(farm As ScaleFarm)
+        m_farm = farm
+    End Sub
+
+    Private Function Read(menu As Integer) As DataSet
+        Dim result As eRNBLResult
+        Dim data As DataSet = m_farm.GetTable(menu, result)
+        Assert.Equal(eRNBLResult.API_SUCCESS, result)
+        Return data
     End Function
 
-    ''' <summary>
-    ''' Preferences as the engine hands them to a table with related tables: the commands it holds
-    ''' (command, size), and the tables created by class name as the engine creates them.
-    ''' </summary>
-    Private Shared Function RelatedPreferences(objController As ControllerMemory, strTableName As String, intCommand As Short, sizes As Dictionary(Of Short, Integer), ParamArray strFields() As String) As TablesPreferencesInitiator
-        Dim objPrefs As TablesPreferencesInitiator = Preferences(objController, strTableName, intCommand, sizes(intCommand), strFields)
-        objPrefs.ControllerCommandsSet = New XElement("Version_1", sizes.Select(Function(c) New XElement("Command_" & c.Key, New XElement("ID", c.Key), New XElement("Size", c.Value), New XElement("Version", 1))))
-        objPrefs.FuncCreateReferenceToTableObject = Function(name) CType(GetType(cPlatinumProTable).Assembly.CreateInstance("PlatinumPro." & name), cTable)
-        objPrefs.GetTableSizeAndVersion = Sub(cmd As Short, ByRef version As Integer, ByRef size As Integer)
-                                              version = 1
-                                              size = sizes(cmd)
-                                          End Sub
-        Return objPrefs
-    End Function
+    Private Sub Write(command As Integer, data As Byte())
+        File.WriteAllBytes(Path.Combine(m_farm.Unit, command & ".bin"), data)
+    End Sub
 
     <Fact>
-    Public Sub TheSelectedFemaleCurveIsShownWithTheCurrentDaysWeightAndSavedBack()
+    Public Sub TheSelectedCurveIsShownWithTheCurrentDaysWeightAndSavedBack()
         ' 30 days (0, 7, 14, ...), then six blocks of 30 weights: curve 0 female and male, curve 1
-        ' female and male, curve 2 female and male. The general setting (58) selects curve 1; the
-        ' growth day (11) is 10 and the time (93) noon.
-        Dim objController As New ControllerMemory
+        ' female and male, curve 2 female and male. The scales' general setting (58) selects curve 1;
+        ' the farm's growth day is 42 at 14:35. The installation data (144) gives the sexed mode: a
+        ' female and a male weight. The reference weights (79) and curve offset (218) are read with it.
         Dim curve As New List(Of Byte)
         curve.AddRange(Enumerable.Range(0, 30).SelectMany(Function(i) BitConverter.GetBytes(CShort(7 * i))))
         For block As Integer = 0 To 5
             Dim intBlock As Integer = block
             curve.AddRange(Enumerable.Range(0, 30).SelectMany(Function(i) BitConverter.GetBytes(CSng(intBlock + 0.1 * i + 0.05))))
         Next
-        objController.Tables(44) = curve.ToArray()
-        objController.Tables(58) = {CByte(0), CByte(10), CByte(1)}.Concat(New Byte(10) {}).ToArray()
-        objController.Tables(11) = BitConverter.GetBytes(10S).Concat(New Byte(1) {}).ToArray()
-        objController.Tables(93) = BitConverter.GetBytes(720.0F)
-        For Each intCommand As Short In {79, 218, 13, 94}
-            objController.Tables(intCommand) = New Byte(7) {}
-        Next
-        Dim sizes As New Dictionary(Of Short, Integer) From {{44, 780}, {58, 14}, {11, 4}, {93, 4}, {79, 8}, {218, 8}, {13, 8}, {94, 8}}
+        Write(44, curve.ToArray())
+        Write(58, {CByte(0), CByte(10), CByte(1)}.Concat(New Byte(10) {}).ToArray())
+        Write(79, New Byte(7) {})
+        Write(218, New Byte(3) {})
+        Dim data As DataSet = Read(44)
+        Dim rows As DataRow() = data.Tables("Data").Rows.Cast(Of DataRow).ToArray()
+        Assert.Equal(New String() {"0 2.050 3.050", "7 2.150 3.150"}, rows.Take(2).Select(Function(r) r(0) & " " & r(1) & " " & r(2)).ToArray())
+        ' Day 42 at 14:35 lies 875 / 1440 of a day past row 6 (day 42) toward row 7 (day 49).
+        Assert.Equal("LangKey_CurrentDay 2.66 3.66", rows(30)(0) & " " & rows(30)(1) & " " & rows(30)(2))
 
-        Dim objTable As cTable = Factory().CreateTable("scale", "Bird Curve")
-        objTable.MemoryVersion = 11
-        Dim objPrefs As TablesPreferencesInitiator = RelatedPreferences(objController, "BirdCurve", 44, sizes, "Day", "FemaleWeight")
-        ' The scale mode as the controller's installation data names it: a female flock.
-        objPrefs.ScaleMode = ScaleMode.FEMALE
-        objTable.InitializeTable(objPrefs)
-        Assert.True(objTable.ReadData(5))
-        Assert.True(objTable.ReadRelatedTables())
-        objTable.CopyData(DataDirection.DATA_TO_PC)
-
-        ' Curve 1's female weights; on day 10 at noon the weight is halfway from day 7 to day 14.
-        Dim dg As datagridTable = ConvertedGrid(objTable)
-        Assert.Equal(New String() {"0 2.050", "7 2.150", "14 2.250"}, Enumerable.Range(0, 3).Select(Function(r) dg(r, 0).ToString & " " & dg(r, 1).ToString).ToArray())
-        Assert.Equal("LangKey_CurrentDay 2.20", dg(30, 0).ToString & " " & dg(30, 1).ToString)
-
-        dg(1, 1) = "2.180"
-        objTable.UpdateStruct(dg)
-        objTable.CopyData(DataDirection.DATA_TO_CONTROLLER)
-        Assert.True(objTable.TransmitData(5))
+        rows(1)(1) = "2.180"
+        Assert.Equal(eRNBLResult.API_SUCCESS, m_farm.Save(44, data))
         ' Curve 1's female block starts after the days and two blocks: 60 + 2 * 120 bytes.
-        Assert.Equal(2.18F, BitConverter.ToSingle(objController.Tables(44), 300 + 4))
-        Assert.Equal(curve.Skip(420).ToArray(), objController.Tables(44).Skip(420).ToArray())
+        Dim sent As Byte() = m_farm.Table(44)
+        Assert.Equal(2.18F, BitConverter.ToSingle(sent, 300 + 4))
+        Assert.Equal(curve.Skip(420).ToArray(), sent.Skip(420).ToArray())
+        Assert.Equal("2.180", Read(44).Tables("Data").Rows(1)(1).ToString)
     End Sub
 
     <Fact>
-    Public Sub BeforeMemoryVersion15TheScaleTestReadsTheShortRecordOfEachScaleChannel()
-        ' Two scale channels, neither connected: device, A/D and channel, 7 bytes each.
-        Dim objController As New ControllerMemory
-        objController.Tables(90) = Enumerable.Range(0, 2).SelectMany(Function(c) BitConverter.GetBytes(Utilities.NOT_CONNECTED_IO).Concat(BitConverter.GetBytes(CUShort(0))).Concat({CByte(c)})).ToArray()
-        Dim objTable As cTable = Factory().CreateTable("scale", "Scale Test")
-        objTable.MemoryVersion = 11
-        CType(objTable, ScaleTest).Configurator = CardsConfigurator(CardRecord(0, CARD_KIND.SCALE_CARD, 0, 4, 2, 0))
-        objTable.InitializeTable(Preferences(objController, "ScaleTest", 90, 14))
-        Assert.True(objTable.ReadData(5))
-        Assert.Equal("read 90 14@0", objController.Requests.Single())
-        objTable.CopyData(DataDirection.DATA_TO_PC)
-        Assert.Equal(New String() {"LangKey_NONE", "0", "0"}, Enumerable.Range(0, 3).Select(Function(c) ConvertedGrid(objTable)(0, c).ToString).ToArray())
+    Public Sub TheBirdScaleSettingSavesTheSexedRangeAndTheReferenceWeights()
+        ' The scales' general setting (58): sexed, uniformity 10, curve 0, sexed range 20 above and
+        ' 15 below, the mixed ranges, weigh on feed, then the weighing window 06:00 to 18:00 in
+        ' minutes. The reference weights (79): 1.25 and 2.5.
+        Write(58, New Byte() {0, 10, 0, 20, 15, 0, 0, 0, 0, 0}.Concat(BitConverter.GetBytes(360S)).Concat(BitConverter.GetBytes(1080S)).ToArray())
+        Write(79, {1.25F, 2.5F}.SelectMany(Function(v) BitConverter.GetBytes(v)).ToArray())
+        Dim data As DataSet = Read(58)
+        ' The installation data's sexed mode (144) keeps the one range and the reference weights.
+        Assert.Equal(New String() {"BirdScaleSetting_StartTime 06:00", "BirdScaleSetting_EndTime 18:00", "BirdScaleSetting_UpperRange 20", "BirdScaleSetting_LowerRange 15", "BirdScaleSetting_ReferenceWeight_1 1.250", "BirdScaleSetting_ReferenceWeight_2 2.500"},
+                     data.Tables("Data").Rows.Cast(Of DataRow).Select(Function(r) r("key") & " " & r("text")).ToArray())
+        data.Tables("Data").Rows(2)("text") = "25"
+        data.Tables("Data").Rows(4)("text") = "1.5"
+        Assert.Equal(eRNBLResult.API_SUCCESS, m_farm.Save(58, data))
+        Assert.Equal(25, m_farm.Table(58)(3))
+        Assert.Equal(1.5F, BitConverter.ToSingle(m_farm.Table(79), 0))
+        Assert.Equal(New String() {"25", "1.500"}, Read(58).Tables("Data").Rows.Cast(Of DataRow).Where(Function(r, i) i = 2 OrElse i = 4).Select(Function(r) r("text").ToString).ToArray())
+    End Sub
+
+    <Fact>
+    Public Sub TheFeedConversionHistoryShowsEachDaysWeightFeedAndConversion()
+        ' The daily history property (339) names record 3 the last; records 1 to 3 (147): growth day,
+        ' index, bird weight in grams, feed conversion in ten-thousandths (record 2 has none: -1) and
+        ' daily feed in tenths.
+        Write(147, Enumerable.Range(1, 3).SelectMany(Function(n) BitConverter.GetBytes(CShort(n)).Concat(BitConverter.GetBytes(CUShort(n))).Concat(BitConverter.GetBytes(CUShort(2000 + 100 * n))) _
+            .Concat(BitConverter.GetBytes(If(n = 2, -1, 15000 + 100 * n))).Concat(BitConverter.GetBytes(CUInt(12340 + n)))).ToArray())
+        Dim shown As DataTable = Read(147).Tables("Data")
+        Assert.Equal(New String() {"1|2.1|1234|1.51", "2|2.2|1234|" & Utilities.LANG_KEY_NA, "3|2.3|1234|1.53"}, shown.AsEnumerable().Select(Function(r) String.Join("|", r.ItemArray)).ToArray())
+    End Sub
+
+    <Fact>
+    Public Sub TheFeedInventoryShowsEachDaysFeedAndTheSilosTotalsAndSavesAnAmount()
+        ' 100 records of a DOS date and four silos' feed (record 1: 10 December 2026, 500 and 250),
+        ' the four total feeds, the active bin, then each silo's device, channel and weight (1200,
+        ' 800). The feed inventory set point (128) is read with it.
+        Dim dosDate As Short = ((2026 - 1980) << 9) Or (12 << 5) Or 10
+        Dim silos = Function(second As Single) New Byte(17) {}.Concat(BitConverter.GetBytes(dosDate)).Concat({500.0F, second, 0.0F, 0.0F}.SelectMany(Function(v) BitConverter.GetBytes(v))) _
+            .Concat(New Byte(98 * 18 + 16 + 4 - 1) {}).Concat({1200.0F, 800.0F, 0.0F, 0.0F}.SelectMany(Function(w) New Byte(5) {}.Concat(BitConverter.GetBytes(w)))).ToArray()
+        Write(10, silos(250.0F))
+        Write(128, New Byte(43) {})
+        Dim data As DataSet = Read(10)
+        Dim rows As DataRow() = data.Tables("Data").Rows.Cast(Of DataRow).ToArray()
+        Assert.Equal(New Date(2026, 12, 10), Date.Parse(rows(0)(0).ToString, Globalization.CultureInfo.CurrentCulture))
+        Assert.Equal(New String() {"500.000", "250.000"}, {rows(0)(1).ToString, rows(0)(2).ToString})
+        ' Row 98 totals each silo by the weight the controller keeps for it.
+        Assert.Equal(New String() {"LangKey_TotalFeed", "1200", "800", "0", "0"}, rows(98).ItemArray.Select(Function(v) v.ToString).ToArray())
+
+        rows(0)(2) = "300"
+        Assert.Equal(eRNBLResult.API_SUCCESS, m_farm.Save(10, data))
+        ' The amount goes back in record 1; the silos' weights stay as the controller has them.
+        Assert.Equal(silos(300.0F), m_farm.Table(10))
+    End Sub
+
+    <Fact>
+    Public Sub TheScaleCalibrationShowsEachScaleChannelsDeviceFactorAndOffset()
+        ' A record a channel of the scale card: the device, its offset, factor and channel (sent from
+        ' 0): silo 70's first scale with offset 12 and factor 1.5, then no device.
+        Dim silo As New DeviceID With {.GroupID = 70, .IOType = DeviceIOType.ScaleInput}
+        Write(17, BitConverter.GetBytes(silo.v).Concat(BitConverter.GetBytes(12S)).Concat(BitConverter.GetBytes(1.5F)).Concat({CByte(0)}).Concat(
+              BitConverter.GetBytes(Utilities.NOT_CONNECTED_IO)).Concat(New Byte(5) {}).Concat({CByte(1)}).ToArray())
+        Assert.Equal(New String() {"1 Silo 1 1.500 12", "2  0 0.000 0"}, Read(17).Tables("Data").Rows.Cast(Of DataRow).Select(Function(r) String.Join(" ", r.ItemArray)).ToArray())
+    End Sub
+
+    <Fact>
+    Public Sub TheScalesGeneralSettingSavesTheSelectedCurve()
+        ' Sexed (0), uniformity 10, curve 0; the rest of the general setting (58) as it is. The mode
+        ' saved is the one the program setup keeps for the bird scale setting.
+        Write(58, New Byte() {0, 10, 0, 20, 15, 5, 6, 7, 8, 0}.Concat(BitConverter.GetBytes(360S)).Concat(BitConverter.GetBytes(1080S)).ToArray())
+        Dim data As DataSet = Read(1058)
+        Assert.Equal(New String() {"GlobalSetting_ScaleMode 0", "GlobalSetting_UniformityRange 10", "GlobalSetting_CurveSelector 0"}, data.Tables("Data").Rows.Cast(Of DataRow).Select(Function(r) r("key") & " " & r("text")).ToArray())
+        data.Tables("Data").Rows(2)("text") = "2"
+        Assert.Equal(eRNBLResult.API_SUCCESS, m_farm.Save(1058, data))
+        Assert.Equal(New Byte() {0, 10, 2, 20, 15, 5, 6, 7, 8, 0}.Concat(BitConverter.GetBytes(360S)).Concat(BitConverter.GetBytes(1080S)).ToArray(), m_farm.Table(58))
+        Assert.Equal("2", Read(1058).Tables("Data").Rows(2)("text").ToString)
     End Sub
 End Class

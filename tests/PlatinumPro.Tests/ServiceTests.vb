@@ -79,39 +79,4 @@ Public Class ServiceTests
         Assert.Equal(New String() {"0 0 LangKey_RDT5 Channels=16", "1 1 LangKey_Relays Channels=16"}, headers)
     End Sub
 
-    <Fact>
-    Public Sub TheOnlyEmergencyCardShowsItsTemperatureAndBatteryInTheFirstSlot()
-        ' Batteries good and low, cycle on 30 and off 90, set point 22.5, temperatures 18.5 and 100.
-        Dim objController As New ControllerMemory
-        objController.Tables(78) = {CByte(2), CByte(1)}.Concat(BitConverter.GetBytes(30S)).Concat(BitConverter.GetBytes(90S)) _
-            .Concat({22.5F, 18.5F, 100.0F}.SelectMany(Function(v) BitConverter.GetBytes(v))).ToArray()
-        Dim objTable As cTable = New PlatinumProTableFactory(DalnoMex.ControllerType.PLATINUM_PLUS_PRO_BROILER_PRECISION, 11).CreateTable("test", "Emergency Status")
-        CType(objTable, EmergencyStatus).Configurator = CardsConfigurator(CardRecord(0, CARD_KIND.RELAY_CARD, 0, 1, 8, RelayCardType.EMERGENCY))
-        objTable.InitializeTable(Preferences(objController, "EmergencyStatus", 78, 18))
-        Assert.True(objTable.ReadData(5))
-        objTable.CopyData(DataDirection.DATA_TO_PC)
-
-        Dim dg As datagridTable = ConvertedGrid(objTable)
-        Assert.Equal(New String() {"18.5", Utilities.LANG_KEY_NA, "22.5", "LangKey_Good", Utilities.LANG_KEY_NA, "30", "90"},
-                     Enumerable.Range(0, 7).Select(Function(r) dg(r, 1).ToString).ToArray())
-    End Sub
-
-    <Fact>
-    Public Sub TheVersionShowsTheControllerAndNeedsTheSiteBesideTheTables()
-        ' The controller's type and version come from the house info; the UI server's version is
-        ' the site's assembly beside PlatinumPro.dll, which only the site's folder holds.
-        Dim objTable As New VersionInfo
-        objTable.Configurator = CardsConfigurator()
-        objTable.InitializeTable(Preferences(New ControllerMemory, "VersionInfo", 254, 0))
-        Assert.True(objTable.ReadData(5))
-        Dim dg As New datagridTable
-        dg.Initialize(New DataTable)
-        objTable.SetRowsAndColsNum()
-        objTable.AddRowsAndColumnsToDatatable(dg)
-        Dim ex = Assert.Throws(Of FileNotFoundException)(Sub() objTable.ConvertDataFromStructureToDataTable(dg, Lang.ENGLISH))
-        Assert.Contains("DalraZo.WebSite.dll", ex.FileName)
-        Assert.Equal(New String() {"AP_HouseScan_CONTROLLER_TYPE AP_ControllerTypes_PLATINUM_PLUS_PRO_BROILER_PRECISION", "LangKey_ContVersion 8.1.0"},
-                     Enumerable.Range(0, 2).Select(Function(r) dg(r, 0).ToString & " " & dg(r, 1).ToString).ToArray())
-    End Sub
-
 End Class

@@ -1,0 +1,142 @@
+''' <summary>
+''' The common farm with other cards (system configuration 14): its relay card; an analog input card
+''' of 16 channels from channel 1 in slot 3; an emergency relay card of 8 relays in slot 4; a scale
+''' card of 2 channels in slot 5; and a digital input card of 16 channels from channel 1 in slot 6.
+''' Its inputs (35) add an inside humidity sensor (60) and two water meters (63); the IO map (28)
+''' puts the temperature sensors on analog channels 1 and 2, the humidity sensor on 3 and the water
+''' meters on digital channels 1 and 2.
+''' </summary>
+Public Class TestAndServiceFarm
+    Inherits Farm
+
+    Public Sub New()
+        MyBase.New(New Dictionary(Of Integer, Byte()) From {
+            {14, Farm.Tables()(14).Take(11).Concat(CardRecord(1, CARD_KIND.ANALOG_IN_CARD, 1, 3, 16, 0)).Concat(
+                 CardRecord(33, CARD_KIND.RELAY_CARD, 2, 4, 8, RelayCardType.EMERGENCY)).Concat(CardRecord(0, CARD_KIND.SCALE_CARD, 0, 5, 2, 0)).Concat(
+                 CardRecord(1, CARD_KIND.DIGITAL_IN_CARD, 0, 6, 16, 0)).Concat(New Byte(1023 - 55) {}).ToArray()},
+            {35, Groups({53, 2, InputDeviceTypeIs.IS_ANALOG_IN}, {62, 1, InputDeviceTypeIs.IS_ANALOG_IN}, {70, 4, InputDeviceTypeIs.IS_SCALE}, {60, 1, InputDeviceTypeIs.IS_ANALOG_IN}, {63, 2, InputDeviceTypeIs.IS_DIGITAL_IN})},
+            {28, Farm.Tables()(28).Take(23).Concat(
+                 Sensor(53, 0, DeviceIOType.AnalogInput, 1, 3, CARD_KIND.ANALOG_IN_CARD)).Concat(Sensor(53, 1, DeviceIOType.AnalogInput, 2, 3, CARD_KIND.ANALOG_IN_CARD)).Concat(
+                 Sensor(60, 0, DeviceIOType.AnalogInput, 3, 3, CARD_KIND.ANALOG_IN_CARD)).Concat(
+                 Sensor(63, 0, DeviceIOType.DigitalInput, 1, 6, CARD_KIND.DIGITAL_IN_CARD)).Concat(Sensor(63, 1, DeviceIOType.DigitalInput, 2, 6, CARD_KIND.DIGITAL_IN_CARD)).ToArray()}})
+    End Sub
+
+    Private Shared Function Sensor(group As Byte, number As Short, type As DeviceIOType, channel As Short, slot As Short, kind As CARD_KIND) As Byte()
+        Return Device(New DeviceID With {.GroupID = group, .DeviceNumber = number, .IOType = type}, channel, slot, kind)
+    End Function
+End Class
+
+''' <summary>
+''' The test and service menus' tables through the engine by their menus (BC_3010_MenuList.json),
+''' grid rows and command sizes, on the controller stand-in of TestAndServiceFarm.
+''' </summary>
+Public Class TestAndServiceTests
+    Implements IClassFixture(Of TestAndServiceFarm)
+
+    Private ReadOnly m_farm As Farm
+
+    Public Sub New(farm As TestAndServiceFarm)
+        m_farm = farm
+    End Sub
+
+    Private Function Read(menu As Integer) As DataSet
+        Dim result As eRNBLResult
+        Dim data As DataSet = m_farm.GetTable(menu, result)
+        Assert.Equal(eRNBLResult.API_SUCCESS, result)
+        Return data
+    End Function
+
+    Private Shared Function Values(data As DataSet, column As Integer) As String()
+        Return data.Tables("Data").Rows.Cast(Of DataRow).Select(Function(r) r(column).ToString).ToArray()
+    End Function
+
+    Private Sub Write(command As Integer, data As Byte())
+        File.WriteAllBytes(Path.Combine(m_farm.Unit, command & ".bin"), data)
+    End Sub
+
+    <Fact>
+    Public Sub TheOnlyEmergencyCardShowsItsTemperatureAndBatteryInTheFirstSlot()
+        ' Batteries good and low, cycle on 30 and off 90, set point 22.5, temperatures 18.5 and 100.
+        Write(78, {CByte(2), CByte(1)}.Concat(BitConverter.GetBytes(30S)).Concat(BitConverter.GetBytes(90S)) _
+            .Concat({22.5F, 18.5F, 100.0F}.SelectMany(Function(v) BitConverter.GetBytes(v))).ToArray())
+        Assert.Equal(New String() {"18.5", Utilities.LANG_KEY_NA, "22.5", "LangKey_Good", Utilities.LANG_KEY_NA, "30", "90"}, Values(Read(78), 1))
+    End Sub
+
+    <Fact>
+    Public Sub TheScaleTestShowsEachScaleChannelsDeviceAndAToD()
+        ' Memory version 11: device, A/D and channel (7 bytes) for each of the scale card's 2
+        ' channels: silo 70's first scale on channel 0, nothing on channel 1.
+        Dim silo As New DeviceID With {.GroupID = 70, .IOType = DeviceIOType.ScaleInput}
+        Write(90, BitConverter.GetBytes(silo.v).Concat(BitConverter.GetBytes(CUShort(512))).Concat({CByte(0)}).Concat(
+              BitConverter.GetBytes(Utilities.NOT_CONNECTED_IO)).Concat(BitConverter.GetBytes(CUShort(7))).Concat({CByte(1)}).ToArray())
+        Dim data As DataSet = Read(90)
+        Assert.Equal(New String() {"Silo 1", "LangKey_NONE"}, Values(data, 0))
+        Assert.Equal(New String() {"512", "0"}, Values(data, 2))
+    End Sub
+
+    Private Shared Function Rows(data As DataSet, count As Integer) As String()
+        Return data.Tables("Data").Rows.Cast(Of DataRow).Take(count).Select(Function(r) String.Join(" ", r.ItemArray)).ToArray()
+    End Function
+
+    <Fact>
+    Public Sub TheAnalogSensorsTestNamesTheIOMapsSensorsAndShowsTheirReadings()
+        ' Version 2: channel (from 0), A/D, value (temperatures in hundredths) and factor (14 bytes)
+        ' for each of the analog card's 16 channels; the IO map's sensors are on the first three.
+        Write(122, Enumerable.Range(0, 16).SelectMany(Function(c) BitConverter.GetBytes(c).Concat(BitConverter.GetBytes(CShort(100 + c))).Concat(BitConverter.GetBytes(2050.0F + 100 * c)).Concat(BitConverter.GetBytes(1.0F))).ToArray())
+        Dim data As DataSet = Read(122)
+        Assert.Equal(16, data.Tables("Data").Rows.Count)
+        Assert.Equal(New String() {"1 Temperature 1 100 20.5", "2 Temperature 2 101 21.5", "3 HumidityIn 1 102 2250"}, Rows(data, 3))
+    End Sub
+
+    <Fact>
+    Public Sub TheDigitalSensorsTestShowsEachDigitalInputsPulsesUnderItsCard()
+        ' Version 2: channel (from 0), pulse and count (9 bytes) for each of the digital card's 16
+        ' channels.
+        Write(123, Enumerable.Range(0, 16).SelectMany(Function(c) BitConverter.GetBytes(c).Concat({CByte(c Mod 2)}).Concat(BitConverter.GetBytes(1000 + c))).ToArray())
+        Dim data As DataSet = Read(123)
+        Assert.Equal(New String() {"WaterMeter 1 0 1000", "WaterMeter 2 1 1001"}, Rows(data, 2))
+        ' One header spans the card's 16 rows: card 1 in the main box, slot 6 shown from 1.
+        Assert.Equal(New String() {"0 15 LangKey_Card||1||||$LangKey_Main||||$LangKey_Slot||7"}, data.Tables("SecondaryMDT").Rows.Cast(Of DataRow).Select(Function(h) h(0) & " " & h(1) & " " & h(2)).ToArray())
+    End Sub
+
+    <Fact>
+    Public Sub TheHumidityCalibrationShowsEachHumiditySensorsReadingAndFactor()
+        ' Memory version 11: device, reading and factor (10 bytes) of the inside humidity sensor.
+        Dim sensor As New DeviceID With {.GroupID = 60, .IOType = DeviceIOType.AnalogInput}
+        Write(16, BitConverter.GetBytes(sensor.v).Concat(BitConverter.GetBytes(55.5F)).Concat(BitConverter.GetBytes(3S)).Concat(New Byte(9) {}).ToArray())
+        Assert.Equal(New String() {"HumidityIn1 55.5 3"}, Rows(Read(16), 1))
+    End Sub
+
+    <Fact>
+    Public Sub TheWaterCalibrationShowsTheMetersBeforeTheCoolPadAndFogger()
+        ' The cool pad's factor, one for each of the two water meters, then the fogger's.
+        Write(48, {1.5F, 2.5F, 3.5F, 4.5F}.SelectMany(Function(v) BitConverter.GetBytes(v)).ToArray())
+        Assert.Equal(New String() {"2.5", "3.5", "1.5", "4.5"}, Values(Read(48), 1))
+    End Sub
+
+    <Fact>
+    Public Sub TheWindDirectionCalibrationShowsTheDirectionAndFactor()
+        ' Device, direction and factor.
+        Write(228, BitConverter.GetBytes(0).Concat(BitConverter.GetBytes(90.0F)).Concat(BitConverter.GetBytes(1.5F)).ToArray())
+        Assert.Equal(New String() {" 90 1.5"}, Rows(Read(228), 1))
+    End Sub
+
+    <Fact>
+    Public Sub TheFeedCalibrationShowsEachSilosSystemAndAmount()
+        ' One record a silo (group 70 holds 4): system, a spare byte, then the amount.
+        Write(47, Enumerable.Range(0, 4).SelectMany(Function(c) {CByte(c), CByte(0)}.Concat(BitConverter.GetBytes(10.0F * (c + 1)))).ToArray())
+        Assert.Equal(New String() {" 1 0 10", " 2 1 20", " 3 2 30", " 4 3 40"}, Rows(Read(47), 4))
+    End Sub
+
+    <Fact>
+    Public Sub TheFeedLineCalibrationIsSavedAndReadBack()
+        ' Lines 1 up, 1 down, 2 up and 2 down; the rows show them as lines 1, 3, 2 and 4.
+        Write(235, New Short() {10, 20, 30, 40}.SelectMany(Function(v) BitConverter.GetBytes(v)).ToArray())
+        Dim data As DataSet = Read(235)
+        Assert.Equal(New String() {"PP_FeedLine_1 10", "PP_FeedLine_3 20", "PP_FeedLine_2 30", "PP_FeedLine_4 40"}, Rows(data, 4))
+        data.Tables("Data").Rows(2)(1) = "35"
+        Assert.Equal(eRNBLResult.API_SUCCESS, m_farm.Save(235, data))
+        Assert.Equal(New Short() {10, 20, 35, 40}.SelectMany(Function(v) BitConverter.GetBytes(v)).ToArray(), m_farm.Table(235))
+        Assert.Equal("35", Values(Read(235), 1)(2))
+    End Sub
+End Class
