@@ -1390,7 +1390,7 @@ Public Class cDevicesGroupsManager
     Public Function GroupDevicesIDs(ByVal GroupName As String, ByVal TypeOfIO As TypeOfIO, Optional ByVal ConnectedDeviceOnly As Boolean = True) As List(Of Integer)
         Try
             '
-            SetWorkingList(TypeOfIO)
+            SetWorkingList(GroupName, TypeOfIO)
             If ConnectedDeviceOnly Then
                 Return (m_objWorkingList.Item(GroupName).ConnectedDevicesIDs)
             Else

@@ -556,21 +556,24 @@ Public Enum TypeOfIO As Byte
 	' Names that callers in other parts use: an alias stands for the member it means; no source numbers the rest.
 	Analog = Input
 	Analog_Input = Input
-	analog_io = 5
+	' The line hopper valves, found by name in either list.
+	analog_io = NONE
 	Analog_OUT = Output
 	Analog_Output = Output
 	AnalogInput = Input
 	Any = NONE
 	AO = NONE
 	Command = Output
-	Defined = 12
+	' The RDT5 tables' group, an input.
+	Defined = Input
 	Digital = Output
 	Digital_Device = Output
 	DIGITAL_INPUT = Input
 	DIGITAL_OUT = Output
 	Digital_Output = Output
 	[DO] = 18
-	Dosing = 19
+	' The dosing pumps, found by name in either list.
+	Dosing = NONE
 	enumInput = Input
 	eOutput = Output
 	eTOI_AI = Input
@@ -586,14 +589,15 @@ Public Enum TypeOfIO As Byte
 	IO_TYPE_IO = Input
 	LOGICAL_DEVICES = Output
 	Mega_Output = Output
-	NET = 31
+	NET = Input
 	NotSelected = NONE
 	Numbers = Input
 	Output_Device = Output
 	Output_Digital = Output
 	Output_IO = 34
 	Outputs = Output
-	Physical = 35
+	' Water on demand: its valves (outputs) and its WOD sensors (inputs), found by name.
+	Physical = NONE
 	Relay = Output
 	System = 37
 	TCP_IP = Output

@@ -63,13 +63,14 @@ Public Enum MDT_COLUMNS As Byte
     Filters
 
     ' Names that callers in other parts use: an alias stands for the member it means; no source numbers the rest.
-    BoundTo = 51
+    ' The feeders and drinkers' criteria: the field a row is bound to, and the language keys of its header and caption.
+    BoundTo = FIELD_NAME
     ' The tables' (001/002) name for the caption column.
     Caption = CAPTION_TEXT
     CaptionText = CAPTION_TEXT
     ' The history tables' name for the column header they show.
     DisplayName = HEADER_TEXT
-    FromLangKey = 54
+    FromLangKey = HEADER_TEXT
     HeaderText = HEADER_TEXT
     LeftMenuItem = 55
     ListOfValue = 56
@@ -78,5 +79,5 @@ Public Enum MDT_COLUMNS As Byte
     mdtIDS_to_be_replaced = 59
     Template = 60
     TextKey = 61
-    ToLangKey = 62
+    ToLangKey = CAPTION_TEXT
 End Enum

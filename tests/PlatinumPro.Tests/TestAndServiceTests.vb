@@ -4,7 +4,8 @@
 ''' card of 2 channels in slot 5; and a digital input card of 16 channels from channel 1 in slot 6.
 ''' Its inputs (35) add an inside humidity sensor (60) and two water meters (63); the IO map (28)
 ''' puts the temperature sensors on analog channels 1 and 2, the humidity sensor on 3 and the water
-''' meters on digital channels 1 and 2.
+''' meters on digital channels 1 and 2. Its outputs (33) add the feeder window's open and close
+''' relays (26, 27) and the feed line's up and down relays (28, 29), on relay channels 6 to 9.
 ''' </summary>
 Public Class TestAndServiceFarm
     Inherits Farm
@@ -14,11 +15,14 @@ Public Class TestAndServiceFarm
             {14, Farm.Tables()(14).Take(11).Concat(CardRecord(1, CARD_KIND.ANALOG_IN_CARD, 1, 3, 16, 0)).Concat(
                  CardRecord(33, CARD_KIND.RELAY_CARD, 2, 4, 8, RelayCardType.EMERGENCY)).Concat(CardRecord(0, CARD_KIND.SCALE_CARD, 0, 5, 2, 0)).Concat(
                  CardRecord(1, CARD_KIND.DIGITAL_IN_CARD, 0, 6, 16, 0)).Concat(New Byte(1023 - 55) {}).ToArray()},
+            {33, Groups({3, 2, OutputDeviceTypeIs.IS_RELAY}, {5, 2, OutputDeviceTypeIs.IS_RELAY}, {11, 1, OutputDeviceTypeIs.IS_RELAY}, {12, 1, OutputDeviceTypeIs.IS_RELAY}, {50, 1, OutputDeviceTypeIs.IS_ANALOG_OUT},
+                 {26, 1, OutputDeviceTypeIs.IS_RELAY}, {27, 1, OutputDeviceTypeIs.IS_RELAY}, {28, 1, OutputDeviceTypeIs.IS_RELAY}, {29, 1, OutputDeviceTypeIs.IS_RELAY})},
             {35, Groups({53, 2, InputDeviceTypeIs.IS_ANALOG_IN}, {62, 1, InputDeviceTypeIs.IS_ANALOG_IN}, {70, 4, InputDeviceTypeIs.IS_SCALE}, {60, 1, InputDeviceTypeIs.IS_ANALOG_IN}, {63, 2, InputDeviceTypeIs.IS_DIGITAL_IN})},
             {28, Farm.Tables()(28).Take(23).Concat(
                  Sensor(53, 0, DeviceIOType.AnalogInput, 1, 3, CARD_KIND.ANALOG_IN_CARD)).Concat(Sensor(53, 1, DeviceIOType.AnalogInput, 2, 3, CARD_KIND.ANALOG_IN_CARD)).Concat(
                  Sensor(60, 0, DeviceIOType.AnalogInput, 3, 3, CARD_KIND.ANALOG_IN_CARD)).Concat(
-                 Sensor(63, 0, DeviceIOType.DigitalInput, 1, 6, CARD_KIND.DIGITAL_IN_CARD)).Concat(Sensor(63, 1, DeviceIOType.DigitalInput, 2, 6, CARD_KIND.DIGITAL_IN_CARD)).ToArray()}})
+                 Sensor(63, 0, DeviceIOType.DigitalInput, 1, 6, CARD_KIND.DIGITAL_IN_CARD)).Concat(Sensor(63, 1, DeviceIOType.DigitalInput, 2, 6, CARD_KIND.DIGITAL_IN_CARD)).Concat(
+                 Enumerable.Range(26, 4).SelectMany(Function(g) Sensor(CByte(g), 0, DeviceIOType.Relay, CShort(g - 20), 2, CARD_KIND.RELAY_CARD))).ToArray()}})
     End Sub
 
     Private Shared Function Sensor(group As Byte, number As Short, type As DeviceIOType, channel As Short, slot As Short, kind As CARD_KIND) As Byte()
@@ -27,7 +31,7 @@ Public Class TestAndServiceFarm
 End Class
 
 ''' <summary>
-''' The test and service menus' tables through the engine by their menus (BC_3010_MenuList.json),
+''' The test and service menus' tables (and Water On Demand) through the engine by their menus (BC_3010_MenuList.json),
 ''' grid rows and command sizes, on the controller stand-in of TestAndServiceFarm.
 ''' </summary>
 Public Class TestAndServiceTests
@@ -138,5 +142,68 @@ Public Class TestAndServiceTests
         Assert.Equal(eRNBLResult.API_SUCCESS, m_farm.Save(235, data))
         Assert.Equal(New Short() {10, 20, 35, 40}.SelectMany(Function(v) BitConverter.GetBytes(v)).ToArray(), m_farm.Table(235))
         Assert.Equal("35", Values(Read(235), 1)(2))
+    End Sub
+
+    <Fact>
+    Public Sub TheTemperatureCalibrationShowsEachSensorsReadingAndFactor()
+        ' Device, reading in hundredths and factor in thousandths (10 bytes) of each of the two
+        ' temperature sensors; a reading of 10000 is a sensor that is not connected.
+        Write(19, {0, 1}.SelectMany(Function(n) BitConverter.GetBytes(New DeviceID With {.GroupID = 53, .DeviceNumber = CShort(n), .IOType = DeviceIOType.AnalogInput}.v).Concat(
+              BitConverter.GetBytes(If(n = 0, 2050.0F, 10000.0F))).Concat(BitConverter.GetBytes(500S))).ToArray())
+        Assert.Equal(New String() {"1 Temperature 1 20.5 0.5", "2 Temperature 2 " & Utilities.LANG_KEY_NA & " LangKey_NotConnectectSign"}, Rows(Read(19), 2))
+    End Sub
+
+    <Fact>
+    Public Sub TheStaticPressureTestShowsTheReading()
+        ' One Short; the table writes only the value's column.
+        Write(124, BitConverter.GetBytes(35S))
+        Assert.Equal(New String() {"35"}, Values(Read(124), 1))
+    End Sub
+
+    <Fact>
+    Public Sub TheNippleFlushingIsSavedAndReadBack()
+        ' All 20 start times (minutes from midnight), then the 20 on times, then the 20 statuses.
+        Write(139, Enumerable.Range(0, 20).SelectMany(Function(i) BitConverter.GetBytes(CShort(390 + 60 * i))).Concat(
+              Enumerable.Range(0, 20).Select(Function(i) CByte(5 + i))).Concat(Enumerable.Range(0, 20).Select(Function(i) CByte(i Mod 2))).ToArray())
+        Dim data As DataSet = Read(139)
+        Assert.Equal(New String() {"06:30 5 0", "07:30 6 1"}, Rows(data, 2))
+        data.Tables("Data").Rows(1)(0) = "08:15"
+        data.Tables("Data").Rows(1)(1) = "9"
+        Assert.Equal(eRNBLResult.API_SUCCESS, m_farm.Save(139, data))
+        Dim saved As Byte() = m_farm.Table(139)
+        Assert.Equal(495S, BitConverter.ToInt16(saved, 2))
+        Assert.Equal(9, saved(41))
+        Assert.Equal(New String() {"06:30 5 0", "08:15 9 1"}, Rows(Read(139), 2))
+    End Sub
+
+    <Fact>
+    Public Sub TheFeedersAndDrinkersShowTheWindowAndFeedLineOfEachDay()
+        ' Ten days of day, window position, a spare byte, drinker and feed line lifts in tenths.
+        Write(137, Enumerable.Range(0, 10).SelectMany(Function(i) BitConverter.GetBytes(CShort(i * 7)).Concat({CByte(10 + i), CByte(0)}).Concat(
+              BitConverter.GetBytes(CShort(300 + i))).Concat(BitConverter.GetBytes(CShort(125 + i)))).ToArray())
+        Dim data As DataSet = Read(137)
+        ' Without drink line relays, no drinker column: day, window position and feed line lift.
+        Assert.Equal(New String() {"0 10 12.5", "7 11 12.6"}, Rows(data, 2))
+        ' The feed line's header and caption name its unit (centimetres); the drinker's field is gone.
+        Assert.Equal(New String() {"FeedDrink_Day 0 FeedDrink_Day FeedDrink_Day", "FeedDrink_WinPos 1 FeedDrink_WinPos FeedDrink_WinPos",
+            "FeedDrink_FeederLineLift 2 LangKey_FeederLineLiftCm LangKey_FeederLineLiftCm"}, data.Tables("MDT").Rows.Cast(Of DataRow).Select(Function(r) r("FieldName") & " " & r("FromCol") & " " & r("HeaderText") & " " & r("CaptionText")).ToArray())
+        data.Tables("Data").Rows(0)(2) = "13.5"
+        Assert.Equal(eRNBLResult.API_SUCCESS, m_farm.Save(137, data))
+        Dim saved As Byte() = m_farm.Table(137)
+        Assert.Equal(New Short() {300, 135}, {BitConverter.ToInt16(saved, 4), BitConverter.ToInt16(saved, 6)})
+        Assert.Equal(New String() {"0 10 13.5"}, Rows(Read(137), 1))
+    End Sub
+
+    <Fact>
+    Public Sub TheWaterOnDemandIsSavedAndReadBack()
+        ' Version 1, sized by the controller: 50 rows of valve, day, from and to times (minutes from
+        ' midnight); the rows show day, from, to and valve.
+        Write(165, Enumerable.Range(0, 50).SelectMany(Function(i) New Short() {CShort(i + 1), CShort(i), CShort(360 + i), CShort(420 + i)}).SelectMany(Function(v) BitConverter.GetBytes(v)).ToArray())
+        Dim data As DataSet = Read(165)
+        Assert.Equal(New String() {"0 06:00 07:00 1", "1 06:01 07:01 2"}, Rows(data, 2))
+        data.Tables("Data").Rows(1)(2) = "08:00"
+        Assert.Equal(eRNBLResult.API_SUCCESS, m_farm.Save(165, data))
+        Assert.Equal(480S, BitConverter.ToInt16(m_farm.Table(165), 14))
+        Assert.Equal(New String() {"0 06:00 07:00 1", "1 06:01 08:00 2"}, Rows(Read(165), 2))
     End Sub
 End Class
