@@ -594,7 +594,7 @@ Public Enum TypeOfIO As Byte
 	Numbers = Input
 	Output_Device = Output
 	Output_Digital = Output
-	Output_IO = 34
+	Output_IO = Output
 	Outputs = Output
 	' Water on demand: its valves (outputs) and its WOD sensors (inputs), found by name.
 	Physical = NONE

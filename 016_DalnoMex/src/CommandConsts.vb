@@ -1226,7 +1226,7 @@ Public Enum DataDirection
     fromRAMtoClass = DATA_TO_CONTROLLER
     FromReceivedBufferToVariable = DATA_TO_PC
     FromTable = DATA_TO_CONTROLLER
-    FromTableToClass = DATA_TO_CONTROLLER
+    FromTableToClass = DATA_TO_PC
     FromTableToProcess = DATA_TO_CONTROLLER
     FromTableToStruct = DATA_TO_CONTROLLER
     FromVariableToSendBuffer = DATA_TO_CONTROLLER

@@ -128,8 +128,8 @@ Public Class EngineTests
 End Class
 
 ''' <summary>
-''' The main screen on a farm of its own: menu 0 starts the engine's background main-screen reads,
-''' which the other tests' reads after a save would meet.
+''' The main screen and the web dashboard on a farm of their own: menu 0 starts the engine's
+''' background main-screen reads, which the other tests' reads after a save would meet.
 ''' </summary>
 Public Class MainScreenTests
     Implements IClassFixture(Of Farm)
@@ -175,5 +175,27 @@ Public Class MainScreenTests
         Finally
             RemoveHandler m_farm.Engine.OnControllerDTChanged, handler
         End Try
+    End Sub
+
+    <Fact>
+    Public Sub TheWebDashboardFillsTheHousesRowFromTheOverviewTable()
+        ' The overview (260): the CFM level, then daily feed, daily water (987 tenths of a litre),
+        ' feed conversion (17500 ten-thousandths), birds, initial birds and CFM percentage as
+        ' Integers, 24 Shorts from the CO2 level (-1: no reading), then the average humidity 65.
+        Dim buffer As Byte() = New Byte(3) {}.Concat(New Integer() {0, 987, 17500, 0, 0, 0}.SelectMany(Function(v) BitConverter.GetBytes(v))).
+            Concat(BitConverter.GetBytes(CShort(-1))).Concat(New Byte(45) {}).Concat({CByte(65)}).Concat(New Byte(175) {}).ToArray()
+        File.WriteAllBytes(Path.Combine(m_farm.Unit, "260.bin"), buffer)
+        Dim data As DataSet = Nothing, result As eRNBLResult = eRNBLResult.API_NULL_RESULT
+        Dim done As New ManualResetEvent(False)
+        m_farm.Engine.GetSiteControllersInfo(New GetSiteControllersInfoCallArguments(Guid.NewGuid().ToString(), "test", 0,
+            Sub(res, id, ds, houses)
+                result = res
+                data = ds
+                done.Set()
+            End Sub))
+        Assert.True(done.WaitOne(30000), "no GetSiteControllersInfo callback")
+        Assert.Equal(eRNBLResult.API_SUCCESS, result)
+        Dim house As DataRow = data.Tables("Houses").Select("House_Number = '1'").Single()
+        Assert.Equal({"99", "1.75", "65", "- - -"}, {"WaterUsage", "FCR", "HumidityActual", "CO2Actual"}.Select(Function(c) house(c).ToString).ToArray())
     End Sub
 End Class

@@ -141,4 +141,14 @@ Public Class ScaleAndFeedTests
         Assert.Equal(New Byte() {0, 10, 2, 20, 15, 5, 6, 7, 8, 0}.Concat(BitConverter.GetBytes(360S)).Concat(BitConverter.GetBytes(1080S)).ToArray(), m_farm.Table(58))
         Assert.Equal("2", Read(1058).Tables("Data").Rows(2)("text").ToString)
     End Sub
+
+    <Fact>
+    Public Sub TheScaleLayoutListsTheScaleCardsChannels()
+        ' A record a channel: the device and the channel; neither channel holds a device.
+        Write(56, New Byte(11) {})
+        Dim data As DataSet = Read(56)
+        Assert.Equal(New String() {"48 0 0", "49 0 0"}, data.Tables("Data").Rows.Cast(Of DataRow).Select(Function(r) String.Join(" ", r.ItemArray)).ToArray())
+        ' The card's header: card 2 of the main box, in slot 5 (slots are shown from 1).
+        Assert.Equal("LangKey_Card||2||||$LangKey_Main||||$LangKey_Slot||5", data.Tables("SecondaryMDT").Rows(0)("GroupName").ToString)
+    End Sub
 End Class
