@@ -988,7 +988,7 @@ Public Class cDevicesGroupsManager
     Public Function GroupNameForDisplay(ByVal GroupKeyName As String, ByVal TypeOfIO As TypeOfIO) As String
         Dim strReturnName As String '
         '
-        SetWorkingList(TypeOfIO)
+        SetWorkingList(GroupKeyName, TypeOfIO)
         '
         If m_objWorkingList.ContainsGroup(GroupKeyName) = False Then
             Return ""

@@ -589,7 +589,7 @@ Public Enum CARD_KIND As Byte
     AnalogOutputGroup = 16
     AnalogOutputs = ANALOG_OUT_CARD
     AO = ANALOG_OUT_CARD
-    AUGER = 17
+    AUGER = RELAY_CARD
     ButterflyController = 18
     C131 = 19
     C131_WOD = 20

@@ -272,10 +272,12 @@ Public Class ConnectDeviceToDeviceTableBaseClass
 
 
         If ChaneDataStruct.mSlaveDeviceNumber > 0 Then
-            ' PWM-card slaves resolve through their analog input, all others through their digital
-            ' input.
+            ' PWM-card slaves resolve through their analog input, augers (relays) as the device map
+            ' gives them, all others through their digital input.
             If m_enumSlaveDeviceCardKind = CARD_KIND.PWM Then
                 ChaneDataStruct.mStructDatacesChangeData.mSlaveDeviceID = m_objDevicesGroupsManager.ToDeviceID(m_strSlaveDeviceGroupName, ChaneDataStruct.mSlaveDeviceNumber, DeviceIOType.Analog_In)
+            ElseIf m_enumSlaveDeviceCardKind = CARD_KIND.Auger Then
+                ChaneDataStruct.mStructDatacesChangeData.mSlaveDeviceID = m_objDevicesGroupsManager.GroupDeviceIDByDeviceNumber(m_strSlaveDeviceGroupName, ChaneDataStruct.mSlaveDeviceNumber, TypeOfIO.Output)
             Else
                 ChaneDataStruct.mStructDatacesChangeData.mSlaveDeviceID = m_objDevicesGroupsManager.ToDeviceID(m_strSlaveDeviceGroupName, ChaneDataStruct.mSlaveDeviceNumber, DeviceIOType.Digital_In)
             End If

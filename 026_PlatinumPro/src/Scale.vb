@@ -352,7 +352,7 @@ Public Class AugerLayout
 
     Public Overrides Sub InitializeTable(TablePreferncesSet As Object, Optional RelatedObjects As List(Of Object) = Nothing)
         MyBase.InitializeTable(TablePreferncesSet, RelatedObjects)
-        m_strSlaveDeviceGroupDisplayName = m_objDevicesGroupsManager.GroupNameForDisplay("Auger")
+        m_strSlaveDeviceGroupDisplayName = m_objDevicesGroupsManager.GroupNameForDisplay("Auger", TypeOfIO.NONE)
 
         ' Eight rows are shown only for these four controller types when AdvanceFeed is set;
         ' all others show 4.

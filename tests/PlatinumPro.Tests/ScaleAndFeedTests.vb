@@ -1,14 +1,21 @@
 ''' <summary>
 ''' Farm.vb's controller with a scale card besides (system configuration 14): two channels from
-''' channel 48 in slot 4.
+''' channel 48 in slot 4; and an auger group (output group 25, two relays) whose augers 1 and 2 sit
+''' on channels 6 and 7 of the relay card in slot 2 (IO map 28).
 ''' </summary>
 Public Class ScaleFarm
     Inherits Farm
 
     Public Sub New()
         MyBase.New(New Dictionary(Of Integer, Byte()) From {
-            {14, Farm.Tables()(14).Take(22).Concat(CardRecord(48, CARD_KIND.SCALE_CARD, 1, 4, 2, 0)).Concat(New Byte(1023 - 33) {}).ToArray()}})
+            {14, Farm.Tables()(14).Take(22).Concat(CardRecord(48, CARD_KIND.SCALE_CARD, 1, 4, 2, 0)).Concat(New Byte(1023 - 33) {}).ToArray()},
+            {33, Farm.Tables()(33).Take(25).Concat(Groups({25, 2, OutputDeviceTypeIs.IS_RELAY})).Take(1024).ToArray()},
+            {28, Farm.Tables()(28).Concat(Device(Auger(1), 6, 2, CARD_KIND.RELAY_CARD)).Concat(Device(Auger(2), 7, 2, CARD_KIND.RELAY_CARD)).ToArray()}})
     End Sub
+
+    Public Shared Function Auger(number As Integer) As DeviceID
+        Return New DeviceID With {.GroupID = 25, .DeviceNumber = number - 1, .IOType = DeviceIOType.Relay}
+    End Function
 End Class
 
 ''' <summary>
@@ -150,5 +157,22 @@ Public Class ScaleAndFeedTests
         Assert.Equal(New String() {"48 0 0", "49 0 0"}, data.Tables("Data").Rows.Cast(Of DataRow).Select(Function(r) String.Join(" ", r.ItemArray)).ToArray())
         ' The card's header: card 2 of the main box, in slot 5 (slots are shown from 1).
         Assert.Equal("LangKey_Card||2||||$LangKey_Main||||$LangKey_Slot||5", data.Tables("SecondaryMDT").Rows(0)("GroupName").ToString)
+    End Sub
+
+    <Fact>
+    Public Sub TheSiloAugerLayoutShowsEachSilosAugerAndSavesANewOne()
+        ' A record a silo (4): the silo, then its auger, Int32s; silo 1 feeds from auger 2, the others
+        ' from none.
+        Dim silo = Function(n As Integer) New DeviceID With {.GroupID = 70, .DeviceNumber = n - 1, .IOType = DeviceIOType.ScaleInput}.v
+        Dim layout = Function(augers As Integer()) Enumerable.Range(1, 4).SelectMany(Function(n) BitConverter.GetBytes(silo(n)).Concat(BitConverter.GetBytes(augers(n - 1)))).ToArray()
+        Write(215, layout({ScaleFarm.Auger(2).v, Utilities.NOT_CONNECTED_IO, Utilities.NOT_CONNECTED_IO, Utilities.NOT_CONNECTED_IO}))
+        Dim data As DataSet = Read(215)
+        Dim rows As DataRow() = data.Tables("Data").Rows.Cast(Of DataRow).ToArray()
+        Assert.Equal(New String() {"LangKey_ParametersOnly_2||$DeviceGroup_Silo||1 1 2", "LangKey_ParametersOnly_2||$DeviceGroup_Silo||2 0 ---"}, rows.Take(2).Select(Function(r) String.Join(" ", r.ItemArray)).ToArray())
+
+        rows(1)(1) = "1"
+        rows(1)(2) = "1"
+        Assert.Equal(eRNBLResult.API_SUCCESS, m_farm.Save(215, data))
+        Assert.Equal(layout({ScaleFarm.Auger(2).v, ScaleFarm.Auger(1).v, Utilities.NOT_CONNECTED_IO, Utilities.NOT_CONNECTED_IO}), m_farm.Table(215))
     End Sub
 End Class
