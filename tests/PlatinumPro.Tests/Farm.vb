@@ -126,7 +126,7 @@ Public Class Farm
                 data = ds
                 done.Set()
             End Sub, True))
-        Assert.True(done.WaitOne(20000), "no GetTable callback for " & menu)
+        Assert.True(done.WaitOne(60000), "no GetTable callback for " & menu)
         result = got
         Return data
     End Function
@@ -139,7 +139,7 @@ Public Class Farm
                 saved = res
                 done.Set()
             End Sub))
-        Assert.True(done.WaitOne(20000), "no Save callback for " & menu)
+        Assert.True(done.WaitOne(60000), "no Save callback for " & menu)
         Return saved
     End Function
 

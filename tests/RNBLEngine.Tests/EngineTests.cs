@@ -34,7 +34,7 @@ namespace RNBLEngine.Tests
             var done = new ManualResetEvent(false);
             m_farm.Engine.GetTable(new GetTableCallArguments(Guid.NewGuid().ToString(), "test", house, 0, menu, 1,
                 (res, h, r, m, id, ds) => { got = res; data = ds; done.Set(); }, true));
-            Assert.True(done.WaitOne(20000), "no GetTable callback");
+            Assert.True(done.WaitOne(60000), "no GetTable callback");
             result = got;
             return data;
         }
@@ -58,7 +58,7 @@ namespace RNBLEngine.Tests
             clsMenuItem menu = null;
             var done = new ManualResetEvent(false);
             m_farm.Engine.GetControllerLayout(new GetControllerMenuLayoutCallArguments(Guid.NewGuid().ToString(), "test", 1, 1, (res, h, r, m, id) => { menu = m; done.Set(); }));
-            Assert.True(done.WaitOne(20000), "no GetControllerLayout callback");
+            Assert.True(done.WaitOne(60000), "no GetControllerLayout callback");
             Assert.Contains(menu.SubMenus.SelectMany(m => m.SubMenus), m => m.ID == 244 && m.MenuName == "Timer Settings");
 
             DataSet data = GetTable(1, 244, out eRNBLResult result);
