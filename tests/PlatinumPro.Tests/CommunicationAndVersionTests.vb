@@ -14,17 +14,6 @@ Public Class CommunicationAndVersionTests
         m_farm = farm
     End Sub
 
-    Private Function Read(menu As Integer) As DataSet
-        Dim result As eRNBLResult
-        Dim data As DataSet = m_farm.GetTable(menu, result)
-        Assert.Equal(eRNBLResult.API_SUCCESS, result)
-        Return data
-    End Function
-
-    Private Shared Function Values(data As DataSet, column As Integer) As String()
-        Return data.Tables("Data").Rows.Cast(Of DataRow).Select(Function(r) r(column).ToString).ToArray()
-    End Function
-
     ' The light dimmer channels (237): ten device IDs, none (0x00FFFF00) but where a dimmer is given.
     Private Shared Function Dimmers(ParamArray ids() As Integer) As Byte()
         Return ids.Concat(Enumerable.Repeat(&HFFFF00, 10 - ids.Length)).SelectMany(Function(v) BitConverter.GetBytes(v)).ToArray()
@@ -39,15 +28,15 @@ Public Class CommunicationAndVersionTests
         File.WriteAllBytes(Path.Combine(m_farm.Unit, "237.bin"), Dimmers())
         ' The site checks each edited cell on the table it read (Farm's token, "test") before it saves;
         ' a dimmer that another channel took is refused there.
-        Dim data As DataSet = Read(23)
-        Assert.Equal(New String() {"3", "7", "0", "0", "0", "0"}, Values(data, 1))
+        Dim data As DataSet = m_farm.Read(23)
+        Assert.Equal(New String() {"3", "7", "0", "0", "0", "0"}, Farm.Values(data, 1))
         Dim check = Function(row As Short) m_farm.Engine.CheckValidition(New CheckValidationCallArguments("test", 1, 23, "1", row, 1, data, 1)).CheckValidationChanges.Rows(row)(1).ToString
         Assert.Equal("1", check(3))
         Assert.Equal("0", check(4))
         data.Tables("Data").Rows(3)(1) = "1"
         Assert.Equal(eRNBLResult.API_SUCCESS, m_farm.Save(23, data))
         Assert.Equal(Dimmers(&HFFFF00, dimmer), m_farm.Table(237))
-        Assert.Equal(New String() {"3", "7", "0", "1", "0", "0"}, Values(Read(23), 1))
+        Assert.Equal(New String() {"3", "7", "0", "1", "0", "0"}, Farm.Values(m_farm.Read(23), 1))
     End Sub
 
     <Fact>
@@ -65,7 +54,7 @@ Public Class CommunicationAndVersionTests
         ' the site's bin.
         Dim folder As String = Path.GetDirectoryName(GetType(VersionInfo).Assembly.Location)
         Dim version = Function(file As String) AssemblyName.GetAssemblyName(Path.Combine(folder, file)).Version.ToString
-        Dim data As DataSet = Read(254)
+        Dim data As DataSet = m_farm.Read(254)
         Assert.Equal(New String() {"AP_HouseScan_CONTROLLER_TYPE AP_ControllerTypes_PLATINUM_PLUS_PRO_BROILER_PRECISION", "LangKey_ContVersion 8.1.0",
                                    "LangKey_UIServerVersion " & version("DalraZo.WebSite.dll"), "LangKey_UIClientVersion " & version("ValbeTix.dll")},
                      data.Tables("Data").Rows.Cast(Of DataRow).Select(Function(r) r(0).ToString & " " & r(1).ToString).ToArray())

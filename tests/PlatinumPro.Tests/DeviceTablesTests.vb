@@ -27,18 +27,11 @@ Public Class DeviceTablesTests
     End Sub
 
     Private Function Read(menu As Integer) As DataTable
-        Dim result As eRNBLResult
-        Dim data As DataSet = m_farm.GetTable(menu, result)
-        Assert.Equal(eRNBLResult.API_SUCCESS, result)
-        Return data.Tables("Data")
+        Return m_farm.Read(menu).Tables("Data")
     End Function
 
     Private Sub Save(menu As Integer, data As DataTable)
         Assert.Equal(eRNBLResult.API_SUCCESS, m_farm.Save(menu, data.DataSet))
-    End Sub
-
-    Private Sub Write(command As Integer, data As Byte())
-        File.WriteAllBytes(Path.Combine(m_farm.Unit, command & ".bin"), data)
     End Sub
 
     Private Shared Function Rows(data As DataTable, count As Integer) As String()
@@ -53,7 +46,7 @@ Public Class DeviceTablesTests
     ' name only once LoadDevicesGroupsDefinition sets the fallback names it builds.
     <Fact>
     Public Sub TheRelayLayoutShowsTheIOMapsRelaysOnTheirChannelsAndSendsTheEditedLayout()
-        Write(50, New Byte(32 * 7 - 1) {})
+        m_farm.Write(50, New Byte(32 * 7 - 1) {})
         Dim data As DataTable = Read(50)
         ' One row a channel of the relay card: relay, group, device number (from 1), normally closed.
         Assert.Equal(32, data.Rows.Count)
@@ -78,7 +71,7 @@ Public Class DeviceTablesTests
         ' heater uses sensor 1, zone 1 none.
         Dim radiant As Integer = Id(3, 1, DeviceIOType.Relay)
         Dim bytes = Function(zone As Byte()) BitConverter.GetBytes(radiant).Concat({CByte(1), CByte(0)}).Concat(BitConverter.GetBytes(1)).Concat(zone).ToArray()
-        Write(53, bytes({0, 0}))
+        m_farm.Write(53, bytes({0, 0}))
         Dim data As DataTable = Read(53)
         ' A column a sensor in use or connected (the IO map's temperature sensors 1 and 2).
         Assert.Equal({"TempDefinition_DevID", "TempDefinition_TemperatureDevice_1", "TempDefinition_TemperatureDevice_2"}, data.Columns.Cast(Of DataColumn).Select(Function(c) c.ColumnName).ToArray())
@@ -96,7 +89,7 @@ Public Class DeviceTablesTests
         Dim curtain As Integer = Id(11, 0, DeviceIOType.Relay)
         Dim bytes = Function(potentiometer As Integer, open As Short) BitConverter.GetBytes(curtain).Concat(BitConverter.GetBytes(potentiometer)) _
             .Concat(BitConverter.GetBytes(open)).Concat(BitConverter.GetBytes(40S)).ToArray()
-        Write(54, bytes(Id(62, 0, DeviceIOType.AnalogInput), 30))
+        m_farm.Write(54, bytes(Id(62, 0, DeviceIOType.AnalogInput), 30))
         Dim data As DataTable = Read(54)
         ' No potentiometer is connected, so none is shown.
         Assert.Equal({"LangKey_ParametersOnly_2||$HelperDeviceGroup_CurtainOpen||1", "0", "0", "30", "40"}, data.Rows.Cast(Of DataRow).Single().ItemArray.Take(5).Select(Function(v) v.ToString).ToArray())
@@ -114,7 +107,7 @@ Public Class DeviceTablesTests
         ' default metric units).
         Dim fan As Integer = Id(5, 0, DeviceIOType.Relay)
         Dim bytes = Function(capacity As Single) BitConverter.GetBytes(fan).Concat(BitConverter.GetBytes(capacity)).ToArray()
-        Write(66, bytes(5000))
+        m_farm.Write(66, bytes(5000))
         Dim data As DataTable = Read(66)
         Assert.Equal("LangKey_ParametersOnly_2||$DeviceGroup_TunnelFan||1 5000", Rows(data, 1).Single())
 

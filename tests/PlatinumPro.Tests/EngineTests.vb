@@ -15,10 +15,7 @@ Public Class EngineTests
     End Sub
 
     Private Function Read(menu As Integer) As DataTable
-        Dim result As eRNBLResult
-        Dim data As DataSet = m_farm.GetTable(menu, result)
-        Assert.Equal(eRNBLResult.API_SUCCESS, result)
-        Return data.Tables("Data")
+        Return m_farm.Read(menu).Tables("Data")
     End Function
 
     Private Shared Function Row(table As DataTable, index As Integer) As String()

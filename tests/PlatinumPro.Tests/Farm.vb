@@ -131,6 +131,24 @@ Public Class Farm
         Return data
     End Function
 
+    ' GetTable by menu id, which must answer with success.
+    Public Function Read(menu As Integer) As DataSet
+        Dim result As eRNBLResult
+        Dim data As DataSet = GetTable(menu, result)
+        Assert.Equal(eRNBLResult.API_SUCCESS, result)
+        Return data
+    End Function
+
+    ' A column of the data rows, as text.
+    Public Shared Function Values(data As DataSet, column As Integer) As String()
+        Return data.Tables("Data").Rows.Cast(Of DataRow).Select(Function(r) r(column).ToString).ToArray()
+    End Function
+
+    ' The table the controller holds for a command, from its next request on.
+    Public Sub Write(command As Integer, data As Byte())
+        File.WriteAllBytes(Path.Combine(Unit, command & ".bin"), data)
+    End Sub
+
     Public Function Save(menu As Integer, data As DataSet) As eRNBLResult
         Dim saved As eRNBLResult = eRNBLResult.API_NULL_RESULT
         Dim done As New ManualResetEvent(False)

@@ -31,17 +31,6 @@ Public Class ScaleAndFeedTests
         m_farm = farm
     End Sub
 
-    Private Function Read(menu As Integer) As DataSet
-        Dim result As eRNBLResult
-        Dim data As DataSet = m_farm.GetTable(menu, result)
-        Assert.Equal(eRNBLResult.API_SUCCESS, result)
-        Return data
-    End Function
-
-    Private Sub Write(command As Integer, data As Byte())
-        File.WriteAllBytes(Path.Combine(m_farm.Unit, command & ".bin"), data)
-    End Sub
-
     <Fact>
     Public Sub TheSelectedCurveIsShownWithTheCurrentDaysWeightAndSavedBack()
         ' 30 days (0, 7, 14, ...), then six blocks of 30 weights: curve 0 female and male, curve 1
@@ -54,11 +43,11 @@ Public Class ScaleAndFeedTests
             Dim intBlock As Integer = block
             curve.AddRange(Enumerable.Range(0, 30).SelectMany(Function(i) BitConverter.GetBytes(CSng(intBlock + 0.1 * i + 0.05))))
         Next
-        Write(44, curve.ToArray())
-        Write(58, {CByte(0), CByte(10), CByte(1)}.Concat(New Byte(10) {}).ToArray())
-        Write(79, New Byte(7) {})
-        Write(218, New Byte(3) {})
-        Dim data As DataSet = Read(44)
+        m_farm.Write(44, curve.ToArray())
+        m_farm.Write(58, {CByte(0), CByte(10), CByte(1)}.Concat(New Byte(10) {}).ToArray())
+        m_farm.Write(79, New Byte(7) {})
+        m_farm.Write(218, New Byte(3) {})
+        Dim data As DataSet = m_farm.Read(44)
         Dim rows As DataRow() = data.Tables("Data").Rows.Cast(Of DataRow).ToArray()
         Assert.Equal(New String() {"0 2.050 3.050", "7 2.150 3.150"}, rows.Take(2).Select(Function(r) r(0) & " " & r(1) & " " & r(2)).ToArray())
         ' Day 42 at 14:35 lies 875 / 1440 of a day past row 6 (day 42) toward row 7 (day 49).
@@ -70,7 +59,7 @@ Public Class ScaleAndFeedTests
         Dim sent As Byte() = m_farm.Table(44)
         Assert.Equal(2.18F, BitConverter.ToSingle(sent, 300 + 4))
         Assert.Equal(curve.Skip(420).ToArray(), sent.Skip(420).ToArray())
-        Assert.Equal("2.180", Read(44).Tables("Data").Rows(1)(1).ToString)
+        Assert.Equal("2.180", m_farm.Read(44).Tables("Data").Rows(1)(1).ToString)
     End Sub
 
     <Fact>
@@ -78,9 +67,9 @@ Public Class ScaleAndFeedTests
         ' The scales' general setting (58): sexed, uniformity 10, curve 0, sexed range 20 above and
         ' 15 below, the mixed ranges, weigh on feed, then the weighing window 06:00 to 18:00 in
         ' minutes. The reference weights (79): 1.25 and 2.5.
-        Write(58, New Byte() {0, 10, 0, 20, 15, 0, 0, 0, 0, 0}.Concat(BitConverter.GetBytes(360S)).Concat(BitConverter.GetBytes(1080S)).ToArray())
-        Write(79, {1.25F, 2.5F}.SelectMany(Function(v) BitConverter.GetBytes(v)).ToArray())
-        Dim data As DataSet = Read(58)
+        m_farm.Write(58, New Byte() {0, 10, 0, 20, 15, 0, 0, 0, 0, 0}.Concat(BitConverter.GetBytes(360S)).Concat(BitConverter.GetBytes(1080S)).ToArray())
+        m_farm.Write(79, {1.25F, 2.5F}.SelectMany(Function(v) BitConverter.GetBytes(v)).ToArray())
+        Dim data As DataSet = m_farm.Read(58)
         ' The installation data's sexed mode (144) keeps the one range and the reference weights.
         Assert.Equal(New String() {"BirdScaleSetting_StartTime 06:00", "BirdScaleSetting_EndTime 18:00", "BirdScaleSetting_UpperRange 20", "BirdScaleSetting_LowerRange 15", "BirdScaleSetting_ReferenceWeight_1 1.250", "BirdScaleSetting_ReferenceWeight_2 2.500"},
                      data.Tables("Data").Rows.Cast(Of DataRow).Select(Function(r) r("key") & " " & r("text")).ToArray())
@@ -89,7 +78,7 @@ Public Class ScaleAndFeedTests
         Assert.Equal(eRNBLResult.API_SUCCESS, m_farm.Save(58, data))
         Assert.Equal(25, m_farm.Table(58)(3))
         Assert.Equal(1.5F, BitConverter.ToSingle(m_farm.Table(79), 0))
-        Assert.Equal(New String() {"25", "1.500"}, Read(58).Tables("Data").Rows.Cast(Of DataRow).Where(Function(r, i) i = 2 OrElse i = 4).Select(Function(r) r("text").ToString).ToArray())
+        Assert.Equal(New String() {"25", "1.500"}, m_farm.Read(58).Tables("Data").Rows.Cast(Of DataRow).Where(Function(r, i) i = 2 OrElse i = 4).Select(Function(r) r("text").ToString).ToArray())
     End Sub
 
     <Fact>
@@ -97,9 +86,9 @@ Public Class ScaleAndFeedTests
         ' The daily history property (339) names record 3 the last; records 1 to 3 (147): growth day,
         ' index, bird weight in grams, feed conversion in ten-thousandths (record 2 has none: -1) and
         ' daily feed in tenths.
-        Write(147, Enumerable.Range(1, 3).SelectMany(Function(n) BitConverter.GetBytes(CShort(n)).Concat(BitConverter.GetBytes(CUShort(n))).Concat(BitConverter.GetBytes(CUShort(2000 + 100 * n))) _
+        m_farm.Write(147, Enumerable.Range(1, 3).SelectMany(Function(n) BitConverter.GetBytes(CShort(n)).Concat(BitConverter.GetBytes(CUShort(n))).Concat(BitConverter.GetBytes(CUShort(2000 + 100 * n))) _
             .Concat(BitConverter.GetBytes(If(n = 2, -1, 15000 + 100 * n))).Concat(BitConverter.GetBytes(CUInt(12340 + n)))).ToArray())
-        Dim shown As DataTable = Read(147).Tables("Data")
+        Dim shown As DataTable = m_farm.Read(147).Tables("Data")
         Assert.Equal(New String() {"1|2.1|1234|1.51", "2|2.2|1234|" & Utilities.LANG_KEY_NA, "3|2.3|1234|1.53"}, shown.AsEnumerable().Select(Function(r) String.Join("|", r.ItemArray)).ToArray())
     End Sub
 
@@ -111,9 +100,9 @@ Public Class ScaleAndFeedTests
         Dim dosDate As Short = ((2026 - 1980) << 9) Or (12 << 5) Or 10
         Dim silos = Function(second As Single) New Byte(17) {}.Concat(BitConverter.GetBytes(dosDate)).Concat({500.0F, second, 0.0F, 0.0F}.SelectMany(Function(v) BitConverter.GetBytes(v))) _
             .Concat(New Byte(98 * 18 + 16 + 4 - 1) {}).Concat({1200.0F, 800.0F, 0.0F, 0.0F}.SelectMany(Function(w) New Byte(5) {}.Concat(BitConverter.GetBytes(w)))).ToArray()
-        Write(10, silos(250.0F))
-        Write(128, New Byte(43) {})
-        Dim data As DataSet = Read(10)
+        m_farm.Write(10, silos(250.0F))
+        m_farm.Write(128, New Byte(43) {})
+        Dim data As DataSet = m_farm.Read(10)
         Dim rows As DataRow() = data.Tables("Data").Rows.Cast(Of DataRow).ToArray()
         Assert.Equal(New Date(2026, 12, 10), Date.Parse(rows(0)(0).ToString, Globalization.CultureInfo.CurrentCulture))
         Assert.Equal(New String() {"500.000", "250.000"}, {rows(0)(1).ToString, rows(0)(2).ToString})
@@ -131,29 +120,29 @@ Public Class ScaleAndFeedTests
         ' A record a channel of the scale card: the device, its offset, factor and channel (sent from
         ' 0): silo 70's first scale with offset 12 and factor 1.5, then no device.
         Dim silo As New DeviceID With {.GroupID = 70, .IOType = DeviceIOType.ScaleInput}
-        Write(17, BitConverter.GetBytes(silo.v).Concat(BitConverter.GetBytes(12S)).Concat(BitConverter.GetBytes(1.5F)).Concat({CByte(0)}).Concat(
+        m_farm.Write(17, BitConverter.GetBytes(silo.v).Concat(BitConverter.GetBytes(12S)).Concat(BitConverter.GetBytes(1.5F)).Concat({CByte(0)}).Concat(
               BitConverter.GetBytes(Utilities.NOT_CONNECTED_IO)).Concat(New Byte(5) {}).Concat({CByte(1)}).ToArray())
-        Assert.Equal(New String() {"1 Silo 1 1.500 12", "2  0 0.000 0"}, Read(17).Tables("Data").Rows.Cast(Of DataRow).Select(Function(r) String.Join(" ", r.ItemArray)).ToArray())
+        Assert.Equal(New String() {"1 Silo 1 1.500 12", "2  0 0.000 0"}, m_farm.Read(17).Tables("Data").Rows.Cast(Of DataRow).Select(Function(r) String.Join(" ", r.ItemArray)).ToArray())
     End Sub
 
     <Fact>
     Public Sub TheScalesGeneralSettingSavesTheSelectedCurve()
         ' Sexed (0), uniformity 10, curve 0; the rest of the general setting (58) as it is. The mode
         ' saved is the one the program setup keeps for the bird scale setting.
-        Write(58, New Byte() {0, 10, 0, 20, 15, 5, 6, 7, 8, 0}.Concat(BitConverter.GetBytes(360S)).Concat(BitConverter.GetBytes(1080S)).ToArray())
-        Dim data As DataSet = Read(1058)
+        m_farm.Write(58, New Byte() {0, 10, 0, 20, 15, 5, 6, 7, 8, 0}.Concat(BitConverter.GetBytes(360S)).Concat(BitConverter.GetBytes(1080S)).ToArray())
+        Dim data As DataSet = m_farm.Read(1058)
         Assert.Equal(New String() {"GlobalSetting_ScaleMode 0", "GlobalSetting_UniformityRange 10", "GlobalSetting_CurveSelector 0"}, data.Tables("Data").Rows.Cast(Of DataRow).Select(Function(r) r("key") & " " & r("text")).ToArray())
         data.Tables("Data").Rows(2)("text") = "2"
         Assert.Equal(eRNBLResult.API_SUCCESS, m_farm.Save(1058, data))
         Assert.Equal(New Byte() {0, 10, 2, 20, 15, 5, 6, 7, 8, 0}.Concat(BitConverter.GetBytes(360S)).Concat(BitConverter.GetBytes(1080S)).ToArray(), m_farm.Table(58))
-        Assert.Equal("2", Read(1058).Tables("Data").Rows(2)("text").ToString)
+        Assert.Equal("2", m_farm.Read(1058).Tables("Data").Rows(2)("text").ToString)
     End Sub
 
     <Fact>
     Public Sub TheScaleLayoutListsTheScaleCardsChannels()
         ' A record a channel: the device and the channel; neither channel holds a device.
-        Write(56, New Byte(11) {})
-        Dim data As DataSet = Read(56)
+        m_farm.Write(56, New Byte(11) {})
+        Dim data As DataSet = m_farm.Read(56)
         Assert.Equal(New String() {"48 0 0", "49 0 0"}, data.Tables("Data").Rows.Cast(Of DataRow).Select(Function(r) String.Join(" ", r.ItemArray)).ToArray())
         ' The card's header: card 2 of the main box, in slot 5 (slots are shown from 1).
         Assert.Equal("LangKey_Card||2||||$LangKey_Main||||$LangKey_Slot||5", data.Tables("SecondaryMDT").Rows(0)("GroupName").ToString)
@@ -165,8 +154,8 @@ Public Class ScaleAndFeedTests
         ' from none.
         Dim silo = Function(n As Integer) New DeviceID With {.GroupID = 70, .DeviceNumber = n - 1, .IOType = DeviceIOType.ScaleInput}.v
         Dim layout = Function(augers As Integer()) Enumerable.Range(1, 4).SelectMany(Function(n) BitConverter.GetBytes(silo(n)).Concat(BitConverter.GetBytes(augers(n - 1)))).ToArray()
-        Write(215, layout({ScaleFarm.Auger(2).v, Utilities.NOT_CONNECTED_IO, Utilities.NOT_CONNECTED_IO, Utilities.NOT_CONNECTED_IO}))
-        Dim data As DataSet = Read(215)
+        m_farm.Write(215, layout({ScaleFarm.Auger(2).v, Utilities.NOT_CONNECTED_IO, Utilities.NOT_CONNECTED_IO, Utilities.NOT_CONNECTED_IO}))
+        Dim data As DataSet = m_farm.Read(215)
         Dim rows As DataRow() = data.Tables("Data").Rows.Cast(Of DataRow).ToArray()
         Assert.Equal(New String() {"LangKey_ParametersOnly_2||$DeviceGroup_Silo||1 1 2", "LangKey_ParametersOnly_2||$DeviceGroup_Silo||2 0 ---"}, rows.Take(2).Select(Function(r) String.Join(" ", r.ItemArray)).ToArray())
 

@@ -14,10 +14,7 @@ Public Class SetPointEngineTests
     End Sub
 
     Private Function Read(menu As Integer) As DataTable
-        Dim result As eRNBLResult
-        Dim data As DataSet = m_farm.GetTable(menu, result)
-        Assert.Equal(eRNBLResult.API_SUCCESS, result)
-        Return data.Tables("Data")
+        Return m_farm.Read(menu).Tables("Data")
     End Function
 
     Private Shared Function Rows(table As DataTable, columns As Integer) As String()
