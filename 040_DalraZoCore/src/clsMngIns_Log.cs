@@ -5,7 +5,8 @@ using DalraZo.Contract;
 using DalraZo.Contract.Enums;
 using DalraZo.Helpers;
 using DalraZo.Helpers.Data;
-using DalraZo.Helpers.Logger;
+using LorviNor.Helpers.Logger;
+using clsHelperMngBase_Log = DalraZo.Helpers.Logger.clsHelperMngBase_Log;
 using DalraZo.Helpers.Validation;
 
 namespace DalraZo.Core

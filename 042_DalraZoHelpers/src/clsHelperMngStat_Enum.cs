@@ -1,21 +1,10 @@
 using System;
-using System.Collections.Generic;
 
 namespace DalraZo.Helpers
 {
-    public class clsHelperMngStat_Enum
+    /// <summary>The enum helpers of LorviNor.Helpers (038), with the one the DalraZo callers add.</summary>
+    public class clsHelperMngStat_Enum : LorviNor.Helpers.clsHelperMngStat_Enum
     {
-        /// <summary>The names and values of an enum, as the web pages read them.</summary>
-        public static Dictionary<string, int> ConvertToStringIntDictionary(Type prmEnumType)
-        {
-            var dic = new Dictionary<string, int>();
-            foreach (string name in Enum.GetNames(prmEnumType))
-            {
-                dic[name] = Convert.ToInt32(Enum.Parse(prmEnumType, name));
-            }
-            return dic;
-        }
-
         /// <summary>The value's [Description] text, else its name.</summary>
         public static string GetDescription(Enum prmValue)
         {

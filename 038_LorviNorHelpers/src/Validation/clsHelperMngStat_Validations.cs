@@ -8,9 +8,10 @@ namespace LorviNor.Helpers
     {
         /// <summary>
         /// Checks an e-mail address; a wrong one adds a notification for the field, whose text is prmMessage
-        /// (prmIsMessageText true) or the language key prmMessage.
+        /// (prmIsMessageText true) or the language key prmMessage; TNotification is the caller's notification class.
         /// </summary>
-        public static bool ValidateEmail(string prmFieldName, string prmEmail, bool prmIsMessageText, string prmMessage, ref List<Validation.clsValidationNotification> refLstNotifications)
+        public static bool ValidateEmail<TNotification>(string prmFieldName, string prmEmail, bool prmIsMessageText, string prmMessage, ref List<TNotification> refLstNotifications)
+            where TNotification : Validation.IValidationNotification, new()
         {
             bool lIsValid;
             try
@@ -23,9 +24,7 @@ namespace LorviNor.Helpers
             }
             if (!lIsValid)
             {
-                var lNotification = new Validation.clsValidationNotification(prmFieldName, prmIsMessageText ? null : prmMessage);
-                lNotification.Message = prmMessage;
-                refLstNotifications.Add(lNotification);
+                refLstNotifications.Add(new TNotification { FieldName = prmFieldName, MessageLanguageKey = prmIsMessageText ? null : prmMessage, Message = prmMessage });
             }
             return lIsValid;
         }

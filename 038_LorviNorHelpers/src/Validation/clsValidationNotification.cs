@@ -3,7 +3,17 @@ using System.Collections.Generic;
 
 namespace LorviNor.Helpers.Validation
 {
-    public class clsValidationNotification
+    /// <summary>A validation notification, as the validations fill it (038's class and 042's implement it).</summary>
+    public interface IValidationNotification
+    {
+        string FieldName { get; set; }
+
+        string MessageLanguageKey { get; set; }
+
+        string Message { get; set; }
+    }
+
+    public class clsValidationNotification : IValidationNotification
     {
         public string FieldName { get; set; }
 

@@ -2,7 +2,7 @@ using System.Collections.Generic;
 
 namespace DalraZo.Helpers.Validation
 {
-    public class clsValidationNotification
+    public class clsValidationNotification : LorviNor.Helpers.Validation.IValidationNotification
     {
         public string FieldName { get; set; }
 
