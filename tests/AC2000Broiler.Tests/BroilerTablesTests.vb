@@ -36,6 +36,7 @@ Public Class BroilerTablesTests
         Assert.Equal(1, objMain.VentMode)
 
         m_objController.Tables.Clear()
+        m_objController.ReadError = &H77 ' the controller stops answering: NackTimeout
         Assert.Equal(&H77, objMain.ReadMainScreen(5, False))
     End Sub
 

@@ -1,42 +1,4 @@
 ''' <summary>
-''' Test double of the message assembly that the tables call late bound (017's MessageAssembly):
-''' it serves reads from and keeps writes in a byte array per command; a read of a command it
-''' lacks fails, and GetProtocolError then answers a timeout (&amp;H77).
-''' </summary>
-Public Class ControllerMemory
-    Public ReadOnly Tables As New Dictionary(Of Short, Byte())
-    Public Property ProtocolBlockSize As Integer = 255
-    Private m_intError As Integer
-
-    Public Function ReadMessage(ByRef conv_buf() As Byte, ByVal ControllerID As Byte, ByVal MessageCommand As Short,
-                                ByVal TotalMessageSize As UShort, ByVal MessageOffset As UShort, ByVal MessageVersion As Byte) As Boolean
-        m_intError = If(Tables.ContainsKey(MessageCommand), 0, &H77)
-        If m_intError <> 0 Then Return False
-        Array.Copy(Tables(MessageCommand), MessageOffset, conv_buf, 1, TotalMessageSize)
-        Return True
-    End Function
-
-    Public Function ReadHistoryMessage(ByRef conv_buf() As Byte, ByVal ControllerID As Byte, ByVal MessageCommand As Short,
-                                       ByVal MessageBlockSize As UShort, ByVal MessageOffset As UShort, ByVal MessageVersion As Byte,
-                                       Optional ByVal MessageRecordSize As Integer = 0, Optional ByVal MessageTotalSize As Integer = 0) As Boolean
-        Return ReadMessage(conv_buf, ControllerID, MessageCommand, MessageBlockSize, MessageOffset, MessageVersion)
-    End Function
-
-    Public Function TransmitMessage(ByRef conv_buf() As Byte, ByVal ControllerID As Byte, ByVal MessageCommand As Short,
-                                    ByVal TotalMessageSize As UShort, ByVal MessageOffset As UShort, ByVal MessageVersion As Byte,
-                                    Optional ByVal MessageRecordSize As Integer = 0, Optional ByVal SpecialTableDelay As Integer = 0) As Boolean
-        Dim data(MessageOffset + TotalMessageSize - 1) As Byte
-        Array.Copy(conv_buf, 1, data, MessageOffset, TotalMessageSize)
-        Tables(MessageCommand) = data
-        Return True
-    End Function
-
-    Public Function GetProtocolError() As Integer
-        Return m_intError
-    End Function
-End Class
-
-''' <summary>
 ''' What the engine (029) hands a table: preferences with the message assembly, the commands'
 ''' sizes and versions, and the factory that finds a table class by name in the tables'
 ''' assemblies, the first assembly first; and the grid it shows a table in.

@@ -93,7 +93,7 @@ Public Class HistoryTests
         Dim dtSaved = ReadHistory(objLog, 0)
 
         ' 12-byte records, two to a 24-byte block.
-        Assert.Equal({"94 24@0", "94 12@24"}, objController.Requests.ToArray())
+        Assert.Equal({"read 94 24@0", "read 94 12@24"}, objController.Requests.Where(Function(r) r.StartsWith("read 94 ")).ToArray())
         Assert.Equal({"1", "2", "3"}, dtSaved.Rows.Cast(Of DataRow)().Select(Function(r) r("RecordIndex").ToString).ToArray())
         Assert.Equal({"61.0", "62.0", "63.0"}, dtSaved.Rows.Cast(Of DataRow)().Select(Function(r) r("HUMIDITY_AVG").ToString).ToArray())
         Assert.Equal("50.0", dtSaved.Rows(2)("HUMIDITY_1").ToString)
@@ -111,7 +111,7 @@ Public Class HistoryTests
         ' engine reloads the PC's saved rows after the related tables, so only the new ones are here.
         Dim dtSaved = ReadHistory(objLog, 2)
 
-        Assert.Equal({"94 24@12", "94 12@36"}, objController.Requests.Skip(1).ToArray())
+        Assert.Equal({"read 94 24@12", "read 94 12@36"}, objController.Requests.Where(Function(r) r.StartsWith("read 94 ")).Skip(1).ToArray())
         Assert.Equal({"3", "4"}, dtSaved.Rows.Cast(Of DataRow)().Select(Function(r) r("RecordIndex").ToString).ToArray())
         Assert.Equal("64.0", dtSaved.Rows(1)("HUMIDITY_AVG").ToString)
     End Sub
@@ -135,7 +135,7 @@ Public Class HistoryTests
         Dim dtSaved = ReadHistory(objAlarms, 1)
 
         ' The PC holds record 1: records 2 to 4 from byte 12, two 12-byte records to a block.
-        Assert.Equal({"96 24@12", "96 12@36"}, objController.Requests.ToArray())
+        Assert.Equal({"read 96 24@12", "read 96 12@36"}, objController.Requests.Where(Function(r) r.StartsWith("read 96 ")).ToArray())
         Assert.Equal({"2", "3", "4"}, dtSaved.Rows.Cast(Of DataRow)().Select(Function(r) r("RecordIndex").ToString).ToArray())
         Assert.Equal({"102", "103", "104"}, dtSaved.Rows.Cast(Of DataRow)().Select(Function(r) r("Code").ToString).ToArray())
         Assert.Equal({"0", "1", "0"}, dtSaved.Rows.Cast(Of DataRow)().Select(Function(r) r("IsActive").ToString).ToArray())

@@ -1,38 +1,4 @@
 ''' <summary>
-''' Test double of the message assembly that the tables call late bound (017's MessageAssembly):
-''' it serves reads from and keeps writes in a byte array per command. An unknown command fails
-''' like a controller NACK.
-''' </summary>
-Public Class ControllerMemory
-    Public ReadOnly Tables As New Dictionary(Of Short, Byte())
-    Public Property ProtocolBlockSize As Integer = 255
-    Public ReadOnly Requests As New List(Of String)
-
-    Public Function ReadMessage(ByRef conv_buf() As Byte, ByVal ControllerID As Byte, ByVal MessageCommand As Short,
-                                ByVal TotalMessageSize As UShort, ByVal MessageOffset As UShort, ByVal MessageVersion As Byte) As Boolean
-        Requests.Add(String.Format("read {0} {1}@{2}", MessageCommand, TotalMessageSize, MessageOffset))
-        If Not Tables.ContainsKey(MessageCommand) Then Return False
-        Array.Copy(Tables(MessageCommand), MessageOffset, conv_buf, 1, TotalMessageSize)
-        Return True
-    End Function
-
-    Public Function ReadHistoryMessage(ByRef conv_buf() As Byte, ByVal ControllerID As Byte, ByVal MessageCommand As Short,
-                                       ByVal MessageBlockSize As UShort, ByVal MessageOffset As UShort, ByVal MessageVersion As Byte,
-                                       Optional ByVal MessageRecordSize As Integer = 0, Optional ByVal MessageTotalSize As Integer = 0) As Boolean
-        Return ReadMessage(conv_buf, ControllerID, MessageCommand, MessageBlockSize, MessageOffset, MessageVersion)
-    End Function
-
-    Public Function TransmitMessage(ByRef conv_buf() As Byte, ByVal ControllerID As Byte, ByVal MessageCommand As Short,
-                                    ByVal TotalMessageSize As UShort, ByVal MessageOffset As UShort, ByVal MessageVersion As Byte,
-                                    Optional ByVal MessageRecordSize As Integer = 0, Optional ByVal SpecialTableDelay As Integer = 0) As Boolean
-        Dim data(MessageOffset + TotalMessageSize - 1) As Byte
-        Array.Copy(conv_buf, 1, data, MessageOffset, TotalMessageSize)
-        Tables(MessageCommand) = data
-        Return True
-    End Function
-End Class
-
-''' <summary>
 ''' The tables keep their folders and logger in shared state, so the tests run one at a time
 ''' against one temporary root.
 ''' </summary>
