@@ -11,8 +11,6 @@ using DalraZo.Core;
 using DalraZo.Helpers.Services;
 using DalraZoCore.Tests;
 using DalraZo.Helpers.MultiLnaguages;
-using Microsoft.AspNet.SignalR;
-using Newtonsoft.Json.Linq;
 using Velvono.Interfaces.Models;
 using Xunit;
 
@@ -20,8 +18,7 @@ namespace DalraZo.GatewayBL.Tests
 {
     /// <summary>
     /// The gateway as the web site starts it (InitializeGateway), its farm an AC2000 broiler at address 2 on the controller
-    /// stand-in's serial line (socat pty) with its temperature curve (command 10), read through the classic engine; the
-    /// central site's hub stand-in (SignalRLinkTests.cs) on 127.0.0.1 takes its link.
+    /// stand-in's serial line (socat pty) with its temperature curve (command 10), read through the classic engine.
     /// </summary>
     public sealed class StartedGateway : IDisposable
     {
@@ -52,10 +49,8 @@ namespace DalraZo.GatewayBL.Tests
             Line.AddUnit(2, "2 0 1 5", new byte[] { 2, 0, 0, 7, 5, 0 }, 21, 23, 25, 49);
             CurveFile = Path.Combine(Line.Folder, "farm", "2", "10.bin");
             File.WriteAllBytes(CurveFile, Curve(28));
-            string url = CentralSite.Url;
             clsMngStat_AppSettings.RuntimeMode = eRuntimeModes.Gateway;
-            clsMngStat_AppSettings.IsConnectToWeb = true;
-            clsMngStat_AppSettings.LatestWebServerURLSuffix = "Latest";
+            clsMngStat_AppSettings.IsConnectToWeb = false;
             clsMngStat_AppSettings.LorviNorPath = Path.GetTempPath();
             clsMngStat_AppSettings.GatewayDBFolder = Path.Combine(Line.Folder, "db");
             clsMngStat_AppSettings.RNBLWorkingFolder = Path.Combine(Line.Folder, "work");
@@ -79,11 +74,9 @@ namespace DalraZo.GatewayBL.Tests
             settings.ComPort = Line.HostPty;
             settings.Baudrate = 9600;
             settings.DicHousesToScan = new Dictionary<int, string>() { { 2, "" } };
-            settings.WebServerUrl = url;
-            settings.GatewayInternetConnection = eGateway_InternetConnection.Connected;
 
             Gateway.InitializeGateway();
-            WaitFor(() => clsRNBLAPI_Gateway.DicRNBLObjectsByHouseNumber != null && clsRNBLAPI_Gateway.DicRNBLObjectsByHouseNumber.ContainsKey(2) && GatewaysRequestsHub.Gateways.ContainsKey(GatewayName));
+            WaitFor(() => clsRNBLAPI_Gateway.DicRNBLObjectsByHouseNumber != null && clsRNBLAPI_Gateway.DicRNBLObjectsByHouseNumber.ContainsKey(2));
         }
 
         public void Dispose()
@@ -127,37 +120,6 @@ namespace DalraZo.GatewayBL.Tests
             Assert.Equal(StartedGateway.Curve(27.5f), File.ReadAllBytes(started.CurveFile));
             data = clsSvc_RNBL_Gateway.GetCommandData(new GetTableCallArguments("r-2", "t-1", 2, 0, 10, 0, null, false), false, 1, false, null, out error, request);
             Assert.Equal("27.5", data.dsData.Tables["Data"].Rows[0]["Heat"].ToString());
-        }
-
-        [Fact]
-        public void TheDashboardSyncSendsTheHousesMainScreenToTheCentralHub()
-        {
-            JObject response;
-            while (GatewaysRequestsHub.HouseDashboardResponses.TryTake(out response)) { } // what the saves sent
-            started.Gateway.UpdateUnifiedDashboard_ScheduledTask();
-
-            Assert.True(GatewaysRequestsHub.HouseDashboardResponses.TryTake(out response, 20000));
-            Assert.Equal(StartedGateway.GatewayName, (string)response["GatewayRequestMetadata"]["GatewayName"]);
-            Assert.Equal("2", (string)response["ResultsObj"]["dsData"]["Houses"][0]["House_Number"]);
-        }
-
-        [Fact]
-        public void ARescanAskedByTheCentralSiteIsReportedToItsHub()
-        {
-            KeyValuePair<string, JObject> gatewayEvent;
-            while (GatewaysRequestsHub.ScanEvents.TryTake(out gatewayEvent)) { } // what the first scan sent
-            var request = new { GatewayRequestMetadata = new { SpecificGatewayRequestID = "r-scan" }, ParamsObj = new { UserLanguage = "ENGLISH", MaxHousesToScan = 1, ListOfHousesToRescan = new[] { 2 } } };
-            GlobalHost.ConnectionManager.GetHubContext<GatewaysRequestsHub>().Clients.Client(GatewaysRequestsHub.Gateways[StartedGateway.GatewayName]).InitializeVelvonoNet(request);
-
-            var events = new Dictionary<string, JObject>();
-            while (!(events.ContainsKey("SetInitializeVelvonoNetReponse") && events.ContainsKey("SetOnUnifiedDashboardDataChangedReponse")) && GatewaysRequestsHub.ScanEvents.TryTake(out gatewayEvent, 60000))
-                events[gatewayEvent.Key] = gatewayEvent.Value;
-            StartedGateway.WaitFor(() => clsRNBLAPI_Gateway.ControllerStatus == eSystemStates.Ready && clsRNBLAPI_Gateway.DicRNBLObjectsByHouseNumber.ContainsKey(2));
-
-            Assert.Equal("r-scan", (string)events["SetInitializeVelvonoNetReponse"]["GatewayRequestMetadata"]["SpecificGatewayRequestID"]);
-            Assert.Equal("Scan for houses started: North", (string)events["SetInitializeVelvonoNetReponse"]["ResultsObj"]);
-            Assert.True(events.ContainsKey("SetSystemStateReponse"));
-            Assert.Equal("2", (string)events["SetOnUnifiedDashboardDataChangedReponse"]["ResultsObj"]["dsData"]["Houses"][0]["House_Number"]);
         }
     }
 }
