@@ -245,6 +245,9 @@ namespace DalraZoWebSite.Tests
                 } }.ToString(), userToken, farmConnectionToken);
                 Assert.Equal("30", (string)data["reponseObj"]["dsData"]["Data"][0]["Vent"]);
 
+                // the gateway's farm users, asked through the central site
+                Assert.Equal("admin", (string)post(central + "GetFarmUsers", "{}", userToken, farmConnectionToken)["reponseObj"][0]["UserName"]);
+
                 // the user's page on the farm's dashboard (no house) links to the central site's push hub, and the houses' dashboards come live
                 var dashboard = new System.Threading.Tasks.TaskCompletionSource<JToken[]>();
                 using (var push = new HubConnection(centralSite,
