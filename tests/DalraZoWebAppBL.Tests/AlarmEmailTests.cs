@@ -62,6 +62,7 @@ namespace DalraZoWebAppBL.Tests
             var webDB = new clsMngIns_WebDB_WebAppBL(null, new clsHelperMngIng_MultiLanguage(SmtpListener.WriteLanguageFile(), "ENGLISH"));
             var code = "GW" + Guid.NewGuid().ToString("N").Substring(0, 12);
             webDB.RegisterCombox(new clsFarmUser { ID = 1 }, "factory", code, "5.1");
+            Microsoft.Win32.Registry.SetValue(clsCryptoHelper.KeyPath, clsCryptoHelper.KeyName, "farm-test-key");
             var dsMails = new DataSet();
             dsMails.Tables.Add("Mails");
             dsMails.Tables[0].Columns.Add("Address");
