@@ -122,8 +122,8 @@ namespace Element.RNBLNext.Services.Tests
 
             engine.GetControllerLayout(new GetControllerMenuLayoutCallArguments("1", "", 11, 0, (result, house, room, menu, id) => layout = menu));
 
-            var setpoints = Assert.Single(layout.SubMenus);
-            Assert.Equal(SetpointsMenu, setpoints.ID);
+            Assert.Equal(new[] { SetpointsMenu, 20, 30, 40 }, layout.SubMenus.Select(m => m.ID));
+            var setpoints = layout.SubMenus[0];
             Assert.Equal("Set points", setpoints.MenuName);
             Assert.Equal("MainMenu", setpoints.MenuParentName);
         }
@@ -155,7 +155,7 @@ namespace Element.RNBLNext.Services.Tests
                 var controllers = _farm.Engine.ControllerManager.Controllers;
                 WaitFor(() => controllers.ContainsKey(14) && controllers[14].ControllerLayout != null);
                 Assert.Equal("_T47_V1", controllers[14].ControllerMDTVersion);
-                Assert.Equal(SetpointsMenu, _farm.Engine.RnblService.GetControllerLayout(14).Menu.SubMenus.Single().ID);
+                Assert.Equal(SetpointsMenu, _farm.Engine.RnblService.GetControllerLayout(14).Menu.SubMenus[0].ID);
             }
             finally
             {
