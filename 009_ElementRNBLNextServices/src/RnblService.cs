@@ -717,7 +717,7 @@ namespace Element.RNBLNext.Services
 
                                 hotTables.AddRange(controller.ControllerLayout.Tables.Split(';').Where(t =>
                                         setPointAffectedTables.Any(sp => sp == t.Split(',')[0]))
-                                    .Select(x => new Tuple<string, int>(x, i)));
+                                    .Select(x => new Tuple<string, int>(x, roomNum)));
                             }
 
 
@@ -730,7 +730,7 @@ namespace Element.RNBLNext.Services
                                     if (_dashBoardCancellationToken.IsCancellationRequested) break;
 
                                     var getResponse = await _HalService.SendGetCommandAsync(Guid.NewGuid().ToString(),
-                                        hotTable.Item1.Split(',')[0], controller.Id, i, "", true);
+                                        hotTable.Item1.Split(',')[0], controller.Id, roomNum, "", true);
 
                                     if (getResponse == null || !getResponse.Succeeded || getResponse.Table == null)
                                     {
@@ -740,7 +740,7 @@ namespace Element.RNBLNext.Services
                                             getResponse = await _HalService.SendGetCommandAsync(
                                                  Guid.NewGuid().ToString(), hotTable.Item1.Split(',')[0],
                                                 controller.Id,
-                                                i, "", true);
+                                                roomNum, "", true);
 
                                             if (getResponse != null && getResponse.Succeeded &&
                                                 getResponse.Table != null)
@@ -756,7 +756,7 @@ namespace Element.RNBLNext.Services
                                         {
                                             _Logger.Error(string.Format(
                                                 "cannot load table from house equipment: house number {0}, frame number {1}, table name {2}. Maybe timeout was too low?",
-                                                controller.Id, i, hotTable.Item1));
+                                                controller.Id, roomNum, hotTable.Item1));
 
                                             continue;
                                         }
@@ -766,14 +766,14 @@ namespace Element.RNBLNext.Services
                                     var currentHashFrame =
                                         _DataConverterService.ConvertHalToRnblDataSet(getResponse.Table, false).Result;
 
-                                    if (controller.Cache[controller.Id][i].Tables[hotTable.Item1.Split(',')[0]].RnblDataSet != currentHashFrame)
+                                    if (controller.Cache[controller.Id][roomNum].Tables[hotTable.Item1.Split(',')[0]].RnblDataSet != currentHashFrame)
                                     {
-                                        controller.Cache[controller.Id][i]
+                                        controller.Cache[controller.Id][roomNum]
                                             .UpdateTable(hotTable.Item1.Split(',')[0],
                                                 currentHashFrame, getResponse.Table);
                                         var dataSetReady = new DataSetReadyEventArgs(hotTable.Item1.Split(',')[0],
                                             houseNum,
-                                            i,
+                                            roomNum,
                                             currentHashFrame,
                                             getResponse.Table, bool.Parse(hotTable.Item1.Split(',')[1]), "");
                                         RaiseOnMenuChange(dataSetReady);
