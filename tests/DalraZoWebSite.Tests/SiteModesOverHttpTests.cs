@@ -69,13 +69,14 @@ namespace DalraZoWebSite.Tests
             return p;
         }
 
-        private static JObject post(string prmUrl, string prmJson, string prmUserToken = null, string prmFarmConnectionToken = null)
+        private static JObject post(string prmUrl, string prmJson, string prmUserToken = null, string prmFarmConnectionToken = null, string prmConnectionId = null)
         {
             using (var client = new WebClient())
             {
                 client.Headers[HttpRequestHeader.ContentType] = "application/json";
                 if (prmUserToken != null) client.Headers["userToken"] = prmUserToken;
                 if (prmFarmConnectionToken != null) client.Headers["farmConnectionToken"] = prmFarmConnectionToken;
+                if (prmConnectionId != null) client.Headers["connectionId"] = prmConnectionId;
                 return JObject.Parse(client.UploadString(prmUrl, prmJson));
             }
         }
@@ -97,7 +98,9 @@ namespace DalraZoWebSite.Tests
             string modeConfig = File.ReadAllText(Path.Combine(source, "src", "RuntimeModes", prmModeConfig))
                 .Replace("\\var\\lib\\dalrazo\\" + prmModeFolder + "\\", root.Replace('/', '\\') + "\\")
                 // the central site is this site in web mode; a gateway's central site is the one given, else a port where nothing answers (a call to itself would wait on itself)
-                .Replace("http://127.0.0.1:8081/", prmModeFolder == "web" ? "http://127.0.0.1:" + webPort + "/" : prmCentralSite ?? "http://127.0.0.1:" + freePort() + "/");
+                .Replace("http://127.0.0.1:8081/", prmModeFolder == "web" ? "http://127.0.0.1:" + webPort + "/" : prmCentralSite ?? "http://127.0.0.1:" + freePort() + "/")
+                // the gateway communication service's and the parser's folders (README: /tmp/velvono), this test's own
+                .Replace("/tmp/velvono", Path.Combine(_root, "velvono")).Replace("\\tmp\\velvono\\", Path.Combine(_root, "velvono").Replace('/', '\\') + "\\");
             if (prmComPort != null)
                 modeConfig = modeConfig.Replace("/tmp/farm/ttyHost", prmComPort);
             if (prmConnectionString != null)
@@ -133,7 +136,7 @@ namespace DalraZoWebSite.Tests
             for (int i = 0; i < 120; i++)
             {
                 JToken menu = post(prmServices + "RNBL_GetMenu", new JObject { ["prmGetMenuParams"] = new JObject { ["HouseNumber"] = prmHouseNumber, ["RoomNumber"] = 0, ["ClientLanguageIndex"] = 1 } }.ToString(), prmUserToken)["reponseObj"];
-                if (menu != null && menu.Type != JTokenType.Null) return menu;
+                if (menu != null && menu.Type != JTokenType.Null && menu["SubMenus"].HasValues) return menu;
                 Thread.Sleep(500);
             }
             return null;
@@ -302,6 +305,57 @@ namespace DalraZoWebSite.Tests
         }
 
         [FactWhenSiteRuns]
+        public void GatewayMode_ScansAnElementFarmShowsItsDashboardAndAlarmSavesASettingAndRescans_OverHttp()
+        {
+            using (var farm = new ElementFarm(Path.Combine(_root, "velvono"), 11, 12))
+            {
+                string services = startSite("Gateway.config", "gateway");
+                Assert.NotNull(waitForJsGlobals(services));
+                JObject activated = post(services + "ActivateGateway", new JObject { ["prmGatewayInfo"] = new JObject
+                {
+                    ["GatewayAliasName"] = "Farm", ["ComPort"] = "", ["Baudrate"] = 9600, ["MaxHousesToScan"] = 2, ["DicHousesToScan"] = new JObject { ["11"] = "", ["12"] = "" }
+                } }.ToString());
+                string token = (string)activated["reponseObj"]["FarmUser"]["UserToken"];
+                // the Element engine runs (the stand-in is found by its name) and gives each controller its menus
+                Assert.Contains("Active alarms", waitForMenu(services, 11, token).ToString());
+                Assert.Contains("Active alarms", waitForMenu(services, 12, token).ToString());
+
+                // the page's link to the gateway's hub, whose connection keeps the tables the user reads
+                using (var hub = new HubConnection(services.Substring(0, services.IndexOf("Services/")), new System.Collections.Generic.Dictionary<string, string> { ["userToken"] = token, ["houseNumber"] = "11" }))
+                {
+                    hub.CreateHubProxy("notificationsServices");
+                    hub.Start().Wait(30000);
+                    Func<int, bool, JToken> read = (menu, ignoreCache) => post(services + "RNBL_GetCommandData", new JObject { ["prmGetCommandDataParams"] = new JObject
+                    {
+                        ["HouseNumber"] = 11, ["RoomNumber"] = 0, ["CommandID"] = menu, ["ClientLanguageIndex"] = 1, ["PageNumber"] = 0, ["IsIgnoreCache"] = ignoreCache
+                    } }.ToString(), token, null, hub.ConnectionId)["reponseObj"]["dsData"];
+
+                    // the dashboard's inside temperature and the active alarm, as laid in the controller's files
+                    Assert.Equal("25", (string)read(0, false)["General_View"][0]["Temperature_Current"]);
+                    JToken alarm = read(20, false)["Data"][0];
+                    Assert.Equal("5", (string)alarm["ActiveAlarms_AlarmCode"]);
+                    Assert.Equal("1", (string)alarm["ActiveAlarms_AlarmState"]);
+
+                    // a set point saved, written to the controller and read back from it
+                    read(10, false);
+                    JObject saved = post(services + "RNBL_SaveCommandData", new JObject { ["prmSaveCommandDataParams"] = new JObject
+                    {
+                        ["HouseNumber"] = 11, ["RoomNumber"] = 0, ["CommandID"] = 10, ["ClientLanguageIndex"] = 1,
+                        ["DicGridDataChanges"] = new JObject { ["0"] = new JObject { ["RowNum"] = 0, ["FieldName"] = "TargetTemperature", ["FieldValue"] = "27" } }
+                    } }.ToString(), token, null, hub.ConnectionId);
+                    Assert.True((bool)saved["reponseObj"]["IsSucceed"], saved.ToString());
+                    Assert.Equal("27", (string)read(10, true)["Data"][0]["TargetTemperature"]);
+                    Assert.Equal(new byte[] { 27, 0, 50, 0 }, File.ReadAllBytes(Path.Combine(farm.Unit(11), ElementFarm.SetpointsFile + ".bin")));
+                }
+
+                // a third controller joins the farm and the rescan finds it
+                farm.Lay(13);
+                post(services + "InitializeVelvonoNet", new JObject { ["prmMaxHousesToScan"] = 3, ["prmListOfHousesToRescan"] = new JArray(13) }.ToString(), token);
+                Assert.Contains("Set points", waitForMenu(services, 13, token).ToString());
+            }
+        }
+
+        [FactWhenSiteRuns]
         public void TouchMode_ReadsItsControllersMenuAndReadsAndSavesAValueOverTheLine_OverHttp()
         {
             // the panel's controller at the line's first address
@@ -371,6 +425,62 @@ namespace DalraZoWebSite.Tests
             foreach (Process started in new[] { _simulator, _socat })
                 if (!started.HasExited) { started.Kill(); started.WaitForExit(); }
             try { Directory.Delete(Folder, true); } catch (IOException) { }
+        }
+    }
+
+    /// <summary>
+    /// Element controllers (type 47, communication version 1) behind the gateway communication service's stand-in, started as the
+    /// README starts it (the runtime under the stand-in's name, which the gateway looks for), and the parser service, in the given folder.
+    /// Each controller's inside temperature is 25, its set points 22 and 50; the first has alarm 5 active.
+    /// </summary>
+    public sealed class ElementFarm : IDisposable
+    {
+        public const uint SetpointsFile = (3u << 24) + (1u << 16);
+        private readonly string _root;
+        private readonly Process _gateway;
+        private readonly ParserService.ParserHost _parser;
+
+        public ElementFarm(string prmRoot, params int[] prmAddresses)
+        {
+            _root = prmRoot;
+            string output = AppDomain.CurrentDomain.BaseDirectory, gwcm = Path.Combine(_root, "rcomm_gateway"), config = Path.Combine(_root, "config");
+            Directory.CreateDirectory(gwcm);
+            Directory.CreateDirectory(config);
+            Directory.CreateDirectory("C:/Program Files/Velvono");
+            Directory.CreateDirectory(Path.Combine(_root, "parser_mdt_folder"));
+            foreach (string file in Directory.GetFiles(Path.Combine(output, "mdt"))) File.Copy(file, Path.Combine(_root, "parser_mdt_folder", Path.GetFileName(file)));
+            File.WriteAllText(Path.Combine(gwcm, "GWCM_config.xml"), File.ReadAllText(Path.Combine(output, "GWCM_config.xml")).Replace("/tmp/velvono", _root));
+            File.WriteAllText(Path.Combine(config, "CommunicatorIIConfig0.xml"), File.ReadAllText(Path.Combine(output, "CommunicatorIIConfig0.xml")).Replace("/tmp/velvono", _root));
+            File.WriteAllBytes(Path.Combine(Unit(0), (2u << 24) + ".bin"), new byte[0]);
+            foreach (int address in prmAddresses) Lay(address);
+            File.WriteAllBytes(Path.Combine(Unit(prmAddresses[0]), ((7u << 24) + (1u << 16)) + ".bin"), new byte[] { 5, 0, 1, 0 });
+            File.Copy("/proc/self/exe", Path.Combine(_root, "GatewayCommService"));
+            _gateway = Process.Start(new ProcessStartInfo(Path.Combine(_root, "GatewayCommService"), $"\"{Path.Combine(output, "GatewayCommService.exe")}\" \"{gwcm}\" \"{Path.Combine(_root, "controllers")}\"") { UseShellExecute = false });
+            _parser = new ParserService.ParserHost(new CommunicatorIICommon.ConfigContainer(config));
+            _parser.Start();
+        }
+
+        public string Unit(int prmAddress)
+        {
+            string folder = Path.Combine(_root, "controllers", prmAddress.ToString());
+            Directory.CreateDirectory(folder);
+            return folder;
+        }
+
+        /// <summary>A controller's tables, and its row in the gateway's virtual table (reported connecting, status 4, as the scan by house list takes it).</summary>
+        public void Lay(int prmAddress)
+        {
+            foreach (var table in new[] { Tuple.Create(1u << 24, new byte[] { 1, 0 }), Tuple.Create(SetpointsFile, new byte[] { 22, 0, 50, 0 }), Tuple.Create((4u << 24) + (1u << 16), new byte[] { 0, 0, 25, 0 }),
+                Tuple.Create((7u << 24) + (1u << 16), new byte[4]), Tuple.Create((8u << 24) + (1u << 16), new byte[] { 5, 0, 1, 0 }), Tuple.Create((9u << 24) + (1u << 16), new byte[] { 1, 0 }) })
+                File.WriteAllBytes(Path.Combine(Unit(prmAddress), table.Item1 + ".bin"), table.Item2);
+            using (var virtualTable = new FileStream(Path.Combine(Unit(0), (2u << 24) + ".bin"), FileMode.Append))
+                virtualTable.Write(new byte[] { 47, (byte)prmAddress, 4, 0, (byte)prmAddress, 0, 0, 0 }, 0, 8);
+        }
+
+        public void Dispose()
+        {
+            _parser.Dispose();
+            if (!_gateway.HasExited) { _gateway.Kill(); _gateway.WaitForExit(); }
         }
     }
 }
