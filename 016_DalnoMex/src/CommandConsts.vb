@@ -361,7 +361,7 @@ Public Enum AC2000Type As Byte
     PIGS
     ' Names that callers in other parts use: an alias stands for the member it means; no source numbers the rest.
     AC2000 = 3
-    AC2000_BREEDER = 4
+    AC2000_BREEDER = BREEDER
     AC2000_BROODER = 5
     AC2000PLUS = 6
     HET_Ver2_5 = 7
@@ -386,7 +386,7 @@ Public Enum ControllerConnectionStatus
     DS_CONNECTED
     DS_SET_CONNECTED
     ' Names that callers in other parts use: an alias stands for the member it means; no source numbers the rest.
-    CONNECTED = 5
+    CONNECTED = DS_CONNECTED
 End Enum
 
 Public Enum ControllerInfoCheckLevel
@@ -423,9 +423,9 @@ Public Enum Alarm_Status As Byte
     [_ON]
     ' Names that callers in other parts use: an alias stands for the member it means; no source numbers the rest.
     Alarm = _ON
-    Alarm_Empty = 3
-    Alarm_No = 4
-    Alarm_Yes = 5
+    Alarm_Empty = OFF
+    Alarm_No = RESET
+    Alarm_Yes = _ON
     Destructive = 6
     NoAlarm = OFF
     NORMAL = OFF
@@ -452,7 +452,7 @@ Public Enum COLLECT_RESULOTION As Byte
     ' Names that callers in other parts use: an alias stands for the member it means; no source numbers the rest.
     MED_RES = 13
     OncePerNumbers = 14
-    ONE_DAY = 15
+    ONE_DAY = OnceADay
 End Enum
 
 Public Enum DataToCollect
@@ -543,8 +543,8 @@ Public Enum AlarmState As Short
     MSG_ONLY
     ' Names that callers in other parts use: an alias stands for the member it means; no source numbers the rest.
     ACTIVE = LangKey_Active
-    alState_On = 7
-    casActive = 8
+    alState_On = LangKey_Active
+    casActive = LangKey_Active
     casActiveAccepted = 9
     GarverelHasCommandedHim = 10
     Start = 11

@@ -58,6 +58,10 @@ Public Class AlarmTests
         Assert.Equal(3, objAlarms.MaxActiveAlarms)
         Assert.Equal(2, objAlarms.ListStructActiveAlarm.Count)
         Assert.Equal(12S, objAlarms.Alarm(0).Day)
+        ' State 1 is the controller's active state.
+        Assert.True(objAlarms.Alarm(0).IsAlarmActive)
+        Assert.False(objAlarms.Alarm(1).IsAlarmActive)
+        Assert.True(objAlarms.IsSirenOnExist)
         Dim dg As New datagridTable
         dg.Initialize(New DataTable)
         objAlarms.AddRowsAndColumnsToDatatable(dg)

@@ -34,4 +34,31 @@ Public Class HistoryTests
         Assert.Equal(New String() {"read 83 20@0", "read 83 10@20"}, objController.Requests.ToArray())
     End Sub
 
+    <Fact>
+    Public Sub AnAlarmRecordInTheActiveStateIsMarkedActive()
+        ' Two 12-byte records (growth day, index, source, state, time): state 1 is active, 0 is not.
+        Dim objController As New ControllerMemory
+        Dim lstBytes As New List(Of Byte)
+        For n As Short = 1 To 2
+            For Each v As Short In {n, n, 5S, CShort(2 - n)}
+                lstBytes.AddRange(BitConverter.GetBytes(v))
+            Next
+            lstBytes.AddRange(BitConverter.GetBytes(0UI))
+        Next
+        objController.Tables(87) = lstBytes.ToArray()
+        Dim objHistory As New HistoryAlarms()
+        Dim dtSaved As DataTable = Nothing
+        objHistory.InitializeTable(Preferences(objController, "Alarms", 87, 24))
+        objHistory.SaveHistoryTableDatabaseFunction = Sub(dt) dtSaved = dt
+        objHistory.PrepareForRead(2, 0)
+        objHistory.StartReadProcess()
+        While Not objHistory.DoneReadProcess()
+            Assert.True(objHistory.ReadData(5))
+            objHistory.ProcessReceivedBlockOfData()
+        End While
+        objHistory.DequeueData()
+
+        Assert.Equal(New String() {"1", "0"}, dtSaved.AsEnumerable().Select(Function(r) r("IsActive").ToString).ToArray())
+    End Sub
+
 End Class

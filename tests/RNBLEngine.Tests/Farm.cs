@@ -35,6 +35,8 @@ namespace RNBLEngine.Tests
         public readonly List<string> Requests = new List<string>();
         private readonly ManualResetEvent m_ready = new ManualResetEvent(false);
         private Process m_socat, m_simulator;
+        private readonly eCommType m_commType;
+        private GatewayCommService.GatewayStandIn m_gateway;
 
         // The temperature curve: ten days of a UInt16 day and three Singles (vent, heat, cool), big endian.
         public static byte[] Curve(params float[][] days)
@@ -54,9 +56,10 @@ namespace RNBLEngine.Tests
         {
         }
 
-        protected Farm(eInterfaceConfiguration configuration, List<int> houses)
+        protected Farm(eInterfaceConfiguration configuration, List<int> houses, eCommType commType = eCommType.SerialPort)
         {
             Searched = houses;
+            m_commType = commType;
             // Version (command 1): UInt16 type << 8 | memory version, UInt32 major << 16 | minor << 8 | revision.
             // Signature (command 4): four DOS date-times. The Platinum sizes its tables by asking the
             // controller; the AC2000 takes them from ControllersCommands.DB (0 bytes for those it lacks).
@@ -77,7 +80,7 @@ namespace RNBLEngine.Tests
             WriteUnit(4, "2 0 1 5", Version(2, 0, 7, 1, 0, true), ac);
             try
             {
-                StartControllerLine();
+                if (commType == eCommType.CommunicatorService) StartGateway(); else StartControllerLine();
                 Engine = new clsRNBLEngine(configuration, GUI(HostPty), houses);
                 Engine.OnScanProgress += (s, h, r, scan) => { lock (Scan) Scan.Add(scan); };
                 // A farm is ready with its site's controllers, a touch panel with its one controller.
@@ -85,7 +88,8 @@ namespace RNBLEngine.Tests
                 Engine.OnTouchReady += (s, info) => { TouchController = info; m_ready.Set(); };
                 Engine.OnKeepAlive += s => Interlocked.Increment(ref KeepAlives);
                 if (configuration == eInterfaceConfiguration.TOUCH) Engine.InitializeTouch(); else Engine.InitializeFarm(houses);
-                if (!m_ready.WaitOne(60000)) throw new TimeoutException("The engine did not get ready.");
+                // Through the service the houses are found but never reported ready (only the serial search raises PingOK).
+                if (commType == eCommType.SerialPort && !m_ready.WaitOne(60000)) throw new TimeoutException("The engine did not get ready.");
             }
             catch
             {
@@ -97,8 +101,19 @@ namespace RNBLEngine.Tests
         public GUIConfig GUI(string port) => new GUIConfig
         {
             FarmName = "Farm", WorkingFolder = Path.Combine(Folder, "work"), COM_PORT = port, Baudrate = 9600,
-            MaxSiteControllers = Searched.Count, CommunicationType = eCommType.SerialPort, AppSettingsDictionary = new Dictionary<string, string>()
+            MaxSiteControllers = Searched.Count, CommunicationType = m_commType, AppSettingsDictionary = new Dictionary<string, string>(),
+            GatewayInboxFolder = Box("InBox"), GatewayOutboxFolder = Box("OutBox"), GatewayCompleteFolder = Box("Complete"), GatewayErrorFolder = Box("Dumped")
         };
+
+        string Box(string name) => Path.Combine(Folder, "parser_" + name) + Path.DirectorySeparatorChar;
+
+        // The gateway communication service's stand-in serves 027's request folders from the same farm.
+        void StartGateway()
+        {
+            File.WriteAllText(Path.Combine(Folder, GatewayCommService.GatewayStandIn.ConfigFileName), $"<gwcm_config><Directories><InboxDir>{Box("InBox")}</InboxDir></Directories></gwcm_config>");
+            m_gateway = new GatewayCommService.GatewayStandIn(Folder, FarmFolder);
+            m_gateway.Start();
+        }
 
         public string[] RequestsFor(int unit, int command) { lock (Requests) return Requests.Where(r => r.StartsWith($"unit {unit} command {command} ")).ToArray(); }
 
@@ -139,9 +154,18 @@ namespace RNBLEngine.Tests
         public void Dispose()
         {
             try { Engine?.Shutdown(); } catch { }
+            m_gateway?.Dispose();
             foreach (var p in new[] { m_simulator, m_socat })
                 if (p != null && !p.HasExited) { p.Kill(); p.WaitForExit(); }
             try { Directory.Delete(Folder, true); } catch { }
+        }
+    }
+
+    /// <summary>The same farm reached through the gateway communication service's request folders, as the gateway does when that service runs.</summary>
+    public class GatewayServiceFarm : Farm
+    {
+        public GatewayServiceFarm() : base(eInterfaceConfiguration.Unique, Houses, eCommType.CommunicatorService)
+        {
         }
     }
 

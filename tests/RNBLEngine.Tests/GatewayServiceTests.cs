@@ -1,0 +1,28 @@
+using System.Linq;
+using System.Threading;
+using Velvono.Interfaces.Models;
+using Xunit;
+
+namespace RNBLEngine.Tests
+{
+    /// <summary>The engine on the gateway communication service: it takes its houses from the service's list of connected controllers.</summary>
+    public class GatewayServiceTests : IClassFixture<GatewayServiceFarm>
+    {
+        private readonly GatewayServiceFarm m_farm;
+
+        public GatewayServiceTests(GatewayServiceFarm farm)
+        {
+            m_farm = farm;
+        }
+
+        [Fact]
+        public void EachConnectedControllerOfTheServiceIsScanned()
+        {
+            int[] found = null;
+            for (int i = 0; i < 300 && (found == null || found.Length < 4); i++, Thread.Sleep(100))
+                lock (m_farm.Scan) found = m_farm.Scan.Where(s => s.eScanUpdateType == eScanUpdateType.PING && s.eScanUpdateResult == eScanUpdateResult.PASSED).Select(s => s.intHouseNumber).Distinct().OrderBy(h => h).ToArray();
+            // The service lists houses 1 to 4 (5 has no folder), each as DS_CONNECTED.
+            Assert.Equal(new[] { 1, 2, 3, 4 }, found);
+        }
+    }
+}
