@@ -1,5 +1,4 @@
 Imports SolnoLio
-Imports DalnoMex
 
 ''' <summary>
 ''' Builds tables from keys of the form "[MENU]-&gt;TableName", each mapped to a creator routine.
