@@ -324,7 +324,6 @@ Public Enum YES_NO As Byte
 	Maintenance = 2
 	No_optional = 3
 	Nop = 4
-	Repeat_Yes = 5
 End Enum
 
 ''' <summary>
@@ -455,12 +454,9 @@ Public Enum VentMode As Byte
 	Off = 5
 	Open = 6
 	OPEN_LAB_MODE = 7
-	PrecisionMode = 8
 	Pressure = 9
 	PRESSURE_MODE = 10
-	STANDART = 11
 	Temperature = 12
-	VENT_MODE_STD = 13
 	VENT_MODE_V = 14
 	Ventilation = 15
 	VENTILATION_LEVELS_MODE = 16
@@ -623,12 +619,12 @@ Public Enum _FEED_DELIVERY_STATE As Byte
 	InsertingFeedGap
 	Done
 	' Names that callers in other parts use: an alias stands for the member it means; no source numbers the rest.
-	DELIVERY_STATE_FALLING_ON_SCALE = 7
+	DELIVERY_STATE_FALLING_ON_SCALE = DeliveringLastBatch
 	DELIVERY_STATE_FILL_LINE_HOPPER_AFTER_DELIVERY_1 = 8
 	DELIVERY_STATE_FILL_LINE_HOPPER_AFTER_DELIVERY_2 = 9
-	DELIVERY_STATE_INSERTING_FEED_GAP = 10
-	DELIVERY_STATE_INTER_HOPPER = 11
-	DELIVERY_STATE_OFF = 12
+	DELIVERY_STATE_INSERTING_FEED_GAP = InsertingFeedGap
+	DELIVERY_STATE_INTER_HOPPER = EmptyingInterHopper
+	DELIVERY_STATE_OFF = Idle
 	DELIVERY_STATE_STOP_FOR_FILLING = 13
 End Enum
 

@@ -22,7 +22,7 @@ Public Class HistoryFeed
 		MyBase.InitializeTable(TablePreferncesSet, RelatedObjects)
 		If MyBase.MemoryVersion = 17 Then
 			Select Case m_enumPlatinumType
-				Case ControllerType.PLAT1113, ControllerType.PLAT1116
+				Case ControllerType.PLATINUM_PLUS_PRO_BREEDER_STANDARD, ControllerType.PLATINUM_PLUS_PRO_BREEDER_PRECISION
 					' These names must match the columns written in AddReceivedRecordToDB. Writing
 					' a column missing from this list throws, and the row is then lost in the
 					' catch block.
@@ -37,11 +37,11 @@ Public Class HistoryFeed
 		ElseIf MyBase.MemoryVersion >= 18 Then
 			Select Case m_enumPlatinumType
 				' PLAT1103 rows carry only feeders 1 and 2.
-				Case ControllerType.PLAT1103
+				Case ControllerType.PLATINUM_PLUS_AC2000_3G_PRECISION
 					m_strListDBTableColumnsNames.AddRange({"FeederTotal", "ChangeTotal", "FeedPerBird", _
 															"Feeder_1", "ChangeFeeder_1", "Feeder_2", "ChangeFeeder_2"})
 				' Only PLAT1113 and PLAT1116 have feeders 5 to 10, from memory version 17.
-				Case ControllerType.PLAT1113, ControllerType.PLAT1116
+				Case ControllerType.PLATINUM_PLUS_PRO_BREEDER_STANDARD, ControllerType.PLATINUM_PLUS_PRO_BREEDER_PRECISION
 					m_strListDBTableColumnsNames.AddRange({"FeederTotal", "ChangeTotal", "FeedPerBird", _
 															"Feeder_1", "ChangeFeeder_1", "Feeder_2", "ChangeFeeder_2", _
 															"Feeder_3", "ChangeFeeder_3", "Feeder_4", "ChangeFeeder_4", "Feeder_5", "ChangeFeeder_5", _
@@ -126,13 +126,13 @@ Public Class HistoryFeed
 			m_objTableRecordToAdd("ChangeTotal") = IIf((m_objQueueRecord.ChangeTotal = -1) Or (m_objQueueRecord.ChangeTotal = 255), LANG_KEY_NA, m_objQueueRecord.ChangeTotal)
 			m_objTableRecordToAdd("ChangeFeeder_1") = IIf((m_objQueueRecord.ChangeFeeder_1 = -1) Or (m_objQueueRecord.ChangeFeeder_1 = 255), LANG_KEY_NA, m_objQueueRecord.ChangeFeeder_1)
 			m_objTableRecordToAdd("ChangeFeeder_2") = IIf((m_objQueueRecord.ChangeFeeder_2 = -1) Or (m_objQueueRecord.ChangeFeeder_2 = 255), LANG_KEY_NA, m_objQueueRecord.ChangeFeeder_2)
-			If m_enumPlatinumType <> ControllerType.PLAT1103 Then
+			If m_enumPlatinumType <> ControllerType.PLATINUM_PLUS_AC2000_3G_PRECISION Then
 				m_objTableRecordToAdd("ChangeFeeder_3") = IIf((m_objQueueRecord.ChangeFeeder_3 = -1) Or (m_objQueueRecord.ChangeFeeder_3 = 255), LANG_KEY_NA, m_objQueueRecord.ChangeFeeder_3)
 				m_objTableRecordToAdd("ChangeFeeder_4") = IIf((m_objQueueRecord.ChangeFeeder_4 = -1) Or (m_objQueueRecord.ChangeFeeder_4 = 255), LANG_KEY_NA, m_objQueueRecord.ChangeFeeder_4)
 			End If
 			If MyBase.MemoryVersion >= 17 Then
 				Select Case m_enumPlatinumType
-					Case ControllerType.PLAT1113, ControllerType.PLAT1116
+					Case ControllerType.PLATINUM_PLUS_PRO_BREEDER_STANDARD, ControllerType.PLATINUM_PLUS_PRO_BREEDER_PRECISION
 						m_objTableRecordToAdd("ChangeFeeder_5") = IIf((m_objQueueRecord.ChangeFeeder_5 = -1) Or (m_objQueueRecord.ChangeFeeder_5 = 255), LANG_KEY_NA, m_objQueueRecord.ChangeFeeder_5)
 						m_objTableRecordToAdd("ChangeFeeder_6") = IIf((m_objQueueRecord.ChangeFeeder_6 = -1) Or (m_objQueueRecord.ChangeFeeder_6 = 255), LANG_KEY_NA, m_objQueueRecord.ChangeFeeder_6)
 						m_objTableRecordToAdd("ChangeFeeder_7") = IIf((m_objQueueRecord.ChangeFeeder_7 = -1) Or (m_objQueueRecord.ChangeFeeder_7 = 255), LANG_KEY_NA, m_objQueueRecord.ChangeFeeder_7)
@@ -146,13 +146,13 @@ Public Class HistoryFeed
 			m_objTableRecordToAdd("FeederTotal") = Fix(RoundNumber(WeightToViewNoFormat(m_objQueueRecord.FeederTotal / 10), 0))
 			m_objTableRecordToAdd("Feeder_1") = Fix(RoundNumber(WeightToViewNoFormat(m_objQueueRecord.Feeder_1 / 10), 0))
 			m_objTableRecordToAdd("Feeder_2") = Fix(RoundNumber(WeightToViewNoFormat(m_objQueueRecord.Feeder_2 / 10), 0))
-			If m_enumPlatinumType <> ControllerType.PLAT1103 Then
+			If m_enumPlatinumType <> ControllerType.PLATINUM_PLUS_AC2000_3G_PRECISION Then
 				m_objTableRecordToAdd("Feeder_3") = Fix(RoundNumber(WeightToViewNoFormat(m_objQueueRecord.Feeder_3 / 10), 0))
 				m_objTableRecordToAdd("Feeder_4") = Fix(RoundNumber(WeightToViewNoFormat(m_objQueueRecord.Feeder_4 / 10), 0))
 			End If
 			If MyBase.MemoryVersion >= 17 Then
 				Select Case m_enumPlatinumType
-					Case ControllerType.PLAT1113, ControllerType.PLAT1116
+					Case ControllerType.PLATINUM_PLUS_PRO_BREEDER_STANDARD, ControllerType.PLATINUM_PLUS_PRO_BREEDER_PRECISION
 						m_objTableRecordToAdd("Feeder_5") = Fix(RoundNumber(WeightToViewNoFormat(m_objQueueRecord.Feeder_5 / 10), 0))
 						m_objTableRecordToAdd("Feeder_6") = Fix(RoundNumber(WeightToViewNoFormat(m_objQueueRecord.Feeder_6 / 10), 0))
 						m_objTableRecordToAdd("Feeder_7") = Fix(RoundNumber(WeightToViewNoFormat(m_objQueueRecord.Feeder_7 / 10), 0))

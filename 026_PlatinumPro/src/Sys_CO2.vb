@@ -107,7 +107,7 @@ Public Class Sys_CO2
             ' Only these controller types get the three heater rows (by heater, outside temp, diff
             ' to stop), giving 6 rows; row counts must match the rows InsertDataToTableRows adds.
             Select Case m_enumPlatinumType
-                Case ControllerType.P1101, ControllerType.P1102, ControllerType.P1103, ControllerType.P1104, ControllerType.P1116
+                Case ControllerType.PLATINUM_PLUS_BROILER_PRECISION, ControllerType.PLATINUM_PLUS_BREEDER_PRECISION, ControllerType.PLATINUM_PLUS_AC2000_3G_PRECISION, ControllerType.PLATINUM_PLUS_PRO_BROILER_PRECISION, ControllerType.PLATINUM_PLUS_PRO_BREEDER_PRECISION
                     m_intTableTotalRows = 6
                 Case Else
                     m_intTableTotalRows = 3
@@ -149,7 +149,7 @@ Public Class Sys_CO2
                 dg_table.item(2, 1) = CObj(i)
 
                 Select Case m_enumPlatinumType
-                    Case ControllerType.P1101, ControllerType.P1102, ControllerType.P1103, ControllerType.P1104, ControllerType.P1116
+                    Case ControllerType.PLATINUM_PLUS_BROILER_PRECISION, ControllerType.PLATINUM_PLUS_BREEDER_PRECISION, ControllerType.PLATINUM_PLUS_AC2000_3G_PRECISION, ControllerType.PLATINUM_PLUS_PRO_BROILER_PRECISION, ControllerType.PLATINUM_PLUS_PRO_BREEDER_PRECISION
                         dg_table.item(3, 1) = CObj(CType(m_structCO2, CO2Treatment_ExtVer3).by_heater)
                         ' Heater temperatures go through DiffToView for display and DiffToTransmit
                         ' when stored back.
@@ -180,7 +180,7 @@ Public Class Sys_CO2
 
         If MyBase.Table_Version >= 3 Then
             Select Case m_enumPlatinumType
-                Case ControllerType.P1101, ControllerType.P1102, ControllerType.P1103, ControllerType.P1104, ControllerType.P1116
+                Case ControllerType.PLATINUM_PLUS_BROILER_PRECISION, ControllerType.PLATINUM_PLUS_BREEDER_PRECISION, ControllerType.PLATINUM_PLUS_AC2000_3G_PRECISION, ControllerType.PLATINUM_PLUS_PRO_BROILER_PRECISION, ControllerType.PLATINUM_PLUS_PRO_BREEDER_PRECISION
                     CType(m_structCO2, CO2Treatment_ExtVer3).by_heater = CByte(dg_table.item(3, 1))
                     CType(m_structCO2, CO2Treatment_ExtVer3).outside_temp_by_heater = DiffToTransmit(CSng(dg_table.item(4, 1)))
                     CType(m_structCO2, CO2Treatment_ExtVer3).diff_for_heat = DiffToTransmit(CSng(dg_table.item(5, 1)))
@@ -207,7 +207,7 @@ Public Class Sys_CO2
             End If
             If MyBase.Table_Version >= 3 Then
                 Select Case m_enumPlatinumType
-                    Case ControllerType.P1101, ControllerType.P1102, ControllerType.P1103, ControllerType.P1104, ControllerType.P1116
+                    Case ControllerType.PLATINUM_PLUS_BROILER_PRECISION, ControllerType.PLATINUM_PLUS_BREEDER_PRECISION, ControllerType.PLATINUM_PLUS_AC2000_3G_PRECISION, ControllerType.PLATINUM_PLUS_PRO_BROILER_PRECISION, ControllerType.PLATINUM_PLUS_PRO_BREEDER_PRECISION
                         dg_table.AddRow()
                         .item(row_num, 0) = "SysPar_CO2_TreatmentByHeater"
                         .item(Utilities.increase(row_num), 1) = CObj(CType(m_structCO2, CO2Treatment_ExtVer3).by_heater)
@@ -331,7 +331,7 @@ Public Class Sys_CO2
         End If
         If MyBase.Table_Version >= 3 Then
             Select Case m_enumPlatinumType
-                Case ControllerType.P1101, ControllerType.P1102, ControllerType.P1103, ControllerType.P1104, ControllerType.P1116
+                Case ControllerType.PLATINUM_PLUS_BROILER_PRECISION, ControllerType.PLATINUM_PLUS_BREEDER_PRECISION, ControllerType.PLATINUM_PLUS_AC2000_3G_PRECISION, ControllerType.PLATINUM_PLUS_PRO_BROILER_PRECISION, ControllerType.PLATINUM_PLUS_PRO_BREEDER_PRECISION
                     CType(m_structCO2, CO2Treatment_ExtVer3).by_heater = CByte(Utilities.GetValueFromGridByName(dg_table, "SysPar_CO2_TreatmentByHeater"))
                     CType(m_structCO2, CO2Treatment_ExtVer3).outside_temp_by_heater = DiffToTransmit(CType(Utilities.GetValueFromGridByName(dg_table, "SysPar_CO2_OutsideTemp"), Single))
                     CType(m_structCO2, CO2Treatment_ExtVer3).diff_for_heat = DiffToTransmit(CType(Utilities.GetValueFromGridByName(dg_table, "SysPar_CO2_DiffToStop"), Single))

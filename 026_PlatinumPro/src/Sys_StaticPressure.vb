@@ -309,7 +309,7 @@ Public Class Sys_StaticPressure
 	''' <remarks></remarks>
 	Public Overrides Function PrepareMDT(ByVal SelectedLanguage As Lang, Optional ByVal isWeb As Boolean = False) As Boolean
 		Try
-			If m_enumVentMode = DalnoMex.VentMode.VENT_MODE_STD Then
+			If m_enumVentMode = DalnoMex.VentMode.STANDARD Then
 
 				'The field SysPressure_STD_SecondPressureFan includes 2 sub-fields that link to the DevicesGroupsManager.
 				'This message is too long for the screen.  Therefore we will split this field into 2 diferent rows 

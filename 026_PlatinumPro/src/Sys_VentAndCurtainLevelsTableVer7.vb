@@ -206,14 +206,14 @@ Public Class Sys_VentAndCurtainLevelsTableVer7
             ' UpdateTunnelCurtainsStruct. So for _1111 three day/level pairs are transferred, the
             ' grid shows and edits only the first, and the other two keep the values read from the
             ' controller.
-            Case DalnoMex.ControllerType._1104, _
-            DalnoMex.ControllerType._1111, _
-            DalnoMex.ControllerType._1113, _
-            DalnoMex.ControllerType._1115, _
-            DalnoMex.ControllerType._1116, _
-            DalnoMex.ControllerType._1117, _
-            DalnoMex.ControllerType._1119, _
-            DalnoMex.ControllerType._1120
+            Case DalnoMex.ControllerType.PLATINUM_PLUS_PRO_BROILER_PRECISION, _
+            DalnoMex.ControllerType.PLATINUM_PLUS_PRO_BROILER_STANDARD, _
+            DalnoMex.ControllerType.PLATINUM_PLUS_PRO_BREEDER_STANDARD, _
+            DalnoMex.ControllerType.PLATINUM_PLUS_PRO_LAYER_PRECISION, _
+            DalnoMex.ControllerType.PLATINUM_PLUS_PRO_BREEDER_PRECISION, _
+            DalnoMex.ControllerType.PLATINUM_PLUS_PRO_PIGS_PRECISION, _
+            DalnoMex.ControllerType.PLATINUM_PLUS_PRO_LAYERS_STANDARD, _
+            DalnoMex.ControllerType.PLATINUM_PLUS_PRO_PIGS_STANDARD
                 m_intTotalVent = 4
 
             Case Else
@@ -382,13 +382,13 @@ Public Class Sys_VentAndCurtainLevelsTableVer7
 
             Select Case m_enumPlatinumType
                 ' The empty branch keeps all four day/level rows for these types.
-                Case DalnoMex.ControllerType._1104, _
-                     DalnoMex.ControllerType._1113, _
-                     DalnoMex.ControllerType._1115, _
-                     DalnoMex.ControllerType._1116, _
-                     DalnoMex.ControllerType._1117, _
-                     DalnoMex.ControllerType._1119, _
-                     DalnoMex.ControllerType._1120
+                Case DalnoMex.ControllerType.PLATINUM_PLUS_PRO_BROILER_PRECISION, _
+                     DalnoMex.ControllerType.PLATINUM_PLUS_PRO_BREEDER_STANDARD, _
+                     DalnoMex.ControllerType.PLATINUM_PLUS_PRO_LAYER_PRECISION, _
+                     DalnoMex.ControllerType.PLATINUM_PLUS_PRO_BREEDER_PRECISION, _
+                     DalnoMex.ControllerType.PLATINUM_PLUS_PRO_PIGS_PRECISION, _
+                     DalnoMex.ControllerType.PLATINUM_PLUS_PRO_LAYERS_STANDARD, _
+                     DalnoMex.ControllerType.PLATINUM_PLUS_PRO_PIGS_STANDARD
 
                 Case Else
                     ' Types outside the list lose the third and fourth day/level rows. This
@@ -424,13 +424,13 @@ Public Class Sys_VentAndCurtainLevelsTableVer7
             ' set only column 1. Standard rows also write the field key in column 2 and the row
             ' index in column 3.
             Select Case m_enumPlatinumType
-                Case DalnoMex.ControllerType._1104, _
-                    DalnoMex.ControllerType._1113, _
-                    DalnoMex.ControllerType._1115, _
-                    DalnoMex.ControllerType._1116, _
-                    DalnoMex.ControllerType._1117, _
-                    DalnoMex.ControllerType._1119, _
-                    DalnoMex.ControllerType._1120
+                Case DalnoMex.ControllerType.PLATINUM_PLUS_PRO_BROILER_PRECISION, _
+                    DalnoMex.ControllerType.PLATINUM_PLUS_PRO_BREEDER_STANDARD, _
+                    DalnoMex.ControllerType.PLATINUM_PLUS_PRO_LAYER_PRECISION, _
+                    DalnoMex.ControllerType.PLATINUM_PLUS_PRO_BREEDER_PRECISION, _
+                    DalnoMex.ControllerType.PLATINUM_PLUS_PRO_PIGS_PRECISION, _
+                    DalnoMex.ControllerType.PLATINUM_PLUS_PRO_LAYERS_STANDARD, _
+                    DalnoMex.ControllerType.PLATINUM_PLUS_PRO_PIGS_STANDARD
 
                     .AddRow() : .Item(DalnoMex.Utilities.increase(row_num), 1, -1) = m_structSysCurtain.Inlet2_Day(0)
                     .AddRow() : .Item(DalnoMex.Utilities.increase(row_num), 1, -1) = m_structSysCurtain.Inlet2_Level(0)
@@ -454,7 +454,7 @@ Public Class Sys_VentAndCurtainLevelsTableVer7
             .AddRow() : .Item(DalnoMex.Utilities.increase(row_num), 1, -1) = TempToView(m_structSysCurtain.[Attic_Max_Temp], False)
             ' Zone-inlet rows exist only for _1115 and _1107. UpdateTunnelCurtainsStruct reads
             ' them back under the same condition.
-            If m_enumPlatinumType = DalnoMex.ControllerType._1115 Or m_enumPlatinumType = DalnoMex.ControllerType._1107 Then
+            If m_enumPlatinumType = DalnoMex.ControllerType.PLATINUM_PLUS_PRO_LAYER_PRECISION Or m_enumPlatinumType = DalnoMex.ControllerType.PLATINUM_PLUS_LAYERS_PRECISION Then
                 .AddRow() : .Item(DalnoMex.Utilities.increase(row_num), 1, -1) = CInt(ZoneInletOpMode)
                 .AddRow() : .Item(DalnoMex.Utilities.increase(row_num), 1, -1) = m_structZoneInletSet.Compensation
                 .AddRow() : .Item(DalnoMex.Utilities.increase(row_num), 1, -1) = m_structZoneInletSet.CompensationDelay
@@ -484,13 +484,13 @@ Public Class Sys_VentAndCurtainLevelsTableVer7
 
     Protected Overridable Sub UpdateTunnelCurtainsStruct(ByVal dg_table As DalnoMex.datagridTable)
         Select Case m_enumPlatinumType
-            Case DalnoMex.ControllerType._1104, _
-                              DalnoMex.ControllerType._1113, _
-                              DalnoMex.ControllerType._1115, _
-                              DalnoMex.ControllerType._1116, _
-                              DalnoMex.ControllerType._1117, _
-                              DalnoMex.ControllerType._1119, _
-                              DalnoMex.ControllerType._1120
+            Case DalnoMex.ControllerType.PLATINUM_PLUS_PRO_BROILER_PRECISION, _
+                              DalnoMex.ControllerType.PLATINUM_PLUS_PRO_BREEDER_STANDARD, _
+                              DalnoMex.ControllerType.PLATINUM_PLUS_PRO_LAYER_PRECISION, _
+                              DalnoMex.ControllerType.PLATINUM_PLUS_PRO_BREEDER_PRECISION, _
+                              DalnoMex.ControllerType.PLATINUM_PLUS_PRO_PIGS_PRECISION, _
+                              DalnoMex.ControllerType.PLATINUM_PLUS_PRO_LAYERS_STANDARD, _
+                              DalnoMex.ControllerType.PLATINUM_PLUS_PRO_PIGS_STANDARD
 
                 m_structSysCurtain.[Inlet2_Day](0) = CShort(DalnoMex.Utilities.GetValueFromGridByName(dg_table, "SysParVer7_Curts_SecDay", 0, 0, Nothing))
                 m_structSysCurtain.[Inlet2_Level](0) = CByte(DalnoMex.Utilities.GetValueFromGridByName(dg_table, "SysParVer7_Curts_SecLevel", 0, 0, Nothing))
@@ -518,7 +518,7 @@ Public Class Sys_VentAndCurtainLevelsTableVer7
 
         ' Same condition as the rows added in UpdateCurtainSetInGrid. For other types the
         ' zone-inlet values stay as copied from the controller and are sent back unchanged.
-        If m_enumPlatinumType = DalnoMex.ControllerType._1115 Or m_enumPlatinumType = DalnoMex.ControllerType._1107 Then
+        If m_enumPlatinumType = DalnoMex.ControllerType.PLATINUM_PLUS_PRO_LAYER_PRECISION Or m_enumPlatinumType = DalnoMex.ControllerType.PLATINUM_PLUS_LAYERS_PRECISION Then
             m_structZoneInletSet.Compensation = DalnoMex.Utilities.GetValueFromGridByName(dg_table, "SysParVer7_ZoneInlet_Compensation", 0, 0, Nothing)
             m_structZoneInletSet.CompensationDelay = DalnoMex.Utilities.GetValueFromGridByName(dg_table, "SysParVer7_ZoneInlet_CompensationDelay", 0, 0, Nothing)
             m_structZoneInletSet.Hysteresis = DiffToTransmit(DalnoMex.Utilities.GetValueFromGridByName(dg_table, "SysParVer7_ZoneInlet_Hysteresis", 0, 0, Nothing))

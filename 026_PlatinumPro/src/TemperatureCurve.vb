@@ -95,11 +95,11 @@ Public Class TemperatureCurve
         m_intRecordSize = Len(m_objTemperatureCurve)
 
 
-        ' Column layout. STANDART: day 0, target 1, heat 2, tunnel 3, low alarm 4, high alarm 5,
+        ' Column layout. STANDARD: day 0, target 1, heat 2, tunnel 3, low alarm 4, high alarm 5,
         ' tunnel high alarm 6 (memory version 17 and up). Other modes have no heat or tunnel
         ' column: low alarm 2, high alarm 3, tunnel high alarm 4. Columns not assigned here stay
         ' 0.
-        If m_objProgramSetup.VentMode = DalnoMex.VentMode.STANDART Then
+        If m_objProgramSetup.VentMode = DalnoMex.VentMode.STANDARD Then
             HEAT_COL = 2
             TUNNEL_COL = 3
             LOW_ALARM_COL = 4
@@ -228,12 +228,12 @@ Public Class TemperatureCurve
     Public Overrides Sub SetRowsAndColsNum()
         m_intTableTotalRows = 15
 
-        ' Column count. Example: version 3, STANDART, type 1106 or 1117, two floor heating outputs
+        ' Column count. Example: version 3, STANDARD, type 1106 or 1117, two floor heating outputs
         ' gives 7 + 2 = 9 columns. The floor columns are then TUN_HI_COL + 1 and TUN_HI_COL + 2,
         ' that is 7 and 8.
         Select Case Table_Version
             Case 1, 2
-                If m_objProgramSetup.VentMode = DalnoMex.VentMode.STANDART Then
+                If m_objProgramSetup.VentMode = DalnoMex.VentMode.STANDARD Then
                     m_intTableTotalColumns = 6
 
                     If Table_Version >= 2 And m_enumPlatinumType = 1117 Then
@@ -245,7 +245,7 @@ Public Class TemperatureCurve
 
                 End If
             Case Else
-                If m_objProgramSetup.VentMode = DalnoMex.VentMode.STANDART Then
+                If m_objProgramSetup.VentMode = DalnoMex.VentMode.STANDARD Then
                     m_intTableTotalColumns = 7
 
                     If Table_Version >= 2 And (m_enumPlatinumType = 1106 Or m_enumPlatinumType = 1117) Then
@@ -272,7 +272,7 @@ Public Class TemperatureCurve
                     ' The index is offset by one because list entry 0 is the unshown placeholder
                     ' record.
                     m_objTemperatureCurve = m_listStructTemperatureCurve.Item(rowIndex + 1)
-                    If m_objProgramSetup.VentMode = DalnoMex.VentMode.STANDART Then
+                    If m_objProgramSetup.VentMode = DalnoMex.VentMode.STANDARD Then
                         dg_table.AddData(m_objTemperatureCurve.Day, rowIndex, DAY_COL)
                         ' A row whose day is 0 is converted with the night flag set.
                         IsNightMode = IIf(m_objTemperatureCurve.Day = 0, True, False)
@@ -307,7 +307,7 @@ Public Class TemperatureCurve
             Case Else
                 For rowIndex = 0 To m_intTableTotalRows - 1
                     m_objTemperatureCurve = m_listStructTemperatureCurve_Ver3.Item(rowIndex + 1)
-                    If m_objProgramSetup.VentMode = DalnoMex.VentMode.STANDART Then
+                    If m_objProgramSetup.VentMode = DalnoMex.VentMode.STANDARD Then
                         dg_table.AddData(m_objTemperatureCurve.Day, rowIndex, DAY_COL)
                         IsNightMode = IIf(m_objTemperatureCurve.Day = 0, True, False)
                         dg_table.AddData(TempToView(m_objTemperatureCurve.Vent, IsNightMode), rowIndex, TARGET_COL)
@@ -356,7 +356,7 @@ Public Class TemperatureCurve
         Select Case Table_Version
             Case 1, 2
                 ' The list is rebuilt from scratch on each call. Fields with no grid column in the
-                ' current mode keep the structure default of 0: heat and cool outside STANDART,
+                ' current mode keep the structure default of 0: heat and cool outside STANDARD,
                 ' and floor heating when no output is connected.
                 DalnoMex.Utilities.DisposeObject(m_listStructTemperatureCurve)
                 m_listStructTemperatureCurve = New List(Of TemperatureCurve_Struct)
@@ -367,7 +367,7 @@ Public Class TemperatureCurve
                 m_listStructTemperatureCurve.Add(m_objTemperatureCurve)
                 For rowIndex = 0 To m_intTableTotalRows - 1
                     m_objTemperatureCurve = New TemperatureCurve_Struct
-                    If m_objProgramSetup.VentMode = DalnoMex.VentMode.STANDART Then
+                    If m_objProgramSetup.VentMode = DalnoMex.VentMode.STANDARD Then
                         m_objTemperatureCurve.Day = CShort(dg_table.Item(rowIndex, DAY_COL))
                         m_objTemperatureCurve.Vent = TempToTransmit(dg_table.Item(rowIndex, TARGET_COL))
                         m_objTemperatureCurve.Heat = TempToTransmit(dg_table.Item(rowIndex, HEAT_COL))
@@ -413,7 +413,7 @@ Public Class TemperatureCurve
 
                 For rowIndex = 0 To m_intTableTotalRows - 1
                     m_objTemperatureCurve = New TemperatureCurve_Struct_Ver3
-                    If m_objProgramSetup.VentMode = DalnoMex.VentMode.STANDART Then
+                    If m_objProgramSetup.VentMode = DalnoMex.VentMode.STANDARD Then
                         m_objTemperatureCurve.Day = CShort(dg_table.Item(rowIndex, DAY_COL))
                         m_objTemperatureCurve.Vent = TempToTransmit(dg_table.Item(rowIndex, TARGET_COL))
                         m_objTemperatureCurve.Heat = TempToTransmit(dg_table.Item(rowIndex, HEAT_COL))
@@ -476,8 +476,8 @@ Public Class TemperatureCurve
             MIN_TEMP = -20
         End If
 
-        If m_objProgramSetup.VentMode = DalnoMex.VentMode.STANDART Then
-            ' Case order matters. Outside STANDART mode, HEAT_COL and TUNNEL_COL stay 0, and below
+        If m_objProgramSetup.VentMode = DalnoMex.VentMode.STANDARD Then
+            ' Case order matters. Outside STANDARD mode, HEAT_COL and TUNNEL_COL stay 0, and below
             ' memory version 17 TUN_HI_COL stays 0 too, so they equal DAY_COL. Select Case takes
             ' the first matching case, so DAY_COL must stay first and column 0 then gets the day
             ' range. Likewise TUN_HI_COL + 1 can equal TARGET_COL, which is matched earlier.

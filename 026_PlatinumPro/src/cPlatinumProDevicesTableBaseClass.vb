@@ -159,7 +159,7 @@ Public MustInherit Class cPlatinumProDevicesTableBaseClass
         ' PRO_Controllers is only set here, so SetRowsAndColsNum, FillCommonData and
         ' PrepareSecondaryMDT rely on InitializeTable running first.
         Select Case m_enumPlatinumType
-            Case ControllerType.Edge1104, ControllerType.Edge1111, ControllerType.Edge1113, ControllerType.Edge1115, ControllerType.Edge1116, ControllerType.Edge1117, ControllerType.Edge1119, ControllerType.Edge1120
+            Case ControllerType.PLATINUM_PLUS_PRO_BROILER_PRECISION, ControllerType.PLATINUM_PLUS_PRO_BROILER_STANDARD, ControllerType.PLATINUM_PLUS_PRO_BREEDER_STANDARD, ControllerType.PLATINUM_PLUS_PRO_LAYER_PRECISION, ControllerType.PLATINUM_PLUS_PRO_BREEDER_PRECISION, ControllerType.PLATINUM_PLUS_PRO_PIGS_PRECISION, ControllerType.PLATINUM_PLUS_PRO_LAYERS_STANDARD, ControllerType.PLATINUM_PLUS_PRO_PIGS_STANDARD
                 PRO_Controllers = True
             Case Else
                 PRO_Controllers = False

@@ -229,7 +229,7 @@ Partial Class cControl_PlatinumPro
             ' "---" is shown unless the program config is in precision mode.
             Dim strDisplayText As String = "---"
 
-            If m_objProgramConfigData.VentMode = VentMode.PrecisionMode Then
+            If m_objProgramConfigData.VentMode = VentMode.PRECISION Then
                 strDisplayText = m_objMain_Screen.PrecisionLevel
             End If
 

@@ -89,7 +89,7 @@ Partial Friend Class cControl_PlatinumPro
 
 
                         Case DashboardHouseFields.Tunnel
-                            If (m_objProgramConfigData.TunnelVentilation = YES_NO.Repeat_Yes) Then
+                            If (m_objProgramConfigData.TunnelVentilation = YES_NO.Yes) Then
                                 ' Assigning a Boolean to a String stores "True" or "False".
                                 strValue = True
                             Else
@@ -164,7 +164,7 @@ Partial Friend Class cControl_PlatinumPro
                             End If
 
                         Case DashboardHouseFields.StaticPressure
-                            strValue = m_objOverview_Screen.StaticPressure(m_enumPressureCardFailed = YES_NO.Repeat_Yes, m_objProgramConfigData.ZeroPressure, "LangKey_Fail")
+                            strValue = m_objOverview_Screen.StaticPressure(m_enumPressureCardFailed = YES_NO.Yes, m_objProgramConfigData.ZeroPressure, "LangKey_Fail")
 
                         Case DashboardHouseFields.TargetPressure
                             strValue = m_objOverview_Screen.OverviewTargetPressure
@@ -174,13 +174,13 @@ Partial Friend Class cControl_PlatinumPro
                             ' (Pressure or not) and whether tunnel ventilation is on. The high
                             ' alarm below uses the same choice.
                             If (m_objProgramConfigData.VentMode = VentMode.Pressure) Then
-                                If (m_objProgramConfigData.TunnelVentilation = YES_NO.Repeat_Yes) Then
+                                If (m_objProgramConfigData.TunnelVentilation = YES_NO.Yes) Then
                                     strValue = m_objOverview_Screen.PressureSTDTunnelLowAlarm
                                 Else
                                     strValue = m_objOverview_Screen.PressureSTDMinVentLowAlarm
                                 End If
                             Else
-                                If (m_objProgramConfigData.TunnelVentilation = YES_NO.Repeat_Yes) Then
+                                If (m_objProgramConfigData.TunnelVentilation = YES_NO.Yes) Then
                                     strValue = m_objOverview_Screen.PressurePRETunnelLowAlarm
                                 Else
                                     strValue = m_objOverview_Screen.PressurePREMinVentLowAlarm
@@ -190,13 +190,13 @@ Partial Friend Class cControl_PlatinumPro
 
                         Case DashboardHouseFields.PressureHighAlarm
                             If (m_objProgramConfigData.VentMode = VentMode.Pressure) Then
-                                If (m_objProgramConfigData.TunnelVentilation = YES_NO.Repeat_Yes) Then
+                                If (m_objProgramConfigData.TunnelVentilation = YES_NO.Yes) Then
                                     strValue = m_objOverview_Screen.PressureSTDTunnelHighAlarm
                                 Else
                                     strValue = m_objOverview_Screen.PressureSTDMinVentHighAlarm
                                 End If
                             Else
-                                If (m_objProgramConfigData.TunnelVentilation = YES_NO.Repeat_Yes) Then
+                                If (m_objProgramConfigData.TunnelVentilation = YES_NO.Yes) Then
                                     strValue = m_objOverview_Screen.PressurePRETunnelHighAlarm
                                 Else
                                     strValue = m_objOverview_Screen.PressurePREMinVentHighAlarm
