@@ -16,10 +16,8 @@ namespace NMCCommon
         GW_FAIL,            // some error sending data to (or receiving it from) the device
 
         // The results named by the parser's request layer (003) and the gateway folder wrapper (025).
-        GW_TimeOut = 10,
-        GW_OutOfSequence,
+        GW_OutOfSequence = 10,
         GW_NAK,
-        GW_BadArg,
         GW_RequestStateError,
         GW_BusyTimeOut,
         GW_UnsupportedVersion,
@@ -27,6 +25,8 @@ namespace NMCCommon
         DataMismatch,       // the answer's size differs from the size asked for
         WrapperInitFail,    // no answer came in time
         UI,                 // dumped without an $ERRnnn number
+        GW_TimeOut = GW_TIMEOUT,
+        GW_BadArg = GW_BAD_PARAM,
         Ok = GW_Ok,
         Fail = GW_FAIL
     };    

@@ -577,7 +577,6 @@ Public Enum TypeOfIO As Byte
 	iduDo = Output
 	IN_OUT = Input
 	Input_Device = Input
-	InputDevice = Input
 	InputOutput = 24
 	Inverter = Output
 	IO = Output
@@ -586,7 +585,6 @@ Public Enum TypeOfIO As Byte
 	LOGICAL_DEVICES = Output
 	Mega_Output = Output
 	NET = Input
-	NotSelected = NONE
 	Numbers = Input
 	Output_Device = Output
 	Output_Digital = Output

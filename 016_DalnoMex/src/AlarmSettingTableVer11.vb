@@ -200,16 +200,16 @@ Public Enum EnumAlarmSettingTableVer11_Layers
     ORIGIN_Layers = 93
     Pressure_100_High_Alarm = 94
     Pressure_100_Low_Alarm = 95
-    PSI_2000 = 96
-    PSI_2001 = 97
+    PSI_2000 = 2000
+    PSI_2001 = 2001
     RETURN_Layers = 98
     TEMP_AVERAGE_sens_CO2_layers = 99
     TEMP_AVERAGE_sens_layers = 100
     TEMP_AVERAGE_sens_ROD_layers = 101
     TEMP_SENSITIVITY_layers = 102
-    TIME_2005 = 103
-    TIME_2403 = 104
+    TIME_2005 = 2005
+    TIME_2403 = 2403
     UNIT_TYPE_Layers = 105
-    WEIGHT_700 = 106
-    WEIGHT_800 = 107
+    WEIGHT_700 = 700
+    WEIGHT_800 = 800
 End Enum

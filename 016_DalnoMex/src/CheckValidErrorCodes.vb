@@ -60,7 +60,7 @@ Public Enum CheckValidErrorCodes
     NO_ERROR_IN_CELL = EC_NoError
     NO_ERROR_OR_NO_INPUT = EC_NoError
     No_Errors = EC_NoError
-    NO_VALIDATION_ERRORS = -9980
+    NO_VALIDATION_ERRORS = EC_NoError
     NoErr = EC_NoError
     NoError = EC_NoError
     None = EC_NoError

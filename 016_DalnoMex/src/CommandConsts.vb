@@ -676,7 +676,6 @@ Public Enum CapcityUnits As Byte
     Liter = M3H
     M3 = M3H
     Metric = M3H
-    Percentage = 3
 End Enum
 
 Public Enum EXIST_STATUS As Byte

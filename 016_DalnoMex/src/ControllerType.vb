@@ -181,7 +181,6 @@ Public Enum ControllerType
     DemoRTC = 6079
     Designer = DESIGN_CONTROLLER
     DIFFCON_2000 = 6081
-    DynabilV = 6082
     EA10_ECI = 6083
     ePLATINUM_PRO = 6092
     ePLATINUM_PRO_E = 6093

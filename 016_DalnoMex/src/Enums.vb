@@ -78,7 +78,7 @@ Public Enum DevicesGroups As Byte
     ' Names that callers in other parts use: an alias stands for the member it means; no source numbers the rest.
     Atmospheric_Light = 12
     Cooling_Controls = 13
-    DEV_GROUP_SILO = 14
+    DEV_GROUP_SILO = 17
     Exhausters_2_speeds = 15
     Exhausters_ON_OFF = 16
     Heat_Controls = 17
@@ -352,16 +352,16 @@ Public Enum EnumAlarmSettingTableVer10_Layers
     LOW_ALARM = 90
     LPS_FUNC = 91
     MODE = 92
-    PSI_2000 = 93
-    PSI_2001 = 94
+    PSI_2000 = 2000
+    PSI_2001 = 2001
     SMART_CONVEYOR_BELT = 95
-    TIME_2005 = 96
-    TIME_2403 = 97
+    TIME_2005 = 2005
+    TIME_2403 = 2403
     TRANSFER_SPEED = 98
     TRANSFER_SPEED_BIS = 99
     VERIFY_TOP_HOPPER = 100
-    WEIGHT_700 = 101
-    WEIGHT_800 = 102
+    WEIGHT_700 = 700
+    WEIGHT_800 = 800
     WEIGHT_FILTER = 103
 End Enum
 

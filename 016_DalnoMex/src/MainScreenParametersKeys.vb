@@ -447,7 +447,6 @@ Public Enum MainScreenParametersKeys As Integer
     FOGGER_ON_OFF = 410
     FoggerSwitch = 411
     GLOBAL_ALARM_STATUS = 412
-    GrowthDayItem = 413
     GrowthTime = 414
     HEAT_DIFFRENTIAL = 415
     HEAT_ON_OFF = 416
@@ -644,7 +643,6 @@ Public Enum MainScreenParametersKeys As Integer
     TARGET_CO2_PPM = 607
     TARGET_PRESSURE_UNIT = 608
     TARGET_TEMPERATURE = 609
-    TargetPressureItem = 610
     TEMP_HOUS = 611
     TEMP_SENSORS_LEVEL_1 = 612
     TEMP_SENSORS_LEVEL_2 = 613
@@ -658,10 +656,8 @@ Public Enum MainScreenParametersKeys As Integer
     Temperature_Data_Last_24_Hours = 621
     TemperatureCurve = 622
     TemperatureHistory = 623
-    TemperatureItem = 624
     TemperatureSensor1 = 625
     TENERATURE_AVG = 626
-    TimeItem = 627
     Total_Dayly_Female_Cult = 628
     Total_Dayly_Female_Mortality = 629
     Total_Dayly_Female_Moved = 630
