@@ -16,8 +16,10 @@ namespace NMCCommon
         GW_FAIL,            // some error sending data to (or receiving it from) the device
 
         // The results named by the parser's request layer (003) and the gateway folder wrapper (025).
-        GW_OutOfSequence = 10,
+        GW_TimeOut = 10,
+        GW_OutOfSequence,
         GW_NAK,
+        GW_BadArg,
         GW_RequestStateError,
         GW_BusyTimeOut,
         GW_UnsupportedVersion,
@@ -25,8 +27,6 @@ namespace NMCCommon
         DataMismatch,       // the answer's size differs from the size asked for
         WrapperInitFail,    // no answer came in time
         UI,                 // dumped without an $ERRnnn number
-        GW_TimeOut = GW_TIMEOUT,
-        GW_BadArg = GW_BAD_PARAM,
         Ok = GW_Ok,
         Fail = GW_FAIL
     };    

@@ -104,9 +104,6 @@ Public Enum ControllerType
     ''' </summary>
     ALL = 1127
 
-    ' Bounds of the virtual Platinum types that GetControllerCommandsData maps to PLATINUM_PRO.
-    BER_CHINA_PLE_1100 = VIRTUAL_PLATINUM_CONTROLS_START
-    YORK_VSD_CHILLER_MTHQ_ALL = VIRTUAL_PLATINUM_CONTROLS_END
     ' Names that callers in other parts use: an alias stands for the member it means; no source numbers the rest.
     _2100V2 = 6009
     _2200V2 = 6010
@@ -118,9 +115,7 @@ Public Enum ControllerType
     AC2000_PLUS = 6016
     AC2000_PLUS_FE = 6017
     AC2000_PLUS_FEP = 6018
-    AC2000Breeder = AC2000_BREEDER
     AC2000BreederOne = 6020
-    AC2000Broiler = AC2000_BROILER
     ADAC = 6022
     ADAC_Breeder = 6023
     ADAC_Layer = 6024
@@ -179,7 +174,6 @@ Public Enum ControllerType
     Dairy_Rack = 6077
     DEMO_MULTI_STAGE = 6078
     DemoRTC = 6079
-    Designer = DESIGN_CONTROLLER
     DIFFCON_2000 = 6081
     EA10_ECI = 6083
     ePLATINUM_PRO = 6092
@@ -310,7 +304,6 @@ Public Enum ControllerType
     PlatinumPlusMini = 6225
     PlatinumPlusSuperNova = 6226
     PlatinumPlusSuperStorm = 6227
-    PlatinumPro = PLATINUM_PRO
     PlatinumPro_10_Layers = 6229
     PlatinumPro_12_8DR5 = 6230
     PlatinumPro_12Base = 6231
@@ -338,7 +331,6 @@ Public Enum ControllerType
     PlatinumProT5 = 6253
     PlatinumProT5Upgrade = 6254
     PlatinumProTE = 6255
-    PlatinumSmart = SMART
     PM_022 = 6257
     PM_050 = 6258
     PM_052 = 6259

@@ -576,25 +576,19 @@ Partial Public Class Utilities
         Try
             xdoc = XElement.Load(DBFileName)
 
-            ' Controller types strictly between BER_CHINA_PLE_1100 and YORK_VSD_CHILLER_MTHQ_ALL
+            ' Controller types strictly between VIRTUAL_PLATINUM_CONTROLS_START and _END
             ' that report a memory version use the PLATINUM_PRO command tables.
-            If ControlType > ControllerType.BER_CHINA_PLE_1100 And ControlType < ControllerType.YORK_VSD_CHILLER_MTHQ_ALL Then
+            If ControlType > ControllerType.VIRTUAL_PLATINUM_CONTROLS_START And ControlType < ControllerType.VIRTUAL_PLATINUM_CONTROLS_END Then
                 If memoryVersion > 0 Then
                     ControlType = ControllerType.PLATINUM_PRO
                 End If
             End If
 
-            ' A value with two names (SMART and PlatinumSmart) is keyed under the one the file holds.
-            Dim strTypeName As String = ControlType.ToString
-            For Each strName In [Enum].GetNames(GetType(ControllerType))
-                If xdoc.Element(strName) IsNot Nothing AndAlso [Enum].Parse(GetType(ControllerType), strName) = ControlType Then strTypeName = strName
-            Next
-
             ' Element names under the controller node become numbers by dropping "Version_" and
             ' the dots, so "Version_03.02.05" gives 30205. A name that does not parse this way
             ' throws and is logged below.
-            versions = xdoc.Elements(strTypeName).Elements().Select(Function(el) CInt(el.Name.ToString.Replace("Version_", "").Replace(".", ""))).ToList
-            versionsString = xdoc.Elements(strTypeName).Elements().Select(Function(el) el.Name.ToString).ToList
+            versions = xdoc.Elements(ControlType.ToString).Elements().Select(Function(el) CInt(el.Name.ToString.Replace("Version_", "").Replace(".", ""))).ToList
+            versionsString = xdoc.Elements(ControlType.ToString).Elements().Select(Function(el) el.Name.ToString).ToList
             versions.Sort()
             If memoryVersion < 1 Then
                 ' The requested version is two digits each for major, minor and revision, so 3, 2,
@@ -616,7 +610,7 @@ Partial Public Class Utilities
                     End If
                 Next
 
-                matchVersions = From el In xdoc.Elements(strTypeName).Elements()
+                matchVersions = From el In xdoc.Elements(ControlType.ToString).Elements()
                        Where (el.Name = versionToLoad)
                         Select el
             Else
@@ -624,7 +618,7 @@ Partial Public Class Utilities
                 ' to 0. Setting index to 0 ends the loop after the current pass.
                 For index = memoryVersion To 0 Step -1
                     versionToLoad = "Version_" & index
-                    matchVersions = From el In xdoc.Elements(strTypeName).Elements()
+                    matchVersions = From el In xdoc.Elements(ControlType.ToString).Elements()
                            Where (el.Name = versionToLoad)
                             Select el
                     If matchVersions.Any() Then

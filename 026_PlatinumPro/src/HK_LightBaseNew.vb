@@ -197,7 +197,7 @@ Public Class HK_LightBaseNew
             Case Else
 
                 Dim strLight As String
-                If m_enumPlatinumType = ControllerType.PlatinumPro Then
+                If m_enumPlatinumType = ControllerType.PLATINUM_PRO Then
                     strLight = "Light"
                 Else
                     strLight = "LightDimmer"
@@ -407,7 +407,7 @@ Public Class HK_LightBaseNew
             Case Else
 
                 Dim strLight As String
-                If m_enumPlatinumType = ControllerType.PlatinumPro Then
+                If m_enumPlatinumType = ControllerType.PLATINUM_PRO Then
                     strLight = "Light"
                 Else
                     strLight = "LightDimmer"
@@ -471,7 +471,7 @@ Public Class HK_LightBaseNew
 
     Public Sub ConvertDataFromStructureToDataTable5(ByRef dg_table As datagridTable)
         Dim strLight As String
-        If m_enumPlatinumType = ControllerType.PlatinumPro Then
+        If m_enumPlatinumType = ControllerType.PLATINUM_PRO Then
             strLight = "Light"
         Else
             strLight = "LightDimmer"
@@ -522,7 +522,7 @@ Public Class HK_LightBaseNew
 
     Public Sub ConvertDataFromStructureToDataTable7(ByRef dg_table As datagridTable)
         Dim strLight As String
-        If m_enumPlatinumType = ControllerType.PlatinumPro Then
+        If m_enumPlatinumType = ControllerType.PLATINUM_PRO Then
             strLight = "Light"
         Else
             strLight = "LightDimmer"

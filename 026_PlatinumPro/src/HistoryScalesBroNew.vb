@@ -85,7 +85,7 @@ Public Class HistoryScalesBroNew
             Me.PP_Typt5 = False
         Else
             Select Case Me.m_enumPlatinumType
-                Case ControllerType.PlatinumPro, ControllerType.PlatinumPro_FB
+                Case ControllerType.PLATINUM_PRO, ControllerType.PlatinumPro_FB
                     Me.m_objHistoryRecord = New ScaleHistoryRecordData(2)
 
                     Me.m_listIntNOFColumnsPerScaleMode.Add(Me.m_listStrScaleTableColumnsSuffix.Count * (2 + 1) + 1) 'plus 1 for the common.

@@ -40,7 +40,7 @@ Partial Friend Class cControl_PlatinumPro
             ' The attic inlet has a single device, index 1.
             m_objMainScreenParametersManager.UpdateItemValueByKey(MainScreenParametersKeys.RelayMode_Total_AtticInlet, m_objMain_Screen.DeviceValue("AtticOpen", 1), m_intControllerNumber)
             Select Case m_enumControllerType
-                Case ControllerType.Platinum_10_Europe, ControllerType.Platinum_16_Europe, ControllerType.PlatinumPro, ControllerType.PlatinumPro_Limited
+                Case ControllerType.Platinum_10_Europe, ControllerType.Platinum_16_Europe, ControllerType.PLATINUM_PRO, ControllerType.PlatinumPro_Limited
                     For i As Short = 1 To 12
                         ' The key for zone inlet i is RelayMode_Total_Zone1Inlet1 + (i - 1), so
                         ' MainScreenParametersKeys must keep the twelve zone inlet keys

@@ -482,7 +482,7 @@ Partial Public Class clsControllerManager
 
     Select Case m_structDeviceProtocolInfo.DeviceType
 
-      Case ControllerType.PlatinumPro
+      Case ControllerType.PLATINUM_PRO
         _Controller = New cControl_PlatinumPro(m_objCommunication.MessageAssembly)
 
       ' The whole PlatinumLite1000 to PlatinumLite1021 range uses the PlatinumPro controller
@@ -490,19 +490,19 @@ Partial Public Class clsControllerManager
       Case ControllerType.PlatinumLite1000 To ControllerType.PlatinumLite1021
         _Controller = New cControl_PlatinumPro(m_objCommunication.MessageAssembly)
 
-      Case ControllerType.AC2000Broiler, ControllerType.Rsw3, ControllerType.Poultry5CBC, ControllerType.BroilerOnePhase, ControllerType.PlatinumLayersSure
+      Case ControllerType.AC2000_BROILER, ControllerType.Rsw3, ControllerType.Poultry5CBC, ControllerType.BroilerOnePhase, ControllerType.PlatinumLayersSure
         _Controller = New cControl_AC2000Broiler(m_objCommunication.MessageAssembly)
 
-      Case ControllerType.AC2000BreederOne, ControllerType.AC2000Breeder
+      Case ControllerType.AC2000BreederOne, ControllerType.AC2000_BREEDER
         _Controller = New cControl_AC2000Breeder(m_objCommunication.MessageAssembly)
 
       Case ControllerType.Rsw2
         _Controller = New cControl_Rsw2(m_objCommunication.MessageAssembly)
 
-      Case ControllerType.PlatinumSmart
+      Case ControllerType.SMART
         _Controller = New cControl_Smart(m_objCommunication.MessageAssembly)
 
-      Case ControllerType.Designer
+      Case ControllerType.DESIGN_CONTROLLER
         ' The designer controller is the only one built without the communication message
         ' assembly.
         _Controller = New cControl_Designer

@@ -8,7 +8,7 @@ Public Class MenuLayoutTests
         config_set = New Config
         Dim dicDeviceGroups As New Dictionary(Of Integer, Dictionary(Of Integer, String))
         Dim byteRsw2Type As Byte = 0
-        Return New clsControllerLayoutParser(ControllerType.PlatinumPro, MemoryVersion, 1, 0, LevelControl.CM_ByDay,
+        Return New clsControllerLayoutParser(ControllerType.PLATINUM_PRO, MemoryVersion, 1, 0, LevelControl.CM_ByDay,
                                              New DirectoryInfo(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Data", "Setting", "Metadata")),
                                              ControllerTypeName, DataLoadingType.Generic, dicDeviceGroups, byteRsw2Type)
     End Function
