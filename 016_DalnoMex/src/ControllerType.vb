@@ -104,19 +104,7 @@ Public Enum ControllerType
     ''' </summary>
     ALL = 1127
 
-    ' Bounds of the virtual Platinum types that GetControllerCommandsData maps to PLATINUM_PRO.
-    BER_CHINA_PLE_1100 = VIRTUAL_PLATINUM_CONTROLS_START
-    YORK_VSD_CHILLER_MTHQ_ALL = VIRTUAL_PLATINUM_CONTROLS_END
     ' Names that callers in other parts use: an alias stands for the member it means; no source numbers the rest.
-    _1104 = 6000
-    _1107 = 6001
-    _1111 = 6002
-    _1113 = 6003
-    _1115 = 6004
-    _1116 = 6005
-    _1117 = 6006
-    _1119 = 6007
-    _1120 = 6008
     _2100V2 = 6009
     _2200V2 = 6010
     AC = 6011
@@ -127,9 +115,7 @@ Public Enum ControllerType
     AC2000_PLUS = 6016
     AC2000_PLUS_FE = 6017
     AC2000_PLUS_FEP = 6018
-    AC2000Breeder = AC2000_BREEDER
     AC2000BreederOne = 6020
-    AC2000Broiler = AC2000_BROILER
     ADAC = 6022
     ADAC_Breeder = 6023
     ADAC_Layer = 6024
@@ -188,18 +174,8 @@ Public Enum ControllerType
     Dairy_Rack = 6077
     DEMO_MULTI_STAGE = 6078
     DemoRTC = 6079
-    Designer = DESIGN_CONTROLLER
     DIFFCON_2000 = 6081
-    DynabilV = 6082
     EA10_ECI = 6083
-    Edge1104 = 6084
-    Edge1111 = 6085
-    Edge1113 = 6086
-    Edge1115 = 6087
-    Edge1116 = 6088
-    Edge1117 = 6089
-    Edge1119 = 6090
-    Edge1120 = 6091
     ePLATINUM_PRO = 6092
     ePLATINUM_PRO_E = 6093
     ePLATINUM_PRO_T = 6094
@@ -250,27 +226,19 @@ Public Enum ControllerType
     Nucleus = 6139
     NURSERY_BROODER_FARROWING = 6140
     NURSERY_BROODER_FARROWING_MONO = 6141
-    P1101 = 6142
-    P1102 = 6143
-    P1103 = 6144
-    P1104 = 6145
-    P1116 = 6146
     P_008 = 6147
     P_022 = 6148
     Pacific = 6149
     PacificMax23 = 6150
     PacificPro = 6151
-    PAR_16842752 = 6152
-    PAR_16842754 = 6153
-    PAR_33619969 = 6154
+    PAR_16842752 = 16842752
+    PAR_16842754 = 16842754
+    PAR_33619969 = 33619969
     PB_Momentum_200Gal = 6155
     PB_Momentum_Max = 6156
     Pearl_AC2000_16 = 6157
     Peripheral_Setting_Platinum128 = 6158
     Pig_VB = 6159
-    PLAT1103 = 6160
-    PLAT1113 = 6161
-    PLAT1116 = 6162
     Plat_Pro_Above_330_Simple_With_BreederCurves = 6163
     Plat_Pro_Above_330_With_BreederCurves = 6164
     Plat_Pro_Evap_Above_330_Simple_With_BreederCurves = 6165
@@ -336,7 +304,6 @@ Public Enum ControllerType
     PlatinumPlusMini = 6225
     PlatinumPlusSuperNova = 6226
     PlatinumPlusSuperStorm = 6227
-    PlatinumPro = PLATINUM_PRO
     PlatinumPro_10_Layers = 6229
     PlatinumPro_12_8DR5 = 6230
     PlatinumPro_12Base = 6231
@@ -364,7 +331,6 @@ Public Enum ControllerType
     PlatinumProT5 = 6253
     PlatinumProT5Upgrade = 6254
     PlatinumProTE = 6255
-    PlatinumSmart = SMART
     PM_022 = 6257
     PM_050 = 6258
     PM_052 = 6259
