@@ -50,13 +50,12 @@ namespace CommunicatorII.Tests
             Registry.SetValue(clsCryptoHelper.KeyPath, clsCryptoHelper.KeyName, "farm-test-key");
             SpeechSynthesizer.Program = "true";
 
-            // The parser reads the farm's tables; the gateway keeps controller C's file F as {DataFolder}/C/F.bin.
+            // The parser reads the farm's tables from its shipped metadata; the gateway keeps controller C's file F as {DataFolder}/C/F.bin.
             DataFolder = Path.Combine(Root, "controllers");
             Directory.CreateDirectory(Container.Parser_GwcmFolder);
             Directory.CreateDirectory(Container.ParserMDTFolderName);
             foreach (var file in Directory.GetFiles(Path.Combine(output, "mdt")))
                 File.Copy(file, Path.Combine(Container.ParserMDTFolderName, Path.GetFileName(file)), true);
-            File.Copy(Path.Combine(output, "FarmMetaData.xml"), Path.Combine(Container.ParserMDTFolderName, "MetaData.xml"), true);
             File.WriteAllText(Path.Combine(Container.Parser_GwcmFolder, GatewayStandIn.ConfigFileName),
                 "<gwcm_config><Directories><GWCM_Directories>" + Container.Parser_GwcmFolder + "</GWCM_Directories><InboxDir>" +
                 Path.Combine(Container.Parser_GwcmFolder, "parser_InBox") + "</InboxDir></Directories></gwcm_config>");
