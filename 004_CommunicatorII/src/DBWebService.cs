@@ -935,8 +935,24 @@ namespace CommunicatorII
 			return strRes;
 		}
 
+		/// <summary>
+		/// A query value as the caller sent it: Mono's WCF cuts a value at its first '=' (a Base64 padding), so it is read again
+		/// from the request's own query, split at the first '=' and unescaped ('+' stays '+').
+		/// </summary>
+		private static string QueryValue(string name, string parsed)
+		{
+			var match = System.ServiceModel.Web.WebOperationContext.Current?.IncomingRequest.UriTemplateMatch;
+			if (match == null)
+				return parsed;
+			foreach (string pair in match.RequestUri.Query.TrimStart('?').Split('&'))
+				if (pair.StartsWith(name + "=", StringComparison.OrdinalIgnoreCase))
+					return Uri.UnescapeDataString(pair.Substring(name.Length + 1));
+			return parsed;
+		}
+
 		public clsAlarmSystemResponse GetAlarmSystemNotification(Enums.eAlarmSystemDataTypes RequestedType, string strEncryptedParams)
 		{
+			strEncryptedParams = QueryValue("strEncryptedParams", strEncryptedParams);
 			var Response = new clsAlarmSystemResponse();
 			string encryptedRes = string.Empty;
 			switch (RequestedType)
@@ -1233,6 +1249,7 @@ namespace CommunicatorII
 
 		public clsAlarmSystemResponse SetAlarmSystemNotification(Enums.eAlarmSystemDataTypes RequestedType, string strEncDataSet)
 		{
+			strEncDataSet = QueryValue("MyDataSet", strEncDataSet);
 			var Response = new clsAlarmSystemResponse();
 			if (strEncDataSet == null || strEncDataSet == string.Empty)
 			{

@@ -63,7 +63,7 @@ namespace CommunicatorII
         void SetDisabledAlarmsTable(string strDisabledAlarmsInput, clsAlarmSystemResponse response);
         [OperationContract, WebInvoke(Method = "POST", RequestFormat = WebMessageFormat.Json, ResponseFormat = WebMessageFormat.Json, BodyStyle = WebMessageBodyStyle.WrappedRequest)]
         void StartComPortTest(string strDisabledAlarmsInput, clsAlarmSystemResponse response);
-        [OperationContract(Name = "SetFarm"), WebInvoke(Method = "POST", UriTemplate = "SetFarm", RequestFormat = WebMessageFormat.Json, ResponseFormat = WebMessageFormat.Json, BodyStyle = WebMessageBodyStyle.WrappedRequest)]
+        [OperationContract(Name = "SetFarm"), WebInvoke(Method = "POST", RequestFormat = WebMessageFormat.Json, ResponseFormat = WebMessageFormat.Json, BodyStyle = WebMessageBodyStyle.WrappedRequest)]
         void SetFarmName(string Farm, clsAlarmSystemResponse response);
         [OperationContract, WebInvoke(Method = "POST", RequestFormat = WebMessageFormat.Json, ResponseFormat = WebMessageFormat.Json, BodyStyle = WebMessageBodyStyle.WrappedRequest)]
         void UpdateDBWithEmailResult(string strEmailResults, clsAlarmSystemResponse response);

@@ -64,6 +64,8 @@ namespace CommunicatorII
                 _host = new WebServiceHost(typeof(DBWebService), new Uri(LocalHost + Container.RESTPort + Slash));
                 ServiceEndpoint ep = _host.AddServiceEndpoint(typeof(IDBWebService), new WebHttpBinding(), String.Empty);
                 ep.Behaviors.Add(new WebHttpBehavior());
+                // Mono reads a wrapped request body once per parameter: the web site's behaviour reads it once (two-parameter POSTs).
+                ep.Behaviors.Add(new DalraZo.WebSite.Services.clsWrappedRequestBehavior());
                 _host.Open();
             }
             catch (Exception ex)

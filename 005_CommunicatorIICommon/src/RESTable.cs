@@ -31,7 +31,8 @@ namespace CommunicatorIICommon
         }
 
         /// <summary>
-        /// The value of a column written as an SQL literal.
+        /// The value of a column written as an SQL literal. A text left unset is written as '', as it is read back
+        /// (a stored NULL reads back as ''), so that the WHERE clauses of Remove and Update, built from a row read, match it.
         /// </summary>
         public string Get(string column)
         {
@@ -40,7 +41,7 @@ namespace CommunicatorIICommon
                 throw new ArgumentException("No column " + column + " in " + typeof(T).Name, nameof(column));
 
             var value = property.GetValue(this, null);
-            if (value == null) return "NULL";
+            if (value == null) return property.PropertyType == typeof(string) ? "''" : "NULL";
             if (value is bool) return (bool)value ? "1" : "0";
             if (value is DateTime) return Quote(((DateTime)value).ToString("yyyy-MM-dd HH:mm:ss", CultureInfo.InvariantCulture));
             if (value is Enum) return Convert.ToInt64(value).ToString(CultureInfo.InvariantCulture);
