@@ -12,10 +12,17 @@ namespace CommunicatorIICommon
         public const string DbFileName = "Alarms.sdf";
         private const string SchemaResource = "AlarmsSchema.sql";
 
+        private static string _dataSource;
+
         /// <summary>
-        /// The database file; beside the program unless set before the first use.
+        /// The database file, unless set before the first use: in the configuration's communicator folder, where the
+        /// services that share it (Communicator II, the SMS sender) find it, as they found it in their one install folder.
         /// </summary>
-        public static string DataSource { get; set; } = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, DbFileName);
+        public static string DataSource
+        {
+            get { return _dataSource ?? (_dataSource = Path.Combine(Path.GetDirectoryName(new ConfigContainer().MyFolder.InBox.Name), DbFileName)); }
+            set { _dataSource = value; }
+        }
 
         private static readonly Lazy<SqlCeConnection> _singleton = new Lazy<SqlCeConnection>(Open);
 
@@ -23,6 +30,7 @@ namespace CommunicatorIICommon
 
         private static SqlCeConnection Open()
         {
+            Directory.CreateDirectory(Path.GetDirectoryName(DataSource));
             var isNew = !File.Exists(DataSource);
             var connection = new SqlCeConnection("Data Source=" + DataSource);
             connection.Open();

@@ -107,7 +107,7 @@ namespace SmsSenderService
         /// </summary>
         public bool Send(string header, string content)
         {
-            string[] fields = header.Split(new[] { '$' }, StringSplitOptions.RemoveEmptyEntries);
+            string[] fields = header.Split('$'); // an empty number stays empty, and the modem refuses it
             string kind = fields[0].ToLower();
             string number = fields[1];
             try

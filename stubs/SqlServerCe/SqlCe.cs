@@ -100,7 +100,27 @@ namespace System.Data.SqlServerCe
         public override void Cancel() { Inner.Cancel(); }
         public override void Prepare() { Inner.Prepare(); }
         protected override DbParameter CreateDbParameter() { return Inner.CreateParameter(); }
-        public override int ExecuteNonQuery() { return Inner.ExecuteNonQuery(); }
+
+        // SQL Server Compact stores a 'True' or 'False' written to a bit column as 1 or 0; SQLite keeps the text, which
+        // Mono.Data.Sqlite reads back as false: after a write, the table's bit columns that hold such a text are made bits.
+        private static readonly System.Text.RegularExpressions.Regex Written =
+            new System.Text.RegularExpressions.Regex(@"^\s*(?:update|insert\s+into)\s+(\w+)", System.Text.RegularExpressions.RegexOptions.IgnoreCase);
+        public override int ExecuteNonQuery()
+        {
+            int rows = Inner.ExecuteNonQuery();
+            var table = Written.Match(CommandText);
+            if (table.Success)
+            {
+                var bits = new System.Collections.Generic.List<string>();
+                var info = new SqliteCommand("SELECT name FROM pragma_table_info(@t) WHERE upper(type) = 'BIT'", Inner.Connection);
+                info.Parameters.AddWithValue("@t", table.Groups[1].Value);
+                using (var reader = info.ExecuteReader())
+                    while (reader.Read()) bits.Add(reader.GetString(0));
+                foreach (var bit in bits)
+                    new SqliteCommand("UPDATE " + table.Groups[1].Value + " SET " + bit + " = upper(" + bit + ") = 'TRUE' WHERE upper(" + bit + ") IN ('TRUE', 'FALSE')", Inner.Connection).ExecuteNonQuery();
+            }
+            return rows;
+        }
 
         // SQL Server Compact answers @@IDENTITY as a numeric (decimal).
         public override object ExecuteScalar()

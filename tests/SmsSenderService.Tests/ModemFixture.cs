@@ -1,5 +1,7 @@
 using System;
 using System.Collections.Generic;
+using System.Data;
+using System.Data.SqlServerCe;
 using System.Diagnostics;
 using System.IO;
 using System.Linq;
@@ -23,7 +25,6 @@ namespace SmsSenderService.Tests
         private static readonly string MessagesFile = Root + "/messages.txt";
 
         public readonly FolderGroup SmsFolder = new FolderGroup(Root + "/smsfolder", ConfigXmlFolder.SmsFolderName);
-        public readonly FolderGroup CommunicatorFolder = new FolderGroup(Root + "/communicatorii", ConfigXmlFolder.CommunicatorFolderName);
         public readonly SMSSenderManager Manager;
         private Process _socat, _device;
         private int _key;
@@ -44,7 +45,7 @@ namespace SmsSenderService.Tests
 
             PlugModem(18);
             Manager = new SMSSenderManager();
-            WaitFor(() => ModemState("ModemState") == "On");
+            WaitFor(() => ModemState("Sms") == "True");
         }
 
         public void PlugModem(int signalStrength)
@@ -98,12 +99,14 @@ namespace SmsSenderService.Tests
         }
 
         /// <summary>
-        /// The modem's state as told to Communicator II: ModemState, ModemQuality or ModemNumber.
+        /// The modem's state as Communicator II reads it: a column (Sms, modem_quality, ModemNumber) of the alarms database's HardwareProfile row.
         /// </summary>
-        public string ModemState(string item)
+        public string ModemState(string column)
         {
-            string fileName = CommunicatorFolder.InBox.FullFileName(item + "$SmsSender");
-            return File.Exists(fileName) ? File.ReadAllText(fileName) : null;
+            var table = new DataTable();
+            lock (AlarmsSqlCompactConnection.Singleton)
+                new SqlCeDataAdapter(new SqlCeCommand("SELECT " + column + " FROM HardwareProfile", AlarmsSqlCompactConnection.Singleton)).Fill(table);
+            return table.Rows.Count == 0 ? null : Convert.ToString(table.Rows[0][0]);
         }
 
         public static void WaitFor(Func<bool> condition, int seconds = 60)

@@ -12,7 +12,7 @@ namespace SmsSenderService.Tests
         public SMSSenderManagerTests(ModemFixture modem)
         {
             _modem = modem;
-            ModemFixture.WaitFor(() => _modem.ModemState("ModemState") == "On" && PhoneClient._singletonClient != null);
+            ModemFixture.WaitFor(() => _modem.ModemState("Sms") == "True" && PhoneClient._singletonClient != null);
         }
 
         [Fact]
@@ -32,17 +32,18 @@ namespace SmsSenderService.Tests
         [Fact]
         public void TheModemsStateNumberAndSignalReachCommunicatorII()
         {
-            Assert.Equal("On", _modem.ModemState("ModemState"));
+            Assert.Equal("True", _modem.ModemState("Sms"));
             Assert.Equal(ModemFixture.OwnNumber, _modem.ModemState("ModemNumber"));
-            Assert.Equal("good", _modem.ModemState("ModemQuality"));
+            Assert.Equal("good", _modem.ModemState("modem_quality"));
         }
 
         [Fact]
-        public void AMessageTheModemRefusesIsRecordedAsFailed()
+        public void AMessageWithNoNumberIsRefusedNotSentToItsKey()
         {
-            string name = _modem.DropMessage("sms", "nobody", "Farm 1");
+            string name = _modem.DropMessage("sms", "", "Farm 1");
 
-            ModemFixture.WaitFor(() => _modem.Events().Contains("Failed to Send SMS to  " + name + " sms To nobody Content: Farm 1"));
+            ModemFixture.WaitFor(() => _modem.Events().Any(text => text.StartsWith("Failed to Send SMS to  " + name)));
+            Assert.DoesNotContain(_modem.SentByModem(), line => line.StartsWith(name.Split('$')[2] + "\t"));
         }
 
         [Fact]
@@ -66,7 +67,7 @@ namespace SmsSenderService.Tests
         {
             int disconnections = _modem.Events().Count(text => text == "Modem has been disconnected");
             _modem.UnplugModem();
-            ModemFixture.WaitFor(() => _modem.ModemState("ModemState") == "Off");
+            ModemFixture.WaitFor(() => _modem.ModemState("Sms") == "False");
             ModemFixture.WaitFor(() => _modem.Events().Count(text => text == "Modem has been disconnected") == disconnections + 1);
 
             string waiting = _modem.DropMessage("sms", "+15551230006", "Farm 1\r\nHouse 4 door open");
@@ -75,16 +76,16 @@ namespace SmsSenderService.Tests
 
             _modem.PlugModem(5);
             ModemFixture.WaitFor(() => _modem.SentByModem().Contains("+15551230006\tFarm 1\\r\\nHouse 4 door open"));
-            ModemFixture.WaitFor(() => _modem.ModemState("ModemQuality") == "poor");
+            ModemFixture.WaitFor(() => _modem.ModemState("modem_quality") == "poor");
             string held = _modem.DropMessage("sms", "+15551230007", "Farm 1\r\nHouse 5 door open");
             Thread.Sleep(3000);
             Assert.True(File.Exists(_modem.SmsFolder.InBox.FullFileName(held)));
 
             _modem.UnplugModem();
-            ModemFixture.WaitFor(() => _modem.ModemState("ModemState") == "Off");
+            ModemFixture.WaitFor(() => _modem.ModemState("Sms") == "False");
             _modem.PlugModem(18);
             ModemFixture.WaitFor(() => _modem.SentByModem().Contains("+15551230007\tFarm 1\\r\\nHouse 5 door open"));
-            Assert.Equal("good", _modem.ModemState("ModemQuality"));
+            Assert.Equal("good", _modem.ModemState("modem_quality"));
         }
 
         [Fact]
