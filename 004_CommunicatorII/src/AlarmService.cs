@@ -162,7 +162,8 @@ namespace CommunicatorII
             CompliteInitalizationProccess();
             try
             {
-                Thread thr = new Thread(AlarmsSendToOperators.SendActiveAlarmsToOperator);
+                // Background threads: their loops never end, and a foreground one keeps the process up after OnStop.
+                Thread thr = new Thread(AlarmsSendToOperators.SendActiveAlarmsToOperator) { IsBackground = true };
                 thr.Start();
             }
             catch (Exception)
@@ -171,7 +172,7 @@ namespace CommunicatorII
             }
             try
             {
-                Thread thr = new Thread(AlarmCallToVoiceModem.CallOperatorToPlayTheAlarm);
+                Thread thr = new Thread(AlarmCallToVoiceModem.CallOperatorToPlayTheAlarm) { IsBackground = true };
                 thr.Start();
             }
             catch (Exception e)

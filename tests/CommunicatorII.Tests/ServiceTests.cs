@@ -1,4 +1,5 @@
 using System;
+using System.Diagnostics;
 using System.IO;
 using System.Linq;
 using System.Threading;
@@ -44,6 +45,46 @@ namespace CommunicatorII.Tests
                 scheduler.Shutdown();
                 foreach (var file in Directory.GetFiles(_farm.Container.SmsFolder.InBox)) File.Delete(file);
             }
+        }
+
+        /// <summary>
+        /// The README's start and stop: under mono-service, on an event source made before its first start, the service starts
+        /// its jobs and threads; its stop (kill) ends the process.
+        /// </summary>
+        [Fact]
+        public void TheServiceStartsUnderMonoServiceAndItsStopEndsTheProcess()
+        {
+            string bin = AppDomain.CurrentDomain.BaseDirectory, log = Path.Combine(bin, "CommunicatorII.log"), lockFile = Path.Combine(_farm.Root, "service.lock");
+            string events = Path.Combine(_farm.Root, "eventlog");
+            Directory.CreateDirectory(Path.Combine(events, "CommunicatorIILogs", "MySource"));
+            File.Delete(log);
+            var start = new ProcessStartInfo("mono-service", "-l:" + lockFile + " -m:CommunicatorII CommunicatorII.exe") { WorkingDirectory = bin, UseShellExecute = false };
+            start.EnvironmentVariables["MONO_IOMAP"] = "all";
+            start.EnvironmentVariables["MONO_EVENTLOG_TYPE"] = "local:" + events;
+            Process.Start(start).WaitForExit();
+            WaitUntil(() => File.Exists(lockFile), 10);
+            Process service = Process.GetProcessById(int.Parse(File.ReadAllText(lockFile).Trim()));
+            try
+            {
+                // the end of its start: the initialisation task that runs beside the two threads started with it
+                WaitUntil(() => File.Exists(log) && ReadShared(log).Contains("Get version from power board"), 120);
+                Assert.Contains("Get version from power board", ReadShared(log));
+                Process.Start("kill", service.Id.ToString()).WaitForExit();
+                // mono-service runs it apart from this process, which sees it end in /proc
+                WaitUntil(() => !Directory.Exists("/proc/" + service.Id), 30);
+                Assert.False(Directory.Exists("/proc/" + service.Id));
+            }
+            finally
+            {
+                if (Directory.Exists("/proc/" + service.Id))
+                    service.Kill();
+            }
+        }
+
+        private static string ReadShared(string path)
+        {
+            using (var reader = new StreamReader(new FileStream(path, FileMode.Open, FileAccess.Read, FileShare.ReadWrite)))
+                return reader.ReadToEnd();
         }
 
         private void WaitUntil(Func<bool> condition, int seconds)
