@@ -49,7 +49,7 @@ namespace CommunicatorII.Tests
 
         /// <summary>
         /// The README's start and stop: under mono-service, on an event source made before its first start, the service starts
-        /// its jobs and threads; its stop (kill) ends the process.
+        /// its jobs, threads and REST service; its stop (kill) ends the process.
         /// </summary>
         [Fact]
         public void TheServiceStartsUnderMonoServiceAndItsStopEndsTheProcess()
@@ -69,6 +69,13 @@ namespace CommunicatorII.Tests
                 // the end of its start: the initialisation task that runs beside the two threads started with it
                 WaitUntil(() => File.Exists(log) && ReadShared(log).Contains("Get version from power board"), 120);
                 Assert.Contains("Get version from power board", ReadShared(log));
+                using (var client = new System.Net.WebClient())
+                {
+                    // its REST service answers a POST (of no reply) and goes on answering
+                    client.Headers[System.Net.HttpRequestHeader.ContentType] = "application/json";
+                    client.UploadString("http://127.0.0.1:" + _farm.Container.RESTPort + "/SetFarmName", "POST", "{\"name\":\"Service Farm\"}");
+                    Assert.Equal("\"Service Farm\"", client.DownloadString("http://127.0.0.1:" + _farm.Container.RESTPort + "/GetFarmName"));
+                }
                 Process.Start("kill", service.Id.ToString()).WaitForExit();
                 // mono-service runs it apart from this process, which sees it end in /proc
                 WaitUntil(() => !Directory.Exists("/proc/" + service.Id), 30);
