@@ -112,7 +112,7 @@ namespace DalraZo.Core
             clsHelperBase_LogWriter mainLoggerWriter = null;
             switch (clsMngStat_AppSettings.RuntimeMode)
             {
-                case eRuntimeModes.Server:
+                case eRuntimeModes.Gateway:
                     try
                     {
                         DbLogsTableName = @"[VelvonoWeb].[tb_LogEvents]";                        
@@ -508,7 +508,7 @@ namespace DalraZo.Core
             {
                 switch (clsMngStat_AppSettings.RuntimeMode)
                 {
-                    case eRuntimeModes.Simulators:
+                    case eRuntimeModes.Gateway:
                         prmGatewayRequest.GatewayRequestMetadata.UpdateGatewayStep();
                         if(ServerGatewayTimeGapDataObj != null)
                         {
@@ -516,7 +516,7 @@ namespace DalraZo.Core
                             logMessage.Fields.TryAdd(eLogFieldType.ServerGatewayNetworkLatency, ServerGatewayTimeGapDataObj.ServerGatewayNetworkLatencyInMs.ToString());
                         }                        
                         break;
-                    case eRuntimeModes.Server:
+                    case eRuntimeModes.Web:
                         prmGatewayRequest.GatewayRequestMetadata.UpdateWebStep();
                         break;
                     case eRuntimeModes.Timmy:
@@ -587,7 +587,7 @@ namespace DalraZo.Core
                 case eRuntimeModes.Timmy:
                     AddToLog(c_mainLoggerName, prmLogMessage);
                     break;
-                case eRuntimeModes.Server:
+                case eRuntimeModes.Gateway:
                     if(clsMngStat_AppSettings.RuntimeMode != eRuntimeModes.Simulators || IsSqlLogsDataBaseReady)
                     {
                         AddToLog(c_mainLoggerName, prmLogMessage);

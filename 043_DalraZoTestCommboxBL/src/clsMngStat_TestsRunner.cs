@@ -35,7 +35,7 @@ namespace DalraZo.TestCommbox.BL
         {
             bool prmIsRegistered = false;
 
-            if (clsMngStat_AppSettings.RuntimeMode == Contract.Enums.eRuntimeModes.Server && String.IsNullOrWhiteSpace(clsMngStat_AppSettings.WebServerURL) == false)
+            if (clsMngStat_AppSettings.RuntimeMode == Contract.Enums.eRuntimeModes.Gateway && String.IsNullOrWhiteSpace(clsMngStat_AppSettings.WebServerURL) == false)
             {
                 var httpWebRequest = (HttpWebRequest)WebRequest.Create(clsMngStat_AppSettings.GetLatestVersionWebServerUrl(clsMngStat_AppSettings.WebServerURL, "Services/AllServices.svc/TestRunner_IsRegisterComboxValid"));
                 httpWebRequest.ContentType = "text/json";
@@ -81,7 +81,7 @@ namespace DalraZo.TestCommbox.BL
         public static clsHelper_ServiceSaveReponse RegisterCombox(clsFarmUser prmUser, string prmComments, string prmSerialNumber, string prmVersionNumber)
         {
             clsHelper_ServiceSaveReponse saveResult = new clsHelper_ServiceSaveReponse(0, new List<clsValidationNotification>());
-            if (clsMngStat_AppSettings.RuntimeMode == Contract.Enums.eRuntimeModes.Server && String.IsNullOrWhiteSpace(clsMngStat_AppSettings.WebServerURL) == false)
+            if (clsMngStat_AppSettings.RuntimeMode == Contract.Enums.eRuntimeModes.Gateway && String.IsNullOrWhiteSpace(clsMngStat_AppSettings.WebServerURL) == false)
             {
                 var httpWebRequest = (HttpWebRequest)WebRequest.Create(clsMngStat_AppSettings.GetLatestVersionWebServerUrl(clsMngStat_AppSettings.WebServerURL, "Services/AllServices.svc/TestRunner_RegisterCombox"));
                 httpWebRequest.ContentType = "text/json";
@@ -137,7 +137,7 @@ namespace DalraZo.TestCommbox.BL
         {
             clsCheckLoginResult loginResult = new clsCheckLoginResult() { ResultCode = Contract.Enums.eCheckLoginResultCode.GeneralError };
 
-            if (clsMngStat_AppSettings.RuntimeMode == Contract.Enums.eRuntimeModes.WCF_SQL)
+            if (clsMngStat_AppSettings.RuntimeMode == Contract.Enums.eRuntimeModes.Web)
             {
                 Dictionary<string, object> dic = new Dictionary<string, object>();
                 dic.Add("prmUsername", prmUsername);
@@ -171,7 +171,7 @@ namespace DalraZo.TestCommbox.BL
                     }
                 }
             }
-            else if (clsMngStat_AppSettings.RuntimeMode == Contract.Enums.eRuntimeModes.Server && String.IsNullOrWhiteSpace(clsMngStat_AppSettings.WebServerURL) == false)
+            else if (clsMngStat_AppSettings.RuntimeMode == Contract.Enums.eRuntimeModes.Gateway && String.IsNullOrWhiteSpace(clsMngStat_AppSettings.WebServerURL) == false)
             {
                 var httpWebRequest = (HttpWebRequest)WebRequest.Create(clsMngStat_AppSettings.GetLatestVersionWebServerUrl(clsMngStat_AppSettings.WebServerURL, "Services/AllServices.svc/TestRunner_Login"));
                 httpWebRequest.ContentType = "text/json";

@@ -31,7 +31,7 @@ namespace DalraZoCore.Tests
         }
 
         [Fact]
-        public void OnTheServerAnExceptionIsWrittenToTheDatabaseAndReadBackAsAnEventLogPage()
+        public void OnTheGatewayAnExceptionIsWrittenToTheDatabaseAndReadBackAsAnEventLogPage()
         {
             // the PostgreSQL database that stands in for SQL Server (stubs/sqlserver-postgres, started by .ci/run), its schema laid anew
             string connectionString = Environment.GetEnvironmentVariable("FARM_DB_CONNECTION") ?? "Provider=Npgsql;Host=127.0.0.1;Port=5432;Database=farm;Username=farm;Password=farm";
@@ -44,7 +44,7 @@ namespace DalraZoCore.Tests
                 cmd.ExecuteNonQuery();
             }
             eRuntimeModes runtimeMode = clsMngStat_AppSettings.RuntimeMode;
-            clsMngStat_AppSettings.RuntimeMode = eRuntimeModes.Server;
+            clsMngStat_AppSettings.RuntimeMode = eRuntimeModes.Gateway;
             clsMngStat_AppSettings.ConnectionString = connectionString;
             clsMngStat_AppSettings.GatewayDBConnectionString = connectionString;
             clsMngStat_AppSettings.LogFileName = Path.Combine(Path.GetTempPath(), "dalrazo_server_log.txt");

@@ -30,7 +30,7 @@ namespace DalraZo.TestCommbox.BL.Tests
                     return "{\"reponseObj\":\"2.1.0.0\"}";
                 return "";
             });
-            clsMngStat_AppSettings.RuntimeMode = eRuntimeModes.Server;
+            clsMngStat_AppSettings.RuntimeMode = eRuntimeModes.Gateway;
             clsMngStat_AppSettings.WebServerURL = webSite.BaseUrl;
             clsMngStat_AppSettings.LatestWebServerURLSuffix = "Latest";
             clsMngStat_AppSettings.GatewayDBFolder = Path.Combine(Path.GetTempPath(), "h043-" + Guid.NewGuid().ToString("N"));

@@ -28,8 +28,8 @@ namespace DalraZo.WebSite.Services
             {
                 switch (clsMngStat_AppSettings.RuntimeMode)
                 {
-                    case eRuntimeModes.WinForms:
-                    case eRuntimeModes.Web:
+                    case eRuntimeModes.TouchController:
+                    case eRuntimeModes.Gateway:
                         retPair = new KeyValuePair<bool, string>(true, null);
                         if (!string.IsNullOrWhiteSpace(clsMngStat_LorviNor.LorviNorErrorMessage))
                         {
@@ -69,14 +69,14 @@ namespace DalraZo.WebSite.Services
                 clsFarmUser currUser = null;
                 switch (clsMngStat_AppSettings.RuntimeMode)
                 {
-                    case eRuntimeModes.Web:
+                    case eRuntimeModes.Gateway:
                         if (clsGlobals.GatewayRequestsManagerObj.CurrUser != null)
                         {
                             currUser = clsGlobals.GatewayRequestsManagerObj.CurrUser;
                             ret = clsGlobals.GatewayRequestsManagerObj.GatewayScanResults;
                         }
                         break;
-                    case eRuntimeModes.Web_VS:
+                    case eRuntimeModes.Web:
                         if (clsMngIns_GatewaysRequests_Web.Instace.CurrUser != null)
                         {
                             currUser = clsMngIns_GatewaysRequests_Web.Instace.CurrUser ;
@@ -133,14 +133,14 @@ namespace DalraZo.WebSite.Services
                 clsFarmUser currUser = null;
                 switch (clsMngStat_AppSettings.RuntimeMode)
                 {
-                    case eRuntimeModes.Web:
+                    case eRuntimeModes.Gateway:
                         if (clsGlobals.GatewayRequestsManagerObj.CurrUser != null)
                         {
                             currUser = clsGlobals.GatewayRequestsManagerObj.CurrUser;
                             ret = clsGlobals.GatewayRequestsManagerObj.CancelHouseScan();
                         }
                         break;
-                    case eRuntimeModes.Web_VS:
+                    case eRuntimeModes.Web:
                         if (clsMngIns_GatewaysRequests_Web.Instace.CurrUser != null)
                         {
                             currUser = clsMngIns_GatewaysRequests_Web.Instace.CurrUser;
@@ -190,14 +190,14 @@ namespace DalraZo.WebSite.Services
                 clsFarmUser currUser = null;
                 switch (clsMngStat_AppSettings.RuntimeMode)
                 {
-                    case eRuntimeModes.Web:
+                    case eRuntimeModes.Gateway:
                         if (clsGlobals.GatewayRequestsManagerObj.CurrUser != null)
                         {
                             currUser = clsGlobals.GatewayRequestsManagerObj.CurrUser;
                             ret = clsGlobals.GatewayRequestsManagerObj.InitializeVelvonoNet(userLang, prmMaxHousesToScan, prmListOfHousesToRescan);
                         }
                         break;
-                    case eRuntimeModes.Web_VS:
+                    case eRuntimeModes.Web:
                         if (clsMngIns_GatewaysRequests_Web.Instace.CurrUser != null)
                         {
                             currUser = clsMngIns_GatewaysRequests_Web.Instace.CurrUser;

@@ -43,7 +43,7 @@ namespace DalraZo.WebSite.Services
             {
                 clsResponseError objError = null;
 
-                if (clsMngStat_AppSettings.RuntimeMode == Contract.Enums.eRuntimeModes.Web && clsGlobals.TestsRunnerManager != null)
+                if (clsMngStat_AppSettings.RuntimeMode == Contract.Enums.eRuntimeModes.Gateway && clsGlobals.TestsRunnerManager != null)
                 {
                     objResults = clsGlobals.TestsRunnerManager.GetCurrentTestsProgress(prmIsInit, prmIsDiagnosticMode);
                 }
@@ -75,7 +75,7 @@ namespace DalraZo.WebSite.Services
             {
                 clsResponseError objError = null;
 
-                if (clsMngStat_AppSettings.RuntimeMode != eRuntimeModes.Server)
+                if (clsMngStat_AppSettings.RuntimeMode != eRuntimeModes.Web)
                 {
                     clsAvailableLorviNors objAvailableLorviNors = null;
 
@@ -118,7 +118,7 @@ namespace DalraZo.WebSite.Services
             {
                 switch (clsMngStat_AppSettings.RuntimeMode)
                 {
-                    case eRuntimeModes.Web:
+                    case eRuntimeModes.Gateway:
                         clsAlarmSystemResponse objAlarmSystemResponse = clsMngStat_Communicator.SetAlarmSystemNotification(Contract.AlarmSystem.Enums.eAlarmSystemDataTypes.ClientCommand_ExecuteFirmwareUpdate, prmDsData);
 
                         if (objAlarmSystemResponse != null)
@@ -159,7 +159,7 @@ namespace DalraZo.WebSite.Services
             {
                 switch (clsMngStat_AppSettings.RuntimeMode)
                 {
-                    case eRuntimeModes.Web:
+                    case eRuntimeModes.Gateway:
                         clsAlarmSystemResponse objAlarmSystemResponse = clsMngStat_Communicator.GetAlarmSystemNotification(Contract.AlarmSystem.Enums.eAlarmSystemDataTypes.ClientCommand_FirmwareUpdateStatus, null);
 
                         if (objAlarmSystemResponse != null)
@@ -222,14 +222,14 @@ namespace DalraZo.WebSite.Services
                         objFarmUser = clsRNBLAPI.TouchUser;
                         break;
 
-                    case Contract.Enums.eRuntimeModes.Web:
+                    case Contract.Enums.eRuntimeModes.Gateway:
                         if (clsGlobals.GatewayRequestsManagerObj.CurrUser != null)
                         {
                             objFarmUser = clsGlobals.GatewayRequestsManagerObj.CurrUser;
                         }
                         break;
 
-                    case Contract.Enums.eRuntimeModes.Server:
+                    case Contract.Enums.eRuntimeModes.Web:
                         if (clsMngIns_GatewaysRequests_Web.Instace.CurrUser != null)
                         {
                             objFarmUser = clsMngIns_GatewaysRequests_Web.Instace.CurrUser;
@@ -299,7 +299,7 @@ namespace DalraZo.WebSite.Services
 
             try
             {
-                if (clsMngStat_AppSettings.RuntimeMode == eRuntimeModes.Web)
+                if (clsMngStat_AppSettings.RuntimeMode == eRuntimeModes.Gateway)
                 {
                     objSystemTimeInfo = LorviNor.Contract.clsMngStat_SystemDateTimeHelpers.GetSystemTimeInfo();
                     objResponse = objFactory.CreateResponse(objSystemTimeInfo);
@@ -324,7 +324,7 @@ namespace DalraZo.WebSite.Services
 
             try
             {
-                if (clsMngStat_AppSettings.RuntimeMode == eRuntimeModes.Web)
+                if (clsMngStat_AppSettings.RuntimeMode == eRuntimeModes.Gateway)
                 {
                     objSystemTimeInfo = clsSvc_RNBL_Gateway.SetSystemTimeInfo(prmSystemTimeInfo);
                     objResponse = objFactory.CreateResponse(objSystemTimeInfo);
@@ -356,7 +356,7 @@ namespace DalraZo.WebSite.Services
                 objJsGlobals_Results = new clsJsGlobals_Results();
                 stopWatch.Stop();
 
-                if (clsMngStat_AppSettings.RuntimeMode == Contract.Enums.eRuntimeModes.Server)
+                if (clsMngStat_AppSettings.RuntimeMode == Contract.Enums.eRuntimeModes.Web)
                 {
                     if (clsMngIns_GatewaysRequests_Web.Instace.CurrUser != null)
                     {
@@ -375,7 +375,7 @@ namespace DalraZo.WebSite.Services
                     }
                 }
 
-                if (clsMngStat_AppSettings.RuntimeMode == Contract.Enums.eRuntimeModes.Web)
+                if (clsMngStat_AppSettings.RuntimeMode == Contract.Enums.eRuntimeModes.Gateway)
                 {
                     if (objJsGlobals_Results.GatewayInfo != null)
                     {

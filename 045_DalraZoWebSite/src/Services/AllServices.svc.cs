@@ -39,7 +39,7 @@ namespace DalraZo.WebSite.Services
                 switch (clsMngStat_AppSettings.RuntimeMode)
                 {
                     case (eRuntimeModes.Gateway):
-                    case (eRuntimeModes.App):
+                    case (eRuntimeModes.TouchController):
                         {
                             clsGlobals.LastUserActivityDT = DateTime.Now;
 
@@ -84,7 +84,7 @@ namespace DalraZo.WebSite.Services
                 switch (clsMngStat_AppSettings.RuntimeMode)
                 {
                     case (eRuntimeModes.Gateway):
-                    case (eRuntimeModes.App):
+                    case (eRuntimeModes.TouchController):
                         {
                             vrLastUserActivityDT_OleDate = clsGlobals.LastUserActivityDT.ToOADate();
                             break;

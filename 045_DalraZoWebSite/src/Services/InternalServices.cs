@@ -38,12 +38,12 @@ namespace DalraZo.WebSite.Services
                 {
                     switch (clsMngStat_AppSettings.RuntimeMode)
                     {
-                        case eRuntimeModes.WebSite:
+                        case eRuntimeModes.TouchController:
                         case eRuntimeModes.Gateway:
                             {
                                 break;
                             }
-                        case eRuntimeModes.CentralWeb:
+                        case eRuntimeModes.Web:
                             {
                                 clsMngIns_GatewaysRequests_Web.Instace.RegisterGatewayInCentralWebServer(prmGatewayInfo, prmSignalrConnectionID);
                                 resultObj = true;
@@ -86,12 +86,12 @@ namespace DalraZo.WebSite.Services
                 {
                     switch (clsMngStat_AppSettings.RuntimeMode)
                     {
-                        case eRuntimeModes.WebSite:
+                        case eRuntimeModes.TouchController:
                         case eRuntimeModes.Gateway:
                             {
                                 break;
                             }
-                        case eRuntimeModes.CentralWeb:
+                        case eRuntimeModes.Web:
                             {
                                 clsMngIns_GatewaysRequests_Web.Instace.SetGatewayDisconnected(prmGatewayInfo, prmSignalrConnectionID);
                                 resultObj = true;
@@ -134,12 +134,12 @@ namespace DalraZo.WebSite.Services
                 {
                     switch (clsMngStat_AppSettings.RuntimeMode)
                     {
-                        case eRuntimeModes.WebSite:
+                        case eRuntimeModes.TouchController:
                         case eRuntimeModes.Gateway:
                             {
                                 break;
                             }
-                        case eRuntimeModes.CentralWeb:
+                        case eRuntimeModes.Web:
                             {
                                 clsMngIns_GatewaysRequests_Web.Instace.UpdateGatewayHouseScanStatus(prmGatewayInfo.GatewayName, prmSystemState);
                                 resultObj = true;
@@ -182,13 +182,13 @@ namespace DalraZo.WebSite.Services
             {
                 switch (clsMngStat_AppSettings.RuntimeMode)
                 {
-                    case eRuntimeModes.CentralWeb:
+                    case eRuntimeModes.Web:
                         {
                             resultObj = clsMngIns_GatewaysRequests_Web.Instace.ConnectGatewayToPreviousVersionServer(prmGatewayInfo, prmFarmConnection, prmFarmUser, prmLanguageName);
                             break;
                         }
                     case eRuntimeModes.Gateway:
-                    case eRuntimeModes.WebSite:
+                    case eRuntimeModes.TouchController:
                         {
                             break;
                         }
