@@ -236,6 +236,8 @@ namespace DalraZo.GatewayBL
 
         public static bool SaveGateway(clsGatewayInfo prmGatewayInfo)
         {
+            // an activated gateway stays activated, whatever form its settings come from
+            prmGatewayInfo.IsActivated = prmGatewayInfo.IsActivated || IsGatewayActivated;
             GetGatewayData().ConvertFromOldGatewayInfoDataStructure(prmGatewayInfo);
             GatewayData.UpdateUnifiedGatewayInfo();
             SaveDataToFile(eGatewayDBComponents.AllComponents, true);

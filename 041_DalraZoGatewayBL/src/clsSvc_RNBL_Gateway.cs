@@ -783,9 +783,9 @@ namespace DalraZo.GatewayBL
 				_existingGatewayAliasName = clsMngStat_GatewayDB.GatewayData.GatewayData_UserSettings.GatewayAliasName;
 			}
 
+			prmGatewayInfo.IsActivated = true;
 			if (!clsMngStat_GatewayDB.IsGatewayActivated)
 			{
-				prmGatewayInfo.IsActivated = true;
 				_isGatewayActivated = true;
 			}
 
