@@ -514,7 +514,9 @@ namespace DalraZo.GatewayBL
                 { "@TimeStampTo", prmTimeStampTo.HasValue ? (object)prmTimeStampTo.Value : string.Empty },
                 { "@UserName", prmUserName ?? string.Empty },
                 { "@CommandID", prmCommandID ?? string.Empty },
-                { "@LowLevelEventTypeIDs", clsMngStat_LogActions.GetLogActionIDsDataTable(prmSubEventID, prmEventID) }
+                // the gateway keeps its log actions as a list (clsMngStat_LogActions.Init), handed on in the procedure's XML form
+                { "@LowLevelEventTypeIDs", new System.Xml.Linq.XElement("Root", clsMngStat_LogActions.GetLogActionIDsStr(prmSubEventID, prmEventID).Split(new[] { ',' }, StringSplitOptions.RemoveEmptyEntries)
+                    .Select(id => new System.Xml.Linq.XElement("Item", new System.Xml.Linq.XAttribute("LowLevelEventTypeID", id)))).ToString() }
             };
             using (clsHelperMngIns_AdoDataSet adoContext = new clsHelperMngIns_AdoDataSet(DbConnectionString))
             {
