@@ -60,9 +60,10 @@ namespace DalraZo.WebSite.Services
     }
 
     /// <summary>
-    /// Reads a wrapped request body once (JSON or XML). The reply, made by the formatter it wraps, is written out here, so
-    /// that a value that can't be serialized fails as the operation's fault: Mono would fail it while sending, then fail
-    /// again writing that fault in JSON, on a thread of its own, which ends fastcgi-mono-server4.
+    /// Reads a wrapped request body once (JSON or XML). A JSON reply is written by Newtonsoft.Json, as the program's own
+    /// readers read it (a dictionary as an object, get-only members kept); another reply, made by the formatter it wraps,
+    /// is written out here, so that a value that can't be serialized fails as the operation's fault: Mono would fail it
+    /// while sending, then fail again writing that fault in JSON, on a thread of its own, which ends fastcgi-mono-server4.
     /// </summary>
     public class clsWrappedRequestFormatter : IDispatchMessageFormatter
     {
@@ -106,6 +107,9 @@ namespace DalraZo.WebSite.Services
                         // Mono's DataContractJsonSerializer refuses a class with a read-only property: the part, written back as
                         // JSON, is read by Newtonsoft.Json, which takes the same forms (dates as "\/Date(...)\/").
                         MemoryStream objJson = new MemoryStream();
+                        // a null member is read with an empty text, which Mono's JSON writer refuses to write back
+                        foreach (XElement objNull in objValue.DescendantsAndSelf().Where(e => (string)e.Attribute("type") == "null"))
+                            objNull.RemoveNodes();
                         using (XmlDictionaryWriter objJsonWriter = JsonReaderWriterFactory.CreateJsonWriter(objJson, Encoding.UTF8, false))
                             new XElement("root", objValue.Attributes(), objValue.Nodes()).WriteTo(objJsonWriter);
                         parameters[i] = Newtonsoft.Json.JsonConvert.DeserializeObject(Encoding.UTF8.GetString(objJson.ToArray()), objPart.Type);
@@ -130,6 +134,28 @@ namespace DalraZo.WebSite.Services
             Message objReply = m_InnerFormatter.SerializeReply(messageVersion, parameters, result);
             if (objReply.IsEmpty)
                 return objReply;
+            object objFormat;
+            if (result != null && objReply.Properties.TryGetValue(WebBodyFormatMessageProperty.Name, out objFormat) &&
+                objFormat is WebBodyFormatMessageProperty && ((WebBodyFormatMessageProperty)objFormat).Format == WebContentFormat.Json)
+            {
+                try
+                {
+                    // Dates in the data contract serializer's form ("\/Date(...)\/").
+                    string strJson = Newtonsoft.Json.JsonConvert.SerializeObject(result, new Newtonsoft.Json.JsonSerializerSettings
+                    {
+                        DateFormatHandling = Newtonsoft.Json.DateFormatHandling.MicrosoftDateFormat,
+                        ReferenceLoopHandling = Newtonsoft.Json.ReferenceLoopHandling.Ignore
+                    });
+                    XmlDictionaryReader objJsonReader = JsonReaderWriterFactory.CreateJsonReader(Encoding.UTF8.GetBytes(strJson), XmlDictionaryReaderQuotas.Max);
+                    objJsonReader.MoveToContent();
+                    Message objJsonReply = Message.CreateMessage(objReply.Version, objReply.Headers.Action, objJsonReader);
+                    objJsonReply.Properties.CopyProperties(objReply.Properties);
+                    return objJsonReply;
+                }
+                catch (Exception)
+                {
+                }
+            }
             MemoryStream objBuffer = new MemoryStream();
             try
             {
@@ -138,27 +164,6 @@ namespace DalraZo.WebSite.Services
             }
             catch (Exception ex)
             {
-                // What the data contract serializer can't write (a data set's unnamed tables, a class without a parameterless
-                // constructor) is written by Newtonsoft.Json, dates in the same form.
-                if (result != null)
-                {
-                    try
-                    {
-                        string strJson = Newtonsoft.Json.JsonConvert.SerializeObject(result, new Newtonsoft.Json.JsonSerializerSettings
-                        {
-                            DateFormatHandling = Newtonsoft.Json.DateFormatHandling.MicrosoftDateFormat,
-                            ReferenceLoopHandling = Newtonsoft.Json.ReferenceLoopHandling.Ignore
-                        });
-                        XmlDictionaryReader objJsonReader = JsonReaderWriterFactory.CreateJsonReader(Encoding.UTF8.GetBytes(strJson), XmlDictionaryReaderQuotas.Max);
-                        objJsonReader.MoveToContent();
-                        Message objJsonReply = Message.CreateMessage(objReply.Version, objReply.Headers.Action, objJsonReader);
-                        objJsonReply.Properties.CopyProperties(objReply.Properties);
-                        return objJsonReply;
-                    }
-                    catch (Exception)
-                    {
-                    }
-                }
                 // Answered as a JSON string with status 500.
                 Message objError = Message.CreateMessage(messageVersion, null, ex.Message, new DataContractJsonSerializer(typeof(string)));
                 objError.Properties.Add(WebBodyFormatMessageProperty.Name, new WebBodyFormatMessageProperty(WebContentFormat.Json));
