@@ -212,6 +212,7 @@ namespace DalraZo.WebAppBL.VelvonoUsers.ManageUsers
                     });
                 }
             }
+            RefreshAllUserAccountsCache();
         }
 
         /// <summary>Mails the user of that address a link to the reset-password page that carries a new token.</summary>
