@@ -31,6 +31,7 @@ namespace DalraZoWebSite.Tests
         private readonly System.Collections.Generic.List<Process> _fastCgis = new System.Collections.Generic.List<Process>();
         private readonly System.Collections.Generic.List<Process> _nginxes = new System.Collections.Generic.List<Process>();
         private readonly System.Collections.Generic.List<string> _nginxArgs = new System.Collections.Generic.List<string>();
+        private readonly System.Collections.Generic.List<string[]> _fastCgiArgs = new System.Collections.Generic.List<string[]>();
 
         public static string FindTool(string prmName)
         {
@@ -112,8 +113,17 @@ namespace DalraZoWebSite.Tests
             _nginxArgs.Add($"-p {root}/nginx -c {root}/nginx/nginx.conf");
             _nginxes.Add(start(FindTool("nginx"), _nginxArgs.Last() + " -g \"daemon off;\""));
             // the engine opens the controller stand-in's pseudo-terminal as a serial port (README)
-            _fastCgis.Add(start(FindTool("fastcgi-mono-server4"), $"/applications=/:{site} /socket=tcp:127.0.0.1:{fastCgiPort}", Path.Combine(site, "bin", "libptymodemlines.so")));
+            _fastCgiArgs.Add(new[] { $"/applications=/:{site} /socket=tcp:127.0.0.1:{fastCgiPort}", Path.Combine(site, "bin", "libptymodemlines.so") });
+            _fastCgis.Add(start(FindTool("fastcgi-mono-server4"), _fastCgiArgs.Last()[0], _fastCgiArgs.Last()[1]));
             return $"http://127.0.0.1:{webPort}/Services/AllServices.svc/";
+        }
+
+        /// <summary>The site started as the given one, stopped and started again on its folders (a restart of the machine).</summary>
+        private void restartSite(int prmIndex)
+        {
+            _fastCgis[prmIndex].Kill();
+            _fastCgis[prmIndex].WaitForExit(10000);
+            _fastCgis[prmIndex] = start(FindTool("fastcgi-mono-server4"), _fastCgiArgs[prmIndex][0], _fastCgiArgs[prmIndex][1]);
         }
 
         /// <summary>The first call, made once the site answers: its start (Global.Application_Start, clsGlobals.Init) runs on it.</summary>
@@ -201,7 +211,8 @@ namespace DalraZoWebSite.Tests
         {
             using (var line = new ControllerLine(2))
             {
-                string central = startSite("CentralWeb.config", "web", layCentralDatabase());
+                string database = layCentralDatabase();
+                string central = startSite("CentralWeb.config", "web", database);
                 Assert.NotNull(waitForJsGlobals(central));
                 string centralSite = central.Substring(0, central.IndexOf("Services/"));
                 // the farmer's account on the central site; the gateway's combox registered there at the factory, its serial number on the gateway
@@ -214,7 +225,7 @@ namespace DalraZoWebSite.Tests
                 Directory.CreateDirectory(Path.Combine(_root, "gateway", "DB"));
                 File.WriteAllText(Path.Combine(_root, "gateway", "DB", "ComboxSerialNumber.txt"), serial);
 
-                string gateway = startSite("Gateway.config", "gateway", prmCentralSite: centralSite);
+                string gateway = startSite("Gateway.config", "gateway", database, prmCentralSite: centralSite);
                 Assert.NotNull(waitForJsGlobals(gateway));
                 // the gateway's activation form: the farm's settings, then (below) the accounts it joins on the central site
                 var farm = new JObject { ["GatewayAliasName"] = "North", ["ComPort"] = line.HostPty, ["Baudrate"] = 9600, ["MaxHousesToScan"] = 2, ["DicHousesToScan"] = new JObject { ["2"] = "" } };
@@ -225,12 +236,19 @@ namespace DalraZoWebSite.Tests
                 // the gateway is joined to the farmer's account on the central site, and links to its hub
                 farm["GatewayName"] = serial;
                 farm["RegionUrl"] = centralSite;
+                // a link with a token the central site refuses shows the central site's reason at the gateway
+                JObject refused = post(gateway + "SaveGatewayAccounts", new JObject
+                {
+                    ["prmGatewayInfo"] = farm, ["prmActivationUserToken"] = "not-a-token", ["prmLstAccountIDs"] = new JArray(accountID), ["prmGatewayCodeToRepalce"] = null
+                }.ToString(), adminToken);
+                Assert.Equal("The activation user token is not valid", (string)refused["reponseObj"]["ResultMessage"]);
                 JObject joined = post(gateway + "SaveGatewayAccounts", new JObject
                 {
                     ["prmGatewayInfo"] = farm,
                     ["prmActivationUserToken"] = userToken, ["prmLstAccountIDs"] = new JArray(accountID), ["prmGatewayCodeToRepalce"] = null
                 }.ToString(), adminToken);
                 Assert.Equal(0, (int)joined["reponseObj"]["ResultCode"]);
+                Assert.Equal(true, (bool?)post(gateway + "JsGlobals_GetJsGlobals", "{}", adminToken)["reponseObj"]["GatewayInfo"]["IsActivated"]);
 
                 JObject connected = null;
                 for (int i = 0; i < 120 && (connected == null || (int)connected["reponseObj"]["ResultCode"] != 0); i++, Thread.Sleep(500))
@@ -244,6 +262,25 @@ namespace DalraZoWebSite.Tests
                     ["HouseNumber"] = 2, ["RoomNumber"] = 0, ["CommandID"] = 10, ["ClientLanguageIndex"] = 1, ["PageNumber"] = 0
                 } }.ToString(), userToken, farmConnectionToken);
                 Assert.Equal("30", (string)data["reponseObj"]["dsData"]["Data"][0]["Vent"]);
+
+                // the farm's rescan asked through the central site, and its scan status from the gateway
+                post(central + "InitializeVelvonoNet", new JObject { ["prmMaxHousesToScan"] = 2, ["prmListOfHousesToRescan"] = new JArray(2) }.ToString(), userToken, farmConnectionToken);
+                JToken scan = null;
+                for (int i = 0; i < 120 && (scan == null || scan.Type == JTokenType.Null || (bool)scan["IsScanningFarmHouses"]); i++, Thread.Sleep(500))
+                    scan = post(central + "GetHouseScanStatus", "{}", userToken, farmConnectionToken)["reponseObj"];
+                Assert.Equal("AC2000_BROILER", (string)scan["DicHouses"]["2_0"]["Type"]);
+
+                // a user invited to the account accepts, and reaches the farm at once
+                post(central + "SaveAccountInvitedUsers", new JObject
+                {
+                    ["prmLstAccountUsers"] = new JArray(new JObject { ["UserEmailAddress"] = "guest@example.com", ["AccessTypeID"] = 2, ["IsAdded"] = true, ["IsActive"] = true }), ["prmAccountID"] = accountID
+                }.ToString(), userToken);
+                post(central + "Signup", new JObject { ["prmUserName"] = "Guest", ["prmUserEmail"] = "guest@example.com", ["prmPassword"] = "Secret-2" }.ToString());
+                string guestToken = (string)login(central, "guest@example.com", "Secret-2")["reponseObj"]["FarmUser"]["UserToken"];
+                JToken invitation = post(central + "GetUserPendingInvitations", "{}", guestToken)["reponseObj"][0];
+                invitation["ActivationResponseTypeID"] = 1;
+                post(central + "SavePendingInvitations", new JObject { ["prmLstPendingInvitations"] = new JArray(invitation) }.ToString(), guestToken);
+                Assert.Equal(0, (int)post(central + "ConnectToGateway", new JObject { ["prmGatewayCode"] = serial, ["prmGatewayAliasName"] = "North" }.ToString(), guestToken)["reponseObj"]["ResultCode"]);
 
                 // the user's page on the farm's dashboard (no house) links to the central site's push hub, and the houses' dashboards come live
                 var dashboard = new System.Threading.Tasks.TaskCompletionSource<JToken[]>();
@@ -267,19 +304,36 @@ namespace DalraZoWebSite.Tests
         {
             using (var line = new ControllerLine(2))
             {
-                string services = startSite("Gateway.config", "gateway");
+                // the gateway's event log on its own database
+                string services = startSite("Gateway.config", "gateway", layCentralDatabase());
                 JObject globals = waitForJsGlobals(services);
                 Assert.NotNull(globals);
                 // InitGatewayMode ends by asking the engine for the serial line's baud rates
                 Assert.Contains("9600", globals["reponseObj"]["Baudrates"].Select(b => (string)b));
 
                 // activation: the farm's settings, then the scan of house 2 on the line; the farm's admin is logged in
-                JObject activated = post(services + "ActivateGateway", new JObject { ["prmGatewayInfo"] = new JObject
+                string activation = new JObject { ["prmGatewayInfo"] = new JObject
                 {
                     ["GatewayAliasName"] = "Farm", ["ComPort"] = line.HostPty, ["Baudrate"] = 9600, ["MaxHousesToScan"] = 2, ["DicHousesToScan"] = new JObject { ["2"] = "" }
-                } }.ToString());
+                } }.ToString();
+                JObject activated = post(services + "ActivateGateway", activation);
                 string token = (string)activated["reponseObj"]["FarmUser"]["UserToken"];
                 Assert.Contains("Temperature", waitForMenu(services, 2, token).ToString());
+
+                // the settings page's rescan, then its scan status: house 2 found again, an AC2000 broiler
+                post(services + "InitializeVelvonoNet", new JObject { ["prmMaxHousesToScan"] = 2, ["prmListOfHousesToRescan"] = new JArray(2) }.ToString(), token);
+                JToken scan = null;
+                for (int i = 0; i < 120 && (scan == null || scan.Type == JTokenType.Null || (bool)scan["IsScanningFarmHouses"]); i++, Thread.Sleep(500))
+                    scan = post(services + "GetHouseScanStatus", "{}", token)["reponseObj"];
+                Assert.Equal("AC2000_BROILER", (string)scan["DicHouses"]["2_0"]["Type"]);
+
+                // the engine's state changes the site logged, read back from its event log
+                JObject events = post(services + "GetLogEvents", new JObject
+                {
+                    ["prmPageNumber"] = 1, ["prmPageSize"] = 10, ["prmEventID"] = -1, ["prmSubEventID"] = 20153 /* RNBLEventOnSystemStateChanged */
+                }.ToString(), token);
+                Assert.NotEqual(0, (int)events["reponseObj"]["TotalRows"]);
+                Assert.Equal(20153, (int)((JObject)events["reponseObj"]["PageDataTable"][0]).GetValue("LogActionID", StringComparison.OrdinalIgnoreCase));
                 JObject data = post(services + "RNBL_GetCommandData", new JObject { ["prmGetCommandDataParams"] = new JObject
                 {
                     ["HouseNumber"] = 2, ["RoomNumber"] = 0, ["CommandID"] = 10, ["ClientLanguageIndex"] = 1, ["PageNumber"] = 0
@@ -298,6 +352,11 @@ namespace DalraZoWebSite.Tests
                 Assert.Equal(1, (int)login(services, "nobody", "wrong")["reponseObj"]["ResultCode"]);
                 for (int i = 0; i < 9; i++) login(services, "nobody", "wrong");
                 Assert.Equal(2, (int)login(services, "nobody", "wrong")["reponseObj"]["ResultCode"]);
+
+                // a second activation (the settings page's re-scan form) keeps the gateway activated, also after a restart
+                post(services + "ActivateGateway", activation, token);
+                restartSite(0);
+                Assert.Equal(true, (bool?)waitForJsGlobals(services)["reponseObj"]["GatewayInfo"]["IsActivated"]);
             }
         }
 

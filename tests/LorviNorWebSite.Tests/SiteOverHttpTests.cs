@@ -159,6 +159,13 @@ namespace LorviNorWebSite.Tests
             Assert.Contains("Upgrade success", progress["LstUserLogLines"].Select(l => (string)l["Message"]));
             Assert.Equal("new site", File.ReadAllText(Path.Combine(_root, "Prod/WebApps/DalraZo.WebSite/index.html")));
             Assert.Equal("1.50.8", (string)post(services + "LorviNor_GetLorviNorInfo", "{}")["reponseObj"]["CurrentVersion"]);
+
+            // the page's globals carry the main site, the product, the versions and the upgrade's progress
+            JObject globals = (JObject)post(services + "JsGlobals_GetJsGlobals", "{}")["reponseObj"];
+            Assert.Empty(new[] { "MainAppUrl", "ProductType", "AppVersion", "LorviNorVersion", "LorviNorInfo", "CurrentLorviNorProgressObj" }.Except(globals.Properties().Select(p => p.Name)));
+            Assert.Equal("http://127.0.0.1:8080/Main.html", (string)globals["MainAppUrl"]);
+            Assert.Equal("1.50.8", (string)globals["LorviNorInfo"]["CurrentVersion"]);
+            Assert.True((bool)globals["CurrentLorviNorProgressObj"]["IsUpgradeCompleted"]);
         }
     }
 }
