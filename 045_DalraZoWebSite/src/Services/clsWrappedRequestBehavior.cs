@@ -172,6 +172,9 @@ namespace DalraZo.WebSite.Services
                 objError.Properties.Add(HttpResponseMessageProperty.Name, objResponse);
                 return objError;
             }
+            // A void operation under a self-hosted WebServiceHost writes no body: its answer stays empty.
+            if (objBuffer.Length == 0)
+                return Message.CreateMessage(objReply.Version, objReply.Headers.Action);
             XmlDictionaryReader objReader = XmlDictionaryReader.CreateBinaryReader(objBuffer.ToArray(), XmlDictionaryReaderQuotas.Max);
             objReader.MoveToContent();
             Message objWritten = Message.CreateMessage(objReply.Version, objReply.Headers.Action, objReader);
