@@ -201,6 +201,12 @@ RETURNS void LANGUAGE sql AS $$
     VALUES (prmSerialNumber, prmSerialNumber, prmComments, prmVersionNumber, prmRegisteredByUserID);
 $$;
 
+-- VelvonoWeb.TestUserLogin: the factory tester's login on the central site (043 clsMngStat_TestsRunner.Login): the active web user of that name or e-mail and password.
+CREATE OR REPLACE FUNCTION VelvonoWeb.TestUserLogin(prmUsername varchar, prmPassword varchar)
+RETURNS TABLE (ID int, FirstName varchar, LastName varchar, Username varchar, Email varchar, Phone varchar) LANGUAGE sql AS $$
+    SELECT ID, FirstName, LastName, Username, Email, PhoneNumber FROM WebSecurity.ValidateUserLogin(prmUsername, prmPassword);
+$$;
+
 -- VelvonoWeb.UpdateGatewayInfo: the state a connected gateway reports; a gateway not yet known is added.
 CREATE OR REPLACE FUNCTION VelvonoWeb.UpdateGatewayInfo(GatewayCode varchar, GatewayAliasName varchar, RegionCode varchar, RegionUrl varchar,
     GatewayType int, IsConnectedToWeb boolean, IsScanningFarmHouses boolean, VersionNumber varchar, RnblVersion varchar, HousesCount int,
