@@ -226,7 +226,7 @@ Public Enum ControllerType
     IC = 6115
     iChick = 6116
     IntegratorA = 6117
-    IRRIGATION = 6118
+    IRRIGATION = 91
     [IS] = 6119
     Layer = 6120
     Layermate_4L = 6121

@@ -807,7 +807,7 @@ Public Class cControl_Irrigation
             End If
         Catch ex As Exception
             m_boolLoadConfigProcessSucceded = False
-            WriteErrorToFile("Irrigation", "LoadControllerHardwareMap", m_intControllerNumber, Command(), ex.ToString)
+            WriteErrorToFile("Irrigation", "LoadControllerHardwareMap", m_intControllerNumber, 0, ex.ToString)
         End Try
         Return m_boolLoadConfigProcessSucceded
     End Function

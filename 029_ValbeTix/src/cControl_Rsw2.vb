@@ -383,6 +383,7 @@ Public Class cControl_Rsw2
         Public RSW2Feed_By_Qty As Boolean 'for control system parameters
         Public RSW2Feed_Cycle As Boolean 'for control system parameters
         Public RSW2Type As Byte 'For Main screen 
+        Public Configurator As ControllerConfiguration.clsControllerConfiguratorManager
     End Class
 
 End Class

@@ -2,6 +2,7 @@
 // exactly as GalneNix.clsRNP (019) speaks it, on one end of a socat pseudo-terminal pair, and
 // keeps what is written to it in the farm folder.
 // Start: mono ControllerSimulator.exe <pty path> <farm folder>   (layout in Farm.cs)
+// Lay a farm: mono ControllerSimulator.exe lay <farm folder> <unit>=<family> ...   (Farm.Families)
 //
 // Request (18 bytes): FF 'A' 'T' 'T' 'E' link-control, then b0..b10 = address>>16, command>>8,
 // request type, 0, unit, version, command low byte, direction, address low, address>>8, block
@@ -36,6 +37,11 @@ namespace ControllerSimulator
 
         public static void Main(string[] args)
         {
+            if (args[0] == "lay")
+            {
+                foreach (string[] unit in args.Skip(2).Select(a => a.Split('='))) Farm.Lay(args[1], int.Parse(unit[0]), unit[1]);
+                return;
+            }
             m_farm = new Farm(args[1]);
             m_line = new FileStream(args[0], FileMode.Open, FileAccess.ReadWrite, FileShare.ReadWrite, 1);
             Console.WriteLine("ready " + args[0]);

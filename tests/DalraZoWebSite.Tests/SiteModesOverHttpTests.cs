@@ -1,4 +1,5 @@
 using System;
+using System.Collections.Generic;
 using System.Diagnostics;
 using System.IO;
 using System.Linq;
@@ -330,8 +331,9 @@ namespace DalraZoWebSite.Tests
     }
 
     /// <summary>
-    /// The controller stand-in (stubs/ControllerSimulator) on a socat pseudo-terminal pair: one AC2000 broiler (type 2, version 7.5.0)
-    /// at the given address, with its temperature curve (command 10: day 1 vent 30, heat 28, cool 32).
+    /// The controller stand-in (stubs/ControllerSimulator) on a socat pseudo-terminal pair, each unit of a family as the stand-in lays it
+    /// (its Farm.Families) with the tables given; by default one AC2000 broiler (type 2, version 7.5.0) at the given address. An AC2000
+    /// holds its temperature curve (command 10: day 1 vent 30, heat 28, cool 32).
     /// </summary>
     public sealed class ControllerLine : IDisposable
     {
@@ -339,20 +341,25 @@ namespace DalraZoWebSite.Tests
         public readonly string HostPty;
         private readonly Process _socat, _simulator;
 
-        public ControllerLine(int prmAddress)
+        public ControllerLine(int prmAddress) : this(new Dictionary<int, string> { [prmAddress] = "AC2000Broiler" })
         {
-            string unit = Path.Combine(Folder, "farm", prmAddress.ToString());
-            Directory.CreateDirectory(unit);
-            File.WriteAllText(Path.Combine(unit, "unit.txt"), "2 0 1 5");
-            File.WriteAllBytes(Path.Combine(unit, "1.bin"), new byte[] { 2, 0, 0, 7, 5, 0 });
-            foreach (int table in new[] { 21, 23, 25, 49 }) File.WriteAllBytes(Path.Combine(unit, table + ".bin"), new byte[0]);
-            var curve = new System.Collections.Generic.List<byte>();
+        }
+
+        public ControllerLine(Dictionary<int, string> prmUnits, Dictionary<int, Dictionary<int, byte[]>> prmTables = null)
+        {
+            var curve = new List<byte>();
             foreach (float[] day in new[] { new float[] { 1, 30, 28, 32 } }.Concat(Enumerable.Repeat(new float[4], 9)))
             {
                 curve.AddRange(Enumerable.Reverse(BitConverter.GetBytes((ushort)day[0])));
                 for (int k = 1; k < 4; k++) curve.AddRange(Enumerable.Reverse(BitConverter.GetBytes(day[k])));
             }
-            File.WriteAllBytes(Path.Combine(unit, "10.bin"), curve.ToArray());
+            foreach (var unit in prmUnits)
+            {
+                var tables = new Dictionary<int, byte[]>();
+                if (unit.Value.StartsWith("AC2000")) tables[10] = curve.ToArray();
+                if (prmTables != null && prmTables.ContainsKey(unit.Key)) foreach (var t in prmTables[unit.Key]) tables[t.Key] = t.Value;
+                ControllerSimulator.Farm.Lay(Path.Combine(Folder, "farm"), unit.Key, unit.Value, tables);
+            }
             HostPty = Path.Combine(Folder, "ttyHost");
             string device = Path.Combine(Folder, "ttyController");
             _socat = Process.Start(new ProcessStartInfo("socat", $"pty,raw,echo=0,link={HostPty} pty,raw,echo=0,link={device}") { UseShellExecute = false });

@@ -42,14 +42,16 @@ namespace RNBLEngine.Tests
         [Fact]
         public void ScanFindsTheHousesOnTheLineAndLoadsEachFamilysControllerClass()
         {
-            Assert.Equal(new[] { 1, 2, 3, 4 }, Farm.Houses.Where(h => Scanned(eScanUpdateType.PING, h).Any(s => s.eScanUpdateResult == eScanUpdateResult.PASSED)));
+            Assert.Equal(new[] { 1, 2, 3, 4, 6, 7, 8 }, Farm.Houses.Where(h => Scanned(eScanUpdateType.PING, h).Any(s => s.eScanUpdateResult == eScanUpdateResult.PASSED)));
             // The controller class is picked by the type byte the ping answers with.
             // A Platinum takes its virtual type from the sub type its version names (1100 + 4).
             Assert.Contains(Analyzed(1), s => s.eScanUpdateResult == eScanUpdateResult.PASSED && s.strControllerType == "PLATINUM_PLUS_PRO_BROILER_PRECISION" && s.strController == "8.1.0");
             Assert.Contains(Analyzed(2), s => s.eScanUpdateResult == eScanUpdateResult.PASSED && s.strControllerType == "AC2000_BROILER");
             Assert.Contains(Analyzed(3), s => s.eScanUpdateResult == eScanUpdateResult.PASSED && s.strController == "7.5.0");
-            // The farm is made as the gateway makes it (Unique), and its controllers get ready.
-            Assert.Equal(new[] { 1, 2, 3 }, m_farm.SiteControllers.Keys.OrderBy(k => k));
+            // The farm is made as the gateway makes it (Unique), and its controllers get ready: each family the engine tells apart.
+            Assert.Equal(new[] { 1, 2, 3, 6, 7, 8 }, m_farm.SiteControllers.Keys.OrderBy(k => k));
+            Assert.Equal(new[] { "cControl_PlatinumPro", "cControl_AC2000Broiler", "cControl_AC2000Breeder", "cControl_Rsw2", "cControl_Irrigation", "cControl_Smart" },
+                m_farm.SiteControllers.OrderBy(c => c.Key).Select(c => c.Value.ControllerInfo.ClassName));
         }
 
         [Fact]
@@ -147,9 +149,9 @@ namespace RNBLEngine.Tests
                 (res, id, ds, houses) => { result = res; data = ds; statuses = houses; done.Set(); }));
             Assert.True(done.WaitOne(30000), "no GetSiteControllersInfo callback");
             Assert.Equal(eRNBLResult.API_SUCCESS, result);
-            Assert.Equal(new[] { 1, 2, 3 }, statuses.Keys.OrderBy(k => k));
+            Assert.Equal(new[] { 1, 2, 3, 6, 7, 8 }, statuses.Keys.OrderBy(k => k));
             DataTable houses = data.Tables["Houses"];
-            Assert.Equal(new[] { "1", "2", "3" }, houses.Rows.Cast<DataRow>().Select(r => r["House_Number"].ToString()).OrderBy(h => h));
+            Assert.Equal(new[] { "1", "2", "3", "6", "7", "8" }, houses.Rows.Cast<DataRow>().Select(r => r["House_Number"].ToString()).OrderBy(h => h));
             // Each controller fills the dashboard fields of its own family.
             DataRow platinum = houses.Select("House_Number = '1'")[0], broiler = houses.Select("House_Number = '2'")[0];
             Assert.Equal("0", platinum["GrowthDay"].ToString());

@@ -16,14 +16,15 @@ namespace RNBLEngine.Tests
     /// A touch panel starts it on its one house instead: InitializeTouch, then OnTouchReady.
     /// House 1: a Platinum Pro (type 20) whose version names its sub type 4, virtual type 1104. House 2: an AC2000 broiler (type 2) with its temperature curve
     /// (command 10). House 3: an AC2000 breeder (type 3). House 4: an AC2000 broiler whose software
-    /// (7.1) the engine does not support. House 5 is not on the line.
+    /// (7.1) the engine does not support. House 5 is not on the line. Houses 6, 7 and 8: an RSW2 (type 4),
+    /// an Irrigation (type 91) and a Smart (type 61).
     /// </summary>
     public class Farm : IDisposable
     {
         public readonly string Folder = Path.Combine(Path.GetTempPath(), "rnbl_" + Guid.NewGuid().ToString("N"));
         public string FarmFolder => Path.Combine(Folder, "farm");
         public string HostPty => Path.Combine(Folder, "ttyHost");
-        public static readonly List<int> Houses = new List<int> { 1, 2, 3, 4, 5 };
+        public static readonly List<int> Houses = new List<int> { 1, 2, 3, 4, 5, 6, 7, 8 };
         public readonly List<int> Searched;
 
         public readonly clsRNBLEngine Engine;
@@ -57,24 +58,20 @@ namespace RNBLEngine.Tests
         protected Farm(eInterfaceConfiguration configuration, List<int> houses)
         {
             Searched = houses;
-            // Version (command 1): UInt16 type << 8 | memory version, UInt32 major << 16 | minor << 8 | revision.
-            // Signature (command 4): four DOS date-times. The Platinum sizes its tables by asking the
-            // controller; the AC2000 takes them from ControllersCommands.DB (0 bytes for those it lacks).
-            WriteUnit(1, "20 0 0 5", Version(4, 11, 8, 1, 0, false), new Dictionary<int, byte[]>
+            // Each family as the controller stand-in lays it (its Farm.Families), with these tables of its own.
+            Lay(1, "PlatinumPro", new Dictionary<int, byte[]>
             {
-                { 4, new byte[] { 0, 0x50, 0x8F, 0x5D, 1, 0x50, 0x8F, 0x5D, 2, 0x50, 0x8F, 0x5D, 3, 0x50, 0x8F, 0x5D } },
-                { 14, new byte[1024] }, { 28, new byte[1024] }, { 33, new byte[1024] }, { 35, new byte[1024] }, { 144, new byte[1024] }, { 43, new byte[1024] }, { 261, new byte[1024] },
-                // Passwords (command 18): owner 1111, user 1 1234, the others none; the security user (266) it logs in as.
-                { 18, new byte[] { 0x57, 4, 0xD2, 4, 0, 0, 0, 0, 0, 0, 0, 0, 0, 0, 0, 0 } }, { 266, new byte[16] },
+                // Passwords (command 18): owner 1111, user 1 1234, the others none.
+                { 18, new byte[] { 0x57, 4, 0xD2, 4, 0, 0, 0, 0, 0, 0, 0, 0, 0, 0, 0, 0 } },
                 // Timer settings (244): five Int16 pairs (off, on); the grid shows the last four.
-                { 244, new byte[] { 0, 0, 0, 0, 30, 0, 10, 0, 40, 0, 20, 0, 0, 0, 0, 0, 0, 0, 0, 0 } },
-                // What the operator confirms: the switch changes (262), the temperature reminder (265), the warning (319).
-                { 262, new byte[16] }, { 265, new byte[10] }, { 319, new byte[2] }
+                { 244, new byte[] { 0, 0, 0, 0, 30, 0, 10, 0, 40, 0, 20, 0, 0, 0, 0, 0, 0, 0, 0, 0 } }
             });
-            var ac = new Dictionary<int, byte[]> { { 21, new byte[0] }, { 23, new byte[0] }, { 25, new byte[0] }, { 49, new byte[0] } };
-            WriteUnit(2, "2 0 1 5", Version(2, 0, 7, 5, 0, true), new Dictionary<int, byte[]>(ac) { { 10, Curve(new float[] { 1, 30, 28, 32 }, new float[] { 7, 28, 26, 30 }) } });
-            WriteUnit(3, "3 0 1 5", Version(3, 0, 7, 5, 0, true), ac);
-            WriteUnit(4, "2 0 1 5", Version(2, 0, 7, 1, 0, true), ac);
+            Lay(2, "AC2000Broiler", new Dictionary<int, byte[]> { { 10, Curve(new float[] { 1, 30, 28, 32 }, new float[] { 7, 28, 26, 30 }) } });
+            Lay(3, "AC2000Breeder");
+            Lay(4, "AC2000Broiler", new Dictionary<int, byte[]> { { 1, ControllerSimulator.Farm.Version(0, 0, 7, 1, 0, true) } });
+            Lay(6, "RSW2");
+            Lay(7, "Irrigation");
+            Lay(8, "Smart");
             try
             {
                 StartControllerLine();
@@ -106,21 +103,7 @@ namespace RNBLEngine.Tests
 
         static byte[] BigEndian(byte[] b) { if (BitConverter.IsLittleEndian) Array.Reverse(b); return b; }
 
-        static byte[] Version(int type, int memory, int major, int minor, int revision, bool bigEndian)
-        {
-            byte[] a = BitConverter.GetBytes((ushort)(type << 8 | memory)), b = BitConverter.GetBytes((uint)(major << 16 | minor << 8 | revision));
-            if (bigEndian) { a = BigEndian(a); b = BigEndian(b); }
-            return a.Concat(b).ToArray();
-        }
-
-        void WriteUnit(int unit, string attributes, byte[] version, Dictionary<int, byte[]> tables)
-        {
-            string folder = Path.Combine(FarmFolder, unit.ToString());
-            Directory.CreateDirectory(folder);
-            File.WriteAllText(Path.Combine(folder, "unit.txt"), attributes);
-            File.WriteAllBytes(Path.Combine(folder, "1.bin"), version);
-            foreach (var t in tables) File.WriteAllBytes(Path.Combine(folder, t.Key + ".bin"), t.Value);
-        }
+        void Lay(int unit, string family, Dictionary<int, byte[]> tables = null) => ControllerSimulator.Farm.Lay(FarmFolder, unit, family, tables);
 
         void StartControllerLine()
         {
