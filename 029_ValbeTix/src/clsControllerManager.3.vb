@@ -516,10 +516,10 @@ Partial Public Class clsControllerManager
         'If controller is not response with such information / still not supported to get such information, return failure.
         If Not IsControllerSupportFastMainScreen() Then
 
-            ' When fast main screen is not supported the failure is only logged; the applicant
-            ' gets no notification.
+            ' When fast main screen is not supported the failure is logged and answered.
             Utilities.WriteErrorToFile(
                         "", "", 0, 0, "The request to Fast Main Screen was requested. BUT THERE IS NO SUPPORT TO FAST MAIN SCREEN!")
+            NotifyRequestApplicant(Request, eRNBLResult.Failed, MainScreenDataSet:=New DataSet)
         Else
 
             Dim dsFastMainScreen As DataSet

@@ -843,6 +843,8 @@ Partial Public Class clsRNBLEngine : Implements IDisposable
 														 Arguments.ResponseCallBack)
 		WriteLoggerFile("clsRNBLEngine", "GetTable", 0, 0, $"Received GetTable request with the following params: {requestDescription}", 0, config_set.DebugSet.LogRequestResponse)
 
+		' The request is built in shared fields: a host's threads (a page, the dashboard's sync) ask one at a time.
+		SyncLock m_objRequestDetails
 		ResetRequest()
 		Dim aryTargetHouses As List(Of Integer) = (New Integer() {Arguments.TargetHouseNumber}).ToList()
 		If Arguments.IsIgnoreCache = True Then
@@ -878,6 +880,7 @@ Partial Public Class clsRNBLEngine : Implements IDisposable
 		Catch ex As Exception
 			WriteErrorToFile("clsRNBLEngine", "GetTable", 0, 0, ex.ToString, 0, False)
 		End Try
+		End SyncLock
 
 	End Sub
 

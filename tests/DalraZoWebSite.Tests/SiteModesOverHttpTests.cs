@@ -303,6 +303,53 @@ namespace DalraZoWebSite.Tests
         }
 
         [FactWhenSiteRuns]
+        public void GatewayMode_EachFamilyIsScannedAndItsMainScreenValuesReachTheDashboard_OverHttp()
+        {
+            var units = new Dictionary<int, string> { [1] = "PlatinumPro", [2] = "AC2000Broiler", [3] = "AC2000Breeder", [6] = "RSW2", [7] = "Irrigation", [8] = "Smart" };
+            // the Platinum's dashboard (261): growth day 42; the broiler's main screen (50, big endian): six status bytes, then growth day 21 ... daily water 1234
+            var tables = new Dictionary<int, Dictionary<int, byte[]>>
+            {
+                [1] = new Dictionary<int, byte[]> { [261] = new byte[48].Concat(BitConverter.GetBytes((short)42)).Concat(new byte[974]).ToArray() },
+                [2] = new Dictionary<int, byte[]> { [50] = new byte[6].Concat(new short[] { 21, 0, 0, 0, 0, 0, 0, 0, 0, 0, 0, 0, 0, 0, 0, 1234 }.SelectMany(v => Enumerable.Reverse(BitConverter.GetBytes(v)))).ToArray() }
+            };
+            using (var line = new ControllerLine(units, tables))
+            {
+                string services = startSite("Gateway.config", "gateway");
+                Assert.NotNull(waitForJsGlobals(services));
+                JObject activated = post(services + "ActivateGateway", new JObject { ["prmGatewayInfo"] = new JObject
+                {
+                    ["GatewayAliasName"] = "Farm", ["ComPort"] = line.HostPty, ["Baudrate"] = 9600, ["MaxHousesToScan"] = 8, ["DicHousesToScan"] = new JObject(units.Keys.Select(h => new JProperty(h.ToString(), "")))
+                } }.ToString());
+                string token = (string)activated["reponseObj"]["FarmUser"]["UserToken"];
+                foreach (int house in units.Keys) Assert.NotNull(waitForMenu(services, house, token));
+
+                // the farm's dashboard page, with the push link it keeps to the gateway's hub
+                using (var push = new HubConnection(services.Substring(0, services.IndexOf("Services/")), new Dictionary<string, string> { ["userToken"] = token, ["houseNumber"] = "-1" }))
+                {
+                    push.CreateHubProxy("notificationsServices");
+                    push.Start().Wait(30000);
+                    JToken dashboard = null;
+                    for (int i = 0; i < 60 && dashboard?.SelectToken("reponseObj.DicComparisonItems[?(@.Key == 'Growth_Day')].Value[?(@.Key == 'House2')].Value")?.ToString() != "21"; i++, Thread.Sleep(1000))
+                        dashboard = post(services + "GetSiteControllersInfo", "{}", token);
+                    Assert.Equal(new[] { "PLATINUM_PLUS_PRO_BROILER_PRECISION", "AC2000_BROILER", "AC2000Breeder", "RSW2", "IRRIGATION", "PlatinumSmart" },
+                        dashboard["reponseObj"]["FarmHouses"].Select(h => (string)h["HouseControllerTypeInfo"]["ControllerTypeStr"]));
+                    Assert.Equal("42", (string)dashboard.SelectToken("reponseObj.DicComparisonItems[?(@.Key == 'Growth_Day')].Value[?(@.Key == 'House1')].Value"));
+
+                    // the broiler's main screen (CommandID 0); the Platinum has no fast main screen (CommandID 1) and says so at once
+                    Func<int, int, JObject> commandData = (house, command) => post(services + "RNBL_GetCommandData", new JObject { ["prmGetCommandDataParams"] = new JObject
+                    {
+                        ["HouseNumber"] = house, ["RoomNumber"] = 0, ["CommandID"] = command, ["ClientLanguageIndex"] = 1, ["PageNumber"] = 0
+                    } }.ToString(), token);
+                    Assert.Equal("1234", (string)commandData(2, 0)["reponseObj"]["dsData"]["General"].Single(r => (string)r["ParameterKeyName"] == "Daily_Water")["ParameterValue"]);
+                    var asked = Stopwatch.StartNew();
+                    JObject fast = commandData(1, 1);
+                    Assert.True(asked.Elapsed.TotalSeconds < 20, fast.ToString());
+                    Assert.False((bool)fast["isSucceed"] && (string)fast.SelectToken("reponseObj.dsData.Result[0].Result") == "API_SUCCESS", fast.ToString());
+                }
+            }
+        }
+
+        [FactWhenSiteRuns]
         public void TouchMode_ReadsItsControllersMenuAndReadsAndSavesAValueOverTheLine_OverHttp()
         {
             // the panel's controller at the line's first address

@@ -71,6 +71,15 @@ namespace RNBLEngine.Tests
         }
 
         [Fact]
+        public void MainScreenRequestsAskedAtOnceAreEachAnswered()
+        {
+            // A page's main screen (0) and the dashboard's sync (2) of several houses, asked by the host's threads at once.
+            var results = Enumerable.Range(0, 16).AsParallel().WithDegreeOfParallelism(16)
+                .Select(i => { GetTable(new[] { 1, 2, 3, 6 }[i % 4], i % 3 == 0 ? 2 : 0, out eRNBLResult result); return result; }).ToArray();
+            Assert.All(results, r => Assert.Equal(eRNBLResult.API_SUCCESS, r));
+        }
+
+        [Fact]
         public void GetHistoryTablesListsEachControllersHistoryMenus()
         {
             var history = m_farm.Engine.GetHistoryTables(new GetHistoryTablesCallArguments("test"));
