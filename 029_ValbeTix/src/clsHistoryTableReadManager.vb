@@ -484,7 +484,11 @@ Public Class clsHistoryTableReadManager
 
             If Me.m_objController.IsSupportHistoryDatabase Then
 
-
+                ' No record yet (a new history's header is zeros): the table comes with no rows.
+                If controllerHistoryIndex = 0 Then
+                    m_enumState = HistoryProcessStates.END_OF_PROCESS
+                    Exit Sub
+                End If
                 'validate info
                 If controllerHistoryIndex <= 0 Then
                     errormsg = "Invalid Index value received from controller"

@@ -173,7 +173,8 @@ namespace DalraZo.Core
             {
                 COM_PORT = prmComPort, WorkingFolder = prmRNBLWorkingFolder, Baudrate = prmBaudrate, AppSettingsDictionary = prmDicRNBLAppSettings,
                 ProtocolInboxFolder = prmProtocolInboxFolder, ProtocolOutboxFolder = prmProtocolOutboxFolder, ProtocolErrorFolder = prmProtocolErrorFolder,
-                ProtocolCompleteFolder = prmProtocolCompleteFolder, IsOfflineCommunication = prmIsOfflineCommunication, CommunicationType = eCommType.SerialPort
+                ProtocolCompleteFolder = prmProtocolCompleteFolder, IsOfflineCommunication = prmIsOfflineCommunication, CommunicationType = eCommType.SerialPort,
+                GlobalFolderAvailbleForWritingFiles = clsMngStat_AppSettings.GlobalFolderAvailbleForWritingFiles
             };
             // the panel's one controller, at the line's first address
             RNBLObj = new RNBLEngine.clsRNBLEngine(eInterfaceConfiguration.TOUCH, guiObj, new List<int> { 1 });
@@ -181,7 +182,10 @@ namespace DalraZo.Core
             {
                 SelectedHouseNumber = info.ControllerID;
                 DicSupportedLanguages = GetSupportedLanguages(s);
-                CommandHelpers.DicHouseWorkSpaces[info.ControllerID] = new clsMngIns_HouseWorkSpace { HouseNumber = info.ControllerID, DicSupportedLanguages = DicSupportedLanguages };
+                CommandHelpers.DicHouseWorkSpaces[info.ControllerID] = new clsMngIns_HouseWorkSpace { HouseNumber = info.ControllerID, DicSupportedLanguages = DicSupportedLanguages,
+                    HouseControllerTypeInfo = GetControllerTypeInfo(new clsControllerInfo { ControllerID = info.ControllerID, ControllerName = info.ControllerName, ControllerMemoryVersion = info.ControllerMemoryVersion,
+                        ControllerVersionMajor = info.ControllerVersionMajor, ControllerVersionMinor = info.ControllerVersionMinor, ControllerVersionRevision = info.ControllerVersionRevision,
+                        MainScreenIndex = info.MainScreenIndex, ClassName = info.ClassName, ControllerType = info.ControllerType }) };
                 setControllerStatus(eSystemStates.Ready);
             };
             RNBLObj.OnSystemStateChanged += (s, state) => { if (state != eSystemStates.Ready || CommandHelpers.DicHouseWorkSpaces.ContainsKey(SelectedHouseNumber)) setControllerStatus(state); };

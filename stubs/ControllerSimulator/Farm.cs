@@ -36,9 +36,10 @@ namespace ControllerSimulator
             // sub type 4 (virtual type 1104), memory version 11, 8.1.0; configuration (14), IO map (28),
             // device groups (33, 35), installation (144), the web cache's signatures (43, 267), the
             // dashboard (261) and overview (260), time (93) with date (92), growth day (11), flock (13),
-            // new flock (94), the security user (266) and what the operator confirms (262, 265, 319)
+            // new flock (94), the security user (266), what the operator confirms (262, 265, 319) and the
+            // daily history's header (339: signatures and last record index, zeros for no record yet)
             { "PlatinumPro", Family("20 0 0 5", Version(4, 11, 8, 1, 0, false), new[] { 4, 16, 14, 1024, 28, 1024, 33, 1024, 35, 1024, 144, 1024, 43, 1024, 261, 1024, 260, 1024, 267, 1024,
-                93, 16, 92, 16, 11, 16, 13, 16, 94, 16, 18, 16, 266, 16, 262, 16, 265, 10, 319, 2 }) },
+                93, 16, 92, 16, 11, 16, 13, 16, 94, 16, 18, 16, 266, 16, 262, 16, 265, 10, 319, 2, 339, 12 }) },
             // 7.5.0: relay layout (21), system variables (23), flock number (25), communication settings
             // (49), main screen (50), alarms (2), time (52), configuration (18), temperature curve (10), foggers (38)
             { "AC2000Broiler", Family("2 0 1 5", Version(0, 0, 7, 5, 0, true), Ac2000) },

@@ -334,6 +334,9 @@ namespace DalraZoWebSite.Tests
                     Assert.Equal(new[] { "PLATINUM_PLUS_PRO_BROILER_PRECISION", "AC2000_BROILER", "AC2000Breeder", "RSW2", "IRRIGATION", "PlatinumSmart" },
                         dashboard["reponseObj"]["FarmHouses"].Select(h => (string)h["HouseControllerTypeInfo"]["ControllerTypeStr"]));
                     Assert.Equal("42", (string)dashboard.SelectToken("reponseObj.DicComparisonItems[?(@.Key == 'Growth_Day')].Value[?(@.Key == 'House1')].Value"));
+                    // the houses list carries each controller's type, as the house's data does
+                    Assert.Equal(new[] { "cControl_PlatinumPro 8", "cControl_AC2000Broiler 7", "cControl_AC2000Breeder 7", "cControl_Rsw2 7", "cControl_Irrigation 3", "cControl_Smart 1" },
+                        post(services + "RNBL_GetListOfHouses", "{}", token)["reponseObj"].Select(h => h["HouseControllerTypeInfo"]["ClassName"] + " " + h["HouseControllerTypeInfo"]["ControllerVersionMajor"]));
 
                     // the broiler's main screen (CommandID 0); the Platinum has no fast main screen (CommandID 1) and says so at once
                     Func<int, int, JObject> commandData = (house, command) => post(services + "RNBL_GetCommandData", new JObject { ["prmGetCommandDataParams"] = new JObject
@@ -345,6 +348,10 @@ namespace DalraZoWebSite.Tests
                     JObject fast = commandData(1, 1);
                     Assert.True(asked.Elapsed.TotalSeconds < 20, fast.ToString());
                     Assert.False((bool)fast["isSucceed"] && (string)fast.SelectToken("reponseObj.dsData.Result[0].Result") == "API_SUCCESS", fast.ToString());
+                    // the Platinum's humidity history, whose header is zeros (no record yet): no rows
+                    JObject history = commandData(1, 84);
+                    Assert.True((bool)history["isSucceed"], history.ToString());
+                    Assert.Empty(history["reponseObj"]["dsData"]["Data"]);
                 }
             }
         }
@@ -373,6 +380,31 @@ namespace DalraZoWebSite.Tests
                 Assert.Equal("31", (string)data["reponseObj"]["dsData"]["Data"][0]["Vent"]);
                 // the stand-in keeps it: day 1's vent, after the day number, as a big-endian float
                 Assert.Equal(31f, BitConverter.ToSingle(File.ReadAllBytes(Path.Combine(line.Folder, "farm", "1", "10.bin")).Skip(2).Take(4).Reverse().ToArray(), 0));
+            }
+        }
+
+        [FactWhenSiteRuns]
+        public void TouchMode_APlatinumsHistoryComesBackAsRowsAndItsHouseCarriesItsType_OverHttp()
+        {
+            // the daily history's header (339): database and table signatures, last record index 3; the humidity history (84) holds
+            // records 1 to 3 (growth day, index, average, minimum, maximum in tenths of a percent)
+            var platinum = new Dictionary<int, byte[]>
+            {
+                [339] = new[] { 0x5D8F5000, 0x5D8F5100, 3 }.SelectMany(BitConverter.GetBytes).ToArray(),
+                [84] = Enumerable.Range(1, 3).SelectMany(n => new short[] { (short)n, (short)n, (short)(500 + 10 * n), 400, 600 }).SelectMany(BitConverter.GetBytes).ToArray()
+            };
+            using (var line = new ControllerLine(new Dictionary<int, string> { [1] = "PlatinumPro" }, new Dictionary<int, Dictionary<int, byte[]>> { [1] = platinum }))
+            {
+                string services = startSite("Touch.config", "touch", prmComPort: line.HostPty);
+                Assert.NotNull(waitForJsGlobals(services));
+                Assert.NotNull(waitForMenu(services, 1));
+                JToken house = post(services + "RNBL_GetListOfHouses", "{}")["reponseObj"].Single();
+                Assert.Equal("cControl_PlatinumPro 8", house["HouseControllerTypeInfo"]["ClassName"] + " " + house["HouseControllerTypeInfo"]["ControllerVersionMajor"]);
+                JObject history = post(services + "RNBL_GetCommandData", new JObject { ["prmGetCommandDataParams"] = new JObject
+                {
+                    ["HouseNumber"] = 1, ["RoomNumber"] = 0, ["CommandID"] = 84, ["ClientLanguageIndex"] = 1, ["PageNumber"] = 0, ["IsIgnoreCache"] = true
+                } }.ToString());
+                Assert.Equal(3, history["reponseObj"]["dsData"]["Data"].Count());
             }
         }
     }

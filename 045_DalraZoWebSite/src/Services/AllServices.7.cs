@@ -173,7 +173,7 @@ namespace DalraZo.WebSite.Services
                 {
                     case eRuntimeModes.VelvonoServiceBusiness:
                         lobjHouseList = clsRNBLAPI.CommandHelpers.DicHouseWorkSpaces
-                            .Select(item => new clsHouse(item.Value.HouseNumber)).ToList();
+                            .Select(item => new clsHouse(item.Value.HouseNumber) { HouseControllerTypeInfo = item.Value.HouseControllerTypeInfo }).ToList();
 
                         break;
 
@@ -182,7 +182,7 @@ namespace DalraZo.WebSite.Services
                         {
                             lobjCurrentCalltedUser = clsGlobals.GatewayRequestsManagerObj.CurrUser;
                             lobjHouseList = clsRNBLAPI_Gateway.CommandHelpers.DicHouseWorkSpaces
-                            .Select(item => new clsHouse(item.Value.HouseNumber)).ToList();
+                            .Select(item => new clsHouse(item.Value.HouseNumber) { HouseControllerTypeInfo = item.Value.HouseControllerTypeInfo }).ToList();
                         }
                         break;
 
@@ -194,7 +194,7 @@ namespace DalraZo.WebSite.Services
                                 lobjHouseList = clsMngIns_GatewaysRequests_Web.Instace
                                     .CurrUser_ConnectedGatewayObj
                             .CommandHelpers.DicHouseWorkSpaces
-                            .Select(item => new clsHouse(item.Value.HouseNumber)).ToList();
+                            .Select(item => new clsHouse(item.Value.HouseNumber) { HouseControllerTypeInfo = item.Value.HouseControllerTypeInfo }).ToList();
                             }
                         
                         break;
