@@ -27,7 +27,7 @@ namespace DalraZoCore.Tests
             using (var line = new ControllerLine())
             {
                 // an AC2000 broiler (type 2, version 7.5.0) at address 2
-                line.AddUnit(2, "2 0 1 5", new byte[] { 2, 0, 0, 7, 5, 0 }, 23, 49, 25, 21);
+                line.AddUnit(2, "AC2000Broiler");
                 string work = Path.Combine(line.Folder, "work");
                 clsMngStat_AppSettings.CommunicatorServiceExeName = Path.Combine(line.Folder, "no_communication_service.exe");
                 clsMngStat_AppSettings.LogDetailsMode = "Normal";

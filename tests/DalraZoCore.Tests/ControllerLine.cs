@@ -35,15 +35,10 @@ namespace DalraZoCore.Tests
             ready.WaitOne(10000);
         }
 
-        /// <summary>A unit: its attributes ("type subtype bigendian protocol"), its version block (table 1) and empty tables.</summary>
-        public void AddUnit(int address, string attributes, byte[] version, params int[] emptyTables)
+        /// <summary>A unit of a family as the controller stand-in lays it (its Farm.Families).</summary>
+        public void AddUnit(int address, string family)
         {
-            string unit = Path.Combine(_farm, address.ToString());
-            Directory.CreateDirectory(unit);
-            File.WriteAllText(Path.Combine(unit, "unit.txt"), attributes);
-            File.WriteAllBytes(Path.Combine(unit, "1.bin"), version);
-            foreach (int table in emptyTables)
-                File.WriteAllBytes(Path.Combine(unit, table + ".bin"), new byte[0]);
+            ControllerSimulator.Farm.Lay(_farm, address, family);
         }
 
         public void Dispose()

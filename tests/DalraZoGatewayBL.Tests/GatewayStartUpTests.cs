@@ -49,7 +49,7 @@ namespace DalraZo.GatewayBL.Tests
 
         public StartedGateway()
         {
-            Line.AddUnit(2, "2 0 1 5", new byte[] { 2, 0, 0, 7, 5, 0 }, 21, 23, 25, 49);
+            Line.AddUnit(2, "AC2000Broiler");
             CurveFile = Path.Combine(Line.Folder, "farm", "2", "10.bin");
             File.WriteAllBytes(CurveFile, Curve(28));
             string url = CentralSite.Url;
