@@ -1,4 +1,5 @@
 using System;
+using System.Collections.Generic;
 using System.Diagnostics;
 using System.IO;
 using System.Linq;
@@ -418,6 +419,60 @@ namespace DalraZoWebSite.Tests
         }
 
         [FactWhenSiteRuns]
+        public void GatewayMode_EachFamilyIsScannedAndItsMainScreenValuesReachTheDashboard_OverHttp()
+        {
+            var units = new Dictionary<int, string> { [1] = "PlatinumPro", [2] = "AC2000Broiler", [3] = "AC2000Breeder", [6] = "RSW2", [7] = "Irrigation", [8] = "Smart" };
+            // the Platinum's dashboard (261): growth day 42; the broiler's main screen (50, big endian): six status bytes, then growth day 21 ... daily water 1234
+            var tables = new Dictionary<int, Dictionary<int, byte[]>>
+            {
+                [1] = new Dictionary<int, byte[]> { [261] = new byte[48].Concat(BitConverter.GetBytes((short)42)).Concat(new byte[974]).ToArray() },
+                [2] = new Dictionary<int, byte[]> { [50] = new byte[6].Concat(new short[] { 21, 0, 0, 0, 0, 0, 0, 0, 0, 0, 0, 0, 0, 0, 0, 1234 }.SelectMany(v => Enumerable.Reverse(BitConverter.GetBytes(v)))).ToArray() }
+            };
+            using (var line = new ControllerLine(units, tables))
+            {
+                string services = startSite("Gateway.config", "gateway");
+                Assert.NotNull(waitForJsGlobals(services));
+                JObject activated = post(services + "ActivateGateway", new JObject { ["prmGatewayInfo"] = new JObject
+                {
+                    ["GatewayAliasName"] = "Farm", ["ComPort"] = line.HostPty, ["Baudrate"] = 9600, ["MaxHousesToScan"] = 8, ["DicHousesToScan"] = new JObject(units.Keys.Select(h => new JProperty(h.ToString(), "")))
+                } }.ToString());
+                string token = (string)activated["reponseObj"]["FarmUser"]["UserToken"];
+                foreach (int house in units.Keys) Assert.NotNull(waitForMenu(services, house, token));
+
+                // the farm's dashboard page, with the push link it keeps to the gateway's hub
+                using (var push = new HubConnection(services.Substring(0, services.IndexOf("Services/")), new Dictionary<string, string> { ["userToken"] = token, ["houseNumber"] = "-1" }))
+                {
+                    push.CreateHubProxy("notificationsServices");
+                    push.Start().Wait(30000);
+                    JToken dashboard = null;
+                    for (int i = 0; i < 60 && dashboard?.SelectToken("reponseObj.DicComparisonItems[?(@.Key == 'Growth_Day')].Value[?(@.Key == 'House2')].Value")?.ToString() != "21"; i++, Thread.Sleep(1000))
+                        dashboard = post(services + "GetSiteControllersInfo", "{}", token);
+                    Assert.Equal(new[] { "PLATINUM_PLUS_PRO_BROILER_PRECISION", "AC2000_BROILER", "AC2000Breeder", "RSW2", "IRRIGATION", "PlatinumSmart" },
+                        dashboard["reponseObj"]["FarmHouses"].Select(h => (string)h["HouseControllerTypeInfo"]["ControllerTypeStr"]));
+                    Assert.Equal("42", (string)dashboard.SelectToken("reponseObj.DicComparisonItems[?(@.Key == 'Growth_Day')].Value[?(@.Key == 'House1')].Value"));
+                    // the houses list carries each controller's type, as the house's data does
+                    Assert.Equal(new[] { "cControl_PlatinumPro 8", "cControl_AC2000Broiler 7", "cControl_AC2000Breeder 7", "cControl_Rsw2 7", "cControl_Irrigation 3", "cControl_Smart 1" },
+                        post(services + "RNBL_GetListOfHouses", "{}", token)["reponseObj"].Select(h => h["HouseControllerTypeInfo"]["ClassName"] + " " + h["HouseControllerTypeInfo"]["ControllerVersionMajor"]));
+
+                    // the broiler's main screen (CommandID 0); the Platinum has no fast main screen (CommandID 1) and says so at once
+                    Func<int, int, JObject> commandData = (house, command) => post(services + "RNBL_GetCommandData", new JObject { ["prmGetCommandDataParams"] = new JObject
+                    {
+                        ["HouseNumber"] = house, ["RoomNumber"] = 0, ["CommandID"] = command, ["ClientLanguageIndex"] = 1, ["PageNumber"] = 0
+                    } }.ToString(), token);
+                    Assert.Equal("1234", (string)commandData(2, 0)["reponseObj"]["dsData"]["General"].Single(r => (string)r["ParameterKeyName"] == "Daily_Water")["ParameterValue"]);
+                    var asked = Stopwatch.StartNew();
+                    JObject fast = commandData(1, 1);
+                    Assert.True(asked.Elapsed.TotalSeconds < 20, fast.ToString());
+                    Assert.False((bool)fast["isSucceed"] && (string)fast.SelectToken("reponseObj.dsData.Result[0].Result") == "API_SUCCESS", fast.ToString());
+                    // the Platinum's humidity history, whose header is zeros (no record yet): no rows
+                    JObject history = commandData(1, 84);
+                    Assert.True((bool)history["isSucceed"], history.ToString());
+                    Assert.Empty(history["reponseObj"]["dsData"]["Data"]);
+                }
+            }
+        }
+
+        [FactWhenSiteRuns]
         public void TouchMode_ReadsItsControllersMenuAndReadsAndSavesAValueOverTheLine_OverHttp()
         {
             // the panel's controller at the line's first address
@@ -443,11 +498,37 @@ namespace DalraZoWebSite.Tests
                 Assert.Equal(31f, BitConverter.ToSingle(File.ReadAllBytes(Path.Combine(line.Folder, "farm", "1", "10.bin")).Skip(2).Take(4).Reverse().ToArray(), 0));
             }
         }
+
+        [FactWhenSiteRuns]
+        public void TouchMode_APlatinumsHistoryComesBackAsRowsAndItsHouseCarriesItsType_OverHttp()
+        {
+            // the daily history's header (339): database and table signatures, last record index 3; the humidity history (84) holds
+            // records 1 to 3 (growth day, index, average, minimum, maximum in tenths of a percent)
+            var platinum = new Dictionary<int, byte[]>
+            {
+                [339] = new[] { 0x5D8F5000, 0x5D8F5100, 3 }.SelectMany(BitConverter.GetBytes).ToArray(),
+                [84] = Enumerable.Range(1, 3).SelectMany(n => new short[] { (short)n, (short)n, (short)(500 + 10 * n), 400, 600 }).SelectMany(BitConverter.GetBytes).ToArray()
+            };
+            using (var line = new ControllerLine(new Dictionary<int, string> { [1] = "PlatinumPro" }, new Dictionary<int, Dictionary<int, byte[]>> { [1] = platinum }))
+            {
+                string services = startSite("Touch.config", "touch", prmComPort: line.HostPty);
+                Assert.NotNull(waitForJsGlobals(services));
+                Assert.NotNull(waitForMenu(services, 1));
+                JToken house = post(services + "RNBL_GetListOfHouses", "{}")["reponseObj"].Single();
+                Assert.Equal("cControl_PlatinumPro 8", house["HouseControllerTypeInfo"]["ClassName"] + " " + house["HouseControllerTypeInfo"]["ControllerVersionMajor"]);
+                JObject history = post(services + "RNBL_GetCommandData", new JObject { ["prmGetCommandDataParams"] = new JObject
+                {
+                    ["HouseNumber"] = 1, ["RoomNumber"] = 0, ["CommandID"] = 84, ["ClientLanguageIndex"] = 1, ["PageNumber"] = 0, ["IsIgnoreCache"] = true
+                } }.ToString());
+                Assert.Equal(3, history["reponseObj"]["dsData"]["Data"].Count());
+            }
+        }
     }
 
     /// <summary>
-    /// The controller stand-in (stubs/ControllerSimulator) on a socat pseudo-terminal pair: one AC2000 broiler (type 2, version 7.5.0)
-    /// at the given address, with its temperature curve (command 10: day 1 vent 30, heat 28, cool 32).
+    /// The controller stand-in (stubs/ControllerSimulator) on a socat pseudo-terminal pair, each unit of a family as the stand-in lays it
+    /// (its Farm.Families) with the tables given; by default one AC2000 broiler (type 2, version 7.5.0) at the given address. An AC2000
+    /// holds its temperature curve (command 10: day 1 vent 30, heat 28, cool 32).
     /// </summary>
     public sealed class ControllerLine : IDisposable
     {
@@ -455,20 +536,25 @@ namespace DalraZoWebSite.Tests
         public readonly string HostPty;
         private readonly Process _socat, _simulator;
 
-        public ControllerLine(int prmAddress)
+        public ControllerLine(int prmAddress) : this(new Dictionary<int, string> { [prmAddress] = "AC2000Broiler" })
         {
-            string unit = Path.Combine(Folder, "farm", prmAddress.ToString());
-            Directory.CreateDirectory(unit);
-            File.WriteAllText(Path.Combine(unit, "unit.txt"), "2 0 1 5");
-            File.WriteAllBytes(Path.Combine(unit, "1.bin"), new byte[] { 2, 0, 0, 7, 5, 0 });
-            foreach (int table in new[] { 21, 23, 25, 49 }) File.WriteAllBytes(Path.Combine(unit, table + ".bin"), new byte[0]);
-            var curve = new System.Collections.Generic.List<byte>();
+        }
+
+        public ControllerLine(Dictionary<int, string> prmUnits, Dictionary<int, Dictionary<int, byte[]>> prmTables = null)
+        {
+            var curve = new List<byte>();
             foreach (float[] day in new[] { new float[] { 1, 30, 28, 32 } }.Concat(Enumerable.Repeat(new float[4], 9)))
             {
                 curve.AddRange(Enumerable.Reverse(BitConverter.GetBytes((ushort)day[0])));
                 for (int k = 1; k < 4; k++) curve.AddRange(Enumerable.Reverse(BitConverter.GetBytes(day[k])));
             }
-            File.WriteAllBytes(Path.Combine(unit, "10.bin"), curve.ToArray());
+            foreach (var unit in prmUnits)
+            {
+                var tables = new Dictionary<int, byte[]>();
+                if (unit.Value.StartsWith("AC2000")) tables[10] = curve.ToArray();
+                if (prmTables != null && prmTables.ContainsKey(unit.Key)) foreach (var t in prmTables[unit.Key]) tables[t.Key] = t.Value;
+                ControllerSimulator.Farm.Lay(Path.Combine(Folder, "farm"), unit.Key, unit.Value, tables);
+            }
             HostPty = Path.Combine(Folder, "ttyHost");
             string device = Path.Combine(Folder, "ttyController");
             _socat = Process.Start(new ProcessStartInfo("socat", $"pty,raw,echo=0,link={HostPty} pty,raw,echo=0,link={device}") { UseShellExecute = false });
