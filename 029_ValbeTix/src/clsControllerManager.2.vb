@@ -188,7 +188,7 @@ Partial Public Class clsControllerManager : Implements IDisposable
         ' later.
         If Not (Controller.ControlType = ControllerType.AC2000 OrElse _
         Controller.ControlType = ControllerType.SmartOne OrElse _
-        Controller.ControlType = ControllerType.Rsw2 OrElse Controller.ControlType = ControllerType.PlatinumSmart OrElse Controller.ControlType = ControllerType.IRRIGATION OrElse _
+        Controller.ControlType = ControllerType.Rsw2 OrElse Controller.ControlType = ControllerType.SMART OrElse Controller.ControlType = ControllerType.IRRIGATION OrElse _
         Controller.ControlType = ControllerType.Broiler2000 OrElse _
         Controller.ControlType = ControllerType.Broiler2000XL OrElse _
         Controller.ControlType = ControllerType.Broiler2000XLS OrElse _
