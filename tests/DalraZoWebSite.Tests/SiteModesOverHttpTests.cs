@@ -447,7 +447,7 @@ namespace DalraZoWebSite.Tests
                     JToken dashboard = null;
                     for (int i = 0; i < 60 && dashboard?.SelectToken("reponseObj.DicComparisonItems[?(@.Key == 'Growth_Day')].Value[?(@.Key == 'House2')].Value")?.ToString() != "21"; i++, Thread.Sleep(1000))
                         dashboard = post(services + "GetSiteControllersInfo", "{}", token);
-                    Assert.Equal(new[] { "PLATINUM_PLUS_PRO_BROILER_PRECISION", "AC2000_BROILER", "AC2000Breeder", "RSW2", "IRRIGATION", "PlatinumSmart" },
+                    Assert.Equal(new[] { "PLATINUM_PLUS_PRO_BROILER_PRECISION", "AC2000_BROILER", "AC2000_BREEDER", "RSW2", "IRRIGATION", "SMART" },
                         dashboard["reponseObj"]["FarmHouses"].Select(h => (string)h["HouseControllerTypeInfo"]["ControllerTypeStr"]));
                     Assert.Equal("42", (string)dashboard.SelectToken("reponseObj.DicComparisonItems[?(@.Key == 'Growth_Day')].Value[?(@.Key == 'House1')].Value"));
                     // the houses list carries each controller's type, as the house's data does

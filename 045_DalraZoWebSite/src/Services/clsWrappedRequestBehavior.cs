@@ -173,7 +173,7 @@ namespace DalraZo.WebSite.Services
                 return objError;
             }
             // A void operation under a self-hosted WebServiceHost writes no body: its answer stays empty.
-            if (objBuffer.Length == 0)
+            if (objBuffer.ToArray().Length == 0)
                 return Message.CreateMessage(objReply.Version, objReply.Headers.Action);
             XmlDictionaryReader objReader = XmlDictionaryReader.CreateBinaryReader(objBuffer.ToArray(), XmlDictionaryReaderQuotas.Max);
             objReader.MoveToContent();
