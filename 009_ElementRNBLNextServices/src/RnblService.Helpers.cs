@@ -131,9 +131,10 @@ namespace Element.RNBLNext.Services
                         ? _HouseNumbersToScan.ToList()
                         : _ControllerManager.FailedControllers.Keys.ToList();
                     m_bIsFullScanInBackgroundScheduled = false;
-                    foreach (var house in houses)
-                        _ControllerManager.FailedControllers.Remove(house);
                     await SearchHouses(houses, false);
+                    // a house is no longer failed once the rescan has loaded it
+                    foreach (var house in houses.Where(h => _ControllerManager.Controllers.ContainsKey(h)))
+                        _ControllerManager.FailedControllers.Remove(house);
                 }
                 catch (Exception e)
                 {
