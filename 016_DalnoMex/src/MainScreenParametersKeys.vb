@@ -283,12 +283,12 @@ Public Enum MainScreenParametersKeys As Integer
     ''' END_PARAMS is 249, one past Rsw2Auger2 at 248.
     ''' </summary>
     END_PARAMS
-    ' Names that callers in other parts use: an alias stands for the member it means; no source numbers the rest.
+    ' Names that callers in other parts use; no source numbers them. A name that means a member above goes, and its
+    ' callers take that member: a key's name is its text in the main-screen file and tables, one name a value.
     Active_Order = 250
     AirIn = 251
     AirOut = 252
     ALARM_ON_OFF = 253
-    AlarmStatus = 254
     Ammonia_Treatment = 255
     Analog_Output_Channel_Set = 256
     ANALOG_VALUE_COOL = 257
@@ -306,10 +306,8 @@ Public Enum MainScreenParametersKeys As Integer
     AUGER_MOTOR = 269
     AugerSwitch = 270
     AutoCalibrationImpulse = 271
-    Avg_Temp = 272
     Avrage_Weight = 273
     BinaryOverridState = 274
-    BOARDING_MODE = 275
     BodyWeight = 276
     Booster_ = 277
     CAPACITY = 278
@@ -320,27 +318,10 @@ Public Enum MainScreenParametersKeys As Integer
     Circuit_Breaker = 283
     CO2_PERCENT = 284
     CO2_ppm = 285
-    CO2_VALUE = 286
     CONTROL_MODE = 287
     Control_States = 288
-    CONTROLLER_TIME = 289
-    ControlSystemAuger1LastFeed = 290
-    ControlSystemAuger2LastFeed = 291
     ControlSystemControlWork = 292
-    ControlSystemDailyFeed1 = 293
-    ControlSystemDailyFeed2 = 294
-    ControlSystemFeedCycle1 = 295
-    ControlSystemFeedCycle2 = 296
-    ControlSystemParametersGrowthDay = 297
-    ControlSystemParametersHouseMode = 298
-    ControlSystemParametersTime = 299
-    ControlSystemSilo1 = 300
-    ControlSystemSilo2 = 301
-    COOL_DIFFRENTIAL = 302
-    COOL_ON_OFF = 303
     COOL_PAD_ON_OFF = 304
-    COOL_STATUS = 305
-    COOL_TEMPERATURE = 306
     CoolerSwitch = 307
     Cooling_ = 308
     Cooling_Fan_Step_Indication_A = 309
@@ -376,13 +357,6 @@ Public Enum MainScreenParametersKeys As Integer
     ctrlWaterSrelay = 339
     Current_Birds_Count = 340
     Current_CFM_level = 341
-    CURRENT_CO2_SENSOR = 342
-    CURRENT_HUMIDITY = 343
-    CURRENT_HUMIDITY_OUT = 344
-    CURRENT_PRESSURE = 345
-    CURRENT_TEMPERATURE = 346
-    CURRENT_TUNNEL_LEVEL = 347
-    CURRENT_VENTILATION = 348
     CurrentBreedTempAdjusted = 349
     CurrentFanSpeed = 350
     CurrentFanWatt_WeightSensorB1 = 351
@@ -395,11 +369,9 @@ Public Enum MainScreenParametersKeys As Integer
     Cycle_Act = 358
     Cycle_Prog = 359
     CycleStatus = 360
-    D_Date = 361
     Daily_DayFeedRate = 362
     Daily_WaterFeedRate = 363
     DailyWaterConsumption = 364
-    DAY = 365
     DEAD_WEIGHT_DAILY = 366
     Dry_Cont = 367
     EC_ACT_ARRAY = 368
@@ -410,7 +382,6 @@ Public Enum MainScreenParametersKeys As Integer
     Egg_RoomTemperature = 373
     Emergincy_Temperature_1 = 374
     Emergincy_Temperature_2 = 375
-    EMPTY_HOUSE = 376
     EstimatedBL = 377
     EXHAUST_FAN_ON_OFF = 378
     ExhaustFanSwitch = 379
@@ -429,7 +400,6 @@ Public Enum MainScreenParametersKeys As Integer
     FeederMotor = 392
     FeederTemp = 393
     FeedMotorSwitch = 394
-    FEMALES_WEIGHT = 395
     Fert_ = 396
     Fert_Actual = 397
     Fert_Prog = 398
@@ -444,15 +414,8 @@ Public Enum MainScreenParametersKeys As Integer
     Flushing_Delta_Pressue = 407
     Flushing_Filter_Qty = 408
     Flushing_Status = 409
-    FOGGER_ON_OFF = 410
     FoggerSwitch = 411
-    GLOBAL_ALARM_STATUS = 412
     GrowthTime = 414
-    HEAT_DIFFRENTIAL = 415
-    HEAT_ON_OFF = 416
-    HEAT_STATUS = 417
-    HEAT_TEMPERATURE = 418
-    HEAT_TEMPERATURE_TARGET = 419
     HeatSwitch = 420
     HOPPER_PRESET_HEADER = 421
     HOUSE_UNITS_CURTIANS_STATUS = 422
@@ -461,11 +424,7 @@ Public Enum MainScreenParametersKeys As Integer
     HOUSE_UNITS_TUNNEL_STATUS = 425
     HOUSE_UNITS_VARIABLE_HEAT = 426
     HOUSE_UNITS_ZONE_INLET_PARAMETERS = 427
-    Humidity = 428
-    HUMIDITY_AVG = 429
     Humidity_Out = 430
-    HUMIDITY_ROOF = 431
-    HUMIDITY_TARGET = 432
     INLET_OPEN_1_ON_OFF = 433
     InletOpenSwitch1 = 434
     Irrigation_ = 435
@@ -508,7 +467,6 @@ Public Enum MainScreenParametersKeys As Integer
     LightTimeSeconds = 472
     Livability_Percents = 473
     LIVE_WEIGHT_DAILY = 474
-    LogicTime = 475
     Main_Valve1 = 476
     Main_Valve2 = 477
     Main_Valve3 = 478
@@ -516,14 +474,11 @@ Public Enum MainScreenParametersKeys As Integer
     Main_Valve5 = 480
     Main_Valve6 = 481
     MainValue = 482
-    MALES_WEIGHT = 483
     Manual_Prog = 484
     MasterKeyIsOn = 485
     Meat_Thermometer1_Sensor = 486
     Meat_Thermometer2_Sensor = 487
-    MINIMUM_STATIC_PRESSURE = 488
     Misting_ = 489
-    MISTING_PADS_STATUS = 490
     Nebulizer_Timer_1_Indication = 491
     Nebulizer_Timer_2_Indication = 492
     Nebulizer_Timer_3_Indication = 493
@@ -533,7 +488,6 @@ Public Enum MainScreenParametersKeys As Integer
     Next_Seq_Time = 497
     NumAlarms = 498
     OFFSET_TEMPERATURE = 499
-    OUT_TEMPERATURE = 500
     OutputRelay1 = 501
     OutputRelay10 = 502
     OutputRelay16 = 503
@@ -568,7 +522,6 @@ Public Enum MainScreenParametersKeys As Integer
     PrecisionType = 532
     PreCooling_Motor = 533
     PreCooling_Pump = 534
-    PRESSURE_HOUS = 535
     PressureOverridState = 536
     PrimeTempDisplay = 537
     ProbesGroup1 = 538
@@ -639,17 +592,7 @@ Public Enum MainScreenParametersKeys As Integer
     StirFanSwitch = 603
     SVALVE = 604
     SVALVE_ON_OFF = 605
-    TARGET_CO2_LEVEL = 606
-    TARGET_CO2_PPM = 607
     TARGET_PRESSURE_UNIT = 608
-    TARGET_TEMPERATURE = 609
-    TEMP_HOUS = 611
-    TEMP_SENSORS_LEVEL_1 = 612
-    TEMP_SENSORS_LEVEL_2 = 613
-    TEMP_SENSORS_LEVEL_3 = 614
-    TEMP_SENSORS_LEVEL_4 = 615
-    TEMP_SENSORS_LEVEL_5 = 616
-    Temp_SENSORS_LEVEL_MIX = 617
     Temperature1Sensor = 618
     Temperature_1 = 619
     Temperature_Data_for_Last_24_Hours = 620
@@ -657,7 +600,6 @@ Public Enum MainScreenParametersKeys As Integer
     TemperatureCurve = 622
     TemperatureHistory = 623
     TemperatureSensor1 = 625
-    TENERATURE_AVG = 626
     Total_Dayly_Female_Cult = 628
     Total_Dayly_Female_Mortality = 629
     Total_Dayly_Female_Moved = 630
@@ -698,7 +640,6 @@ Public Enum MainScreenParametersKeys As Integer
     VentMin = 665
     Water_Act_Qty = 666
     Water_Act_Time = 667
-    WATER_DAILY = 668
     Water_Heater_Pump = 669
     Water_Left = 670
     Water_Mode = 671
@@ -715,8 +656,56 @@ Public Enum MainScreenParametersKeys As Integer
     WeightHistory = 682
     WeightSensor = 683
     WeightSensorID = 684
-    WIND_CHILL = 685
     WSC = 686
     ZONE_INLET_POS_1_ON_OFF = 687
     ZoneInletSwitch1 = 688
+    ' The EC/pH dosing channels that the Irrigation main screen finds by name.
+    Fert_Open1 = 689
+    Fert_Open2 = 690
+    Fert_Open3 = 691
+    Fert_Open4 = 692
+    Fert_Open5 = 693
+    Fert_Open6 = 694
+    Fert_Open7 = 695
+    Fert_Open8 = 696
+    Fert_Min1 = 697
+    Fert_Min2 = 698
+    Fert_Min3 = 699
+    Fert_Min4 = 700
+    Fert_Min5 = 701
+    Fert_Min6 = 702
+    Fert_Min7 = 703
+    Fert_Min8 = 704
+    Fert_Act1 = 705
+    Fert_Act2 = 706
+    Fert_Act3 = 707
+    Fert_Act4 = 708
+    Fert_Act5 = 709
+    Fert_Act6 = 710
+    Fert_Act7 = 711
+    Fert_Act8 = 712
+    Fert_Max1 = 713
+    Fert_Max2 = 714
+    Fert_Max3 = 715
+    Fert_Max4 = 716
+    Fert_Max5 = 717
+    Fert_Max6 = 718
+    Fert_Max7 = 719
+    Fert_Max8 = 720
+    Fert_Flow1 = 721
+    Fert_Flow2 = 722
+    Fert_Flow3 = 723
+    Fert_Flow4 = 724
+    Fert_Flow5 = 725
+    Fert_Flow6 = 726
+    Fert_Flow7 = 727
+    Fert_Flow8 = 728
+    Dosing_Pump_Type1 = 729
+    Dosing_Pump_Type2 = 730
+    Dosing_Pump_Type3 = 731
+    Dosing_Pump_Type4 = 732
+    Dosing_Pump_Type5 = 733
+    Dosing_Pump_Type6 = 734
+    Dosing_Pump_Type7 = 735
+    Dosing_Pump_Type8 = 736
 End Enum

@@ -610,13 +610,16 @@ Public Class clsMainScreenParametersManager
 
     End Function
     ''' <summary>
-    ''' Reads Value on the stored object by late binding. Any failure, including a plain "" left by
-    ''' a reset, returns "".
+    ''' Reads Value on the stored object by late binding; a plain number (RSW2's silos and daily
+    ''' feeds, which the caller scales by the shared silo capacity) is the value itself. Any
+    ''' failure, including a plain "" left by a reset, returns "".
     ''' </summary>
     Public Function GetSiloValueByKey(ItemKey As MainScreenParametersKeys, srcControllerNumber As Byte) As Object
         If ItemExist(ItemKey) Then
             Try
-                Return m_structListMainScreenParamsDef(m_intItemIndex).Value(srcControllerNumber).Value
+                Dim objValue As Object = m_structListMainScreenParamsDef(m_intItemIndex).Value(srcControllerNumber)
+                If IsNumeric(objValue) Then Return objValue
+                Return objValue.Value
             Catch ex As Exception
                 Return ""
             End Try

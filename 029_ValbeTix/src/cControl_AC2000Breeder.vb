@@ -136,50 +136,50 @@ Class cControl_AC2000Breeder
             ' reading.
             m_objMainScreenParametersManager.ResetAllParametersValues(m_intControllerNumber)
             load_alarm_value_to_main_screen_array()
-            m_objMainScreenParametersManager.UpdateItemValueByKey(MainScreenParametersKeys.DAY, m_objMainScreen.MainScreen.growth_day, Me.m_intControllerNumber)
+            m_objMainScreenParametersManager.UpdateItemValueByKey(MainScreenParametersKeys.Growth_Day, m_objMainScreen.MainScreen.growth_day, Me.m_intControllerNumber)
             m_objTablesPreferencesInitiator.GrowthDay = m_objMainScreen.MainScreen.growth_day
-            m_objMainScreenParametersManager.UpdateItemValueByKey(MainScreenParametersKeys.CONTROLLER_TIME, m_strControllerTime, Me.m_intControllerNumber)
-            m_objMainScreenParametersManager.UpdateItemValueByKey(MainScreenParametersKeys.BOARDING_MODE, Me.HouseBroodingMode, Me.m_intControllerNumber)
+            m_objMainScreenParametersManager.UpdateItemValueByKey(MainScreenParametersKeys.Time, m_strControllerTime, Me.m_intControllerNumber)
+            m_objMainScreenParametersManager.UpdateItemValueByKey(MainScreenParametersKeys.House_Mode, Me.HouseBroodingMode, Me.m_intControllerNumber)
             ' target, heat_temp and cool_temp arrive in hundredths, e.g. 2550 -> 25.5 before
             ' TempToView.
-            m_objMainScreenParametersManager.UpdateItemValueByKey(MainScreenParametersKeys.HEAT_TEMPERATURE_TARGET, m_objMainScreen.TempToView(m_objMainScreen.MainScreen.target / 100), Me.m_intControllerNumber)
-            m_objMainScreenParametersManager.UpdateItemValueByKey(MainScreenParametersKeys.HEAT_DIFFRENTIAL, m_objMainScreen.TempToView(m_objMainScreen.MainScreen.heat_temp / 100), Me.m_intControllerNumber)
-            m_objMainScreenParametersManager.UpdateItemValueByKey(MainScreenParametersKeys.COOL_DIFFRENTIAL, m_objMainScreen.TempToView(m_objMainScreen.MainScreen.cool_temp / 100), Me.m_intControllerNumber)
+            m_objMainScreenParametersManager.UpdateItemValueByKey(MainScreenParametersKeys.Set_Temperature, m_objMainScreen.TempToView(m_objMainScreen.MainScreen.target / 100), Me.m_intControllerNumber)
+            m_objMainScreenParametersManager.UpdateItemValueByKey(MainScreenParametersKeys.Heating_Temperatue, m_objMainScreen.TempToView(m_objMainScreen.MainScreen.heat_temp / 100), Me.m_intControllerNumber)
+            m_objMainScreenParametersManager.UpdateItemValueByKey(MainScreenParametersKeys.Cooling_Temperatue, m_objMainScreen.TempToView(m_objMainScreen.MainScreen.cool_temp / 100), Me.m_intControllerNumber)
             'minimum humidity
             If m_objMainScreen.MainScreen.target_humidity = &H3E8 Then
                 ' A raw value of exactly &H3E8 (1000) always shows "---". Other values are tenths,
                 ' e.g. 654 -> 65.4 -> "65".
-                m_objMainScreenParametersManager.UpdateItemValueByKey(MainScreenParametersKeys.HUMIDITY_TARGET, "---", Me.m_intControllerNumber)
+                m_objMainScreenParametersManager.UpdateItemValueByKey(MainScreenParametersKeys.Target_Humidity, "---", Me.m_intControllerNumber)
             Else
-                m_objMainScreenParametersManager.UpdateItemValueByKey(MainScreenParametersKeys.HUMIDITY_TARGET, Format(m_objMainScreen.MainScreen.target_humidity / 10, "##0"), Me.m_intControllerNumber)
+                m_objMainScreenParametersManager.UpdateItemValueByKey(MainScreenParametersKeys.Target_Humidity, Format(m_objMainScreen.MainScreen.target_humidity / 10, "##0"), Me.m_intControllerNumber)
             End If
             ' Sensor levels need both major >= 8 and minor >= 12. Otherwise all six keys read
             ' "N/A".
             If Me.m_intControllerVerMajor >= 8 And Me.m_intControllerVerMinor >= 12 Then
-                m_objMainScreenParametersManager.UpdateItemValueByKey(MainScreenParametersKeys.TEMP_SENSORS_LEVEL_1, m_objMainScreen.MainScreen.TemperatureSensor_1, Me.m_intControllerNumber)
-                m_objMainScreenParametersManager.UpdateItemValueByKey(MainScreenParametersKeys.TEMP_SENSORS_LEVEL_2, m_objMainScreen.MainScreen.TemperatureSensor_2, Me.m_intControllerNumber)
-                m_objMainScreenParametersManager.UpdateItemValueByKey(MainScreenParametersKeys.TEMP_SENSORS_LEVEL_3, m_objMainScreen.MainScreen.TemperatureSensor_3, Me.m_intControllerNumber)
-                m_objMainScreenParametersManager.UpdateItemValueByKey(MainScreenParametersKeys.TEMP_SENSORS_LEVEL_4, m_objMainScreen.MainScreen.TemperatureSensor_4, Me.m_intControllerNumber)
-                m_objMainScreenParametersManager.UpdateItemValueByKey(MainScreenParametersKeys.TEMP_SENSORS_LEVEL_5, m_objMainScreen.MainScreen.TemperatureSensor_5, Me.m_intControllerNumber)
-                m_objMainScreenParametersManager.UpdateItemValueByKey(MainScreenParametersKeys.Temp_SENSORS_LEVEL_MIX, m_objMainScreen.MainScreen.TemperatureSensor_5, Me.m_intControllerNumber)
+                m_objMainScreenParametersManager.UpdateItemValueByKey(MainScreenParametersKeys.Temperature_Sensor_1, m_objMainScreen.MainScreen.TemperatureSensor_1, Me.m_intControllerNumber)
+                m_objMainScreenParametersManager.UpdateItemValueByKey(MainScreenParametersKeys.Temperature_Sensor_2, m_objMainScreen.MainScreen.TemperatureSensor_2, Me.m_intControllerNumber)
+                m_objMainScreenParametersManager.UpdateItemValueByKey(MainScreenParametersKeys.Temperature_Sensor_3, m_objMainScreen.MainScreen.TemperatureSensor_3, Me.m_intControllerNumber)
+                m_objMainScreenParametersManager.UpdateItemValueByKey(MainScreenParametersKeys.Temperature_Sensor_4, m_objMainScreen.MainScreen.TemperatureSensor_4, Me.m_intControllerNumber)
+                m_objMainScreenParametersManager.UpdateItemValueByKey(MainScreenParametersKeys.Temperature_Sensor_5, m_objMainScreen.MainScreen.TemperatureSensor_5, Me.m_intControllerNumber)
+                m_objMainScreenParametersManager.UpdateItemValueByKey(MainScreenParametersKeys.Temperature_Sensor_6, m_objMainScreen.MainScreen.TemperatureSensor_5, Me.m_intControllerNumber)
             Else
-                m_objMainScreenParametersManager.UpdateItemValueByKey(MainScreenParametersKeys.TEMP_SENSORS_LEVEL_1, "N/A", Me.m_intControllerNumber)
-                m_objMainScreenParametersManager.UpdateItemValueByKey(MainScreenParametersKeys.TEMP_SENSORS_LEVEL_2, "N/A", Me.m_intControllerNumber)
-                m_objMainScreenParametersManager.UpdateItemValueByKey(MainScreenParametersKeys.TEMP_SENSORS_LEVEL_3, "N/A", Me.m_intControllerNumber)
-                m_objMainScreenParametersManager.UpdateItemValueByKey(MainScreenParametersKeys.TEMP_SENSORS_LEVEL_4, "N/A", Me.m_intControllerNumber)
-                m_objMainScreenParametersManager.UpdateItemValueByKey(MainScreenParametersKeys.TEMP_SENSORS_LEVEL_5, "N/A", Me.m_intControllerNumber)
-                m_objMainScreenParametersManager.UpdateItemValueByKey(MainScreenParametersKeys.Temp_SENSORS_LEVEL_MIX, "N/A", Me.m_intControllerNumber)
+                m_objMainScreenParametersManager.UpdateItemValueByKey(MainScreenParametersKeys.Temperature_Sensor_1, "N/A", Me.m_intControllerNumber)
+                m_objMainScreenParametersManager.UpdateItemValueByKey(MainScreenParametersKeys.Temperature_Sensor_2, "N/A", Me.m_intControllerNumber)
+                m_objMainScreenParametersManager.UpdateItemValueByKey(MainScreenParametersKeys.Temperature_Sensor_3, "N/A", Me.m_intControllerNumber)
+                m_objMainScreenParametersManager.UpdateItemValueByKey(MainScreenParametersKeys.Temperature_Sensor_4, "N/A", Me.m_intControllerNumber)
+                m_objMainScreenParametersManager.UpdateItemValueByKey(MainScreenParametersKeys.Temperature_Sensor_5, "N/A", Me.m_intControllerNumber)
+                m_objMainScreenParametersManager.UpdateItemValueByKey(MainScreenParametersKeys.Temperature_Sensor_6, "N/A", Me.m_intControllerNumber)
             End If
             ' Only the minor version is checked here. Below 11 the CO2 keys are not written.
             If Me.m_intControllerVerMinor >= 11 Then
                 ' -1 means no CO2 reading and is shown as "---".
                 If m_objMainScreen.MainScreen.CO2Sensor = -1 Then
                     strTemp = "---"
-                    m_objMainScreenParametersManager.UpdateItemValueByKey(MainScreenParametersKeys.CO2_VALUE, strTemp, Me.m_intControllerNumber)
+                    m_objMainScreenParametersManager.UpdateItemValueByKey(MainScreenParametersKeys.CO2, strTemp, Me.m_intControllerNumber)
                 Else
-                    m_objMainScreenParametersManager.UpdateItemValueByKey(MainScreenParametersKeys.CO2_VALUE, m_objMainScreen.MainScreen.CO2Sensor, Me.m_intControllerNumber)
+                    m_objMainScreenParametersManager.UpdateItemValueByKey(MainScreenParametersKeys.CO2, m_objMainScreen.MainScreen.CO2Sensor, Me.m_intControllerNumber)
                 End If
-                m_objMainScreenParametersManager.UpdateItemValueByKey(MainScreenParametersKeys.TARGET_CO2_PPM, m_objMainScreen.MainScreen.CO2Target, Me.m_intControllerNumber)
+                m_objMainScreenParametersManager.UpdateItemValueByKey(MainScreenParametersKeys.CO2_Target, m_objMainScreen.MainScreen.CO2Target, Me.m_intControllerNumber)
             End If
             ' CO2_PERCENT is always "N/A" for this controller.
             m_objMainScreenParametersManager.UpdateItemValueByKey(MainScreenParametersKeys.CO2_PERCENT, "N/A", Me.m_intControllerNumber) 'for old AC4000 partner
@@ -193,16 +193,16 @@ Class cControl_AC2000Breeder
                 strTemp = (m_objMainScreen.Pressure_Convert_AC2000(strTemp)).ToString
             End If
 
-            m_objMainScreenParametersManager.UpdateItemValueByKey(MainScreenParametersKeys.MINIMUM_STATIC_PRESSURE, strTemp, Me.m_intControllerNumber)
+            m_objMainScreenParametersManager.UpdateItemValueByKey(MainScreenParametersKeys.Target_Pressure, strTemp, Me.m_intControllerNumber)
 
 
             m_objMainScreenParametersManager.UpdateItemValueByKey(MainScreenParametersKeys.VENT_MODE, Me.VentMode, Me.m_intControllerNumber)
 
             m_objMainScreenParametersManager.UpdateItemValueByKey(MainScreenParametersKeys.VENT_LEVEL, m_objMainScreen.MainScreen.vent_level, Me.m_intControllerNumber)
-            m_objMainScreenParametersManager.UpdateItemValueByKey(MainScreenParametersKeys.TENERATURE_AVG, m_objMainScreen.AvrageTemperature, Me.m_intControllerNumber)
+            m_objMainScreenParametersManager.UpdateItemValueByKey(MainScreenParametersKeys.Average_Temperature, m_objMainScreen.AvrageTemperature, Me.m_intControllerNumber)
             ' Tenths, e.g. 623 -> 62.3. This value is not passed through Format.
             strTemp = (Val(m_objMainScreen.MainScreen.humidity) / 10)
-            m_objMainScreenParametersManager.UpdateItemValueByKey(MainScreenParametersKeys.HUMIDITY_AVG, strTemp, Me.m_intControllerNumber)
+            m_objMainScreenParametersManager.UpdateItemValueByKey(MainScreenParametersKeys.Inside_Humidity, strTemp, Me.m_intControllerNumber)
 
             ' Readings below -2000 are treated as no outside sensor and shown as "--".
             If m_objMainScreen.MainScreen.temp_out < -2000 Then
@@ -212,15 +212,15 @@ Class cControl_AC2000Breeder
                 strTemp = m_objMainScreen.TempToView_Int(strTemp)
             End If
             If IsNumeric(strTemp) Then
-                m_objMainScreenParametersManager.UpdateItemValueByKey(MainScreenParametersKeys.TEMP_HOUS, strTemp, Me.m_intControllerNumber)
+                m_objMainScreenParametersManager.UpdateItemValueByKey(MainScreenParametersKeys.Outside_Temperature, strTemp, Me.m_intControllerNumber)
             Else
-                m_objMainScreenParametersManager.UpdateItemValueByKey(MainScreenParametersKeys.TEMP_HOUS, strTemp, Me.m_intControllerNumber)
+                m_objMainScreenParametersManager.UpdateItemValueByKey(MainScreenParametersKeys.Outside_Temperature, strTemp, Me.m_intControllerNumber)
             End If
 
             strTemp = m_objMainScreen.MainScreen.humidity_out
             ' Tenths with one decimal, e.g. 455 -> "45.5".
             strTemp = Format(strTemp / 10, "#0.0")
-            m_objMainScreenParametersManager.UpdateItemValueByKey(MainScreenParametersKeys.HUMIDITY_ROOF, strTemp, Me.m_intControllerNumber)
+            m_objMainScreenParametersManager.UpdateItemValueByKey(MainScreenParametersKeys.Outside_Humidity, strTemp, Me.m_intControllerNumber)
 
 
             strTemp = m_objMainScreen.MainScreen.static_pressure
@@ -231,7 +231,7 @@ Class cControl_AC2000Breeder
             End If
 
 
-            m_objMainScreenParametersManager.UpdateItemValueByKey(MainScreenParametersKeys.PRESSURE_HOUS, strTemp, Me.m_intControllerNumber)
+            m_objMainScreenParametersManager.UpdateItemValueByKey(MainScreenParametersKeys.Static_Pressure, strTemp, Me.m_intControllerNumber)
 
             '''''''Daily''''''''
             strTemp = m_objMainScreen.MainScreen.weight(0) / 1000
@@ -247,14 +247,14 @@ Class cControl_AC2000Breeder
             m_objMainScreenParametersManager.UpdateItemValueByKey(MainScreenParametersKeys.ScreenWeight_DAILY, strTemp, Me.m_intControllerNumber)
             ' Water and feed are shown as whole numbers with no scaling.
             strTemp = Format(m_objMainScreen.MainScreen.daily_water, "#####0")
-            m_objMainScreenParametersManager.UpdateItemValueByKey(MainScreenParametersKeys.WATER_DAILY, strTemp, Me.m_intControllerNumber)
+            m_objMainScreenParametersManager.UpdateItemValueByKey(MainScreenParametersKeys.Daily_Water, strTemp, Me.m_intControllerNumber)
             strTemp = Format(m_objMainScreen.MainScreen.daily_feed, "#####0")
             m_objMainScreenParametersManager.UpdateItemValueByKey(MainScreenParametersKeys.DAILY_Feed, strTemp, Me.m_intControllerNumber)
 
             ''''''''''sensors''''''''''''''''''
-            m_objMainScreenParametersManager.UpdateItemValueByKey(MainScreenParametersKeys.HEAT_STATUS, LANG_KEY_ON_OFF(m_objMainScreen.MainScreen.heater), Me.m_intControllerNumber)
-            m_objMainScreenParametersManager.UpdateItemValueByKey(MainScreenParametersKeys.COOL_STATUS, LANG_KEY_ON_OFF(m_objMainScreen.MainScreen.cooling), Me.m_intControllerNumber)
-            m_objMainScreenParametersManager.UpdateItemValueByKey(MainScreenParametersKeys.MISTING_PADS_STATUS, LANG_KEY_ON_OFF(m_objMainScreen.MainScreen.foggers), Me.m_intControllerNumber)
+            m_objMainScreenParametersManager.UpdateItemValueByKey(MainScreenParametersKeys.Heaters, LANG_KEY_ON_OFF(m_objMainScreen.MainScreen.heater), Me.m_intControllerNumber)
+            m_objMainScreenParametersManager.UpdateItemValueByKey(MainScreenParametersKeys.Cooling, LANG_KEY_ON_OFF(m_objMainScreen.MainScreen.cooling), Me.m_intControllerNumber)
+            m_objMainScreenParametersManager.UpdateItemValueByKey(MainScreenParametersKeys.Foggers, LANG_KEY_ON_OFF(m_objMainScreen.MainScreen.foggers), Me.m_intControllerNumber)
             ' The grid is loaded only after every key is updated. An exception anywhere above
             ' returns DATA_FILL_FAULT without loading it.
             LoadMainScreenParametersToGrid(TableObj, SelectedLanguage)

@@ -257,15 +257,15 @@ Friend Class cControl_AC2000Broiler
 
             Me.m_objMainScreenParametersManager.UpdateItemValueByKey(MainScreenParametersKeys.GROWTH_DAY, m_objMainScreen.MainScreen.growth_day, Me.m_intControllerNumber)
             Me.m_objTablesPreferencesInitiator.GrowthDay = m_objMainScreen.MainScreen.growth_day
-            Me.m_objMainScreenParametersManager.UpdateItemValueByKey(MainScreenParametersKeys.CONTROLLER_TIME, Me.m_strControllerTime, Me.m_intControllerNumber)
-            Me.m_objMainScreenParametersManager.UpdateItemValueByKey(MainScreenParametersKeys.EMPTY_HOUSE, CInt(HouseBroodingMode), Me.m_intControllerNumber)
+            Me.m_objMainScreenParametersManager.UpdateItemValueByKey(MainScreenParametersKeys.Time, Me.m_strControllerTime, Me.m_intControllerNumber)
+            Me.m_objMainScreenParametersManager.UpdateItemValueByKey(MainScreenParametersKeys.House_Mode, CInt(HouseBroodingMode), Me.m_intControllerNumber)
 
             'Broiler ONLY ********************************************************
-            Me.m_objMainScreenParametersManager.UpdateItemValueByKey(MainScreenParametersKeys.TARGET_TEMPERATURE, m_objMainScreen.TempToView(m_objMainScreen.MainScreen.target / 100), Me.m_intControllerNumber)
+            Me.m_objMainScreenParametersManager.UpdateItemValueByKey(MainScreenParametersKeys.Set_Temperature, m_objMainScreen.TempToView(m_objMainScreen.MainScreen.target / 100), Me.m_intControllerNumber)
             '************************************************************************
             'Breeder ONLY ********************************************************
-            Me.m_objMainScreenParametersManager.UpdateItemValueByKey(MainScreenParametersKeys.HEAT_TEMPERATURE, m_objMainScreen.TempToView(m_objMainScreen.MainScreen.heat_temp / 100), Me.m_intControllerNumber)
-            Me.m_objMainScreenParametersManager.UpdateItemValueByKey(MainScreenParametersKeys.COOL_TEMPERATURE, m_objMainScreen.TempToView(m_objMainScreen.MainScreen.cool_temp / 100), Me.m_intControllerNumber)
+            Me.m_objMainScreenParametersManager.UpdateItemValueByKey(MainScreenParametersKeys.Heating_Temperatue, m_objMainScreen.TempToView(m_objMainScreen.MainScreen.heat_temp / 100), Me.m_intControllerNumber)
+            Me.m_objMainScreenParametersManager.UpdateItemValueByKey(MainScreenParametersKeys.Cooling_Temperatue, m_objMainScreen.TempToView(m_objMainScreen.MainScreen.cool_temp / 100), Me.m_intControllerNumber)
             '************************************************************************
             If ((Me.m_intControllerVerMajor >= 8) And (Me.m_intControllerVerMinor >= 12)) Then
                 Me.m_objMainScreenParametersManager.UpdateItemValueByKey(MainScreenParametersKeys.TARGET_HUMIDITY, Format(m_objMainScreen.MainScreen.target_humidity, "##0"), Me.m_intControllerNumber)
@@ -315,27 +315,27 @@ Friend Class cControl_AC2000Broiler
             End Select
             Me.m_objMainScreenParametersManager.UpdateItemValueByKey(MainScreenParametersKeys.TARGET_PRESSURE, objTempValue, Me.m_intControllerNumber)
 
-            Me.m_objMainScreenParametersManager.UpdateItemValueByKey(MainScreenParametersKeys.EMPTY_HOUSE, CInt(HouseBroodingMode), Me.m_intControllerNumber)
+            Me.m_objMainScreenParametersManager.UpdateItemValueByKey(MainScreenParametersKeys.House_Mode, CInt(HouseBroodingMode), Me.m_intControllerNumber)
 
             '       BREEDER & BROILER
             '----------------------------------------------------------------
             'Current Temp:
             'Temp. Process
-            Me.m_objMainScreenParametersManager.UpdateItemValueByKey(MainScreenParametersKeys.CURRENT_VENTILATION, CInt(Me.m_objMainScreen.VentMode), Me.m_intControllerNumber)
-            Me.m_objMainScreenParametersManager.UpdateItemValueByKey(MainScreenParametersKeys.CURRENT_TUNNEL_LEVEL, Me.m_objMainScreen.MainScreen.vent_level, Me.m_intControllerNumber)
+            Me.m_objMainScreenParametersManager.UpdateItemValueByKey(MainScreenParametersKeys.Vent_Mode, CInt(Me.m_objMainScreen.VentMode), Me.m_intControllerNumber)
+            Me.m_objMainScreenParametersManager.UpdateItemValueByKey(MainScreenParametersKeys.Vent_Level, Me.m_objMainScreen.MainScreen.vent_level, Me.m_intControllerNumber)
 
             '                   BROILER
             '------------------------------------------------------------------------------
             'Current AVR temp:
-            Me.m_objMainScreenParametersManager.UpdateItemValueByKey(MainScreenParametersKeys.CURRENT_TEMPERATURE, Me.m_objMainScreen.AvrageTemperature, Me.m_intControllerNumber)
+            Me.m_objMainScreenParametersManager.UpdateItemValueByKey(MainScreenParametersKeys.Average_Temperature, Me.m_objMainScreen.AvrageTemperature, Me.m_intControllerNumber)
 
             '---------------------------
             'Current Humidity:
             objTempValue = Me.m_objMainScreen.MainScreen.humidity
             If ((Me.m_intControllerVerMajor >= 8) And (Me.m_intControllerVerMinor >= 12)) Then
-                Me.m_objMainScreenParametersManager.UpdateItemValueByKey(MainScreenParametersKeys.CURRENT_HUMIDITY, objTempValue, Me.m_intControllerNumber)
+                Me.m_objMainScreenParametersManager.UpdateItemValueByKey(MainScreenParametersKeys.Inside_Humidity, objTempValue, Me.m_intControllerNumber)
             Else
-                Me.m_objMainScreenParametersManager.UpdateItemValueByKey(MainScreenParametersKeys.CURRENT_HUMIDITY, objTempValue / 10, Me.m_intControllerNumber)
+                Me.m_objMainScreenParametersManager.UpdateItemValueByKey(MainScreenParametersKeys.Inside_Humidity, objTempValue / 10, Me.m_intControllerNumber)
             End If
 
             'Current Outdoor Temp:
@@ -347,9 +347,9 @@ Friend Class cControl_AC2000Broiler
             End If
 
             If IsNumeric(objTempValue) Then
-                Me.m_objMainScreenParametersManager.UpdateItemValueByKey(MainScreenParametersKeys.OUT_TEMPERATURE, objTempValue, Me.m_intControllerNumber)
+                Me.m_objMainScreenParametersManager.UpdateItemValueByKey(MainScreenParametersKeys.Outside_Temperature, objTempValue, Me.m_intControllerNumber)
             Else
-                Me.m_objMainScreenParametersManager.UpdateItemValueByKey(MainScreenParametersKeys.OUT_TEMPERATURE, objTempValue, Me.m_intControllerNumber)
+                Me.m_objMainScreenParametersManager.UpdateItemValueByKey(MainScreenParametersKeys.Outside_Temperature, objTempValue, Me.m_intControllerNumber)
 
             End If
 
@@ -364,18 +364,18 @@ Friend Class cControl_AC2000Broiler
                 If (m_objMainScreen.MainScreen.WindChill < -2000) Then objTempValue = "---" Else objTempValue = m_objMainScreen.MainScreen.WindChill
                 objTempValue = Me.m_objMainScreen.TempToView_Int(objTempValue)
                 If IsNumeric(objTempValue) Then
-                    Me.m_objMainScreenParametersManager.UpdateItemValueByKey(MainScreenParametersKeys.WIND_CHILL, objTempValue, Me.m_intControllerNumber)
+                    Me.m_objMainScreenParametersManager.UpdateItemValueByKey(MainScreenParametersKeys.Wind_Chill_Temperature, objTempValue, Me.m_intControllerNumber)
                 Else
-                    Me.m_objMainScreenParametersManager.UpdateItemValueByKey(MainScreenParametersKeys.WIND_CHILL, objTempValue, Me.m_intControllerNumber)
+                    Me.m_objMainScreenParametersManager.UpdateItemValueByKey(MainScreenParametersKeys.Wind_Chill_Temperature, objTempValue, Me.m_intControllerNumber)
                 End If
             End If
 
             '------------------------------------------------------------------------------------
             'Current Humidity Out:
             If ((Me.m_intControllerVerMajor >= 8) And (Me.m_intControllerVerMinor >= 12)) Then
-                Me.m_objMainScreenParametersManager.UpdateItemValueByKey(MainScreenParametersKeys.CURRENT_HUMIDITY_OUT, Format(m_objMainScreen.MainScreen.humidity_out, "#0.0"), Me.m_intControllerNumber)
+                Me.m_objMainScreenParametersManager.UpdateItemValueByKey(MainScreenParametersKeys.Outside_Humidity, Format(m_objMainScreen.MainScreen.humidity_out, "#0.0"), Me.m_intControllerNumber)
             Else
-                Me.m_objMainScreenParametersManager.UpdateItemValueByKey(MainScreenParametersKeys.CURRENT_HUMIDITY_OUT, Format(m_objMainScreen.MainScreen.humidity_out / 10, "#0.0"), Me.m_intControllerNumber)
+                Me.m_objMainScreenParametersManager.UpdateItemValueByKey(MainScreenParametersKeys.Outside_Humidity, Format(m_objMainScreen.MainScreen.humidity_out / 10, "#0.0"), Me.m_intControllerNumber)
             End If
 
             'Current static pressure:
@@ -396,7 +396,7 @@ Friend Class cControl_AC2000Broiler
                             End Select
                     End Select
             End Select
-            Me.m_objMainScreenParametersManager.UpdateItemValueByKey(MainScreenParametersKeys.CURRENT_PRESSURE, objTempValue, Me.m_intControllerNumber)
+            Me.m_objMainScreenParametersManager.UpdateItemValueByKey(MainScreenParametersKeys.Static_Pressure, objTempValue, Me.m_intControllerNumber)
             Select Case Me.ControlType
                 Case ControllerType.AC2000_BREEDER, ControllerType.AC2000_BREEDERFE, ControllerType.AC2000_PLUS, ControllerType.AC2000_PLUS_FE
                     ' CO2 values exist only for breeder and plus types with minor version 11 or
@@ -404,11 +404,11 @@ Friend Class cControl_AC2000Broiler
                     If Me.m_intControllerVerMinor >= 11 Then
                         If (Me.m_objMainScreen.MainScreen.CO2Sensor = -1) Then
                             objTempValue = "---"
-                            Me.m_objMainScreenParametersManager.UpdateItemValueByKey(MainScreenParametersKeys.CURRENT_CO2_SENSOR, objTempValue, Me.m_intControllerNumber)
+                            Me.m_objMainScreenParametersManager.UpdateItemValueByKey(MainScreenParametersKeys.CO2, objTempValue, Me.m_intControllerNumber)
                         Else
-                            Me.m_objMainScreenParametersManager.UpdateItemValueByKey(MainScreenParametersKeys.CURRENT_CO2_SENSOR, Me.m_objMainScreen.MainScreen.CO2Sensor, Me.m_intControllerNumber)
+                            Me.m_objMainScreenParametersManager.UpdateItemValueByKey(MainScreenParametersKeys.CO2, Me.m_objMainScreen.MainScreen.CO2Sensor, Me.m_intControllerNumber)
                         End If
-                        Me.m_objMainScreenParametersManager.UpdateItemValueByKey(MainScreenParametersKeys.TARGET_CO2_LEVEL, Me.m_objMainScreen.MainScreen.CO2Target, Me.m_intControllerNumber)
+                        Me.m_objMainScreenParametersManager.UpdateItemValueByKey(MainScreenParametersKeys.CO2_Target, Me.m_objMainScreen.MainScreen.CO2Target, Me.m_intControllerNumber)
                     End If
             End Select
 
@@ -420,10 +420,10 @@ Friend Class cControl_AC2000Broiler
             ' "2.350".
             Me.m_objMainScreenParametersManager.UpdateItemValueByKey(MainScreenParametersKeys.AVERAGE_WEIGHT, Format(objTempValue / 1000, "#0.000"), Me.m_intControllerNumber)
             objTempValue = Me.m_objMainScreen.MainScreen.weight(1)
-            Me.m_objMainScreenParametersManager.UpdateItemValueByKey(MainScreenParametersKeys.MALES_WEIGHT, Format(objTempValue / 1000, "#0.000"), Me.m_intControllerNumber)
+            Me.m_objMainScreenParametersManager.UpdateItemValueByKey(MainScreenParametersKeys.Male_Weight, Format(objTempValue / 1000, "#0.000"), Me.m_intControllerNumber)
 
             objTempValue = Me.m_objMainScreen.MainScreen.weight(2)
-            Me.m_objMainScreenParametersManager.UpdateItemValueByKey(MainScreenParametersKeys.FEMALES_WEIGHT, Format(objTempValue / 1000, "#0.000"), Me.m_intControllerNumber)
+            Me.m_objMainScreenParametersManager.UpdateItemValueByKey(MainScreenParametersKeys.Female_Weight, Format(objTempValue / 1000, "#0.000"), Me.m_intControllerNumber)
 
 
             '--------------------------------
@@ -440,11 +440,11 @@ Friend Class cControl_AC2000Broiler
 
             '------------------------------------------------------------------------------------
             '------------------------------------------------------------------------------------
-            Me.m_objMainScreenParametersManager.UpdateItemValueByKey(MainScreenParametersKeys.HEAT_ON_OFF, Utilities.LANG_KEY_ON_OFF(m_objMainScreen.MainScreen.heater), Me.m_intControllerNumber)
+            Me.m_objMainScreenParametersManager.UpdateItemValueByKey(MainScreenParametersKeys.Heaters, Utilities.LANG_KEY_ON_OFF(m_objMainScreen.MainScreen.heater), Me.m_intControllerNumber)
 
-            Me.m_objMainScreenParametersManager.UpdateItemValueByKey(MainScreenParametersKeys.COOL_ON_OFF, Utilities.LANG_KEY_ON_OFF(m_objMainScreen.MainScreen.cooling), Me.m_intControllerNumber)
+            Me.m_objMainScreenParametersManager.UpdateItemValueByKey(MainScreenParametersKeys.Cooling, Utilities.LANG_KEY_ON_OFF(m_objMainScreen.MainScreen.cooling), Me.m_intControllerNumber)
 
-            Me.m_objMainScreenParametersManager.UpdateItemValueByKey(MainScreenParametersKeys.FOGGER_ON_OFF, Utilities.LANG_KEY_ON_OFF(m_objMainScreen.MainScreen.foggers), Me.m_intControllerNumber)
+            Me.m_objMainScreenParametersManager.UpdateItemValueByKey(MainScreenParametersKeys.Foggers, Utilities.LANG_KEY_ON_OFF(m_objMainScreen.MainScreen.foggers), Me.m_intControllerNumber)
 
             LoadMainScreenParametersToGrid(TableObj, SelectedLanguage)
 
@@ -461,15 +461,15 @@ Friend Class cControl_AC2000Broiler
 #End Region
 #Region "MainScreen Device Group"
     Public Overrides Sub SetGroupNameToDevices()
-        Me.m_listMainScreenParameterToDeviceGroup(MainScreenParametersKeys.HEAT_ON_OFF) = "Heat"
+        Me.m_listMainScreenParameterToDeviceGroup(MainScreenParametersKeys.Heaters) = "Heat"
         Me.m_listMainScreenParameterToDeviceGroup(MainScreenParametersKeys.RADIANT_LOW_ON_OFF) = "RadiantLow"
         Me.m_listMainScreenParameterToDeviceGroup(MainScreenParametersKeys.RADIANT_HIGH_ON_OFF) = "RadiantHigh"
         Me.m_listMainScreenParameterToDeviceGroup(MainScreenParametersKeys.TUNNEL_FAN_ON_OFF) = "TunnelFan"
         Me.m_listMainScreenParameterToDeviceGroup(MainScreenParametersKeys.EXHAUST_FAN_ON_OFF) = "ExhaustFan"
         Me.m_listMainScreenParameterToDeviceGroup(MainScreenParametersKeys.STIR_FAN_ON_OFF) = "StirFan"
-        Me.m_listMainScreenParameterToDeviceGroup(MainScreenParametersKeys.COOL_ON_OFF) = "Cooling"
+        Me.m_listMainScreenParameterToDeviceGroup(MainScreenParametersKeys.Cooling) = "Cooling"
         Me.m_listMainScreenParameterToDeviceGroup(MainScreenParametersKeys.COOL_PAD_ON_OFF) = "CoolPad"
-        Me.m_listMainScreenParameterToDeviceGroup(MainScreenParametersKeys.FOGGER_ON_OFF) = "Fogger"
+        Me.m_listMainScreenParameterToDeviceGroup(MainScreenParametersKeys.Foggers) = "Fogger"
         Me.m_listMainScreenParameterToDeviceGroup(MainScreenParametersKeys.WATER_MOTOR) = "Water"
         Me.m_listMainScreenParameterToDeviceGroup(MainScreenParametersKeys.FEEDER_MOTOR) = "Feeding"
         Me.m_listMainScreenParameterToDeviceGroup(MainScreenParametersKeys.AUGER_MOTOR) = "Auger"
@@ -1085,14 +1085,14 @@ Friend Class cControl_AC2000Broiler
         ' An empty house never shows a global alarm, and the average-temperature alarm check is
         ' skipped.
         If (Me.m_enumEmptyHouse = YES_NO.YES) Then
-            Me.m_objMainScreenParametersManager.UpdateItemValueByKey(MainScreenParametersKeys.GLOBAL_ALARM_STATUS, False, Me.m_intControllerNumber)
+            Me.m_objMainScreenParametersManager.UpdateItemValueByKey(MainScreenParametersKeys.Alarm, False, Me.m_intControllerNumber)
             Exit Sub
         End If
 
         If ((Me.m_objAlarms.Global_Alarm_Status = Alarm_Status.NORMAL) Or (Me.m_enumEmptyHouse = YES_NO.YES)) Then
-            Me.m_objMainScreenParametersManager.UpdateItemValueByKey(MainScreenParametersKeys.GLOBAL_ALARM_STATUS, False, Me.m_intControllerNumber)
+            Me.m_objMainScreenParametersManager.UpdateItemValueByKey(MainScreenParametersKeys.Alarm, False, Me.m_intControllerNumber)
         ElseIf (Me.m_objAlarms.Global_Alarm_Status = Alarm_Status.ALARM) Then
-            Me.m_objMainScreenParametersManager.UpdateItemValueByKey(MainScreenParametersKeys.GLOBAL_ALARM_STATUS, True, Me.m_intControllerNumber)
+            Me.m_objMainScreenParametersManager.UpdateItemValueByKey(MainScreenParametersKeys.Alarm, True, Me.m_intControllerNumber)
         End If
 
         'Call AVG Temperature alarm calculation

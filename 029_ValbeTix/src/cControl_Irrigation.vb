@@ -254,9 +254,9 @@ Public Class cControl_Irrigation
         ' neither NoAlarm nor Alarm leaves AlarmStatus as it was, while the alarm count is
         ' still written.
         If m_objAlarms.Global_Alarm_Status = Alarm_Status.NoAlarm Or m_enumEmptyHouse = YES_NO.Yes Then
-            m_objMainScreenParametersManager.UpdateItemValueByKey(MainScreenParametersKeys.AlarmStatus, False, m_intControllerNumber)
+            m_objMainScreenParametersManager.UpdateItemValueByKey(MainScreenParametersKeys.Alarm, False, m_intControllerNumber)
         ElseIf m_objAlarms.Global_Alarm_Status = Alarm_Status.Alarm Then
-            m_objMainScreenParametersManager.UpdateItemValueByKey(MainScreenParametersKeys.AlarmStatus, True, m_intControllerNumber)
+            m_objMainScreenParametersManager.UpdateItemValueByKey(MainScreenParametersKeys.Alarm, True, m_intControllerNumber)
         End If
         m_objMainScreenParametersManager.UpdateItemValueByKey(MainScreenParametersKeys.NumAlarms, m_objAlarms.AlarmCount, m_intControllerNumber)
         CheckAlarm(m_objAlarms.NetAlarm)
@@ -582,7 +582,7 @@ Public Class cControl_Irrigation
             Else
                 tempTime = String.Empty
             End If
-            m_objMainScreenParametersManager.UpdateItemValueByKey(MainScreenParametersKeys.LogicTime, tempTime, Me.m_intControllerNumber)
+            m_objMainScreenParametersManager.UpdateItemValueByKey(MainScreenParametersKeys.Time, tempTime, Me.m_intControllerNumber)
             Me.load_alarm_value_to_main_screen_array()
         Catch ex As Exception
             WriteErrorToFile("Irrigation", "ShowStatusParametersValuesInMainScreen", m_intControllerNumber, 0, ex.ToString)
@@ -670,8 +670,8 @@ Public Class cControl_Irrigation
             m_objMainScreenParametersManager.UpdateItemValueByKey(MainScreenParametersKeys.PH_Target, Me.m_objMain_Screen.m_objEC_PH_Status.Ph_Target, Me.m_intControllerNumber)
             m_objMainScreenParametersManager.UpdateItemValueByKey(MainScreenParametersKeys.PH_Actual, Me.m_objMain_Screen.m_objEC_PH_Status.Ph_Actual, Me.m_intControllerNumber)
 
-            m_objMainScreenParametersManager.UpdateItemValueByKey(MainScreenParametersKeys.Avg_Temp, Me.m_objMain_Screen.Avg_Temp, Me.m_intControllerNumber)
-            m_objMainScreenParametersManager.UpdateItemValueByKey(MainScreenParametersKeys.Humidity, Me.m_objMain_Screen.Humidity, Me.m_intControllerNumber)
+            m_objMainScreenParametersManager.UpdateItemValueByKey(MainScreenParametersKeys.Average_Temperature, Me.m_objMain_Screen.Avg_Temp, Me.m_intControllerNumber)
+            m_objMainScreenParametersManager.UpdateItemValueByKey(MainScreenParametersKeys.Inside_Humidity, Me.m_objMain_Screen.Humidity, Me.m_intControllerNumber)
             m_objMainScreenParametersManager.UpdateItemValueByKey(MainScreenParametersKeys.Flow, Me.m_objMain_Screen.Flow, Me.m_intControllerNumber)
             m_objMainScreenParametersManager.UpdateItemValueByKey(MainScreenParametersKeys.Flow_nom, Me.m_objMain_Screen.Flow_nom, Me.m_intControllerNumber)
             m_objMainScreenParametersManager.UpdateItemValueByKey(MainScreenParametersKeys.Next_Seq_Time, Me.m_objMain_Screen.Next_Seq_Time, Me.m_intControllerNumber)
@@ -686,7 +686,7 @@ Public Class cControl_Irrigation
             m_objMainScreenParametersManager.UpdateItemValueByKey(MainScreenParametersKeys.Water_Left, Me.m_objMain_Screen.Water_Left, Me.m_intControllerNumber)
             m_objMainScreenParametersManager.UpdateItemValueByKey(MainScreenParametersKeys.Water_Prg_Time, Me.m_objMain_Screen.Water_Prg_Time, Me.m_intControllerNumber)
             m_objMainScreenParametersManager.UpdateItemValueByKey(MainScreenParametersKeys.Water_Act_Time, Me.m_objMain_Screen.Water_Act_Time, Me.m_intControllerNumber)
-            m_objMainScreenParametersManager.UpdateItemValueByKey(MainScreenParametersKeys.D_Date, Me.m_objMain_Screen.DDate, Me.m_intControllerNumber)
+            m_objMainScreenParametersManager.UpdateItemValueByKey(MainScreenParametersKeys.ControllerDate, Me.m_objMain_Screen.DDate, Me.m_intControllerNumber)
             ' These values come from the statuses table, so the fast path refreshes them. The
             ' chart arrays come from the dashboard structure.
             m_objMainScreenParametersManager.UpdateItemValueByKey(MainScreenParametersKeys.Flushing_Status, Me.m_objMain_Screen.m_objMain_Screen_Statuses.Flushing_Status, Me.m_intControllerNumber)

@@ -72,7 +72,7 @@ Partial Friend Class cControl_PlatinumPro
 
             m_objMainScreenParametersManager.UpdateItemValueByKey(MainScreenParametersKeys.Humidity_1, m_objMain_Screen.DeviceValue("HumidityIn", 1), m_intControllerNumber)
             m_objMainScreenParametersManager.UpdateItemValueByKey(MainScreenParametersKeys.Humidity_2, m_objMain_Screen.DeviceValue("HumidityIn", 2), m_intControllerNumber)
-            m_objMainScreenParametersManager.UpdateItemValueByKey(MainScreenParametersKeys.Humidity_Avg, m_objMain_Screen.Humidity_avg, m_intControllerNumber)
+            m_objMainScreenParametersManager.UpdateItemValueByKey(MainScreenParametersKeys.Inside_Humidity, m_objMain_Screen.Humidity_avg, m_intControllerNumber)
             m_objMainScreenParametersManager.UpdateItemValueByKey(MainScreenParametersKeys.Humidity_Out, m_objMain_Screen.DeviceValue("HumidityOut", 1), m_intControllerNumber)
 
             m_objMainScreenParametersManager.UpdateItemValueByKey(MainScreenParametersKeys.Wind_Direction, m_objMain_Screen.WindDir, m_intControllerNumber)

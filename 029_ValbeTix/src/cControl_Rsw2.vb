@@ -82,23 +82,23 @@ Public Class cControl_Rsw2
             ' the new ones.
             m_objMainScreenParametersManager.ResetAllParametersValues(m_intControllerNumber)
 
-            m_objMainScreenParametersManager.UpdateItemValueByKey(MainScreenParametersKeys.ControlSystemParametersGrowthDay, m_objMainScreen.Growth_Day, m_intControllerNumber)
-            m_objMainScreenParametersManager.UpdateItemValueByKey(MainScreenParametersKeys.ControlSystemParametersTime, GetControllerTime(), m_intControllerNumber)
-            m_objMainScreenParametersManager.UpdateItemValueByKey(MainScreenParametersKeys.ControlSystemParametersHouseMode, HouseBroodingMode, m_intControllerNumber)
+            m_objMainScreenParametersManager.UpdateItemValueByKey(MainScreenParametersKeys.Growth_Day, m_objMainScreen.Growth_Day, m_intControllerNumber)
+            m_objMainScreenParametersManager.UpdateItemValueByKey(MainScreenParametersKeys.Time, GetControllerTime(), m_intControllerNumber)
+            m_objMainScreenParametersManager.UpdateItemValueByKey(MainScreenParametersKeys.House_Mode, HouseBroodingMode, m_intControllerNumber)
 
             'Control System Silo 
-            m_objMainScreenParametersManager.UpdateItemValueByKey(MainScreenParametersKeys.ControlSystemSilo1, m_objMainScreen.Silo1, m_intControllerNumber)
-            m_objMainScreenParametersManager.UpdateItemValueByKey(MainScreenParametersKeys.ControlSystemSilo2, m_objMainScreen.Silo2, m_intControllerNumber)
-            m_objMainScreenParametersManager.UpdateItemValueByKey(MainScreenParametersKeys.ControlSystemDailyFeed1, m_objMainScreen.DailyFeed1, m_intControllerNumber)
-            m_objMainScreenParametersManager.UpdateItemValueByKey(MainScreenParametersKeys.ControlSystemDailyFeed2, m_objMainScreen.DailyFeed2, m_intControllerNumber)
-            m_objMainScreenParametersManager.UpdateItemValueByKey(MainScreenParametersKeys.ControlSystemAuger1LastFeed, m_objMainScreen.Auger1, m_intControllerNumber)
-            m_objMainScreenParametersManager.UpdateItemValueByKey(MainScreenParametersKeys.ControlSystemAuger2LastFeed, m_objMainScreen.Auger2, m_intControllerNumber)
+            m_objMainScreenParametersManager.UpdateItemValueByKey(MainScreenParametersKeys.Rsw2Silo1, m_objMainScreen.Silo1, m_intControllerNumber)
+            m_objMainScreenParametersManager.UpdateItemValueByKey(MainScreenParametersKeys.Rsw2Silo2, m_objMainScreen.Silo2, m_intControllerNumber)
+            m_objMainScreenParametersManager.UpdateItemValueByKey(MainScreenParametersKeys.Rsw2DailyFeed1, m_objMainScreen.DailyFeed1, m_intControllerNumber)
+            m_objMainScreenParametersManager.UpdateItemValueByKey(MainScreenParametersKeys.Rsw2DailyFeed2, m_objMainScreen.DailyFeed2, m_intControllerNumber)
+            m_objMainScreenParametersManager.UpdateItemValueByKey(MainScreenParametersKeys.Rsw2Auger1, m_objMainScreen.Auger1, m_intControllerNumber)
+            m_objMainScreenParametersManager.UpdateItemValueByKey(MainScreenParametersKeys.Rsw2Auger2, m_objMainScreen.Auger2, m_intControllerNumber)
             ' Both feed cycle entries get the same value: 1 while feeding and 0 otherwise.
             Dim objFeedCycle As Object = IIf(m_objMainScreen.Feed_Cycle, 1, 0)
 
             'this value represent only if we are in feeding mode. if m_objMainScreen.Feed_Cycle is FALSE it is not in feeding mode
-            m_objMainScreenParametersManager.UpdateItemValueByKey(MainScreenParametersKeys.ControlSystemFeedCycle1, objFeedCycle, m_intControllerNumber)
-            m_objMainScreenParametersManager.UpdateItemValueByKey(MainScreenParametersKeys.ControlSystemFeedCycle2, objFeedCycle, m_intControllerNumber)
+            m_objMainScreenParametersManager.UpdateItemValueByKey(MainScreenParametersKeys.IsOnDailyFeed1, objFeedCycle, m_intControllerNumber)
+            m_objMainScreenParametersManager.UpdateItemValueByKey(MainScreenParametersKeys.IsOnDailyFeed2, objFeedCycle, m_intControllerNumber)
 
             'this value represent only if we are in FAN test mode. if ControlWork is FALSE it is not in FAN test mode
             Dim objControlWork As Object = IIf(m_objMainScreen.Net_Alarm.Global_Alarm_Status = Alarm_Status.Destructive, True, False)

@@ -422,11 +422,19 @@ namespace DalraZoWebSite.Tests
         public void GatewayMode_EachFamilyIsScannedAndItsMainScreenValuesReachTheDashboard_OverHttp()
         {
             var units = new Dictionary<int, string> { [1] = "PlatinumPro", [2] = "AC2000Broiler", [3] = "AC2000Breeder", [6] = "RSW2", [7] = "Irrigation", [8] = "Smart" };
-            // the Platinum's dashboard (261): growth day 42; the broiler's main screen (50, big endian): six status bytes, then growth day 21 ... daily water 1234
+            // the Platinum's dashboard (261): growth day 42; the AC2000 main screen (50, big endian): six status bytes, then growth day, two pressures,
+            // inside temperature, target (hundredths), heat, cool, outside, humidity (tenths), outside humidity, target humidity, daily feed, three weights, daily water
+            Func<short[], byte[]> bigEndian = values => values.SelectMany(v => Enumerable.Reverse(BitConverter.GetBytes(v))).ToArray();
             var tables = new Dictionary<int, Dictionary<int, byte[]>>
             {
                 [1] = new Dictionary<int, byte[]> { [261] = new byte[48].Concat(BitConverter.GetBytes((short)42)).Concat(new byte[974]).ToArray() },
-                [2] = new Dictionary<int, byte[]> { [50] = new byte[6].Concat(new short[] { 21, 0, 0, 0, 0, 0, 0, 0, 0, 0, 0, 0, 0, 0, 0, 1234 }.SelectMany(v => Enumerable.Reverse(BitConverter.GetBytes(v)))).ToArray() }
+                [2] = new Dictionary<int, byte[]> { [50] = new byte[6].Concat(bigEndian(new short[] { 21, 0, 0, 0, 0, 0, 0, 0, 0, 0, 0, 0, 0, 0, 0, 1234 })).ToArray() },
+                [3] = new Dictionary<int, byte[]> { [50] = new byte[6].Concat(bigEndian(new short[] { 33, 0, 0, 0, 2550, 0, 0, 0, 655, 0, 0, 0, 0, 0, 0, 4321 })).ToArray() },
+                // the RSW2's (44, version 4): alarm info and five alarms, flock (Int32), daily feeds, silos, growth day, then mode, augers, alarm, feed by quantity, cycle
+                [6] = new Dictionary<int, byte[]> { [44] = bigEndian(new short[] { 0, 0, 0, 0, 0, 0, 0, 7, 120, 130, 1500, 1600, 28 }).Concat(new byte[] { 0, 1, 0, 0, 0, 1 }).ToArray() },
+                // the Irrigation's (12, little endian): 33 status bytes, the EC/pH programs and actuals, average temperature 23.5; its EC/pH status (60): EC target, actual 2.5 (hundredths)
+                [7] = new Dictionary<int, byte[]> { [12] = new byte[41].Concat(BitConverter.GetBytes((short)235)).Concat(new byte[47]).ToArray(),
+                    [60] = new byte[6].Concat(BitConverter.GetBytes(250f)).Concat(new byte[192]).ToArray() }
             };
             using (var line = new ControllerLine(units, tables))
             {
@@ -445,11 +453,13 @@ namespace DalraZoWebSite.Tests
                     push.CreateHubProxy("notificationsServices");
                     push.Start().Wait(30000);
                     JToken dashboard = null;
-                    for (int i = 0; i < 60 && dashboard?.SelectToken("reponseObj.DicComparisonItems[?(@.Key == 'Growth_Day')].Value[?(@.Key == 'House2')].Value")?.ToString() != "21"; i++, Thread.Sleep(1000))
+                    Func<int, string> growthDay = house => (string)dashboard?.SelectToken($"reponseObj.DicComparisonItems.Growth_Day.House{house}");
+                    for (int i = 0; i < 60 && !(growthDay(2) == "21" && growthDay(3) == "33" && growthDay(6) == "28"); i++, Thread.Sleep(1000))
                         dashboard = post(services + "GetSiteControllersInfo", "{}", token);
-                    Assert.Equal(new[] { "PLATINUM_PLUS_PRO_BROILER_PRECISION", "AC2000_BROILER", "AC2000Breeder", "RSW2", "IRRIGATION", "PlatinumSmart" },
+                    Assert.Equal(new[] { "21", "33", "28" }, new[] { 2, 3, 6 }.Select(growthDay));
+                    Assert.Equal(new[] { "PLATINUM_PLUS_PRO_BROILER_PRECISION", "AC2000_BROILER", "AC2000_BREEDER", "RSW2", "IRRIGATION", "SMART" },
                         dashboard["reponseObj"]["FarmHouses"].Select(h => (string)h["HouseControllerTypeInfo"]["ControllerTypeStr"]));
-                    Assert.Equal("42", (string)dashboard.SelectToken("reponseObj.DicComparisonItems[?(@.Key == 'Growth_Day')].Value[?(@.Key == 'House1')].Value"));
+                    Assert.Equal("42", growthDay(1));
                     // the houses list carries each controller's type, as the house's data does
                     Assert.Equal(new[] { "cControl_PlatinumPro 8", "cControl_AC2000Broiler 7", "cControl_AC2000Breeder 7", "cControl_Rsw2 7", "cControl_Irrigation 3", "cControl_Smart 1" },
                         post(services + "RNBL_GetListOfHouses", "{}", token)["reponseObj"].Select(h => h["HouseControllerTypeInfo"]["ClassName"] + " " + h["HouseControllerTypeInfo"]["ControllerVersionMajor"]));
@@ -459,7 +469,12 @@ namespace DalraZoWebSite.Tests
                     {
                         ["HouseNumber"] = house, ["RoomNumber"] = 0, ["CommandID"] = command, ["ClientLanguageIndex"] = 1, ["PageNumber"] = 0
                     } }.ToString(), token);
-                    Assert.Equal("1234", (string)commandData(2, 0)["reponseObj"]["dsData"]["General"].Single(r => (string)r["ParameterKeyName"] == "Daily_Water")["ParameterValue"]);
+                    Func<int, string, string> mainScreen = (house, key) => (string)commandData(house, 0)["reponseObj"]["dsData"]["General"].Single(r => (string)r["ParameterKeyName"] == key)["ParameterValue"];
+                    Assert.Equal("1234", mainScreen(2, "Daily_Water"));
+                    // the breeder's, the RSW2's and the Irrigation's, under the keys of the main-screen file
+                    Assert.Equal(new[] { "25.5", "65.5", "4321" }, new[] { "Set_Temperature", "Inside_Humidity", "Daily_Water" }.Select(key => mainScreen(3, key)));
+                    Assert.Equal(new[] { "1500", "130", "LangKey_On" }, new[] { "Rsw2Silo1", "Rsw2DailyFeed2", "Rsw2Auger1" }.Select(key => mainScreen(6, key)));
+                    Assert.Equal(new[] { "23.5", "2.5" }, new[] { "Average_Temperature", "EC_Actual" }.Select(key => mainScreen(7, key)));
                     var asked = Stopwatch.StartNew();
                     JObject fast = commandData(1, 1);
                     Assert.True(asked.Elapsed.TotalSeconds < 20, fast.ToString());
