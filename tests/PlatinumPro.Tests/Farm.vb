@@ -28,7 +28,7 @@ Public Class Farm
     ' The device groups (records of group ID, most devices and device type): outputs (33) radiant
     ' high 3 (2 relays), tunnel fans 5 (2 relays), curtain open 11 and close 12 (1 relay each), light
     ' dimmer 50 (1 analog output); inputs (35) temperature 53 (2 analog inputs), potentiometer 62 (1)
-    ' and silo 70 (4 scales). The system configuration (14) names the relay card and an analog input
+    ' and silo 17 (4 scales). The system configuration (14) names the relay card and an analog input
     ' card of 16 channels from channel 32 in slot 3.
     ' The IO map (28, 23-byte records): group 3's device numbered 1 (a relay) on channel 5 of the
     ' relay card in slot 2; temperature sensors 1 and 2 on channels 32 and 33 of the analog input
@@ -40,7 +40,7 @@ Public Class Farm
             {4, New Byte() {0, &H50, &H8F, &H5D, 1, &H50, &H8F, &H5D, 2, &H50, &H8F, &H5D, 3, &H50, &H8F, &H5D}},
             {14, New Byte() {0, 0, 0, 0, CARD_KIND.RELAY_CARD, 1, 0, 2, 32, 0, 0, 32, 0, 0, 0, CARD_KIND.ANALOG_IN_CARD, 1, 0, 3, 16, 0, 0}.Concat(New Byte(1001) {}).ToArray()},
             {33, Groups({3, 2, OutputDeviceTypeIs.IS_RELAY}, {5, 2, OutputDeviceTypeIs.IS_RELAY}, {11, 1, OutputDeviceTypeIs.IS_RELAY}, {12, 1, OutputDeviceTypeIs.IS_RELAY}, {50, 1, OutputDeviceTypeIs.IS_ANALOG_OUT})},
-            {35, Groups({53, 2, InputDeviceTypeIs.IS_ANALOG_IN}, {62, 1, InputDeviceTypeIs.IS_ANALOG_IN}, {70, 4, InputDeviceTypeIs.IS_SCALE})}, {144, New Byte(1023) {}}, {43, New Byte(1023) {}},
+            {35, Groups({53, 2, InputDeviceTypeIs.IS_ANALOG_IN}, {62, 1, InputDeviceTypeIs.IS_ANALOG_IN}, {17, 4, InputDeviceTypeIs.IS_SCALE})}, {144, New Byte(1023) {}}, {43, New Byte(1023) {}},
             {261, New Byte(47) {}.Concat(BitConverter.GetBytes(CShort(42))).Concat(New Byte(973) {}).ToArray()}, {267, New Byte(1023) {}},
             {18, New Byte() {&H57, 4, &HD2, 4, 0, 0, 0, 0, 0, 0, 0, 0, 0, 0, 0, 0}}, {266, New Byte(15) {}},
             {3, New Byte(15) {}},

@@ -118,8 +118,8 @@ Public Class ScaleAndFeedTests
     <Fact>
     Public Sub TheScaleCalibrationShowsEachScaleChannelsDeviceFactorAndOffset()
         ' A record a channel of the scale card: the device, its offset, factor and channel (sent from
-        ' 0): silo 70's first scale with offset 12 and factor 1.5, then no device.
-        Dim silo As New DeviceID With {.GroupID = 70, .IOType = DeviceIOType.ScaleInput}
+        ' 0): silo 17's first scale with offset 12 and factor 1.5, then no device.
+        Dim silo As New DeviceID With {.GroupID = 17, .IOType = DeviceIOType.ScaleInput}
         m_farm.Write(17, BitConverter.GetBytes(silo.v).Concat(BitConverter.GetBytes(12S)).Concat(BitConverter.GetBytes(1.5F)).Concat({CByte(0)}).Concat(
               BitConverter.GetBytes(Utilities.NOT_CONNECTED_IO)).Concat(New Byte(5) {}).Concat({CByte(1)}).ToArray())
         Assert.Equal(New String() {"1 Silo 1 1.500 12", "2  0 0.000 0"}, m_farm.Read(17).Tables("Data").Rows.Cast(Of DataRow).Select(Function(r) String.Join(" ", r.ItemArray)).ToArray())
@@ -152,7 +152,7 @@ Public Class ScaleAndFeedTests
     Public Sub TheSiloAugerLayoutShowsEachSilosAugerAndSavesANewOne()
         ' A record a silo (4): the silo, then its auger, Int32s; silo 1 feeds from auger 2, the others
         ' from none.
-        Dim silo = Function(n As Integer) New DeviceID With {.GroupID = 70, .DeviceNumber = n - 1, .IOType = DeviceIOType.ScaleInput}.v
+        Dim silo = Function(n As Integer) New DeviceID With {.GroupID = 17, .DeviceNumber = n - 1, .IOType = DeviceIOType.ScaleInput}.v
         Dim layout = Function(augers As Integer()) Enumerable.Range(1, 4).SelectMany(Function(n) BitConverter.GetBytes(silo(n)).Concat(BitConverter.GetBytes(augers(n - 1)))).ToArray()
         m_farm.Write(215, layout({ScaleFarm.Auger(2).v, Utilities.NOT_CONNECTED_IO, Utilities.NOT_CONNECTED_IO, Utilities.NOT_CONNECTED_IO}))
         Dim data As DataSet = m_farm.Read(215)

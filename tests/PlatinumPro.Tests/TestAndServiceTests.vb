@@ -17,7 +17,7 @@ Public Class TestAndServiceFarm
                  CardRecord(1, CARD_KIND.DIGITAL_IN_CARD, 0, 6, 16, 0)).Concat(New Byte(1023 - 55) {}).ToArray()},
             {33, Groups({3, 2, OutputDeviceTypeIs.IS_RELAY}, {5, 2, OutputDeviceTypeIs.IS_RELAY}, {11, 1, OutputDeviceTypeIs.IS_RELAY}, {12, 1, OutputDeviceTypeIs.IS_RELAY}, {50, 1, OutputDeviceTypeIs.IS_ANALOG_OUT},
                  {26, 1, OutputDeviceTypeIs.IS_RELAY}, {27, 1, OutputDeviceTypeIs.IS_RELAY}, {28, 1, OutputDeviceTypeIs.IS_RELAY}, {29, 1, OutputDeviceTypeIs.IS_RELAY})},
-            {35, Groups({53, 2, InputDeviceTypeIs.IS_ANALOG_IN}, {62, 1, InputDeviceTypeIs.IS_ANALOG_IN}, {70, 4, InputDeviceTypeIs.IS_SCALE}, {60, 1, InputDeviceTypeIs.IS_ANALOG_IN}, {63, 2, InputDeviceTypeIs.IS_DIGITAL_IN})},
+            {35, Groups({53, 2, InputDeviceTypeIs.IS_ANALOG_IN}, {62, 1, InputDeviceTypeIs.IS_ANALOG_IN}, {17, 4, InputDeviceTypeIs.IS_SCALE}, {60, 1, InputDeviceTypeIs.IS_ANALOG_IN}, {63, 2, InputDeviceTypeIs.IS_DIGITAL_IN})},
             {28, Farm.Tables()(28).Take(23).Concat(
                  Sensor(53, 0, DeviceIOType.AnalogInput, 1, 3, CARD_KIND.ANALOG_IN_CARD)).Concat(Sensor(53, 1, DeviceIOType.AnalogInput, 2, 3, CARD_KIND.ANALOG_IN_CARD)).Concat(
                  Sensor(60, 0, DeviceIOType.AnalogInput, 3, 3, CARD_KIND.ANALOG_IN_CARD)).Concat(
@@ -54,8 +54,8 @@ Public Class TestAndServiceTests
     <Fact>
     Public Sub TheScaleTestShowsEachScaleChannelsDeviceAndAToD()
         ' Memory version 11: device, A/D and channel (7 bytes) for each of the scale card's 2
-        ' channels: silo 70's first scale on channel 0, nothing on channel 1.
-        Dim silo As New DeviceID With {.GroupID = 70, .IOType = DeviceIOType.ScaleInput}
+        ' channels: silo 17's first scale on channel 0, nothing on channel 1.
+        Dim silo As New DeviceID With {.GroupID = 17, .IOType = DeviceIOType.ScaleInput}
         m_farm.Write(90, BitConverter.GetBytes(silo.v).Concat(BitConverter.GetBytes(CUShort(512))).Concat({CByte(0)}).Concat(
               BitConverter.GetBytes(Utilities.NOT_CONNECTED_IO)).Concat(BitConverter.GetBytes(CUShort(7))).Concat({CByte(1)}).ToArray())
         Dim data As DataSet = m_farm.Read(90)
@@ -112,7 +112,7 @@ Public Class TestAndServiceTests
 
     <Fact>
     Public Sub TheFeedCalibrationShowsEachSilosSystemAndAmount()
-        ' One record a silo (group 70 holds 4): system, a spare byte, then the amount.
+        ' One record a silo (group 17 holds 4): system, a spare byte, then the amount.
         m_farm.Write(47, Enumerable.Range(0, 4).SelectMany(Function(c) {CByte(c), CByte(0)}.Concat(BitConverter.GetBytes(10.0F * (c + 1)))).ToArray())
         Assert.Equal(New String() {" 1 0 10", " 2 1 20", " 3 2 30", " 4 3 40"}, Rows(m_farm.Read(47), 4))
     End Sub
