@@ -19,10 +19,10 @@ namespace RNBLEngine.Tests
         public void EachConnectedControllerOfTheServiceIsScanned()
         {
             int[] found = null;
-            for (int i = 0; i < 300 && (found == null || found.Length < 4); i++, Thread.Sleep(100))
+            for (int i = 0; i < 300 && (found == null || found.Length < 7); i++, Thread.Sleep(100))
                 lock (m_farm.Scan) found = m_farm.Scan.Where(s => s.eScanUpdateType == eScanUpdateType.PING && s.eScanUpdateResult == eScanUpdateResult.PASSED).Select(s => s.intHouseNumber).Distinct().OrderBy(h => h).ToArray();
-            // The service lists houses 1 to 4 (5 has no folder), each as DS_CONNECTED.
-            Assert.Equal(new[] { 1, 2, 3, 4 }, found);
+            // The service lists houses 1 to 4 and 6 to 8 (5 has no folder), each as DS_CONNECTED.
+            Assert.Equal(new[] { 1, 2, 3, 4, 6, 7, 8 }, found);
         }
     }
 }
