@@ -124,7 +124,7 @@ namespace DalraZo.Core
                   {
                     if (
                                (clsMngStat_AppSettings.RuntimeMode == eRuntimeModes.Gateway && updFileVer.Minor == C_GatewayMinor)
-                            || (clsMngStat_AppSettings.RuntimeMode == eRuntimeModes.Application && updFileVer.Minor != C_GatewayMinor)
+                            || (clsMngStat_AppSettings.RuntimeMode == eRuntimeModes.TouchController && updFileVer.Minor != C_GatewayMinor)
                        )
                     {
                       if (latestVersionFileInfo == null || latestVersionFileInfo.Version == null || updFileVer > latestVersionFileInfo.Version)
@@ -165,7 +165,7 @@ namespace DalraZo.Core
             {
               if (
                        (clsMngStat_AppSettings.RuntimeMode == eRuntimeModes.Gateway && onlineLorviNorVer.Minor == C_GatewayMinor)
-                    || (clsMngStat_AppSettings.RuntimeMode == eRuntimeModes.Application && onlineLorviNorVer.Minor != C_GatewayMinor)
+                    || (clsMngStat_AppSettings.RuntimeMode == eRuntimeModes.TouchController && onlineLorviNorVer.Minor != C_GatewayMinor)
                )
               {
                 if (latestVersionFileInfo == null || latestVersionFileInfo.Version == null || onlineLorviNorVer > latestVersionFileInfo.Version)
