@@ -635,6 +635,8 @@ namespace DalraZo.GatewayBL
             clstskSignalRConnectionWatchDog tskSignalRConnectionWatchDog = new clstskSignalRConnectionWatchDog(this);
             clsMngIns_WebServerRequests_Gateway.ScheduledTasksManager.Add(tskSignalRConnectionWatchDog);
 
+            clsMngIns_WebServerRequests_Gateway.ScheduledTasksManager.Add(new clstskUpdateControllerStatus(this));
+
             if (DalraZo.Contract.clsMngStat_AppSettings.IsDataCollectEnabled)
             {
                 clstskCollect tskCollect = new clstskCollect();
@@ -652,9 +654,20 @@ namespace DalraZo.GatewayBL
             this.syncUnifiedDashboardData();
         }
 
+        /// <summary>Reads the status of each house a user looks at and hands it to the users' pages, here and on the central site.</summary>
         public void UpdateControllerStatus_ScheduledTask()
         {
-
+            // (a house on its main screen answers with the main screen, not here)
+            foreach (int houseNumber in clsRNBLAPI_Gateway.CommandHelpers.DicOnlineUserConnections_Gateway.Values.Select(e => e.ConnectedHouseNumber).Distinct().Where(clsRNBLAPI_Gateway.DicRNBLObjectsByHouseNumber.ContainsKey).ToList())
+            {
+                clsRNBLAPI_Gateway.DicRNBLObjectsByHouseNumber[houseNumber].GetControllerStatus(new Velvono.Interfaces.Models.GetControllerStatusCallArguments(Guid.NewGuid().ToString(), null, houseNumber, 0, (result, house, room, requestID, status) =>
+                {
+                    var response = new clsControllerStatusResponse(status, result) { HouseNumber = house, RoomNumber = room };
+                    OnControllerStatusChanged?.Invoke(house, room, response, clsRNBLAPI_Gateway.CommandHelpers);
+                    if (HubConnection != null && HubConnection.State == Microsoft.AspNet.SignalR.Client.ConnectionState.Connected && gatewaysRequestsHub != null)
+                        gatewaysRequestsHub.Invoke("SetControllerStatusChangedReponse", CreateNewGatewayResponseObj("SetControllerStatusChangedReponse", response, null, null, null));
+                }));
+            }
         }
 
         private void clsRNBLAPI_Gateway_OnSiteControllersInfoProgress(System.Data.DataSet prmControllersInfo, Dictionary<int, Velvono.Interfaces.Models.clsHouseStatus> prmHousesStatus)

@@ -20,18 +20,12 @@ namespace Velvono.Interfaces.Models
         NEW,
         COMMUNICATION,
         ERROR,
-        HOLDING,
-        OPERATIONAL,
-        Online,
-        Collecting,
         Finished,
         error,
         farmAborted,
         farmStoped,
         retStop,
         scanStart,
-        IDLE11,
-        IDLE16,
         TriggerScan,
         ScanFinished,
         GroupConfigurationRequired,
@@ -45,7 +39,10 @@ namespace Velvono.Interfaces.Models
         ReadingMachineStatus,
         SystemReady,
         UpdatingMachineStatus,
-        CompletedManual
+        CompletedManual,
+        // the gateway's names for the engine's Ready state (the engines set no other)
+        Online = Ready,
+        Collecting = Ready
 
     }
 }
