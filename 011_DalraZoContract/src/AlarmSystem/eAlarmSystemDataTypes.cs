@@ -24,12 +24,10 @@ namespace DalraZo.Contract.AlarmSystem.Enums
         GatewaySetting,
         GatewayStartUp,
         GatewayUser,
-        GeneratorProfile,
         GetAlarmSettings,
         GetHouseNumbersToScan,
         GetLanguage,
         GetPagers,
-        HardwareProfile,
         HardwareProfileInformation,
         HistoryCsv,
         IsAlarmOn,
@@ -37,7 +35,6 @@ namespace DalraZo.Contract.AlarmSystem.Enums
         NewFarmUserSaveData,
         OperatorsTable,
         PowerBoardInformation,
-        PowerManagement,
         PropertyUpdate,
         PropertyUpdateNotification,
         SELECT_COMPLEX_KEY_VALUE,
@@ -60,8 +57,12 @@ namespace DalraZo.Contract.AlarmSystem.Enums
         TestCommPort,
         TestELRO,
         User_AddOrUpdate,
-        WebServer,
         getGeneralDecodersInformation,
-        tbl_User_Farm
+        tbl_User_Farm,
+        // the names the gateway acts on for what the communicator sends (ClsConnectToWebApp)
+        WebServer = SendEmailData,
+        PowerManagement = SetPowerStatus,
+        HardwareProfile = SetHardWareProfile,
+        GeneratorProfile = SetGeneratorProfile
     }
 }
