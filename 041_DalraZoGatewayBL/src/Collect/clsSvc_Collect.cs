@@ -633,14 +633,10 @@ namespace DalraZo.GatewayBL.Collect
                                             {
                                                 case clsSvc_Collect.ElementType:
                                                     {
-                                                        dicTableIds.Add((int)ElementEnum.AlarmHistory, "AlarmHistory");
-
                                                         break;
                                                     }
                                                 case clsSvc_Collect.SuperguardType:
                                                     {
-                                                        dicTableIds.Add((int)SuperguardEnum.AlarmHistory, "AlarmHistory");
-
                                                         break;
                                                     }
                                                 default:
