@@ -523,7 +523,7 @@ namespace SelleTor
                 _tableRequestsByHouse.Clear();
                 _selectedTablesByHouses = selectedHistoryTablesByHouses;
 
-                CollectorEvents.RaiseCollectorNotificationEvent(this, CollectTypeEnum.History, "Collection process started.", true, CollectStateEnum.Started, string.Empty);
+                CollectorEvents.RaiseCollectorNotificationEvent(this, CollectTypeEnum.MainScreen, "Collection process started.", true, CollectStateEnum.Started, string.Empty);
 
                 //loop on houses seleccted
                 foreach (var curHouse in _selectedTablesByHouses)

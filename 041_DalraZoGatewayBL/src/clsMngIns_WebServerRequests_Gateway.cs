@@ -311,6 +311,8 @@ namespace DalraZo.GatewayBL
             {
                 try
                 {
+                    // only a gateway linked to the central site has its hub to tell
+                    if (HubConnection == null || HubConnection.State != Microsoft.AspNet.SignalR.Client.ConnectionState.Connected || gatewaysRequestsHub == null) return;
                     var pCollectStateResponse = new clsCollectStateResponse { Event = prmEvent, QueLogRecords = prmQueLogRecords };
                     var request = this.CreateNewGatewayResponseObj("SetCollectLogsResponse", pCollectStateResponse);
 

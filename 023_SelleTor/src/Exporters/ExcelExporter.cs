@@ -14,6 +14,8 @@ namespace SelleTor.Exporters
 
             foreach (KeyValuePair<int, System.Data.DataSet> dataSet in exportParams.TablesToExport)
             {
+                // the main screen's answer and a table the engine could not read carry no metadata: no sheet
+                if (!dataSet.Value.Tables.Contains("MDT")) continue;
                 Excel.Worksheet daaSheet = xlWorkBook.Sheets.Add();
                 daaSheet.DisplayRightToLeft = false;
                 daaSheet.Name = dataSet.Value.Tables["MDT"].Rows[0]["CommandName"].ToString();
@@ -47,11 +49,13 @@ namespace SelleTor.Exporters
             k = xlWorkBook.Worksheets["Sheet3"];
             k.Delete();
 
-            xlWorkBook.SaveAs($"{exportParams.Path}H{exportParams.HouseNumber}_{DateTime.Now:yyyyMMdd-HHmmss}");
+            string file = System.IO.Path.Combine(exportParams.Path, $"H{exportParams.HouseNumber}_{DateTime.Now:yyyyMMdd-HHmmss}");
+            xlWorkBook.SaveAs(file);
             xlWorkBook.Close();
             xlApp.Quit();
 
-            return string.Empty;
+            // the workbook's name, as Excel completes it, for the upload
+            return file + ".xlsx";
         }
     }
 }

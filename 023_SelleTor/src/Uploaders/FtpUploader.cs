@@ -162,6 +162,8 @@ namespace SelleTor.Uploaders
 
         private void SendAllFilesToServer(CollectorSettings settings)
         {
+            // the files left from before this upload: the collector's next exports are being written beside them meanwhile
+            DateTime uploadedDT = DateTime.Now;
             Task.Factory.StartNew(() =>
             {
                 lock (UploadingOldFilesFromFolder)
@@ -174,7 +176,7 @@ namespace SelleTor.Uploaders
                     }
                     // select the latest files from the pending folder with a max of 1000
                     var sortedFiles = Directory.GetFiles(settings.LocalFolderForSavedFile, "*.json")
-                        .Select(x => new FileInfo(x)).OrderByDescending(x => x.LastWriteTime).Take(1000).ToArray();
+                        .Select(x => new FileInfo(x)).Where(x => x.LastWriteTime < uploadedDT).OrderByDescending(x => x.LastWriteTime).Take(1000).ToArray();
                     // get relevant local upload settings
                     string targetFolder = settings.FtpTargetFolder;
                     // If port is not valid.
@@ -239,7 +241,7 @@ namespace SelleTor.Uploaders
                     }
 
                     // final cleanup - remove remaining files.
-                    foreach (var file in Directory.GetFiles(settings.LocalFolderForSavedFile))
+                    foreach (var file in Directory.GetFiles(settings.LocalFolderForSavedFile).Where(x => File.GetLastWriteTime(x) < uploadedDT))
                     {
                         File.Delete(file);
                     }

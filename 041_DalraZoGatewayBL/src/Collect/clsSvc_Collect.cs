@@ -155,14 +155,11 @@ namespace DalraZo.GatewayBL.Collect
                                 string strFilename = e.FileName;
 
 
-                                // get house number
-                                int nIndexHouse = strFilename.LastIndexOf("_") + 1;
-                                int nIndexTxt = strFilename.LastIndexOf(".txt") - nIndexHouse;
-
-                                int nHouseNumber = int.Parse(strFilename.Substring(nIndexHouse, nIndexTxt));
+                                // get house number: "..._HOUSE_2_RoomNumber_0.txt" (.xml, .json), "...\H2_20240131-120000.xlsx"
+                                int nHouseNumber = int.Parse(System.Text.RegularExpressions.Regex.Match(strFilename, @"(?:_HOUSE_|[\\/]H)(\d+)_").Groups[1].Value);
 
                                 // Save last file name per house
-                                clsMngStat_GatewayDB.GatewayData.GatewayData_UserSettings.CollectDataObj.DicLastCollectFiles.Add(nHouseNumber, strFilename);
+                                clsMngStat_GatewayDB.GatewayData.GatewayData_UserSettings.CollectDataObj.DicLastCollectFiles[nHouseNumber] = strFilename;
 
                                 break;
                             }
