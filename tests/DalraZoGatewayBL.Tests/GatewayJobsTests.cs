@@ -41,6 +41,7 @@ namespace DalraZo.GatewayBL.Tests
                 if (path.EndsWith("/GetGatewayAccounts")) return "[{\"AccountID\":5,\"AccountName\":\"North farm\"}]";
                 if (path.EndsWith("/GetServerDate")) return DateTime.Now.AddHours(1).Ticks.ToString();
                 if (path.EndsWith("/SetAlarmSystemNotification")) return "{\"LstErrors\":[]}";
+                if (path.EndsWith("/SendAlarmsEmail")) return "{\"reponseObj\":{\"LstErrors\":[]}}";
                 if (path.EndsWith("/GetAvailableLorviNors")) return "{\"reponseObj\":{\"IsNewVersionAvailable\":" + body.Contains("\"prmProductTypeID\":2").ToString().ToLower() + "}}";
                 if (path.EndsWith("/LorviNor_SetMachineName")) return "{\"reponseObj\":" + body.Contains("FARM-2").ToString().ToLower() + "}";
                 return "";
@@ -127,6 +128,31 @@ namespace DalraZo.GatewayBL.Tests
             Assert.Equal(((int)eAlarmSystemDataTypes.Communicator).ToString(), values["RequestedType"]);
             DataSet sent = clsCryptoHelper.DecryptToDataSet(values["MyDataSet"]);
             Assert.Equal("clsAlarmSettings", sent.Tables[0].TableName);
+        }
+
+        [Fact]
+        public void TheCommunicatorsAlarmMailIsHandedToTheCentralSiteToSend()
+        {
+            clsMngIns_CommandHelpers scannedHouses = clsRNBLAPI_Gateway.CommandHelpers;
+            try
+            {
+                clsRNBLAPI_Gateway.CommandHelpers = new clsMngIns_CommandHelpers(clsSvc_RNBL_Gateway.LogManagerObj) { GatewayInfo = new clsGatewayInfo() { GatewayName = "ABCDEF123456", GatewayAliasName = "North" } };
+                var mails = new DataSet();
+                mails.Tables.Add("Emails").Columns.Add("Address");
+                mails.Tables[0].Columns.Add("Content");
+                mails.Tables[0].Rows.Add("farmer@example.com", "House 1: high temperature");
+
+                // as the communicator sends it (ClsConnectToWebApp.SendEmailToWebApp) and the site hands it on (AllServices.SetData)
+                clsMngStat_Communicator.SetData(eAlarmSystemDataTypes.SendEmailData, clsCryptoHelper.EncryptFromDataSet(mails));
+            }
+            finally
+            {
+                clsRNBLAPI_Gateway.CommandHelpers = scannedHouses;
+            }
+
+            var request = JsonConvert.DeserializeObject<Dictionary<string, clsAlarmSystemWebRequest>>(webSite.Requests.Single(e => e.Key == "/Services/AllServices.svc/SendAlarmsEmail").Value)["prmSendAlarmsEmailRequest"];
+            Assert.Equal("ABCDEF123456", request.GatewayName);
+            Assert.Equal("farmer@example.com", clsCryptoHelper.DecryptToDataSet(request.DataStr).Tables[0].Rows[0]["Address"]);
         }
 
         [Fact]

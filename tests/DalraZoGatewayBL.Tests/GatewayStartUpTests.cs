@@ -8,6 +8,12 @@ using DalraZo.Contract;
 using DalraZo.Contract.Enums;
 using DalraZo.Contract.VelvonoUsers.Enums;
 using DalraZo.Core;
+using DalraZo.PushGateway;
+using DalraZo.Core.Collect;
+using DalraZo.GatewayBL.Collect;
+using DalraZo.GatewayBL.ScheduledTasks;
+using SelleTor.Model;
+using SelleTor.Tests;
 using DalraZo.Helpers.Services;
 using DalraZoCore.Tests;
 using DalraZo.Helpers.MultiLnaguages;
@@ -20,8 +26,8 @@ namespace DalraZo.GatewayBL.Tests
 {
     /// <summary>
     /// The gateway as the web site starts it (InitializeGateway), its farm an AC2000 broiler at address 2 on the controller
-    /// stand-in's serial line (socat pty) with its temperature curve (command 10), read through the classic engine; the
-    /// central site's hub stand-in (SignalRLinkTests.cs) on 127.0.0.1 takes its link.
+    /// stand-in's serial line (socat pty) with its temperature curve (command 10) and a Platinum Pro at address 1, read through
+    /// the classic engine; the central site's hub stand-in (SignalRLinkTests.cs) on 127.0.0.1 takes its link.
     /// </summary>
     public sealed class StartedGateway : IDisposable
     {
@@ -29,6 +35,8 @@ namespace DalraZo.GatewayBL.Tests
         public readonly ControllerLine Line = new ControllerLine();
         public readonly string CurveFile;
         public readonly clsMngIns_WebServerRequests_Gateway Gateway;
+        public readonly PushNotificationService.PushNotificationStandIn Push = new PushNotificationService.PushNotificationStandIn();
+        private readonly System.ServiceModel.ServiceHost pushHost;
 
         // ten days of a UInt16 day and three Singles (vent, heat, cool), big endian
         public static byte[] Curve(float prmHeat)
@@ -49,7 +57,18 @@ namespace DalraZo.GatewayBL.Tests
 
         public StartedGateway()
         {
+            // the site's folder (its GeneralResources), as the web site hosts the gateway
+            string site = AppDomain.CurrentDomain.BaseDirectory;
+            while (!Directory.Exists(Path.Combine(site, "045_DalraZoWebSite"))) site = Path.GetDirectoryName(site.TrimEnd('/'));
+            AppDomain.CurrentDomain.SetData(".appPath", Path.Combine(site, "045_DalraZoWebSite", "src") + "/");
             Line.AddUnit(2, "2 0 1 5", new byte[] { 2, 0, 0, 7, 5, 0 }, 21, 23, 25, 49);
+            // house 1: a Platinum Pro (sub type 4, memory version 11, 8.1.0) whose active alarms (7) hold alarm 12 on day 5 at 14:05
+            Line.AddUnit(1, "20 0 0 5", BitConverter.GetBytes((ushort)(4 << 8 | 11)).Concat(BitConverter.GetBytes((uint)(8 << 16 | 1 << 8))).ToArray());
+            foreach (int table in new[] { 14, 28, 33, 35, 144, 43 }) File.WriteAllBytes(Path.Combine(Line.Folder, "farm", "1", table + ".bin"), new byte[1024]);
+            // its main screen (261) with the alarm flag raised (byte 86)
+            File.WriteAllBytes(Path.Combine(Line.Folder, "farm", "1", "261.bin"), new byte[1024].Select((e, i) => (byte)(i == 86 ? 1 : 0)).ToArray());
+            File.WriteAllBytes(Path.Combine(Line.Folder, "farm", "1", "4.bin"), new byte[] { 0, 0x50, 0x8F, 0x5D, 1, 0x50, 0x8F, 0x5D, 2, 0x50, 0x8F, 0x5D, 3, 0x50, 0x8F, 0x5D });
+            File.WriteAllBytes(Path.Combine(Line.Folder, "farm", "1", "7.bin"), new short[] { 12, 1, 5, 14 << 11 | 5 << 5, 0, 0, 0, 0 }.SelectMany(BitConverter.GetBytes).ToArray());
             CurveFile = Path.Combine(Line.Folder, "farm", "2", "10.bin");
             File.WriteAllBytes(CurveFile, Curve(28));
             string url = CentralSite.Url;
@@ -73,34 +92,78 @@ namespace DalraZo.GatewayBL.Tests
             clsMngStat_GatewayDB.LoadDB();
             string languageFile = Path.Combine(Line.Folder, "MultiLanguage.csv");
             File.WriteAllText(languageFile, "MsgTag\tENGLISH\nAP_Web_Main_Screen_ScanForHousesStarted\tScan for houses started:\n");
-            Gateway = new clsMngIns_WebServerRequests_Gateway("1.0.0.0", log, new clsHelperMngIng_MultiLanguage(languageFile, "ENGLISH"), null, new Dictionary<string, string>());
+            clsMngStat_AppSettings.MultiLanguagePath = languageFile; // the site's language file, whose keys the collector's XML names its elements by
+            // as the site starts gateway mode (clsGlobals): the users' language and the dashboard's fields
+            clsFarmUser.MultiLanguageManagerObj = new clsHelperMngIng_MultiLanguage(languageFile, "ENGLISH");
+            clsMngIns_CommandHelpers.LoadComparisonDisplayFields();
+            Gateway = new clsMngIns_WebServerRequests_Gateway("1.0.0.0", log, clsFarmUser.MultiLanguageManagerObj, null, new Dictionary<string, string>());
             clsSvc_RNBL_Gateway.ActivateGateway(new clsGatewayInfo() { GatewayName = GatewayName, GatewayAliasName = "North" });
             var settings = clsMngStat_GatewayDB.GatewayData.GatewayData_UserSettings;
             settings.ComPort = Line.HostPty;
             settings.Baudrate = 9600;
-            settings.DicHousesToScan = new Dictionary<int, string>() { { 2, "" } };
+            settings.DicHousesToScan = new Dictionary<int, string>() { { 1, "" }, { 2, "" } };
             settings.WebServerUrl = url;
             settings.GatewayInternetConnection = eGateway_InternetConnection.Connected;
+            // the farmer gets the alarms pushed, through the push service's stand-in
+            settings.IsPushEnabled = true;
+            settings.LstPushUsers = new List<DalraZo.Core.VelvonoUsers.ServiceContract.clsPushUser> { new DalraZo.Core.VelvonoUsers.ServiceContract.clsPushUser { EmailAddress = "farmer@example.com" } };
+            var probe = new System.Net.Sockets.TcpListener(System.Net.IPAddress.Loopback, 0);
+            probe.Start();
+            clsPushGateway.ServiceUrl = "http://127.0.0.1:" + ((System.Net.IPEndPoint)probe.LocalEndpoint).Port + "/PushNotificationService";
+            probe.Stop();
+            pushHost = PushNotificationService.PushNotificationStandIn.Open(Push, clsPushGateway.ServiceUrl);
 
             Gateway.InitializeGateway();
-            WaitFor(() => clsRNBLAPI_Gateway.DicRNBLObjectsByHouseNumber != null && clsRNBLAPI_Gateway.DicRNBLObjectsByHouseNumber.ContainsKey(2) && GatewaysRequestsHub.Gateways.ContainsKey(GatewayName));
+            WaitFor(() => clsRNBLAPI_Gateway.DicRNBLObjectsByHouseNumber != null && clsRNBLAPI_Gateway.DicRNBLObjectsByHouseNumber.ContainsKey(1) && clsRNBLAPI_Gateway.DicRNBLObjectsByHouseNumber.ContainsKey(2) && GatewaysRequestsHub.Gateways.ContainsKey(GatewayName));
         }
 
         public void Dispose()
         {
             Gateway.CloseSignalRConnection();
+            pushHost.Close();
             Line.Dispose();
         }
     }
 
-    public class GatewayStartUpTests : IClassFixture<StartedGateway>
+    public class GatewayStartUpTests : IClassFixture<StartedGateway>, IClassFixture<LocalFtpServer>
     {
         private static readonly clsGatewayRequest<object> request = new clsGatewayRequest<object> { GatewayRequestMetadata = new clsGatewayRequestMetadata { UserAccessType = eAccessType.Admin } };
         private readonly StartedGateway started;
+        private readonly LocalFtpServer ftp;
 
-        public GatewayStartUpTests(StartedGateway prmStarted)
+        public GatewayStartUpTests(StartedGateway prmStarted, LocalFtpServer prmFtp)
         {
             started = prmStarted;
+            ftp = prmFtp;
+        }
+
+        [Fact]
+        public void ACollectOfBothHousesAsksThePlatinumForItsHistoryTablesAndUploadsEveryExport()
+        {
+            clsSvc_Collect.Init(clsRNBLAPI_Gateway.LogManagerObj);
+            clsSvc_Collect.SaveCollect(new clsCollectSettings()
+            {
+                FarmName = "North", FtpHostAddress = "127.0.0.1", FtpPortNumber = ftp.Port, FtpUserName = LocalFtpServer.User, FtpPassword = LocalFtpServer.Password, FtpTargetFolder = "upload",
+                ExportTypes = new List<ExportTypeEnum> { ExportTypeEnum.MainScreenText, ExportTypeEnum.Excel, ExportTypeEnum.xml, ExportTypeEnum.json },
+                DeliveryTypes = new List<DeliveryTypeEnum> { DeliveryTypeEnum.Ftp }, SelectedHousesForMainScreenCollection = new List<int> { 1, 2 },
+                IsAutoCollect = true, IntervalInMin = 0, IsActiveAlarm = true, IsCollectActiveAlarms = true, IsVFD = true
+            }, false);
+
+            Assert.True(clsSvc_Collect.StartCollect());
+            StartedGateway.WaitFor(() => clsSvc_Collect.QueLogRecords.Any(e => e.Message == "Collection Process Has Ended."));
+
+            // the Platinum's main screen, alarm history, active alarms, feed quality, drive fans, silos and power meter
+            var collect = clsMngStat_GatewayDB.GatewayData.GatewayData_UserSettings.CollectDataObj;
+            Assert.Equal(new[] { 0, 87, 7, 315, 257, 326, 334 }, collect.SelectedHistoryTablesByHouses[1].Keys);
+            string[] uploaded = Directory.GetFiles(ftp.UploadFolder).Select(Path.GetFileName).ToArray();
+            foreach (string extension in new[] { ".txt", ".xml", ".json" })
+                Assert.Contains(uploaded, e => e.EndsWith("_HOUSE_1_RoomNumber_0" + extension));
+            // the active alarm read from the Platinum, in its workbook's sheet
+            using (var workbook = new ClosedXML.Excel.XLWorkbook(Path.Combine(ftp.UploadFolder, uploaded.Single(e => e.StartsWith("H1_") && e.EndsWith(".xlsx")))))
+                Assert.Contains("Alarm_List_12", workbook.Worksheet("ActiveAlarm").Row(2).Cells().Select(e => e.GetString()));
+            // the gateway's collect log and its last file of each house
+            Assert.Contains(clsSvc_Collect.QueLogRecords, e => e.Message == "Collection process started.");
+            Assert.Equal(new[] { 1, 2 }, collect.DicLastCollectFiles.Keys.OrderBy(e => e));
         }
 
         [Fact]
@@ -134,11 +197,41 @@ namespace DalraZo.GatewayBL.Tests
         {
             JObject response;
             while (GatewaysRequestsHub.HouseDashboardResponses.TryTake(out response)) { } // what the saves sent
-            started.Gateway.UpdateUnifiedDashboard_ScheduledTask();
-
-            Assert.True(GatewaysRequestsHub.HouseDashboardResponses.TryTake(out response, 20000));
+            // the first sync of the site's dashboard sends it whole; each later one a house's main screen
+            for (int i = 0; i < 6 && response == null; i++)
+            {
+                started.Gateway.UpdateUnifiedDashboard_ScheduledTask();
+                GatewaysRequestsHub.HouseDashboardResponses.TryTake(out response, 10000);
+            }
             Assert.Equal(StartedGateway.GatewayName, (string)response["GatewayRequestMetadata"]["GatewayName"]);
-            Assert.Equal("2", (string)response["ResultsObj"]["dsData"]["Houses"][0]["House_Number"]);
+            // one message a house
+            Assert.Contains((string)response["ResultsObj"]["dsData"]["Houses"][0]["House_Number"], new[] { "1", "2" });
+        }
+
+        [Fact]
+        public void TheScheduledStatusUpdateSendsTheStatusOfAHouseAUserLooksAtToTheCentralHub()
+        {
+            started.Gateway.AddUserConnection(new clsUserConnection() { SignalrConnectionId = "t-2", ConnectedHouseNumber = 2, FarmUser = new clsFarmUser() { UserName = "farmer", UserToken = "u-2" } });
+            // a table read takes the house off its main screen, where the status comes with the main screen
+            clsResponseError error;
+            clsSvc_RNBL_Gateway.GetCommandData(new GetTableCallArguments("r-3", "t-2", 2, 0, 10, 0, null, false), false, 1, false, null, out error, request);
+
+            new clstskUpdateControllerStatus(started.Gateway).Execute();
+
+            JObject response;
+            Assert.True(GatewaysRequestsHub.ControllerStatusResponses.TryTake(out response, 20000));
+            Assert.Equal(2, (int)response["ResultsObj"]["HouseNumber"]);
+        }
+
+        [Fact]
+        public void ThePlatinumsActiveAlarmReadByTheGatewayIsPushedToItsPushUsers()
+        {
+            started.Gateway.UpdateUnifiedDashboard_ScheduledTask(); // the houses' main screens, if the scan's read had not yet come
+            StartedGateway.WaitFor(() => started.Push.Received.Count > 0);
+
+            var received = started.Push.Received.Single();
+            Assert.Equal("farmer@example.com", received.UserId);
+            Assert.Contains("House Number: 1", received.Message);
         }
 
         [Fact]
@@ -157,7 +250,7 @@ namespace DalraZo.GatewayBL.Tests
             Assert.Equal("r-scan", (string)events["SetInitializeVelvonoNetReponse"]["GatewayRequestMetadata"]["SpecificGatewayRequestID"]);
             Assert.Equal("Scan for houses started: North", (string)events["SetInitializeVelvonoNetReponse"]["ResultsObj"]);
             Assert.True(events.ContainsKey("SetSystemStateReponse"));
-            Assert.Equal("2", (string)events["SetOnUnifiedDashboardDataChangedReponse"]["ResultsObj"]["dsData"]["Houses"][0]["House_Number"]);
+            Assert.Contains("2", events["SetOnUnifiedDashboardDataChangedReponse"]["ResultsObj"]["dsData"]["Houses"].Select(e => (string)e["House_Number"]));
         }
     }
 }

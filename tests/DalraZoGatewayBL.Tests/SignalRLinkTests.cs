@@ -24,6 +24,7 @@ namespace DalraZo.GatewayBL.Tests
         public static readonly BlockingCollection<JObject> FarmUsersResponses = new BlockingCollection<JObject>();
         public static readonly BlockingCollection<JObject> HouseDashboardResponses = new BlockingCollection<JObject>();
         public static readonly BlockingCollection<KeyValuePair<string, JObject>> ScanEvents = new BlockingCollection<KeyValuePair<string, JObject>>();
+        public static readonly BlockingCollection<JObject> ControllerStatusResponses = new BlockingCollection<JObject>();
 
         public override System.Threading.Tasks.Task OnConnected()
         {
@@ -39,6 +40,11 @@ namespace DalraZo.GatewayBL.Tests
         public void SetOnHouseDashboardDataChangedReponse(JObject prmResponseObj)
         {
             HouseDashboardResponses.Add(prmResponseObj);
+        }
+
+        public void SetControllerStatusChangedReponse(JObject prmResponseObj)
+        {
+            ControllerStatusResponses.Add(prmResponseObj);
         }
 
         public void SetInitializeVelvonoNetReponse(JObject prmResponseObj)

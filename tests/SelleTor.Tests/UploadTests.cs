@@ -72,6 +72,18 @@ namespace SelleTor.Tests
         }
 
         [Fact]
+        public void TheNextExportWrittenAfterAnUploadIsLeftForItsOwnUpload()
+        {
+            string folder = TestData.NewFolder();
+            File.WriteAllText(Path.Combine(folder, "pending-" + Guid.NewGuid().ToString("N") + ".json"), "{\"XMLExport\":{}}");
+            Assert.True(new FtpUploader().UploadFile(Settings(folder), new MainScreenTextExporter().Export(TestData.Params(folder, house: 7)), false).Success);
+            string next = new XMLExporterSydaNix().Export(TestData.Params(folder, house: 7));
+
+            Thread.Sleep(2000); // the backlog's resend and clean-up run meanwhile
+            Assert.True(File.Exists(next));
+        }
+
+        [Fact]
         public void ConnectionTestUploadsAndDeletesATestFile()
         {
             var before = Directory.GetFiles(_ftp.UploadFolder, "*.txt").Length;
