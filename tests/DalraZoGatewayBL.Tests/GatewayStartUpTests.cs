@@ -8,6 +8,12 @@ using DalraZo.Contract;
 using DalraZo.Contract.Enums;
 using DalraZo.Contract.VelvonoUsers.Enums;
 using DalraZo.Core;
+using DalraZo.PushGateway;
+using DalraZo.Core.Collect;
+using DalraZo.GatewayBL.Collect;
+using DalraZo.GatewayBL.ScheduledTasks;
+using SelleTor.Model;
+using SelleTor.Tests;
 using DalraZo.Helpers.Services;
 using DalraZoCore.Tests;
 using DalraZo.Helpers.MultiLnaguages;
@@ -18,7 +24,8 @@ namespace DalraZo.GatewayBL.Tests
 {
     /// <summary>
     /// The gateway as the web site starts it (InitializeGateway), its farm an AC2000 broiler at address 2 on the controller
-    /// stand-in's serial line (socat pty) with its temperature curve (command 10), read through the classic engine.
+    /// stand-in's serial line (socat pty) with its temperature curve (command 10) and a Platinum Pro at address 1, read through
+    /// the classic engine.
     /// </summary>
     public sealed class StartedGateway : IDisposable
     {
@@ -26,6 +33,8 @@ namespace DalraZo.GatewayBL.Tests
         public readonly ControllerLine Line = new ControllerLine();
         public readonly string CurveFile;
         public readonly clsMngIns_WebServerRequests_Gateway Gateway;
+        public readonly PushNotificationService.PushNotificationStandIn Push = new PushNotificationService.PushNotificationStandIn();
+        private readonly System.ServiceModel.ServiceHost pushHost;
 
         // ten days of a UInt16 day and three Singles (vent, heat, cool), big endian
         public static byte[] Curve(float prmHeat)
@@ -46,7 +55,15 @@ namespace DalraZo.GatewayBL.Tests
 
         public StartedGateway()
         {
+            // the site's folder (its GeneralResources), as the web site hosts the gateway
+            string site = AppDomain.CurrentDomain.BaseDirectory;
+            while (!Directory.Exists(Path.Combine(site, "045_DalraZoWebSite"))) site = Path.GetDirectoryName(site.TrimEnd('/'));
+            AppDomain.CurrentDomain.SetData(".appPath", Path.Combine(site, "045_DalraZoWebSite", "src") + "/");
             Line.AddUnit(2, "AC2000Broiler");
+            // house 1: a Platinum Pro whose main screen (261) has the alarm flag raised (byte 86) and whose active alarms (7) hold alarm 12 on day 5 at 14:05
+            Line.AddUnit(1, "PlatinumPro");
+            File.WriteAllBytes(Path.Combine(Line.Folder, "farm", "1", "261.bin"), new byte[1024].Select((e, i) => (byte)(i == 86 ? 1 : 0)).ToArray());
+            File.WriteAllBytes(Path.Combine(Line.Folder, "farm", "1", "7.bin"), new short[] { 12, 1, 5, 14 << 11 | 5 << 5, 0, 0, 0, 0 }.SelectMany(BitConverter.GetBytes).ToArray());
             CurveFile = Path.Combine(Line.Folder, "farm", "2", "10.bin");
             File.WriteAllBytes(CurveFile, Curve(28));
             clsMngStat_AppSettings.RuntimeMode = eRuntimeModes.Gateway;
@@ -68,32 +85,77 @@ namespace DalraZo.GatewayBL.Tests
             clsMngStat_GatewayDB.LoadDB();
             string languageFile = Path.Combine(Line.Folder, "MultiLanguage.csv");
             File.WriteAllText(languageFile, "MsgTag\tENGLISH\nAP_Web_Main_Screen_ScanForHousesStarted\tScan for houses started:\n");
-            Gateway = new clsMngIns_WebServerRequests_Gateway("1.0.0.0", log, new clsHelperMngIng_MultiLanguage(languageFile, "ENGLISH"), null, new Dictionary<string, string>());
+            clsMngStat_AppSettings.MultiLanguagePath = languageFile; // the site's language file, whose keys the collector's XML names its elements by
+            // as the site starts gateway mode (clsGlobals): the users' language and the dashboard's fields
+            clsFarmUser.MultiLanguageManagerObj = new clsHelperMngIng_MultiLanguage(languageFile, "ENGLISH");
+            clsMngIns_CommandHelpers.LoadComparisonDisplayFields();
+            Gateway = new clsMngIns_WebServerRequests_Gateway("1.0.0.0", log, clsFarmUser.MultiLanguageManagerObj, null, new Dictionary<string, string>());
             clsSvc_RNBL_Gateway.ActivateGateway(new clsGatewayInfo() { GatewayName = GatewayName, GatewayAliasName = "North" });
             var settings = clsMngStat_GatewayDB.GatewayData.GatewayData_UserSettings;
             settings.ComPort = Line.HostPty;
             settings.Baudrate = 9600;
-            settings.DicHousesToScan = new Dictionary<int, string>() { { 2, "" } };
+            settings.DicHousesToScan = new Dictionary<int, string>() { { 1, "" }, { 2, "" } };
+            settings.GatewayInternetConnection = eGateway_InternetConnection.Connected;
+            // the farmer gets the alarms pushed, through the push service's stand-in
+            settings.IsPushEnabled = true;
+            settings.LstPushUsers = new List<DalraZo.Core.VelvonoUsers.ServiceContract.clsPushUser> { new DalraZo.Core.VelvonoUsers.ServiceContract.clsPushUser { EmailAddress = "farmer@example.com" } };
+            var probe = new System.Net.Sockets.TcpListener(System.Net.IPAddress.Loopback, 0);
+            probe.Start();
+            clsPushGateway.ServiceUrl = "http://127.0.0.1:" + ((System.Net.IPEndPoint)probe.LocalEndpoint).Port + "/PushNotificationService";
+            probe.Stop();
+            pushHost = PushNotificationService.PushNotificationStandIn.Open(Push, clsPushGateway.ServiceUrl);
 
             Gateway.InitializeGateway();
-            WaitFor(() => clsRNBLAPI_Gateway.DicRNBLObjectsByHouseNumber != null && clsRNBLAPI_Gateway.DicRNBLObjectsByHouseNumber.ContainsKey(2));
+            WaitFor(() => clsRNBLAPI_Gateway.DicRNBLObjectsByHouseNumber != null && clsRNBLAPI_Gateway.DicRNBLObjectsByHouseNumber.ContainsKey(1) && clsRNBLAPI_Gateway.DicRNBLObjectsByHouseNumber.ContainsKey(2));
         }
 
         public void Dispose()
         {
             Gateway.CloseSignalRConnection();
+            pushHost.Close();
             Line.Dispose();
         }
     }
 
-    public class GatewayStartUpTests : IClassFixture<StartedGateway>
+    public class GatewayStartUpTests : IClassFixture<StartedGateway>, IClassFixture<LocalFtpServer>
     {
         private static readonly clsGatewayRequest<object> request = new clsGatewayRequest<object> { GatewayRequestMetadata = new clsGatewayRequestMetadata { UserAccessType = eAccessType.Admin } };
         private readonly StartedGateway started;
+        private readonly LocalFtpServer ftp;
 
-        public GatewayStartUpTests(StartedGateway prmStarted)
+        public GatewayStartUpTests(StartedGateway prmStarted, LocalFtpServer prmFtp)
         {
             started = prmStarted;
+            ftp = prmFtp;
+        }
+
+        [Fact]
+        public void ACollectOfBothHousesAsksThePlatinumForItsHistoryTablesAndUploadsEveryExport()
+        {
+            clsSvc_Collect.Init(clsRNBLAPI_Gateway.LogManagerObj);
+            clsSvc_Collect.SaveCollect(new clsCollectSettings()
+            {
+                FarmName = "North", FtpHostAddress = "127.0.0.1", FtpPortNumber = ftp.Port, FtpUserName = LocalFtpServer.User, FtpPassword = LocalFtpServer.Password, FtpTargetFolder = "upload",
+                ExportTypes = new List<ExportTypeEnum> { ExportTypeEnum.MainScreenText, ExportTypeEnum.Excel, ExportTypeEnum.xml, ExportTypeEnum.json },
+                DeliveryTypes = new List<DeliveryTypeEnum> { DeliveryTypeEnum.Ftp }, SelectedHousesForMainScreenCollection = new List<int> { 1, 2 },
+                IsAutoCollect = true, IntervalInMin = 0, IsActiveAlarm = true, IsCollectActiveAlarms = true, IsVFD = true
+            }, false);
+
+            Assert.True(clsSvc_Collect.StartCollect());
+            StartedGateway.WaitFor(() => clsSvc_Collect.QueLogRecords.Any(e => e.Message == "Collection Process Has Ended."));
+
+            // the Platinum's main screen, alarm history, active alarms, feed quality, drive fans, silos and power meter
+            var collect = clsMngStat_GatewayDB.GatewayData.GatewayData_UserSettings.CollectDataObj;
+            Assert.Equal(new[] { 0, 87, 7, 315, 257, 326, 334 }, collect.SelectedHistoryTablesByHouses[1].Keys);
+            string[] uploaded = Directory.GetFiles(ftp.UploadFolder).Select(Path.GetFileName).ToArray();
+            foreach (string extension in new[] { ".txt", ".xml", ".json" })
+                Assert.Contains(uploaded, e => e.EndsWith("_HOUSE_1_RoomNumber_0" + extension));
+            // the active alarm read from the Platinum, in its workbook's sheet
+            using (var workbook = new ClosedXML.Excel.XLWorkbook(Path.Combine(ftp.UploadFolder, uploaded.Single(e => e.StartsWith("H1_") && e.EndsWith(".xlsx")))))
+                Assert.Contains("Alarm_List_12", workbook.Worksheet("ActiveAlarm").Row(2).Cells().Select(e => e.GetString()));
+            // the gateway's collect log and its last file of each house
+            Assert.Contains(clsSvc_Collect.QueLogRecords, e => e.Message == "Collection process started.");
+            Assert.Equal(new[] { 1, 2 }, collect.DicLastCollectFiles.Keys.OrderBy(e => e));
         }
 
         [Fact]
@@ -120,6 +182,34 @@ namespace DalraZo.GatewayBL.Tests
             Assert.Equal(StartedGateway.Curve(27.5f), File.ReadAllBytes(started.CurveFile));
             data = clsSvc_RNBL_Gateway.GetCommandData(new GetTableCallArguments("r-2", "t-1", 2, 0, 10, 0, null, false), false, 1, false, null, out error, request);
             Assert.Equal("27.5", data.dsData.Tables["Data"].Rows[0]["Heat"].ToString());
+        }
+
+        [Fact]
+        public void TheScheduledStatusUpdateHandsTheStatusOfAHouseAUserLooksAtToTheUsersPages()
+        {
+            var statuses = new System.Collections.Concurrent.BlockingCollection<clsControllerStatusResponse>();
+            clsMngIns_WebServerRequests_Gateway.OnControllerStatusChanged += (house, room, status, helpers) => statuses.Add(status);
+            started.Gateway.AddUserConnection(new clsUserConnection() { SignalrConnectionId = "t-2", ConnectedHouseNumber = 2, FarmUser = new clsFarmUser() { UserName = "farmer", UserToken = "u-2" } });
+            // a table read takes the house off its main screen, where the status comes with the main screen
+            clsResponseError error;
+            clsSvc_RNBL_Gateway.GetCommandData(new GetTableCallArguments("r-3", "t-2", 2, 0, 10, 0, null, false), false, 1, false, null, out error, request);
+
+            new clstskUpdateControllerStatus(started.Gateway).Execute();
+
+            clsControllerStatusResponse response;
+            Assert.True(statuses.TryTake(out response, 20000));
+            Assert.Equal(2, response.HouseNumber);
+        }
+
+        [Fact]
+        public void ThePlatinumsActiveAlarmReadByTheGatewayIsPushedToItsPushUsers()
+        {
+            started.Gateway.UpdateUnifiedDashboard_ScheduledTask(); // the houses' main screens, if the scan's read had not yet come
+            StartedGateway.WaitFor(() => started.Push.Received.Count > 0);
+
+            var received = started.Push.Received.Single();
+            Assert.Equal("farmer@example.com", received.UserId);
+            Assert.Contains("House Number: 1", received.Message);
         }
     }
 }
