@@ -240,6 +240,10 @@ namespace DalraZoWebSite.Tests
                 // the gateway is joined to the farmer's account on the central site, and links to its hub
                 farm["GatewayName"] = serial;
                 farm["RegionUrl"] = centralSite;
+                // the settings page has turned push on for the farmer
+                farm["IsPushEnabled"] = true;
+                farm["LstPushUsers"] = new JArray(new JObject { ["EmailAddress"] = "farmer@example.com", ["UserDisplayName"] = "Farmer", ["CreatedDT"] = "/Date(1700000000000)/" });
+                post(gateway + "SaveGatewayInfo", new JObject { ["prmGatewayInfo"] = farm }.ToString(), adminToken);
                 // a link with a token the central site refuses shows the central site's reason at the gateway
                 JObject refused = post(gateway + "SaveGatewayAccounts", new JObject
                 {
@@ -276,6 +280,10 @@ namespace DalraZoWebSite.Tests
                 for (int i = 0; i < 120 && (scan == null || scan.Type == JTokenType.Null || (bool)scan["IsScanningFarmHouses"]); i++, Thread.Sleep(500))
                     scan = post(central + "GetHouseScanStatus", "{}", userToken, farmConnectionToken)["reponseObj"];
                 Assert.Equal("AC2000_BROILER", (string)scan["DicHouses"]["2_0"]["Type"]);
+                // the gateway's push settings, as the central site holds them
+                JToken linked = post(central + "JsGlobals_GetJsGlobals", "{}", userToken, farmConnectionToken)["reponseObj"]["GatewayInfo"];
+                Assert.Equal(true, (bool?)linked["IsPushEnabled"]);
+                Assert.Equal("farmer@example.com", (string)linked.SelectToken("LstPushUsers[0].EmailAddress"));
 
                 // a user invited to the account accepts, and reaches the farm at once
                 post(central + "SaveAccountInvitedUsers", new JObject
