@@ -18,6 +18,7 @@ using DalraZo.Helpers.Services;
 using DalraZoCore.Tests;
 using DalraZo.Helpers.MultiLnaguages;
 using Velvono.Interfaces.Models;
+using Newtonsoft.Json.Linq;
 using Xunit;
 
 namespace DalraZo.GatewayBL.Tests
@@ -64,6 +65,17 @@ namespace DalraZo.GatewayBL.Tests
             Line.AddUnit(1, "PlatinumPro");
             File.WriteAllBytes(Path.Combine(Line.Folder, "farm", "1", "261.bin"), new byte[1024].Select((e, i) => (byte)(i == 86 ? 1 : 0)).ToArray());
             File.WriteAllBytes(Path.Combine(Line.Folder, "farm", "1", "7.bin"), new short[] { 12, 1, 5, 14 << 11 | 5 << 5, 0, 0, 0, 0 }.SelectMany(BitConverter.GetBytes).ToArray());
+            // its alarm history (header 340: signatures, last record 2; records 87: day, index, alarm, state, DOS time), a day's production
+            // (315: floor eggs 120), a UNI_IO card of 2 channels (14) whose drive fans (257: fan, no device, type) are 1 and 2, the web
+            // weights (312: four series of 128 Shorts, the first 1500), the cards' counters (326: card 1 counts 7) and power meters (334: card 1 uses 250 now)
+            File.WriteAllBytes(Path.Combine(Line.Folder, "farm", "1", "340.bin"), new[] { 0x5D8F5000, 0x5D8F5100, 2 }.SelectMany(BitConverter.GetBytes).ToArray());
+            File.WriteAllBytes(Path.Combine(Line.Folder, "farm", "1", "87.bin"), new[] { 1, 2 }.SelectMany(n => new short[] { (short)(4 + n), (short)n, 12, 1, 14 << 11 | 5 << 5, 0 }).SelectMany(BitConverter.GetBytes).ToArray());
+            File.WriteAllBytes(Path.Combine(Line.Folder, "farm", "1", "315.bin"), new[] { 120 }.Concat(new int[32]).SelectMany(BitConverter.GetBytes).ToArray());
+            File.WriteAllBytes(Path.Combine(Line.Folder, "farm", "1", "14.bin"), new byte[] { 0, 0, 0, 0, (byte)DalnoMex.CARD_KIND.UNI_IO_CARD, 1, 0, 2, 2 }.Concat(new byte[1015]).ToArray());
+            File.WriteAllBytes(Path.Combine(Line.Folder, "farm", "1", "257.bin"), new[] { 1, 2 }.SelectMany(n => BitConverter.GetBytes((short)n).Concat(BitConverter.GetBytes(16776960)).Concat(BitConverter.GetBytes((short)(n - 1)))).ToArray());
+            File.WriteAllBytes(Path.Combine(Line.Folder, "farm", "1", "312.bin"), new short[512].Select((e, i) => (short)(i == 0 ? 1500 : 0)).SelectMany(BitConverter.GetBytes).ToArray());
+            File.WriteAllBytes(Path.Combine(Line.Folder, "farm", "1", "326.bin"), new ushort[] { 7 }.Concat(new ushort[9]).SelectMany(BitConverter.GetBytes).ToArray());
+            File.WriteAllBytes(Path.Combine(Line.Folder, "farm", "1", "334.bin"), new float[25].Select((e, i) => i == 0 ? 250f : 0f).SelectMany(BitConverter.GetBytes).ToArray());
             CurveFile = Path.Combine(Line.Folder, "farm", "2", "10.bin");
             File.WriteAllBytes(CurveFile, Curve(28));
             clsMngStat_AppSettings.RuntimeMode = eRuntimeModes.Gateway;
@@ -71,6 +83,7 @@ namespace DalraZo.GatewayBL.Tests
             clsMngStat_AppSettings.LorviNorPath = Path.GetTempPath();
             clsMngStat_AppSettings.GatewayDBFolder = Path.Combine(Line.Folder, "db");
             clsMngStat_AppSettings.RNBLWorkingFolder = Path.Combine(Line.Folder, "work");
+            clsMngStat_AppSettings.GlobalFolderAvailbleForWritingFiles = Path.Combine(Line.Folder, "files"); // the engine's history files, as Gateway.config gives them
             clsMngStat_AppSettings.CommunicatorServiceExeName = Path.Combine(Line.Folder, "no_communication_service.exe");
             clsMngStat_AppSettings.LogFileName = Path.Combine(Line.Folder, "gateway.txt");
             clsMngStat_AppSettings.MaxLogFileSizeInMegabytes = 5;
@@ -136,7 +149,7 @@ namespace DalraZo.GatewayBL.Tests
             clsSvc_Collect.SaveCollect(new clsCollectSettings()
             {
                 FarmName = "North", FtpHostAddress = "127.0.0.1", FtpPortNumber = ftp.Port, FtpUserName = LocalFtpServer.User, FtpPassword = LocalFtpServer.Password, FtpTargetFolder = "upload",
-                ExportTypes = new List<ExportTypeEnum> { ExportTypeEnum.MainScreenText, ExportTypeEnum.Excel, ExportTypeEnum.xml, ExportTypeEnum.json },
+                ExportTypes = new List<ExportTypeEnum> { ExportTypeEnum.MainScreenText, ExportTypeEnum.Excel, ExportTypeEnum.xml, ExportTypeEnum.json, ExportTypeEnum.xmlSydaNix },
                 DeliveryTypes = new List<DeliveryTypeEnum> { DeliveryTypeEnum.Ftp }, SelectedHousesForMainScreenCollection = new List<int> { 1, 2 },
                 IsAutoCollect = true, IntervalInMin = 0, IsActiveAlarm = true, IsCollectActiveAlarms = true, IsVFD = true
             }, false);
@@ -144,12 +157,20 @@ namespace DalraZo.GatewayBL.Tests
             Assert.True(clsSvc_Collect.StartCollect());
             StartedGateway.WaitFor(() => clsSvc_Collect.QueLogRecords.Any(e => e.Message == "Collection Process Has Ended."));
 
-            // the Platinum's main screen, alarm history, active alarms, feed quality, drive fans, silos and power meter
+            // the Platinum's main screen, alarm history, active alarms, feed quality, drive fans, silos, power meter and (for the Sydanix export) web weights
             var collect = clsMngStat_GatewayDB.GatewayData.GatewayData_UserSettings.CollectDataObj;
-            Assert.Equal(new[] { 0, 87, 7, 315, 257, 326, 334 }, collect.SelectedHistoryTablesByHouses[1].Keys);
+            Assert.Equal(new[] { 0, 87, 7, 315, 257, 326, 334, 312 }, collect.SelectedHistoryTablesByHouses[1].Keys);
             string[] uploaded = Directory.GetFiles(ftp.UploadFolder).Select(Path.GetFileName).ToArray();
             foreach (string extension in new[] { ".txt", ".xml", ".json" })
                 Assert.Contains(uploaded, e => e.EndsWith("_HOUSE_1_RoomNumber_0" + extension));
+            // the rows laid in the Platinum's tables, in its export
+            JToken export = JObject.Parse(File.ReadAllText(Path.Combine(ftp.UploadFolder, uploaded.Single(e => e.EndsWith("_HOUSE_1_RoomNumber_0.json")))))["XMLExport"];
+            Assert.Equal(new[] { "5", "6" }, export["AlarmHistory"].Children<JProperty>().Select(e => (string)e.Value["Day"]));
+            Assert.Equal("120", (string)export["FDQ"]["FDQ_FloorEggs"]);
+            Assert.Equal(new[] { "1", "2" }, export["JalberaDriveFans"].Children<JProperty>().Select(e => (string)e.Value["JalberaDrive_FanID"]));
+            Assert.Equal("7", (string)export["SSC"]["ssc1"]);
+            Assert.Equal("250", (string)export["PowerMeter"]["row1"]["PowerMeter_InstantPower"]);
+            Assert.StartsWith("1500,", (string)export["WebWeight"]["row1"]["WebWeight1"]);
             // the active alarm read from the Platinum, in its workbook's sheet
             using (var workbook = new ClosedXML.Excel.XLWorkbook(Path.Combine(ftp.UploadFolder, uploaded.Single(e => e.StartsWith("H1_") && e.EndsWith(".xlsx")))))
                 Assert.Contains("Alarm_List_12", workbook.Worksheet("ActiveAlarm").Row(2).Cells().Select(e => e.GetString()));
