@@ -72,16 +72,18 @@ namespace DalraZo.Contract
                 }
             }
 
-            foreach (eLogActionType action in Enum.GetValues(typeof(eLogActionType)))
+            // by field, as a value's name may be an alias of the member that holds its metadata
+            foreach (FieldInfo field in typeof(eLogActionType).GetFields(BindingFlags.Public | BindingFlags.Static))
             {
-                MemberInfo[] MemberInfo = typeof(eLogActionType).GetMember(action.ToString());
+                eLogActionType action = (eLogActionType)field.GetValue(null);
+                MemberInfo[] MemberInfo = { field };
                 if (MemberInfo != null && MemberInfo.Length > 0)
                 {
                     LogActionMetadataAttribute tmpLogActionMetadata = MemberInfo[0].GetCustomAttribute<LogActionMetadataAttribute>();
                     if (tmpLogActionMetadata != null && !string.IsNullOrWhiteSpace(tmpLogActionMetadata.FriendlyName))
                     {
                         tmpLogActionMetadata.EnumID = (int)action;
-                        tmpLogActionMetadata.EnumName = action.ToString();
+                        tmpLogActionMetadata.EnumName = field.Name;
 
                         if (!DicLogActions.ContainsKey(tmpLogActionMetadata.EnumID.ToString()))
                         {

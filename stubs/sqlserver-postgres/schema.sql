@@ -79,26 +79,27 @@ RETURNS TABLE ("GatewayID" int, "GatewayCode" varchar) LANGUAGE sql AS $$
 $$;
 
 -- The event log ([VelvonoWeb].[tb_LogEvents]): the rows of the log's DB writer (clsMngIns_Log on the server, clsHelper_LogWriterDb),
--- one column per log field that the pages read or filter by; fields without a column are not kept.
+-- one column per log field that the pages read or filter by, named as the log field (quoted); fields without a column are not kept.
 DROP TABLE IF EXISTS VelvonoWeb.tb_LogEvents CASCADE;
 CREATE TABLE VelvonoWeb.tb_LogEvents (
-    LogID serial PRIMARY KEY,
-    TimeStamp timestamp,
-    CreatedTimeStamp timestamp,
-    ElapsedTimeInMilliseconds float8,
-    MessageType varchar(50),
-    ProcessName varchar(200),
-    RuntimeMode varchar(100),
-    LogMessage text,
-    LogActionID int,
-    LogActionType varchar(200),
-    GatewayName varchar(50),
-    UserName varchar(100),
-    CommandID varchar(50),
-    HouseNumber varchar(20),
-    SpecificGatewayRequestID varchar(100),
-    ExceptionAllString text,
-    ExceptionMetaData text
+    "LogID" serial PRIMARY KEY,
+    "TimeStamp" timestamp,
+    "CreatedTimeStamp" timestamp,
+    "ElapsedTimeInMilliseconds" float8,
+    "MessageType" varchar(50),
+    "ProcessName" varchar(200),
+    "RuntimeMode" varchar(100),
+    "InfoMessage" text,
+    "LogMessage" text,
+    "LogActionID" int,
+    "LogActionType" varchar(200),
+    "GatewayName" varchar(50),
+    "UserName" varchar(100),
+    "CommandID" varchar(50),
+    "HouseNumber" varchar(20),
+    "SpecificGatewayRequestID" varchar(100),
+    "ExceptionAllString" text,
+    "ExceptionMetaData" text
 );
 
 -- [VelvonoWeb].[GetLogEvents]: a page of the event log (040 clsMngStat_GatewayDB.GetLogEvents, 044 GetLogEvents), as two
@@ -111,20 +112,20 @@ RETURNS TABLE (ResultSetCursor refcursor) LANGUAGE plpgsql AS $$
 DECLARE
     t text := 'r_' || md5(random()::text || clock_timestamp()::text);
     sortColumn text := coalesce((SELECT c.column_name FROM information_schema.columns c WHERE c.table_schema = 'velvonoweb'
-        AND c.table_name = 'tb_logevents' AND c.column_name = lower(SortColumn)), 'timestamp');
+        AND c.table_name = 'tb_logevents' AND lower(c.column_name) = lower(SortColumn)), 'TimeStamp');
 BEGIN
     EXECUTE format($q$CREATE TEMP TABLE %I ON COMMIT DROP AS
         SELECT l.* FROM VelvonoWeb.tb_LogEvents l
-        WHERE l.LogActionID = ANY($1)
-          AND ($2 IS NULL OR l.GatewayName = $2) AND ($3 IS NULL OR l.UserName = $3) AND ($4 IS NULL OR l.CommandID = $4)
-          AND ($5 IS NULL OR l.TimeStamp >= $5) AND ($6 IS NULL OR l.TimeStamp <= $6)$q$, t)
+        WHERE l."LogActionID" = ANY($1)
+          AND ($2 IS NULL OR l."GatewayName" = $2) AND ($3 IS NULL OR l."UserName" = $3) AND ($4 IS NULL OR l."CommandID" = $4)
+          AND ($5 IS NULL OR l."TimeStamp" >= $5) AND ($6 IS NULL OR l."TimeStamp" <= $6)$q$, t)
     USING (SELECT array_agg(x::text::int) FROM unnest(xpath('/Root/Item/@LowLevelEventTypeID', LowLevelEventTypeIDs::xml)) x),
           NULLIF(GatewayName, ''), NULLIF(UserName, ''), NULLIF(CommandID, ''),
           NULLIF(TimeStampFrom::text, '')::timestamp, NULLIF(TimeStampTo::text, '')::timestamp;
     EXECUTE format('DECLARE %I CURSOR WITH HOLD FOR SELECT count(*) AS TotalRows FROM %I', t || '_count', t);
     ResultSetCursor := t || '_count';
     RETURN NEXT;
-    EXECUTE format('DECLARE %I CURSOR WITH HOLD FOR SELECT * FROM %I ORDER BY %I %s, LogID OFFSET %s LIMIT %s', t, t, sortColumn,
+    EXECUTE format('DECLARE %I CURSOR WITH HOLD FOR SELECT * FROM %I ORDER BY %I %s, "LogID" OFFSET %s LIMIT %s', t, t, sortColumn,
         CASE WHEN upper(SortDirection) = 'ASC' THEN 'ASC' ELSE 'DESC' END,
         greatest(coalesce(PageNumber, 1) - 1, 0) * coalesce(PageSize, 50), coalesce(PageSize, 50));
     ResultSetCursor := t;
@@ -134,5 +135,5 @@ END $$;
 -- [VelvonoWeb].[GetSpecificRequestEventLogs]: the log rows of one request from the central site (040 clsMngStat_GatewayDB).
 CREATE OR REPLACE FUNCTION VelvonoWeb.GetSpecificRequestEventLogs(SignalR_Request_RequestID varchar)
 RETURNS SETOF VelvonoWeb.tb_LogEvents LANGUAGE sql AS $$
-    SELECT * FROM VelvonoWeb.tb_LogEvents l WHERE l.SpecificGatewayRequestID = SignalR_Request_RequestID ORDER BY l.TimeStamp, l.LogID;
+    SELECT * FROM VelvonoWeb.tb_LogEvents l WHERE l."SpecificGatewayRequestID" = SignalR_Request_RequestID ORDER BY l."TimeStamp", l."LogID";
 $$;

@@ -334,13 +334,14 @@ namespace DalraZoWebSite.Tests
                     scan = post(services + "GetHouseScanStatus", "{}", token)["reponseObj"];
                 Assert.Equal("AC2000_BROILER", (string)scan["DicHouses"]["2_0"]["Type"]);
 
-                // the engine's state changes the site logged, read back from its event log
-                JObject events = post(services + "GetLogEvents", new JObject
+                // the event log's page with its default filter (all event types): the site's start and the engine's state changes it logged
+                JArray events = (JArray)post(services + "GetLogEvents", new JObject
                 {
-                    ["prmPageNumber"] = 1, ["prmPageSize"] = 10, ["prmEventID"] = -1, ["prmSubEventID"] = 20153 /* RNBLEventOnSystemStateChanged */
-                }.ToString(), token);
-                Assert.NotEqual(0, (int)events["reponseObj"]["TotalRows"]);
-                Assert.Equal(20153, (int)((JObject)events["reponseObj"]["PageDataTable"][0]).GetValue("LogActionID", StringComparison.OrdinalIgnoreCase));
+                    ["prmPageNumber"] = 1, ["prmPageSize"] = 50, ["prmEventID"] = -1, ["prmSubEventID"] = -1
+                }.ToString(), token)["reponseObj"]["PageDataTable"];
+                Assert.Contains(events, e => (string)e["InfoMessage"] == "----- InitGatewayMode start -----");
+                Assert.Contains(events, e => (int)e["LogActionID"] == (int)DalraZo.Contract.eLogActionType.Gateway_RNBL_Event_OnSystemStateChanged
+                    && ((string)e["InfoMessage"]).EndsWith("Ready"));
                 JObject data = post(services + "RNBL_GetCommandData", new JObject { ["prmGetCommandDataParams"] = new JObject
                 {
                     ["HouseNumber"] = 2, ["RoomNumber"] = 0, ["CommandID"] = 10, ["ClientLanguageIndex"] = 1, ["PageNumber"] = 0
