@@ -35,20 +35,6 @@ Public Module Bench
         Return dg
     End Function
 
-    ''' <summary>Reads a history as the engine's history manager does, and gives the rows saved.</summary>
-    Public Function ReadHistory(ByVal objHistory As cHistoryTable, ByVal ControllerIndex As Long, ByVal PCIndex As Long) As DataTable
-        Dim dtSaved As DataTable = Nothing
-        objHistory.SaveHistoryTableDatabaseFunction = Sub(dt) dtSaved = dt
-        objHistory.PrepareForRead(ControllerIndex, PCIndex)
-        objHistory.StartReadProcess()
-        While Not objHistory.DoneReadProcess()
-            Assert.True(objHistory.ReadData(5))
-            objHistory.ProcessReceivedBlockOfData()
-        End While
-        objHistory.DequeueData()
-        Return dtSaved
-    End Function
-
     Public Function Bytes(ByVal ParamArray values() As Object) As Byte()
         Dim lstBytes As New List(Of Byte)
         For Each value In values

@@ -47,16 +47,8 @@ Public Class HistoryTests
         Next
         objController.Tables(87) = lstBytes.ToArray()
         Dim objHistory As New HistoryAlarms()
-        Dim dtSaved As DataTable = Nothing
         objHistory.InitializeTable(Preferences(objController, "Alarms", 87, 24))
-        objHistory.SaveHistoryTableDatabaseFunction = Sub(dt) dtSaved = dt
-        objHistory.PrepareForRead(2, 0)
-        objHistory.StartReadProcess()
-        While Not objHistory.DoneReadProcess()
-            Assert.True(objHistory.ReadData(5))
-            objHistory.ProcessReceivedBlockOfData()
-        End While
-        objHistory.DequeueData()
+        Dim dtSaved As DataTable = ReadHistory(objHistory, 2, 0)
 
         Assert.Equal(New String() {"1", "0"}, dtSaved.AsEnumerable().Select(Function(r) r("IsActive").ToString).ToArray())
     End Sub

@@ -68,3 +68,19 @@ Public Class ControllerMemory
         Return objPrefs
     End Function
 End Class
+
+Public Module HistoryReader
+    ''' <summary>Reads a history as the engine's history manager does, and gives the rows saved.</summary>
+    Public Function ReadHistory(ByVal objHistory As cHistoryTable, ByVal ControllerIndex As Long, ByVal PCIndex As Long) As DataTable
+        Dim dtSaved As DataTable = Nothing
+        objHistory.SaveHistoryTableDatabaseFunction = Sub(dt) dtSaved = dt
+        objHistory.PrepareForRead(ControllerIndex, PCIndex)
+        objHistory.StartReadProcess()
+        While Not objHistory.DoneReadProcess()
+            Assert.True(objHistory.ReadData(5))
+            objHistory.ProcessReceivedBlockOfData()
+        End While
+        objHistory.DequeueData()
+        Return dtSaved
+    End Function
+End Module
