@@ -173,9 +173,10 @@ namespace DalraZo.WebSite.Services
                 return objError;
             }
             // A void operation under a self-hosted WebServiceHost writes no body: its answer stays empty.
-            if (objBuffer.ToArray().Length == 0)
+            byte[] abytWritten = objBuffer.ToArray();
+            if (abytWritten.Length == 0)
                 return Message.CreateMessage(objReply.Version, objReply.Headers.Action);
-            XmlDictionaryReader objReader = XmlDictionaryReader.CreateBinaryReader(objBuffer.ToArray(), XmlDictionaryReaderQuotas.Max);
+            XmlDictionaryReader objReader = XmlDictionaryReader.CreateBinaryReader(abytWritten, XmlDictionaryReaderQuotas.Max);
             objReader.MoveToContent();
             Message objWritten = Message.CreateMessage(objReply.Version, objReply.Headers.Action, objReader);
             objWritten.Properties.CopyProperties(objReply.Properties);
