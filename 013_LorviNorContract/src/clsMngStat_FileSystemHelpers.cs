@@ -526,6 +526,7 @@ namespace LorviNor.Contract
                                 Events.FireOnFileSystemEvent("Skipping archive entry " + lvEntry.FullName + " because its path leads outside the target folder.");
                                 continue;
                             }
+                            HsChangedFilesAndFolders.Add(GetFolderID(lvSrcEntryLocation));//switched even when its old version folder holds the package's files already (left there by a rollback)
                             lvTargetFileFullPath = lvTargetPathInfo.FullTargetPath + lvFileToCompare;
                             using (var lvNewFile = lvEntry.Open())
                             {

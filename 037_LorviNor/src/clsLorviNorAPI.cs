@@ -780,7 +780,7 @@ namespace LorviNor
                     clsLogMessage logMsg = new clsLogMessage("AP_LorviNor_Copy_Upgrade_Log_File", eLogStatus.Pass);
                     clsGlobals.CurrentLorviNorObj.AddLineToUserLog(logMsg);
 
-                    System.IO.File.Copy(DicExternalParameters[eSystemActionParameter.UpgradeLogFilenamePath].ToString(), Path.Combine(DicExternalParameters[eSystemActionParameter.CurrentVersionPath].ToString(), "UpgradeLog.txt" + "." + $@"{DateTime.Now.ToShortDateString().Replace(@"/", @"_")}_{DateTime.Now.ToShortTimeString().Replace(@":", @"_")}"+ ".txt"));
+                    System.IO.File.Copy(DicExternalParameters[eSystemActionParameter.UpgradeLogFilenamePath].ToString(), Path.Combine(DicExternalParameters[eSystemActionParameter.CurrentVersionPath].ToString(), "UpgradeLog.txt" + "." + $@"{DateTime.Now.ToShortDateString().Replace(@"/", @"_")}_{DateTime.Now.ToShortTimeString().Replace(@":", @"_")}"+ ".txt"), true);
 
                     var act = new clsAction_DeleteFolder();
                     act.Execute(DicExternalParameters[eSystemActionParameter.UpgradeProgressPath].ToString(), null);

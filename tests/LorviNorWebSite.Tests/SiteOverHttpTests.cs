@@ -108,8 +108,7 @@ namespace LorviNorWebSite.Tests
             write("site/Services/AllServices.svc", File.ReadAllText(Path.Combine(source, "src", "Services", "AllServices.svc")));
             write("site/Web.config", File.ReadAllText(Path.Combine(source, "src", "Web.config")).Replace("\\var\\lib\\lorvinor\\", _root.Replace('/', '\\') + "\\"));
             write("Prod/WebApps/DalraZo.WebSite/index.html", "old site");
-            write("Upgrade/CurrentVersion/VersionInfo.json", "{\"Version\":\"1.50.5\",\"BuildNumber\":1,\"MinUpgradeVersion\":\"1.0.0\"}");
-            write("applicationHost.xml", "<configuration><applicationPools><add name=\"DalraZo.website\" state=\"Started\"/></applicationPools></configuration>");
+            Process.Start("sh", $"{Path.Combine(source, "lay-lorvinor.sh")} {_root}").WaitForExit();
 
             // an update package in 013's .upd form
             string package = Path.Combine(_root, "LorviNor_Version_1_50_8_2.upd");

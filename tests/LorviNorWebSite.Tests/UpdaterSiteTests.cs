@@ -109,6 +109,20 @@ namespace LorviNorWebSite.Tests
         }
 
         [Fact]
+        public void UpgradeAfterRollback_InstallsThePackageAgain()
+        {
+            string package = buildPackage();
+            foreach (bool rollBack in new[] { false, true, false })
+                Assert.False(waitForEnd(clsMngStat_LorviNorAPI.StartLorviNor(rollBack ? new clsAvailableUpdate() : availableUpdate(package), rollBack)).IsCriticalError);
+            Assert.Equal("new site", File.ReadAllText(_root + "\\prod\\WebApps\\DalraZo.WebSite\\index.html"));
+            Assert.Equal("1.50.8", clsMngStat_LorviNorAPI.GetLorviNorInfo().CurrentVersion);
+
+            waitForEnd(clsMngStat_LorviNorAPI.StartLorviNor(new clsAvailableUpdate(), true));
+            Assert.Equal("old site", File.ReadAllText(_root + "\\prod\\WebApps\\DalraZo.WebSite\\index.html"));
+            Assert.Equal("1.50.5", clsMngStat_LorviNorAPI.GetLorviNorInfo().CurrentVersion);
+        }
+
+        [Fact]
         public void Download_ChecksTheHashOfWhatTheMainSiteServes()
         {
             string package = buildPackage();
