@@ -73,7 +73,7 @@ namespace CommunicatorII
 
                 DataTable dtTemp = webAppData.Tables[0];
 
-                if (dtTemp.TableName == "HouseNumbersToScan ")
+                if (dtTemp.TableName == "HouseNumbersToScan")
                 {
                     foreach (DataRow item in dtTemp.Rows)
                     {

@@ -156,6 +156,20 @@ namespace DalraZo.GatewayBL.Tests
         }
 
         [Fact]
+        public void TheCommunicatorsStartUpRequestsGetTheFarmNameAndHouses()
+        {
+            var settings = clsMngStat_GatewayDB.GatewayData.GatewayData_UserSettings;
+            settings.GatewayAliasName = "North";
+            settings.DicHousesToScan = new Dictionary<int, string>() { { 1, "" }, { 2, "" } };
+
+            // as the communicator asks at its start (ClsConnectToWebApp.GetData) and the site answers it (AllServices.GetData)
+            DataSet startUp = clsCryptoHelper.DecryptToDataSet(clsMngStat_Communicator.GetDataEncryptedForComm(eAlarmSystemDataTypes.StartUpTables));
+            Assert.Equal("North", startUp.Tables["Settings"].Select("key = 'FarmName'").Single()["value"]);
+            DataSet houses = clsCryptoHelper.DecryptToDataSet(clsMngStat_Communicator.GetDataEncryptedForComm(eAlarmSystemDataTypes.GetHouseNumbersToScan));
+            Assert.Equal(new[] { "1", "2" }, houses.Tables["HouseNumbersToScan"].Rows.Cast<DataRow>().Select(e => e["HouseNumber"].ToString()));
+        }
+
+        [Fact]
         public void TheCollectSettingsAreSavedOnlyWhenTheFtpServerTakesAFile()
         {
             string ftpRoot = Path.Combine(clsMngStat_AppSettings.GatewayDBFolder, "ftp");

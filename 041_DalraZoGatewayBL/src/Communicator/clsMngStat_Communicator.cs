@@ -226,10 +226,12 @@ namespace DalraZo.GatewayBL.Communicator
                     rtnDS = ExportAlarmSettingsToDataSet((clsAlarmSettings)prmStateObj);
                     break;
                 case eAlarmSystemDataTypes.GatewayStartUp:
+                case eAlarmSystemDataTypes.StartUpTables: // the names the communicator asks by (ClsConnectToWebApp)
                     rtnDS = ExportStartupTablesToDataSet();
                     break;
 
                 case eAlarmSystemDataTypes.GatewayHouseCheck:
+                case eAlarmSystemDataTypes.GetHouseNumbersToScan:
                     rtnDS = ExportHouseNumbersToScanToDataSet();
                     break;
 
