@@ -95,6 +95,18 @@ namespace CommunicatorII.Tests
         }
 
         [Fact]
+        public void AnUnknownRequestedTypeIsAnsweredWithAnErrorAndTheServiceGoesOn()
+        {
+            Rest(client =>
+            {
+                var error = Assert.Throws<WebException>(() => client.DownloadString(Url("SetAlarmSystemNotification?RequestedType=NoSuchType&MyDataSet=x")));
+                Assert.Equal(HttpStatusCode.BadRequest, ((HttpWebResponse)error.Response).StatusCode);
+                Post(client, "SetFarmName", "{\"name\":\"After Farm\"}");
+                Assert.Equal("After Farm", JsonConvert.DeserializeObject<string>(client.DownloadString(Url("GetFarmName"))));
+            });
+        }
+
+        [Fact]
         public void ATwoParameterPostRuns()
         {
             var operators = new DataTable("Operators");

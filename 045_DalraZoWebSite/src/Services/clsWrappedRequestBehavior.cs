@@ -46,6 +46,7 @@ namespace DalraZo.WebSite.Services
                 if (objOperation != null)
                     objDispatchOperation.Formatter = new clsWrappedRequestFormatter(objOperation, objDispatchOperation.Formatter, lbReadsRequest);
             }
+            endpointDispatcher.ChannelDispatcher.ErrorHandlers.Add(new clsWebErrorHandler());
         }
 
         public void Validate(ServiceEndpoint endpoint) { }
@@ -164,13 +165,7 @@ namespace DalraZo.WebSite.Services
             }
             catch (Exception ex)
             {
-                // Answered as a JSON string with status 500.
-                Message objError = Message.CreateMessage(messageVersion, null, ex.Message, new DataContractJsonSerializer(typeof(string)));
-                objError.Properties.Add(WebBodyFormatMessageProperty.Name, new WebBodyFormatMessageProperty(WebContentFormat.Json));
-                HttpResponseMessageProperty objResponse = new HttpResponseMessageProperty { StatusCode = HttpStatusCode.InternalServerError };
-                objResponse.Headers[HttpResponseHeader.ContentType] = "application/json; charset=utf-8";
-                objError.Properties.Add(HttpResponseMessageProperty.Name, objResponse);
-                return objError;
+                return CreateErrorMessage(messageVersion, ex.Message, HttpStatusCode.InternalServerError);
             }
             // A void operation under a self-hosted WebServiceHost writes no body: its answer stays empty.
             byte[] abytWritten = objBuffer.ToArray();
@@ -181,6 +176,17 @@ namespace DalraZo.WebSite.Services
             Message objWritten = Message.CreateMessage(objReply.Version, objReply.Headers.Action, objReader);
             objWritten.Properties.CopyProperties(objReply.Properties);
             return objWritten;
+        }
+
+        /// <summary>An error answered as a JSON string with the given status.</summary>
+        public static Message CreateErrorMessage(MessageVersion prmVersion, string prmText, HttpStatusCode prmStatus)
+        {
+            Message objError = Message.CreateMessage(prmVersion, null, prmText, new DataContractJsonSerializer(typeof(string)));
+            objError.Properties.Add(WebBodyFormatMessageProperty.Name, new WebBodyFormatMessageProperty(WebContentFormat.Json));
+            HttpResponseMessageProperty objResponse = new HttpResponseMessageProperty { StatusCode = prmStatus };
+            objResponse.Headers[HttpResponseHeader.ContentType] = "application/json; charset=utf-8";
+            objError.Properties.Add(HttpResponseMessageProperty.Name, objResponse);
+            return objError;
         }
 
         /// <summary>
@@ -207,6 +213,22 @@ namespace DalraZo.WebSite.Services
                 return objField.GetValue(prmObj);
             PropertyInfo objProperty = prmObj.GetType().GetProperty(prmName, C_Flags);
             return objProperty == null ? null : objProperty.GetValue(prmObj);
+        }
+    }
+
+    /// <summary>
+    /// Answers with status 400 a request that fails before its operation runs (a query value that does not convert, such as a
+    /// name no enum member has). Mono's WCF makes no fault of it for a webHttp endpoint but one whose fault code has no namespace,
+    /// which its writer refuses on the listener's thread, ending the host's process. A fault another handler gives stays.
+    /// </summary>
+    public class clsWebErrorHandler : IErrorHandler
+    {
+        public bool HandleError(Exception error) { return false; }
+
+        public void ProvideFault(Exception error, MessageVersion version, ref Message fault)
+        {
+            if (fault == null)
+                fault = clsWrappedRequestFormatter.CreateErrorMessage(version, error.Message, HttpStatusCode.BadRequest);
         }
     }
 
