@@ -98,6 +98,12 @@ Public Class cControl_Smart
 
     Public Overrides Function ReadAndDisplayMainScreenData(ByVal TableObj As cTable, SelectedLanguage As Lang) As MainScreenTableReadProcessStates
         If Not ReadMainScreenTable() Then Return MainScreenTableReadProcessStates.ERROR_IN_READ_MAIN_TABLE
+        ' The main screen's parameters (which the dashboard reads) get what the table decodes.
+        m_objMainScreenParametersManager.UpdateItemValueByKey(MainScreenParametersKeys.Growth_Day, m_objMainScreen.Growth_Day, m_intControllerNumber)
+        m_objMainScreenParametersManager.UpdateItemValueByKey(MainScreenParametersKeys.Average_Temperature, m_objMainScreen.AverageTemperature, m_intControllerNumber)
+        m_objMainScreenParametersManager.UpdateItemValueByKey(MainScreenParametersKeys.Inside_Humidity, m_objMainScreen.Humidity, m_intControllerNumber)
+        m_objMainScreenParametersManager.UpdateItemValueByKey(MainScreenParametersKeys.Daily_Water, m_objMainScreen.Water, m_intControllerNumber)
+        LoadMainScreenParametersToGrid(TableObj, SelectedLanguage)
         Return MainScreenTableReadProcessStates.ReadSucceeded
     End Function
 

@@ -431,19 +431,23 @@ namespace DalraZoWebSite.Tests
         public void GatewayMode_EachFamilyIsScannedAndItsMainScreenValuesReachTheDashboard_OverHttp()
         {
             var units = new Dictionary<int, string> { [1] = "PlatinumPro", [2] = "AC2000Broiler", [3] = "AC2000Breeder", [6] = "RSW2", [7] = "Irrigation", [8] = "Smart" };
-            // the Platinum's dashboard (261): growth day 42; the AC2000 main screen (50, big endian): six status bytes, then growth day, two pressures,
+            // the Platinum's dashboard (261, little endian): daily water (tenths, Single) at 8, growth day 42 at 48, average temperature (hundredths) at 62, humidity at 83;
+            // the AC2000 main screen (50, big endian): six status bytes, then growth day, two pressures,
             // inside temperature, target (hundredths), heat, cool, outside, humidity (tenths), outside humidity, target humidity, daily feed, three weights, daily water
             Func<short[], byte[]> bigEndian = values => values.SelectMany(v => Enumerable.Reverse(BitConverter.GetBytes(v))).ToArray();
             var tables = new Dictionary<int, Dictionary<int, byte[]>>
             {
-                [1] = new Dictionary<int, byte[]> { [261] = new byte[48].Concat(BitConverter.GetBytes((short)42)).Concat(new byte[974]).ToArray() },
-                [2] = new Dictionary<int, byte[]> { [50] = new byte[6].Concat(bigEndian(new short[] { 21, 0, 0, 0, 0, 0, 0, 0, 0, 0, 0, 0, 0, 0, 0, 1234 })).ToArray() },
-                [3] = new Dictionary<int, byte[]> { [50] = new byte[6].Concat(bigEndian(new short[] { 33, 0, 0, 0, 2550, 0, 0, 0, 655, 0, 0, 0, 0, 0, 0, 4321 })).ToArray() },
+                [1] = new Dictionary<int, byte[]> { [261] = new byte[8].Concat(BitConverter.GetBytes(13570f)).Concat(new byte[36]).Concat(BitConverter.GetBytes((short)42)).Concat(new byte[12])
+                    .Concat(BitConverter.GetBytes((short)2450)).Concat(new byte[19]).Concat(new byte[] { 66 }).Concat(new byte[940]).ToArray() },
+                [2] = new Dictionary<int, byte[]> { [50] = new byte[6].Concat(bigEndian(new short[] { 21, 0, 0, 2675, 0, 0, 0, 0, 612, 0, 0, 0, 0, 0, 0, 1234 })).ToArray() },
+                [3] = new Dictionary<int, byte[]> { [50] = new byte[6].Concat(bigEndian(new short[] { 33, 0, 0, 2410, 2550, 0, 0, 0, 655, 0, 0, 0, 0, 0, 0, 4321 })).ToArray() },
                 // the RSW2's (44, version 4): alarm info and five alarms, flock (Int32), daily feeds, silos, growth day, then mode, augers, alarm, feed by quantity, cycle
                 [6] = new Dictionary<int, byte[]> { [44] = bigEndian(new short[] { 0, 0, 0, 0, 0, 0, 0, 7, 120, 130, 1500, 1600, 28 }).Concat(new byte[] { 0, 1, 0, 0, 0, 1 }).ToArray() },
                 // the Irrigation's (12, little endian): 33 status bytes, the EC/pH programs and actuals, average temperature 23.5; its EC/pH status (60): EC target, actual 2.5 (hundredths)
                 [7] = new Dictionary<int, byte[]> { [12] = new byte[41].Concat(BitConverter.GetBytes((short)235)).Concat(new byte[47]).ToArray(),
-                    [60] = new byte[6].Concat(BitConverter.GetBytes(250f)).Concat(new byte[192]).ToArray() }
+                    [60] = new byte[6].Concat(BitConverter.GetBytes(250f)).Concat(new byte[192]).ToArray() },
+                // the Smart's (11, little endian): alarms and relays, daily water (UInt32) at 92, growth day at 118, humidity (tenths), average temperature (hundredths)
+                [8] = new Dictionary<int, byte[]> { [11] = new byte[92].Concat(BitConverter.GetBytes(860u)).Concat(new byte[22]).Concat(new short[] { 12, 583, 2275 }.SelectMany(BitConverter.GetBytes)).Concat(new byte[29]).ToArray() }
             };
             using (var line = new ControllerLine(units, tables))
             {
@@ -462,10 +466,15 @@ namespace DalraZoWebSite.Tests
                     push.CreateHubProxy("notificationsServices");
                     push.Start().Wait(30000);
                     JToken dashboard = null;
-                    Func<int, string> growthDay = house => (string)dashboard?.SelectToken($"reponseObj.DicComparisonItems.Growth_Day.House{house}");
-                    for (int i = 0; i < 60 && !(growthDay(2) == "21" && growthDay(3) == "33" && growthDay(6) == "28"); i++, Thread.Sleep(1000))
+                    Func<string, int, string> field = (name, house) => (string)dashboard?.SelectToken($"reponseObj.DicComparisonItems.{name}.House{house}");
+                    Func<int, string> growthDay = house => field("Growth_Day", house);
+                    for (int i = 0; i < 60 && !(growthDay(2) == "21" && growthDay(3) == "33" && growthDay(6) == "28" && growthDay(8) == "12"); i++, Thread.Sleep(1000))
                         dashboard = post(services + "GetSiteControllersInfo", "{}", token);
-                    Assert.Equal(new[] { "21", "33", "28" }, new[] { 2, 3, 6 }.Select(growthDay));
+                    Assert.Equal(new[] { "21", "33", "28", "12" }, new[] { 2, 3, 6, 8 }.Select(growthDay));
+                    // each house's main-screen values, under the dashboard's names (the RSW2's main screen has none of them)
+                    Assert.Equal(new[] { "24.5", "26.75", "24.1", "", "23.5", "22.75" }, units.Keys.Select(h => field("Temperature_Current", h)));
+                    Assert.Equal(new[] { "66", "61.2", "65.5", "58.3" }, new[] { 1, 2, 3, 8 }.Select(h => field("Humidity_Current", h)));
+                    Assert.Equal(new[] { "1357", "1234", "4321", "860" }, new[] { 1, 2, 3, 8 }.Select(h => field("Water_Daily", h)));
                     Assert.Equal(new[] { "PLATINUM_PLUS_PRO_BROILER_PRECISION", "AC2000_BROILER", "AC2000_BREEDER", "RSW2", "IRRIGATION", "SMART" },
                         dashboard["reponseObj"]["FarmHouses"].Select(h => (string)h["HouseControllerTypeInfo"]["ControllerTypeStr"]));
                     Assert.Equal("42", growthDay(1));
