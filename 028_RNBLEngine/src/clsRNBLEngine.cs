@@ -157,6 +157,8 @@ namespace RNBLEngine
             if (OnScanProgress != null)
             {
                 clsHouseScan houseScan = convertObjectTo<clsHouseScan>(prmHouseScan);
+                // the engine's messages number one more (GET_VERSION_HAS_FAILED_TRYING_AGAIN) than the interface's: each is taken by its name
+                Enum.TryParse(prmHouseScan.eScanUpdateMessage.ToString(), out houseScan.eScanUpdateMessage);
                 OnScanProgress(this, prmHouseNumber, prmRoomNumber, houseScan);
             }
         }

@@ -170,8 +170,13 @@ Partial Public Class clsControllerManager
 
                     Utilities.WriteLoggerFile("clsControllerManager", "RequestsWorkingProcess", m_intControllerNumber, 0,
                                   "RequestsWorkingProcess is sleeping because in scan.", 0, config_set.DebugSet.LogScanProcess, True, "", False, True)
-                    ' While any scan is in progress, this loop takes no requests.
-                    Thread.Sleep(config_set.global_set.TaskSleepInScanProcess)
+                    ' While any scan is in progress, this loop takes no requests: it sleeps until the
+                    ' scan ends, TaskSleepInScanProcess at most.
+                    Dim intSlept As Integer = 0
+                    While IsInScanProcess AndAlso intSlept < config_set.global_set.TaskSleepInScanProcess
+                        Thread.Sleep(50)
+                        intSlept += 50
+                    End While
 
                 ElseIf RequestQueue.PeekRequest IsNot Nothing Then
 

@@ -518,6 +518,14 @@ namespace DalraZoWebSite.Tests
                 Assert.True((bool)saved["reponseObj"]["IsSucceed"], saved.ToString());
                 data = post(services + "RNBL_GetCommandData", new JObject { ["prmGetCommandDataParams"] = getParams }.ToString());
                 Assert.Equal("31", (string)data["reponseObj"]["dsData"]["Data"][0]["Vent"]);
+                // an empty heat is refused and stays in the page's table (as the gateway keeps its page's edits): the save that fills it is taken
+                Func<JObject, JObject> save = changes => post(services + "RNBL_SaveCommandData", new JObject { ["prmSaveCommandDataParams"] = new JObject
+                {
+                    ["HouseNumber"] = 1, ["RoomNumber"] = 0, ["CommandID"] = 10, ["ClientLanguageIndex"] = 1, ["DicGridDataChanges"] = changes
+                } }.ToString());
+                Assert.False((bool)save(new JObject { ["0"] = new JObject { ["RowNum"] = 0, ["FieldName"] = "Heat", ["FieldValue"] = "" } })["reponseObj"]["IsSucceed"]);
+                saved = save(new JObject { ["0"] = new JObject { ["RowNum"] = 0, ["FieldName"] = "Heat", ["FieldValue"] = "27" }, ["1"] = new JObject { ["RowNum"] = 0, ["FieldName"] = "Vent", ["FieldValue"] = "31" } });
+                Assert.True((bool)saved["reponseObj"]["IsSucceed"], saved.ToString());
                 // the stand-in keeps it: day 1's vent, after the day number, as a big-endian float
                 Assert.Equal(31f, BitConverter.ToSingle(File.ReadAllBytes(Path.Combine(line.Folder, "farm", "1", "10.bin")).Skip(2).Take(4).Reverse().ToArray(), 0));
             }

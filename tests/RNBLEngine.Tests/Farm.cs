@@ -163,4 +163,12 @@ namespace RNBLEngine.Tests
         {
         }
     }
+
+    /// <summary>House 2 of the same farm alone, to which a rescan (the gateway's InitializeVelvonoNet) adds others.</summary>
+    public class OneHouseFarm : Farm
+    {
+        public OneHouseFarm() : base(eInterfaceConfiguration.Unique, new List<int> { 2 })
+        {
+        }
+    }
 }

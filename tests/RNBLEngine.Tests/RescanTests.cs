@@ -1,0 +1,55 @@
+using System;
+using System.Collections.Generic;
+using System.Linq;
+using System.Threading;
+using Velvono.Interfaces;
+using Velvono.Interfaces.Models;
+using Xunit;
+
+namespace RNBLEngine.Tests
+{
+    /// <summary>A rescan of some houses, as the gateway's InitializeVelvonoNet asks it (ReScanFarm, not a full one).</summary>
+    public class RescanTests : IClassFixture<OneHouseFarm>
+    {
+        private readonly OneHouseFarm m_farm;
+
+        public RescanTests(OneHouseFarm farm)
+        {
+            m_farm = farm;
+        }
+
+        private eRNBLResult ReadCurve()
+        {
+            eRNBLResult got = eRNBLResult.API_NULL_RESULT;
+            var done = new ManualResetEvent(false);
+            m_farm.Engine.GetTable(new GetTableCallArguments(Guid.NewGuid().ToString(), "test", 2, 0, 10, 1, (res, h, r, m, id, ds) => { got = res; done.Set(); }, true));
+            Assert.True(done.WaitOne(60000), "no GetTable callback");
+            return got;
+        }
+
+        [Fact]
+        public void ARescanOfAHouseThatDoesNotAnswerEndsWithItNotFoundAndTheOtherHousesStayReadable()
+        {
+            Assert.Equal(eRNBLResult.API_SUCCESS, ReadCurve());
+            var ready = new ManualResetEvent(false);
+            OnSiteControllersReadyEventHandler handler = (s, d) => ready.Set();
+            m_farm.Engine.OnSiteControllersReady += handler;
+            try
+            {
+                // house 6 is on the line, house 9 is not
+                m_farm.Engine.ReScanFarm(new List<int> { 6, 9 }, false);
+                Assert.True(ready.WaitOne(60000), "the rescan did not end");
+            }
+            finally
+            {
+                m_farm.Engine.OnSiteControllersReady -= handler;
+            }
+            Assert.Equal(new[] { 2, 6 }, m_farm.SiteControllers.Keys.OrderBy(k => k));
+            lock (m_farm.Scan)
+                Assert.Contains(m_farm.Scan, s => s.intHouseNumber == 9 && s.eScanUpdateType == eScanUpdateType.PING
+                    && s.eScanUpdateResult == eScanUpdateResult.FAILED && s.eScanUpdateMessage == eScanUpdateMessage.CONTROLLER_NOT_FOUND);
+            // the house that was read before the rescan is read again at once
+            Assert.Equal(eRNBLResult.API_SUCCESS, ReadCurve());
+        }
+    }
+}
