@@ -344,32 +344,32 @@ namespace DalraZo.Core
                     {
                         if (containsHeaderText)
                         {
-                            dr["HeaderText"] = clsFarmUser.MultiLanguageManagerObj.GetValue(prmLanguage, dr["HeaderText"].ToString());
+                            dr["HeaderText"] = clsFarmUser.MultiLanguageManagerObj.GetLanguageValueByKey(prmLanguage, dr["HeaderText"].ToString());
                         }
 
                         if (containsMobileHeaderText)
                         {
-                            dr["MobileHeaderText"] = clsFarmUser.MultiLanguageManagerObj.GetValue(prmLanguage, dr["MobileHeaderText"].ToString());
+                            dr["MobileHeaderText"] = clsFarmUser.MultiLanguageManagerObj.GetLanguageValueByKey(prmLanguage, dr["MobileHeaderText"].ToString());
                         }
 
                         if (containsCaptionText)
                         {
-                            dr["CaptionText"] = clsFarmUser.MultiLanguageManagerObj.GetValue(prmLanguage, dr["CaptionText"].ToString());
+                            dr["CaptionText"] = clsFarmUser.MultiLanguageManagerObj.GetLanguageValueByKey(prmLanguage, dr["CaptionText"].ToString());
                         }
 
                         if (containsMobileCaptionText)
                         {
-                            dr["MobileCaptionText"] = clsFarmUser.MultiLanguageManagerObj.GetValue(prmLanguage, dr["MobileCaptionText"].ToString());
+                            dr["MobileCaptionText"] = clsFarmUser.MultiLanguageManagerObj.GetLanguageValueByKey(prmLanguage, dr["MobileCaptionText"].ToString());
                         }
 
                         if (containsGroupName)
                         {
-                            dr["GroupName"] = clsFarmUser.MultiLanguageManagerObj.GetValue(prmLanguage, dr["GroupName"].ToString());
+                            dr["GroupName"] = clsFarmUser.MultiLanguageManagerObj.GetLanguageValueByKey(prmLanguage, dr["GroupName"].ToString());
                         }
 
                         if (containsMobileGroupName)
                         {
-                            dr["MobileGroupName"] = clsFarmUser.MultiLanguageManagerObj.GetValue(prmLanguage, dr["MobileGroupName"].ToString());
+                            dr["MobileGroupName"] = clsFarmUser.MultiLanguageManagerObj.GetLanguageValueByKey(prmLanguage, dr["MobileGroupName"].ToString());
                         }
 
                         if (containsListOfValues)
@@ -386,7 +386,7 @@ namespace DalraZo.Core
                                         continue;
                                     }
 
-                                    lvItemArray[0] = clsFarmUser.MultiLanguageManagerObj.GetValue(prmLanguage, lvItemArray[0]);
+                                    lvItemArray[0] = clsFarmUser.MultiLanguageManagerObj.GetLanguageValueByKey(prmLanguage, lvItemArray[0]);
                                     lvArray[i] = string.Join(c_listOfValuesTextValueDelimiter, lvItemArray);
                                 }
 
@@ -408,7 +408,7 @@ namespace DalraZo.Core
                                         continue;
                                     }
 
-                                    lvItemArray[0] = clsFarmUser.MultiLanguageManagerObj.GetValue(prmLanguage, lvItemArray[0]);
+                                    lvItemArray[0] = clsFarmUser.MultiLanguageManagerObj.GetLanguageValueByKey(prmLanguage, lvItemArray[0]);
                                     lvArray[i] = string.Join(c_listOfValuesTextValueDelimiter, lvItemArray);
                                 }
 
@@ -738,7 +738,7 @@ namespace DalraZo.Core
                     //update language values
                     foreach (string colName in lstCategoryFieldNames)
                     {
-                        dataDr[colName] = clsFarmUser.MultiLanguageManagerObj.GetValue(prmFarmUser.Language, dataDr[colName].ToString());
+                        dataDr[colName] = clsFarmUser.MultiLanguageManagerObj.GetLanguageValueByKey(prmFarmUser.Language, dataDr[colName].ToString());
                     }
 
                     //parse dates
@@ -1192,7 +1192,7 @@ namespace DalraZo.Core
 
                                 for (int rowIndex = fromRow; rowIndex <= toRow && rowIndex < dtData.Rows.Count; rowIndex++)
                                 {
-                                    groupName = clsFarmUser.MultiLanguageManagerObj.GetValue(prmFarmUser.Language, drVisible["GroupName"].ToString());
+                                    groupName = clsFarmUser.MultiLanguageManagerObj.GetLanguageValueByKey(prmFarmUser.Language, drVisible["GroupName"].ToString());
 
                                     // each group keeps the index of its first row to keep the sort by rows index
                                     if (!dicGroupsLastValue.ContainsKey(groupName))
@@ -1684,7 +1684,7 @@ namespace DalraZo.Core
                 {
 
                     string originalDeviceName = drData["RelayTest_DeviceName"].ToString();
-                    string translatedDeviceName = clsFarmUser.MultiLanguageManagerObj.GetValue(prmFarmUser.Language, originalDeviceName);
+                    string translatedDeviceName = clsFarmUser.MultiLanguageManagerObj.GetLanguageValueByKey(prmFarmUser.Language, originalDeviceName);
                     drData["RelayTest_DeviceName"] = translatedDeviceName;
 
                     //create or get extension group
@@ -1798,12 +1798,12 @@ namespace DalraZo.Core
             {
 
                 workerDr = dtResult.NewRow();
-                workerDr["Category"] = clsFarmUser.MultiLanguageManagerObj.GetValue(prmFarmUser.Language, dr[prmGroupBy].ToString());
+                workerDr["Category"] = clsFarmUser.MultiLanguageManagerObj.GetLanguageValueByKey(prmFarmUser.Language, dr[prmGroupBy].ToString());
                 if (containsPositionColumn)
                 {
                     workerDr["PositionNumber"] = dr["ParameterPosition"];
                 }
-                string valueTxt = clsFarmUser.MultiLanguageManagerObj.GetValue(prmFarmUser.Language, dr["ParameterValue"].ToString());
+                string valueTxt = clsFarmUser.MultiLanguageManagerObj.GetLanguageValueByKey(prmFarmUser.Language, dr["ParameterValue"].ToString());
                 if (containsUnitTypeColumn)
                 {
                     string unitType = dr["ParameterUnitType"].ToString();
@@ -1958,7 +1958,7 @@ namespace DalraZo.Core
 
                     if (devicesTableContainsDisplayNameField)
                     {
-                        dr["ParameterDisplayName"] = clsFarmUser.MultiLanguageManagerObj.GetValue(prmFarmUser.Language, dr["ParameterDisplayName"].ToString());
+                        dr["ParameterDisplayName"] = clsFarmUser.MultiLanguageManagerObj.GetLanguageValueByKey(prmFarmUser.Language, dr["ParameterDisplayName"].ToString());
                     }
 
                     if (!string.IsNullOrWhiteSpace(prefixKeyName))
@@ -2040,7 +2040,7 @@ namespace DalraZo.Core
                         }
                         else
                         {
-                            convVal = clsFarmUser.MultiLanguageManagerObj.GetValue(prmFarmUser.Language, convVal);
+                            convVal = clsFarmUser.MultiLanguageManagerObj.GetLanguageValueByKey(prmFarmUser.Language, convVal);
                         }
 
                         dr[prmValueColumnName] = convVal;
@@ -2211,7 +2211,7 @@ namespace DalraZo.Core
                             }
                             else if (!string.IsNullOrEmpty(convVal) && !rgxStartWithNumbers.IsMatch(convVal))
                             {
-                                convVal = clsFarmUser.MultiLanguageManagerObj.GetValue(prmFarmUser.Language, convVal);
+                                convVal = clsFarmUser.MultiLanguageManagerObj.GetLanguageValueByKey(prmFarmUser.Language, convVal);
                             }
 
                             currDrView[prefixKeyName] = convVal;
