@@ -95,7 +95,7 @@ Public Class TemperatureCurve
         m_intRecordSize = Len(m_objTemperatureCurve)
 
 
-        ' Column layout. STANDARD: day 0, target 1, heat 2, tunnel 3, low alarm 4, high alarm 5,
+        ' Column layout. STANDART: day 0, target 1, heat 2, tunnel 3, low alarm 4, high alarm 5,
         ' tunnel high alarm 6 (memory version 17 and up). Other modes have no heat or tunnel
         ' column: low alarm 2, high alarm 3, tunnel high alarm 4. Columns not assigned here stay
         ' 0.
@@ -228,7 +228,7 @@ Public Class TemperatureCurve
     Public Overrides Sub SetRowsAndColsNum()
         m_intTableTotalRows = 15
 
-        ' Column count. Example: version 3, STANDARD, type 1106 or 1117, two floor heating outputs
+        ' Column count. Example: version 3, STANDART, type 1106 or 1117, two floor heating outputs
         ' gives 7 + 2 = 9 columns. The floor columns are then TUN_HI_COL + 1 and TUN_HI_COL + 2,
         ' that is 7 and 8.
         Select Case Table_Version
@@ -356,7 +356,7 @@ Public Class TemperatureCurve
         Select Case Table_Version
             Case 1, 2
                 ' The list is rebuilt from scratch on each call. Fields with no grid column in the
-                ' current mode keep the structure default of 0: heat and cool outside STANDARD,
+                ' current mode keep the structure default of 0: heat and cool outside STANDART,
                 ' and floor heating when no output is connected.
                 DalnoMex.Utilities.DisposeObject(m_listStructTemperatureCurve)
                 m_listStructTemperatureCurve = New List(Of TemperatureCurve_Struct)
@@ -477,7 +477,7 @@ Public Class TemperatureCurve
         End If
 
         If m_objProgramSetup.VentMode = DalnoMex.VentMode.STANDARD Then
-            ' Case order matters. Outside STANDARD mode, HEAT_COL and TUNNEL_COL stay 0, and below
+            ' Case order matters. Outside STANDART mode, HEAT_COL and TUNNEL_COL stay 0, and below
             ' memory version 17 TUN_HI_COL stays 0 too, so they equal DAY_COL. Select Case takes
             ' the first matching case, so DAY_COL must stay first and column 0 then gets the day
             ' range. Likewise TUN_HI_COL + 1 can equal TARGET_COL, which is matched earlier.
