@@ -75,14 +75,15 @@ Public Enum DevicesGroups As Byte
     COOL
     TIMER
     VAR_SPEED_FAN
-    ' Names that callers in other parts use: an alias stands for the member it means; no source numbers the rest.
-    Atmospheric_Light = 12
-    Cooling_Controls = 13
+    ' Names that callers in other parts use, numbered as 006's ControllersDevicesGroups.db numbers their groups
+    ' (Light, Cool, Silo, VentSpeed, ExhaustFan, Heat, CurtainOpen).
+    Atmospheric_Light = 24
+    Cooling_Controls = 8
     DEV_GROUP_SILO = 17
-    Exhausters_2_speeds = 15
-    Exhausters_ON_OFF = 16
-    Heat_Controls = 17
-    Screen_Curtains_Open_Close = 18
+    Exhausters_2_speeds = 33
+    Exhausters_ON_OFF = 6
+    Heat_Controls = 1
+    Screen_Curtains_Open_Close = 11
 End Enum
 
 
