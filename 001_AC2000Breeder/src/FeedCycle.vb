@@ -1,6 +1,3 @@
-Imports DalnoMex
-Imports SolnoLio
-
 ''' <summary>
 ''' Added for issue 6: the feed cycle length (days) that ManagementTimeAndGrowthDay asks for by
 ''' name as the upper bound of the day of cycle; one Int16 from offset 1. The command ID is not

@@ -1,5 +1,3 @@
-Imports AC2000_Broiler
-
 ''' <summary>
 ''' Added for issue 6: the male mortality history that NewHistoryMortality and
 ''' MortalityManagement ask for by name; it fills the male columns beside the female history.

@@ -1,6 +1,3 @@
-Imports SolnoLio
-Imports DalnoMex
-
 ''' <summary>
 ''' Added for issue 6: the temperature calibration table that TestTemperatureHelper asks for by
 ''' name. It holds one Int16 offset per sensor, read from offset 1, indexed 1 to 6 as

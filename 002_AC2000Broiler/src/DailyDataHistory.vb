@@ -1,6 +1,3 @@
-Imports DalnoMex
-Imports SolnoLio
-
 ''' <summary>
 ''' Added for issue 6: a history table of one value a day (the breeder's mortality, eggs and
 ''' hatches). A record holds the day's value and the running total from the first day read;

@@ -1,5 +1,3 @@
-Imports DalnoMex
-
 ''' <summary>
 ''' One device slot of a group. Its ID packs the group ID, the zero-based device number and the IO
 ''' type into a DeviceID; it is connected while it holds card data.

@@ -1,5 +1,3 @@
-Imports DalnoMex
-
 Partial Public Class clsDeviceGroup
 
     ''' <summary>

@@ -1,5 +1,3 @@
-Imports System.Runtime.CompilerServices
-
 ''' <summary>
 ''' Row counters in the table classes call counter.increase: each returns the old value and
 ''' increments the caller's variable, as Utilities.increase does.

@@ -1,5 +1,3 @@
-Imports DalnoMex
-
 ''' <summary>
 ''' Positions of the metadata columns that cXMLTable reads by number. A sub-header's options are
 ''' its list of values ("Off:0;On:1").

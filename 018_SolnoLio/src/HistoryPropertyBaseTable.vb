@@ -1,5 +1,3 @@
-Imports DalnoMex
-
 ''' <summary>
 ''' The property table of a history table: the controller's database signature, the table
 ''' signature and the controller's current record index, in that order, 4 bytes each.

@@ -1,5 +1,3 @@
-Imports DalnoMex
-
 ''' <summary>
 ''' Base of the AC2000 (broiler and breeder) tables. Its properties carry the names of the
 ''' AC2000TablesPreferencesInitiatorObj fields, so InitializeTable (SetPreferencesValues) fills

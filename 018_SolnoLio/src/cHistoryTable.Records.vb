@@ -1,5 +1,3 @@
-Imports DalnoMex
-
 ''' <summary>
 ''' The block-wise read of a history table: each ReadData call reads the next block of records, as
 ''' many as fit in one protocol block; once none is left the read process stops, so

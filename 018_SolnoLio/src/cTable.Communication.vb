@@ -1,5 +1,3 @@
-Imports DalnoMex
-
 ''' <summary>
 ''' The members of cTable that cTable.vb leaves out. The communication half reads and writes the
 ''' table through the message assembly that the preferences hand in (017's MessageAssembly, called

@@ -1,7 +1,3 @@
-Imports DalnoMex
-Imports System.IO
-Imports System.Xml.Serialization
-
 ''' <summary>
 ''' One configuration of a house (card map, IO map or program), kept as an XML file named
 ''' prefix + signature + CONFIG_FILE_NAME_SUFFIX in the house's folder under the config folder. A

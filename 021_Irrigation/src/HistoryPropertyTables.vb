@@ -1,5 +1,3 @@
-Imports SolnoLio
-
 ''' <summary>
 ''' The property tables that the engine creates by name in this assembly: cIrrigationHistoryTable
 ''' asks for "DailyHistoryPropertyTable" before a history table sets its own, and HistoryAlarms

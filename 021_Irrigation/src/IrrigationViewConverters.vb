@@ -1,6 +1,3 @@
-Imports System.Runtime.CompilerServices
-Imports DalnoMex
-
 ''' <summary>
 ''' Command ids, logger levels and the value-to-view converters that the irrigation tables call
 ''' and that no other part holds. Raw readings of 10000 mark a missing value and 10001 an

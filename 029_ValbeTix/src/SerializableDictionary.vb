@@ -1,7 +1,3 @@
-Imports System.Xml
-Imports System.Xml.Schema
-Imports System.Xml.Serialization
-
 Namespace Global.CSharpLibraries
 
     ''' <summary>

@@ -1,6 +1,3 @@
-Imports DalnoMex
-Imports SolnoLio
-
 ''' <summary>
 ''' The table a designer controller (cControl_Designer) opens for a menu: it has no controller
 ''' behind it, so it holds the menu's command ID and main class name and no data.

@@ -1,5 +1,3 @@
-Imports DalnoMex
-
 ''' <summary>
 ''' Menu IDs of the settings tables that Send To All checks (clsSite.CompareRelays). They are the
 ''' MenuID values of the menu data files (Data\Setting\Metadata\{type}_MenuList.json: CoolPad,
