@@ -85,7 +85,11 @@ Public Class Farm
         If Gateway IsNot Nothing Then Gateway.Dispose()
         For Each started As Process In {m_simulator, m_socat}
             If started IsNot Nothing AndAlso Not started.HasExited Then
-                started.Kill()
+                Try
+                    started.Kill()
+                Catch ex As ComponentModel.Win32Exception ' it ended by itself meanwhile
+                Catch ex As InvalidOperationException
+                End Try
                 started.WaitForExit()
             End If
         Next

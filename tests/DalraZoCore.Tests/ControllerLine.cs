@@ -47,7 +47,7 @@ namespace DalraZoCore.Tests
             {
                 if (!started.HasExited)
                 {
-                    started.Kill();
+                    try { started.Kill(); } catch (System.ComponentModel.Win32Exception) { } catch (InvalidOperationException) { } // it ended by itself meanwhile
                     started.WaitForExit();
                 }
             }

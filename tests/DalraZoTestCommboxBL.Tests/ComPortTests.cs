@@ -34,7 +34,7 @@ namespace DalraZo.TestCommbox.BL.Tests
             }
             finally
             {
-                socat.Kill();
+                try { socat.Kill(); } catch (System.ComponentModel.Win32Exception) { } catch (InvalidOperationException) { } // it ended by itself meanwhile
             }
         }
     }

@@ -13,18 +13,6 @@ using Xunit;
 
 namespace DalraZoWebSite.Tests
 {
-    // Runs where the site's hosts (Debian's mono-fastcgi-server4 and nginx) are installed and the site's code is in its build.
-    public sealed class FactWhenSiteRunsAttribute : FactAttribute
-    {
-        public FactWhenSiteRunsAttribute()
-        {
-            if (SiteModesOverHttpTests.FindTool("fastcgi-mono-server4") == null || SiteModesOverHttpTests.FindTool("nginx") == null)
-                Skip = "fastcgi-mono-server4 or nginx is not installed";
-            else if (Type.GetType("DalraZo.WebSite.Global, DalraZo.WebSite") == null)
-                Skip = "the site's code (Global.asax.cs and the services) is not in DalraZo.WebSite.dll yet";
-        }
-    }
-
     // Sites of the given modes from their start, each under fastcgi-mono-server4 behind its nginx on free local ports, their folders made here.
     public class SiteModesOverHttpTests : IDisposable
     {
@@ -167,7 +155,7 @@ namespace DalraZoWebSite.Tests
             }
             foreach (Process fastCgi in _fastCgis.Where(p => !p.HasExited))
             {
-                fastCgi.Kill();
+                try { fastCgi.Kill(); } catch (System.ComponentModel.Win32Exception) { } catch (InvalidOperationException) { } // it ended by itself meanwhile
                 fastCgi.WaitForExit(10000);
             }
             try { Directory.Delete(_root, true); } catch (IOException) { }
@@ -190,7 +178,7 @@ namespace DalraZoWebSite.Tests
             return connectionString;
         }
 
-        [FactWhenSiteRuns]
+        [Fact]
         public void WebMode_SignupLoginAndFailedLogin_OverHttp()
         {
             string services = startSite("CentralWeb.config", "web", layCentralDatabase());
@@ -210,7 +198,7 @@ namespace DalraZoWebSite.Tests
             Assert.Equal(JTokenType.Null, failed["reponseObj"]["FarmUser"].Type);
         }
 
-        [FactWhenSiteRuns]
+        [Fact]
         public void CentralSiteAndGateway_AUserJoinsTheGatewayAndReadsItsControllerThroughTheCentralSite_OverHttp()
         {
             using (var line = new ControllerLine(2))
@@ -314,7 +302,7 @@ namespace DalraZoWebSite.Tests
             }
         }
 
-        [FactWhenSiteRuns]
+        [Fact]
         public void GatewayMode_ScansItsFarmReadsAControllerAndSuspendsRepeatedFailedLogins_OverHttp()
         {
             using (var line = new ControllerLine(2))
@@ -376,7 +364,7 @@ namespace DalraZoWebSite.Tests
             }
         }
 
-        [FactWhenSiteRuns]
+        [Fact]
         public void GatewayMode_ScansAnElementFarmShowsItsDashboardAndAlarmSavesASettingAndRescans_OverHttp()
         {
             using (var farm = new ElementFarm(Path.Combine(_root, "velvono"), 11, 12))
@@ -427,7 +415,7 @@ namespace DalraZoWebSite.Tests
             }
         }
 
-        [FactWhenSiteRuns]
+        [Fact]
         public void GatewayMode_EachFamilyIsScannedAndItsMainScreenValuesReachTheDashboard_OverHttp()
         {
             var units = new Dictionary<int, string> { [1] = "PlatinumPro", [2] = "AC2000Broiler", [3] = "AC2000Breeder", [6] = "RSW2", [7] = "Irrigation", [8] = "Smart" };
@@ -496,7 +484,7 @@ namespace DalraZoWebSite.Tests
             }
         }
 
-        [FactWhenSiteRuns]
+        [Fact]
         public void TouchMode_ReadsItsControllersMenuAndReadsAndSavesAValueOverTheLine_OverHttp()
         {
             // the panel's controller at the line's first address
@@ -523,7 +511,7 @@ namespace DalraZoWebSite.Tests
             }
         }
 
-        [FactWhenSiteRuns]
+        [Fact]
         public void TouchMode_APlatinumsHistoryComesBackAsRowsAndItsHouseCarriesItsType_OverHttp()
         {
             // the daily history's header (339): database and table signatures, last record index 3; the humidity history (84) holds
@@ -595,7 +583,7 @@ namespace DalraZoWebSite.Tests
         public void Dispose()
         {
             foreach (Process started in new[] { _simulator, _socat })
-                if (!started.HasExited) { started.Kill(); started.WaitForExit(); }
+                if (!started.HasExited) { try { started.Kill(); } catch (System.ComponentModel.Win32Exception) { } catch (InvalidOperationException) { } started.WaitForExit(); } // a kill that fails: it ended by itself meanwhile
             try { Directory.Delete(Folder, true); } catch (IOException) { }
         }
     }
@@ -652,7 +640,7 @@ namespace DalraZoWebSite.Tests
         public void Dispose()
         {
             _parser.Dispose();
-            if (!_gateway.HasExited) { _gateway.Kill(); _gateway.WaitForExit(); }
+            if (!_gateway.HasExited) { try { _gateway.Kill(); } catch (System.ComponentModel.Win32Exception) { } catch (InvalidOperationException) { } _gateway.WaitForExit(); } // a kill that fails: it ended by itself meanwhile
         }
     }
 }

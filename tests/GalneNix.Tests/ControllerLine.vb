@@ -67,7 +67,11 @@ Public Class ControllerLine
         If Port IsNot Nothing Then Port.Close()
         For Each started As Process In {m_simulator, m_socat}
             If started IsNot Nothing AndAlso Not started.HasExited Then
-                started.Kill()
+                Try
+                    started.Kill()
+                Catch ex As ComponentModel.Win32Exception ' it ended by itself meanwhile
+                Catch ex As InvalidOperationException
+                End Try
                 started.WaitForExit()
             End If
         Next

@@ -11,16 +11,6 @@ using Xunit;
 
 namespace LorviNorWebSite.Tests
 {
-    // Runs only where the site's hosts (Debian's mono-fastcgi-server4 and nginx) are installed.
-    public sealed class FactWhenSiteHostsInstalledAttribute : FactAttribute
-    {
-        public FactWhenSiteHostsInstalledAttribute()
-        {
-            if (SiteOverHttpTests.FindTool("fastcgi-mono-server4") == null || SiteOverHttpTests.FindTool("nginx") == null)
-                Skip = "fastcgi-mono-server4 or nginx is not installed";
-        }
-    }
-
     // The updater site from its start, under fastcgi-mono-server4 behind nginx on free local ports, on folders made here.
     public class SiteOverHttpTests : IDisposable
     {
@@ -89,13 +79,13 @@ namespace LorviNorWebSite.Tests
             }
             if (_fastCgi != null && !_fastCgi.HasExited)
             {
-                _fastCgi.Kill();
+                try { _fastCgi.Kill(); } catch (System.ComponentModel.Win32Exception) { } catch (InvalidOperationException) { } // it ended by itself meanwhile
                 _fastCgi.WaitForExit(10000);
             }
             try { Directory.Delete(_root, true); } catch (IOException) { }
         }
 
-        [FactWhenSiteHostsInstalled]
+        [Fact]
         public void StatusUpgradeAndProgress_OverHttp()
         {
             // the site as shipped, with its data folders pointed here

@@ -168,7 +168,11 @@ Public Class Farm
         End Try
         For Each p In {m_simulator, m_socat}
             If p IsNot Nothing AndAlso Not p.HasExited Then
-                p.Kill()
+                Try
+                    p.Kill()
+                Catch ex As ComponentModel.Win32Exception ' it ended by itself meanwhile
+                Catch ex As InvalidOperationException
+                End Try
                 p.WaitForExit()
             End If
         Next

@@ -22,29 +22,7 @@ Public Module TestFolders
     ''' </summary>
     Public Function Preferences(objController As ControllerMemory, strTableName As String, intCommand As Short, intSize As Integer, ParamArray strFields() As String) As TablesPreferencesInitiator
         Init()
-        Dim dt As New DataTable
-        For i As Integer = 0 To MDT_COLUMNS.Filters
-            Select Case i
-                Case MDT_COLUMNS.COMMAND_NAME : dt.Columns.Add("CommandName")
-                Case MDT_COLUMNS.COMMAND_ID : dt.Columns.Add("CommandID")
-                Case MDT_COLUMNS.LEVEL_CONTROL : dt.Columns.Add("LevelControl")
-                Case MDT_COLUMNS.SCALE_MODE : dt.Columns.Add("ScaleMode")
-                Case MDT_COLUMNS.FIELD_NAME : dt.Columns.Add("FieldName")
-                Case MDT_COLUMNS.VISIBLE_INDEX : dt.Columns.Add("VisibleIndex")
-                Case Else : dt.Columns.Add("C" & i)
-            End Select
-        Next
-        For i As Integer = 0 To strFields.Length - 1
-            Dim dr As DataRow = dt.NewRow
-            dr("CommandName") = strTableName
-            dr("CommandID") = intCommand.ToString
-            dr("LevelControl") = "0"
-            dr("ScaleMode") = "0"
-            dr("VisibleIndex") = i.ToString
-            dr("FieldName") = strFields(i)
-            dr(MDT_COLUMNS.ScreenTamplate) = MDT_ScreenTemplate.ST_MenuTable.ToString
-            dt.Rows.Add(dr)
-        Next
+        Dim dt As DataTable = LaidOutMetadata(strFields.Select(Function(f, i) New String() {strTableName, intCommand.ToString, "0", i.ToString, f}).ToArray())
         Dim objPrefs As New TablesPreferencesInitiator(objController)
         objPrefs.EventManager = New clsEventsManager
         objPrefs.AllTablesMetadata = dt

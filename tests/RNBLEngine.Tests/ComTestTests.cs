@@ -54,7 +54,7 @@ namespace RNBLEngine.Tests
 
         public void Dispose()
         {
-            if (!m_socat.HasExited) { m_socat.Kill(); m_socat.WaitForExit(); }
+            if (!m_socat.HasExited) { try { m_socat.Kill(); } catch (System.ComponentModel.Win32Exception) { } catch (InvalidOperationException) { } m_socat.WaitForExit(); } // a kill that fails: it ended by itself meanwhile
             try { Directory.Delete(m_folder, true); } catch { }
         }
     }

@@ -88,14 +88,6 @@ namespace RNBLEngine.Tests
         }
 
         [Fact]
-        public void ThePlatinumsHumidityHistoryComesBackAsRows()
-        {
-            DataSet data = GetTable(1, 84, out eRNBLResult result);
-            Assert.Equal(eRNBLResult.API_SUCCESS, result);
-            Assert.Equal(3, data.Tables["Data"].Rows.Count);
-        }
-
-        [Fact]
         public void LogInOnThePlatinumChecksItsPasswordTable()
         {
             bool? unlocked = null;

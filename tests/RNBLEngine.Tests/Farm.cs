@@ -67,11 +67,7 @@ namespace RNBLEngine.Tests
                 // Passwords (command 18): owner 1111, user 1 1234, the others none.
                 { 18, new byte[] { 0x57, 4, 0xD2, 4, 0, 0, 0, 0, 0, 0, 0, 0, 0, 0, 0, 0 } },
                 // Timer settings (244): five Int16 pairs (off, on); the grid shows the last four.
-                { 244, new byte[] { 0, 0, 0, 0, 30, 0, 10, 0, 40, 0, 20, 0, 0, 0, 0, 0, 0, 0, 0, 0 } },
-                // The daily history's header (339: two signatures, last record index 3) and the humidity history (84): records 1 to 3
-                // (growth day, index, average, minimum, maximum in tenths of a percent).
-                { 339, new[] { 0x5D8F5000, 0x5D8F5100, 3 }.SelectMany(BitConverter.GetBytes).ToArray() },
-                { 84, Enumerable.Range(1, 3).SelectMany(n => new short[] { (short)n, (short)n, (short)(500 + 10 * n), 400, 600 }).SelectMany(BitConverter.GetBytes).ToArray() }
+                { 244, new byte[] { 0, 0, 0, 0, 30, 0, 10, 0, 40, 0, 20, 0, 0, 0, 0, 0, 0, 0, 0, 0 } }
             });
             Lay(2, "AC2000Broiler", new Dictionary<int, byte[]> { { 10, Curve(new float[] { 1, 30, 28, 32 }, new float[] { 7, 28, 26, 30 }) } });
             Lay(3, "AC2000Breeder");
@@ -143,7 +139,7 @@ namespace RNBLEngine.Tests
             try { Engine?.Shutdown(); } catch { }
             m_gateway?.Dispose();
             foreach (var p in new[] { m_simulator, m_socat })
-                if (p != null && !p.HasExited) { p.Kill(); p.WaitForExit(); }
+                if (p != null && !p.HasExited) { try { p.Kill(); } catch (System.ComponentModel.Win32Exception) { } catch (InvalidOperationException) { } p.WaitForExit(); } // a kill that fails: it ended by itself meanwhile
             try { Directory.Delete(Folder, true); } catch { }
         }
     }

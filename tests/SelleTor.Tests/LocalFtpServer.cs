@@ -59,7 +59,7 @@ namespace SelleTor.Tests
 
         public void Dispose()
         {
-            try { if (!_process.HasExited) _process.Kill(); } catch (InvalidOperationException) { }
+            try { if (!_process.HasExited) _process.Kill(); } catch (InvalidOperationException) { } catch (System.ComponentModel.Win32Exception) { } // it ended by itself meanwhile
             _process.Dispose();
             try { Directory.Delete(Root, true); } catch (IOException) { }
         }

@@ -76,10 +76,18 @@ namespace SelleTor.Tests
         {
             string folder = TestData.NewFolder();
             File.WriteAllText(Path.Combine(folder, "pending-" + Guid.NewGuid().ToString("N") + ".json"), "{\"XMLExport\":{}}");
+            string leftOver = Path.Combine(folder, "pending.txt");
+            File.WriteAllText(leftOver, "[HEADER]");
             Assert.True(new FtpUploader().UploadFile(Settings(folder), new MainScreenTextExporter().Export(TestData.Params(folder, house: 7)), false).Success);
             string next = new XMLExporterSydaNix().Export(TestData.Params(folder, house: 7));
 
-            Thread.Sleep(2000); // the backlog's resend and clean-up run meanwhile
+            // the clean-up's last step removes the files left from before the upload
+            var watch = Stopwatch.StartNew();
+            while (File.Exists(leftOver) && watch.Elapsed < TimeSpan.FromSeconds(20))
+            {
+                Thread.Sleep(100);
+            }
+            Assert.False(File.Exists(leftOver));
             Assert.True(File.Exists(next));
         }
 

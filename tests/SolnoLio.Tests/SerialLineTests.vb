@@ -57,7 +57,11 @@ Public Class SerialLineTests
         If m_objManager IsNot Nothing Then m_objManager.CloseCommunicationPort()
         For Each objStarted As Process In m_lstProcesses
             If Not objStarted.HasExited Then
-                objStarted.Kill()
+                Try
+                    objStarted.Kill()
+                Catch ex As ComponentModel.Win32Exception ' it ended by itself meanwhile
+                Catch ex As InvalidOperationException
+                End Try
                 objStarted.WaitForExit()
             End If
         Next

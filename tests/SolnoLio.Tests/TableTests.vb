@@ -47,39 +47,12 @@ Public Class TableTests
         Directory.Delete(m_strOfflineFolder, True)
     End Sub
 
-    ''' <summary>
-    ''' Metadata laid out as the layout parser hands it on: CommandName, CommandID, LevelControl,
-    ''' ScaleMode, FieldName, VisibleIndex and ScreenTamplate at their MDT_COLUMNS positions.
-    ''' </summary>
     Private Shared Function Metadata() As DataTable
-        Dim dt As New DataTable
-        For i As Integer = 0 To MDT_COLUMNS.Filters
-            Select Case i
-                Case MDT_COLUMNS.COMMAND_NAME : dt.Columns.Add("CommandName")
-                Case MDT_COLUMNS.COMMAND_ID : dt.Columns.Add("CommandID")
-                Case MDT_COLUMNS.LEVEL_CONTROL : dt.Columns.Add("LevelControl")
-                Case MDT_COLUMNS.SCALE_MODE : dt.Columns.Add("ScaleMode")
-                Case MDT_COLUMNS.FIELD_NAME : dt.Columns.Add("FieldName")
-                Case MDT_COLUMNS.VISIBLE_INDEX : dt.Columns.Add("VisibleIndex")
-                Case Else : dt.Columns.Add("C" & i)
-            End Select
-        Next
-        For Each row As String() In {New String() {"TwoValuesTable", "93", "0", "10", "Second"},
-                                     New String() {"TwoValuesTable", "93", "0", "9", "First"},
-                                     New String() {"TwoValuesTable", "94", "0", "1", "OtherCommand"},
-                                     New String() {"OtherTable", "93", "0", "1", "OtherTable"},
-                                     New String() {"TwoValuesTable", "93", "2", "1", "OtherLevel"}}
-            Dim dr As DataRow = dt.NewRow
-            dr("CommandName") = row(0)
-            dr("CommandID") = row(1)
-            dr("LevelControl") = row(2)
-            dr("ScaleMode") = "0"
-            dr("VisibleIndex") = row(3)
-            dr("FieldName") = row(4)
-            dr(MDT_COLUMNS.ScreenTamplate) = MDT_ScreenTemplate.ST_MenuTable.ToString
-            dt.Rows.Add(dr)
-        Next
-        Return dt
+        Return LaidOutMetadata(New String() {"TwoValuesTable", "93", "0", "10", "Second"},
+                               New String() {"TwoValuesTable", "93", "0", "9", "First"},
+                               New String() {"TwoValuesTable", "94", "0", "1", "OtherCommand"},
+                               New String() {"OtherTable", "93", "0", "1", "OtherTable"},
+                               New String() {"TwoValuesTable", "93", "2", "1", "OtherLevel"})
     End Function
 
     Private Function Preferences() As TablesPreferencesInitiator
