@@ -161,7 +161,7 @@ Class cControl_AC2000Breeder
                 m_objMainScreenParametersManager.UpdateItemValueByKey(MainScreenParametersKeys.Temperature_Sensor_3, m_objMainScreen.MainScreen.TemperatureSensor_3, Me.m_intControllerNumber)
                 m_objMainScreenParametersManager.UpdateItemValueByKey(MainScreenParametersKeys.Temperature_Sensor_4, m_objMainScreen.MainScreen.TemperatureSensor_4, Me.m_intControllerNumber)
                 m_objMainScreenParametersManager.UpdateItemValueByKey(MainScreenParametersKeys.Temperature_Sensor_5, m_objMainScreen.MainScreen.TemperatureSensor_5, Me.m_intControllerNumber)
-                m_objMainScreenParametersManager.UpdateItemValueByKey(MainScreenParametersKeys.Temperature_Sensor_6, m_objMainScreen.MainScreen.TemperatureSensor_5, Me.m_intControllerNumber)
+                m_objMainScreenParametersManager.UpdateItemValueByKey(MainScreenParametersKeys.Temperature_Sensor_6, m_objMainScreen.MainScreen.TemperatureSensor_6, Me.m_intControllerNumber)
             Else
                 m_objMainScreenParametersManager.UpdateItemValueByKey(MainScreenParametersKeys.Temperature_Sensor_1, "N/A", Me.m_intControllerNumber)
                 m_objMainScreenParametersManager.UpdateItemValueByKey(MainScreenParametersKeys.Temperature_Sensor_2, "N/A", Me.m_intControllerNumber)

@@ -281,7 +281,7 @@ Friend Class cControl_AC2000Broiler
                 Me.m_objMainScreenParametersManager.UpdateItemValueByKey(MainScreenParametersKeys.TEMPERATURE_SENSOR_3, m_objMainScreen.MainScreen.TemperatureSensor_3, Me.m_intControllerNumber)
                 Me.m_objMainScreenParametersManager.UpdateItemValueByKey(MainScreenParametersKeys.TEMPERATURE_SENSOR_4, m_objMainScreen.MainScreen.TemperatureSensor_4, Me.m_intControllerNumber)
                 Me.m_objMainScreenParametersManager.UpdateItemValueByKey(MainScreenParametersKeys.TEMPERATURE_SENSOR_5, m_objMainScreen.MainScreen.TemperatureSensor_5, Me.m_intControllerNumber)
-                Me.m_objMainScreenParametersManager.UpdateItemValueByKey(MainScreenParametersKeys.TEMPERATURE_SENSOR_6, m_objMainScreen.MainScreen.TemperatureSensor_5, Me.m_intControllerNumber)
+                Me.m_objMainScreenParametersManager.UpdateItemValueByKey(MainScreenParametersKeys.TEMPERATURE_SENSOR_6, m_objMainScreen.MainScreen.TemperatureSensor_6, Me.m_intControllerNumber)
             Else
                 Me.m_objMainScreenParametersManager.UpdateItemValueByKey(MainScreenParametersKeys.TEMPERATURE_SENSOR_1, "N/A", Me.m_intControllerNumber)
                 Me.m_objMainScreenParametersManager.UpdateItemValueByKey(MainScreenParametersKeys.TEMPERATURE_SENSOR_2, "N/A", Me.m_intControllerNumber)

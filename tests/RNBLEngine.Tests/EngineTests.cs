@@ -84,7 +84,7 @@ namespace RNBLEngine.Tests
         {
             var history = m_farm.Engine.GetHistoryTables(new GetHistoryTablesCallArguments("test"));
             Assert.Equal("Humidity History", history[1][84]);
-            Assert.Empty(history[2]);
+            Assert.Equal("Alarm History", history[2][87]);
         }
 
         [Fact]

@@ -79,6 +79,7 @@ namespace RNBLEngine.Tests
             Lay(6, "RSW2");
             Lay(7, "Irrigation");
             Lay(8, "Smart");
+            LayMore();
             try
             {
                 if (commType == eCommType.CommunicatorService) StartGateway(); else StartControllerLine();
@@ -122,7 +123,10 @@ namespace RNBLEngine.Tests
 
         static byte[] BigEndian(byte[] b) { if (BitConverter.IsLittleEndian) Array.Reverse(b); return b; }
 
-        void Lay(int unit, string family, Dictionary<int, byte[]> tables = null) => ControllerSimulator.Farm.Lay(FarmFolder, unit, family, tables);
+        protected void Lay(int unit, string family, Dictionary<int, byte[]> tables = null) => ControllerSimulator.Farm.Lay(FarmFolder, unit, family, tables);
+
+        // A farm of a test's own lays more units or tables here, before the line starts.
+        protected virtual void LayMore() { }
 
         void StartControllerLine()
         {

@@ -1,0 +1,115 @@
+using System;
+using System.Collections.Generic;
+using System.Data;
+using System.IO;
+using System.Linq;
+using System.Threading;
+using Velvono.Interfaces;
+using Velvono.Interfaces.Models;
+using Xunit;
+
+namespace RNBLEngine.Tests
+{
+    /// <summary>
+    /// The AC2000 broiler (2) and breeder (3) of Farm.cs at 7.5.0 with tables of their own, and a broiler (4) and a breeder (5)
+    /// at 8.12.0, whose main screen (50) is version 5 with its six temperature sensors; all big endian.
+    /// </summary>
+    public class Ac2000Farm : Farm
+    {
+        public Ac2000Farm() : base(eInterfaceConfiguration.Unique, new List<int> { 2, 3, 4, 5 })
+        {
+        }
+
+        public static byte[] BigEndian(params short[] values) => values.SelectMany(v => BitConverter.GetBytes(v).Reverse()).ToArray();
+
+        protected override void LayMore()
+        {
+            // The main screen (50: six status bytes, then growth day 3), the flock number (25) and new-flock flag (53), the temperature history (58: minimum,
+            // average, maximum in hundredths a day, days 1 to 3) and the alarm history (62: 99 records of code, alarm, day, minutes
+            // since midnight and a spare byte; alarm 12 on day 3 at 14:05, alarm 7 on day 2 at 10:00).
+            byte[] alarms = new byte[99 * 8];
+            new byte[] { 1 }.Concat(BigEndian(12, 3, 14 * 60 + 5)).Concat(new byte[] { 0, 1 }).Concat(BigEndian(7, 2, 10 * 60)).ToArray().CopyTo(alarms, 0);
+            foreach (var unit in new[] { Tuple.Create(2, "AC2000Broiler", (byte)7), Tuple.Create(3, "AC2000Breeder", (byte)9) })
+                Lay(unit.Item1, unit.Item2, new Dictionary<int, byte[]>
+                {
+                    { 50, new byte[6].Concat(BigEndian(3)).Concat(new byte[30]).ToArray() }, { 25, new[] { unit.Item3 } }, { 53, new byte[1] },
+                    { 58, BigEndian(2000, 2150, 2300, 2010, 2160, 2310, 2020, 2170, 2320) }, { 62, alarms }
+                });
+            // From 8.12 the main screen (version 5, 53 bytes) ends with the six sensors: here sensor 5 reads 21.50, sensor 6 23.75.
+            byte[] mainScreen = new byte[41].Concat(BigEndian(2000, 2050, 2100, 2125, 2150, 2375)).ToArray();
+            var version812 = ControllerSimulator.Farm.Version(0, 0, 8, 12, 0, true);
+            Lay(4, "AC2000Broiler", new Dictionary<int, byte[]> { { 1, version812 }, { 50, mainScreen } });
+            Lay(5, "AC2000Breeder", new Dictionary<int, byte[]> { { 1, version812 }, { 50, mainScreen } });
+        }
+    }
+
+    /// <summary>The AC2000's tables through 028's IRNBLEngine, as the web site calls it.</summary>
+    public class Ac2000Tests : IClassFixture<Ac2000Farm>
+    {
+        private readonly Ac2000Farm m_farm;
+
+        public Ac2000Tests(Ac2000Farm farm)
+        {
+            m_farm = farm;
+        }
+
+        private DataSet Read(int house, int menu)
+        {
+            DataSet data = null;
+            eRNBLResult result = eRNBLResult.API_NULL_RESULT;
+            var done = new ManualResetEvent(false);
+            m_farm.Engine.GetTable(new GetTableCallArguments(Guid.NewGuid().ToString(), "test", house, 0, menu, 1, (res, h, r, m, id, ds) => { result = res; data = ds; done.Set(); }, true));
+            Assert.True(done.WaitOne(60000), "no GetTable callback");
+            Assert.Equal(eRNBLResult.API_SUCCESS, result);
+            return data;
+        }
+
+        private static string[] Column(DataSet data, string column) => data.Tables["Data"].Rows.Cast<DataRow>().Select(r => r[column].ToString()).ToArray();
+
+        [Fact]
+        public void TheBroilerAndBreederListTheirTablesAndReadAlarmManagementAndHistoryTables()
+        {
+            foreach (var house in new[] { Tuple.Create(2, "7"), Tuple.Create(3, "9") })
+            {
+                clsMenuItem menu = null;
+                var done = new ManualResetEvent(false);
+                m_farm.Engine.GetControllerLayout(new GetControllerMenuLayoutCallArguments(Guid.NewGuid().ToString(), "test", house.Item1, 1, (res, h, r, m, id) => { menu = m; done.Set(); }));
+                Assert.True(done.WaitOne(60000), "no GetControllerLayout callback");
+                Assert.Subset(new HashSet<string>(menu.SubMenus.Select(m => m.MenuName)), new HashSet<string> { "Control", "Management", "History", "Installation", "Test", "Service" });
+                Assert.Contains(menu.SubMenus.SelectMany(m => m.SubMenus), m => m.ID == 87 && m.MenuName == "Alarm History");
+
+                // The growth day comes with the main screen; the histories read up to it.
+                Read(house.Item1, 0);
+                Assert.Equal(new[] { "3 14:05 Alarm_List_12 12", "2 10:00 Alarm_List_7 7" },
+                    Read(house.Item1, 87).Tables["Data"].Rows.Cast<DataRow>().Select(r => $"{r["GrowthDay"]} {r["Time"]} {r["Message"]} {r["Code"]}").ToArray());
+                Assert.Equal(new[] { "Flock_Number " + house.Item2, "Flock_NewFlock 0" }, Read(house.Item1, 25).Tables["Data"].Rows.Cast<DataRow>().Select(r => r["key"] + " " + r["text"]).ToArray());
+                DataSet history = Read(house.Item1, 58);
+                Assert.Equal(new[] { "1", "2", "3" }, Column(history, "GrowthDay"));
+                Assert.Equal(new[] { "21.5", "21.6", "21.7" }, Column(history, "AverageValue"));
+            }
+
+            // The broiler's flock number saved.
+            DataSet flock = Read(2, 1025);
+            // The grid's metadata comes with it, its columns named as the site (040) reads them.
+            Assert.NotNull(flock.Tables["MDT"].Columns["KeyPadTitle"]);
+            flock.Tables["Data"].Rows[0]["text"] = "8";
+            eRNBLResult saved = eRNBLResult.API_NULL_RESULT;
+            var written = new ManualResetEvent(false);
+            m_farm.Engine.Save(new SaveCallArguments(Guid.NewGuid().ToString(), "test", 2, 0, 1025, flock, 1, (res, h, r, m, id) => { saved = res; written.Set(); }));
+            Assert.True(written.WaitOne(20000), "no Save callback");
+            Assert.Equal(eRNBLResult.API_SUCCESS, saved);
+            Assert.Equal(new byte[] { 8 }, m_farm.Table(2, 25));
+        }
+
+        [Fact]
+        public void FromVersion812EachTemperatureSensorShowsUnderItsOwnKey()
+        {
+            foreach (int house in new[] { 4, 5 })
+            {
+                DataTable general = Read(house, 0).Tables["General"];
+                Func<string, string> value = key => general.Select($"ParameterKeyName = '{key}'")[0]["ParameterValue"].ToString();
+                Assert.Equal(new[] { "21.5", "23.75" }, new[] { value("Temperature_Sensor_5"), value("Temperature_Sensor_6") });
+            }
+        }
+    }
+}
