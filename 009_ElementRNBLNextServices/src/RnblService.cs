@@ -802,7 +802,10 @@ namespace Element.RNBLNext.Services
                 return string.Join(",", lst.ToArray());
         }
 
-        private async Task ScanFarmInternalAsync(int numberOfHouses = -1, List<int> houseNumbersToScan = null, bool resScan = false, bool prmIsAllHousesRescan = true)
+        private Task ScanFarmInternalAsync(int numberOfHouses = -1, List<int> houseNumbersToScan = null, bool resScan = false, bool prmIsAllHousesRescan = true) =>
+            OneScanAtATime(() => ScanFarmOnceAsync(numberOfHouses, houseNumbersToScan, resScan, prmIsAllHousesRescan));
+
+        private async Task ScanFarmOnceAsync(int numberOfHouses, List<int> houseNumbersToScan, bool resScan, bool prmIsAllHousesRescan)
         {
             bool found;
 

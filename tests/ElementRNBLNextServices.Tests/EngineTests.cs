@@ -163,6 +163,27 @@ namespace Element.RNBLNext.Services.Tests
             }
         }
 
+        // The gateway's first scan and a rescan it asks for while that one runs (InitController: InitializeFarm, then ReScanFarm) meet: no house is scanned twice.
+        [Fact]
+        public async Task ARescanAskedForWhileAScanIsOnScansNoHouseASecondTime()
+        {
+            ScannedFarm();
+            var houses = new List<int> { 11, 12 };
+            var scanned = new List<int>();
+            Element.Common.Delegates.OnScanProgressEventHandler handler = (house, room, scan) => { if (scan.ScanUpdateType == ScanUpdateType.House) lock (scanned) scanned.Add(house); };
+            _farm.Engine.RnblService.OnScanProgress += handler;
+            try
+            {
+                await Task.WhenAll(_farm.Engine.RnblService.InitializeFarm(houses), _farm.Engine.RnblService.ScanFarm(houses, true, false));
+
+                Assert.Equal(scanned.Distinct(), scanned);
+            }
+            finally
+            {
+                _farm.Engine.RnblService.OnScanProgress -= handler;
+            }
+        }
+
         [Fact]
         public void ADashboardChangeRaisesTheMenuChange()
         {
