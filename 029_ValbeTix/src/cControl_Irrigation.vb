@@ -1107,6 +1107,8 @@ Public Class cControl_Irrigation
             If m_boolLoadConfigProcessSucceded Then
                 Try
                     Me.m_objConfigurator.SaveSignature(SignatureType.ControllerProgram)
+                    ' The program data the units are checked against, with the temperature unit read.
+                    m_objProgramConfigData = New cProgramConfigData With {.TemperatureUnit = ProgramInstallConfig.ConfigData.TemperatureUnit}
                 Catch ex As Exception
                     WriteErrorToFile("Irrigation", "LoadControllrtInstallData", m_intControllerNumber, 0, ex.ToString)
                     Throw New Exception("While Copy Config Data to controller class!")

@@ -95,6 +95,31 @@ namespace RNBLEngine.Tests
             Assert.Equal(3, data.Tables["Data"].Rows.Count);
         }
 
+        private clsMenuItem Layout(int house)
+        {
+            clsMenuItem menu = null;
+            var done = new ManualResetEvent(false);
+            m_farm.Engine.GetControllerLayout(new GetControllerMenuLayoutCallArguments(Guid.NewGuid().ToString(), "test", house, 1, (res, h, r, m, id) => { menu = m; done.Set(); }));
+            Assert.True(done.WaitOne(60000), "no GetControllerLayout callback");
+            return menu;
+        }
+
+        [Fact]
+        public void TheIrrigationListsAndReadsItsProgramTableAndItsSensorsLog()
+        {
+            // The RSW2 layout files hold the Irrigation's menus under its family; the RSW2 itself is not offered them.
+            Assert.Contains(Layout(7).SubMenus.SelectMany(m => m.SubMenus), m => m.ID == 23 && m.MenuName == "Water Run Time");
+            Assert.DoesNotContain(Layout(6).SubMenus.SelectMany(m => m.SubMenus), m => m.ID == 23);
+
+            DataTable programs = GetTable(7, 23, out eRNBLResult result).Tables["Data"];
+            Assert.Equal(eRNBLResult.API_SUCCESS, result);
+            Assert.Equal(new object[] { "1", "1", "12.5", "01:00:00" }, new[] { "Program", "Method", "Water", "Water_Time" }.Select(c => programs.Rows[0]["ProgWaterRunTime_" + c].ToString()));
+
+            DataTable log = GetTable(7, 94, out result).Tables["Data"];
+            Assert.Equal(eRNBLResult.API_SUCCESS, result);
+            Assert.Equal(new[] { "61.0", "62.0", "63.0" }, log.Rows.Cast<DataRow>().Select(r => r["HistorySensorsLog_HUMIDITY_AVG"].ToString()));
+        }
+
         [Fact]
         public void LogInOnThePlatinumChecksItsPasswordTable()
         {

@@ -52,6 +52,29 @@ namespace RNBLEngine.Tests
             return bytes.ToArray();
         }
 
+        // The Irrigation's water run times (23): sixty programs of a method, three volumes and three times (seconds); program 1 by
+        // method 1, 12.5 water over an hour. Its sensors log: the header (196: two signatures, last record 3), the selected items
+        // (36: a group and a flag for each of the 78 items; date, time, average humidity and humidity 1) and records 1 to 3 (94:
+        // index, date, time, then the humidities in tenths).
+        public static Dictionary<int, byte[]> IrrigationTables()
+        {
+            var programs = new List<byte>();
+            for (int i = 0; i < 60; i++)
+            {
+                programs.Add((byte)(i == 0 ? 1 : 0));
+                programs.AddRange(new float[] { i == 0 ? 12.5f : 0, 0, 0 }.SelectMany(BitConverter.GetBytes));
+                programs.AddRange(new uint[] { i == 0 ? 3600u : 0, 0, 0 }.SelectMany(BitConverter.GetBytes));
+            }
+            var selected = new Dictionary<int, byte> { [0] = 10, [1] = 11, [11] = 12, [12] = 12 };
+            return new Dictionary<int, byte[]>
+            {
+                [23] = programs.ToArray(),
+                [196] = new[] { 0x5D8F5000, 0x5D8F5100, 3 }.SelectMany(BitConverter.GetBytes).ToArray(),
+                [36] = Enumerable.Range(0, 78).SelectMany(i => selected.ContainsKey(i) ? new byte[] { selected[i], 1 } : new byte[2]).ToArray(),
+                [94] = Enumerable.Range(1, 3).SelectMany(n => new[] { n, (26 << 9) + (3 << 5) + n, 3600 * n, 600 + 10 * n, 500 }).SelectMany(BitConverter.GetBytes).ToArray()
+            };
+        }
+
         // Made as the gateway (040's clsRNBLAPI_Gateway) makes it.
         public Farm() : this(eInterfaceConfiguration.Unique, Houses)
         {
@@ -77,7 +100,7 @@ namespace RNBLEngine.Tests
             Lay(3, "AC2000Breeder");
             Lay(4, "AC2000Broiler", new Dictionary<int, byte[]> { { 1, ControllerSimulator.Farm.Version(0, 0, 7, 1, 0, true) } });
             Lay(6, "RSW2");
-            Lay(7, "Irrigation");
+            Lay(7, "Irrigation", IrrigationTables());
             Lay(8, "Smart");
             try
             {
@@ -152,6 +175,14 @@ namespace RNBLEngine.Tests
     public class GatewayServiceFarm : Farm
     {
         public GatewayServiceFarm() : base(eInterfaceConfiguration.Unique, Houses, eCommType.CommunicatorService)
+        {
+        }
+    }
+
+    /// <summary>A touch panel on the farm's Irrigation (house 7).</summary>
+    public class IrrigationTouchFarm : Farm
+    {
+        public IrrigationTouchFarm() : base(eInterfaceConfiguration.TOUCH, new List<int> { 7 })
         {
         }
     }

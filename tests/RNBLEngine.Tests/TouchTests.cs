@@ -1,3 +1,6 @@
+using System;
+using System.Threading;
+using Velvono.Interfaces.Models;
 using Xunit;
 
 namespace RNBLEngine.Tests
@@ -20,6 +23,28 @@ namespace RNBLEngine.Tests
             int keepAlives = m_farm.KeepAlives;
             System.Threading.Thread.Sleep(2500);
             Assert.True(m_farm.KeepAlives > keepAlives);
+        }
+    }
+
+    /// <summary>Touch mode on an Irrigation: it loads (its program data read, its units from it) and gives its menu.</summary>
+    public class IrrigationTouchTests : IClassFixture<IrrigationTouchFarm>
+    {
+        private readonly IrrigationTouchFarm m_farm;
+
+        public IrrigationTouchTests(IrrigationTouchFarm farm)
+        {
+            m_farm = farm;
+        }
+
+        [Fact]
+        public void InitializeTouchLoadsTheIrrigationAndGivesItsMenu()
+        {
+            Assert.Equal("cControl_Irrigation", m_farm.TouchController.ClassName);
+            clsMenuItem menu = null;
+            var done = new ManualResetEvent(false);
+            m_farm.Engine.GetControllerLayout(new GetControllerMenuLayoutCallArguments(Guid.NewGuid().ToString(), "test", 7, 1, (res, h, r, m, id) => { menu = m; done.Set(); }));
+            Assert.True(done.WaitOne(60000), "no GetControllerLayout callback");
+            Assert.Contains(menu.SubMenus, m => m.MenuName == "Programs");
         }
     }
 }
