@@ -55,11 +55,7 @@ namespace RNBLEngine.Tests
 
         private DataSet Read(int house, int menu)
         {
-            DataSet data = null;
-            eRNBLResult result = eRNBLResult.API_NULL_RESULT;
-            var done = new ManualResetEvent(false);
-            m_farm.Engine.GetTable(new GetTableCallArguments(Guid.NewGuid().ToString(), "test", house, 0, menu, 1, (res, h, r, m, id, ds) => { result = res; data = ds; done.Set(); }, true));
-            Assert.True(done.WaitOne(60000), "no GetTable callback");
+            DataSet data = m_farm.GetTable(house, menu, out eRNBLResult result);
             Assert.Equal(eRNBLResult.API_SUCCESS, result);
             return data;
         }
@@ -71,10 +67,7 @@ namespace RNBLEngine.Tests
         {
             foreach (var house in new[] { Tuple.Create(2, "7"), Tuple.Create(3, "9") })
             {
-                clsMenuItem menu = null;
-                var done = new ManualResetEvent(false);
-                m_farm.Engine.GetControllerLayout(new GetControllerMenuLayoutCallArguments(Guid.NewGuid().ToString(), "test", house.Item1, 1, (res, h, r, m, id) => { menu = m; done.Set(); }));
-                Assert.True(done.WaitOne(60000), "no GetControllerLayout callback");
+                clsMenuItem menu = m_farm.Layout(house.Item1);
                 Assert.Subset(new HashSet<string>(menu.SubMenus.Select(m => m.MenuName)), new HashSet<string> { "Control", "Management", "History", "Installation", "Test", "Service" });
                 Assert.Contains(menu.SubMenus.SelectMany(m => m.SubMenus), m => m.ID == 87 && m.MenuName == "Alarm History");
 

@@ -27,17 +27,7 @@ namespace RNBLEngine.Tests
 
         private clsHouseScan[] Analyzed(int house) => Scanned(eScanUpdateType.ANALYZE, house);
 
-        private DataSet GetTable(int house, int menu, out eRNBLResult result)
-        {
-            DataSet data = null;
-            eRNBLResult got = eRNBLResult.API_NULL_RESULT;
-            var done = new ManualResetEvent(false);
-            m_farm.Engine.GetTable(new GetTableCallArguments(Guid.NewGuid().ToString(), "test", house, 0, menu, 1,
-                (res, h, r, m, id, ds) => { got = res; data = ds; done.Set(); }, true));
-            Assert.True(done.WaitOne(60000), "no GetTable callback");
-            result = got;
-            return data;
-        }
+        private DataSet GetTable(int house, int menu, out eRNBLResult result) => m_farm.GetTable(house, menu, out result);
 
         [Fact]
         public void ScanFindsTheHousesOnTheLineAndLoadsEachFamilysControllerClass()
@@ -57,11 +47,7 @@ namespace RNBLEngine.Tests
         [Fact]
         public void ThePlatinumGivesItsMenusAndReadsATimerTable()
         {
-            clsMenuItem menu = null;
-            var done = new ManualResetEvent(false);
-            m_farm.Engine.GetControllerLayout(new GetControllerMenuLayoutCallArguments(Guid.NewGuid().ToString(), "test", 1, 1, (res, h, r, m, id) => { menu = m; done.Set(); }));
-            Assert.True(done.WaitOne(60000), "no GetControllerLayout callback");
-            Assert.Contains(menu.SubMenus.SelectMany(m => m.SubMenus), m => m.ID == 244 && m.MenuName == "Timer Settings");
+            Assert.Contains(m_farm.Layout(1).SubMenus.SelectMany(m => m.SubMenus), m => m.ID == 244 && m.MenuName == "Timer Settings");
 
             DataSet data = GetTable(1, 244, out eRNBLResult result);
             Assert.Equal(eRNBLResult.API_SUCCESS, result);
@@ -87,21 +73,12 @@ namespace RNBLEngine.Tests
             Assert.Equal("Alarm History", history[2][87]);
         }
 
-        private clsMenuItem Layout(int house)
-        {
-            clsMenuItem menu = null;
-            var done = new ManualResetEvent(false);
-            m_farm.Engine.GetControllerLayout(new GetControllerMenuLayoutCallArguments(Guid.NewGuid().ToString(), "test", house, 1, (res, h, r, m, id) => { menu = m; done.Set(); }));
-            Assert.True(done.WaitOne(60000), "no GetControllerLayout callback");
-            return menu;
-        }
-
         [Fact]
         public void TheIrrigationListsAndReadsItsProgramTableAndItsSensorsLog()
         {
             // The RSW2 layout files hold the Irrigation's menus under its family; the RSW2 itself is not offered them.
-            Assert.Contains(Layout(7).SubMenus.SelectMany(m => m.SubMenus), m => m.ID == 23 && m.MenuName == "Water Run Time");
-            Assert.DoesNotContain(Layout(6).SubMenus.SelectMany(m => m.SubMenus), m => m.ID == 23);
+            Assert.Contains(m_farm.Layout(7).SubMenus.SelectMany(m => m.SubMenus), m => m.ID == 23 && m.MenuName == "Water Run Time");
+            Assert.DoesNotContain(m_farm.Layout(6).SubMenus.SelectMany(m => m.SubMenus), m => m.ID == 23);
 
             DataTable programs = GetTable(7, 23, out eRNBLResult result).Tables["Data"];
             Assert.Equal(eRNBLResult.API_SUCCESS, result);

@@ -1,11 +1,14 @@
 using System;
 using System.Collections.Generic;
+using System.Data;
 using System.Diagnostics;
 using System.IO;
 using System.Linq;
 using System.Threading;
 using DalnoMex;
+using Velvono.Interfaces;
 using Velvono.Interfaces.Models;
+using Xunit;
 
 namespace RNBLEngine.Tests
 {
@@ -137,6 +140,29 @@ namespace RNBLEngine.Tests
         }
 
         public string[] RequestsFor(int unit, int command) { lock (Requests) return Requests.Where(r => r.StartsWith($"unit {unit} command {command} ")).ToArray(); }
+
+        /// <summary>A house's table as the web site asks it (GetTable), once its callback has come.</summary>
+        public DataSet GetTable(int house, int menu, out eRNBLResult result)
+        {
+            DataSet data = null;
+            eRNBLResult got = eRNBLResult.API_NULL_RESULT;
+            var done = new ManualResetEvent(false);
+            Engine.GetTable(new GetTableCallArguments(Guid.NewGuid().ToString(), "test", house, 0, menu, 1,
+                (res, h, r, m, id, ds) => { got = res; data = ds; done.Set(); }, true));
+            Assert.True(done.WaitOne(60000), "no GetTable callback");
+            result = got;
+            return data;
+        }
+
+        /// <summary>A house's menus (GetControllerLayout), once its callback has come.</summary>
+        public clsMenuItem Layout(int house)
+        {
+            clsMenuItem menu = null;
+            var done = new ManualResetEvent(false);
+            Engine.GetControllerLayout(new GetControllerMenuLayoutCallArguments(Guid.NewGuid().ToString(), "test", house, 1, (res, h, r, m, id) => { menu = m; done.Set(); }));
+            Assert.True(done.WaitOne(60000), "no GetControllerLayout callback");
+            return menu;
+        }
 
         public byte[] Table(int unit, int command) => File.ReadAllBytes(Path.Combine(FarmFolder, unit.ToString(), command + ".bin"));
 

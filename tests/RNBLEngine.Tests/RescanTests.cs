@@ -20,11 +20,8 @@ namespace RNBLEngine.Tests
 
         private eRNBLResult ReadCurve()
         {
-            eRNBLResult got = eRNBLResult.API_NULL_RESULT;
-            var done = new ManualResetEvent(false);
-            m_farm.Engine.GetTable(new GetTableCallArguments(Guid.NewGuid().ToString(), "test", 2, 0, 10, 1, (res, h, r, m, id, ds) => { got = res; done.Set(); }, true));
-            Assert.True(done.WaitOne(60000), "no GetTable callback");
-            return got;
+            m_farm.GetTable(2, 10, out eRNBLResult result);
+            return result;
         }
 
         [Fact]

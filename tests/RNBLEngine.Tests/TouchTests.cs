@@ -1,6 +1,3 @@
-using System;
-using System.Threading;
-using Velvono.Interfaces.Models;
 using Xunit;
 
 namespace RNBLEngine.Tests
@@ -40,11 +37,7 @@ namespace RNBLEngine.Tests
         public void InitializeTouchLoadsTheIrrigationAndGivesItsMenu()
         {
             Assert.Equal("cControl_Irrigation", m_farm.TouchController.ClassName);
-            clsMenuItem menu = null;
-            var done = new ManualResetEvent(false);
-            m_farm.Engine.GetControllerLayout(new GetControllerMenuLayoutCallArguments(Guid.NewGuid().ToString(), "test", 7, 1, (res, h, r, m, id) => { menu = m; done.Set(); }));
-            Assert.True(done.WaitOne(60000), "no GetControllerLayout callback");
-            Assert.Contains(menu.SubMenus, m => m.MenuName == "Programs");
+            Assert.Contains(m_farm.Layout(7).SubMenus, m => m.MenuName == "Programs");
         }
     }
 }
