@@ -35,6 +35,7 @@ namespace CommunicatorII
             /// <param name="monitoredFileBase"></param>
             public void EnableEvents(string monitoredFileBase)
             {
+                while (_mySemaphore.WaitOne(0)) { } // a reply that came after its request's time-out must not answer this request
                 Value = string.Empty;
                 _monitoredFileBase = monitoredFileBase;
             }
