@@ -75,15 +75,15 @@ Public Enum DevicesGroups As Byte
     COOL
     TIMER
     VAR_SPEED_FAN
-    ' Names that callers in other parts use, numbered as 006's ControllersDevicesGroups.db numbers their groups
-    ' (Light, Cool, Silo, VentSpeed, ExhaustFan, Heat, CurtainOpen).
-    Atmospheric_Light = 24
-    Cooling_Controls = 8
+    ' Names that 024's main screen uses: each stands for the Smart's group above that it shows (light, cool,
+    ' fans 1-2, fans 3-9, room heat, curtain). DEV_GROUP_SILO (026) is the Platinum's input group Silo, 17.
+    Atmospheric_Light = LIGHT
+    Cooling_Controls = COOL
     DEV_GROUP_SILO = 17
-    Exhausters_2_speeds = 33
-    Exhausters_ON_OFF = 6
-    Heat_Controls = 1
-    Screen_Curtains_Open_Close = 11
+    Exhausters_2_speeds = MV_FAN
+    Exhausters_ON_OFF = ON_OFF_FAN
+    Heat_Controls = ROOM_HEAT
+    Screen_Curtains_Open_Close = CURTAIN_OPEN
 End Enum
 
 

@@ -11,8 +11,8 @@ Public Class SmartTests
             w.Write(&H100S)                                  ' alarm info: one alarm
             w.Write(5S) : w.Write(0S) : w.Write(0S) : w.Write(0S) : w.Write(0S)
             For i As Integer = 0 To 9                        ' device id (group in its low byte), IO state, value:
-                w.Write(If(i = 1, 1, If(i = 9, 24, 0)))      ' relay 1 in the heat group (1), relay 9 in the light group (24), on
-                w.Write(If(i = 1 OrElse i = 9, 1S, 0S)) : w.Write(0S)
+                w.Write(If(i = 0, CInt(DevicesGroups.FLOOR_HEAT), If(i = 9, CInt(DevicesGroups.LIGHT), 0))) ' relay 0 floor heat, relay 9 light, on
+                w.Write(If(i = 0 OrElse i = 9, 1S, 0S)) : w.Write(0S)
             Next
             w.Write(120UI) : w.Write(80UI)                   ' water, feed
             w.Write(0) : w.Write(0)                          ' wind direction, speed
@@ -45,8 +45,9 @@ Public Class SmartTests
         Assert.Equal(CStr(24), objMainScreen.TargetTemperature)
         Assert.Equal("N/A", objMainScreen.TemperatureSensor(modConst.TemeratureSensors.TemeratureSensor2))
         Assert.Equal(1, objMainScreen.Net_Alarm.Alarm.Count)
-        ' the relays' groups as 006's ControllersDevicesGroups.db numbers them
-        Assert.Equal("SM_OFF_ON1", objMainScreen.Room_Heat(0))
+        ' a floor-heat relay is floor heat, not room heat
+        Assert.Equal("SM_OFF_ON1", objMainScreen.Floor_Heat(0))
+        Assert.Equal("----", objMainScreen.Room_Heat(0))
         Assert.Equal("SM_OFF_ON1", objMainScreen.Light(8))
         Assert.Equal("----", objMainScreen.Cooling(0))
     End Sub
