@@ -103,6 +103,8 @@ Public Class cControl_Smart
         m_objMainScreenParametersManager.UpdateItemValueByKey(MainScreenParametersKeys.Average_Temperature, m_objMainScreen.AverageTemperature, m_intControllerNumber)
         m_objMainScreenParametersManager.UpdateItemValueByKey(MainScreenParametersKeys.Inside_Humidity, m_objMainScreen.Humidity, m_intControllerNumber)
         m_objMainScreenParametersManager.UpdateItemValueByKey(MainScreenParametersKeys.Daily_Water, m_objMainScreen.Water, m_intControllerNumber)
+        m_objMainScreenParametersManager.UpdateItemValueByKey(MainScreenParametersKeys.Floor_Heater, m_objMainScreen.Floor_Heat(m_enumSmartType), m_intControllerNumber)
+        m_objMainScreenParametersManager.UpdateItemValueByKey(MainScreenParametersKeys.Room_Heater, m_objMainScreen.Room_Heat(m_enumSmartType), m_intControllerNumber)
         LoadMainScreenParametersToGrid(TableObj, SelectedLanguage)
         Return MainScreenTableReadProcessStates.ReadSucceeded
     End Function

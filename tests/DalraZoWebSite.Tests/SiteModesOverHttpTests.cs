@@ -434,8 +434,8 @@ namespace DalraZoWebSite.Tests
                 // the Irrigation's (12, little endian): 33 status bytes, the EC/pH programs and actuals, average temperature 23.5; its EC/pH status (60): EC target, actual 2.5 (hundredths)
                 [7] = new Dictionary<int, byte[]> { [12] = new byte[41].Concat(BitConverter.GetBytes((short)235)).Concat(new byte[47]).ToArray(),
                     [60] = new byte[6].Concat(BitConverter.GetBytes(250f)).Concat(new byte[192]).ToArray() },
-                // the Smart's (11, little endian): alarms and relays, daily water (UInt32) at 92, growth day at 118, humidity (tenths), average temperature (hundredths)
-                [8] = new Dictionary<int, byte[]> { [11] = new byte[92].Concat(BitConverter.GetBytes(860u)).Concat(new byte[22]).Concat(new short[] { 12, 583, 2275 }.SelectMany(BitConverter.GetBytes)).Concat(new byte[29]).ToArray() }
+                // the Smart's (11, little endian): alarms, relays (relay 0 a floor heater (group 1), on), daily water (UInt32) at 92, growth day at 118, humidity (tenths), average temperature (hundredths)
+                [8] = new Dictionary<int, byte[]> { [11] = new byte[12].Concat(new byte[] { 1, 0, 0, 0, 1, 0 }).Concat(new byte[74]).Concat(BitConverter.GetBytes(860u)).Concat(new byte[22]).Concat(new short[] { 12, 583, 2275 }.SelectMany(BitConverter.GetBytes)).Concat(new byte[29]).ToArray() }
             };
             using (var line = new ControllerLine(units, tables))
             {
@@ -481,6 +481,7 @@ namespace DalraZoWebSite.Tests
                     Assert.Equal(new[] { "25.5", "65.5", "4321" }, new[] { "Set_Temperature", "Inside_Humidity", "Daily_Water" }.Select(key => mainScreen(3, key)));
                     Assert.Equal(new[] { "1500", "130", "LangKey_On" }, new[] { "Rsw2Silo1", "Rsw2DailyFeed2", "Rsw2Auger1" }.Select(key => mainScreen(6, key)));
                     Assert.Equal(new[] { "23.5", "2.5" }, new[] { "Average_Temperature", "EC_Actual" }.Select(key => mainScreen(7, key)));
+                    Assert.Equal(new[] { "SM_OFF_ON1", "----" }, new[] { "Floor_Heater", "Room_Heater" }.Select(key => mainScreen(8, key)));
                     var asked = Stopwatch.StartNew();
                     JObject fast = commandData(1, 1);
                     Assert.True(asked.Elapsed.TotalSeconds < 20, fast.ToString());
