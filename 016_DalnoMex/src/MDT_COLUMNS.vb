@@ -72,8 +72,9 @@ Public Enum MDT_COLUMNS As Byte
     DisplayName = HEADER_TEXT
     FromLangKey = HEADER_TEXT
     HeaderText = HEADER_TEXT
+    ' The system variables' (002) criteria: the column of a row's language keys ("<HeaderText>..;<CaptionText>..;<GroupName>..;<ListOfValue>;").
+    ListOfValue = LANGKEY
     LeftMenuItem = 55
-    ListOfValue = 56
     mdtColumnNumberonPrintOut = 57
     mdtData_Field = 58
     mdtIDS_to_be_replaced = 59

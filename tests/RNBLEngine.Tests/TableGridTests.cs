@@ -11,11 +11,12 @@ namespace RNBLEngine.Tests
 {
     /// <summary>
     /// Houses with tables of their own: an Irrigation (7, little endian) with expansion box 1 alone, three fertilisers and no main
-    /// filter.
+    /// filter; an AC2000 breeder (3, 7.5.0) whose system variables 49 and 50 read 49 and 50; an AC2000 broiler (2) at 8.13 on
+    /// growth day 3 with three days of water and feed history (61: growth day, feed, water) and its water pulse (27).
     /// </summary>
     public class TableGridsFarm : Farm
     {
-        public TableGridsFarm() : base(eInterfaceConfiguration.Unique, new List<int> { 7 })
+        public TableGridsFarm() : base(eInterfaceConfiguration.Unique, new List<int> { 2, 3, 7 })
         {
         }
 
@@ -48,10 +49,19 @@ namespace RNBLEngine.Tests
                 [60] = ecph,
                 [61] = Bytes(w => { w.Write(new byte[] { 0, 1, 0, 1, 2, 3 }); w.Write(600); w.Write(90); w.Write(5400); w.Write(0.5f); })
             });
+            var variables = new byte[220];
+            Ac2000Farm.BigEndian(0x4244, 0, 0x4248, 0).CopyTo(variables, 48 * 4);
+            Lay(3, "AC2000Breeder", new Dictionary<int, byte[]> { [23] = variables });
+            Lay(2, "AC2000Broiler", new Dictionary<int, byte[]>
+            {
+                [1] = ControllerSimulator.Farm.Version(0, 0, 8, 13, 0, true),
+                [50] = new byte[9].Concat(Ac2000Farm.BigEndian(3)).Concat(new byte[42]).ToArray(), [27] = new byte[4],
+                [61] = Ac2000Farm.BigEndian(1, 110, 210, 2, 120, 220, 3, 130, 230).Concat(new byte[1776]).ToArray()
+            });
         }
     }
 
-    /// <summary>The Irrigation's grids as the web site reads them (GetTable): each value under the name its class gives it.</summary>
+    /// <summary>The Irrigation's and AC2000's grids as the web site reads them (GetTable): each value under the name its class gives it.</summary>
     public class TableGridTests : IClassFixture<TableGridsFarm>
     {
         private readonly TableGridsFarm m_farm;
@@ -88,6 +98,24 @@ namespace RNBLEngine.Tests
             Assert.Equal(7, flushing.Count);
             Assert.Equal("00:10:00", flushing["HK_FilterFlushingStatus_Time_To_Next_Flush"]);
             Assert.DoesNotContain("Main_Filter_Delay", flushing.Keys);
+        }
+
+        [Fact]
+        public void TheBreedersSystemVariablesReadUnderTheirAnimalCaptions()
+        {
+            DataSet variables = Read(3, 23);
+            Dictionary<string, string> named = variables.Tables["Data"].Rows.Cast<DataRow>().ToDictionary(r => r["key"].ToString(), r => r["text"].ToString());
+            Assert.Equal(55, named.Count);
+            Assert.Equal(new[] { "49", "50" }, new[] { "Ac2_Inst_Variable49", "Ac2_Inst_Variable50" }.Select(k => named[k]));
+            Assert.Equal("Ac2_Inst_VariableAnimals49", variables.Tables["MDT"].Select("FieldName = 'Ac2_Inst_Variable49'")[0]["CaptionText"]);
+        }
+
+        [Fact]
+        public void From813TheWaterHistoryReadsTheWaterOfTheWaterAndFeedRecords()
+        {
+            // The growth day comes with the main screen; the history reads up to it.
+            Read(2, 0);
+            Assert.Equal(new[] { "1 210", "2 220", "3 230" }, Read(2, 60).Tables["Data"].Rows.Cast<DataRow>().Select(r => $"{r["GrowthDay"]} {r["WaterDaily"]}"));
         }
     }
 }
