@@ -235,19 +235,11 @@ namespace Element.RNBLNext.Services
             OnAlarmChanged?.Invoke(houseNumber, roomNumber,
                 _ControllerManager.Controllers.TryGetValue(houseNumber, out var controller) ? CacheOf(controller, roomNumber).ActiveAlarmsData ?? new List<AlarmData>() : new List<AlarmData>());
 
-        /// <summary>Tells the client that a menu's table changed: the menu of the controller's layout, or one named after the table.</summary>
+        /// <summary>Tells the client that a table of a house changed, with the house's whole menu (its controller layout's), which the readers keep as the house's menu.</summary>
         private void RaiseOnMenuChange(int houseNumber, int roomNumber, string tableName, HalResponseTable halTable = null, DataSet dataSet = null, bool isPredefinedTable = false)
         {
-            _ControllerManager.Controllers.TryGetValue(houseNumber, out var controller);
-            var menuId = _MetaDataService.ControllersMenuList.Where(kvp => controller?.ControllerMDTVersion?.StartsWith(kvp.Key) ?? true)
-                .SelectMany(kvp => kvp.Value.Values).FirstOrDefault(m => m.CommandName == tableName)?.MenuId;
-            var menu = menuId != null && controller?.ControllerLayout?.Menu != null ? controller.ControllerLayout.GetMenu(menuId.Value) : null;
-            if (menu == null)
-            {
-                menu = new MenuItem { ID = menuId ?? -1, MenuName = tableName };
-                menu.listCommandID.Add(tableName);
-            }
-            OnMenuChange?.Invoke(houseNumber, roomNumber, menu);
+            if (_ControllerManager.Controllers.TryGetValue(houseNumber, out var controller) && controller.ControllerLayout?.Menu != null)
+                OnMenuChange?.Invoke(houseNumber, roomNumber, controller.ControllerLayout.Menu);
         }
 
         private void RaiseOnMenuChange(DataSetReadyEventArgs e) =>

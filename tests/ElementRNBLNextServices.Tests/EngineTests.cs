@@ -189,15 +189,14 @@ namespace Element.RNBLNext.Services.Tests
         {
             var engine = ScannedFarm();
             var changed = new TaskCompletionSource<clsMenuItem>();
-            OnMenuChangeEventHandler handler = (sender, house, room, menu) => { if (house == 11 && menu.MenuName == "DashBoard") changed.TrySetResult(menu); };
+            OnMenuChangeEventHandler handler = (sender, house, room, menu) => { if (house == 11 && _farm.Engine.ControllerManager.GetController(11).Cache[11][0].GetOriginalTable("DashBoard").Rows.Last().Value == "23") changed.TrySetResult(menu); };
             engine.OnMenuChange += handler;
             try
             {
                 File.WriteAllBytes(Path.Combine(_farm.Unit(11), DashboardFile + ".bin"), new byte[] { 0, 0, 23, 0 });
 
                 Assert.True(changed.Task.Wait(TimeSpan.FromSeconds(20)));
-                Assert.Equal("DashBoard", changed.Task.Result.MenuName);
-                Assert.Equal("23", _farm.Engine.ControllerManager.GetController(11).Cache[11][0].GetOriginalTable("DashBoard").Rows.Last().Value);
+                Assert.Equal(new[] { SetpointsMenu, 20, 30, 40 }, changed.Task.Result.SubMenus.Select(m => m.ID));
             }
             finally
             {
@@ -226,7 +225,7 @@ namespace Element.RNBLNext.Services.Tests
             var changed = new TaskCompletionSource<bool>();
             OnMenuChangeEventHandler handler = (sender, house, room, menu) =>
             {
-                if (house == 11 && menu.ID == 20 && cache.GetOriginalTable("ActiveAlarms")?.Rows[0].Value == "6" && cache.ActiveAlarmsData?.Single().m_strAlarmMsg == "6")
+                if (house == 11 && cache.GetOriginalTable("ActiveAlarms")?.Rows[0].Value == "6" && cache.ActiveAlarmsData?.Single().m_strAlarmMsg == "6")
                     changed.TrySetResult(true);
             };
             engine.OnMenuChange += handler;
@@ -242,18 +241,19 @@ namespace Element.RNBLNext.Services.Tests
             }
         }
 
-        // The background menu task, started by the scan once a controller's 17 cache signatures are in, re-reads the menu the user has open and tells the client of its change.
+        // The background menu task, started by the scan once a controller's 17 cache signatures are in, re-reads the menu the user has open and tells the client of its change,
+        // with the house's whole menu, which the gateway keeps as the house's menu (RNBL_GetMenu).
         [Fact]
         public void TheBackgroundTaskRaisesTheMenuChangeOfTheOpenMenu()
         {
             var engine = ScannedFarm();
             var setpoints = Path.Combine(_farm.Unit(11), SetpointsFile + ".bin");
             var before = File.ReadAllBytes(setpoints);
-            var changed = new TaskCompletionSource<bool>();
+            var changed = new TaskCompletionSource<clsMenuItem>();
             OnMenuChangeEventHandler handler = (sender, house, room, menu) =>
             {
-                if (house == 11 && menu.ID == SetpointsMenu && _farm.Engine.ControllerManager.GetController(11).Cache[11][0].GetOriginalTable("Setpoints").Rows[0].Value == "29")
-                    changed.TrySetResult(true);
+                if (house == 11 && _farm.Engine.ControllerManager.GetController(11).Cache[11][0].GetOriginalTable("Setpoints").Rows[0].Value == "29")
+                    changed.TrySetResult(menu);
             };
             Assert.True(GetTable(engine, 11, SetpointsMenu, true).Wait(TimeSpan.FromSeconds(20)));
             engine.OnMenuChange += handler;
@@ -262,6 +262,8 @@ namespace Element.RNBLNext.Services.Tests
                 File.WriteAllBytes(setpoints, new byte[] { 29, 0, before[2], before[3] });
 
                 Assert.True(changed.Task.Wait(TimeSpan.FromSeconds(40)));
+                Assert.Equal(new[] { SetpointsMenu, 20, 30, 40 }, changed.Task.Result.SubMenus.Select(m => m.ID));
+                Assert.Equal("Set points", changed.Task.Result.SubMenus[0].MenuName);
             }
             finally
             {
