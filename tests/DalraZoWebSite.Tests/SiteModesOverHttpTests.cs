@@ -369,6 +369,8 @@ namespace DalraZoWebSite.Tests
         {
             using (var farm = new ElementFarm(Path.Combine(_root, "velvono"), 11, 12))
             {
+                // house 12's inside temperature 19
+                File.WriteAllBytes(Path.Combine(farm.Unit(12), ((4u << 24) + (1u << 16)) + ".bin"), new byte[] { 0, 0, 19, 0 });
                 string services = startSite("Gateway.config", "gateway");
                 Assert.NotNull(waitForJsGlobals(services));
                 JObject activated = post(services + "ActivateGateway", new JObject { ["prmGatewayInfo"] = new JObject
@@ -406,6 +408,16 @@ namespace DalraZoWebSite.Tests
                     Assert.True((bool)saved["reponseObj"]["IsSucceed"], saved.ToString());
                     Assert.Equal("27", (string)read(10, true)["Data"][0]["TargetTemperature"]);
                     Assert.Equal(new byte[] { 27, 0, 50, 0 }, File.ReadAllBytes(Path.Combine(farm.Unit(11), ElementFarm.SetpointsFile + ".bin")));
+                }
+
+                // the farm's dashboard page, with the push link it keeps to the gateway's hub: each house's inside temperature under the dashboard's name
+                using (var push = new HubConnection(services.Substring(0, services.IndexOf("Services/")), new System.Collections.Generic.Dictionary<string, string> { ["userToken"] = token, ["houseNumber"] = "-1" }))
+                {
+                    push.CreateHubProxy("notificationsServices");
+                    push.Start().Wait(30000);
+                    Func<int, string> temperature = house => (string)post(services + "GetSiteControllersInfo", "{}", token, null, push.ConnectionId).SelectToken($"reponseObj.DicComparisonItems.Temperature_Current.House{house}");
+                    for (int i = 0; i < 60 && !(temperature(11) == "25" && temperature(12) == "19"); i++) Thread.Sleep(1000);
+                    Assert.Equal(new[] { "25", "19" }, new[] { 11, 12 }.Select(temperature));
                 }
 
                 // a third controller joins the farm and the rescan finds it
