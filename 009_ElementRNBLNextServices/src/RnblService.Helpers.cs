@@ -131,10 +131,11 @@ namespace Element.RNBLNext.Services
                         ? _HouseNumbersToScan.ToList()
                         : _ControllerManager.FailedControllers.Keys.ToList();
                     m_bIsFullScanInBackgroundScheduled = false;
+                    // through ScanFarmInternalAsync as every scan: one at a time, and its end starts again the background menu task that SearchHouses stops
+                    await ScanFarmInternalAsync(houseNumbersToScan: houses, prmIsAllHousesRescan: false);
                     // a house is no longer failed once the rescan has loaded it
-                    if (await OneScanAtATime(() => SearchHouses(houses, false)))
-                        foreach (var house in houses.Where(h => _ControllerManager.Controllers.ContainsKey(h)))
-                            _ControllerManager.FailedControllers.Remove(house);
+                    foreach (var house in houses.Where(h => _ControllerManager.Controllers.ContainsKey(h)))
+                        _ControllerManager.FailedControllers.Remove(house);
                 }
                 catch (Exception e)
                 {
@@ -146,30 +147,6 @@ namespace Element.RNBLNext.Services
                 }
                 backgroundScanOn();
             });
-        }
-
-        /// <summary>Runs a scan while no other is on (_IsRescanOn): the first scan, a requested rescan and the background rescan
-        /// scan a house one at a time; a scan asked for while another is on is not started. False when it did not run.</summary>
-        private async Task<bool> OneScanAtATime(Func<Task> scan)
-        {
-            lock (_Sync)
-            {
-                if (_IsRescanOn)
-                {
-                    _Logger.Info("RNBLNext-RnblService-a scan is on: no other is started");
-                    return false;
-                }
-                _IsRescanOn = true;
-            }
-            try
-            {
-                await scan();
-                return true;
-            }
-            finally
-            {
-                _IsRescanOn = false;
-            }
         }
 
         /// <summary>Starts, once, the timers that read a house room's dashboard and active alarms every BackgroundTimer seconds.</summary>

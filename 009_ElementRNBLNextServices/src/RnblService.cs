@@ -802,12 +802,11 @@ namespace Element.RNBLNext.Services
                 return string.Join(",", lst.ToArray());
         }
 
-        private Task ScanFarmInternalAsync(int numberOfHouses = -1, List<int> houseNumbersToScan = null, bool resScan = false, bool prmIsAllHousesRescan = true) =>
-            OneScanAtATime(() => ScanFarmOnceAsync(numberOfHouses, houseNumbersToScan, resScan, prmIsAllHousesRescan));
-
-        private async Task ScanFarmOnceAsync(int numberOfHouses, List<int> houseNumbersToScan, bool resScan, bool prmIsAllHousesRescan)
+        private async Task ScanFarmInternalAsync(int numberOfHouses = -1, List<int> houseNumbersToScan = null, bool resScan = false, bool prmIsAllHousesRescan = true)
         {
             bool found;
+            // one scan at a time: a scan asked for while another is on is not started
+            lock (_Sync) { if (_IsRescanOn) return; _IsRescanOn = true; }
 
             if (numberOfHouses > 0)
             {
@@ -820,6 +819,7 @@ namespace Element.RNBLNext.Services
 
             if (!found)
             {
+                _IsRescanOn = false;
                 if (numberOfHouses > 0)
                 {
                     foundNothing(numberOfHouses);
@@ -1004,7 +1004,8 @@ namespace Element.RNBLNext.Services
                         {
                             try
                             {
-                                if (!m_bIsBackgroundScanTaskRunning)
+                                // a task that a later scan has stopped and replaced ends too (the flag is the new task's)
+                                if (!m_bIsBackgroundScanTaskRunning || m_backgroundScanTask?.Id != Task.CurrentId)
                                 {
                                     _Logger.Debug("breaking 4.1 Various. (m_SystemState:" + m_MySystemState.ToString() + ")");
                                     break;
