@@ -2,6 +2,7 @@ using System;
 using System.Collections.Generic;
 using System.IO;
 using System.Linq;
+using System.Reflection;
 using System.Threading;
 using System.Threading.Tasks;
 using Element.Common.Models;
@@ -33,6 +34,13 @@ namespace Element.RNBLNext.Services.Tests
             for (var i = 0; i < 300 && !condition(); i++) Thread.Sleep(100);
         }
 
+        // A scan asked for while another is on is not started: a test's own scan waits for the end of the background rescan of the failed house 13.
+        private void WaitForNoScan()
+        {
+            var isRescanOn = typeof(RnblService).GetField("_IsRescanOn", BindingFlags.NonPublic | BindingFlags.Instance);
+            for (var i = 0; i < 900 && (bool)isRescanOn.GetValue(_farm.Engine.RnblService); i++) Thread.Sleep(100);
+        }
+
         // Two Element controllers (type 47, communication version 1) at addresses 11 and 12, and one of version 0 at 13, scanned once.
         private clsRNBLEngine ScannedFarm()
         {
@@ -48,10 +56,8 @@ namespace Element.RNBLNext.Services.Tests
                     File.WriteAllBytes(Path.Combine(_farm.Unit(address), ActiveAlarmsFile + ".bin"), new byte[] { 0, 0, 0, 0 });
                 }
                 _Engine = new clsRNBLEngine(eInterfaceConfiguration.None, null);
-                _Engine.InitializeFarm(3);
-                var controllers = _farm.Engine.ControllerManager.Controllers;
-                WaitFor(() => new[] { 11, 12 }.All(a => controllers.ContainsKey(a) && controllers[a].ControllerMDTVersion != null)
-                    && _farm.Engine.ControllerManager.FailedControllers.ContainsKey(13));
+                // the whole scan (031's InitializeFarm awaits it): a scan asked for while it is on would not start
+                Assert.True(_farm.Engine.RnblService.InitializeFarm(3).Wait(TimeSpan.FromSeconds(60)));
                 return _Engine;
             }
         }
@@ -150,6 +156,7 @@ namespace Element.RNBLNext.Services.Tests
             File.WriteAllBytes(virtualTable, firstFarm.Concat(new byte[] { 47, 14, 3, 0, 4, 0, 0, 0 }).ToArray());
             try
             {
+                WaitForNoScan();
                 engine.ReScanFarm(4);
 
                 var controllers = _farm.Engine.ControllerManager.Controllers;
@@ -163,11 +170,12 @@ namespace Element.RNBLNext.Services.Tests
             }
         }
 
-        // The gateway's first scan and a rescan it asks for while that one runs (InitController: InitializeFarm, then ReScanFarm) meet: no house is scanned twice.
+        // The gateway's first scan and a rescan it asks for while that one runs (InitController: InitializeFarm, then ReScanFarm) meet: each house is scanned once.
         [Fact]
         public async Task ARescanAskedForWhileAScanIsOnScansNoHouseASecondTime()
         {
             ScannedFarm();
+            WaitForNoScan();
             var houses = new List<int> { 11, 12 };
             var scanned = new List<int>();
             Element.Common.Delegates.OnScanProgressEventHandler handler = (house, room, scan) => { if (scan.ScanUpdateType == ScanUpdateType.House) lock (scanned) scanned.Add(house); };
@@ -176,7 +184,7 @@ namespace Element.RNBLNext.Services.Tests
             {
                 await Task.WhenAll(_farm.Engine.RnblService.InitializeFarm(houses), _farm.Engine.RnblService.ScanFarm(houses, true, false));
 
-                Assert.Equal(scanned.Distinct(), scanned);
+                Assert.Equal(houses, scanned.OrderBy(h => h));
             }
             finally
             {
