@@ -1,25 +1,26 @@
 using System;
 using System.Configuration;
+using System.Diagnostics;
 using System.IO;
 using System.Linq;
 using System.Xml.Linq;
 using CommunicatorIICommon;
 using GatewayCommService;
-using ParserService;
 using RNBLNext.Bootstrap;
 using Xunit;
 
 namespace Element.RNBLNext.Services.Tests
 {
     /// <summary>
-    /// A farm behind the gateway stand-in, the parser service serving the engine's parser folder (the ParserFolder setting),
-    /// and the engine wired by its bootstrapper.
+    /// A farm behind the gateway stand-in, the parser service serving the engine's parser folder (the ParserFolder setting) in its own
+    /// process as the README starts it (in the test's process the engine's write of a request was refused now and then with a sharing
+    /// violation), and the engine wired by its bootstrapper.
     /// </summary>
     public sealed class FarmFixture : IDisposable
     {
         public readonly string FarmFolder;
         private readonly GatewayStandIn _gateway;
-        private readonly ParserHost _parser;
+        private readonly Process _parser;
 
         public FarmFixture()
         {
@@ -44,8 +45,9 @@ namespace Element.RNBLNext.Services.Tests
 
             _gateway = new GatewayStandIn(gwcmFolder, FarmFolder);
             _gateway.Start();
-            _parser = new ParserHost(new ConfigContainer(configFolder));
-            _parser.Start();
+            _parser = Process.Start(new ProcessStartInfo("mono", $"\"{Path.Combine(output, "ParserService.exe")}\" \"{configFolder}\"") { UseShellExecute = false, RedirectStandardOutput = true });
+            for (var line = ""; line != null && !line.StartsWith("Parser serving"); line = _parser.StandardOutput.ReadLine()) { }
+            _parser.StandardOutput.ReadToEndAsync();
         }
 
         public Bootstrapper Engine => Bootstrapper.Instance;
@@ -60,7 +62,7 @@ namespace Element.RNBLNext.Services.Tests
 
         public void Dispose()
         {
-            _parser.Dispose();
+            if (!_parser.HasExited) { _parser.Kill(); _parser.WaitForExit(); }
             _gateway.Dispose();
         }
     }
