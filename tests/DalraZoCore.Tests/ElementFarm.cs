@@ -8,7 +8,6 @@ using System.Collections.Generic;
 using DalraZo.Contract;
 using DalraZo.Core;
 using GatewayCommService;
-using ParserService;
 using Velvono.Interfaces.Models;
 using Xunit;
 
@@ -17,7 +16,8 @@ namespace DalraZoCore.Tests
     /// <summary>
     /// Element controllers (type 47) at addresses 11 and 12, behind the gateway communication service (its stand-in,
     /// run as the program the gateway looks for: clsMngStat_AppSettings.CommunicatorServiceExeName) and the parser
-    /// serving RNBL Next's parser folder (the test's ParserFolder setting); the gateway's InitController scans them once.
+    /// serving RNBL Next's parser folder (the test's ParserFolder setting) in its own process, as the README starts it (in the test's
+    /// process the engine's write of a request was refused now and then with a sharing violation); the gateway's InitController scans them once.
     /// </summary>
     public sealed class ElementFarm : IDisposable
     {
@@ -26,7 +26,7 @@ namespace DalraZoCore.Tests
         public readonly string Root;
         public readonly string FarmFolder;
         private readonly Process _gateway;
-        private readonly ParserHost _parser;
+        private readonly Process _parser;
 
         public ElementFarm()
         {
@@ -61,8 +61,9 @@ namespace DalraZoCore.Tests
             }
 
             _gateway = Process.Start(new ProcessStartInfo("mono", string.Format("\"{0}\" \"{1}\" \"{2}\"", Path.Combine(output, "GatewayCommService.exe"), gwcmFolder, FarmFolder)) { UseShellExecute = false });
-            _parser = new ParserHost(new ConfigContainer(configFolder));
-            _parser.Start();
+            _parser = Process.Start(new ProcessStartInfo("mono", $"\"{Path.Combine(output, "ParserService.exe")}\" \"{configFolder}\"") { UseShellExecute = false, RedirectStandardOutput = true });
+            for (var line = ""; line != null && !line.StartsWith("Parser serving"); line = _parser.StandardOutput.ReadLine()) { }
+            _parser.StandardOutput.ReadToEndAsync();
         }
 
         /// <summary>The gateway's controller communication, started as the gateway program starts it, once the houses are found.</summary>
@@ -104,7 +105,7 @@ namespace DalraZoCore.Tests
 
         public void Dispose()
         {
-            _parser.Dispose();
+            if (!_parser.HasExited) { _parser.Kill(); _parser.WaitForExit(); }
             _gateway.Kill();
             _gateway.Dispose();
         }
