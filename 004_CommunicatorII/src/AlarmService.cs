@@ -226,6 +226,7 @@ namespace CommunicatorII
             if (_scheduler != null)
                 _scheduler.Shutdown();
             WebFactory.Stop();
+            LineModemContext.Instance.SetNewState(new Preliminary()); // a call's polling of the line modem (PasswordConfirm, PlayVoice) ends with its state
         }
 
         public void StartConsole()

@@ -100,9 +100,13 @@ namespace CommunicatorII.Tests
                 Thread.Sleep(100);
         }
 
-        /// <summary>The line modem from its start: a caller with a wrong PIN is refused after three tries; then an alarm makes it call the operator.</summary>
+        /// <summary>
+        /// The line modem from its start: a caller with a wrong PIN is refused after three tries; then an alarm makes it call the operator,
+        /// and the service's stop during that call ends the call's polling of the line modem (at its exit Mono aborts that thread and
+        /// waits for it, and a catch of the polling can keep it from the abort): a key pressed after the stop is not read.
+        /// </summary>
         [Fact]
-        public void LineModemRefusesAWrongPinThreeTimesThenCallsTheOperatorAboutAnAlarm()
+        public void LineModemRefusesAWrongPinThreeTimesThenCallsTheOperatorAboutAnAlarmUntilTheServiceStops()
         {
             const string wrong = "LineModem In Confirm password state wrong password inserted";
             _farm.AddOperator("Voice", "508889999", 1, "4321", voice: 1);
@@ -124,7 +128,16 @@ namespace CommunicatorII.Tests
             WaitUntil(() => board.CalledNumber != null, 60);
             Assert.Equal("0508889999", board.CalledNumber);
             Assert.Equal("Voice", LineModemContext.Instance.GetOperator().Name);
-            board.Press("0");
+
+            const string read = "LineModem received DTMF 1";
+            WaitUntil(() => LineModemContext.Instance.GetState() is PlayVoice, 30);
+            int before = ObjectFactory.CreateType<DbEvents>().Count(one => one.Text == read);
+            new AlarmService().Stop();
+            Thread.Sleep(1000);
+            board.Press("1");
+            WaitUntil(() => ObjectFactory.CreateType<DbEvents>().Count(one => one.Text == read) > before, 6);
+            Assert.Equal(before, ObjectFactory.CreateType<DbEvents>().Count(one => one.Text == read));
+            board.ClearKeys();
         }
     }
 }

@@ -359,7 +359,7 @@ namespace CommunicatorII.LineModem
                     }
 
                 }
-                while (m_bIsContinueGetUserInputThread);
+                while (m_bIsContinueGetUserInputThread && m_lineModemContext.GetState() == this);
                 ErrorHandler.DebugMessage("LineModem PasswordConfirm End of Get User Data thread");
             });
 

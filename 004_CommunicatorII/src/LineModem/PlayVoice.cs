@@ -342,7 +342,7 @@ namespace CommunicatorII.LineModem
                     {
                         GetLineModemStatusMsg();
                     }
-                    while (m_strKeyPressedReturnValueFromModem != m_strModemIsNotConnected);
+                    while (m_strKeyPressedReturnValueFromModem != m_strModemIsNotConnected && m_lineModemContext.GetState() == this);
 
                     ErrorHandler.DebugMessage("LineModem In play voice Modem is not connected End the call and stop all play messages");
 
