@@ -78,14 +78,21 @@ namespace CommunicatorII.Tests
                 }
                 Process.Start("kill", service.Id.ToString()).WaitForExit();
                 // mono-service runs it apart from this process, which sees it end in /proc
-                WaitUntil(() => !Directory.Exists("/proc/" + service.Id), 30);
-                Assert.False(Directory.Exists("/proc/" + service.Id));
+                WaitUntil(() => Ended(service.Id), 30);
+                Assert.True(Ended(service.Id));
             }
             finally
             {
-                if (Directory.Exists("/proc/" + service.Id))
+                if (!Ended(service.Id))
                     service.Kill();
             }
+        }
+
+        /// <summary>Gone from /proc, or a zombie there: an ended process that nothing has reaped yet (a sandbox's first process may not).</summary>
+        private static bool Ended(int pid)
+        {
+            try { return File.ReadAllText("/proc/" + pid + "/stat").Contains(") Z "); }
+            catch (IOException) { return true; }
         }
 
         private static string ReadShared(string path)
