@@ -87,13 +87,14 @@ namespace LorviNorWebSite.Tests
         }
 
         [Fact]
-        public void StatusThenUpgradeThenRollback_RunThroughTheSiteLayer()
+        public void StatusThenUpgradeThenRollbackThenUpgradeAgain_RunThroughTheSiteLayer()
         {
             clsMngIns_LorviNorInfo info = clsMngStat_LorviNorAPI.GetLorviNorInfo();
             Assert.Equal("1.50.5", info.CurrentVersion);
             Assert.False(info.IsLastLorviNorCrashed);
 
-            clsMngIns_LorviNorProgress progress = waitForEnd(clsMngStat_LorviNorAPI.StartLorviNor(availableUpdate(buildPackage()), false));
+            string package = buildPackage();
+            clsMngIns_LorviNorProgress progress = waitForEnd(clsMngStat_LorviNorAPI.StartLorviNor(availableUpdate(package), false));
 
             Assert.False(progress.IsCriticalError);
             Assert.Contains(progress.LstUserLogLines, l => l.Message == "Upgrade succeeded");
@@ -106,14 +107,9 @@ namespace LorviNorWebSite.Tests
             Assert.False(progress.IsCriticalError);
             Assert.Equal("old site", File.ReadAllText(_root + "\\prod\\WebApps\\DalraZo.WebSite\\index.html"));
             Assert.Equal("1.50.5", clsMngStat_LorviNorAPI.GetLorviNorInfo().CurrentVersion);
-        }
 
-        [Fact]
-        public void UpgradeAfterRollback_InstallsThePackageAgain()
-        {
-            string package = buildPackage();
-            foreach (bool rollBack in new[] { false, true, false })
-                Assert.False(waitForEnd(clsMngStat_LorviNorAPI.StartLorviNor(rollBack ? new clsAvailableUpdate() : availableUpdate(package), rollBack)).IsCriticalError);
+            // after the rollback the same package installs again, and a second rollback puts the kept version back again
+            Assert.False(waitForEnd(clsMngStat_LorviNorAPI.StartLorviNor(availableUpdate(package), false)).IsCriticalError);
             Assert.Equal("new site", File.ReadAllText(_root + "\\prod\\WebApps\\DalraZo.WebSite\\index.html"));
             Assert.Equal("1.50.8", clsMngStat_LorviNorAPI.GetLorviNorInfo().CurrentVersion);
 
