@@ -78,14 +78,21 @@ namespace CommunicatorII.Tests
                 }
                 Process.Start("kill", service.Id.ToString()).WaitForExit();
                 // mono-service runs it apart from this process, which sees it end in /proc
-                WaitUntil(() => !Directory.Exists("/proc/" + service.Id), 30);
-                Assert.False(Directory.Exists("/proc/" + service.Id));
+                WaitUntil(() => Ended(service.Id), 30);
+                Assert.True(Ended(service.Id));
             }
             finally
             {
-                if (Directory.Exists("/proc/" + service.Id))
+                if (!Ended(service.Id))
                     service.Kill();
             }
+        }
+
+        /// <summary>Gone from /proc, or a zombie there: an ended process that nothing has reaped yet (a sandbox's first process may not).</summary>
+        private static bool Ended(int pid)
+        {
+            try { return File.ReadAllText("/proc/" + pid + "/stat").Contains(") Z "); }
+            catch (IOException) { return true; }
         }
 
         private static string ReadShared(string path)
@@ -100,9 +107,13 @@ namespace CommunicatorII.Tests
                 Thread.Sleep(100);
         }
 
-        /// <summary>The line modem from its start: a caller with a wrong PIN is refused after three tries; then an alarm makes it call the operator.</summary>
+        /// <summary>
+        /// The line modem from its start: a caller with a wrong PIN is refused after three tries; then an alarm makes it call the operator,
+        /// and the service's stop during that call ends the call's polling of the line modem (at its exit Mono aborts that thread and
+        /// waits for it, and a catch of the polling can keep it from the abort): a key pressed after the stop is not read.
+        /// </summary>
         [Fact]
-        public void LineModemRefusesAWrongPinThreeTimesThenCallsTheOperatorAboutAnAlarm()
+        public void LineModemRefusesAWrongPinThreeTimesThenCallsTheOperatorAboutAnAlarmUntilTheServiceStops()
         {
             const string wrong = "LineModem In Confirm password state wrong password inserted";
             _farm.AddOperator("Voice", "508889999", 1, "4321", voice: 1);
@@ -124,7 +135,16 @@ namespace CommunicatorII.Tests
             WaitUntil(() => board.CalledNumber != null, 60);
             Assert.Equal("0508889999", board.CalledNumber);
             Assert.Equal("Voice", LineModemContext.Instance.GetOperator().Name);
-            board.Press("0");
+
+            const string read = "LineModem received DTMF 1";
+            WaitUntil(() => LineModemContext.Instance.GetState() is PlayVoice, 30);
+            int before = ObjectFactory.CreateType<DbEvents>().Count(one => one.Text == read);
+            new AlarmService().Stop();
+            Thread.Sleep(1000);
+            board.Press("1");
+            WaitUntil(() => ObjectFactory.CreateType<DbEvents>().Count(one => one.Text == read) > before, 6);
+            Assert.Equal(before, ObjectFactory.CreateType<DbEvents>().Count(one => one.Text == read));
+            board.ClearKeys();
         }
     }
 }
