@@ -105,7 +105,7 @@ Partial Public Class clsControllerManager
             If m_mainRequestTask Is Nothing Then
 
                 ' The first call only starts the worker loop and does not inspect the queue; it
-                ' runs until the process ends.
+                ' runs until the manager is disposed.
                 m_mainRequestTask = Task.Run(
                     Sub()
                         RequestsWorkingProcess()
@@ -160,7 +160,7 @@ Partial Public Class clsControllerManager
         Dim intSleepCounter As Integer
         Dim blnCancel As Boolean
 
-        While True
+        While Not m_disposed
 
             Try
 
@@ -171,9 +171,9 @@ Partial Public Class clsControllerManager
                     Utilities.WriteLoggerFile("clsControllerManager", "RequestsWorkingProcess", m_intControllerNumber, 0,
                                   "RequestsWorkingProcess is sleeping because in scan.", 0, config_set.DebugSet.LogScanProcess, True, "", False, True)
                     ' While any scan is in progress, this loop takes no requests: it sleeps until the
-                    ' scan ends, TaskSleepInScanProcess at most.
+                    ' scan ends or the manager is disposed, TaskSleepInScanProcess at most.
                     Dim intSlept As Integer = 0
-                    While IsInScanProcess AndAlso intSlept < config_set.global_set.TaskSleepInScanProcess
+                    While IsInScanProcess AndAlso Not m_disposed AndAlso intSlept < config_set.global_set.TaskSleepInScanProcess
                         Thread.Sleep(50)
                         intSlept += 50
                     End While

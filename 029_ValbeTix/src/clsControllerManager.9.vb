@@ -455,7 +455,10 @@ Partial Public Class clsControllerManager
     Protected Overridable Sub Dispose(disposing As Boolean)
         ' m_disposed makes repeated Dispose calls do nothing.
         If Not m_disposed Then
+            ' The request loop ends on m_disposed; its task must have ended before it is disposed.
+            m_disposed = True
             If disposing Then
+                m_mainRequestTask?.Wait()
                 ' Dispose managed objects.
                 m_backCurrentTableObj?.Dispose()
                 m_mainRequestTask?.Dispose()
@@ -484,7 +487,6 @@ Partial Public Class clsControllerManager
                 m_objMainScreenWatchDogTimer?.Stop()
                 m_objMainScreenWatchDogTimer?.Dispose()
             End If
-            m_disposed = True
         End If
     End Sub
 

@@ -255,12 +255,12 @@ Partial Class clsSite
             WriteLoggerFile("clsSite", "ClearAll", 0, 0, "  ", 0, True, False, "", False, False, "", False)
             m_boolStopSearchProcess = False
             ' On a full rescan, each controller's config loading is stopped before the
-            ' dictionary is emptied.
+            ' dictionary is emptied; a shutdown keeps the managers for Dispose to dispose.
             If IsFullReScan Then
                 For Each mngr As cController In dicControllerManagers.LstControllers
                     mngr.StopLoadControllerConfigDataThread()
                 Next
-                dicControllerManagers.Clear()
+                If Not m_boolApplicationEndRequest Then dicControllerManagers.Clear()
             End If
             If m_boolApplicationEndRequest = False Then
                 m_boolApplicationEndRequest = False
@@ -404,6 +404,8 @@ Partial Class clsSite
     Protected Overridable Sub Dispose(ByVal disposing As Boolean)
         ' m_disposed makes repeated Dispose calls do nothing.
         If Not m_disposed Then
+            ' The idle loop ends on m_disposed; its task must have ended before it is disposed.
+            m_disposed = True
             If disposing Then
                 LanguageControl?.Dispose()
                 m_dtDataForGUI?.Dispose()
@@ -414,6 +416,7 @@ Partial Class clsSite
                 ' so these tasks must be finished before disposal.
                 m_mainRequestTask?.Dispose()
                 m_dtUnitTypes?.Dispose()
+                m_objMainScreenIdleTask?.Wait()
                 m_objMainScreenIdleTask?.Dispose()
                 ' The timer is stopped before it is disposed.
                 m_objCommandsRequestsWatchDogTimer?.Stop()
@@ -428,7 +431,6 @@ Partial Class clsSite
                     mngr.Dispose()
                 Next
             End If
-            m_disposed = True
         End If
     End Sub
 End Class

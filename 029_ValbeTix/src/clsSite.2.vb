@@ -275,12 +275,12 @@ Partial Friend Class clsSite
     End Sub
 
     Public Sub CheckIfMainScreenIdle()
-        ' The task is created only once. It loops for the lifetime of the process, and touch
+        ' The task is created only once. It loops until the site is disposed, and touch
         ' configurations never track idleness.
         If Not IsTouch AndAlso m_objMainScreenIdleTask Is Nothing Then
             m_objMainScreenIdleTask = Task.Run(Sub()
                                                    m_mainScreenIdleStopper.Start()
-                                                   While True
+                                                   While Not m_disposed
                                                        ' The lock is held during the 100 ms sleep, so
                                                        ' ResetMainScreenIdleStopper can wait up to about
                                                        ' 100 ms before it gets the lock.

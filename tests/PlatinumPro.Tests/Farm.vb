@@ -163,7 +163,9 @@ Public Class Farm
 
     Public Sub Dispose() Implements IDisposable.Dispose
         Try
+            ' Shut down and disposed as the gateway (040) does.
             Engine?.Shutdown()
+            Engine?.Dispose()
         Catch
         End Try
         For Each p In {m_simulator, m_socat}

@@ -189,7 +189,8 @@ namespace RNBLEngine.Tests
 
         public void Dispose()
         {
-            try { Engine?.Shutdown(); } catch { }
+            // Shut down and disposed as the gateway (040) does.
+            try { Engine?.Shutdown(); Engine?.Dispose(); } catch { }
             m_gateway?.Dispose();
             foreach (var p in new[] { m_simulator, m_socat })
                 if (p != null && !p.HasExited) { try { p.Kill(); } catch (System.ComponentModel.Win32Exception) { } catch (InvalidOperationException) { } p.WaitForExit(); } // a kill that fails: it ended by itself meanwhile
