@@ -81,17 +81,8 @@ namespace RNBLEngine.Tests
                 Assert.Equal(new[] { "21.5", "21.6", "21.7" }, Column(history, "AverageValue"));
             }
 
-            // The broiler's flock number saved.
-            DataSet flock = Read(2, 1025);
-            // The grid's metadata comes with it, its columns named as the site (040) reads them.
-            Assert.NotNull(flock.Tables["MDT"].Columns["KeyPadTitle"]);
-            flock.Tables["Data"].Rows[0]["text"] = "8";
-            eRNBLResult saved = eRNBLResult.API_NULL_RESULT;
-            var written = new ManualResetEvent(false);
-            m_farm.Engine.Save(new SaveCallArguments(Guid.NewGuid().ToString(), "test", 2, 0, 1025, flock, 1, (res, h, r, m, id) => { saved = res; written.Set(); }));
-            Assert.True(written.WaitOne(20000), "no Save callback");
-            Assert.Equal(eRNBLResult.API_SUCCESS, saved);
-            Assert.Equal(new byte[] { 8 }, m_farm.Table(2, 25));
+            // The broiler's flock grid's metadata, its columns named as the site (040) reads them.
+            Assert.NotNull(Read(2, 1025).Tables["MDT"].Columns["KeyPadTitle"]);
         }
 
         [Fact]

@@ -32,10 +32,7 @@ namespace RNBLEngine.Tests
         [Fact]
         public void SendToAllWritesTheBroilersCurveAndRefusesTheBreeder()
         {
-            DataSet data = null;
-            var read = new ManualResetEvent(false);
-            m_farm.Engine.GetTable(new GetTableCallArguments(Guid.NewGuid().ToString(), "test", 2, 0, 10, 1, (res, h, r, m, id, ds) => { data = ds; read.Set(); }, true));
-            Assert.True(read.WaitOne(20000), "no GetTable callback");
+            DataSet data = m_farm.GetTable(2, 10, out _);
             data.Tables["Data"].Rows[0]["Heat"] = 25.5;
 
             var statuses = new List<(int, eRNBLResult, string)>();
