@@ -2,14 +2,17 @@
 // GatewayStandIn hands it every "RNBL$..." file that appears in the InBox. It answers from the same
 // farm folder as the controller stand-in on the serial line (stubs/ControllerSimulator/Farm.cs):
 //   {farm}/{unit}/unit.txt "type subtype bigendian protocol", {farm}/{unit}/{cmd}.bin the tables,
-//   and here also {farm}/{unit}/rooms.txt, the house's room numbers (none when missing).
+//   and here also {farm}/{unit}/rooms.txt, the house's room numbers (none when missing). The tables
+//   are answered as they lie: 027 reads every unit through the service little endian
+//   (VelvonoNetAPI.Ping), so a unit served here is laid so (unit.txt bigendian 0).
 // Request "RNBL${guid}{cmd_C}{ver_V}[{room_R}]${type}${unit}${C<<24|V<<16}${offset}${size}.req":
 //   raw types: device_type, mdt (11 bytes: type, sub-type, unit, status 3 = connected, serial),
 //   attribute (14 bytes: size, date, CRC, 0, 0), get, dbi (record {offset} of {size} bytes), set
 //   (the request's bytes at offset); answered with "{name}.resp" in the OutBox, then
 //   "{name}.complete" in the Complete folder.
 //   XML types (the request is an XMLRequest, see 027's GWCommAPI): COMMAND_ACTION on command 1
-//   lists the houses, on command 0 the unit's rooms; GET answers the table as a hex "Data"
+//   lists the houses (the units with a unit.txt, whose type it gives; an Element's folder and the
+//   gateway's virtual table 0 have none), on command 0 the unit's rooms; GET answers the table as a hex "Data"
 //   property, SET writes such a property; answered with "{name}.resp" in the OutBox only.
 // Failures go to the Dumped folder: "{name}$ERR{code}.err" for raw requests, "{name}.err" holding
 // <XMLRequest Result="ERR{code}"/> for XML, the code as ProtocolError numbers it: 119 (NackTimeout) when the unit is not on the line, 116
@@ -102,7 +105,7 @@ namespace GatewayCommService
             {
                 case "COMMAND_ACTION":
                     IEnumerable<XElement> found = command == 1
-                        ? Directory.GetDirectories(farm).Select(folder => Device("House", folder, int.Parse(Path.GetFileName(folder))))
+                        ? Directory.GetDirectories(farm).Where(folder => File.Exists(Path.Combine(folder, "unit.txt"))).Select(folder => Device("House", folder, int.Parse(Path.GetFileName(folder))))
                         : Rooms(unitFolder).Select(room => Device("Room", unitFolder, room));
                     return new XElement("XMLRequest", new XAttribute("Result", "OK"),
                         new XElement("Entity", new XAttribute("name", "Gateway"), new XElement("Entities",

@@ -112,8 +112,7 @@ namespace RNBLEngine.Tests
                 Engine.OnTouchReady += (s, info) => { TouchController = info; m_ready.Set(); };
                 Engine.OnKeepAlive += s => Interlocked.Increment(ref KeepAlives);
                 if (configuration == eInterfaceConfiguration.TOUCH) Engine.InitializeTouch(); else Engine.InitializeFarm(houses);
-                // Through the service the houses are found but never reported ready (only the serial search raises PingOK).
-                if (commType == eCommType.SerialPort && !m_ready.WaitOne(60000)) throw new TimeoutException("The engine did not get ready.");
+                if (!m_ready.WaitOne(120000)) throw new TimeoutException("The engine did not get ready.");
             }
             catch
             {
@@ -203,6 +202,16 @@ namespace RNBLEngine.Tests
     {
         public GatewayServiceFarm() : base(eInterfaceConfiguration.Unique, Houses, eCommType.CommunicatorService)
         {
+        }
+
+        // 027 reads every unit through the service little endian (VelvonoNetAPI.Ping), so house 2 is laid so: 7.5.0, its curve's
+        // day 1 vent 30, heat 28, cool 32. Folder 0 holds the gateway's virtual table, no controller.
+        protected override void LayMore()
+        {
+            Lay(2, "AC2000Broiler", new Dictionary<int, byte[]> { { 1, ControllerSimulator.Farm.Version(0, 0, 7, 5, 0, false) },
+                { 10, BitConverter.GetBytes((ushort)1).Concat(new[] { 30f, 28f, 32f }.SelectMany(BitConverter.GetBytes)).Concat(new byte[126]).ToArray() } });
+            File.WriteAllText(Path.Combine(FarmFolder, "2", "unit.txt"), "2 0 0 5");
+            Directory.CreateDirectory(Path.Combine(FarmFolder, "0"));
         }
     }
 
