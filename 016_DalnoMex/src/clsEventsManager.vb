@@ -131,7 +131,6 @@ Public Class clsEventsManager
         AbortSearchingTimerReset
         CancelSiteCommandsRequests
         OnRNBLReportError
-        UpdateConnectionMultiMonitor
         UpdateSystemLoadingFinishState
         ' Names that callers in other parts use for the cold start they request.
         CombinedRawDataEvent = COLD_START_NOTIFICATION
@@ -144,6 +143,7 @@ Public Class clsEventsManager
         History_Table_Read_Finished = DoneReadingHistoryTable
         FORM_PING_SUCCESS = PingOK
         OnHouseScanDone = PingOK
+        UpdateConnectionMultiMonitor = PingOK
         FORM_PING_FAILED = PingFailed
         PING_CONTROLLERS_IDLE = PingToAllControllersFinished
         Notify_Gateway_Controller_Is_Ready = LoadControllerDoneOK
