@@ -53,13 +53,6 @@ namespace RNBLEngine.Tests
             m_farm = farm;
         }
 
-        private DataSet Read(int house, int menu)
-        {
-            DataSet data = m_farm.GetTable(house, menu, out eRNBLResult result);
-            Assert.Equal(eRNBLResult.API_SUCCESS, result);
-            return data;
-        }
-
         private static string[] Column(DataSet data, string column) => data.Tables["Data"].Rows.Cast<DataRow>().Select(r => r[column].ToString()).ToArray();
 
         [Fact]
@@ -72,17 +65,17 @@ namespace RNBLEngine.Tests
                 Assert.Contains(menu.SubMenus.SelectMany(m => m.SubMenus), m => m.ID == 87 && m.MenuName == "Alarm History");
 
                 // The growth day comes with the main screen; the histories read up to it.
-                Read(house.Item1, 0);
+                m_farm.Read(house.Item1, 0);
                 Assert.Equal(new[] { "3 14:05 Alarm_List_12 12", "2 10:00 Alarm_List_7 7" },
-                    Read(house.Item1, 87).Tables["Data"].Rows.Cast<DataRow>().Select(r => $"{r["GrowthDay"]} {r["Time"]} {r["Message"]} {r["Code"]}").ToArray());
-                Assert.Equal(new[] { "Flock_Number " + house.Item2, "Flock_NewFlock 0" }, Read(house.Item1, 25).Tables["Data"].Rows.Cast<DataRow>().Select(r => r["key"] + " " + r["text"]).ToArray());
-                DataSet history = Read(house.Item1, 58);
+                    m_farm.Read(house.Item1, 87).Tables["Data"].Rows.Cast<DataRow>().Select(r => $"{r["GrowthDay"]} {r["Time"]} {r["Message"]} {r["Code"]}").ToArray());
+                Assert.Equal(new[] { "Flock_Number " + house.Item2, "Flock_NewFlock 0" }, m_farm.Read(house.Item1, 25).Tables["Data"].Rows.Cast<DataRow>().Select(r => r["key"] + " " + r["text"]).ToArray());
+                DataSet history = m_farm.Read(house.Item1, 58);
                 Assert.Equal(new[] { "1", "2", "3" }, Column(history, "GrowthDay"));
                 Assert.Equal(new[] { "21.5", "21.6", "21.7" }, Column(history, "AverageValue"));
             }
 
             // The broiler's flock grid's metadata, its columns named as the site (040) reads them.
-            Assert.NotNull(Read(2, 1025).Tables["MDT"].Columns["KeyPadTitle"]);
+            Assert.NotNull(m_farm.Read(2, 1025).Tables["MDT"].Columns["KeyPadTitle"]);
         }
 
         [Fact]
@@ -90,7 +83,7 @@ namespace RNBLEngine.Tests
         {
             foreach (int house in new[] { 4, 5 })
             {
-                DataTable general = Read(house, 0).Tables["General"];
+                DataTable general = m_farm.Read(house, 0).Tables["General"];
                 Func<string, string> value = key => general.Select($"ParameterKeyName = '{key}'")[0]["ParameterValue"].ToString();
                 Assert.Equal(new[] { "21.5", "23.75" }, new[] { value("Temperature_Sensor_5"), value("Temperature_Sensor_6") });
             }

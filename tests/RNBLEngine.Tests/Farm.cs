@@ -153,6 +153,14 @@ namespace RNBLEngine.Tests
             return data;
         }
 
+        /// <summary>A table that the engine read (API_SUCCESS).</summary>
+        public DataSet Read(int house, int menu)
+        {
+            DataSet data = GetTable(house, menu, out eRNBLResult result);
+            Assert.Equal(eRNBLResult.API_SUCCESS, result);
+            return data;
+        }
+
         /// <summary>A house's menus (GetControllerLayout), once its callback has come.</summary>
         public clsMenuItem Layout(int house)
         {

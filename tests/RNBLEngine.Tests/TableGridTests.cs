@@ -71,16 +71,9 @@ namespace RNBLEngine.Tests
             m_farm = farm;
         }
 
-        private DataSet Read(int house, int menu)
-        {
-            DataSet data = m_farm.GetTable(house, menu, out eRNBLResult result);
-            Assert.Equal(eRNBLResult.API_SUCCESS, result);
-            return data;
-        }
-
         // A settings grid's named rows (key, text); a row its metadata does not name has no key.
         private Dictionary<string, string> Named(int house, int menu) =>
-            Read(house, menu).Tables["Data"].Rows.Cast<DataRow>().Where(r => r["key"] != DBNull.Value && r["key"].ToString() != "").ToDictionary(r => r["key"].ToString(), r => r["text"].ToString());
+            m_farm.Read(house, menu).Tables["Data"].Rows.Cast<DataRow>().Where(r => r["key"] != DBNull.Value && r["key"].ToString() != "").ToDictionary(r => r["key"].ToString(), r => r["text"].ToString());
 
         [Fact]
         public void TheIrrigationsStatusAndAlarmGridsNameEachValueAndNoRowOfAnAbsentUnit()
@@ -103,7 +96,7 @@ namespace RNBLEngine.Tests
         [Fact]
         public void TheBreedersSystemVariablesReadUnderTheirAnimalCaptions()
         {
-            DataSet variables = Read(3, 23);
+            DataSet variables = m_farm.Read(3, 23);
             Dictionary<string, string> named = variables.Tables["Data"].Rows.Cast<DataRow>().ToDictionary(r => r["key"].ToString(), r => r["text"].ToString());
             Assert.Equal(55, named.Count);
             Assert.Equal(new[] { "49", "50" }, new[] { "Ac2_Inst_Variable49", "Ac2_Inst_Variable50" }.Select(k => named[k]));
@@ -114,8 +107,8 @@ namespace RNBLEngine.Tests
         public void From813TheWaterHistoryReadsTheWaterOfTheWaterAndFeedRecords()
         {
             // The growth day comes with the main screen; the history reads up to it.
-            Read(2, 0);
-            Assert.Equal(new[] { "1 210", "2 220", "3 230" }, Read(2, 60).Tables["Data"].Rows.Cast<DataRow>().Select(r => $"{r["GrowthDay"]} {r["WaterDaily"]}"));
+            m_farm.Read(2, 0);
+            Assert.Equal(new[] { "1 210", "2 220", "3 230" }, m_farm.Read(2, 60).Tables["Data"].Rows.Cast<DataRow>().Select(r => $"{r["GrowthDay"]} {r["WaterDaily"]}"));
         }
     }
 }
