@@ -125,6 +125,9 @@ namespace DalraZo.GatewayBL.Tests
         public void Dispose()
         {
             Gateway.CloseSignalRConnection();
+            // the engine shut down as the site's end does, and disposed as the gateway does before another (040)
+            clsRNBLAPI_Gateway.Shutdown();
+            clsRNBLAPI_Gateway.RNBLObj?.Dispose();
             pushHost.Close();
             Line.Dispose();
         }
