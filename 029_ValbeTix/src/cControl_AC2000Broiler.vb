@@ -1289,6 +1289,13 @@ Friend Class cControl_AC2000Broiler
 
             Me.m_boolRequestForHistoryTable = False
             Me.ClearTableRelatedObjectsList()
+            ' The menu's further classes are the tables its table reads with; each is created as
+            ' the menu's table is and handed on to it.
+            For Each strClassName As String In Me.m_objMenuManager.MenuRelatedClassNames(MenuID)
+                Dim objRelatedTable As cTable = Me.CreateTableObject(strClassName)
+                objRelatedTable.InitializeTable(Me.m_objTablesPreferencesInitiator)
+                _TableRelatedObjectList.Add(objRelatedTable)
+            Next
             Me.m_strRequestedTableMultiLanguageName = Me.m_strRequestedTableKeyName
 
             TableObj.InitializeTable(Me.m_objTablesPreferencesInitiator, _TableRelatedObjectList)

@@ -50,6 +50,15 @@ Public Class clsMenuManager
         Return m_objMenuDef.MenuObjects(0).ClassName
     End Function
 
+    ''' <summary>
+    ''' The classes the menu names after its main one: the tables its main table reads with.
+    ''' </summary>
+    Public Function MenuRelatedClassNames(ByVal MenuID As Integer) As List(Of String)
+        If MenuNotExist(MenuID) Then Return New List(Of String)
+
+        Return m_listObjClassesDefinition(MenuID).MenuObjects.Skip(1).Select(Function(x) x.ClassName).ToList
+    End Function
+
     Public Function GetTableMenusIDs() As List(Of Integer)
         Return m_listObjClassesDefinition.Keys.ToList
     End Function

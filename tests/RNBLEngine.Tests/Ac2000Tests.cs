@@ -22,6 +22,8 @@ namespace RNBLEngine.Tests
 
         public static byte[] BigEndian(params short[] values) => values.SelectMany(v => BitConverter.GetBytes(v).Reverse()).ToArray();
 
+        static byte[] Single(float value) => BitConverter.GetBytes(value).Reverse().ToArray();
+
         protected override void LayMore()
         {
             // The main screen (50: six status bytes, then growth day 3), the flock number (25) and new-flock flag (53), the temperature history (58: minimum,
@@ -29,11 +31,19 @@ namespace RNBLEngine.Tests
             // since midnight and a spare byte; alarm 12 on day 3 at 14:05, alarm 7 on day 2 at 10:00).
             byte[] alarms = new byte[99 * 8];
             new byte[] { 1 }.Concat(BigEndian(12, 3, 14 * 60 + 5)).Concat(new byte[] { 0, 1 }).Concat(BigEndian(7, 2, 10 * 60)).ToArray().CopyTo(alarms, 0);
+            // The broiler's last weights (76: 100 Singles a scale; scale 1 weighed 2500 and 2600, scale 2 3100) with their pointers (78:
+            // an Int32 a scale), its last 24 hours (63: temperature, humidity, water pulses, feed, ammonia an hour) with the water pulse
+            // (27: a Single, 2.5); the breeder's female and male mortality (66, 67: an Int16 a day from day 0).
+            byte[] weights = new byte[800];
+            new[] { 2500f, 2600f }.SelectMany(Single).ToArray().CopyTo(weights, 0);
+            Single(3100f).CopyTo(weights, 400);
+            byte[] last24 = Enumerable.Range(0, 24).SelectMany(h => Single(20).Concat(Single(60)).Concat(BigEndian((short)(10 + h))).Concat(new byte[8])).ToArray();
             foreach (var unit in new[] { Tuple.Create(2, "AC2000Broiler", (byte)7), Tuple.Create(3, "AC2000Breeder", (byte)9) })
                 Lay(unit.Item1, unit.Item2, new Dictionary<int, byte[]>
                 {
                     { 50, new byte[6].Concat(BigEndian(3)).Concat(new byte[30]).ToArray() }, { 25, new[] { unit.Item3 } }, { 53, new byte[1] },
-                    { 58, BigEndian(2000, 2150, 2300, 2010, 2160, 2310, 2020, 2170, 2320) }, { 62, alarms }
+                    { 58, BigEndian(2000, 2150, 2300, 2010, 2160, 2310, 2020, 2170, 2320) }, { 62, alarms },
+                    { 76, weights }, { 78, BigEndian(0, 2, 0, 1) }, { 63, last24 }, { 27, Single(2.5f) }, { 66, BigEndian(4, 5, 6, 7) }, { 67, BigEndian(1, 2, 3, 4) }
                 });
             // From 8.12 the main screen (version 5, 53 bytes) ends with the six sensors: here sensor 5 reads 21.50, sensor 6 23.75.
             byte[] mainScreen = new byte[41].Concat(BigEndian(2000, 2050, 2100, 2125, 2150, 2375)).ToArray();
@@ -63,6 +73,7 @@ namespace RNBLEngine.Tests
                 clsMenuItem menu = m_farm.Layout(house.Item1);
                 Assert.Subset(new HashSet<string>(menu.SubMenus.Select(m => m.MenuName)), new HashSet<string> { "Control", "Management", "History", "Installation", "Test", "Service" });
                 Assert.Contains(menu.SubMenus.SelectMany(m => m.SubMenus), m => m.ID == 87 && m.MenuName == "Alarm History");
+                Assert.DoesNotContain(menu.SubMenus.SelectMany(m => m.SubMenus), m => m.ID == 49);
 
                 // The growth day comes with the main screen; the histories read up to it.
                 m_farm.Read(house.Item1, 0);
@@ -76,6 +87,28 @@ namespace RNBLEngine.Tests
 
             // The broiler's flock grid's metadata, its columns named as the site (040) reads them.
             Assert.NotNull(m_farm.Read(2, 1025).Tables["MDT"].Columns["KeyPadTitle"]);
+        }
+
+        [Fact]
+        public void EachMenuHandsTheTablesItNamesAfterItsOwnOnToIt()
+        {
+            // Last 100 Weights reads as far as the pointers (78) say, newest first; Last 24 Hours gives the water in the pulse's units (27).
+            DataSet weights = m_farm.Read(2, 1076);
+            Assert.Equal(new[] { "2.6", "2.5" }, Column(weights, "Last100_Scale1Weight"));
+            Assert.Equal(new[] { "3.1", "" }, Column(weights, "Last100_Scale2Weight"));
+            Assert.Equal(new[] { "25", "28" }, Column(m_farm.Read(2, 63), "Water").Take(2));
+
+            // Female/Male Mortality saves the day's totals through the update commands (66 and 67), each an Int16 at the start.
+            DataSet mortality = m_farm.Read(3, 4066);
+            mortality.Tables["Data"].Rows[1]["text"] = 16;
+            mortality.Tables["Data"].Rows[3]["text"] = 9;
+            eRNBLResult saved = eRNBLResult.API_NULL_RESULT;
+            var done = new ManualResetEvent(false);
+            m_farm.Engine.Save(new SaveCallArguments(Guid.NewGuid().ToString(), "test", 3, 0, 4066, mortality, 1, (res, h, r, m, id) => { saved = res; done.Set(); }));
+            Assert.True(done.WaitOne(30000), "no Save callback");
+            Assert.Equal(eRNBLResult.API_SUCCESS, saved);
+            Assert.Equal(Ac2000Farm.BigEndian(16, 5, 6, 7), m_farm.Table(3, 66));
+            Assert.Equal(Ac2000Farm.BigEndian(9, 2, 3, 4), m_farm.Table(3, 67));
         }
 
         [Fact]
