@@ -171,14 +171,15 @@ Partial Public Class clsControllerManager
 
 #Region "Tasks and their actions"
     ''' <summary>
-    ''' m_objTask holds only the latest task, and ActivateCache reads its status. On
-    ''' TaskCanceledException the shared token source is replaced and the task is started once more.
+    ''' m_objTask holds only the latest task, and ActivateCache reads its status. When the task
+    ''' was made with a token already cancelled (Start refuses it), the shared token source is
+    ''' replaced and the task is started once more.
     ''' </summary>
     Private Sub RunTask(TaskSub As Action(Of Object), Parameter As Object)
         Try
             m_objTask = New Task(TaskSub, Parameter, m_cancellationToken)
             m_objTask.Start()
-        Catch ex As TaskCanceledException
+        Catch ex As InvalidOperationException When m_objTask.IsCanceled
             Utilities.WriteErrorToFile("clsControllerManager", "RunTask", 0, 0, ex.Message)
             m_tokenSource = New CancellationTokenSource()
             m_cancellationToken = m_tokenSource.Token

@@ -135,6 +135,21 @@ namespace RNBLEngine.Tests
         }
 
         [Fact]
+        public void ATableIsStillReadWhenTheHousesTaskTokenWasJustCancelled()
+        {
+            // A page's next request cancels the house's running task; a task made meanwhile takes the token just cancelled.
+            const System.Reflection.BindingFlags inner = System.Reflection.BindingFlags.NonPublic | System.Reflection.BindingFlags.Instance;
+            object engine = m_farm.Engine.GetType().GetField("rnblObj", inner).GetValue(m_farm.Engine);
+            object site = typeof(ValbeTix.clsRNBLEngine).GetProperty("m_objSite", inner).GetValue(engine);
+            var managers = (ValbeTix.clsMngIns_ControllersManagerDictionary)site.GetType().GetField("dicControllerManagers", inner).GetValue(site);
+            var cancelled = new CancellationTokenSource();
+            cancelled.Cancel();
+            typeof(ValbeTix.clsControllerManager).GetField("m_cancellationToken", inner).SetValue(managers[2], cancelled.Token);
+            GetTable(2, 10, out eRNBLResult result);
+            Assert.Equal(eRNBLResult.API_SUCCESS, result);
+        }
+
+        [Fact]
         public void SaveWritesAChangeToTheControllerAndItReadsBack()
         {
             DataSet data = GetTable(2, 10, out _);
