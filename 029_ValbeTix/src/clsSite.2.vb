@@ -281,9 +281,8 @@ Partial Friend Class clsSite
             m_objMainScreenIdleTask = Task.Run(Sub()
                                                    m_mainScreenIdleStopper.Start()
                                                    While Not m_disposed
-                                                       ' The lock is held during the 100 ms sleep, so
-                                                       ' ResetMainScreenIdleStopper can wait up to about
-                                                       ' 100 ms before it gets the lock.
+                                                       ' The 100 ms sleep is made outside the lock, so
+                                                       ' ResetMainScreenIdleStopper gets the lock between passes.
                                                        SyncLock m_objMainScreenRefreshIntervalLock
                                                            If m_mainScreenIdleStopper.ElapsedMilliseconds >=
                                                               MainScreenIdleIntervalInMs Then
@@ -295,10 +294,9 @@ Partial Friend Class clsSite
                                                                m_mainScreenIdleStopper.Reset()
                                                                m_boolIsMainScreenIdle = True
                                                                ProlongMainScreenRefreshInterval()
-                                                           Else
-                                                               Threading.Thread.Sleep(100)
                                                            End If
                                                        End SyncLock
+                                                       Threading.Thread.Sleep(100)
                                                    End While
                                                End Sub)
         End If
