@@ -731,9 +731,12 @@ Public Class clsHistoryTableReadManager
             If m_objTable.ReadData(controllerNumber) Then
                 m_enumState = HistoryProcessStates.READING_CONTROLLER_HISTORY_TABLE_BLOCK_DONE
             Else
-                ' A failed block read with rows already held is not an abort: it goes to
-                ' waiting for the save so the received rows are kept.
+                ' A failed block read with rows already held is not an abort: the table's read is
+                ' stopped, so that its dequeue thread saves the received rows and ends, and the read
+                ' ends with the error.
                 If DirectCast(m_objTable, SolnoLio.cHistoryTable).TableDB IsNot Nothing And DirectCast(m_objTable, SolnoLio.cHistoryTable).TableDB.Rows.Count > 0 Then
+                    DirectCast(m_objTable, SolnoLio.cHistoryTable).StopProcess()
+                    SetError(HistorErrors.HistoryTableReadFailed)
                     _WAIT_FOR_SAVING_DATA_TO_COMPLETE()
                 Else
                     SetError(HistorErrors.HistoryTableReadFailed)
