@@ -16,6 +16,7 @@ Public Class NewMortalityManagement
     Private m_objFemaleMortalityUpdate As FemaleMortalityUpdate
 
     Public Sub New()
+        m_intTableCommandID = 66
     End Sub
 
     Public Overrides Sub InitializeTable(ByVal TablePreferncesSet As Object, Optional ByVal RelatedObjects As List(Of Object) = Nothing)
