@@ -47,8 +47,18 @@ namespace RNBLEngine.Tests
                 });
             // From 8.12 the main screen (version 5, 53 bytes) ends with the six sensors: here sensor 5 reads 21.50, sensor 6 23.75.
             byte[] mainScreen = new byte[41].Concat(BigEndian(2000, 2050, 2100, 2125, 2150, 2375)).ToArray();
+            // Every other command of the family's 7.02 section laid at its size, zero-filled, and the histories (58-83) at 2400 bytes.
+            var db = System.Xml.Linq.XDocument.Load(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Data", "DB", "ControllersCommands.DB")).Root;
+            foreach (var unit in new[] { Tuple.Create(2, "AC2000_BROILER"), Tuple.Create(3, "AC2000_BREEDER") })
+                foreach (var size in db.Element(unit.Item2).Element("Version_0702").Elements().ToDictionary(c => (int)c.Element("ID"), c => (int)c.Element("Size"))
+                    .Concat(Enumerable.Range(58, 26).Select(c => new KeyValuePair<int, int>(c, 2400))))
+                {
+                    string file = Path.Combine(FarmFolder, unit.Item1.ToString(), size.Key + ".bin");
+                    byte[] table = File.Exists(file) ? File.ReadAllBytes(file) : new byte[0];
+                    if (table.Length < size.Value) File.WriteAllBytes(file, table.Concat(new byte[size.Value - table.Length]).ToArray());
+                }
             var version812 = ControllerSimulator.Farm.Version(0, 0, 8, 12, 0, true);
-            Lay(4, "AC2000Broiler", new Dictionary<int, byte[]> { { 1, version812 }, { 50, mainScreen } });
+            Lay(4, "AC2000Broiler", new Dictionary<int, byte[]> { { 1, version812 }, { 50, mainScreen }, { 63, last24.Take(300).ToArray() }, { 27, Single(2.5f) } });
             Lay(5, "AC2000Breeder", new Dictionary<int, byte[]> { { 1, version812 }, { 50, mainScreen } });
         }
     }
@@ -107,8 +117,33 @@ namespace RNBLEngine.Tests
             m_farm.Engine.Save(new SaveCallArguments(Guid.NewGuid().ToString(), "test", 3, 0, 4066, mortality, 1, (res, h, r, m, id) => { saved = res; done.Set(); }));
             Assert.True(done.WaitOne(30000), "no Save callback");
             Assert.Equal(eRNBLResult.API_SUCCESS, saved);
-            Assert.Equal(Ac2000Farm.BigEndian(16, 5, 6, 7), m_farm.Table(3, 66));
-            Assert.Equal(Ac2000Farm.BigEndian(9, 2, 3, 4), m_farm.Table(3, 67));
+            Assert.Equal(Ac2000Farm.BigEndian(16, 5, 6, 7), m_farm.Table(3, 66).Take(8));
+            Assert.Equal(Ac2000Farm.BigEndian(9, 2, 3, 4), m_farm.Table(3, 67).Take(8));
+        }
+
+        [Fact]
+        public void EveryPageOfBothMenusAnswersItsTable()
+        {
+            // All but the pages the README names: the gateway's own (System), the breeder's own pages on the broiler, and the
+            // broiler's mortality and animal count on the breeder (NewHistoryMortality.vb:212); one menu serves both families.
+            var named = new Dictionary<int, int[]> { [2] = new[] { 100901, 100902, 4066, 5066, 77, 79 }, [3] = new[] { 100901, 100902, 1066, 3066 } };
+            foreach (int house in named.Keys)
+            {
+                m_farm.Read(house, 0);
+                Assert.Empty(m_farm.Layout(house).SubMenus.SelectMany(m => m.SubMenus).Where(page => !named[house].Contains(page.ID))
+                    .Where(page => { m_farm.GetTable(house, page.ID, out eRNBLResult result); return result != eRNBLResult.API_SUCCESS; }).Select(page => page.MenuName).ToList());
+            }
+        }
+
+        [Fact]
+        public void AHistoryReadWhoseLaterBlockIsRefusedEndsWithAnErrorAndTheHouseReadsOn()
+        {
+            // House 4's last 24 hours hold 300 of their 432 bytes: the first block comes, the next is refused.
+            m_farm.GetTable(4, 63, out eRNBLResult result);
+            Assert.Equal(eRNBLResult.API_ERROR, result);
+            // The house reads on, and another house's history too (the read let the engine's history mutex go).
+            m_farm.Read(4, 0);
+            m_farm.Read(2, 58);
         }
 
         [Fact]
