@@ -749,6 +749,7 @@ Public Class clsHistoryTableReadManager
 
     Private Sub ProcessReceivedBlockOfData()
         Try
+            Dim pcIndex As Long = DirectCast(m_objTable, SolnoLio.cHistoryTable).PCTableIndex
             DirectCast(m_objTable, SolnoLio.cHistoryTable).ProcessReceivedBlockOfData()
             Dim p() As Integer = {0, 0}
             p(1) = 100
@@ -756,6 +757,10 @@ Public Class clsHistoryTableReadManager
                 ' Blocks loop 10→11→10 until DoneReadProcess, then _NEXT_STATE moves to 12,
                 ' waiting for saving.
                 _NEXT_STATE()
+            ElseIf DirectCast(m_objTable, SolnoLio.cHistoryTable).PCTableIndex <= pcIndex Then
+                ' The next block is asked from the PC index its records leave: a block whose records
+                ' did not move it on (no record indexes) would be asked again without end.
+                Throw New IO.InvalidDataException("The block's records did not move the PC index on from " & pcIndex)
             Else
                 _GET_NEXT_BLOCK()
             End If
