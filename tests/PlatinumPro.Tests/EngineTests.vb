@@ -122,6 +122,18 @@ Public Class EngineTests
         ' Opened again, the engine reads on from the last record the PC holds: the same three rows.
         Assert.Equal(New String() {"1|40|51|60", "2|40|52|60", "3|40|53|60"}, Read(84).AsEnumerable().Select(Function(r) String.Join("|", r.ItemArray)).ToArray())
     End Sub
+
+    <Fact>
+    Public Sub AHistoryWhoseRecordsDoNotMoveOnAnswersAnErrorAndTheNextHistoryReadAnswers()
+        ' The daily header (339) names records 1 to 3, but the feed conversion table (147) holds
+        ' records without indexes: each block would be asked again from record 0. The read ends
+        ' with an error and lets go of the history manager, so the humidity history still answers.
+        m_farm.Write(147, New Byte(41) {})
+        Dim result As eRNBLResult
+        m_farm.GetTable(147, result)
+        Assert.NotEqual(eRNBLResult.API_SUCCESS, result)
+        Assert.Equal(3, Read(84).Rows.Count)
+    End Sub
 End Class
 
 ''' <summary>
@@ -195,4 +207,87 @@ Public Class MainScreenTests
         Dim house As DataRow = data.Tables("Houses").Select("House_Number = '1'").Single()
         Assert.Equal({"99", "1.75", "65", "- - -"}, {"WaterUsage", "FCR", "HumidityActual", "CO2Actual"}.Select(Function(c) house(c).ToString).ToArray())
     End Sub
+End Class
+
+''' <summary>
+''' Every page of the Platinum's menu, read as the web site reads it (the layout's pages by menu id), on
+''' a farm whose controller holds each page's table: MenuFarm's values where a page's class reads
+''' devices, channels or records, zeros (4 KB) elsewhere.
+''' </summary>
+Public Class MenuPagesTests
+    Implements IClassFixture(Of MenuFarm)
+
+    Private ReadOnly m_farm As Farm
+
+    Public Sub New(farm As MenuFarm)
+        m_farm = farm
+    End Sub
+
+    <Fact>
+    Public Sub EveryPageOfTheMenuAnswersItsTable()
+        Dim menu As Velvono.Interfaces.Models.clsMenuItem = Nothing
+        Dim done As New ManualResetEvent(False)
+        m_farm.Engine.GetControllerLayout(New GetControllerMenuLayoutCallArguments(Guid.NewGuid().ToString(), "test", 1, 1,
+            Sub(res, h, r, m, id)
+                menu = m
+                done.Set()
+            End Sub))
+        Assert.True(done.WaitOne(60000), "no GetControllerLayout callback")
+        ' The gateway's own pages (local users, software update) are the site's, not the controller's.
+        Dim pages = menu.SubMenus.SelectMany(Function(m) m.SubMenus).Where(Function(m) m.ID < 100900).ToList()
+        Assert.Equal(54, pages.Count)
+        Dim failed As New List(Of String)
+        For Each page In pages
+            Dim result As eRNBLResult
+            m_farm.GetTable(page.ID, result)
+            If result <> eRNBLResult.API_SUCCESS Then failed.Add(page.ID & " " & page.MenuName & ": " & result.ToString)
+        Next
+        Assert.Empty(failed)
+    End Sub
+End Class
+
+''' <summary>
+''' The farm of Farm.vb whose controller also holds every other command up to 420 (zeros, 4 KB), and,
+''' in range, the tables whose classes read devices, channels or records: a scale card of two channels
+''' in the configuration (14), the feed conversion records 1 to 3 that the daily history header (339)
+''' names (147: growth day, index, bird weight, feed conversion, daily feed), no light dimmer on the
+''' communication's channels (237), a temperature definition for radiant heater 1 (53: device and its
+''' sensors), the tunnel fans' air capacities (66), the silos' augers (215: silo scale, no auger), the
+''' temperature sensors' calibration (19: device, reading, factor), the analog inputs' test (122: the
+''' card's 16 channels, A/D, value, factor), the scale test (90: device, A/D, channel) and the scales'
+''' calibration (17: device, offset, factor, channel).
+''' </summary>
+Public Class MenuFarm
+    Inherits Farm
+
+    Private Shared Function Id(group As Byte, number As Short, type As DeviceIOType) As Integer
+        Return New DeviceID With {.GroupID = group, .DeviceNumber = number, .IOType = type}.v
+    End Function
+
+    Private Shared Function Bytes(ParamArray values() As Object) As Byte()
+        Return values.SelectMany(Function(v) If(TypeOf v Is Integer, BitConverter.GetBytes(CInt(v)), If(TypeOf v Is Short, BitConverter.GetBytes(CShort(v)),
+            If(TypeOf v Is Single, BitConverter.GetBytes(CSng(v)), {CByte(v)})))).ToArray()
+    End Function
+
+    Public Sub New()
+        MyBase.New(Own())
+    End Sub
+
+    Private Shared Function Own() As Dictionary(Of Integer, Byte())
+        Dim tables As New Dictionary(Of Integer, Byte()) From {
+            {14, Farm.Tables()(14).Take(22).Concat(Bytes(48, CByte(CARD_KIND.SCALE_CARD), CByte(1), CByte(0), CByte(4), CByte(2), CByte(0), CByte(0))).Concat(New Byte(990) {}).ToArray()},
+            {147, Enumerable.Range(1, 3).SelectMany(Function(n) Bytes(CShort(n), CShort(n), CShort(1000 * n), 15000 + n, 12000 * n)).ToArray()},
+            {237, Enumerable.Range(1, 10).SelectMany(Function(n) Bytes(16776960)).ToArray()},
+            {53, Bytes(Id(3, 0, DeviceIOType.Relay), CByte(1), CByte(1))},
+            {66, Bytes(Id(5, 0, DeviceIOType.Relay), 10000.0F, Id(5, 1, DeviceIOType.Relay), 10000.0F)},
+            {215, Enumerable.Range(0, 4).SelectMany(Function(n) Bytes(Id(17, CShort(n), DeviceIOType.ScaleInput), 16776960)).ToArray()},
+            {19, Enumerable.Range(0, 2).SelectMany(Function(n) Bytes(Id(53, CShort(n), DeviceIOType.AnalogInput), 24.5F, CShort(0))).ToArray()},
+            {122, Enumerable.Range(0, 16).SelectMany(Function(c) Bytes(c, CShort(512), 24.5F, 1.0F)).ToArray()},
+            {17, Enumerable.Range(0, 2).SelectMany(Function(n) Bytes(Id(17, CShort(n), DeviceIOType.ScaleInput), CShort(0), 1.0F, CByte(n))).ToArray()},
+            {90, Enumerable.Range(0, 2).SelectMany(Function(n) Bytes(Id(17, CShort(n), DeviceIOType.ScaleInput), CShort(512), CByte(n))).ToArray()}}
+        For Each command In Enumerable.Range(2, 419).Where(Function(c) Not tables.ContainsKey(c) AndAlso Not Farm.Tables().ContainsKey(c))
+            tables(command) = New Byte(4095) {}
+        Next
+        Return tables
+    End Function
 End Class
