@@ -734,12 +734,11 @@ Public Class clsHistoryTableReadManager
                 ' A failed block read with rows already held is not an abort: the table's read is
                 ' stopped, so that its dequeue thread saves the received rows and ends, and the read
                 ' ends with the error.
+                SetError(HistorErrors.HistoryTableReadFailed)
                 If DirectCast(m_objTable, SolnoLio.cHistoryTable).TableDB IsNot Nothing And DirectCast(m_objTable, SolnoLio.cHistoryTable).TableDB.Rows.Count > 0 Then
                     DirectCast(m_objTable, SolnoLio.cHistoryTable).StopProcess()
-                    SetError(HistorErrors.HistoryTableReadFailed)
                     _WAIT_FOR_SAVING_DATA_TO_COMPLETE()
                 Else
-                    SetError(HistorErrors.HistoryTableReadFailed)
                     _ABORT_PROCESS()
                 End If
             End If

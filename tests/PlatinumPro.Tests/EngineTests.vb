@@ -285,7 +285,8 @@ Public Class MenuFarm
             {122, Enumerable.Range(0, 16).SelectMany(Function(c) Bytes(c, CShort(512), 24.5F, 1.0F)).ToArray()},
             {17, Enumerable.Range(0, 2).SelectMany(Function(n) Bytes(Id(17, CShort(n), DeviceIOType.ScaleInput), CShort(0), 1.0F, CByte(n))).ToArray()},
             {90, Enumerable.Range(0, 2).SelectMany(Function(n) Bytes(Id(17, CShort(n), DeviceIOType.ScaleInput), CShort(512), CByte(n))).ToArray()}}
-        For Each command In Enumerable.Range(2, 419).Where(Function(c) Not tables.ContainsKey(c) AndAlso Not Farm.Tables().ContainsKey(c))
+        Dim common = Farm.Tables()
+        For Each command In Enumerable.Range(2, 419).Where(Function(c) Not tables.ContainsKey(c) AndAlso Not common.ContainsKey(c))
             tables(command) = New Byte(4095) {}
         Next
         Return tables
