@@ -96,7 +96,7 @@ Public Class FeedInventoryNew
         Catch ex As Exception
             Utilities.WriteErrorToFile("FeedInventoryNew", "CopyData", CByte(m_intControllerID), 0, ex.ToString)
         End Try
-        ' This runs after every conversion so both rows of the down grid match the active bin.
+        ' This runs after every conversion so the down grid's rows match the active bin.
         UpdateActiveFeedBin()
     End Sub
 
@@ -281,7 +281,8 @@ Public Class FeedInventoryNew
 
     Private Sub UpdateActiveFeedBin()
 
-        ' Down-grid row 0 holds the totals and row 1 holds the active-silo flags.
+        ' Down-grid row 0 holds the totals and row 1, there only when no silo is connected, the
+        ' active-silo flags.
         m_objDtForDownGrid.Rows(0).Item(0) = "LangKey_TotalFeed"
 
         If (Not FeedScaleFlag And Not Me.m_objDevicesGroupsManager.AtLeastOneDeviceInGroupIsConnected("Silo")) Then
@@ -297,7 +298,7 @@ Public Class FeedInventoryNew
                     If (Not FeedScaleFlag And Not Me.m_objDevicesGroupsManager.AtLeastOneDeviceInGroupIsConnected("Silo")) Then
                         ' With no active bin recorded, every silo is flagged as active.
                         m_objDtForDownGrid.Rows(1).Item(j) = 1
-                    Else
+                    ElseIf Not Me.m_objDevicesGroupsManager.AtLeastOneDeviceInGroupIsConnected("Silo") Then
                         m_objDtForDownGrid.Rows(1).Item(j) = 0
                     End If
 

@@ -1,7 +1,7 @@
 ''' <summary>
 ''' Farm.vb's controller with a scale card besides (system configuration 14): two channels from
-''' channel 48 in slot 4; and an auger group (output group 25, two relays) whose augers 1 and 2 sit
-''' on channels 6 and 7 of the relay card in slot 2 (IO map 28).
+''' channel 48 in slot 4, where silos 1 and 2 are connected; and an auger group (output group 25,
+''' two relays) whose augers 1 and 2 sit on channels 6 and 7 of the relay card in slot 2 (IO map 28).
 ''' </summary>
 Public Class ScaleFarm
     Inherits Farm
@@ -10,11 +10,16 @@ Public Class ScaleFarm
         MyBase.New(New Dictionary(Of Integer, Byte()) From {
             {14, Farm.Tables()(14).Take(22).Concat(CardRecord(48, CARD_KIND.SCALE_CARD, 1, 4, 2, 0)).Concat(New Byte(1023 - 33) {}).ToArray()},
             {33, Farm.Tables()(33).Take(25).Concat(Groups({25, 2, OutputDeviceTypeIs.IS_RELAY})).Take(1024).ToArray()},
-            {28, Farm.Tables()(28).Concat(Device(Auger(1), 6, 2, CARD_KIND.RELAY_CARD)).Concat(Device(Auger(2), 7, 2, CARD_KIND.RELAY_CARD)).ToArray()}})
+            {28, Farm.Tables()(28).Concat(Device(Auger(1), 6, 2, CARD_KIND.RELAY_CARD)).Concat(Device(Auger(2), 7, 2, CARD_KIND.RELAY_CARD)).Concat(
+                 Device(Silo(1), 48, 4, CARD_KIND.SCALE_CARD)).Concat(Device(Silo(2), 49, 4, CARD_KIND.SCALE_CARD)).ToArray()}})
     End Sub
 
     Public Shared Function Auger(number As Integer) As DeviceID
         Return New DeviceID With {.GroupID = 25, .DeviceNumber = number - 1, .IOType = DeviceIOType.Relay}
+    End Function
+
+    Public Shared Function Silo(number As Integer) As DeviceID
+        Return New DeviceID With {.GroupID = 17, .DeviceNumber = number - 1, .IOType = DeviceIOType.ScaleInput}
     End Function
 End Class
 
@@ -96,7 +101,8 @@ Public Class ScaleAndFeedTests
     Public Sub TheFeedInventoryShowsEachDaysFeedAndTheSilosTotalsAndSavesAnAmount()
         ' 100 records of a DOS date and four silos' feed (record 1: 10 December 2026, 500 and 250),
         ' the four total feeds, the active bin, then each silo's device, channel and weight (1200,
-        ' 800). The feed inventory set point (128) is read with it.
+        ' 800). The feed inventory set point (128) is read with it. The farm's silos are connected (on
+        ' its scale card), so the page has no active-silo row.
         Dim dosDate As Short = ((2026 - 1980) << 9) Or (12 << 5) Or 10
         Dim silos = Function(second As Single) New Byte(17) {}.Concat(BitConverter.GetBytes(dosDate)).Concat({500.0F, second, 0.0F, 0.0F}.SelectMany(Function(v) BitConverter.GetBytes(v))) _
             .Concat(New Byte(98 * 18 + 16 + 4 - 1) {}).Concat({1200.0F, 800.0F, 0.0F, 0.0F}.SelectMany(Function(w) New Byte(5) {}.Concat(BitConverter.GetBytes(w)))).ToArray()
@@ -108,6 +114,7 @@ Public Class ScaleAndFeedTests
         Assert.Equal(New String() {"500.000", "250.000"}, {rows(0)(1).ToString, rows(0)(2).ToString})
         ' Row 98 totals each silo by the weight the controller keeps for it.
         Assert.Equal(New String() {"LangKey_TotalFeed", "1200", "800", "0", "0"}, rows(98).ItemArray.Select(Function(v) v.ToString).ToArray())
+        Assert.Equal("", rows(99)(0).ToString)
 
         rows(0)(2) = "300"
         Assert.Equal(eRNBLResult.API_SUCCESS, m_farm.Save(10, data))
@@ -152,7 +159,7 @@ Public Class ScaleAndFeedTests
     Public Sub TheSiloAugerLayoutShowsEachSilosAugerAndSavesANewOne()
         ' A record a silo (4): the silo, then its auger, Int32s; silo 1 feeds from auger 2, the others
         ' from none.
-        Dim silo = Function(n As Integer) New DeviceID With {.GroupID = 17, .DeviceNumber = n - 1, .IOType = DeviceIOType.ScaleInput}.v
+        Dim silo = Function(n As Integer) ScaleFarm.Silo(n).v
         Dim layout = Function(augers As Integer()) Enumerable.Range(1, 4).SelectMany(Function(n) BitConverter.GetBytes(silo(n)).Concat(BitConverter.GetBytes(augers(n - 1)))).ToArray()
         m_farm.Write(215, layout({ScaleFarm.Auger(2).v, Utilities.NOT_CONNECTED_IO, Utilities.NOT_CONNECTED_IO, Utilities.NOT_CONNECTED_IO}))
         Dim data As DataSet = m_farm.Read(215)
