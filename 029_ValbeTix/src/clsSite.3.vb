@@ -209,12 +209,15 @@ Partial Friend Class clsSite
 
 
     Public Sub HandleNewRequests()
-        ' At most one worker runs; the worker clears this field when it finds the queue empty.
-        If m_mainRequestTask Is Nothing Then
-            m_mainRequestTask = Task.Run(Sub()
-                                             HandleNewRequestsWorkProcess()
-                                         End Sub)
-        End If
+        ' At most one worker runs; the worker clears this field, under the same lock, when it finds
+        ' the queue empty, so a request queued meanwhile starts a new worker.
+        SyncLock m_objRequestQueue
+            If m_mainRequestTask Is Nothing Then
+                m_mainRequestTask = Task.Run(Sub()
+                                                 HandleNewRequestsWorkProcess()
+                                             End Sub)
+            End If
+        End SyncLock
     End Sub
     Public Sub HandleNewRequestsWorkProcess()
 
@@ -222,7 +225,13 @@ Partial Friend Class clsSite
         Dim result As Boolean
 
 
-        While m_objRequestQueue.Count > 0
+        Do
+            SyncLock m_objRequestQueue
+                If m_objRequestQueue.Count = 0 Then
+                    m_mainRequestTask = Nothing
+                    Exit Do
+                End If
+            End SyncLock
             'Handle new request
 
             result = m_objRequestQueue.GetRequest(newRequest)
@@ -241,8 +250,7 @@ Partial Friend Class clsSite
             'Handle new request	
 
 
-        End While
-        m_mainRequestTask = Nothing
+        Loop
 
     End Sub
 

@@ -265,7 +265,8 @@ namespace DalraZoWebSite.Tests
                 // the farm's rescan asked through the central site, and its scan status from the gateway
                 post(central + "InitializeVelvonoNet", new JObject { ["prmMaxHousesToScan"] = 2, ["prmListOfHousesToRescan"] = new JArray(2) }.ToString(), userToken, farmConnectionToken);
                 JToken scan = null;
-                for (int i = 0; i < 120 && (scan == null || scan.Type == JTokenType.Null || (bool)scan["IsScanningFarmHouses"]); i++, Thread.Sleep(500))
+                // the rescan reaches the gateway through the central site's hub: until the gateway takes it, the status is the one before it
+                for (int i = 0; i < 120 && (scan == null || scan.Type == JTokenType.Null || (bool)scan["IsScanningFarmHouses"] || scan.SelectToken("DicHouses['2_0'].Type") == null); i++, Thread.Sleep(500))
                     scan = post(central + "GetHouseScanStatus", "{}", userToken, farmConnectionToken)["reponseObj"];
                 Assert.Equal("AC2000_BROILER", (string)scan["DicHouses"]["2_0"]["Type"]);
                 // the gateway's push settings, as the central site holds them
