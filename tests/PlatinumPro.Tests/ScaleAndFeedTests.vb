@@ -159,8 +159,7 @@ Public Class ScaleAndFeedTests
     Public Sub TheSiloAugerLayoutShowsEachSilosAugerAndSavesANewOne()
         ' A record a silo (4): the silo, then its auger, Int32s; silo 1 feeds from auger 2, the others
         ' from none.
-        Dim silo = Function(n As Integer) ScaleFarm.Silo(n).v
-        Dim layout = Function(augers As Integer()) Enumerable.Range(1, 4).SelectMany(Function(n) BitConverter.GetBytes(silo(n)).Concat(BitConverter.GetBytes(augers(n - 1)))).ToArray()
+        Dim layout = Function(augers As Integer()) Enumerable.Range(1, 4).SelectMany(Function(n) BitConverter.GetBytes(ScaleFarm.Silo(n).v).Concat(BitConverter.GetBytes(augers(n - 1)))).ToArray()
         m_farm.Write(215, layout({ScaleFarm.Auger(2).v, Utilities.NOT_CONNECTED_IO, Utilities.NOT_CONNECTED_IO, Utilities.NOT_CONNECTED_IO}))
         Dim data As DataSet = m_farm.Read(215)
         Dim rows As DataRow() = data.Tables("Data").Rows.Cast(Of DataRow).ToArray()
