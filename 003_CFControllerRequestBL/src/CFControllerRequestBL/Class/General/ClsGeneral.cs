@@ -99,9 +99,9 @@ namespace CFControllerRequestBL.Class.General
         {
             // Check input exception.
             if (RequestEntity == null)
-                throw new ArgumentNullException("GetRecordSize", "RequestEntity");
+                throw new ArgumentNullException("RequestEntity");
             if (RequestEntity.Name == null)
-                throw new ArgumentNullException("GetRecordSize", "RequestEntity.Name");
+                throw new ArgumentNullException("RequestEntity", "RequestEntity.Name is null.");
 
             string size = GetTablePropertyAttribute(RequestEntity, "Size");
             NornetraRequest.Logger.Debug("GetRecordSize Size = " + size);
