@@ -122,9 +122,9 @@ namespace CFControllerRequestBL
                 }
                 else
                 {
-                    if (UInt32.Parse(ControllerID) > 256)
+                    UInt32 ID;
+                    if (UInt32.TryParse(ControllerID, out ID) && ID >= 256)
                     {
-                        UInt32 ID = UInt32.Parse(ControllerID);
                         UInt32 ID1 = ID & 0xFF;
                         UInt32 ID2 = (ID & 0xFF00) >> 8;
                         ControllerID = Convert.ToString(ID2);
