@@ -89,6 +89,17 @@ namespace CFControllerRequestBL.Tests
             Assert.Equal("513", ConvertDataToString.GetString(data, property, ref index, "81"));
         }
 
+        [Fact]
+        public void UnsignedValuesAboveTheSignedRangeStayPositive()
+        {
+            var data = new byte[] { 0xFF, 0xFF, 0xFF, 0xFF };
+
+            var index = 0;
+            Assert.Equal("65535", ConvertDataToString.GetString(data, new Property { Name = "Count", Type = "unsigned short", Size = "1" }, ref index, "81"));
+            index = 0;
+            Assert.Equal("4294967295", ConvertDataToString.GetString(data, new Property { Name = "Total", Type = "unsigned long", Size = "1" }, ref index, "81"));
+        }
+
         private static string WaitForFile(string path)
         {
             for (var i = 0; i < 100 && !File.Exists(path); i++) System.Threading.Thread.Sleep(100);

@@ -490,7 +490,7 @@ namespace CFControllerRequestBL.NornetraClass
                         for (int i = 0; i < count; i++)
                         {
                             shrData = Get_uint16_BL(pDataObj, pStartIndex, bIsBigEndian);
-                            sb.Append(shrData.ToString(CultureInfo.InvariantCulture));
+                            sb.Append(((ushort)shrData).ToString(CultureInfo.InvariantCulture));
                             if (i != (count - 1))
                                 sb.Append(pFSeperatorVal);
 
@@ -515,7 +515,7 @@ namespace CFControllerRequestBL.NornetraClass
                         for (int i = 0; i < count; i++)
                         {
                             intData = Get_uint32_BL(pDataObj, pStartIndex, bIsBigEndian);
-                            sb.Append(intData.ToString(CultureInfo.InvariantCulture));
+                            sb.Append(((uint)intData).ToString(CultureInfo.InvariantCulture));
                             if (i != (count - 1))
                                 sb.Append(pFSeperatorVal);
 
@@ -538,7 +538,7 @@ namespace CFControllerRequestBL.NornetraClass
                         for (int i = 0; i < count; i++)
                         {
                             intData = Get_uint32_BL(pDataObj, pStartIndex, bIsBigEndian);
-                            sb.Append(intData.ToString(CultureInfo.InvariantCulture));
+                            sb.Append(((uint)intData).ToString(CultureInfo.InvariantCulture));
                             if (i != (count - 1))
                                 sb.Append(pFSeperatorVal);
 
@@ -614,7 +614,7 @@ namespace CFControllerRequestBL.NornetraClass
                 {
                     case EnumTimeFormat.HH_MM:
                         {
-                            float inNumCount = Convert.ToSingle(str);
+                            float inNumCount = Convert.ToSingle(str, CultureInfo.InvariantCulture);
                             int intMinutes = (int)(inNumCount / 60);
                             int intSeconds = (int)(inNumCount % 60);
 
@@ -626,7 +626,7 @@ namespace CFControllerRequestBL.NornetraClass
                         }
                     case EnumTimeFormat.HH_MM_SS:
                         {
-                            float inNumCount = Convert.ToSingle(str);
+                            float inNumCount = Convert.ToSingle(str, CultureInfo.InvariantCulture);
                             int intMinutes = (int)(inNumCount / 60);
                             int intSeconds = (int)(inNumCount % 60);
                             int intFraction = (int)Math.Round((inNumCount - Math.Floor(inNumCount)) * 60);
@@ -641,7 +641,7 @@ namespace CFControllerRequestBL.NornetraClass
                         }
                     case EnumTimeFormat.MM_SS:
                         {
-                            float inNumCount = Convert.ToSingle(str);
+                            float inNumCount = Convert.ToSingle(str, CultureInfo.InvariantCulture);
                             int intMinutes = (int)(inNumCount);
                             int intSeconds = (int)Math.Round((inNumCount - Math.Floor(inNumCount)) * 60);
 
@@ -653,7 +653,7 @@ namespace CFControllerRequestBL.NornetraClass
                         }
                     case EnumTimeFormat.DD_Mmm:
                         {
-                            int date = (int)Convert.ToSingle(str);
+                            int date = (int)Convert.ToSingle(str, CultureInfo.InvariantCulture);
                             int intDay = date & 0x1f;
                             ClsRelatedTypes.AppendLeadingZero(ref pStrBuilder, intDay);
                             pStrBuilder.Append("/");
@@ -664,7 +664,7 @@ namespace CFControllerRequestBL.NornetraClass
                         }
                     case EnumTimeFormat.DD_MM_YY:
                         {
-                            int date = (int)Convert.ToSingle(str);
+                            int date = (int)Convert.ToSingle(str, CultureInfo.InvariantCulture);
                             int intYear = (date & 0xfe00) >> 9;
                             int intMonth = (date & 0x1E0) >> 5;
                             int intDay = date & 0x1f;
@@ -678,7 +678,7 @@ namespace CFControllerRequestBL.NornetraClass
                         }
                     case EnumTimeFormat.HHD_MM_SS:
                         {
-                            float inNumCount = Convert.ToSingle(str);
+                            float inNumCount = Convert.ToSingle(str, CultureInfo.InvariantCulture);
                             int intMinutes = (int)(inNumCount / 60);
                             int intSeconds = (int)(inNumCount % 60);
                             int intFraction = (int)Math.Round((inNumCount - Math.Floor(inNumCount)) * 60);
@@ -693,7 +693,7 @@ namespace CFControllerRequestBL.NornetraClass
                         }
                     case EnumTimeFormat.HHD_MM:
                         {
-                            float inNumCount = Convert.ToSingle(str);
+                            float inNumCount = Convert.ToSingle(str, CultureInfo.InvariantCulture);
                             int intMinutes = (int)(inNumCount / 60);
                             int intSeconds = (int)(inNumCount % 60);
 
@@ -705,7 +705,7 @@ namespace CFControllerRequestBL.NornetraClass
                         }
                     case EnumTimeFormat.MMD_SS_FLOAT:
                         {
-                            float inNumCount = Convert.ToSingle(str);
+                            float inNumCount = Convert.ToSingle(str, CultureInfo.InvariantCulture);
                             int intMinutes = (int)inNumCount;
                             float intFraction = inNumCount - intMinutes;
                             int intSeconds = (int)Math.Round(intFraction * 60);
@@ -718,7 +718,7 @@ namespace CFControllerRequestBL.NornetraClass
                         }
                     case EnumTimeFormat.MMD_SS_SHORT:
                         {
-                            float timerInMin = Convert.ToSingle(str);
+                            float timerInMin = Convert.ToSingle(str, CultureInfo.InvariantCulture);
                             int minPart = ((int)timerInMin / 60);
                             float secFraction = (timerInMin - minPart * 60);
                             int secPart = ((int)Math.Round(secFraction));
