@@ -4,6 +4,7 @@ using System.Linq;
 using System.Text;
 using System.Threading.Tasks;
 using System;
+using System.Globalization;
 using System.Xml;
 using System.Xml.Serialization;
 using System.Xml.Linq;
@@ -203,14 +204,14 @@ namespace CFControllerRequestBL.NornetraClass
                             List<string> list = new List<string>(array);
                             foreach (string item in list)
                             {
-                                fValue = float.Parse(item);
+                                fValue = float.Parse(item, CultureInfo.InvariantCulture);
                                 Put_float_LB(fValue, start, arrByteData, bIsYardstickType);
                                 start += 4;
                             }
                         }
                         else
                         {
-                            fValue = float.Parse(pValue);
+                            fValue = float.Parse(pValue, CultureInfo.InvariantCulture);
                             Put_float_LB(fValue, 0, arrByteData, bIsYardstickType);
                         }
                         break;
@@ -223,14 +224,14 @@ namespace CFControllerRequestBL.NornetraClass
                             List<string> list = new List<string>(array);
                             foreach (string item in list)
                             {
-                                fValue = float.Parse(item) / 1000.0f;
+                                fValue = float.Parse(item, CultureInfo.InvariantCulture) / 1000.0f;
                                 Put_float_LB(fValue, start, arrByteData, bIsYardstickType);
                                 start += 4;
                             }
                         }
                         else
                         {
-                            fValue = float.Parse(pValue) / 1000.0f;
+                            fValue = float.Parse(pValue, CultureInfo.InvariantCulture) / 1000.0f;
                             Put_float_LB(fValue, 0, arrByteData, bIsYardstickType);
                         }
                         break;
@@ -243,14 +244,14 @@ namespace CFControllerRequestBL.NornetraClass
                             List<string> list = new List<string>(array);
                             foreach (string item in list)
                             {
-                                fValue = float.Parse(item) / 100.0f;
+                                fValue = float.Parse(item, CultureInfo.InvariantCulture) / 100.0f;
                                 Put_float_LB(fValue, start, arrByteData, bIsYardstickType);
                                 start += 4;
                             }
                         }
                         else
                         {
-                            fValue = float.Parse(pValue) / 100.0f;
+                            fValue = float.Parse(pValue, CultureInfo.InvariantCulture) / 100.0f;
                             Put_float_LB(fValue, 0, arrByteData, bIsYardstickType);
                         }
                         break;
@@ -263,14 +264,14 @@ namespace CFControllerRequestBL.NornetraClass
                             List<string> list = new List<string>(array);
                             foreach (string item in list)
                             {
-                                fValue = float.Parse(item) / 60.0f;
+                                fValue = float.Parse(item, CultureInfo.InvariantCulture) / 60.0f;
                                 Put_float_LB(fValue, start, arrByteData, bIsYardstickType);
                                 start += 4;
                             }
                         }
                         else
                         {
-                            fValue = float.Parse(pValue) / 60.0f;
+                            fValue = float.Parse(pValue, CultureInfo.InvariantCulture) / 60.0f;
                             Put_float_LB(fValue, 0, arrByteData, bIsYardstickType);
                         }
                         break;
@@ -283,14 +284,14 @@ namespace CFControllerRequestBL.NornetraClass
                             List<string> list = new List<string>(array);
                             foreach (string item in list)
                             {
-                                fValue = float.Parse(item) * 100.0f;
+                                fValue = float.Parse(item, CultureInfo.InvariantCulture) * 100.0f;
                                 Put_float_LB(fValue, start, arrByteData, bIsYardstickType);
                                 start += 4;
                             }
                         }
                         else
                         {
-                            fValue = float.Parse(pValue) * 100.0f;
+                            fValue = float.Parse(pValue, CultureInfo.InvariantCulture) * 100.0f;
                             Put_float_LB(fValue, 0, arrByteData, bIsYardstickType);
                         }
                         break;
@@ -305,14 +306,14 @@ namespace CFControllerRequestBL.NornetraClass
                             List<string> list = new List<string>(array);
                             foreach (string item in list)
                             {
-                                usValue = UInt16.Parse(item);
+                                usValue = unchecked((ushort)Int16.Parse(item));
                                 Put_uint16_LB(usValue, start, arrByteData, bIsYardstickType);
                                 start += 2;
                             }
                         }
                         else
                         {
-                            usValue = UInt16.Parse(pValue);
+                            usValue = unchecked((ushort)Int16.Parse(pValue));
                             Put_uint16_LB(usValue, 0, arrByteData, bIsYardstickType);
                         }
                         break;
@@ -326,14 +327,14 @@ namespace CFControllerRequestBL.NornetraClass
                             List<string> list = new List<string>(array);
                             foreach (string item in list)
                             {
-                                usValue = (ushort)(UInt16.Parse(item) * 10);
+                                usValue = (ushort)Math.Round(float.Parse(item, CultureInfo.InvariantCulture) * 10);
                                 Put_uint16_LB(usValue, start, arrByteData, bIsYardstickType);
                                 start += 2;
                             }
                         }
                         else
                         {
-                            usValue = (ushort)(UInt16.Parse(pValue) * 10);
+                            usValue = (ushort)Math.Round(float.Parse(pValue, CultureInfo.InvariantCulture) * 10);
                             Put_uint16_LB(usValue, 0, arrByteData, bIsYardstickType);
                         }
                         break;
@@ -371,14 +372,14 @@ namespace CFControllerRequestBL.NornetraClass
                             List<string> list = new List<string>(array);
                             foreach (string item in list)
                             {
-                                uiVaue = UInt32.Parse(item);
+                                uiVaue = unchecked((uint)Int32.Parse(item));
                                 Put_uint32_LB(uiVaue, start, arrByteData, bIsYardstickType);
                                 start += 4; 
                             }
                         }
                         else
                         {
-                            uiVaue = UInt32.Parse(pValue);
+                            uiVaue = unchecked((uint)Int32.Parse(pValue));
                             Put_uint32_LB(uiVaue, 0, arrByteData, bIsYardstickType);
                         }
                         break;
@@ -414,14 +415,14 @@ namespace CFControllerRequestBL.NornetraClass
                             List<string> list = new List<string>(array);
                             foreach (string item in list)
                             {
-                                uiVaue = UInt32.Parse(item);
+                                uiVaue = unchecked((uint)Int32.Parse(item));
                                 Put_uint32_LB(uiVaue, start, arrByteData, bIsYardstickType);
                                 start += 4;
                             }
                         }
                         else
                         {
-                            uiVaue = UInt32.Parse(pValue);
+                            uiVaue = unchecked((uint)Int32.Parse(pValue));
                             Put_uint32_LB(uiVaue, 0, arrByteData, bIsYardstickType);
                         }
                         break;
