@@ -39,9 +39,11 @@ namespace ControllerRequestBL.RequestsSchema
         public void SerializeToFile(string fileName)
         {
             XmlSerializer xmlSerializer = new XmlSerializer(typeof(XMLResponse));
-            StreamWriter textWriter = new StreamWriter(fileName);
-            xmlSerializer.Serialize(textWriter, this);
-            textWriter.Close(); 
+            using (StreamWriter textWriter = new StreamWriter(fileName))
+            {
+                xmlSerializer.Serialize(textWriter, this);
+                textWriter.Close(); 
+            }
         }
         #endregion
     }
