@@ -210,8 +210,8 @@ namespace CommunicatorII
                 if (Ccounter.Instance.m_bIsNewAlarmAdded)
                 {
                     ErrorHandler.DebugMessage("Ramkol In Finally Need to play the message", "Execute", "C:\\TFS_NEW\\Communicator2\\Development\\SystemServices\\CommunicatorII\\CommunicatorII\\DorbeVan\\SyncAsyncAndJobs\\AlarmJob.cs", 377);
-                    BuildAndPlayTheMessages();
                     Ccounter.Instance.m_bIsNewAlarmAdded = false;
+                    BuildAndPlayTheMessages();
                 }
 
             }           
@@ -265,6 +265,7 @@ namespace CommunicatorII
                     if (!Ccounter.Instance.event_syckRamkol.WaitOne(3000))
                     {
                         ErrorHandler.DebugMessage("Ramkol In AlarmJob Event event_syckRamkol is occupied by the modem try to play the message in next round", "PlayTheVoice", "C:\\TFS_NEW\\Communicator2\\Development\\SystemServices\\CommunicatorII\\CommunicatorII\\DorbeVan\\SyncAsyncAndJobs\\AlarmJob.cs", 441);
+                        Ccounter.Instance.m_bIsNewAlarmAdded = true;
                         return;
                     }                    
                     ErrorHandler.DebugMessage("Ramkol In AlarmJob After the wait for the Event event_syckRamkol in order to play the message ", "PlayTheVoice", "C:\\TFS_NEW\\Communicator2\\Development\\SystemServices\\CommunicatorII\\CommunicatorII\\DorbeVan\\SyncAsyncAndJobs\\AlarmJob.cs", 446);
