@@ -93,8 +93,7 @@ namespace CommunicatorII
             {
                 EventLog.CreateEventSource("MySource", "CommunicatorIILogs");
                 Console.WriteLine("CreatedEventSource");
-                Console.WriteLine("Exiting, execute the application a second time to use the source.");
-                return;
+                Console.WriteLine("Continuing startup with the new source.");
             }
             EventLog eventLog1 = new EventLog();
             eventLog1.Source = "MySource";
