@@ -54,13 +54,18 @@ namespace CommunicatorII
             {
                 if (bolFlag)
                 {
+                    operFromTime = operFromTime.AddDays(1);
                     operToTime = operToTime.AddDays(1);
 
                 }
-                else
-                {
 
-                    if (operFromTime >= operToTime)
+                if (operFromTime >= operToTime)
+                {
+                    if (FutureTime <= operToTime)
+                    {
+                        operFromTime = operFromTime.AddDays(-1); //the from day is the previous day
+                    }
+                    else
                     {
                         operToTime = operToTime.AddDays(1); //the to day is the next day
                     }
@@ -282,6 +287,12 @@ namespace CommunicatorII
 
                         if (nSentMessages == 0) //RUN ONLY FOR FIRST OPERATOR ON THE LIST 
                         {
+                            if (OperatorEntry.IsActive == 0)  //operator is not active then don't send the message go to the next operator
+                            {
+                                ErrorHandler.DebugMessage("USER " + OperatorEntry.Name + " Is not active");
+                                continue;
+                            }
+
                             if (nCallout <= 0)
                             {
                                 ErrorHandler.DebugMessage("In SendActiveAlarmsToOperator Set call out to default value 1 minute");
@@ -458,6 +469,10 @@ namespace CommunicatorII
 
                             if (OperatorEntry.SendToEmailMsg > 0)
                             {
+                                if (nSentMessages >= arrAlarmTimeEmailSent.Length)
+                                {
+                                    Array.Resize(ref arrAlarmTimeEmailSent, nSentMessages + 1);
+                                }
                                 bMailWillBeSent = bCheckIfNeedToSendEmail(arrAlarmTimeEmailSent[nSentMessages]);
                                 if (bMailWillBeSent)
                                 {

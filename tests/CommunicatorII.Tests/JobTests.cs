@@ -128,6 +128,19 @@ namespace CommunicatorII.Tests
             Assert.Equal("Green Farm", ObjectFactory.CreateType<DBFarmName>().FarmName);
         }
 
+        [Fact]
+        public void AnOperatorIsOnDutyOnlyInsideHisShiftAcrossMidnight()
+        {
+            var valid = typeof(AlarmsSendToOperators).GetMethod("IsOperatorWillBeValidInFuture", System.Reflection.BindingFlags.NonPublic | System.Reflection.BindingFlags.Static);
+            Func<string, string, DateTime, bool> onDuty = (from, to, time) => (bool)valid.Invoke(null, new object[] { new OperatorsTable
+            {
+                FromTime = from, ToTime = to, Day1 = true, Day2 = true, Day3 = true, Day4 = true, Day5 = true, Day6 = true, Day7 = true
+            }, time });
+            // a night shift, after its midnight; a day shift, at night after the next midnight
+            Assert.True(onDuty("22:00", "06:00", DateTime.Today.AddHours(1)));
+            Assert.False(onDuty("08:00", "17:00", DateTime.Today.AddDays(1).AddHours(2)));
+        }
+
         private void WriteSmsRequest(string kind, string phone) =>
             File.WriteAllText(_farm.Container.MyFolder.InBox.FullFileName(kind + "$" + phone + "$" + CommunicatorIIFixture.Controller + "$SmsSender"), string.Empty);
 
