@@ -66,7 +66,7 @@ namespace CommunicatorII
                     long ticks = nowDateTime.Ticks - keyMessage.Value.TimeWeSendTheMessage.Ticks;
                     var ts = new TimeSpan(ticks);
 
-                    if (ts.Seconds >= NumberOfSecondsToWaitForReply)
+                    if (ts.TotalSeconds >= NumberOfSecondsToWaitForReply)
                     {
                         string fileName = keyMessage.Key + "$CommunicatorII" + _folder.InBox.Ext;
                         ErrorHandler.DebugMessage("Delete the file " + keyMessage.Key + " from inbox because no reply received");
@@ -124,7 +124,7 @@ namespace CommunicatorII
                     string allText = string.Empty;
                     try
                     {
-                        string key = ClearFormat(eventArgs.Name);
+                        string key = Keys.FirstOrDefault(k => string.Equals(k, ClearFormat(eventArgs.Name), StringComparison.OrdinalIgnoreCase)) ?? string.Empty;
                         if (!ContainsKey(key))
                         {
                             return;
