@@ -32,6 +32,7 @@ namespace CommunicatorII
             catch (Exception e)
             {
                 ErrorHandler.ProcessException(e);
+                throw;
             }
         }
         public void Execute(IJobExecutionContext context)
