@@ -14,6 +14,8 @@ namespace CommunicatorII
 {
     public static class ClsConnectToWebApp
     {
+        private static readonly object HardwareProfileLock = new object();
+
         public static bool GetStartUpTablesFromWebAppAndUpdateDB()
         {
             var ReturnValue = false;
@@ -296,7 +298,7 @@ namespace CommunicatorII
             {
                 try
                 {
-                    lock (new object())
+                    lock (HardwareProfileLock)
                     {
                         var objDBHardwareProfile = ObjectFactory.CreateType<DbHardwareProfile>();
                         var dt = objDBHardwareProfile.GetDataTable();
