@@ -142,7 +142,7 @@ namespace CommunicatorII
                 {
                     inputH.Time = (DateTime)array[1];
                     inputH.ControllerAlarmTime = (DateTime)array[2];
-                    opertorH.DisabledInTime = DateTime.Now.ToString("dd/MM//yyyy HH:mm:ss");
+                    opertorH.DisabledInTime = DateTime.Now.ToString("dd/MM/yyyy HH:mm:ss");
                     opertorH.Time = inputH.Time;
                     opertorH.ControllerAlarmTime = inputH.ControllerAlarmTime;
                     inputH.DisabledByController = 0;
@@ -186,7 +186,8 @@ namespace CommunicatorII
 
         private ActiveAlarmsTable Find(ActiveAlarmsTable activeAlarmRecord)
         {
-            return this.ToList().Find(x => x.TypeId == activeAlarmRecord.TypeId);
+            return this.ToList().Find(x => x.HouseId == activeAlarmRecord.HouseId &&
+                x.TypeId == activeAlarmRecord.TypeId && x.Attribute == activeAlarmRecord.Attribute);
         }
     }
 }
