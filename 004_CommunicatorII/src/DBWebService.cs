@@ -77,11 +77,11 @@ namespace CommunicatorII
 					{
 						if (j < ds.Tables[0].Columns.Count - 1)
 						{
-							JsonString.Append("\"" + ds.Tables[0].Columns[j].ColumnName.ToString() + "\":" + "\"" + ds.Tables[0].Rows[i][j].ToString() + "\",");
+							JsonString.Append("\"" + ds.Tables[0].Columns[j].ColumnName.ToString() + "\":" + "\"" + EscapeJsonValue(ds.Tables[0].Rows[i][j].ToString()) + "\",");
 						}
 						else if (j == ds.Tables[0].Columns.Count - 1)
 						{
-							JsonString.Append("\"" + ds.Tables[0].Columns[j].ColumnName.ToString() + "\":" + "\"" + ds.Tables[0].Rows[i][j].ToString() + "\"");
+							JsonString.Append("\"" + ds.Tables[0].Columns[j].ColumnName.ToString() + "\":" + "\"" + EscapeJsonValue(ds.Tables[0].Rows[i][j].ToString()) + "\"");
 						}
 					}
 					/*end Of String*/
@@ -101,6 +101,11 @@ namespace CommunicatorII
 			{
 				return null;
 			}
+		}
+
+		private static string EscapeJsonValue(string value)
+		{
+			return value.Replace("\\", "\\\\").Replace("\"", "\\\"").Replace("\r", "\\r").Replace("\n", "\\n").Replace("\t", "\\t");
 		}
 
 		#endregion
@@ -433,13 +438,13 @@ namespace CommunicatorII
 			DateTime endTime;
 			if (!DateTime.TryParse(oper.ToTime, out endTime))
 				errmsg += "Bad to time.";
-			if (!Regex.IsMatch(oper.PhoneNumber, @"\d+$"))
+			if (!Regex.IsMatch(oper.PhoneNumber, @"^\d+$"))
 				errmsg += "Bad phone.";
 			if (oper.PhoneNumber.Length < 7)
 				errmsg += "Bad phone number.";
 
 
-			if (!Regex.IsMatch(oper.SMSNumber, @"\d+$"))
+			if (!Regex.IsMatch(oper.SMSNumber, @"^\d+$"))
 				errmsg += "Bad sms number.";
 			else if (oper.SMSNumber.Length < 7)
 				errmsg += "Bad sms number.";
@@ -585,6 +590,7 @@ namespace CommunicatorII
 
 				catch (Exception ex)
 				{
+					response.LstErrors.Add(Enums.eAlarmSystemErrorTypes.ErrorHandlingRequest);
 					ErrorHandler.ProcessException(ex);
 				}
 			}
@@ -626,6 +632,7 @@ namespace CommunicatorII
 			}
 			catch (Exception)
 			{
+				response.LstErrors.Add(Enums.eAlarmSystemErrorTypes.ErrorHandlingRequest);
 				ErrorHandler.ErrorMessage("Got exception when receiving the Email results");
 				return;
 			}
@@ -834,6 +841,7 @@ namespace CommunicatorII
 			}
 			catch (Exception ex)
 			{
+				response.LstErrors.Add(Enums.eAlarmSystemErrorTypes.ErrorHandlingRequest);
 				ErrorHandler.ProcessException(ex);
 				return;
 			}
@@ -1122,6 +1130,7 @@ namespace CommunicatorII
 					}
 					catch (Exception ex)
 					{
+						Response.LstErrors.Add(Enums.eAlarmSystemErrorTypes.ErrorHandlingRequest);
 						ErrorHandler.ProcessException(ex);
 					}
 					break;
@@ -1148,6 +1157,7 @@ namespace CommunicatorII
 					}
 					catch (Exception ex)
 					{
+						Response.LstErrors.Add(Enums.eAlarmSystemErrorTypes.ErrorHandlingRequest);
 						ErrorHandler.ProcessException(ex);
 					}
 					break;
@@ -1164,6 +1174,7 @@ namespace CommunicatorII
 					}
 					catch (Exception ex)
 					{
+						Response.LstErrors.Add(Enums.eAlarmSystemErrorTypes.ErrorHandlingRequest);
 						ErrorHandler.ProcessException(ex);
 					}
 					break;
@@ -1181,6 +1192,7 @@ namespace CommunicatorII
 					}
 					catch (Exception ex)
 					{
+						Response.LstErrors.Add(Enums.eAlarmSystemErrorTypes.ErrorHandlingRequest);
 						ErrorHandler.ProcessException(ex);
 					}
 					break;
