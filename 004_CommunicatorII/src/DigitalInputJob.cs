@@ -14,9 +14,10 @@ namespace CommunicatorII
             try
             {
                 string strText = string.Empty;
-                if (DigitalInputActiveAlarms.ContainsKey(DI))
+                DigitalInputAlarm alarm = DigitalInputActiveAlarms.Values.FirstOrDefault(one => one.GetDI() == DI);
+                if (alarm != null)
                 {
-                    strText = DigitalInputActiveAlarms[DI].GetText();
+                    strText = alarm.GetText();
                 }
 
                 return strText;
@@ -107,7 +108,7 @@ namespace CommunicatorII
                         if (DigitalInputHolder.DigitalInputActiveAlarms.ContainsKey(Count + 1))
                         {
                             var dbActiveAlarms = ObjectFactory.CreateType<DbActiveAlarmsExtended>();
-                            var audProscessed = new ActiveAlarmsTable(new ProcessedAlarmRecord(new RawAlarmRecord(ExternalAlarmId, Count + 1)));
+                            var audProscessed = new ActiveAlarmsTable(new ProcessedAlarmRecord(new RawAlarmRecord(ExternalAlarmId, DigitalInputHolder.DigitalInputActiveAlarms[Count + 1].GetDI())));
                             dbActiveAlarms.DisableAlarm(audProscessed, HistoryTable.DisabledMode.DisabledByOperator);
                             DigitalInputHolder.DigitalInputActiveAlarms.Remove(Count + 1);
                         }
