@@ -41,7 +41,7 @@ namespace CommunicatorII
                     var newRow = m_DtLanguages.NewRow();
                     for (var column = 0; column < numberOfColumns; column++)
                     {
-                        newRow[column] = headers[column];
+                        newRow[column] = column < headers.Length ? headers[column] : string.Empty;
                     }
                     m_DtLanguages.Rows.Add(newRow);
                 }
@@ -97,7 +97,7 @@ namespace CommunicatorII
                 {
                     ///the column with this language(A_L) is the key
                     ///(the second itam in the array is the name of this language)
-                    if (rowData.ItemArray[1].ToString().Contains(key))
+                    if (rowData.ItemArray[1].ToString() == key)
                     {
                         resultDataRow = rowData;
                         bHaveRow = true;
