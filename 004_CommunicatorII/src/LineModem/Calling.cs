@@ -83,6 +83,8 @@ namespace CommunicatorII.LineModem
 
                 foreach (XmlNode property in properityElement.ChildNodes)
                 {
+                    if (property.Attributes == null || property.Attributes["name"] == null || property.Attributes["name"].Value != "modemstatus")
+                        continue;
                     try
                     {
                         return ProcessProperty(property);
