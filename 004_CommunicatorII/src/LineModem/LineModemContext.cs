@@ -95,15 +95,21 @@ namespace CommunicatorII.LineModem
                     
                     ErrorHandler.DebugMessage("LineModem doing Initialize modem start to query the modem for status");
 
+                    try
+                    {
                     UpdateDBSetLineModemEnableDIsable(false);
                         
                     CurrentState.DoAction(this);
                     
                     UpdateDBSetLineModemEnableDIsable(true);
+                    }
+                    finally
+                    {
 
                     ErrorHandler.DebugMessage("LineModem Finished initialized modem release mutex");
 
                     mutSyncInitModem.ReleaseMutex();
+                    }
                 }
                 else 
                 {
@@ -150,6 +156,8 @@ namespace CommunicatorII.LineModem
             m_strTelNumber = TelNumber;
             m_bIsTestCall = true;
             int nCounter = 10;
+            try
+            {
             do
             {
                 if (CurrentState.GetType() == typeof(Ready))
@@ -176,8 +184,12 @@ namespace CommunicatorII.LineModem
                 }
             } while (nCounter > 0);
 
+            }
+            finally
+            {
             ErrorHandler.DebugMessage("LineModem release the SysncBetweenCalls event from the test call");
             m_EventSyncBetweenCalls.Set();
+            }
         }
 
         public bool GetIsTestCall()
@@ -232,6 +244,8 @@ namespace CommunicatorII.LineModem
             m_CurrentOperator = CurrentOperator;
             
             int nCounter = 15;
+            try
+            {
             do
             {
                 if (CurrentState.GetType() == typeof(Ready))
@@ -258,8 +272,12 @@ namespace CommunicatorII.LineModem
                 }
             } while (nCounter > 0);
 
+            }
+            finally
+            {
             ErrorHandler.DebugMessage("LineModem release the SysncBetweenCalls event from the AlarmsCall");
             m_EventSyncBetweenCalls.Set();
+            }
         
         }
 
