@@ -18,6 +18,7 @@ namespace CommunicatorII.LineModem
         string m_strKeyPressedReturnValueFromModem = String.Empty;
         bool   m_bIsContinueGetUserInputThread = true;
         string m_strPasswordInserted = String.Empty;
+        private readonly object m_lockPasswordInserted = new object();
 
         SpeechSynthesizer m_reader;
         AutoResetEvent m_EventSyncPlayMsg = new AutoResetEvent(true);
@@ -59,7 +60,7 @@ namespace CommunicatorII.LineModem
         {
             ErrorHandler.DebugMessage("LineModem In PasswordConfirm check the string of length " + m_strPasswordInserted.Length);
             //Remove the * at the end
-            m_strPasswordInserted = m_strPasswordInserted.TrimEnd('*');
+            lock (m_lockPasswordInserted) { m_strPasswordInserted = m_strPasswordInserted.TrimEnd('*'); }
             DbOperators lstOperators = ObjectFactory.CreateType<DbOperators>();
             foreach (OperatorsTable operatorObj in lstOperators)
             {
@@ -133,7 +134,7 @@ namespace CommunicatorII.LineModem
                         else
                         {
                             ErrorHandler.DebugMessage("LineModem In PasswordConfirm, user inserted wrong password for the " + iCounterForWrongPasswords);
-                            m_strPasswordInserted = String.Empty;
+                            lock (m_lockPasswordInserted) { m_strPasswordInserted = String.Empty; }
                             PlayMsgByGivenString("Wrong password inserted,  please retry");
                         }
                         
@@ -265,19 +266,19 @@ namespace CommunicatorII.LineModem
                 {
                     m_EventIsThereIsDataToHandle.WaitOne(5000);
                     m_strKeyPressedReturnValueFromModem = "0";
-                    m_strPasswordInserted = m_strPasswordInserted + m_strKeyPressedReturnValueFromModem;
+                    lock (m_lockPasswordInserted) { m_strPasswordInserted = m_strPasswordInserted + m_strKeyPressedReturnValueFromModem; }
                 }
                 else if (propertyValue == "11")
                 {
                     m_EventIsThereIsDataToHandle.WaitOne(5000);
                     m_strKeyPressedReturnValueFromModem = "*";
-                    m_strPasswordInserted = m_strPasswordInserted + m_strKeyPressedReturnValueFromModem;
+                    lock (m_lockPasswordInserted) { m_strPasswordInserted = m_strPasswordInserted + m_strKeyPressedReturnValueFromModem; }
                 }
                 else if (propertyValue == "12")
                 {
                     m_EventIsThereIsDataToHandle.WaitOne(5000);
                     m_strKeyPressedReturnValueFromModem = "#";
-                    m_strPasswordInserted = m_strPasswordInserted + m_strKeyPressedReturnValueFromModem;
+                    lock (m_lockPasswordInserted) { m_strPasswordInserted = m_strPasswordInserted + m_strKeyPressedReturnValueFromModem; }
                 }
                 else if (propertyValue == "0")
                 {
@@ -286,7 +287,7 @@ namespace CommunicatorII.LineModem
                 else if(propertyValue != String.Empty )
                 {
                     m_EventIsThereIsDataToHandle.WaitOne(5000);
-                    m_strPasswordInserted = m_strPasswordInserted + propertyValue;
+                    lock (m_lockPasswordInserted) { m_strPasswordInserted = m_strPasswordInserted + propertyValue; }
                 }
                 
                 ErrorHandler.DebugMessage("LineModem @@@@@@@@@@@@@@@@@@   password length pressed by user is " + m_strPasswordInserted.Length);
