@@ -242,6 +242,7 @@ namespace CommunicatorII.LineModem
                 ErrorHandler.DebugMessage("LineModem In function PlayMsgToAckReplyEtc AFTER waitOne");
                     m_reader = new SpeechSynthesizer();
                     m_reader.Rate = m_nRate;
+                    m_reader.Volume = m_nVolume;
                     ErrorHandler.DebugMessage("LineModem Start of play msg to ack reply etc");
                     m_reader.SpeakCompleted += new EventHandler<SpeakCompletedEventArgs>(reader_SpeakAckResetMessageCompleted);
                     m_bMsgToAckReplyEtcCurrentllyPlaying = true;
@@ -458,6 +459,7 @@ namespace CommunicatorII.LineModem
                                         ErrorHandler.DebugMessage("LineModem@@@@@@@@@@@@@@@@@@@@@@@@@@@@@@@@@@@@@@@@@@@@@@@@  There is no current active message");
                                         ErrorHandler.DebugMessage("LineModem In The default case event m_EventSyncPlayMsg doing set to the event ");
                                         m_EventSyncPlayMsg.Set();
+                                        Thread.Sleep(500);
                                         m_nWaitBeforeRePlayMsgToAckReplyEtc++;
 
                                         if (m_nWaitBeforeRePlayMsgToAckReplyEtc % 10 == 0)
