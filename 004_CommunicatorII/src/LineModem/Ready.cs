@@ -132,6 +132,8 @@ namespace CommunicatorII.LineModem
             {
                 ErrorHandler.DebugMessage("LineModem Got exception when Sending Line modem Status request to power board " + ex.ToString());
                 ErrorHandler.ProcessException(ex);
+                m_lineModemContext.SetNewState(new Preliminary());
+                m_lineModemContext.InitializeModem();
             }
         }
 
@@ -145,6 +147,8 @@ namespace CommunicatorII.LineModem
             {
 
                 bool ContinueToCheckStatus = true;
+                try
+                {
                 do
                 {
                     ErrorHandler.DebugMessage("LineModem Inside CheckModemStatusAndIncomingCalls wait for the event m_EventSyncBetweenIncomingAndOutGoingCalls");
@@ -211,6 +215,12 @@ namespace CommunicatorII.LineModem
                     m_EventSyncBetweenIncomingAndOutGoingCalls.Set();
                     Thread.Sleep(2000);
                 } while (ContinueToCheckStatus);
+                }
+                catch (Exception ex)
+                {
+                    ErrorHandler.ErrorMessage("LineModem In ready state exception in the task of GetIncomingCallModemStatus " + ex.ToString());
+                    m_EventSyncBetweenIncomingAndOutGoingCalls.Set();
+                }
                 ErrorHandler.DebugMessage("LineModem In ready state Exit the task of GetIncomingCallModemStatus.");
             });
         }
@@ -285,8 +295,8 @@ namespace CommunicatorII.LineModem
                 ErrorHandler.DebugMessage("LineModem In Ready state received modem status Incoming Call");
                 return ModemStatus.L_MDM_INCOMMING_CALL;
             }
-            if (name == "modemstatus" && Convert.ToInt32(value) == Convert.ToInt32(ModemStatus.L_MDM_READY)
-                || Convert.ToInt32(value) == Convert.ToInt32(ModemStatus.L_MDM_IN_TEST))
+            if (name == "modemstatus" && (Convert.ToInt32(value) == Convert.ToInt32(ModemStatus.L_MDM_READY)
+                || Convert.ToInt32(value) == Convert.ToInt32(ModemStatus.L_MDM_IN_TEST)))
             {
                 ErrorHandler.DebugMessage("LineModem  In ready state value 2 or during test");
                 return ModemStatus.L_MDM_READY;
