@@ -30,7 +30,7 @@ namespace CommunicatorII
             {
                 ErrorHandler.ErrorMessage("LineModem " + "Get exception when try to send request to update Leds in power"
                                           + e);
-
+                throw;
             }
 
         }
