@@ -80,7 +80,7 @@ namespace CommunicatorII
                     Int64 version = Convert.ToInt32(valueValue);
                     if (version > 1)
                     {
-                        m_Version = version.ToString("X");
+                        m_Version = version.ToString("X7");
                         ErrorHandler.ErrorMessage("***************************  The power board version value =  " + value + 
                                                                                " : " + valueValue + " : " + m_Version);
                         m_Version = m_Version.Insert(1, ".");
