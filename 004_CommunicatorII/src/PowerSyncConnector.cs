@@ -130,6 +130,9 @@ namespace CommunicatorII
             }
             catch (Exception ex)
             {
+                ErrorHandler.ProcessException(ex);
+                _watcherOut.EnableEvents(string.Empty);
+                _watcherDumped.EnableEvents(string.Empty);
                 if (ex.Message.StartsWith("No response to"))
                 {
                     inFileName.SafeCopy(Container.PowerFolder.Dumped.FullFileName(fileNameBase));
