@@ -8,7 +8,7 @@ namespace CommunicatorII
 	{
 		public RawAlarmsNames()
 		{
-			var reader = new StreamReader(ObjectFactory.Container.AlarmList);
+			using (var reader = new StreamReader(ObjectFactory.Container.AlarmList))
 			// ReSharper disable once PossibleNullReferenceException
 			while (reader.EndOfStream == false)
 			{
