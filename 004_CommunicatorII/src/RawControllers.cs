@@ -106,7 +106,7 @@ namespace CommunicatorII
 				}
 				if (name == DeviceStatus)
 				{
-                    newRecord.Status = false;
+                    newRecord.Status = string.Equals(value, StatusOnline, StringComparison.OrdinalIgnoreCase);
                     DEVICE_STATUS status;
 					if (Enum.TryParse(value, true, out status))
 					{
