@@ -35,7 +35,8 @@ namespace CommunicatorII
 
         private bool IsOperatorAllowedToReceiveStatusMessage(string SMSCheckedphoneNumber)
         {
-            SMSCheckedphoneNumber = SMSCheckedphoneNumber.Substring(SMSCheckedphoneNumber.Length - 9);
+            if (SMSCheckedphoneNumber.Length > 9)
+                SMSCheckedphoneNumber = SMSCheckedphoneNumber.Substring(SMSCheckedphoneNumber.Length - 9);
             foreach (var check in ObjectFactory.CreateType<DbOperators>())
             {
                 if (check.SMSNumber == SMSCheckedphoneNumber)
