@@ -33,10 +33,11 @@ namespace CommunicatorII
 
 	    private bool IsOperatorAllowedToResetController(string phoneNumber)
 	    {
-	        phoneNumber = phoneNumber.Substring(phoneNumber.Length - 9);
+	        if (phoneNumber.Length > 9)
+	            phoneNumber = phoneNumber.Substring(phoneNumber.Length - 9);
 	        foreach (OperatorsTable op in ObjectFactory.CreateType<DbOperators>())
 	        {
-	            if (op.SMSNumber.Substring(op.SMSNumber.Length - 9) == phoneNumber)
+	            if (op.SMSNumber != null && op.SMSNumber.Length >= 9 && op.SMSNumber.Substring(op.SMSNumber.Length - 9) == phoneNumber)
 	            {
 	                if (op.ResetMaster == 1)
                         return true;
@@ -134,8 +135,10 @@ namespace CommunicatorII
 			{
                 ErrorHandler.DebugMessage("Because of user request delete all Active alarms that are connected to controller number " + controller);
                 DeleteAlarmsFromActiveAlarmsBecauseOfUserRequest(controller);
-				SyncConnector.Send("CommIIcommand$" + controller, request);
-				_disabledControllers.AddPhone(phone, controller);
+				if (SyncConnector.Send("CommIIcommand$" + controller, request) == null)
+					_failedControllers.AddPhone(phone, controller);
+				else
+					_disabledControllers.AddPhone(phone, controller);
 			}
 			catch
 			{
