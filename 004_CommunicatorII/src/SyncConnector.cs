@@ -38,6 +38,7 @@ namespace CommunicatorII
                 while (_mySemaphore.WaitOne(0)) { } // a reply that came after its request's time-out must not answer this request
                 Value = string.Empty;
                 _monitoredFileBase = monitoredFileBase;
+                while (_mySemaphore.WaitOne(0)) { }
             }
 
             private void Delete(string fileName)
