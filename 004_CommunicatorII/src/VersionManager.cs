@@ -131,7 +131,7 @@ namespace CommunicatorII
                 try
                 {
                     serviceName = wmiService["Caption"].ToString(); // the name here can be GWCOM_C1_1.0.0.49, fullName2 = GWCOM_C2_1.0.0.45   we need msStorm_1.0.0.369 , msStormC2_1.0.0.45   and GWCOM_C1_1.0.0.49 ]
-                    if (serviceName.Contains("GWCOM"))
+                    if (serviceName.Contains("GWCOM_C1"))
                     {
                         version=serviceName.Replace("GWCOM_C1_","");
                         break;
@@ -152,9 +152,9 @@ namespace CommunicatorII
             try
             {
                 ObjectQuery wmiQuery = new ObjectQuery(string.Format("SELECT * FROM Win32_Service WHERE Name like '{0}'", strServiceName));
-                ManagementObjectSearcher searchProcedure = new ManagementObjectSearcher(wmiQuery);
-
-                ManagementObjectCollection procedureCollection = searchProcedure.Get();
+                using (ManagementObjectSearcher searchProcedure = new ManagementObjectSearcher(wmiQuery))
+                using (ManagementObjectCollection procedureCollection = searchProcedure.Get())
+                {
                 if (procedureCollection.Count == 0)
                 {
                     return strServiceDisplayName;
@@ -165,6 +165,7 @@ namespace CommunicatorII
                     {
                         strServiceDisplayName = service["DisplayName"].ToString();  //  Caption - fullName , DisplayName - msStormC2_1.0.0.45   
                     }
+                }
                 }
             }
             catch (Exception ex)
@@ -186,7 +187,7 @@ namespace CommunicatorII
                 {
                     if (process.ProcessName.Contains("ParserService"))
                     {
-                        string version = process.MainModule.FileVersionInfo.FileMajorPart + "." + process.MainModule.FileVersionInfo.FileMinorPart + "." + process.MainModule.FileVersionInfo.FilePrivatePart + "." + process.MainModule.FileVersionInfo.FileBuildPart;
+                        string version = process.MainModule.FileVersionInfo.FileMajorPart + "." + process.MainModule.FileVersionInfo.FileMinorPart + "." + process.MainModule.FileVersionInfo.FileBuildPart + "." + process.MainModule.FileVersionInfo.FilePrivatePart;
                         mDbHardwareProfile.UpdateHardwareProfileTable("ParserUIVersion", version);
                     }
                 }
