@@ -55,6 +55,8 @@ namespace CommunicatorII
                     String lcl_Output = process.StandardOutput.ReadToEnd();
                     lcl_Output += process.StandardError.ReadToEnd();
                     ErrorHandler.DebugMessage("Netsh output: " + lcl_Output);
+                    process.WaitForExit();
+                    process.Dispose();
                 } 
                 }
                 catch (Exception ex)
@@ -92,6 +94,8 @@ namespace CommunicatorII
             catch
             {
                 //Close should throw no exceptions 
+                if (_host != null)
+                    _host.Abort();
             }
         }
     }
