@@ -1,5 +1,7 @@
 using System;
 using System.IO;
+using System.Linq;
+using System.Xml.Linq;
 using System.Xml.Serialization;
 
 namespace CommunicatorIICommon
@@ -41,9 +43,23 @@ namespace CommunicatorIICommon
         {
             var logFileName = Path.Combine(_actualFolder.Value, FileName);
             var s = logFileName.SafeRead();
-            s = s.ToLower();
+            s = LowerNames(s);
             var stringReader = new StringReader(s);
             return stringReader;
+        }
+
+        private static string LowerNames(string s)
+        {
+            var doc = XDocument.Parse(s);
+            foreach (var e in doc.Descendants().ToList())
+            {
+                e.Name = XName.Get(e.Name.LocalName.ToLower(), e.Name.NamespaceName.ToLower());
+                var attrs = e.Attributes()
+                    .Select(a => new XAttribute(XName.Get(a.Name.LocalName.ToLower(), a.Name.NamespaceName.ToLower()), a.Value))
+                    .ToList();
+                e.ReplaceAttributes(attrs);
+            }
+            return doc.ToString();
         }
 
         public ConfigContainer(String folderName)

@@ -29,6 +29,7 @@ namespace CommunicatorIICommon.Tests
             container.RESTPort = 8822;
             container.ComPort = "/dev/ttyusb1";
             container.ParserMaxTimeout = 5000;
+            container.Password = "Farm2Secret";
             container.Save();
 
             var loaded = new ConfigContainer(folder);
@@ -36,6 +37,7 @@ namespace CommunicatorIICommon.Tests
             Assert.Equal("/dev/ttyusb1", loaded.ComPort);
             Assert.Equal(5000, loaded.ParserMaxTimeout);
             Assert.Equal(115200, loaded.BaudRate);
+            Assert.Equal("Farm2Secret", loaded.Password);
         }
 
         [Fact]
