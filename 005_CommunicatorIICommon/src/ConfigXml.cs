@@ -48,7 +48,7 @@ namespace CommunicatorIICommon
                     return "C:/Program Files/Velvono";
                 if (System.IO.Directory.Exists("C:/Program Files (x86)/Velvono"))
                     return "C:/Program Files (x86)/Velvono";
-                throw new Exception("No Program Files/Velvono folder discovered.");
+                return "C:/Program Files/Velvono";
             }).Invoke();
 
         private static string SafeDefaultFolder = "D:/";
