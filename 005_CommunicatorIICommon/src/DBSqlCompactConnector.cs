@@ -84,12 +84,12 @@ namespace CommunicatorIICommon
             {
                 try
                 {
-                    var sqlCeCommand = new SqlCeCommand(commandText, _connection);
-                    ret = sqlCeCommand.ExecuteNonQuery();                                                                       
+                    using (var sqlCeCommand = new SqlCeCommand(commandText, _connection))
+                        ret = sqlCeCommand.ExecuteNonQuery();                                                                       
                 } 
                 catch (Exception)
                 {
-                    return 0;
+                    throw;
                 }
             }
             return ret;
@@ -103,9 +103,9 @@ namespace CommunicatorIICommon
             {
                 try
                 {
-                    SqlCeCommand cmd = new SqlCeCommand(commandText, _connection);
-                    
-                    var dr = new SqlCeCommand(commandText, _connection).ExecuteReader();
+                    using (SqlCeCommand cmd = new SqlCeCommand(commandText, _connection))
+                    using (var dr = cmd.ExecuteReader())
+                    {
 
                     while (dr.Read())
                     {
@@ -127,6 +127,7 @@ namespace CommunicatorIICommon
                     }
 
                     dr.Close();
+                    }
                 }
                 catch (Exception)
                 {
@@ -149,8 +150,8 @@ namespace CommunicatorIICommon
             {
                 try
                 {
-                    var cmdForScalar = new SqlCeCommand("SELECT @@IDENTITY;", _connection);                                      
-                    idKey = (decimal) cmdForScalar.ExecuteScalar();                    
+                    using (var cmdForScalar = new SqlCeCommand("SELECT @@IDENTITY;", _connection))
+                        idKey = (decimal) cmdForScalar.ExecuteScalar();                    
                 }
                 catch (Exception)
                 {
@@ -184,14 +185,17 @@ namespace CommunicatorIICommon
                     _dataTable = new DataTable();
                     string commandText = SELECT + ALL + FROM + TableName + ";";
 
-                    SqlCeCommand selectCommand = new SqlCeCommand(commandText, _connection);
+                    using (SqlCeCommand selectCommand = new SqlCeCommand(commandText, _connection))
+                    {
                     SqlCeDataAdapter da = new SqlCeDataAdapter(selectCommand);
                     da.Fill(_dataTable);
                     da.Dispose();
+                    }
                 }
                 catch (Exception)
                 {
-                    return;
+                    _dataTable = null;
+                    throw;
                 }
             }
         }
