@@ -38,8 +38,9 @@ namespace CommunicatorIICommon
         {           
             var cmd = new SQLiteCommand(_tableQuery.Connection) { CommandText = commandText };
 
-            var res = cmd.ExecuteScalar<T>();
-            string keyName = _autoIncrementFields.First();
+            cmd.ExecuteNonQuery();
+            var res = _tableQuery.Connection.Query<T>("select * from \"" + TableName + "\" where rowid = last_insert_rowid()").First();
+            string keyName = AutoIncrementFields.First();
             string retVal = res.Get(keyName);
             
             return int.Parse(retVal);            
