@@ -20,6 +20,9 @@ namespace CommunicatorIICommon
         private static extern IntPtr OpenService(IntPtr hSCManager, 
 			string lpServiceName, int dwDesiredAccess); 
 
+        [DllImport("advapi32.dll", SetLastError = true)]
+        private static extern bool CloseServiceHandle(IntPtr hSCObject);
+
         [DllImport("advapi32.dll", CharSet = CharSet.Unicode, SetLastError = true)]
         public static extern bool ChangeServiceConfig(IntPtr hService, uint nServiceType,
             uint nStartType, uint nErrorControl, string lpBinaryPathName,
@@ -40,24 +43,28 @@ namespace CommunicatorIICommon
 
             string escapedName = (serviceName ?? String.Empty).Replace("\\", "\\\\").Replace("'", "\\'");
             ObjectQuery q = new ObjectQuery(String.Format("SELECT * FROM Win32_Service WHERE Name = '{0}'", escapedName));
-            ManagementObjectSearcher mos = new ManagementObjectSearcher(scope, q);
-
-            ManagementObjectCollection services = mos.Get();
-
-            if (services.Count == 0) return;
-
-            foreach (ManagementObject service in services)
+            using (ManagementObjectSearcher mos = new ManagementObjectSearcher(scope, q))
+            using (ManagementObjectCollection services = mos.Get())
             {
-                SetServiceDisplayName(serviceName, newDisplayName);
-                service.Dispose();
+                if (services.Count == 0) return;
+
+                foreach (ManagementObject service in services)
+                {
+                    SetServiceDisplayName(serviceName, newDisplayName);
+                    service.Dispose();
+                }
             }
         }
 
         private static void SetServiceDisplayName(string name, string dispName)
         {
             IntPtr hSCMngr = OpenService("", "", name);
+            if (hSCMngr == IntPtr.Zero)
+                throw new InvalidOperationException("Unable to open service " + name);
 
-            ChangeServiceConfig(hSCMngr,
+            try
+            {
+                if (!ChangeServiceConfig(hSCMngr,
                             SERVICE_NO_CHANGE,
                             SERVICE_NO_CHANGE,
                             SERVICE_NO_CHANGE,
@@ -67,7 +74,13 @@ namespace CommunicatorIICommon
                             null,
                             null,
                             null,
-                            dispName);
+                            dispName))
+                    throw new System.ComponentModel.Win32Exception(Marshal.GetLastWin32Error());
+            }
+            finally
+            {
+                CloseServiceHandle(hSCMngr);
+            }
         }
         
         private static IntPtr OpenService(string userName, string password, string serviceName) { 
@@ -75,11 +88,12 @@ namespace CommunicatorIICommon
             IntPtr hService = IntPtr.Zero;
 
             hSCMngr = OpenSCManager( "", null, SC_MANAGER_ALL_ACCESS);
-            if (hSCMngr.ToInt32() <= 0)
+            if (hSCMngr == IntPtr.Zero)
                 return IntPtr.Zero;
 
             hService = OpenService(hSCMngr, serviceName, SERVICE_ALL_ACCESS);
-            if (hService.ToInt32() <= 0)
+            CloseServiceHandle(hSCMngr);
+            if (hService == IntPtr.Zero)
                 return IntPtr.Zero;
 
             return hService;
