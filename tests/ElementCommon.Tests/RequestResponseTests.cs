@@ -78,6 +78,8 @@ namespace Element.Common.Tests
             Assert.Equal(0, table.RoomNumber);
             Assert.Equal("01:30", table.Rows[0].Value);
             Assert.Equal("90", table.Rows[0].RawValue);
+            var dashboard = new HalResponseTable(Answer("GET", "7", "DashBoard", Row(0, "DashBoard", ("DashBoard_Time", ((16 << 11) | (30 << 5)).ToString(), "UT_Time"))));
+            Assert.Equal("16:30", dashboard.Rows[0].Value);
         }
 
         [Fact]

@@ -92,8 +92,8 @@ namespace Element.Common.Extensions
 
         public static string FromDosTimeFormatToTime(this string timeStr)
         {
-            short time;
-            if (!short.TryParse(timeStr, out time)) return timeStr;
+            int time;
+            if (!int.TryParse(timeStr, out time)) return timeStr;
             short min = (short)((short)(time >> 5) & 63);
             short hour = (short)((short)(time >> 11) & 31);
             string minStr = null;
