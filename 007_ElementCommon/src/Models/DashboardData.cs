@@ -51,6 +51,8 @@ namespace Element.Common.Models
                 var halItemTempSesorIcons = halTable.Rows.SingleOrDefault(x => x.Name == "DashBoard_TemperatureSensorIcons");
                 var validTempSensorIcons = halItemTempSesorIcons?.Values;
 
+                if (controller != null)
+                {
                 // Get DB metadata table needed for formatting length etc.
                 var mdtTableDB = metadataService.MetaDataList
                                                 .FirstOrDefault(kvp => kvp.Key.Contains(controller.ControllerMDTVersion))
@@ -99,6 +101,7 @@ namespace Element.Common.Models
                             _OutputTables[table_name].Add(dataItem);
                         }
                     }
+                }
                 }
 
                 // Set houseconnectionstatus in general table
