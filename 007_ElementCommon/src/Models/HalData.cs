@@ -68,6 +68,8 @@ namespace Element.Common.Models
             }
             catch (Exception ex)
             {
+                System.Diagnostics.Trace.TraceWarning("HalDataItem '{0}' in '{1}' could not be converted: {2}", this.Name, tableName, ex.Message);
+                this.Values = this.Value?.TrySplit(',');
             }
         }
 
