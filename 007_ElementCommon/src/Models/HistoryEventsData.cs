@@ -110,7 +110,7 @@ namespace Element.Common.Models
 
                     if (_HistoryEventTableId.ContainsKey(idAsInt))
                     {
-                        if (int.Parse(EventField?.Value) == (int)HistoryEvent.SYSTEM_EVENT)
+                        if (int.TryParse(EventField?.Value, out int eventAsInt) && eventAsInt == (int)HistoryEvent.SYSTEM_EVENT)
                         {
                             _ItemsDictionary.Add(row.RowId, idField?.Value);
                             continue;

@@ -73,7 +73,7 @@ namespace Element.Common.Models
             table.ForEach(item =>
             {
                 if (item.ParameterKeyName != "HistoryEvent_Event") return;
-                if (int.Parse(item.ParameterValue) == 0) return;
+                if (!int.TryParse(item.ParameterValue, out int eventAsInt) || eventAsInt == 0) return;
 
                 //Get low order word (0-7) for the Event and high order word (8-15) for the extra parameter
                 int Event = item.ParameterValue.Mask("0-7");
