@@ -79,6 +79,11 @@ namespace Element.Common.Models
                 RowsFilter = this.RowsFilter,
                 strIconID = this.strIconID,
                 URL = this.URL,
+                CacheAvailability = this.CacheAvailability,
+                IsHistoryTable = this.IsHistoryTable,
+                AffectedMenus = this.AffectedMenus != null ? (string[])this.AffectedMenus.Clone() : null,
+                DependentTable = this.DependentTable,
+                DynamicListsTable = this.DynamicListsTable != null ? new List<object>(this.DynamicListsTable) : null,
             };
 
             cloneMenu.lsMenuCss = new List<string>(this.lsMenuCss);
