@@ -212,9 +212,9 @@ namespace Element.Common.Models
         {
             Controller controller = ControllerManager.Controllers.GetOrDefault(houseNum);
             Dictionary<int, Dictionary<int, Cache>> cache = controller?.Cache;
-            if (cache != null && cache.Count != 0 && cache[houseNum][roomNum]?.IsSynchronized == true)
+            if (cache != null && cache.Count != 0 && cache.TryGetValue(houseNum, out var roomCaches) && roomCaches.TryGetValue(roomNum, out var roomCache) && roomCache?.IsSynchronized == true)
             {
-                var table = cache[houseNum][roomNum].GetOriginalTable(setPointName);
+                var table = roomCache.GetOriginalTable(setPointName);
                 if (table != null)
                 {
                     return table;
