@@ -60,11 +60,12 @@ namespace Element.RNBLNext.Services.Tests
         public void SiteInfoListsEachControllerAsAConnectedHouse()
         {
             ElementController(8);
+            ElementController(9);
 
             var info = _farm.Engine.ControllerManager.GetSiteControllerInfo();
 
             Assert.Equal(new[] { "Houses", "Global", "Alarms", "UnitTypes" }, info.DataSet.Select(t => t.Name));
-            Assert.Contains(info.DataSet[0].Rows, row => (int)row["House_Number"] == 8);
+            Assert.Single(info.DataSet[0].Rows, row => (int)row["House_Number"] == 8);
             Assert.Equal("C", info.DataSet[1].Rows[0]["IsTemperatureMetric"]);
             Assert.Equal(ConnectionStatus.Connected, info.HouseStatusDictionary[8].ConnectionStatus);
         }

@@ -35,6 +35,7 @@ namespace Element.Common.Models
             PrepareWebDashboardTables();
             BeginLoadControllerToDashboard(this._Controllers, true);
             BeginLoadControllerToDashboard(this._Controllers, false);
+            FillGlobalDashboard();
             var dataSet = new DataSet();
             dataSet.Add(_DtHousesData);
             dataSet.Add(_DtGlobalData);
@@ -273,10 +274,10 @@ namespace Element.Common.Models
                                 int mortality;
                                 bool mortalityParsed = int.TryParse(globalRow[DashboardGlobalFields.Mortality_Total.ToString()].ToString(), out mortality);
                                 int globalMortalityTotal;
-                                bool numberBirdsPerSiteParsed = int.TryParse(globalRow[DashboardGlobalFields.Mortality_Total.ToString()].ToString(), out globalMortalityTotal);
+                                bool numberBirdsPerSiteParsed = int.TryParse(globalRow[DashboardGlobalFields.Mortality_Catched.ToString()].ToString(), out globalMortalityTotal);
 
                                 if (globalMortalityTotal != 0 && mortality != 0)
-                                    globalRow[valName] = mortality / (globalMortalityTotal * 100);
+                                    globalRow[valName] = (mortality * 100) / globalMortalityTotal;
                                 else
                                     globalRow[valName] = 0;
                                 break;
@@ -337,7 +338,6 @@ namespace Element.Common.Models
                 }
             }
 
-            FillGlobalDashboard();
             _DtUnitTypes.Name = "UnitTypes";
             _DtHousesData.Name = "Houses";
             _DtGlobalData.Name = "Global";
