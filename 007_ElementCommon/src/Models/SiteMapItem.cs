@@ -34,7 +34,7 @@ namespace Element.Common.Models
                     {
                         foreach(int i in comparable.RoomNumbers)
                         {
-                            if (!this.RoomNumbers.Contains(i))
+                            if (this.RoomNumbers.FindAll(x => x == i).Count != comparable.RoomNumbers.FindAll(x => x == i).Count)
                             {
                                 return false;
                             }
