@@ -13,6 +13,10 @@ namespace Element.Common.Models
         public override bool Equals(Object obj)
         {
             bool those_are_equal = (false);
+            if (!(obj is StructDT))
+            {
+                return false;
+            }
             StructDT ss = ((StructDT)obj);
             if (Year == ss.Year && Month == ss.Month && Day == ss.Day &&
                     Hour == ss.Hour && Minute == ss.Minute)
