@@ -29,16 +29,19 @@ namespace Element.Common.Models
                 for (int index = 0; index < meta?.Rows.Count; index++)
                 {
                     RowMetaData row = meta.Rows[index];
-                    TableGridsMetaDataField itemField = item.Items.SingleOrDefault(x => x.FieldName == row.Name);
-                    if (itemField == null)
+                    List<TableGridsMetaDataField> itemFields = item.Items.Where(x => x.FieldName == row.Name).ToList();
+                    if (itemFields.Count == 0)
                         // field not found in mdt file
                         continue;
 
-                    itemField.UnitType = row.UnitType;
-                    itemField.DataType = row.DataType;
-                    itemField.MinValue = row.MinValueStr;
-                    itemField.MaxValue = row.MaxValueStr;
-                    itemField.DefaultValue = row.DefaultValueStr;
+                    foreach (TableGridsMetaDataField itemField in itemFields)
+                    {
+                        itemField.UnitType = row.UnitType;
+                        itemField.DataType = row.DataType;
+                        itemField.MinValue = row.MinValueStr;
+                        itemField.MaxValue = row.MaxValueStr;
+                        itemField.DefaultValue = row.DefaultValueStr;
+                    }
                 }
             }
 
