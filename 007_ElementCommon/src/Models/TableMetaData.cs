@@ -1,5 +1,6 @@
 using System;
 using System.Collections.Generic;
+using System.Globalization;
 using System.Linq;
 using System.Xml.Linq;
 using Base.Extensions;
@@ -9,8 +10,8 @@ namespace Element.Common.Models
     internal static class TableExtensions
     {
         public static int ToInt(this XAttribute attr) => int.Parse(attr?.Value);
-        public static float ToFloat(this XAttribute attr) => float.Parse(attr?.Value);
-        public static double ToDouble(this XAttribute attr) => double.Parse(attr?.Value.Contains("0x") == true ? Convert.ToInt64(attr?.Value, 16).ToString("#0.00") : attr?.Value);
+        public static float ToFloat(this XAttribute attr) => float.Parse(attr?.Value, CultureInfo.InvariantCulture);
+        public static double ToDouble(this XAttribute attr) => double.Parse(attr?.Value.Contains("0x") == true ? Convert.ToInt64(attr?.Value, 16).ToString("#0.00", CultureInfo.InvariantCulture) : attr?.Value, CultureInfo.InvariantCulture);
         public static short ToShort(this XAttribute attr) => short.Parse(attr?.Value);
         public static ushort ToUShort(this XAttribute attr) => ushort.Parse(attr?.Value);
         public static long ToLong(this XAttribute attr) => long.Parse(attr?.Value);
