@@ -94,6 +94,16 @@ namespace Element.Common.Tests
         }
 
         [Fact]
+        public void PageElementsKeepColonsInValuesAndLoadRowsWithoutParameters()
+        {
+            var elements = new Element.Common.Std.Models.MenuPageElementDictionary(new[] { "header",
+                "10\tTimers\tELEMENT\t\t\t\t\t\t\t\t\tEdit\tName:Start,Default:12:30\t", "20\tTabs\tELEMENT\t\t\t\t\t\t\t\t\tTab\t\t" });
+
+            Assert.Equal("12:30", elements[10][0].Element.Param["Default"]);
+            Assert.Empty(elements[20][0].Element.Param);
+        }
+
+        [Fact]
         public void BitMaskAndDosDateConversions()
         {
             var date = new System.DateTime(2020, 5, 17);

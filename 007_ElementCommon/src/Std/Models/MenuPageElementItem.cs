@@ -59,8 +59,9 @@ namespace Element.Common.Std.Models
             Dictionary<string, object> dict = new Dictionary<string, object>();
             foreach (var param in attrParams)
             {
-                var kvp = param.Split(':');
+                var kvp = param.Split(new[] { ':' }, 2);
                 if (kvp == null) throw new ArgumentNullException("split");
+                if (kvp.Length < 2) continue;
                 if (kvp[0].StartsWith("\""))
                     kvp[0] = kvp[0].Replace("\"", "");
                 if (kvp[1].EndsWith("\""))
