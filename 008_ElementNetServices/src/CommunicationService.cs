@@ -250,7 +250,7 @@ namespace Element.Net.Services
 
             _Logger.Debug("Send dashboard Request", "SendDashboardAsync");
             var response = await _HalService.SendDashboardAsync(requestId, houseNumber, roomNumber, tokenID, false);
-            if (response != null)
+            if (response?.Table != null)
             {
                 var halTable = response.Table;
                 var rnblTable = await _DataConverterService.ConvertHalToRnblTable(halTable, false);
