@@ -464,6 +464,7 @@ namespace Element.RNBLNext.Services
                                         mdtRow["FromMajorVer"] = mdt.FromMajorVer;
                                         mdtRow["ToMajorVer"] = mdt.ToMajorVer;
                                         mdtRow["FromMinorVer"] = mdt.FromMinorVer;
+                                        mdtRow["ToMinorVer"] = mdt.ToMinorVer;
                                         mdtRow["FromMemoryVer"] = mdt.FromMemoryVer;
                                         mdtRow["ToMemoryVer"] = mdt.ToMemoryVer;
                                         mdtRow["FieldName"] = mdt.FieldName;
@@ -538,13 +539,6 @@ namespace Element.RNBLNext.Services
                                 case CommonTableType.Combo:
                                     break;
                             }
-                        }
-                        if (rnblDataTable.Attributes != null)
-                        {
-                            var attributeRow = attributesTable.GetNewRow();
-                            attributeRow["AttributeName"] = rnblDataTable.Attributes.AttributeName;
-                            attributeRow["AttributeValue"] = rnblDataTable.Attributes.AttributeValue;
-                            attributesTable.Add(attributeRow);
                         }
                         if (rnblDataTable.Attributes != null)
                         {
