@@ -7,10 +7,13 @@ namespace Element.RNBLNext
     {
         public static T GetAttribute<T>(this XElement xml, string name)
         {
-            Type type = typeof(T);
+            Type type = Nullable.GetUnderlyingType(typeof(T)) ?? typeof(T);
             XAttribute attr = xml.Attribute(name);
             if (attr == null)
                 return default(T);
+
+            if (type.IsEnum)
+                return (T)Enum.Parse(type, attr.Value);
 
             return (T)Convert.ChangeType(attr.Value, type);
         }
