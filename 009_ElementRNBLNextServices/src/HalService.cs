@@ -84,14 +84,21 @@ namespace Element.RNBLNext.Services
                 }
                 else
                 {
-                    switch (e.FolderType)
+                    try
                     {
-                        case ParserFolderType.CompleteXmlFolder:
-                            HandelRequestComplete(e, request);
-                            break;
-                        case ParserFolderType.DumptedXmlFolder:
-                            HandelRequestDumped(e, request);
-                            break;
+                        switch (e.FolderType)
+                        {
+                            case ParserFolderType.CompleteXmlFolder:
+                                HandelRequestComplete(e, request);
+                                break;
+                            case ParserFolderType.DumptedXmlFolder:
+                                HandelRequestDumped(e, request);
+                                break;
+                        }
+                    }
+                    catch (Exception ex)
+                    {
+                        _Logger.Error(ex.Message);
                     }
                 }
                 _Queue.ReleaseSentRequest(request);
@@ -180,6 +187,8 @@ namespace Element.RNBLNext.Services
                         break;
                     case "SET":
                         {
+                            if (_SetCallbacks.ContainsKey(request.RequestID))
+                                _SetCallbacks[request.RequestID].Invoke(new SetResponseEventArgs(request.RequestID, true, GwResult.SUCCESS));
                             switch (halRes.Name)
                             {
                                 case MIN_MAX_LEVELS_SET:
@@ -190,8 +199,6 @@ namespace Element.RNBLNext.Services
                                     break;
 
                             }
-                            if (_SetCallbacks.ContainsKey(request.RequestID))
-                                _SetCallbacks[request.RequestID].Invoke(new SetResponseEventArgs(request.RequestID, true, GwResult.SUCCESS));
                         }
                         break;
                 }
@@ -421,7 +428,7 @@ namespace Element.RNBLNext.Services
             catch (TimeoutException)
             {
                 _Logger.Warn("request NetVersion Timeout");
-                _Queue.ReleaseSentRequest(reqId, 1);
+                _Queue.ReleaseSentRequest(reqId, houseNumber);
                 return null;
             }
             finally
