@@ -98,7 +98,7 @@ namespace Element.RNBLNext.Services
                         ElementMDTDictionary = new ElementMDTDictionary(_FileSystemService.LoadXml(_ConfigurationService.ElementMDTFields));
                         MenuList = new MenuListDictionary(_FileSystemService.ReadCsvLines(_ConfigurationService.ElementMenuList));
                         MenuPageElements = new MenuPageElementDictionary(_FileSystemService.ReadCsvLines(_ConfigurationService.ElementMenuPageElements));
-                        SetPointAffectedTablesDictionary.Clear();
+                        SetPointAffectedTablesDictionary = new Dictionary<string, string>();
                         foreach (var item in MenuPageElements)
                         {
                             var menuPageElementTabele = item.Value;
@@ -142,7 +142,7 @@ namespace Element.RNBLNext.Services
                         ElementMDTDictionary = new ElementMDTDictionary(_FileSystemService.LoadXml(_ConfigurationService.SGPGMDTFields));
                         MenuList = new MenuListDictionary(_FileSystemService.ReadCsvLines(_ConfigurationService.SGPGMenuList));
                         MenuPageElements = new MenuPageElementDictionary(_FileSystemService.ReadCsvLines(_ConfigurationService.SGPGMenuPageElements));
-                        SetPointAffectedTablesDictionary.Clear();
+                        SetPointAffectedTablesDictionary = new Dictionary<string, string>();
                         foreach (var item in MenuPageElements)
                         {
                             var menuPageElementTabele = item.Value;
