@@ -64,6 +64,19 @@ namespace Element.RNBLNext.Services
                     this._MetaDataService.ControllersMenuList.FirstOrDefault((kvp) =>
                         kvp.Key.Contains(controller.ControllerMDTVersion.Substring(0, 4))).Value;
 
+            if (menuListDictionary == null
+                && menuId != 0
+                && menuId != 2)
+            {
+                this._Logger.Error(
+                    string.Format("cannot find menu list for controller version {0}", controller.ControllerMDTVersion));
+
+                return new RnblResponseEventArgs(
+                    requestId,
+                    null,
+                    TableType.Front);
+            }
+
 
             Dictionary<int, Dictionary<int, Cache>> controllerCache =
                 controller.Cache;
