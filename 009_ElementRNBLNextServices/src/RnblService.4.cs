@@ -316,8 +316,8 @@ namespace Element.RNBLNext.Services
                     if (!controllerLayout.Pages.TryGetValue(kvp.Value.PageId, out var saved))
                     {
                         controllerLayout.Pages.Add(kvp.Value.PageId, page);
+                        saved = page;
                     }
-                    else
                     {
                         foreach (var followingData in page.RawMenuData)
                         {
@@ -330,7 +330,7 @@ namespace Element.RNBLNext.Services
                             if (menu == null)
                                 continue;
 
-                            page.RegisterFollowingData(followingData: followingData.Value, triggeringMenu: menu,
+                            saved.RegisterFollowingData(followingData: followingData.Value, triggeringMenu: menu,
                                 triggeringState: followingData.Value.DependentMenuState);
                         }
                     }
