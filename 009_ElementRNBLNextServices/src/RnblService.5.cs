@@ -51,7 +51,7 @@ namespace Element.RNBLNext.Services
                     if (menuItem.Value.MenuId < 100000)
                     {
                         //check childs
-                        var subMenu = currentMenuList.SingleOrDefault(m => m.Value.ParentId == menuItem.Value.MenuId);
+                        var subMenu = currentMenuList.FirstOrDefault(m => m.Value.ParentId == menuItem.Value.MenuId);
                         if (subMenu.Value != null)
                         {
                             //need load by command id getValue table
@@ -153,6 +153,8 @@ namespace Element.RNBLNext.Services
                         foreach (var deviceHalItems in rowsByDevice)
                         {
                             var deviceModelTypeItem = deviceHalItems.Items.FirstOrDefault(x => x.Name == "DeviceModelType");
+                            if (deviceModelTypeItem == null)
+                                continue;
                             var deviceModelType = Int32.Parse(deviceModelTypeItem.Value);
 
                             if (deviceModelType == 44)
