@@ -54,7 +54,7 @@ namespace Element.RNBLNext.Services
                
                 foreach (var dataTable in dataSet)
                 {
-                    t = commandNameFromMenu[menuId].CommandName;
+                    t = cn;
                     var tableType = CommonTableType.SettingControl;
                     if (metaDataTable.ContainsKey(t))
                     {
@@ -144,6 +144,10 @@ namespace Element.RNBLNext.Services
                     var setResult = await _HalService.SendSetCommandAsync(requestId, houseNumber, roomNumber, halTable, tokenID);
                     
                     setResp = setResult;
+                    if (!setResp.Succeeded)
+                    {
+                        break;
+                    }
                 }
 
                 if (!setResp.Succeeded)
