@@ -667,7 +667,7 @@ namespace DalraZo.Contract
         Gateway_SignalR_TraceMessageClient = 2131,
 
         [LogActionMetadata(EventTypeID = 0, GroupName = "GatewayHubConnectionTraceMessage", FriendlyName = "Gateway Hub Connection Trace Message - Exception ", IsAdvanced = true, IsEndProcessAction = true)]
-        Gateway_SignalR_TraceMessageClient_Exception = 2131,
+        Gateway_SignalR_TraceMessageClient_Exception = 2132,
         #endregion Gateway Signal R
 
         #region Gateway Login Class
