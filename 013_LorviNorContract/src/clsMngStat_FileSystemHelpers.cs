@@ -271,7 +271,7 @@ namespace LorviNor.Contract
                             foreach (var lvFile in prmLstMandatoryFiles)
                             {
                                 lvFilePathInOldVersionFolder = Path.Combine(lvOldVersionFolder, lvFile.FileName);
-                                if (!HsChangedFilesAndFolders.Contains(lvFilePathInOldVersionFolder.ToLower()))
+                                if (!HsChangedFilesAndFolders.Contains(Path.Combine(prmFolderPath, lvFile.FileName).ToLower()))
                                 {
                                     lvIsAction = false;
                                     lvFileName = Path.Combine(prmFolderPath, lvFile.FileName);
@@ -767,6 +767,7 @@ namespace LorviNor.Contract
             string lvError = lvErrorReader.Result;
             if (!string.IsNullOrEmpty(lvError))
             {
+                Process.Close();
                 throw new Exception(lvError);
             }
             Process.Close();
