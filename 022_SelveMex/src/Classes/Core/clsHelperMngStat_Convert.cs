@@ -73,7 +73,7 @@ namespace SelveMex.Classes.Core
 
         public static object ChkDBNullInt(object i_PrmNum)
         {
-            if (IsDBNull(i_PrmNum) || i_PrmNum == null || Double.IsInfinity(Convert.ToInt32(i_PrmNum)))
+            if (IsDBNull(i_PrmNum) || i_PrmNum == null || Double.IsInfinity(Convert.ToDouble(i_PrmNum)) || Double.IsNaN(Convert.ToDouble(i_PrmNum)))
                 return DBNull.Value;
             else
                 return i_PrmNum;
@@ -141,7 +141,7 @@ namespace SelveMex.Classes.Core
             object l_RetDate;
 
             if (IsDBNull(i_PrmDate) || i_PrmDate == null)
-                l_RetDate = null;
+                l_RetDate = DBNull.Value;
             else if (i_PrmDate == DBNull.Value)
                 l_RetDate = DBNull.Value;
             else
