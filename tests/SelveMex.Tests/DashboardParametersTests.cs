@@ -88,5 +88,15 @@ namespace SelveMex.Tests
             Assert.Empty(Names(mng, eControllerType.AC2000_BROILER, 7, 0));
             Assert.Equal(new[] { "P" }, Names(mng, eControllerType.AC2000_BROILER, 8, 0));
         }
+
+        [Fact]
+        public void OwnTypeEntryDecidesOverItsFamilyEntry()
+        {
+            var mng = LoadJson("{ \"LstParameters\": [ " +
+                Param("P", "\"AC2000_BROILER\": { \"Versions\": { \"MinVersion\": \"8.0.0.0\" } }, \"ALL_AC\": {}") + ", " +
+                Param("Q", "\"AC2000_BROILER\": {}, \"ALL_AC\": { \"Versions\": { \"MaxVersion\": \"6.0.0.0\" } }") + " ] }");
+
+            Assert.Equal(new[] { "Q" }, Names(mng, eControllerType.AC2000_BROILER, 7, 0));
+        }
     }
 }

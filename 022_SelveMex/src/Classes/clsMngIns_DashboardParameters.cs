@@ -84,6 +84,7 @@ namespace SelveMex.Classes
                             if (paramInfo.DicDeviceTypes.ContainsKey(currFamilyStr))
                             {
                                 currParameterState = paramInfo.DicDeviceTypes[currFamilyStr].IsVersionSupported(currVersion);
+                                break;
                             }
                         }
                     }
