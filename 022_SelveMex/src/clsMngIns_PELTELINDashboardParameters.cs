@@ -100,7 +100,7 @@ namespace SelveMex
                     LstFastMainScreenParameterNames.Add(parmName);
                 }
 
-                if (parameterInfoObj.Tags.Contains("RelatedToFastDashboard") && !lstFastMainScreenGroupsNames.Contains(parmName))
+                if (parameterInfoObj.Tags.Contains("RelatedToFastDashboard") && !lstFastMainScreenGroupsNames.Contains(groupName))
                 {
                     lstFastMainScreenGroupsNames.Add(groupName);
                 }
@@ -218,6 +218,7 @@ namespace SelveMex
         public void FillMainScreenParametersTablesForDisplay()
         {
             dsParametersDataTables.Clear();
+            dicParamsDataForUI.Clear();
 
             foreach (var oParamInfo in LstParameters)
             {
@@ -265,6 +266,7 @@ namespace SelveMex
         public void FillFastMainScreenParametersTablesForDisplay()
         {
             dsFastParametersDataTables.Clear();
+            dicParamsFastDataForUI.Clear();
 
             foreach (var oParamInfo in LstParameters)
             {
@@ -305,7 +307,7 @@ namespace SelveMex
         {
             if (!dsParametersDataTables.Tables.Contains(prmTableName))
             {
-                dsParametersDataTables.Tables.Add(prmTableName);
+                dsParametersDataTables.Tables.Add(prmDt);
             }
         }
 
@@ -313,7 +315,7 @@ namespace SelveMex
         {
             if (!dsFastParametersDataTables.Tables.Contains(prmTableName))
             {
-                dsFastParametersDataTables.Tables.Add(prmTableName);
+                dsFastParametersDataTables.Tables.Add(prmDt);
             }
         }
 
@@ -327,6 +329,11 @@ namespace SelveMex
                 if (dicParamsByGroup.ContainsKey(prmNewParamObj.GroupName))
                 {
                     dicParamsByGroup[prmNewParamObj.GroupName].Add(prmNewParamObj.ParameterName);
+                }
+                else
+                {
+                    dicParamsByGroup.Add(prmNewParamObj.GroupName, new List<string> { prmNewParamObj.ParameterName });
+                    CreateParamsDataTables();
                 }
 
                 if (!dicParamsDataForUI.ContainsKey(prmNewParamObj.ParameterName) && dsParametersDataTables.Tables.Contains(prmNewParamObj.GroupName))
@@ -351,7 +358,8 @@ namespace SelveMex
 
                     if (prmNewParamObj.IsRelatedToFastScreen == true)
                     {
-                        lstFastMainScreenGroupsNames.Add(prmNewParamObj.GroupName);
+                        if (!lstFastMainScreenGroupsNames.Contains(prmNewParamObj.GroupName))
+                            lstFastMainScreenGroupsNames.Add(prmNewParamObj.GroupName);
                         LstFastMainScreenParameterNames.Add(prmNewParamObj.ParameterName);
                     }
                 }
@@ -498,7 +506,7 @@ namespace SelveMex
 
             if (dicParamsDataForUI.ContainsKey(prmParameterName))
             {
-                r = dicParamsDataForUI[prmParameterName]["Value"];
+                r = dicParamsDataForUI[prmParameterName]["ParameterValue"];
                 if (r == DBNull.Value)
                     r = null;
             }
@@ -520,12 +528,12 @@ namespace SelveMex
 
         public void LockReadWhileUpdatingFastData()
         {
-            mainDataMutex.WaitOne();
+            fastDataMutex.WaitOne();
         }
 
         public void ReleaseLockOnFastData()
         {
-            mainDataMutex.ReleaseMutex();
+            fastDataMutex.ReleaseMutex();
         }
 
         #endregion

@@ -98,5 +98,19 @@ namespace SelveMex.Tests
 
             Assert.Equal(new[] { "Q" }, Names(mng, eControllerType.AC2000_BROILER, 7, 0));
         }
+
+        [Fact]
+        public void ValuesReachTheShownTableAfterTheDisplayIsFilledAgain()
+        {
+            var mng = LoadJson("{ \"LstParameters\": [ " + Param("Growth_Day", "\"All\": {}") + " ] }");
+            var dashboard = mng.GetDashboardParamsManagerObj(new clsControllerInfo(eControllerType.PLATINUM_PRO, 6, 1, 0));
+
+            dashboard.FillMainScreenParametersTablesForDisplay();
+            dashboard.FillMainScreenParametersTablesForDisplay();
+            dashboard.UpdateParameterValue("Growth_Day", "21");
+
+            Assert.Equal("21", dashboard.GetParameterValue("Growth_Day"));
+            Assert.Equal("21", dashboard.GetMainScreenParametersData.Tables["G"].Rows[0]["ParameterValue"]);
+        }
     }
 }
