@@ -1,5 +1,6 @@
 using System.Collections.Generic;
 using System.IO;
+using System.Xml.Linq;
 using DalraZo.Contract;
 using Newtonsoft.Json.Linq;
 using SelleTor.Exporters;
@@ -59,6 +60,22 @@ namespace SelleTor.Tests
             string content = File.ReadAllText(file);
             Assert.True(new FtpUploader().UploadFile(settings, file, false).Success);
             Assert.Equal(content, File.ReadAllText(Path.Combine(_ftp.UploadFolder, Path.GetFileName(file))));
+        }
+
+        [Fact]
+        public void XmlKeepsNamesHoldingNaAndGivesEachSiloItsCapacity()
+        {
+            ExportParams exportParams = TestData.Params(TestData.NewFolder());
+            exportParams.TablesToExport.Add(0, exportParams.TableToExport);
+            exportParams.HouseInfo["FarmName"] = "NATURE FARM";
+            exportParams.TableToExport.Tables["FeedInv"].Rows.Add("Silo_2", "410");
+            exportParams.SiloCapacity = new Dictionary<int, int> { { 2, 900 } };
+
+            XElement export = XDocument.Load(new XMLExporter().Export(exportParams)).Root;
+
+            Assert.Equal("NATURE FARM", export.Element("Headers").Element("FarmName").Value);
+            Assert.Equal("830", export.Element("FeedInv").Element("Silo1").Value);
+            Assert.Equal("900", export.Element("FeedInv").Element("Silo2").Value);
         }
     }
 }

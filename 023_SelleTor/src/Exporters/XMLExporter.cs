@@ -211,7 +211,7 @@ namespace SelleTor.Exporters
                 _fileBody = _fileBody.Replace("- - -", "-9999");
                 _fileBody = _fileBody.Replace("---", "-9999");
                 _fileBody = _fileBody.Replace("LangKey_NA", "-9999");
-                _fileBody = _fileBody.Replace("NA", "-9999");
+                _fileBody = _fileBody.Replace(">NA<", ">-9999<");
                 _fileBody = _fileBody.Replace("N/A", "-9999");
                 _fileBody = _fileBody.Replace("LangKey_NextOff", "Off");
                 return true;
@@ -251,8 +251,8 @@ namespace SelleTor.Exporters
                         colNames.Add(col.ColumnName);
                     }
 
-                    rootElement.Add(new XElement(commandName));
-                    var tableElement = rootElement.Element(commandName);
+                    var tableElement = new XElement(commandName);
+                    rootElement.Add(tableElement);
 
                     if (tableElement == null)
                     {
@@ -291,8 +291,8 @@ namespace SelleTor.Exporters
                         {
                             if (commandName == "ActiveAlarms")
                             {
-                                tableElement.Add(new XElement(rowName));
-                                var rowElement = tableElement.Element(rowName);
+                                var rowElement = new XElement(rowName);
+                                tableElement.Add(rowElement);
                                 if (rowElement == null)
                                 {
                                     continue;
@@ -355,8 +355,8 @@ namespace SelleTor.Exporters
                             }
                             else
                             {
-                                tableElement.Add(new XElement(rowName));
-                                var rowElement = tableElement.Element(rowName);
+                                var rowElement = new XElement(rowName);
+                                tableElement.Add(rowElement);
                                 if (rowElement == null)
                                 {
                                     continue;
@@ -404,8 +404,9 @@ namespace SelleTor.Exporters
                 {
                     if (_exportParams.SiloCapacity.ContainsKey(siloIndex))
                     {
-                        element["ParameterValue"] = _exportParams.SiloCapacity[siloIndex++];
+                        element["ParameterValue"] = _exportParams.SiloCapacity[siloIndex];
                     }
+                    siloIndex++;
                 }
             }
 
@@ -419,7 +420,7 @@ namespace SelleTor.Exporters
                 isParameterData = false;
             }
 
-            paramValueDict = GetDict(dt, isUniqeKey, isParameterData);
+            paramValueDict = GetDict(dt, isParameterData: isParameterData, isUniqeKey: isUniqeKey);
 
             if (tagRootDocument.Element("XMLExport") != null)
             {
@@ -458,6 +459,7 @@ namespace SelleTor.Exporters
                     {
                         var strHelpKeyName = MultiLanguageManagerObj.GetLanguageValueByKey("ENGLISH", keyValuePair.Key);
                         strHelpKeyName = Regex.Replace(strHelpKeyName, "[^a-zA-Z0-9]", "");
+                        if (strHelpKeyName == string.Empty || char.IsDigit(strHelpKeyName[0])) strHelpKeyName = "_" + strHelpKeyName;
                         var strHelpKeyText = MultiLanguageManagerObj.GetLanguageValueByKey("ENGLISH", keyValuePair.Value);
                         strHelpKeyText = strHelpKeyText == string.Empty ? "-9999" : strHelpKeyText;
                         windowsElement.Add(new XElement(strHelpKeyName, strHelpKeyText));
