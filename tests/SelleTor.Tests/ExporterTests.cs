@@ -3,6 +3,7 @@ using System.Linq;
 using System.Xml.Linq;
 using ClosedXML.Excel;
 using SelleTor.Exporters;
+using SelleTor.Model;
 using Xunit;
 
 namespace SelleTor.Tests
@@ -40,6 +41,17 @@ namespace SelleTor.Tests
             Assert.Equal("61", values.Element("Humidity").Value);
             Assert.Equal("830", values.Element("FeedBin1").Value);
             Assert.Equal("-1", values.Element("Light1").Value);
+        }
+
+        [Fact]
+        public void SydaNixXmlKeepsOffInTheFarmName()
+        {
+            ExportParams exportParams = TestData.Params(TestData.NewFolder());
+            exportParams.HouseInfoDT.Rows[0]["FarmName"] = "Offenbach";
+
+            string file = new XMLExporterSydaNix().Export(exportParams);
+
+            Assert.Equal("Offenbach_HOUSE_2", XDocument.Load(file).Root.Element("Header").Element("Source").Value);
         }
 
         [Fact]

@@ -98,7 +98,8 @@ namespace SelleTor.Exporters
                 XmlSerializer xmlSerializer = new XmlSerializer(typeof(SonarData));
                 xmlSerializer.Serialize(utf8, _objSensorData);
                 _fileBody = utf8.ToString();
-                _fileBody = _fileBody.Replace("Off", "-1");
+                int valuesStart = _fileBody.IndexOf("<Values");
+                _fileBody = _fileBody.Substring(0, valuesStart) + _fileBody.Substring(valuesStart).Replace("Off", "-1");
                 _fileBody = _fileBody.Replace("- - -", "-1");
                 return true;
             }
