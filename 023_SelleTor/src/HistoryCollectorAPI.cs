@@ -248,6 +248,8 @@ namespace SelleTor
                     Log.Debug($"Starting Test {dt} Connection.");
                     ftpConnectionResult = uploader.TestConnection(settings);
                     Log.Debug($"Test {dt} Connection finished, returning {ftpConnectionResult.Success} result");
+                    if (!ftpConnectionResult.Success)
+                        break;
                 }
             }
             catch (Exception e)
@@ -288,8 +290,15 @@ namespace SelleTor
         public void Dispose()
         {
             _rnblObj?.Dispose();
-            _historyCollectorTask?.Dispose();
-            _collectorTokenSource?.Dispose();
+            if (_historyCollectorTask == null || _historyCollectorTask.IsCompleted)
+            {
+                _historyCollectorTask?.Dispose();
+                _collectorTokenSource?.Dispose();
+            }
+            else
+            {
+                _collectorTokenSource?.Cancel();
+            }
         }
 
         private void DeleteAllFilesFromLocalFolder(string strPath)
@@ -425,9 +434,15 @@ namespace SelleTor
                         SiloCapacity = SiloCapacity,
                         OpticFlocValue = this._OpticFlocValue
                     };
-                    var filePath = exporter.Export(exportParams);
-
-                    exporter.Dispose();
+                    string filePath;
+                    try
+                    {
+                        filePath = exporter.Export(exportParams);
+                    }
+                    finally
+                    {
+                        exporter.Dispose();
+                    }
                     if (filePath != null && !IsUploadServiceIsRuning())
                     {
                         foreach (var deliveryTypeEnum in _historyCollectorSettings.DeliveryTypes)
@@ -579,8 +594,9 @@ namespace SelleTor
                         else
                             _housesInfo.Add(curHouse.Key, houseInfo);
                     }
-                    catch (Exception)
+                    catch (Exception ex)
                     {
+                        Log.Error($"Failed to read house info for house {curHouse.Key}.", ex);
                         continue;
                     }
 
