@@ -25,7 +25,17 @@ namespace NET_Wrapper.Embedded
 
             T_FILE_ATTRIBUTES fa, s_fa = new T_FILE_ATTRIBUTES();
             fa = s_fa;
-            fa.bfa.size = Convert.ToUInt32(i32Size);
+            fa.bfa.size = unchecked((UInt32)i32Size);
+            if (bytes.Length >= 12)
+            {
+                fa.bfa.timedate = BitConverter.ToUInt32(bytes, 4);
+                fa.bfa.CRC_VAL = BitConverter.ToUInt32(bytes, 8);
+            }
+            if (bytes.Length >= 14)
+            {
+                fa.CustomSize = bytes[12];
+                fa.CustomData = bytes[13];
+            }
 
             return fa;
         }
