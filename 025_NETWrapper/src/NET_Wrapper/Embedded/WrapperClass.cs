@@ -268,12 +268,13 @@ namespace NET_Wrapper.Embedded
             {
                 var path = _folderGroup.InBox.FullFileName(Signature);
                 Logger.Debug(path);
-                var file = new System.CodeDom.Compiler.TempFileCollection(_folderGroup.Uncomplete, true);
+                var file = new System.CodeDom.Compiler.TempFileCollection(_folderGroup.Uncomplete, false);
                 string newPath = file.BasePath;
                 File.WriteAllBytes(newPath, _data);
                 path.SafeDelete();
                 File.Copy(newPath, path);
                 File.Delete(newPath);
+                file.Delete();
             }
 
             void WriteFileNameOnly()
@@ -290,6 +291,7 @@ namespace NET_Wrapper.Embedded
                 catch (Exception e)
                 {
                     Logger.Error("WriteFileNameOnly failed", e);
+                    throw;
                 }
             }
 
@@ -326,7 +328,10 @@ namespace NET_Wrapper.Embedded
                 try
                 {
                     WrapperClass.Logger.Debug("Remove the requst because of time out " + requestToRemove.Signature);
-                    _requests.Remove(requestToRemove);
+                    lock (_syncRequests)
+                    {
+                        _requests.Remove(requestToRemove);
+                    }
                 }
                 catch (Exception)
                 {
@@ -365,7 +370,18 @@ namespace NET_Wrapper.Embedded
                     WrapperClass.NetQueue._requests.Add(request);
                 }
 
-                request.Send();
+                try
+                {
+                    request.Send();
+                }
+                catch (Exception)
+                {
+                    lock (_syncRequests)
+                    {
+                        _requests.Remove(request);
+                    }
+                    throw;
+                }
                 Thread.Sleep(MinTimeout);
                 var a = request.WaitOne(MaxTimeout);
                 return a;
@@ -395,14 +411,23 @@ namespace NET_Wrapper.Embedded
                         WrapperClass.Logger.Debug("ReceiveUncompleted: " + eventArgs.FullPath);
                         request.Failed(eventArgs.FullPath);
                         WrapperClass.Logger.Debug("Remove the requst " + request.Signature);
-                        _requests.Remove(request);
+                        lock (_syncRequests)
+                        {
+                            _requests.Remove(request);
+                        }
                     }
                     else if (sender == _watcherComplete)
                     {
                         WrapperClass.Logger.Debug("ReceiveCompleted: " + eventArgs.FullPath);
                         request.Completed(eventArgs.FullPath);
-                        WrapperClass.Logger.Debug("Remove the requst " + request.Signature);
-                        _requests.Remove(request);
+                        if (request.Ret == GwResult.Ok)
+                        {
+                            WrapperClass.Logger.Debug("Remove the requst " + request.Signature);
+                            lock (_syncRequests)
+                            {
+                                _requests.Remove(request);
+                            }
+                        }
                     }
                     else if (sender == _watcherDumped)
                     {
@@ -410,12 +435,23 @@ namespace NET_Wrapper.Embedded
                         request.Ret = WrapperClass.NetQueue.ConvertErrFileNameToGWResult(eventArgs.Name);
                         request.Failed(eventArgs.FullPath);
                         WrapperClass.Logger.Debug("Remove the requst " + request.Signature);
-                        _requests.Remove(request);
+                        lock (_syncRequests)
+                        {
+                            _requests.Remove(request);
+                        }
                     }
                     else if (sender == _watcherOutBox)
                     {
                         WrapperClass.Logger.Debug("ReceiveOutBox: " + eventArgs.FullPath);
                         request.Recevied();
+                        if (request.Ret == GwResult.Ok)
+                        {
+                            WrapperClass.Logger.Debug("Remove the requst " + request.Signature);
+                            lock (_syncRequests)
+                            {
+                                _requests.Remove(request);
+                            }
+                        }
                     }
                 }
                 catch (Exception e)
