@@ -17,10 +17,10 @@ namespace ParserUIDLL
             // controllerId digits = IP.port.slot.stream.subsystem.lineListID.controllerId versionX
             string[] s = controllerIdString.Split(new char[] { '.' }, System.StringSplitOptions.RemoveEmptyEntries);
 
-            foreach (string strId in s)
+            for (int i = 0; i < s.Length; i++)
             {
-                uint id = uint.Parse(strId);
-                if (id > MaxControllerId)
+                uint id = uint.Parse(s[i]);
+                if (i == s.Length - 1 && id > MaxControllerId)
                 {
                     throw new System.IndexOutOfRangeException("ControllerId = " + controllerIdString + " MaxControllerId  " + MaxControllerId);
                 }
