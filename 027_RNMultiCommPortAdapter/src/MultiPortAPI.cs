@@ -27,12 +27,12 @@ namespace RN_MultiCommPortAdapter
         #endregion //Constants
         #region Parameters
 
-        private static string m_strGd;
+        private string m_strGd;
         private int m_intTableDelay;
         private VelvonoCore.RFileSystemWatcher m_objWatcher;
         
-        private static bool m_boolIsReadyResponse = false;
-        private static string m_strFileName = "";
+        private bool m_boolIsReadyResponse = false;
+        private string m_strFileName = "";
         private int m_intNumberOfRetrays;
         private DelegateWriteToLog m_funcWriteToLog;
 
@@ -180,7 +180,7 @@ namespace RN_MultiCommPortAdapter
                         if (files.Length != 0)
                         {
                             bFileExists = true;
-                            m_strFileName = files[0].ToString();
+                            m_strFileName = Path.GetFileName(files[0].ToString());
                         }
 
                         if (!m_boolIsReadyResponse & bFileExists)
@@ -209,14 +209,14 @@ namespace RN_MultiCommPortAdapter
                     {
                         ReadResponseFile(ResponseLocation, ResponseFile, ref res);
 
-                        if (byteArr != null)
+                        if (byteArr != null && res.result.eResultType == resultType.Success)
                         {
                             if (res.ByteArr.Length > byteArr.Length)
                                 Array.Copy(res.ByteArr, byteArr, byteArr.Length);
                             else
                                 Array.Copy(res.ByteArr, byteArr, res.ByteArr.Length);
                         }
-                        res.isComplete = true;
+                        res.isComplete = res.result.eResultType == resultType.Success;
                     }
                     Tools.File_DeleteOne(ResponseLocation, ResponseFile);
                     Tools.File_DeleteOne(CompleteLocation, CompleteFile);
@@ -298,7 +298,7 @@ namespace RN_MultiCommPortAdapter
                     ReadXMLResponseFile(ResponseLocation, ResponseFile, ref res);
 
 
-                    if (res.xData != null)
+                    if (res.xData != null && res.result.eResultType != resultType.Error)
                     {
                         res.result.eResultType = VelvonoCore.resultType.Success;
                     }
@@ -547,7 +547,7 @@ namespace RN_MultiCommPortAdapter
         private int DataTerminalTimeout(int BaudRate, int DataSize)
         {
             int temporaryTime = 0;
-            temporaryTime = (DataSize * 10) / BaudRate * DEVICE_SAVE_TIME;
+            temporaryTime = (DataSize * 10) * DEVICE_SAVE_TIME / BaudRate;
             return temporaryTime;
         }
         private string GetErrCodeFromFileName(string fileName)
@@ -583,8 +583,8 @@ namespace RN_MultiCommPortAdapter
 
         public static void WriteErrorToLog(string LogFile, string LogLine)
         {
-            m_strLoggerFile = LogFolder + LOGGER_FILE_NAME;
-            Tools.File_AppendText(LogFolder, LOGGER_FILE_NAME, LogLine, Tools.eYesNo.No, eYesNo.Yes,"");
+            m_strLoggerFile = LogFolder + LogFile;
+            Tools.File_AppendText(LogFolder, LogFile, LogLine, Tools.eYesNo.No, eYesNo.Yes,"");
         }
 
     }

@@ -84,6 +84,13 @@ namespace RNMultiCommPortAdapter.Tests
         }
 
         [Fact]
+        public void XmlTable_ControllerErrorFileIsNoAnswer()
+        {
+            var answer = new XElement("XMLRequest");
+            Assert.False(m_folders.NewAPI(true).ReadMessage(ref answer, 1, 0, 77, "Table77", 6, 0, 1));
+        }
+
+        [Fact]
         public void ReadMessage_ControllerErrorFileEndsTheRequestWithItsCode()
         {
             var table = new byte[10];
