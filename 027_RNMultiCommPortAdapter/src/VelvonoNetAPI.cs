@@ -381,7 +381,7 @@ namespace RN_MultiCommPortAdapter
             String VersionField1 = System.Reflection.Assembly.GetExecutingAssembly().GetName().Version.Major.ToString();
             String VersionField2 = System.Reflection.Assembly.GetExecutingAssembly().GetName().Version.Minor.ToString();
             String VersionField3 = System.Reflection.Assembly.GetExecutingAssembly().GetName().Version.Revision.ToString();
-            String VersionField = String.Format("{0:0}.{1:00}.{2:00}", VersionField1, VersionField2, VersionField3);
+            String VersionField = String.Format("{0:0}.{1:00}.{2:00}", Convert.ToInt32(VersionField1), Convert.ToInt32(VersionField2), Convert.ToInt32(VersionField3));
             int m_Version = Convert.ToInt32(VersionField.Replace(".", ""));
 
             return VersionField;
@@ -460,7 +460,7 @@ namespace RN_MultiCommPortAdapter
 
                 if (msgResult.result.eResultType == resultType.OK)
                 {
-                    this.WriteToLog("VelvonoNetAPI", "ExecuteRead", 0, 0, "Response:\n" + ControllerResponse.ToString() + "\n",0, true);
+                    this.WriteToLog("VelvonoNetAPI", "ExecuteRead", 0, 0, "Response:\n" + msgResult.xData + "\n",0, true);
 
                     return msgResult;
                 }
