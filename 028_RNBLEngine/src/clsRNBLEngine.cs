@@ -322,7 +322,7 @@ namespace RNBLEngine
 
         private void GetTable_Callback(ValbeTix.eRNBLResult prmResult, int prmHouseNumber, int prmRoomNumber, int prmMenuID, string prmRequestID, DataSet prmdsData)
         {
-            if (dicGetTableCallbacks.ContainsKey(prmRequestID))
+            if (prmRequestID != null && dicGetTableCallbacks.ContainsKey(prmRequestID))
             {
                 var result = convertObjectTo<Velvono.Interfaces.Models.eRNBLResult>(prmResult);
                 dicGetTableCallbacks[prmRequestID](result, prmHouseNumber, prmRoomNumber, prmMenuID, prmRequestID, prmdsData);
@@ -352,7 +352,7 @@ namespace RNBLEngine
         }
         private void GetSiteControllersInfo_Callback(ValbeTix.eRNBLResult prmResult, string prmRequestID, DataSet prmdsData, Dictionary<int, ValbeTix.clsHouseStatus> prmHousesStatus)
         {
-            if (dicGetSiteControllersInfoCallbacks.ContainsKey(prmRequestID))
+            if (prmRequestID != null && dicGetSiteControllersInfoCallbacks.ContainsKey(prmRequestID))
             {
                  var result = convertObjectTo<Velvono.Interfaces.Models.eRNBLResult>(prmResult);
                  var houseStatus = convertObjectTo<Dictionary<int, Velvono.Interfaces.Models.clsHouseStatus>>(prmHousesStatus);
@@ -382,7 +382,7 @@ namespace RNBLEngine
         }
         private void GetControllerStatus_Callback(ValbeTix.eRNBLResult prmResult, int prmHouseNumber, int prmRoomNumber, string prmRequestID, ValbeTix.clsControllerStatus prmControllerStatus)
         {
-            if (dicGetControllerStatusCallbacks.ContainsKey(prmRequestID))
+            if (prmRequestID != null && dicGetControllerStatusCallbacks.ContainsKey(prmRequestID))
             {
                 var result = convertObjectTo<Velvono.Interfaces.Models.eRNBLResult>(prmResult);
                 var controllerStatus = convertObjectTo<Velvono.Interfaces.Models.clsControllerStatus>(prmControllerStatus);
@@ -413,7 +413,7 @@ namespace RNBLEngine
         }
         private void GetControllerLayout_Callback(ValbeTix.eRNBLResult prmResult, int prmHouseNumber, int prmRoomNumber, ValbeTix.clsMenuItem prmMenu, string prmRequestID)
         {
-            if (dicGetControllerMenuAndLayoutCallbacks.ContainsKey(prmRequestID))
+            if (prmRequestID != null && dicGetControllerMenuAndLayoutCallbacks.ContainsKey(prmRequestID))
             {
                 var result = convertObjectTo<Velvono.Interfaces.Models.eRNBLResult>(prmResult);
                 var menu = convertObjectTo<Velvono.Interfaces.Models.clsMenuItem>(prmMenu);
@@ -446,7 +446,7 @@ namespace RNBLEngine
 
         private void Save_Callback(ValbeTix.eRNBLResult prmResult, int prmHouseNumber, int prmRoomNumber, int prmMenuID, string prmRequestID)
         {
-            if (dicSaveCallbacks.ContainsKey(prmRequestID))
+            if (prmRequestID != null && dicSaveCallbacks.ContainsKey(prmRequestID))
             {
                 var result = convertObjectTo<Velvono.Interfaces.Models.eRNBLResult>(prmResult);
                 dicSaveCallbacks[prmRequestID](result, prmHouseNumber, prmRoomNumber, prmMenuID, prmRequestID);
@@ -477,7 +477,7 @@ namespace RNBLEngine
 
         private void SendToAll_Callback(ValbeTix.eRNBLResult prmResult, int prmHouseNumber, int prmRoomNumber, int prmMenuID, string prmRequestID)
         {
-            if (dicSendToAllCallbacks.ContainsKey(prmRequestID))
+            if (prmRequestID != null && dicSendToAllCallbacks.ContainsKey(prmRequestID))
             {
                 var result = convertObjectTo<Velvono.Interfaces.Models.eRNBLResult>(prmResult);
                 dicSendToAllCallbacks[prmRequestID](result, prmHouseNumber, prmRoomNumber, prmMenuID, prmRequestID);
@@ -648,6 +648,7 @@ namespace RNBLEngine
         /// <param name="prmArguments"></param>
         public bool RunComTest(ComTestCallArguments prmArguments)
         {
+            comTestCallback = null;
             if (prmArguments.ResponseCallBack != null)
             {
                 comTestCallback = prmArguments.ResponseCallBack;
