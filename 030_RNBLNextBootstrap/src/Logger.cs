@@ -102,7 +102,7 @@ namespace RNBLNext.Bootstrap
             {
                 try
                 {
-                    _Logger.Debug(formatLog(msg.ToString(), true));
+                    _Logger.Debug(formatLog(Convert.ToString(msg), true));
                 }
                 catch (Exception) { }
             }
