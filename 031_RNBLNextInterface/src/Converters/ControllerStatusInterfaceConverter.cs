@@ -22,9 +22,9 @@ namespace RNBLNext.Interface.Converters {
             eHouseMode houseMode = eHouseMode.Automatic;
 
             if (entityFrom.HouseMode == HouseMode.Automatic)
-                houseMode = eHouseMode.Debugging;
+                houseMode = eHouseMode.Automatic;
             else if (entityFrom.HouseMode == HouseMode.Debug)
-                houseMode = eHouseMode.RemoteDebugging;
+                houseMode = eHouseMode.Debugging;
 
             return new clsControllerStatus() {
                 SirenStatus = (eSirenStatus)entityFrom.SirenStatus,
