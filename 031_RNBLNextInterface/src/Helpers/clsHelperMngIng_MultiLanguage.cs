@@ -141,6 +141,38 @@ namespace RNBLNext.Interface.Helpers
 
         #region Private Methods
 
+        private static string[] SplitCsvLine(string prmLine)
+        {
+            List<string> values = new List<string>();
+            StringBuilder sb = new StringBuilder();
+            bool inQuotes = false;
+            for (int i = 0; i < prmLine.Length; i++)
+            {
+                char c = prmLine[i];
+                if (inQuotes && c == '"')
+                {
+                    if (i + 1 < prmLine.Length && prmLine[i + 1] == '"') { sb.Append('"'); i++; }
+                    else inQuotes = false;
+                }
+                else if (!inQuotes && c == '"' && sb.Length == 0)
+                {
+                    inQuotes = true;
+                }
+                else if (!inQuotes && string.CompareOrdinal(prmLine, i, c_FileDelimter, 0, c_FileDelimter.Length) == 0)
+                {
+                    values.Add(sb.ToString());
+                    sb.Clear();
+                    i += c_FileDelimter.Length - 1;
+                }
+                else
+                {
+                    sb.Append(c);
+                }
+            }
+            values.Add(sb.ToString());
+            return values.ToArray();
+        }
+
         private void CreateLanguageDictionary(string multiLanguageFullPath)
         {
             DicLanguageIndexs = new Dictionary<string, int>();
@@ -186,7 +218,7 @@ namespace RNBLNext.Interface.Helpers
                     {
                         if (!string.IsNullOrWhiteSpace(line))
                         {
-                            rowValues = line.Split(new string[] { c_FileDelimter }, StringSplitOptions.None);
+                            rowValues = SplitCsvLine(line);
 
                             if (rowValues.Length > 1)
                             {
