@@ -30,6 +30,7 @@ namespace RNBLNext.Interface.Models
             eCheckLoginResultCode = clsHelperMngStat_Enum.ConvertToStringIntDictionary(typeof(eCheckLoginResultCode));
             eConnectionStatus = clsHelperMngStat_Enum.ConvertToStringIntDictionary(typeof(eConnectionStatus));
             eContentType = clsHelperMngStat_Enum.ConvertToStringIntDictionary(typeof(eContentType));
+            eGatewayDissconnectReason = clsHelperMngStat_Enum.ConvertToStringIntDictionary(typeof(eGatewayDissconnectReason));
             eHouseMode = clsHelperMngStat_Enum.ConvertToStringIntDictionary(typeof(eHouseMode));
             eHouseType = clsHelperMngStat_Enum.ConvertToStringIntDictionary(typeof(eHouseType));
             eLengthUnits = clsHelperMngStat_Enum.ConvertToStringIntDictionary(typeof(eLengthUnits));
