@@ -20,8 +20,8 @@ Public Class DateTimePickerCell
         Me.datagrid = datagrid
 
         Me.datatable = datatable
-        ' ReDim takes an upper bound, so each array gets Count + 1 slots. CreatePicker fails once
-        ' combocount passes that bound.
+        ' ReDim takes an upper bound, so each array gets Count + 1 slots. CreatePicker grows them
+        ' once combocount passes that bound.
         ReDim comboCellRow(datatable.Rows.Count)
         ReDim comboCellColumn(datatable.Columns.Count)
     End Sub
@@ -74,7 +74,9 @@ Public Class DateTimePickerCell
         combo.Tag = "c" + combocount.ToString
         ' comboCellRow and comboCellColumn are indexed by the number in the tag, so initialize
         ' must have run first.
+        If combocount > UBound(comboCellRow) Then ReDim Preserve comboCellRow(combocount)
         comboCellRow(combocount) = row
+        If combocount > UBound(comboCellColumn) Then ReDim Preserve comboCellColumn(combocount)
         comboCellColumn(combocount) = column
         combocount = combocount + 1
 
@@ -94,7 +96,7 @@ Public Class DateTimePickerCell
         combo.Show()
 
         If CellX(row, column) > 0 Then
-            combo.Size = New Size(datagrid.Columns(column).Width, CellY(row, column))
+            combo.Size = New Size(datagrid.Columns(column).Width, datagrid.Rows(row).Height)
             combo.Location = New Point(CellX(row, column) + datagrid.RowHeadersWidth, CellY(row, column))
         End If
 
@@ -102,7 +104,7 @@ Public Class DateTimePickerCell
             ' The column is partly scrolled off the left edge, so the width shrinks to where the
             ' next column starts. Width 100 scrolled 30 in: the next column starts at 70, so the
             ' width is 70.
-            combo.Size = New Size(datagrid.Columns(column).Width - (datagrid.Columns(column).Width - CellX(row, column + 1)), CellY(row, column))
+            combo.Size = New Size(datagrid.Columns(column).Width - (datagrid.Columns(column).Width - CellX(row, column + 1)), datagrid.Rows(row).Height)
             ' The picker is pinned just right of the row headers while its column is partly
             ' hidden.
             combo.Location = New Point(datagrid.RowHeadersWidth, CellY(row, column))

@@ -37,7 +37,13 @@ namespace DalnoMex
 			width = datagrid.Rows[row].Cells[column].Size.Width;
 			height = datagrid.Rows[row].Cells[column].Size.Height;
 			combo.Tag = Convert.ToString("c" + combocount.ToString());
+			if (combocount >= comboCellRow.Length) {
+				Array.Resize(ref comboCellRow, combocount + 1);
+			}
 			comboCellRow[combocount] = row;
+			if (combocount >= comboCellColumn.Length) {
+				Array.Resize(ref comboCellColumn, combocount + 1);
+			}
 			comboCellColumn[combocount] = column;
 			combocount++;
 			combo.Size = new Size(width, height);
@@ -53,11 +59,11 @@ namespace DalnoMex
 				combo.Refresh();
 				combo.Show();
 				if (CellX(row, column) > 0) {
-					combo.Size = new Size(datagrid.Columns[column].Width, CellY(row, column));
+					combo.Size = new Size(datagrid.Columns[column].Width, datagrid.Rows[row].Height);
 					combo.Location = new Point(CellX(row, column) + datagrid.RowHeadersWidth, CellY(row, column));
 				}
 				if (!(CellX(row, column) > 0)) {
-					combo.Size = new Size(datagrid.Columns[column].Width - (datagrid.Columns[column].Width - CellX(row, column + 1)), CellY(row, column));
+					combo.Size = new Size(datagrid.Columns[column].Width - (datagrid.Columns[column].Width - CellX(row, column + 1)), datagrid.Rows[row].Height);
 					combo.Location = new Point(datagrid.RowHeadersWidth, CellY(row, column));
 				}
 				combo.Refresh();
