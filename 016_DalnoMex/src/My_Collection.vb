@@ -347,11 +347,11 @@ Public Class LanguageCollection
     Default Public Overrides ReadOnly Property Item(index As Integer) As Object
         Get
             If index = 0 Then Return ""
-            ' The same index picks both the entry, counted from zero, and the language slot of
-            ' that entry. An empty slot falls back to slot 1, the default text.
+            ' The index picks the entry, counted from zero; the entry's own SelectedLanguage picks
+            ' the text. An empty slot falls back to slot 1, the default text.
             Dim LangItem As ControllerLanguage = CType(Col.ElementAt(index).Value, ControllerLanguage)
-            If LangItem.KeyLanguagesStr(index) = "" Then Return LangItem.KeyLanguagesStr(1)
-            Return LangItem.KeyLanguagesStr(index)
+            If LangItem.KeyLanguagesStr(LangItem.SelectedLanguage) = "" Then Return LangItem.KeyLanguagesStr(1)
+            Return LangItem.KeyLanguagesStr(LangItem.SelectedLanguage)
         End Get
     End Property
 

@@ -19,11 +19,11 @@ namespace DalnoMex
                 res = (ControllerLanguage)Col.ElementAt(index).Value;
 
                 //If no text exists for the requested language, fall back to the language in the first element.
-                if (string.IsNullOrEmpty(res.KeyLanguagesStr[index]))
+                if (string.IsNullOrEmpty(res.KeyLanguagesStr[(byte)res.SelectedLanguage]))
                 {
                     return res.KeyLanguagesStr[1];
                 }
-                return res.KeyLanguagesStr[index];
+                return res.KeyLanguagesStr[(byte)res.SelectedLanguage];
             }
         }
         public override object this[string key]
