@@ -325,9 +325,9 @@ Partial Public Class Utilities
         If errorMsg = "" Then
             errorMsg = ProtocolError
         End If
-        ' Requires InitLogger to have created the logger first, because this call has no Nothing
-        ' check.
-        LogObj.WriteErrorToSystemMessageFile(tblName, eventMsg, errorMsg, growthDay, controllerID)
+        ' Without a logger (InitLogger not run, logger off, or its construction failed) nothing is
+        ' written.
+        If LogObj IsNot Nothing Then LogObj.WriteErrorToSystemMessageFile(tblName, eventMsg, errorMsg, growthDay, controllerID)
         ProtocolError = ""
     End Sub
     ''' <summary>

@@ -58,8 +58,7 @@ Partial Public Class Utilities
         Dim newCol As DataColumn
         For Each member As MemberInfo In objRecord.GetType.GetFields
             If (CType(member, FieldInfo).FieldType.IsPrimitive()) Then
-                If NestedTypeName <> "" Then NestedTypeName = NestedTypeName & "_"
-                newColumnName = NestedTypeName & member.Name
+                newColumnName = If(NestedTypeName <> "", NestedTypeName & "_", "") & member.Name
 
                 ' Primitive fields whose names contain "day" in any case, or equal "RecordIndex",
                 ' keep their own type; all others become String columns.
@@ -86,8 +85,7 @@ Partial Public Class Utilities
                     Next
                 Else
                     For i As Integer = 0 To arr.length - 1
-                        If NestedTypeName <> "" Then NestedTypeName = NestedTypeName & "_"
-                        newColumnName = NestedTypeName & member.Name & "_" & (i + 1).ToString
+                        newColumnName = If(NestedTypeName <> "", NestedTypeName & "_", "") & member.Name & "_" & (i + 1).ToString
                         newCol = New DataColumn(newColumnName, Type.GetType("System.String"))
                         EmptyDataTable.Columns.Add(newCol)
                     Next

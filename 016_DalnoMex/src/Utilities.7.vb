@@ -306,9 +306,9 @@ Partial Public Class Utilities
    Public Shared Function DeserializeXMLFileToObject(ByVal ObjType As Type, ByRef obj As Object, ByVal file_name As String) As Boolean
       Try
          Dim x As XmlSerializer = New XmlSerializer(ObjType)
-         Dim reader As FileStream = New FileStream(file_name, FileMode.Open, FileAccess.Read)
-         obj = x.Deserialize(reader)
-         reader.Close()
+         Using reader As FileStream = New FileStream(file_name, FileMode.Open, FileAccess.Read)
+            obj = x.Deserialize(reader)
+         End Using
          Return True
       Catch ex As Exception
          ' XmlSerializer wraps parse failures in an InvalidOperationException, so the inner
@@ -515,10 +515,11 @@ Partial Public Class Utilities
    End Function
 
    Public Function RainConvertView(ByVal OriginalUnit As RainUnits, ByVal Unit As RainUnits, ByVal rain As Short, ByVal data_direction As DataDirection) As Single
+      ' The raw rain value is scaled so that inch to metric is x2.54, as cUnits.RainConvert does.
       If OriginalUnit = RainUnits.INCH And Unit = RainUnits.MM Then
-         Return rain / 2.54
-      ElseIf OriginalUnit = RainUnits.MM And Unit = RainUnits.INCH Then
          Return rain * 2.54
+      ElseIf OriginalUnit = RainUnits.MM And Unit = RainUnits.INCH Then
+         Return rain / 2.54
       End If
       Return rain
    End Function

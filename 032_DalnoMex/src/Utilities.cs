@@ -158,6 +158,8 @@ namespace DalnoMex
         }
         public static void StartStopLogger(bool start_stop = true)
         {
+            if (LogObj == null)
+                return;
             LogObj.ActivateLogger = start_stop;
             if (start_stop)
             {
@@ -325,7 +327,7 @@ namespace DalnoMex
             {
                 errorMsg = ProtocolError;
             }
-            LogObj.WriteErrorToSystemMessageFile(tblName, eventMsg, errorMsg, growthDay, controllerID);
+            LogObj?.WriteErrorToSystemMessageFile(tblName, eventMsg, errorMsg, growthDay, controllerID);
             ProtocolError = "";
         }
         public static void ResetLog()
@@ -340,9 +342,9 @@ namespace DalnoMex
         }
         public static void WriteLoggerFile(string module_nm = "", string func_nm = "", byte control_num = 0, int table_number = 0, string log_str = "", int attempt = 0, bool write_anyway = false, bool ShowMiliSec = false, string debugModule = "", bool WriteToDebugModuleOnly = false, bool EmphasisMsg = false)
         {
-            if (!(table_number == 2 || log_str.ToLower().Contains(" table 2 ")))
+            if (table_number == 2 || log_str.ToLower().Contains(" table 2 "))
                 return;
-            if (!(table_number == 121 || log_str.ToLower().Contains(" table 121 ")))
+            if (table_number == 121 || log_str.ToLower().Contains(" table 121 "))
                 return;
             if (!show_serial_comm_event_handler_in_logger && func_nm.Contains("SerialComm_PinChanged"))
                 return;
@@ -1152,10 +1154,10 @@ namespace DalnoMex
                     for (var i = FoundNameIndex; i >= 0; i += -1)
                     {
 
-                        FoundControllerCommandsDataName = "Version_" + memoryVersion;
+                        FoundControllerCommandsDataName = "Version_" + i;
                         SelectedCommandVersion = from el in ControllerCommands.Elements(ControlType.ToString()).Elements() where el.Name == FoundControllerCommandsDataName select el;
                         
-                        if (SelectedCommandVersion != null)
+                        if (SelectedCommandVersion.Any())
                         {
                             i = -1; //exit_loop
                         }
@@ -1502,7 +1504,7 @@ namespace DalnoMex
             {
                 for (i = 0; i < array1.Length; i++)
                 {
-                    if (!(array1[i] == array2[i]))
+                    if (!object.Equals(array1[i], array2[i]))
                     {
                         retval = false;
                         break;
@@ -1766,7 +1768,8 @@ namespace DalnoMex
             if (FileSystem.FileExists(NameOfFileToCheck))
             {
                 StreamReader SR = File.OpenText(NameOfFileToCheck);
-                if (SR.ReadLine() == null)
+                var FirstLine = SR.ReadLine();
+                if (FirstLine == null)
                 {
                     SR.Close();
                     FileSystem.DeleteFile(NameOfFileToCheck);
@@ -1774,7 +1777,6 @@ namespace DalnoMex
                 }
 
 
-                var FirstLine = SR.ReadLine();
                 SR.Close();
 
                 var Strings = FirstLine.Split(',');
@@ -2259,12 +2261,13 @@ namespace DalnoMex
             {
                 if (((FieldInfo)field).FieldType.IsPrimitive == true)
                 {
+                    string ColumnPrefix = NestedTypeName;
                     if (!string.IsNullOrEmpty(NestedTypeName))
                     {
-                        NestedTypeName += "_";
+                        ColumnPrefix = NestedTypeName + "_";
                     }
 
-                    ColumnName = NestedTypeName + field.Name;
+                    ColumnName = ColumnPrefix + field.Name;
                     if (ColumnName != "GrowthDay" && ColumnName != "RecordIndex" && ColumnName.ToLower() != "day" && !ColumnName.ToLower().Contains("day"))
                     {
                         NewColumn = new DataColumn(ColumnName, Type.GetType("System.String"));
@@ -2291,12 +2294,12 @@ namespace DalnoMex
                     {
                         for (int i = 0, loopTo = ((Array)RecordValue).Length; i < loopTo; i++)
                         {
-                           
+                            string ColumnPrefix = NestedTypeName;
                             if (!string.IsNullOrEmpty(NestedTypeName))
                             {
-                                NestedTypeName += "_";
+                                ColumnPrefix = NestedTypeName + "_";
                             }
-                            ColumnName = NestedTypeName + field.Name + "_" + (i + 1).ToString();
+                            ColumnName = ColumnPrefix + field.Name + "_" + (i + 1).ToString();
                             NewColumn = new DataColumn(ColumnName, Type.GetType("System.String"));
                             EmptyDataTable.Columns.Add(NewColumn);
                         }
@@ -2768,9 +2771,9 @@ namespace DalnoMex
             else
             {
                 Int16 seconds = (short)(Time & 31);
-                Int16 minutes = (short)((Time >> 5 & 63) != 0 ? -1 : 0);
-                Int16 hours = (short)((Time >> 11 & 31) != 0 ? -1 : 0);
-                Int16 day_of_month = (short)((Time >> 16 & 31) != 0 ? -1 : 0);
+                Int16 minutes = (short)(Time >> 5 & 63);
+                Int16 hours = (short)(Time >> 11 & 31);
+                Int16 day_of_month = (short)(Time >> 16 & 31);
 
                 long month = Time >> 21 & 15;
                 long year = (Time >> 25 & 127) + 1980L;
@@ -2857,9 +2860,9 @@ namespace DalnoMex
         public static object FromDosTimeFormatToTime(long Time)
         {
             Int16 seconds = (short)(Time & 31);
-            Int16 minutes = (short)((Time >> 5 & 63) != 0 ? -1 : 0);
-            Int16 hours = (short)((Time >> 11 & 31) != 0 ? -1 : 0);
-            Int16 day_of_month = (short)((Time >> 16 & 31) != 0 ? -1 : 0);
+            Int16 minutes = (short)(Time >> 5 & 63);
+            Int16 hours = (short)(Time >> 11 & 31);
+            Int16 day_of_month = (short)(Time >> 16 & 31);
             long month = Time >> 21 & 15;
             long year = (Time >> 25 & 127) + 1980;
 
@@ -3226,7 +3229,7 @@ namespace DalnoMex
                         break;
 
                     case 5:
-                        if (Value.ToString().IndexOf(":") == -1 && Value.ToString().Substring(2, 1) == ":")
+                        if (Value.ToString().IndexOf(":") != -1 && Value.ToString().Substring(2, 1) == ":")
                         {
                             Val1 = Value.ToString().Substring(0, 2);
                             Val2 = Value.ToString().Substring(Value.ToString().Length - 2);
@@ -3296,7 +3299,7 @@ namespace DalnoMex
                         break;
 
                     case 7:
-                        if (Value.ToString().IndexOf(":") == -1 && Value.ToString().Substring(1, 1) == ":")
+                        if (Value.ToString().IndexOf(":") != -1 && Value.ToString().Substring(1, 1) == ":")
                         {
                             Val1 = Value.ToString().Substring(0, 1);
                             Val2 = Value.ToString().Substring(2, 2);
@@ -3344,7 +3347,7 @@ namespace DalnoMex
                         break;
 
                     case 8:
-                        if (Value.ToString().IndexOf(":") == -1 && Value.ToString().Substring(2, 1) == ":" && Value.ToString().Substring(5, 1) == ":")
+                        if (Value.ToString().IndexOf(":") != -1 && Value.ToString().Substring(2, 1) == ":" && Value.ToString().Substring(5, 1) == ":")
                         {
                             Val1 = Value.ToString().Substring(0, 2);
                             Val2 = Value.ToString().Substring(3, 2);
@@ -3603,7 +3606,7 @@ namespace DalnoMex
             if (Sign == 0)
                 return 0;
             Num = 256;
-            if (Sign > 128)
+            if (Sign >= 128)
                 return (Int16)((int)Sign - Num);
             else
                 return Sign;
@@ -4255,9 +4258,11 @@ namespace DalnoMex
         {
             XmlSerializer reader = new XmlSerializer(ObjType);
 
-            FileStream file = new FileStream(file_name, FileMode.Open, FileAccess.Read);
-            obj = reader.Deserialize(file);
-            file.Close();
+            using (FileStream file = new FileStream(file_name, FileMode.Open, FileAccess.Read))
+            {
+                obj = reader.Deserialize(file);
+                file.Close();
+            }
             return true;
         }
         catch (Exception ex)
@@ -4536,9 +4541,9 @@ namespace DalnoMex
         public float RainConvertView(RainUnits OriginalUnit, RainUnits Unit, Int16 rain, DataDirection data_direction)
         {
             if ((OriginalUnit == RainUnits.INCH) && Unit == RainUnits.MM)
-                return (float)((rain / 2.54));
-            else if ((OriginalUnit == RainUnits.MM) && Unit == RainUnits.INCH)
                 return (float)((rain * 2.54));
+            else if ((OriginalUnit == RainUnits.MM) && Unit == RainUnits.INCH)
+                return (float)((rain / 2.54));
             else
                 return (rain);
         }

@@ -60,5 +60,9 @@ Public Class SettingsXmlTests
         Assert.True(Utilities.DeserializeXMLFileToObject(GetType(NumricMinMaxValueObject), back, name & ".xml"))
         Assert.Equal({"-5", "40", "range", "True"}, {back.MinValue, back.MaxValue, back.Message, CStr(back.IsPreventUnitConversion)})
         Assert.False(Utilities.DeserializeXMLFileToObject(GetType(NumricMinMaxValueObject), back, name & ".missing"))
+        ' A file that fails to load is closed again, so it can be written over.
+        File.WriteAllText(name & ".xml", "<broken")
+        Assert.False(Utilities.DeserializeXMLFileToObject(GetType(NumricMinMaxValueObject), back, name & ".xml"))
+        File.WriteAllText(name & ".xml", "")
     End Sub
 End Class
