@@ -61,8 +61,8 @@ Public Class cVelvonoMessageBox
 
 
     ''' <summary>
-    ''' The default time of -1 leaves the timer off, so the box stays until the user answers. Show
-    ''' always replaces any time set by the constructor or property.
+    ''' The default time of -1 keeps the time set by the constructor or property; a time of -1 leaves
+    ''' the timer off, so the box stays until the user answers.
     ''' </summary>
     Public Function Show(text As String, Optional message_display_time As Integer = -1, Optional caption As String = " Message", Optional buttons As MessageBoxButtons = MessageBoxButtons.OK _
                             , Optional icon As MessageBoxIcon = MessageBoxIcon.Error Or MessageBoxIcon.Stop, Optional defaultButton As MessageBoxDefaultButton = MessageBoxDefaultButton.Button1 _
@@ -72,7 +72,7 @@ Public Class cVelvonoMessageBox
         ' Another window with the same title could be found instead.
         caption = My.Application.Info.ProductName & caption
 
-        message_time = message_display_time
+        If message_display_time <> -1 Then message_time = message_display_time
         message_text = text
         message_title = caption
         message_buttons = buttons

@@ -70,7 +70,8 @@ namespace DalnoMex
             DialogResult result_box = DialogResult.None;
             caption = MyApplication.Application.Info.ProductName + caption;
 
-            message_time = message_display_time;
+            if (message_display_time != -1)
+                message_time = message_display_time;
 
             message_text = text;
             message_title = caption;
