@@ -185,6 +185,7 @@ Public Class clsDeviceScanner
 
     Private WithEvents m_objSerialComm As New IO.Ports.SerialPort  'Used for CheckModemPresentBySerialComm
     Private m_objMre As Threading.ManualResetEvent 'used for CheckModemPresentBySerialComm
+    Private m_strModemReadBuffer As String = ""
 
     Private m_enumSelectedonectionType As Utilities.TransportDevices 'this will be used to check what connection to use (com / modem)
 
@@ -859,14 +860,14 @@ Public Class clsDeviceScanner
     ''' <returns></returns>
     ''' <remarks></remarks>
     Private Function GetComName(ByVal full_name As String) As String
-        ' Returns the text between the first "(" and ")", or "COM" plus the digits after "COM", or
+        ' Returns the text between the last "(" and ")", or "COM" plus the digits after "COM", or
         ' "" when neither form is present. Example: "Usb Serial Port (COM7)" gives index_start 17
         ' and index_end 21, so Substring(17, 4) = "COM7".
         Dim com_name As String = full_name
         Dim com_number As String
-        Dim index_start As Int16 = com_name.IndexOf("(") + 1
-        Dim index_end As Int16 = com_name.IndexOf(")")
-        ' Without parentheses both IndexOf calls give -1, so the sum is 0 + -1 = -1 and the
+        Dim index_start As Int16 = com_name.LastIndexOf("(") + 1
+        Dim index_end As Int16 = com_name.LastIndexOf(")")
+        ' Without parentheses both LastIndexOf calls give -1, so the sum is 0 + -1 = -1 and the
         ' fallback runs. Empty parentheses "()" give 1 + 1 = 2 and also fall back.
         If index_start + index_end < 3 Then
             If full_name.Contains("COM") Then
@@ -1062,9 +1063,8 @@ Public Class clsDeviceScanner
 
         'Get devices info
         Query_Modem_PNP()
-        ' Query_Modem_PNP also sets _ModemsList to its own results. This merge writes only
-        ' _AllModemsFoundForTest, so _ModemsList stays PNP-only unless CheckModemPresentByAPI
-        ' rebuilds it.
+        ' Query_Modem_PNP also sets _ModemsList to its own results; the merged list replaces
+        ' them below.
         Dim Modems2() As _MODEM_DATA = Me._AllModemsFoundForTest
 
         ' Both empty leaves _AllModemsFoundForTest as Nothing, as Query_Modem_PNP left it.
@@ -1076,6 +1076,7 @@ Public Class clsDeviceScanner
 
         If Modems2 Is Nothing Then
             Me._AllModemsFoundForTest = Modems1
+            Me._ModemsList = Me._AllModemsFoundForTest
             Exit Sub
         End If
 
@@ -1107,6 +1108,7 @@ Public Class clsDeviceScanner
 
         'Ok - we have our BiggestArrayOfDevices!!
         Me._AllModemsFoundForTest = BiggestArray
+        Me._ModemsList = Me._AllModemsFoundForTest
     End Sub
 
     'number 10
@@ -1317,6 +1319,7 @@ Public Class clsDeviceScanner
         Try
             ' A new unsignalled event is created before writing, so a reply that arrives before
             ' WaitOne still releases the wait.
+            Me.m_strModemReadBuffer = ""
             Me.m_objMre = New Threading.ManualResetEvent(False)
             Utilities.WriteLoggerFile("clsDeviceScanner", "WriteCommandToModem", 0, 0, "Send Modem At Command: " + cmd + ", comm port: " + Me.m_objSerialComm.PortName, 0, modem_alive, True, "", False, False, "")
             ' The modem needs a line end after the command before it will answer.
@@ -1347,18 +1350,17 @@ Public Class clsDeviceScanner
     ''' <param name="e"></param>
     ''' <remarks></remarks>
     Private Sub m_objSerialComm_DataReceived(sender As Object, e As System.IO.Ports.SerialDataReceivedEventArgs) Handles m_objSerialComm.DataReceived
-        ' newbytes starts empty on every event, so matching sees only the text read in this event.
-        Dim newbytes As String = ""
         Try
             Dim modem_full_respond As String = ""
             Dim modem_respond_str As String = Me.m_objSerialComm.ReadExisting
             Utilities.WriteLoggerFile("clsDeviceScanner", "SerialCommForTest_DataReceived", 0, 0, "Modem response: " & modem_respond_str, 0, True, True, "", False, False, "")
-            newbytes = newbytes & modem_respond_str
+            ' A reply may arrive over several events, so the text is gathered until it matches.
+            Me.m_strModemReadBuffer &= modem_respond_str
 
             ' The event is signalled for any recognised result code, so ERROR or BUSY also counts
             ' as a modem that answered.
-            If modem_respond(newbytes, modem_full_respond) Then
-                newbytes = modem_full_respond
+            If modem_respond(Me.m_strModemReadBuffer, modem_full_respond) Then
+                Me.m_strModemReadBuffer = ""
                 If Me.m_objMre IsNot Nothing Then Me.m_objMre.Set()
             End If
         Catch ex As Exception

@@ -96,6 +96,7 @@ namespace DalnoMex
 			}
 		}
 		private System.Threading.ManualResetEvent m_objMre;
+		private string m_strModemReadBuffer = "";
 
 		readonly string[] _MODEM_QUERY_METHODS = {
 			"MQM_POTS",
@@ -766,8 +767,8 @@ namespace DalnoMex
 		private string GetComName(string full_name)
 		{
 			string res = full_name;
-			short firstCharIndex = System.Convert.ToInt16(res.IndexOf("(") + 1);
-			short lastCharIndex = System.Convert.ToInt16(res.IndexOf(")"));
+			short firstCharIndex = System.Convert.ToInt16(res.LastIndexOf("(") + 1);
+			short lastCharIndex = System.Convert.ToInt16(res.LastIndexOf(")"));
 			// did not find the '(' or ')'
 			if (firstCharIndex + lastCharIndex < 3)
 			{
@@ -872,7 +873,7 @@ namespace DalnoMex
 					// .Port values will be identical.
 					string port_founded="";
 					AddModemToList(_pnpDevice, ref _AllModemsFoundForTest, ref index,ref port_founded);
-					Utilities.WriteLoggerFile("clsDevicesScanner", "Query_Modem_POTS", 0, 0, "Modem found and add to list: " + _pnpDevice["Name"].ToString() + " Attached port: " + _pnpDevice["AttachedTo"].ToString(), 0, _LogMe);
+					Utilities.WriteLoggerFile("clsDevicesScanner", "Query_Modem_POTS", 0, 0, "Modem found and add to list: " + _pnpDevice["Name"].ToString() + " Attached port: " + System.Convert.ToString(_pnpDevice["AttachedTo"]), 0, _LogMe);
 				}
 				_ModemsList = _AllModemsFoundForTest;
 				Utilities.WriteLoggerFile("clsDevicesScanner", "Query_Modem_POTS", 0, 0, "Number of items found:" + _AllModemsFoundForTest.Length.ToString(), 0, _LogMe);
@@ -958,7 +959,7 @@ namespace DalnoMex
 			_MODEM_DATA[] smaller_arr = null;
 			bool exist = false;
 			Query_Modem_POTS();
-			itemsFoundBy_POTSModem = _AllModemsFoundForTest;
+			itemsFoundBy_POTSModem = (_AllModemsFoundForTest == null) ? null : (_MODEM_DATA[])_AllModemsFoundForTest.Clone();
 			Query_Modem_PNP();
 			itemsFoundBy_PNPEntity = _AllModemsFoundForTest;
 
@@ -975,6 +976,7 @@ namespace DalnoMex
 			if (itemsFoundBy_PNPEntity == null)
 			{
 				_AllModemsFoundForTest = itemsFoundBy_POTSModem;
+				_ModemsList = _AllModemsFoundForTest;
 				return;
 			}
 
@@ -1003,6 +1005,7 @@ namespace DalnoMex
 				}
 			}
 			_AllModemsFoundForTest = res_arr_copy_for_resize;
+			_ModemsList = _AllModemsFoundForTest;
 		}
 		private void Query_Modem_PNP_AND_POTS_WITH_OPEN_FILE()
 		{
@@ -1171,6 +1174,7 @@ namespace DalnoMex
 			bool _entRejectSameCmd = false;
 			try
 			{
+				m_strModemReadBuffer = "";
 				m_objMre = new System.Threading.ManualResetEvent(false);
 				Utilities.WriteLoggerFile("clsDeviceScanner", "WriteCommandToModem", 0, 0, "Send Modem At Command: " + cmd + ", comm port: " + m_objSerialComm.PortName, 0, _entRejectSameCmd, true);
 				m_objSerialComm.Write(cmd + Environment.NewLine);
@@ -1199,10 +1203,12 @@ namespace DalnoMex
 				string RetStr   = "";
 				inStr = m_objSerialComm.ReadExisting();
 				Utilities.WriteLoggerFile("clsDeviceScanner", "SerialCommForTest_DataReceived", 0, 0, "Modem response: " + inStr, 0, true, true);
-				ReadStr  += inStr ;
+				m_strModemReadBuffer += inStr;
+				ReadStr  = m_strModemReadBuffer;
 				if (modem_respond(ReadStr , ref RetStr))
 				{
 					ReadStr  = RetStr;
+					m_strModemReadBuffer = "";
 					if (m_objMre != null)
 						m_objMre.Set();
 				}
