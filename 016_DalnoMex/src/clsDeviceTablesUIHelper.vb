@@ -48,6 +48,7 @@ Public Class clsDeviceTablesUIHelper
     Private NONE_DEVICE_ID As Integer
     Private m_boolIsRollbackDevices As Boolean
     Private m_boolIsAfterSave As Boolean
+    Private m_boolIsCloned As Boolean
 
     Public Sub New(GroupsData As Dictionary(Of String, GroupDataForDisplay), IOType As DeviceIOType,
                           NoneDeviceID As Integer, FirstExistChannel As Integer, LastExistChannel As Integer)
@@ -122,6 +123,7 @@ Public Class clsDeviceTablesUIHelper
             ' The sort keeps the lowest free number at index 0 for
             ' GetGroupNextAvailableDeviceNumber.
             m_listGroupsData(strKeyName).GroupAvialableNumbersForConnect.Sort()
+            m_listIntNumbersSelected(strKeyName).Remove(CShort(intDeviceNumberAllocation))
             m_listIntUnAssignChannels.Add(CShort(Channel), CShort(m_listStructRow(CShort(Channel)).RowNumber))
 
             ' Only channels loaded with FromConfig are recorded as freed, so
@@ -150,9 +152,9 @@ Public Class clsDeviceTablesUIHelper
             strExistDevice = GetGroupKeyNameByGroupDisplayName(GroupKeyName)
         End If
 
-        ' This check runs before the same-group test below, so a full group reports
-        ' NO_FREE_NUMBER_AVAILABLE even when the channel already belongs to it.
-        If m_listGroupsData(strExistDevice).GroupAvialableNumbersForConnect.Count = 0 Then
+        ' A full group is refused unless the channel already belongs to it, which the same-group
+        ' test below answers with NO_ERROR.
+        If m_listGroupsData(strExistDevice).GroupAvialableNumbersForConnect.Count = 0 AndAlso Not (ChannelInuse(RequestedChannel) AndAlso m_listStructRow(RequestedChannel).KeyName = GroupKeyName) Then
             Return ValidationError.NO_FREE_NUMBER_AVAILABLE
         End If
 
@@ -175,24 +177,23 @@ Public Class clsDeviceTablesUIHelper
     Public Sub CloneData()
         Dim listTmp As SortedSet(Of Short)
 
-        ' Each snapshot is taken only while its clone is empty, so repeated calls keep the first
-        ' snapshot until UpdateDevicesDataAfterSave replaces it; a collection that was empty when
-        ' cloned gets snapshotted on a later call.
-        If m_listIntNumbersSelectedClone.Count = 0 Then
+        ' Repeated calls keep the first snapshot until UpdateDevicesDataAfterSave replaces it; the
+        ' selected numbers and rows are kept even when they were empty, the other collections are
+        ' snapshotted again while their clone is empty.
+        If Not m_boolIsCloned Then
             'clone lists object
             For Each item In m_listIntNumbersSelected
                 listTmp = New SortedSet(Of Short)(item.Value)
                 m_listIntNumbersSelectedClone.Add(item.Key, listTmp)
             Next
-        End If
 
-        If m_listStructRowClone.Count = 0 Then
             'clone GroupData object
             For Each item In m_listStructRow
                 ' RowStruct is a class, so rows are copied rather than shared; otherwise edits
                 ' made through m_objRowData would also change the snapshot.
                 m_listStructRowClone.Add(item.Key, CreateNewRowStruct(item.Value))
             Next
+            m_boolIsCloned = True
         End If
 
         If m_listIntFreedChannelsClone.Count = 0 Then
@@ -290,6 +291,7 @@ Public Class clsDeviceTablesUIHelper
         For Each item As KeyValuePair(Of Short, RowStruct) In m_listStructRow
             m_listStructRowClone.Add(item.Key, CreateNewRowStruct(item.Value))
         Next
+        m_boolIsCloned = True
 
         m_listIntUnAssignChannelsClone.Clear()
         For Each item As KeyValuePair(Of Short, Short) In m_listIntUnAssignChannels

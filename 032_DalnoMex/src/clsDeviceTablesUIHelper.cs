@@ -26,6 +26,7 @@ namespace DalnoMex
 
         // dictionaries for assigned device numbers
         public SortedList<string, SortedSet<short>> m_listIntNumbersSelected = new SortedList<string, SortedSet<short>>();
+        private readonly SortedList<string, SortedSet<short>> m_listIntNumbersSelectedClone = new SortedList<string, SortedSet<short>>();
 
         // dictionaries for unassign channels
         private readonly SortedList<short, short> m_listIntUnAssignChannels = new SortedList<short, short>();
@@ -43,6 +44,7 @@ namespace DalnoMex
         private short m_intExtansionFirstChannelNumber;
         private bool m_boolIsRollbackDevices;
         private bool m_boolIsAfterSave;
+        private bool m_boolIsStructRowCloned;
 
         private class RowStruct
         {
@@ -131,11 +133,12 @@ namespace DalnoMex
             m_listGroupsData[GroupName].GroupAvialableNumbersForConnect.Remove(DeviceNumber);
 
             // display group name
-            if (m_listGroupsData[GroupName].GroupLangaugeNames.Count <= (byte)m_enumLanguageForDisplay)
+            byte displayLang = (byte)m_enumLanguageForDisplay;
+            if (m_listGroupsData[GroupName].GroupLangaugeNames.Count <= displayLang)
             {
-                m_enumLanguageForDisplay = Lang.KEY;
+                displayLang = (byte)Lang.KEY;
             }
-            m_objRowData.DisplayedGroupName = m_listGroupsData[GroupName].GroupLangaugeNames[(byte)m_enumLanguageForDisplay];
+            m_objRowData.DisplayedGroupName = m_listGroupsData[GroupName].GroupLangaugeNames[displayLang];
             if (string.IsNullOrEmpty(m_objRowData.DisplayedGroupName))
             {
                 m_objRowData.DisplayedGroupName = m_listGroupsData[GroupName].GroupLangaugeNames[0];
@@ -167,6 +170,7 @@ namespace DalnoMex
                 DeviceNumber = (short)(m_listStructRow[Channel].DeviceID.DeviceNumber + 1);
                 m_listGroupsData[Group].GroupAvialableNumbersForConnect.Add(DeviceNumber);
                 m_listGroupsData[Group].GroupAvialableNumbersForConnect.Sort();
+                m_listIntNumbersSelected[Group].Remove(DeviceNumber);
                 // add unassign channel
                 m_listIntUnAssignChannels.Add(Channel, (short)m_listStructRow[Channel].RowNumber);
                 // if this channel was originally assigned
@@ -206,7 +210,7 @@ namespace DalnoMex
             }
 
             // there is no available number for that group
-            if (m_listGroupsData[groupKeyName].GroupAvialableNumbersForConnect.Count == 0)
+            if (m_listGroupsData[groupKeyName].GroupAvialableNumbersForConnect.Count == 0 && !(ChannelInuse(RequestedChannel) && m_listStructRow[RequestedChannel].DisplayedGroupName == DisplayedGroupName))
             {
                 return (short)ValidationError.NO_FREE_NUMBER_AVAILABLE;
             }
@@ -235,12 +239,17 @@ namespace DalnoMex
         private void CloneData()
         {
             // clones dictionaries for Stored config
-            if (m_listStructRowClone.Count == 0)
+            if (!m_boolIsStructRowCloned)
             {
                 foreach (var itm in m_listStructRow)
                 {
                     m_listStructRowClone.Add(itm.Key, itm.Value);
                 }
+                foreach (var itm in m_listIntNumbersSelected)
+                {
+                    m_listIntNumbersSelectedClone.Add(itm.Key, new SortedSet<short>(itm.Value));
+                }
+                m_boolIsStructRowCloned = true;
             }
             if (m_listIntFreedChannelsClone.Count == 0)
             {
@@ -293,12 +302,17 @@ namespace DalnoMex
         private void RollbackDevicesData()
         {
             // return data clone to original dictionaries
-            if (m_listStructRowClone.Count > 0)
+            if (m_boolIsStructRowCloned)
             {
                 m_listStructRow.Clear();
                 foreach (var itm in m_listStructRowClone)
                 {
                     m_listStructRow.Add(itm.Key, itm.Value);
+                }
+                m_listIntNumbersSelected.Clear();
+                foreach (var itm in m_listIntNumbersSelectedClone)
+                {
+                    m_listIntNumbersSelected.Add(itm.Key, new SortedSet<short>(itm.Value));
                 }
             }
             if (m_listIntUnAssignChannelsClone.Count > 0)
@@ -344,6 +358,8 @@ namespace DalnoMex
             m_listIntUnAssignChannelsClone.Clear();
             m_listIntFreedChannelsClone.Clear();
             m_listGroupsDataClone.Clear();
+            m_listIntNumbersSelectedClone.Clear();
+            m_boolIsStructRowCloned = false;
             // This flag should be false after finishing UpdateDevicesDataAfterSave
             IsAfterSave = false;
             CloneData();
@@ -370,6 +386,7 @@ namespace DalnoMex
             CloneData();
 
             m_listStructRow.Remove(Channel);
+            m_objRowData = new RowStruct { ChannelNumber = m_objRowData.ChannelNumber, SelectedDeviceNumber = m_objRowData.SelectedDeviceNumber, DisplayedGroupName = m_objRowData.DisplayedGroupName, DeviceID = m_objRowData.DeviceID, KeyName = m_objRowData.KeyName, RowNumber = m_objRowData.RowNumber };
 
             m_listIntNumbersSelected[m_objRowData.KeyName].Add(Convert.ToInt16(NewDeviceNumber));
             m_listIntNumbersSelected[m_objRowData.KeyName].Remove(m_objRowData.SelectedDeviceNumber);
@@ -484,12 +501,27 @@ namespace DalnoMex
 
         private string GetGroupKeyNameByGroupDisplayName(string GroupDisplayName)
         {
-            GroupDataForDisplay tmp = m_listGroupsData.Values.FirstOrDefault(x => x.GroupLangaugeNames[(byte)m_enumLanguageForDisplay] == GroupDisplayName);
+            GroupDataForDisplay tmp = m_listGroupsData.Values.FirstOrDefault(x => GetGroupDisplayName(x) == GroupDisplayName);
             if (tmp == null)
             {
                 return "";
             }
             return tmp.GroupKeyName;
+        }
+
+        private string GetGroupDisplayName(GroupDataForDisplay Group)
+        {
+            byte displayLang = (byte)m_enumLanguageForDisplay;
+            if (Group.GroupLangaugeNames.Count <= displayLang)
+            {
+                displayLang = (byte)Lang.KEY;
+            }
+            string name = Group.GroupLangaugeNames[displayLang];
+            if (string.IsNullOrEmpty(name))
+            {
+                name = Group.GroupLangaugeNames[0];
+            }
+            return name;
         }
 
         public SortedSet<short> GetUnAssignChannels()

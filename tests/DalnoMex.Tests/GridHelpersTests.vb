@@ -15,6 +15,8 @@ Public Class GridHelpersTests
         Assert.Equal(2S, helper.AssignChannelAndGetNextDeviceNumber(2, "Fans", 1))
         ' The group is full now.
         Assert.Equal(-2S, helper.AssignChannelAndGetNextDeviceNumber(3, "Fans", 2))
+        ' Choosing the same group again for one of its channels changes nothing.
+        Assert.Equal(-1S, helper.AssignChannelAndGetNextDeviceNumber(2, "Fans", 1))
         ' Moving channel 2 to heaters frees fan number 2.
         Assert.Equal(1S, helper.AssignChannelAndGetNextDeviceNumber(2, "Heaters", 1))
         Assert.Equal(2S, helper.GetGroupNextAvailableDeviceNumber("Fans"))
@@ -27,6 +29,10 @@ Public Class GridHelpersTests
         Assert.True(helper.UnAssignChannel(1))
         Assert.False(helper.UnAssignChannel(1))
         Assert.Equal(1S, helper.GetGroupNextAvailableDeviceNumber("Fans"))
+        ' A freed number can be typed in for another channel of its group.
+        Assert.Equal(2S, helper.AssignChannelAndGetNextDeviceNumber(1, "Heaters", 0))
+        Assert.True(helper.UnAssignChannel(2))
+        Assert.Equal(-1S, helper.ReplaceChannelDeviceNumber(1, "1"))
     End Sub
 
     <Fact>
