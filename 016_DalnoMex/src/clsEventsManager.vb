@@ -284,6 +284,9 @@ Public Class clsEventsManager
             Case Is = Events.ShowAlarm
                 RaiseEvent ShowAlarm()
 
+            Case Is = Events.RequestToDisconnect
+                RaiseEvent RequestToDisconnect()
+
             ' The marker values themselves fall inside these ranges; passed in, they reach the
             ' helper, match no Case and raise nothing.
             Case Events.COMMUNICATION_EVENTS_START To Events.COMMUNICATION_EVENTS_END

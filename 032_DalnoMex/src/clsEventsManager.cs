@@ -117,6 +117,11 @@ namespace DalnoMex
                 if ((ShowAlarm != null))
                     ShowAlarm();
             }
+            else if (RequestedEvent == Events.RequestToDisconnect)
+            {
+                if ((RequestToDisconnect != null))
+                    RequestToDisconnect();
+            }
             else if ((RequestedEvent >= Events.COMMUNICATION_EVENTS_START) && (RequestedEvent <= Events.COMMUNICATION_EVENTS_END))
             {
                 RaiseCommunicationEvents(RequestedEvent, EventParam);
