@@ -80,8 +80,11 @@ Public Class clsMainScreenParametersManager
                 ALL_BREEDER_PLATINUMS.Add(VType)
             End If
         Next
-        ' Only this one value is taken out of the list without layers.
+        ' Every layer type is taken out of the list without layers.
         ALL_NEW_PLATINUMS_WITHOUT_LAYERS.Remove(RelevencyTypes.PLATINUM_PLUS_LAYERS_PRECISION)
+        ALL_NEW_PLATINUMS_WITHOUT_LAYERS.Remove(RelevencyTypes.PLATINUM_PLUS_PRO_LAYER_PRECISION)
+        ALL_NEW_PLATINUMS_WITHOUT_LAYERS.Remove(RelevencyTypes.PLATINUM_PLUS_LAYERS_STANDARD)
+        ALL_NEW_PLATINUMS_WITHOUT_LAYERS.Remove(RelevencyTypes.PLATINUM_PLUS_PRO_LAYERS_STANDARD)
         LoadMainScreenListFromFile(_MainScreenParamsFileName, DisplayLanguage)
     End Sub
 
@@ -910,8 +913,8 @@ Public Class clsMainScreenParametersManager
     End Function
 
     ''' <summary>
-    ''' Worked example with controller 5.3.2: "xx" and "5.xx" pass. "5.2" passes because 5 ≥ 5 and 3
-    ''' ≥ 2. "5.2.2" passes, but "5.2.1" fails because a given revision must match exactly.
+    ''' Worked example with controller 5.3.2: "xx", "5.xx" and "4.9" pass. "5.2" passes because 5 ≥ 5
+    ''' and 3 ≥ 2. "5.2.2" passes, but "5.2.1" fails because a given revision must match exactly.
     ''' m_intControllerVersion must already be filled by LoadControllerType. If the version list has
     ''' fewer entries than the type list, reading entry index throws. Val("") is 0.
     ''' </summary>
@@ -928,7 +931,7 @@ Public Class clsMainScreenParametersManager
         Dim VersionSplit() As String = AllVersions(index).Split(".")
 
         If m_intControllerVersion(MAJOR) >= Val(VersionSplit(MAJOR)) Then
-            If VersionSplit(MINOR) = "xx" Then
+            If VersionSplit(MINOR) = "xx" OrElse m_intControllerVersion(MAJOR) > Val(VersionSplit(MAJOR)) Then
                 Return True
             Else
                 If m_intControllerVersion(MINOR) >= Val(VersionSplit(MINOR)) Then

@@ -161,6 +161,9 @@ namespace DalnoMex
                 }
             }
             ALL_NEW_PLATINUMS_WITHOUT_LAYERS.Remove(RelevencyTypes.PLATINUM_PLUS_LAYERS_PRECISION);
+            ALL_NEW_PLATINUMS_WITHOUT_LAYERS.Remove(RelevencyTypes.PLATINUM_PLUS_PRO_LAYER_PRECISION);
+            ALL_NEW_PLATINUMS_WITHOUT_LAYERS.Remove(RelevencyTypes.PLATINUM_PLUS_LAYERS_STANDARD);
+            ALL_NEW_PLATINUMS_WITHOUT_LAYERS.Remove(RelevencyTypes.PLATINUM_PLUS_PRO_LAYERS_STANDARD);
         }
         public clsMainScreenParametersManager(string _MainScreenParamsFileName, Lang DisplayLanguage)
         {
@@ -178,6 +181,9 @@ namespace DalnoMex
                 }
             }
             ALL_NEW_PLATINUMS_WITHOUT_LAYERS.Remove(RelevencyTypes.PLATINUM_PLUS_LAYERS_PRECISION);
+            ALL_NEW_PLATINUMS_WITHOUT_LAYERS.Remove(RelevencyTypes.PLATINUM_PLUS_PRO_LAYER_PRECISION);
+            ALL_NEW_PLATINUMS_WITHOUT_LAYERS.Remove(RelevencyTypes.PLATINUM_PLUS_LAYERS_STANDARD);
+            ALL_NEW_PLATINUMS_WITHOUT_LAYERS.Remove(RelevencyTypes.PLATINUM_PLUS_PRO_LAYERS_STANDARD);
             LoadMainScreenListFromFile(_MainScreenParamsFileName, DisplayLanguage);
         }
         /// <summary>
@@ -202,6 +208,9 @@ namespace DalnoMex
                 }
             }
             ALL_NEW_PLATINUMS_WITHOUT_LAYERS.Remove(RelevencyTypes.PLATINUM_PLUS_LAYERS_PRECISION);
+            ALL_NEW_PLATINUMS_WITHOUT_LAYERS.Remove(RelevencyTypes.PLATINUM_PLUS_PRO_LAYER_PRECISION);
+            ALL_NEW_PLATINUMS_WITHOUT_LAYERS.Remove(RelevencyTypes.PLATINUM_PLUS_LAYERS_STANDARD);
+            ALL_NEW_PLATINUMS_WITHOUT_LAYERS.Remove(RelevencyTypes.PLATINUM_PLUS_PRO_LAYERS_STANDARD);
             m_enumControllerType = ControllerType;
             m_intControllerVersion.AddRange(controllerVersion);
             CopyData(ParameterData);
@@ -225,6 +234,10 @@ namespace DalnoMex
 
             m_structListMainScreenParamsDef.Clear();
             //If UNICODE char are used, should chang the encodoing accordingly
+            if (!System.IO.File.Exists(_FileName))
+            {
+                return false;
+            }
             FileStream stream = new FileStream(_FileName, FileMode.Open, FileAccess.Read, FileShare.Read);
             if (stream.CanSeek)
             {
@@ -509,10 +522,10 @@ namespace DalnoMex
         public void set_MainScreenParameters(bool DisplayedItemsOnly, System.Collections.Generic.List<MainScreenParameterDefinition> value)
         {
             MainScreenParametersKeys tempKey = MainScreenParametersKeys.STATUS_START;
-            for (int i = 0; i < m_structListMainScreenParamsDef.Count; i++)
+            for (int i = 0; i < value.Count; i++)
             {
                 tempKey = (MainScreenParametersKeys)Enum.Parse(tempKey.GetType(), value[i].ParameterKey);
-                UpdateItemsDisplayStatusByKey((MainScreenParametersKeys)Convert.ToInt32(value[i].ParameterKey), value[i].ParameterIsDisplay);
+                UpdateItemsDisplayStatusByKey(tempKey, value[i].ParameterIsDisplay);
             }
         }
         public System.Collections.Generic.List<string> ParametersNames
@@ -1044,7 +1057,7 @@ namespace DalnoMex
                         case clsMainScreenParametersManager.MainScreenParameterDefinitionStructMembers.DisplayStatus:
                             if ((m_structItem.AllwayDisplay) && (!Convert.ToBoolean(value)))
                             {
-                                return;
+                                break;
                             }
                             m_structItem.DisplayStatus = Convert.ToBoolean(value);
                             break;
@@ -1188,7 +1201,7 @@ namespace DalnoMex
                 vPP = vP[index].Split('.');
                 if (m_intControllerVersion[MAJOR] >= Simulate.Val(vPP[MAJOR]))
                 {
-                    if (vPP[MINOR] == "xx")
+                    if (vPP[MINOR] == "xx" || m_intControllerVersion[MAJOR] > Simulate.Val(vPP[MAJOR]))
                     {
                         return true;
                     }

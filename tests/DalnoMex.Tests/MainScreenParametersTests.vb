@@ -52,6 +52,10 @@ Public Class MainScreenParametersTests
         Dim older As New clsMainScreenParametersManager(file, Lang.ENGLISH)
         older.LoadControllerType(New ControllerInfo(ControllerType.PLATINUM_PRO, 5, 1, 0))
         Assert.False(older.ItemRelevant(MainScreenParametersKeys.Alarm))
+        ' A newer major version passes whatever its minor number.
+        Dim newer As New clsMainScreenParametersManager(file, Lang.ENGLISH)
+        newer.LoadControllerType(New ControllerInfo(ControllerType.PLATINUM_PRO, 6, 0, 0))
+        Assert.True(newer.ItemRelevant(MainScreenParametersKeys.Alarm))
 
         Dim ac As New clsMainScreenParametersManager(file, Lang.ENGLISH)
         ac.LoadControllerType(New ControllerInfo(ControllerType.AC2000_BROILER, 1, 0, 0))
