@@ -86,10 +86,13 @@ Public Class clsPerformanceDataManager
         If _requests.ContainsKey(mMenuId) Then
             mData = _requests(mMenuId)
             ' A start time arriving when this key already has one marks a new request for the
-            ' same menu, so the earlier timing is written out before its fields are cleared.
+            ' same menu, so the earlier timing is written out before its fields are cleared; the
+            ' cleared entry is kept under its key for the new request.
             If Not String.IsNullOrEmpty(mData.RequestStartProcessTime) And RequestStartProcessTime IsNot Nothing Then
                 WriteDataToLogFile(mData)
                 ClearData(mData)
+                mData.MenuId = mMenuId
+                _requests(mMenuId) = mData
             End If
             ' Each field keeps its first value: a value passed later is ignored until the
             ' field is cleared again.

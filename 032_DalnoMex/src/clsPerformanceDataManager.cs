@@ -109,6 +109,8 @@ namespace DalnoMex
                 {
                     WriteDataToLogFile(currentEntry);
                     ClearData(currentEntry);
+                    currentEntry.MenuId = currentCommandKey;
+                    _requests[currentCommandKey] = currentEntry;
                 }
 
                 currentEntry.RequestStartProcessTime = (string.IsNullOrEmpty(currentEntry.RequestStartProcessTime) && RequestStartProcessTime != null) ? RequestStartProcessTime : currentEntry.RequestStartProcessTime;
@@ -265,11 +267,11 @@ namespace DalnoMex
                     string total = null;
                     if (!CommandsConditionIndependent.Contains(Data.MenuId))
                     {
-                        if (!string.IsNullOrEmpty(Data.ReceivedRequestFromUITime))
+                        if (!string.IsNullOrEmpty(Data.ReceivedRequestFromUITime) && !string.IsNullOrEmpty(Data.RequestDeliveredToUITime))
                         {
                             total = DateTime.Parse(Data.RequestDeliveredToUITime).Subtract(DateTime.Parse(Data.ReceivedRequestFromUITime)).ToString();
                         }
-                        else if (!string.IsNullOrEmpty(Data.TimeRequestSentToController))
+                        else if (!string.IsNullOrEmpty(Data.TimeRequestSentToController) && !string.IsNullOrEmpty(Data.TimeResponseReceivedFromController))
                         {
                             total = DateTime.Parse(Data.TimeResponseReceivedFromController).Subtract(DateTime.Parse(Data.TimeRequestSentToController)).ToString();
                         }
