@@ -229,9 +229,9 @@ Public Class datagridDisplay
                             dt = New DataTable
                             dt = m_objDataGridView.DataSource
                             ' Grid rows are matched to DataTable rows by index, so this expects
-                            ' the grid to show the table in its own order, with one grid row per
-                            ' table row.
-                            For i = 0 To m_objDataGridView.Rows.Count - 1
+                            ' the grid to show the table in its own order; the grid's new row has
+                            ' no table row.
+                            For i = 0 To dt.Rows.Count - 1
                                 ' A number becomes True when non-zero and False when zero; text
                                 ' becomes True only if it is "True". The table is rewritten first
                                 ' so the new checkbox cells show Boolean values.
@@ -271,7 +271,7 @@ Public Class datagridDisplay
                                 m_strArraySpecialColumnsText.Add(colnum, "")
                             Catch ex As Exception
                             End Try
-                            For i = 0 To m_objDataGridView.Rows.Count - 1
+                            For i = 0 To dt.Rows.Count - 1
                                 cbCol(i) = New DataGridViewComboBoxCell
                                 ' Each combo starts with the cell's current value as its only
                                 ' item, so the bound value is one of its items.
@@ -552,19 +552,19 @@ Public Class datagridDisplay
     End Sub
 
     Public Function GetStringLengthInPixel(ByVal TheString As String, ByVal TheStringFont As Font) As Int32
-        Dim Graph As Graphics
-        Graph = m_lableObjGridHeader.CreateGraphics
-        m_objSize = Graph.MeasureString(TheString, TheStringFont)
+        Using Graph As Graphics = m_lableObjGridHeader.CreateGraphics
+            m_objSize = Graph.MeasureString(TheString, TheStringFont)
+        End Using
         ' Width is a Single and is rounded to the nearest Int32, with halves going to the even
         ' number: 56.5 becomes 56 and 57.5 becomes 58. Measuring uses the caption label's
         ' Graphics, so the caption label must be set.
         Return m_objSize.Width
     End Function
     Public Function GetStringLengthInPixel(ByVal TheString As String) As Int32
-        Dim Graph As Graphics
-        Graph = m_lableObjGridHeader.CreateGraphics
         ' Measures in the grid's font rather than a font passed in.
-        m_objSize = Graph.MeasureString(TheString, m_objDataGridView.Font)
+        Using Graph As Graphics = m_lableObjGridHeader.CreateGraphics
+            m_objSize = Graph.MeasureString(TheString, m_objDataGridView.Font)
+        End Using
         Return m_objSize.Width
     End Function
     Public Function ActualGridWidth() As Int32

@@ -209,7 +209,7 @@ namespace DalnoMex
 						if (m_objDataGridView.DataSource != null) {
 							dt = new DataTable();
 							dt = (DataTable)m_objDataGridView.DataSource;
-							for (i = 0; i <= m_objDataGridView.Rows.Count - 1;
+							for (i = 0; i <= dt.Rows.Count - 1;
 								i++) {
 								if (Simulate.IsNumeric(dt.Rows[i][colnum])) {
 									if (Convert.ToSingle(dt.Rows[i][colnum]) != 0)
@@ -217,7 +217,7 @@ namespace DalnoMex
 									else
 										dt.Rows[i][colnum] = false;
 								} else {
-									if (dt.Rows[i][colnum] == (object)"True")
+									if (Convert.ToString(dt.Rows[i][colnum]) == "True")
 										dt.Rows[i][colnum] = true;
 									else
 										dt.Rows[i][colnum] = false;
@@ -239,7 +239,7 @@ namespace DalnoMex
 							} catch (Exception) {
 							}
 							cc = new DataGridViewComboBoxCell[m_objDataGridView.Rows.Count];
-							for (i = 0; i <= m_objDataGridView.Rows.Count - 1; i++) {
+							for (i = 0; i <= dt.Rows.Count - 1; i++) {
 								cc[i] = new DataGridViewComboBoxCell();
 								cc[i].Items.Add(dt.Rows[i][colnum].ToString());
 								m_objDataGridView.Rows[i].Cells[colnum] = cc[i];
@@ -370,7 +370,7 @@ namespace DalnoMex
 				} else {
 					//If the value was changed - we want to remove the previous object from the combobox
 					//in order to maintain the current options only
-					if ((value == dt.Rows[rownum][colnum])) {
+					if (object.Equals(value, dt.Rows[rownum][colnum])) {
 						if (cb.Items.Count > 0) {
 							cb.Items.RemoveAt(0);
 							cb.Items.Add(value);
@@ -494,15 +494,17 @@ namespace DalnoMex
 
 		public int GetStringLengthInPixel(string TheString, Font TheStringFont)
 		{
-			Graphics graph = m_lableObjGridHeader.CreateGraphics();
-			m_objSize = graph.MeasureString(TheString, TheStringFont);
+			using (Graphics graph = m_lableObjGridHeader.CreateGraphics()) {
+				m_objSize = graph.MeasureString(TheString, TheStringFont);
+			}
 			return (int)m_objSize.Width;
 		}
 
 		public int GetStringLengthInPixel(string TheString)
 		{
-			Graphics graph = m_lableObjGridHeader.CreateGraphics();
-			m_objSize = graph.MeasureString(TheString, m_objDataGridView.Font);
+			using (Graphics graph = m_lableObjGridHeader.CreateGraphics()) {
+				m_objSize = graph.MeasureString(TheString, m_objDataGridView.Font);
+			}
 			return (int)m_objSize.Width;
 		}
 
