@@ -404,6 +404,7 @@ Public Class datagridTable
             End If
 
         Catch ex As Exception
+            Utilities.WriteErrorToFile("cDataGridTable", "AddData", 0, 0, ex.ToString, 0, False, "", Nothing, RNBL_ERRORS_CODES.ERROR_GENERAL_PROGRAM, Nothing)
         End Try
 
     End Sub
@@ -433,6 +434,7 @@ Public Class datagridTable
             dt.Rows(row)(columnname) = data
 
         Catch ex As Exception
+            Utilities.WriteErrorToFile("cDataGridTable", "AddData", 0, 0, ex.ToString, 0, False, "", Nothing, RNBL_ERRORS_CODES.ERROR_GENERAL_PROGRAM, Nothing)
         End Try
 
     End Sub
@@ -454,6 +456,7 @@ Public Class datagridTable
             row = dt.NewRow
             dt.Rows.Add(row)
         Catch ex As Exception
+            Utilities.WriteErrorToFile("cDataGridTable", "AddRow", 0, 0, ex.ToString, 0, False, "", Nothing, RNBL_ERRORS_CODES.ERROR_GENERAL_PROGRAM, Nothing)
         End Try
 
     End Sub
@@ -472,10 +475,10 @@ Public Class datagridTable
         ' Column caption
         '
         Try
-            ' A duplicate name throws, which is swallowed, and the column is not added.
+            ' A duplicate name throws, which is logged, and the column is not added.
             dt.Columns.Add(caption)
         Catch ex As Exception
-
+            Utilities.WriteErrorToFile("cDataGridTable", "AddColumn", 0, 0, ex.ToString, 0, False, "", Nothing, RNBL_ERRORS_CODES.ERROR_GENERAL_PROGRAM, Nothing)
         End Try
     End Sub
 

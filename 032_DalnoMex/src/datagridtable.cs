@@ -29,6 +29,7 @@ namespace DalnoMex
             }
             catch (Exception e)
             {
+                Utilities.WriteErrorToFile("cDataGridTable", "AddRow", e.ToString());
             }
         }
         public void AddRows(int num_of_rows)
@@ -48,6 +49,7 @@ namespace DalnoMex
             }
             catch (Exception e)
             {
+                Utilities.WriteErrorToFile("cDataGridTable", "AddColumn", e.ToString());
             }
         }
         public void AddColumns(int num_of_columns)
@@ -73,6 +75,7 @@ namespace DalnoMex
             }
             catch (Exception e)
             {
+                Utilities.WriteErrorToFile("cDataGridTable", "AddData", e.ToString());
             }
 
 
@@ -85,6 +88,7 @@ namespace DalnoMex
             }
             catch (Exception e)
             {
+                Utilities.WriteErrorToFile("cDataGridTable", "AddData", e.ToString());
             }
 
 
