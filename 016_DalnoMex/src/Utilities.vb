@@ -156,8 +156,8 @@ Public Class ReverseComparer : Implements IComparer
 End Class
 
 ''' <summary>
-''' Orders objects, placing Nothing first. With a member name it compares the public fields of that
-''' name; otherwise it compares the objects themselves.
+''' Orders objects, placing Nothing first. With a member name it compares the public fields or
+''' properties of that name; otherwise it compares the objects themselves.
 ''' </summary>
 Public Class object_comparer
     Implements IComparer(Of Object)
@@ -182,20 +182,22 @@ Public Class object_comparer
         If compered_member <> "" Then
 
             ' Compare the members given on calling
-            If y.GetType.GetFields.Length > 0 Then
+            x_val = Nothing
+            y_val = Nothing
+            If y.GetType.GetFields.Length > 0 OrElse y.GetType.GetProperties.Length > 0 Then
                 Dim ytype As Type = y.GetType()
                 Dim xtype As Type = x.GetType()
 
                 ' get x, y members
-                For Each ymember In ytype.GetFields
+                For Each ymember In ytype.GetMembers
                     If ymember.Name = compered_member Then
-                        y_val = CType(ymember, FieldInfo).GetValue(y)
+                        y_val = GetMemberValue(ymember, y)
                     End If
                 Next
 
-                For Each ymember In xtype.GetFields
+                For Each ymember In xtype.GetMembers
                     If ymember.Name = compered_member Then
-                        x_val = CType(ymember, FieldInfo).GetValue(x)
+                        x_val = GetMemberValue(ymember, x)
                     End If
                 Next
 
@@ -212,6 +214,12 @@ Public Class object_comparer
         If x_val < y_val Then Return -1
 
         Return 0
+    End Function
+
+    Private Shared Function GetMemberValue(member As MemberInfo, obj As Object) As Object
+        If TypeOf member Is FieldInfo Then Return CType(member, FieldInfo).GetValue(obj)
+        If TypeOf member Is PropertyInfo AndAlso CType(member, PropertyInfo).GetIndexParameters.Length = 0 Then Return CType(member, PropertyInfo).GetValue(obj, Nothing)
+        Return Nothing
     End Function
 
 End Class

@@ -37,21 +37,23 @@ namespace  DalnoMex
             {
                 if (!string.IsNullOrEmpty(this.compered_member))
                 {
-                    if (y.GetType().GetFields().Length != 0)
+                    x_val = null;
+                    y_val = null;
+                    if (y.GetType().GetFields().Length != 0 || y.GetType().GetProperties().Length != 0)
                     {
                         Type yType = y.GetType();
                         Type xType = x.GetType();
 
-                        foreach (MemberInfo member in yType.GetFields())
+                        foreach (MemberInfo member in yType.GetMembers())
                         {
-                            if (member.Name == this.compered_member)
-                                y_val = ((FieldInfo)member).GetValue(y);
+                            if (member.Name == this.compered_member && (member is FieldInfo || member is PropertyInfo))
+                                y_val = GetMemberValue(member, y);
                         }
 
-                        foreach (MemberInfo member in xType.GetFields())
+                        foreach (MemberInfo member in xType.GetMembers())
                         {
-                            if (member.Name == this.compered_member)
-                                x_val = ((FieldInfo)member).GetValue(x);
+                            if (member.Name == this.compered_member && (member is FieldInfo || member is PropertyInfo))
+                                x_val = GetMemberValue(member, x);
                         }
 
                     }
@@ -61,11 +63,11 @@ namespace  DalnoMex
                     x_val = x;
                     y_val = y;
                 }
-                if ((double)x_val > (double)y_val)
+                if (Convert.ToDouble(x_val) > Convert.ToDouble(y_val))
                 {
                     return 1;
                 }
-                else if ((double)x_val < (double)y_val)
+                else if (Convert.ToDouble(x_val) < Convert.ToDouble(y_val))
                 {
                     return -1;
                 }
@@ -74,6 +76,17 @@ namespace  DalnoMex
                     return 0;
                 }
             }
+        }
+
+        private static object GetMemberValue(MemberInfo member, object obj)
+        {
+            FieldInfo field = member as FieldInfo;
+            if (field != null)
+                return field.GetValue(obj);
+            PropertyInfo prop = member as PropertyInfo;
+            if (prop != null && prop.GetIndexParameters().Length == 0)
+                return prop.GetValue(obj, null);
+            return null;
         }
     }
 }
