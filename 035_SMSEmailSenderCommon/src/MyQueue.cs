@@ -107,7 +107,7 @@ namespace SMSEmailSenderCommon
                 }
                 if (!success)
                 {
-                    Failed($"{pair.Key}", pair.Value.Text);
+                    Failed?.Invoke($"{pair.Key}", pair.Value.Text);
                     _logger.Debug($"In {nameof(MessageQueue)} Receive error and stop the thread execution");
                     lock (_syncObject)
                     {
@@ -123,7 +123,7 @@ namespace SMSEmailSenderCommon
                     _dictionary.Remove(pair.Key);
                 }
 
-                Sent($"{pair.Key}", pair.Value.Text);
+                Sent?.Invoke($"{pair.Key}", pair.Value.Text);
                 
             }
             catch (Exception exception)
@@ -131,7 +131,7 @@ namespace SMSEmailSenderCommon
                 _client = null;
                 CommunicatorIICommon.ErrorHandler.DebugMessage($"Got exception when trying to write to modem exception is {exception.ToString()}", string.Format("Send"));
                 CommunicatorIICommon.ErrorHandler.DebugMessage($"Make sure sim is correctlly inside", string.Format("Send"));
-                Failed($"{pair.Key}", pair.Value.Text);
+                Failed?.Invoke($"{pair.Key}", pair.Value.Text);
                 lock (_syncObject)
                 {
                     _dictionary.Remove(pair.Key);
