@@ -35,6 +35,9 @@ namespace SMSEmailSenderCommon
         [DllImport("advapi32.dll", SetLastError = true, CharSet = CharSet.Unicode)]
         public static extern bool ChangeServiceConfig(System.IntPtr hService, uint nServiceType, uint nStartType, uint nErrorControl, string lpBinaryPathName, string lpLoadOrderGroup, System.IntPtr lpdwTagId, [In] char[] lpDependencies, string lpServiceStartName, string lpPassword, string lpDisplayName);
 
+        [DllImport("advapi32.dll", SetLastError = true)]
+        private static extern bool CloseServiceHandle(System.IntPtr hSCObject);
+
         #endregion
 
         public static void UpdateServiceDisplayName(string serviceName, string newDisplayName)
@@ -44,20 +47,21 @@ namespace SMSEmailSenderCommon
             var query = new ObjectQuery($"SELECT * FROM Win32_Service WHERE Name = '{escapedName}'");
 
             // Execute the query using a ManagementObjectSearcher
-            var searcher = new ManagementObjectSearcher(null, query);
-            var services = searcher.Get();
-
-            //Service is not installed when empty
-            if (services.Count == 0)
-                return;
-
-            // Iterate over all found services
-            foreach (ManagementObject service in services)
+            using (var searcher = new ManagementObjectSearcher(null, query))
+            using (var services = searcher.Get())
             {
-                SetServiceDisplayName(serviceName, newDisplayName);
+                //Service is not installed when empty
+                if (services.Count == 0)
+                    return;
 
-                // Dispose of the service object                
-                service.Dispose();
+                // Iterate over all found services
+                foreach (ManagementObject service in services)
+                {
+                    SetServiceDisplayName(serviceName, newDisplayName);
+
+                    // Dispose of the service object                
+                    service.Dispose();
+                }
             }
         }
 
@@ -66,7 +70,13 @@ namespace SMSEmailSenderCommon
             // create system pointer             
             // call the OpenService using the system pointer             
             System.IntPtr service = OpenService("", "", name);
-            ChangeServiceConfig(service, SERVICE_NO_CHANGE, SERVICE_NO_CHANGE, SERVICE_NO_CHANGE, null, null, System.IntPtr.Zero, null, null, null, dispName);
+            if (service == System.IntPtr.Zero)
+                throw new System.InvalidOperationException($"Unable to open service '{name}'.");
+            bool changed = ChangeServiceConfig(service, SERVICE_NO_CHANGE, SERVICE_NO_CHANGE, SERVICE_NO_CHANGE, null, null, System.IntPtr.Zero, null, null, null, dispName);
+            int error = Marshal.GetLastWin32Error();
+            CloseServiceHandle(service);
+            if (!changed)
+                throw new System.ComponentModel.Win32Exception(error);
         }
 
         private static System.IntPtr OpenService(string userName, string password, string serviceName)
@@ -76,12 +86,13 @@ namespace SMSEmailSenderCommon
 
 
             service_manager = OpenSCManager("", null, SC_MANAGER_ALL_ACCESS);
-            if ((int)service_manager <= 0)
+            if (service_manager == System.IntPtr.Zero)
                 return System.IntPtr.Zero;
 
             service = OpenService(service_manager, serviceName, SERVICE_ALL_ACCESS);
+            CloseServiceHandle(service_manager);
 
-            if ((int)service <= 0)
+            if (service == System.IntPtr.Zero)
                 return System.IntPtr.Zero;
             
             return service;
