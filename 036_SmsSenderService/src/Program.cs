@@ -14,6 +14,7 @@ namespace SmsSenderService
             }
             catch(Exception)
             {
+                throw;
             }
         }
     }
