@@ -57,9 +57,14 @@ namespace LorviNor.CriticalUpgrades
                 using (ZipArchive archive = ZipFile.Open(sourcePath, ZipArchiveMode.Read))
                 {
                     var overLengthEntries = getOverLengthEntries(archive, targetPath);
+                    foreach (var overLengthEntry in overLengthEntries)
+                        errorMessages.Add($"OverLengthEntry,{overLengthEntry}");
 
-                    logs.Add($"ExtractZipFile,{targetPath}");
-                    archive.ExtractToDirectory(targetPath);
+                    if (errorMessages.Count == 0)
+                    {
+                        logs.Add($"ExtractZipFile,{targetPath}");
+                        archive.ExtractToDirectory(targetPath);
+                    }
 
                     var directories = targetDirectoryInfoObj.GetDirectories();
                     if (directories.Length > 0)
@@ -102,16 +107,17 @@ namespace LorviNor.CriticalUpgrades
                             {
                                 // Restore local group policy
                                 FileInfo restoreCmdFileInfo = new FileInfo(Path.Combine(targetDirectoryInfoObj.FullName, @"Files\SystemServices\VelvonoSetup\ADMIN\LGPO\restore.cmd"));
-                                Process executeRestoreCmdProcess = new Process
+                                using (Process executeRestoreCmdProcess = new Process
                                 {
                                     StartInfo = new ProcessStartInfo(restoreCmdFileInfo.FullName)
-                                };
+                                })
+                                {
+                                    executeRestoreCmdProcess.Exited += executeRestoreCmd_Exited;
 
-                                executeRestoreCmdProcess.Exited += executeRestoreCmd_Exited;
-
-                                executeRestoreCmdProcess.Start();
-                                if (!executeRestoreCmdProcess.WaitForExit(20000))
-                                    executeRestoreCmdProcess.Kill();
+                                    executeRestoreCmdProcess.Start();
+                                    if (!executeRestoreCmdProcess.WaitForExit(20000))
+                                        executeRestoreCmdProcess.Kill();
+                                }
                             }
                             catch (Exception)
                             {
