@@ -72,7 +72,7 @@ namespace LorviNor.SystemActions
 
             if (!resolveOnlyOneFileInTheSameDirectory(prmSrcPath, prmTargetPath))
             {
-                string argsStr = string.Format(@"{0} {1} /f /e /i /r /y /s /c", prmSrcPath, prmTargetPath);
+                string argsStr = string.Format(@"""{0}"" ""{1}"" /f /e /i /r /y /s /c", prmSrcPath, prmTargetPath);
                 _argsStr = argsStr;
                 procInfo.Arguments = argsStr;
                 proc.StartInfo = procInfo;
@@ -82,6 +82,8 @@ namespace LorviNor.SystemActions
                 proc.BeginErrorReadLine();
                 proc.WaitForExit();
             }
+
+            proc.Dispose();
         }
 
         /// <summary>
