@@ -70,7 +70,7 @@ namespace LorviNor.SystemActions
 
             if (!resolveOnlyOneFileInTheSameDirectory(prmSrcPath, prmTargetPath))
             {
-                string argsStr = string.Format(@"{0} {1} /f /e /i /r /y /s /c", prmSrcPath, prmTargetPath);
+                string argsStr = string.Format(@"""{0}"" ""{1}"" /f /e /i /r /y /s /c", prmSrcPath, prmTargetPath);
                 _argsStr = argsStr;
                 procInfo.Arguments = argsStr;
                 proc.StartInfo = procInfo;
@@ -79,6 +79,7 @@ namespace LorviNor.SystemActions
                 proc.BeginErrorReadLine();
                 proc.WaitForExit();
             }
+            proc.Dispose();
         }
 
         /// <summary>
