@@ -29,8 +29,7 @@ namespace LorviNor.SystemActions
                 clsGlobals.CurrentLorviNorObj.AddLineToUserLog(logMessageObj);
             }
 
-            ServerManager iis = new ServerManager();
-
+            using (ServerManager iis = new ServerManager())
             switch (prmIISResourceType)
             {
                 case eIISResourceType.Site:
@@ -91,17 +90,18 @@ namespace LorviNor.SystemActions
         {
             string sitePhysicalPath = null;
             
-            ServerManager iis = new ServerManager();
-
-            Site site = iis.Sites.FirstOrDefault(s => s.Name.ToLower() == prmSiteName.ToLower());
-            
-            if (site != null)
+            using (ServerManager iis = new ServerManager())
             {
-                sitePhysicalPath=site.Applications["/"].VirtualDirectories["/"].PhysicalPath;
-            }
-            else
-            {
-                throw new InvalidOperationException("Could not find website!");
+                Site site = iis.Sites.FirstOrDefault(s => s.Name.ToLower() == prmSiteName.ToLower());
+                
+                if (site != null)
+                {
+                    sitePhysicalPath=site.Applications["/"].VirtualDirectories["/"].PhysicalPath;
+                }
+                else
+                {
+                    throw new InvalidOperationException("Could not find website!");
+                }
             }
 
             return sitePhysicalPath;
@@ -111,19 +111,20 @@ namespace LorviNor.SystemActions
         {
             clsSystemActionResult systemActionResultObj = new clsSystemActionResult();
 
-            ServerManager iis = new ServerManager();
-
-            Site site = iis.Sites.FirstOrDefault(s => s.Name.ToLower() == prmSiteName.ToLower());
-
-            if (site != null)
+            using (ServerManager iis = new ServerManager())
             {
-                site.Applications["/"].VirtualDirectories["/"].PhysicalPath = prmNewSitePhysicalPath;
-                iis.CommitChanges();
-                systemActionResultObj.IsSucceed = true;
-            }
-            else
-            {
-                throw new InvalidOperationException("Could not find website!");
+                Site site = iis.Sites.FirstOrDefault(s => s.Name.ToLower() == prmSiteName.ToLower());
+
+                if (site != null)
+                {
+                    site.Applications["/"].VirtualDirectories["/"].PhysicalPath = prmNewSitePhysicalPath;
+                    iis.CommitChanges();
+                    systemActionResultObj.IsSucceed = true;
+                }
+                else
+                {
+                    throw new InvalidOperationException("Could not find website!");
+                }
             }
 
             return systemActionResultObj;
