@@ -30,6 +30,7 @@ namespace LorviNor.SystemActions
             ManagementObjectCollection moc = mos.Get();
             ServiceController serviceObj = null;
             foreach (ManagementObject mo in moc)
+            using (mo)
             {
                 string queryServicetName = mo["Name"] as string;
                 string queryExePath = mo["PathName"] as string;
@@ -40,6 +41,8 @@ namespace LorviNor.SystemActions
                     break;
                 }
             }
+            moc.Dispose();
+            mos.Dispose();
 
             try
             {
@@ -84,6 +87,10 @@ namespace LorviNor.SystemActions
                 clsLogMessage logMessageObj = new clsLogMessage("AP_LorviNor_Fail_To_Stop_Windows_Service", new Dictionary<string, string> { { "{0}", prmServiceName } });
                 clsGlobals.CurrentLorviNorObj.AddLineToUserLog(logMessageObj);
                 throw;
+            }
+            finally
+            {
+                serviceObj?.Dispose();
             }
 
             return systemActionResultObj;
