@@ -277,6 +277,13 @@ namespace LorviNor.Versions.Combox
             clsMngStat_FileSystemHelpers.SwitchCurrentAndOldFolders(eSystemActionParameter.Touch_RNBLFolder.ToString(), prmDicExternalParameters[eSystemActionParameter.Touch_RNBLFolder].ToString());
             clsMngStat_FileSystemHelpers.SwitchCurrentAndOldFolders(eSystemActionParameter.Touch_DalraZoFolder.ToString(), prmDicExternalParameters[eSystemActionParameter.Touch_DalraZoFolder].ToString());
 
+            if (lstSystemServicesToUpgrade != null)
+            {
+                //switch version and old folders for system services back
+                foreach (clsSystemServiceInfo objSysSevice in lstSystemServicesToUpgrade)
+                    clsMngStat_FileSystemHelpers.SwitchCurrentAndOldFolders(objSysSevice.ServiceName, System.IO.Path.Combine(prmDicExternalParameters[eSystemActionParameter.ProdPath].ToString(), objSysSevice.ServiceFolder));
+            }
+
             return res;
         }
 

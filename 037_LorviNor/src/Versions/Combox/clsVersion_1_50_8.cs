@@ -518,6 +518,14 @@ namespace LorviNor.Versions.Combox
                   , prmDicExternalParameters[eSystemActionParameter.Touch_DalraZoFolder].ToString()
                   , null);
 
+            //switch system services folders back...
+            if (lstSystemServicesToUpgrade != null)
+            {
+                foreach (clsSystemServiceInfo lSystemServicesToUpgrade in lstSystemServicesToUpgrade)
+                    clsMngStat_FileSystemHelpers.SwitchCurrentAndOldFolders(lSystemServicesToUpgrade.ServiceName
+                                                                            , Path.Combine(prmDicExternalParameters[eSystemActionParameter.ProdPath].ToString(), lSystemServicesToUpgrade.ServiceFolder));
+            }
+
             return resultRollback;
         }
         #endregion Rollback...
