@@ -483,9 +483,6 @@ namespace LorviNor.Versions.Combox
                 catch (Exception ex)
                 {
                     clsLorviNorAPI.LogManagerObj.AddExceptionMessageToLog(ex, "Execute Group Policy Script");
-                }
-                finally
-                {
                     lclsLogMessage = new clsLogMessage("AP_LorviNor_Failed_Executing_Group_Policy_Script", eLogStatus.Pass);
                 }
                 clsGlobals.CurrentLorviNorObj.AddLineToUserLog(lclsLogMessage);
