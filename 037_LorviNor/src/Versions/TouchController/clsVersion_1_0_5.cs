@@ -130,6 +130,8 @@ namespace LorviNor.Versions.TouchController
 
             #endregion Step 1) backup Web Application
 
+            objResult.IsSucceed = true;
+
             return objResult;
         }
 
@@ -217,6 +219,8 @@ namespace LorviNor.Versions.TouchController
 
             clsAction_StartProcess actTouchActiveService = new clsAction_StartProcess();
             actTouchActiveService.Execute((clsGlobals.CurrentLorviNorObj.DicExternalParameters[eSystemActionParameter.Touch_WrapperAppFolder].ToString() + @"TP.WWrap.exe"), "AP_LorviNor_Start_Wrapper_Application");
+
+            objResult.IsSucceed = true;
             
             return objResult;
         }
