@@ -337,7 +337,7 @@ namespace LorviNor
         {
             try
             {
-                var currentVersionInfoJsonFile = DicExternalParameters[eSystemActionParameter.CurrentVersionPath].ToString() + "VersionInfo.json";
+                var currentVersionInfoJsonFile = Path.Combine(DicExternalParameters[eSystemActionParameter.CurrentVersionPath].ToString(), "VersionInfo.json");
                 if (File.Exists(currentVersionInfoJsonFile))
                 {
                     var tempJson = File.ReadAllText(currentVersionInfoJsonFile);
@@ -526,14 +526,22 @@ namespace LorviNor
 
                 if (SelectedAvailableUpdate.IsCritical)
                 {
-                    PrepareUpgrade();
+                    var prepareRes = PrepareUpgrade();
                     LoadNewVersionInfo();
-                    if (IsCriticalError == false)
+                    if (prepareRes.IsSucceed && IsCriticalError == false)
                     {
                         WriteUpgradeStatus(eUpgradeStatus.UpgradePrepareSucceed);
-                    }
 
-                    CriticalUpgrades.clsMngState_LorviNorManager.StartCriticalLorviNor(SelectedAvailableUpdate);
+                        CriticalUpgrades.clsMngState_LorviNorManager.StartCriticalLorviNor(SelectedAvailableUpdate);
+                    }
+                    else
+                    {
+                        WriteUpgradeStatus(eUpgradeStatus.UpgradePrepareFailed);
+                        logMsg = new clsLogMessage("AP_LorviNor_Upgrade_Prepare_Failed", eLogStatus.Fail);
+                        clsGlobals.CurrentLorviNorObj.AddLineToUserLog(logMsg);
+
+                        res.IsCriticalError = true;
+                    }
                 }
                 else
                 {
@@ -678,6 +686,11 @@ namespace LorviNor
             else
             {
                 clsCurrentSystemVersion oldInstalledVersionInfoObj = GetOldInstalledVersionInfoObj();
+                if (oldInstalledVersionInfoObj == null || InstalledVersionObj == null)
+                {
+                    res.IsSucceed = false;
+                    return res;
+                }
                 if (oldInstalledVersionInfoObj != null)
                 {
                     Directory.CreateDirectory(DicExternalParameters[eSystemActionParameter.UpgradeProgressPath].ToString());
@@ -847,7 +860,7 @@ namespace LorviNor
             {
                 var newVersion = NewVersionObj as ISystemVersion;
                 var currentVersion = InstalledVersionObj as ISystemVersion;
-                res.IsSucceed = newVersion.MinUpgradeVersion.CompareTo(currentVersion.Version) <= 0;
+                res.IsSucceed = new Version(newVersion.MinUpgradeVersion).CompareTo(new Version(currentVersion.Version)) <= 0;
             }
             return res;
         }

@@ -165,5 +165,14 @@ namespace LorviNor.Tests
             Assert.True(Directory.Exists(current + "_Old_2026_Jan_01_00_00_00_0001"));
             Assert.False(api.IsLastLorviNorCrashed);
         }
+
+        [Fact]
+        public void RollBack_WithNoVersionKeptAside_ReportsFailure()
+        {
+            clsLorviNorAPI api = createApi();
+
+            Assert.False(api.RollBack().IsSucceed);
+            Assert.Equal("1.50.5", JsonConvert.DeserializeObject<clsCurrentSystemVersion>(File.ReadAllText(_upgrade + "CurrentVersion/VersionInfo.json")).Version);
+        }
     }
 }
