@@ -125,7 +125,7 @@ namespace LorviNor
 
       //Copy all the files
       foreach (string newPath in System.IO.Directory.GetFiles(prmSrcPath))
-        System.IO.File.Copy((newPath), System.IO.Path.Combine(prmTargetPath, System.IO.Path.GetFileName(newPath)));
+        System.IO.File.Copy((newPath), System.IO.Path.Combine(prmTargetPath, System.IO.Path.GetFileName(newPath)), true);
     }
   }
 }
