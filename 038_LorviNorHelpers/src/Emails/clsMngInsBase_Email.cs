@@ -169,7 +169,10 @@ namespace LorviNor.Helpers.Emails
                             outExMes = outExMes + string.Format("'{0}': '{1}' '{2}'", curParam.Key, curParam.Value, Environment.NewLine);
                         }
                         Exception exToReport = new Exception(outExMes, ex);
-                        prmLogger.AddExceptionMessageToLog(exToReport, "");
+                        if (prmLogger != null)
+                        {
+                            prmLogger.AddExceptionMessageToLog(exToReport, "");
+                        }
                     }
                 });
             }
@@ -186,11 +189,18 @@ namespace LorviNor.Helpers.Emails
             if (outValidationResult.Count == 0)
             {
                 var outMailMessage = createMailMessage(prmEmailData);
-                using (SmtpClient outSmtpClient = CreateSmtpClient())
+                try
                 {
-                    outSmtpClient.Send(outMailMessage);
+                    using (SmtpClient outSmtpClient = CreateSmtpClient())
+                    {
+                        outSmtpClient.Send(outMailMessage);
+                    }
                 }
-                DisposeAttachments(outMailMessage);
+                finally
+                {
+                    DisposeAttachments(outMailMessage);
+                    outMailMessage.Dispose();
+                }
             }
             return outValidationResult;
         }
