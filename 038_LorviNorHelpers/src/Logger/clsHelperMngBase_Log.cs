@@ -53,6 +53,7 @@ namespace LorviNor.Helpers.Logger
         private int _lastLogEventID = 0;
         private System.Timers.Timer _logFilesTimer;
         private bool _inProccess = false;
+        private readonly object _writersSync = new object();
         [DllImport("Kernel32.dll")]
         private static extern bool QueryPerformanceCounter(out long lpPerformanceCount);
 
@@ -68,13 +69,19 @@ namespace LorviNor.Helpers.Logger
             get
             {
                 string result = string.Empty;
-                ManagementObjectSearcher myProcessorObject = new ManagementObjectSearcher("select * from Win32_Processor");
-                foreach (ManagementObject obj in myProcessorObject.Get())
+                using (ManagementObjectSearcher myProcessorObject = new ManagementObjectSearcher("select * from Win32_Processor"))
+                using (ManagementObjectCollection processors = myProcessorObject.Get())
                 {
-                    object id = obj["ProcessorID"];
-                    object vendor = obj["Manufacturer"];
-                    object name = obj["Name"];
-                    result += (string.IsNullOrEmpty(result) ? "" : " ~~ ") + (id == null ? string.Empty : id.ToString().Trim()) + " - " + (vendor == null ? string.Empty : vendor.ToString().Trim()) + " - " + (name == null ? string.Empty : name.ToString().Trim());
+                    foreach (ManagementObject obj in processors)
+                    {
+                        using (obj)
+                        {
+                            object id = obj["ProcessorID"];
+                            object vendor = obj["Manufacturer"];
+                            object name = obj["Name"];
+                            result += (string.IsNullOrEmpty(result) ? "" : " ~~ ") + (id == null ? string.Empty : id.ToString().Trim()) + " - " + (vendor == null ? string.Empty : vendor.ToString().Trim()) + " - " + (name == null ? string.Empty : name.ToString().Trim());
+                        }
+                    }
                 }
 
                 return result;
@@ -101,7 +108,7 @@ namespace LorviNor.Helpers.Logger
                 {
                     Process.GetCurrentProcess().Refresh();
 
-                    memStr = string.Format("{0:N2}MBytes", (Process.GetCurrentProcess().WorkingSet64 / 1000000));
+                    memStr = string.Format("{0:N2}MBytes", (Process.GetCurrentProcess().WorkingSet64 / 1000000.0));
                 }
                 catch (Exception ex)
                 {
@@ -290,6 +297,7 @@ namespace LorviNor.Helpers.Logger
 
         private void executeLogWriters()
         {
+            lock (_writersSync)
             if (!_inProccess)
             {
                 _inProccess = true;
@@ -326,7 +334,7 @@ namespace LorviNor.Helpers.Logger
 
         protected string _MachineIDMsgStr
         {
-            get { return System.Environment.UserDomainName; }
+            get { return System.Environment.MachineName; }
         }
 
         protected string _LoggedinUserMsgStr
@@ -368,11 +376,11 @@ namespace LorviNor.Helpers.Logger
         {
             if (_MessageTypeCounter.ContainsKey(prmMessageType))
             {
-                _MessageTypeCounter[prmMessageType] = _MessageTypeCounter[prmMessageType] + 1;
+                _MessageTypeCounter.AddOrUpdate(prmMessageType, 1, (key, count) => count + 1);
             }
             else
             {
-                _MessageTypeCounter.TryAdd(prmMessageType, 1);
+                _MessageTypeCounter.AddOrUpdate(prmMessageType, 1, (key, count) => count + 1);
             }
         }
 
@@ -675,6 +683,7 @@ namespace LorviNor.Helpers.Logger
                         }
 
                         _logFileName = newFileFullPath;
+                        _logFileMutex.Dispose();
                         _logFileMutex = new Mutex(false, string.Format("Global\\{0}", Path.GetFileName(_logFileName)));
                     }
 
@@ -685,6 +694,7 @@ namespace LorviNor.Helpers.Logger
                     {
                         fileNameTmp = fileNameTmp.Replace(string.Format(".part{0}", partIndexInt), string.Format(".part{0}", partIndexInt + 1));
                         _logFileName = directoryTmp + fileNameTmp + extTmp;
+                        _logFileMutex.Dispose();
                         _logFileMutex = new Mutex(false, string.Format("Global\\{0}", Path.GetFileName(_logFileName)));
                     }
                 }
