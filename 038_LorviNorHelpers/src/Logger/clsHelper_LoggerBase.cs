@@ -103,7 +103,7 @@ namespace LorviNor.Helpers.Logger
 
         public static clsHelper_StringItem FW_Data04 = new clsHelper_StringItem("FW_Data04", "fail to open connection entity framework, for connectionstring: '{0}'.");
         public static clsHelper_StringItem FW_Data05 = new clsHelper_StringItem("FW_Data05", "The following columns '{0}' are not exist in the table '{1}'.");
-        public static clsHelper_StringItem FW_Data06 = new clsHelper_StringItem("FW_Data06", "At the table: '{0}', the following columns should be in the correct type: '{0}'.");
+        public static clsHelper_StringItem FW_Data06 = new clsHelper_StringItem("FW_Data06", "At the table: '{0}', the following columns should be in the correct type: '{1}'.");
 
         public static clsHelper_StringItem FW_Data07 = new clsHelper_StringItem("FW_Data07", "'{0}' should implement the interface 'IEntitySaveState'.");
         public static clsHelper_StringItem FW_Data08 = new clsHelper_StringItem("FW_Data08", "EntitySavedState Flagged as Added but its EntityKey is not null. For the Entity with PK: '{0}'");
