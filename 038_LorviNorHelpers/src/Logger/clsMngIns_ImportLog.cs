@@ -153,6 +153,15 @@ namespace LorviNor.Helpers.Logger
                                         isAnyFieldWasInserted = true;
                                     }
                                 }
+                                else if (refDtLog.Columns[columnName.Trim()].DataType == typeof(double))
+                                {
+                                    double tmpDoubleValue;
+                                    if (double.TryParse(value, out tmpDoubleValue))
+                                    {
+                                        curDataRow[columnName.Trim()] = tmpDoubleValue;
+                                        isAnyFieldWasInserted = true;
+                                    }
+                                }
                                 else
                                 {
                                     curDataRow[columnName.Trim()] = value.Trim(); ;
@@ -201,6 +210,10 @@ namespace LorviNor.Helpers.Logger
                         {
                             orderedRows = orderedRows.ThenBy(e => clsHelperMngStat_Convert.ChkNullDate(e["TimeStamp"]));
                         }
+                    }
+                    if (orderedRows == null)
+                    {
+                        orderedRows = refDtLog.AsEnumerable().OrderBy(e => 0);
                     }
                     break;
                 case eLogView_OredrByType.UTCTimeStamp:
