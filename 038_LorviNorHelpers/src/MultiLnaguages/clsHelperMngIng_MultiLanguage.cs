@@ -140,8 +140,10 @@ namespace LorviNor.Helpers.MultiLnaguages
                 {
                     if (!string.IsNullOrWhiteSpace(tag))
                     {
-                        if (lContentDic.TryGetValue(tag, out lResult))
+                        string lMsg = null;
+                        if (lContentDic.TryGetValue(tag, out lMsg))
                         {
+                            lResult = lMsg;
                             break;
                         }
                     }
