@@ -313,6 +313,10 @@ namespace LorviNor.Helpers.Reflactions
                                     foreach (string extPropName in dicExtFieldNames.Keys)
                                     {
                                         string columnName = "DicExtFieldNames." + extPropName;
+                                        if (!table.Columns.Contains(columnName))
+                                        {
+                                            table.Columns.Add(columnName, typeof(string));
+                                        }
                                         row[columnName] = dicExtFieldNames[extPropName];
                                     }
                                 }
@@ -415,7 +419,7 @@ namespace LorviNor.Helpers.Reflactions
                 {
                     object srcVal = null;
                     srcVal = prmDrSource[property.Name];
-                    if ((srcVal != null) && (srcVal != DBNull.Value))
+                    if ((srcVal != null) && (srcVal != DBNull.Value) && property.PropertyType.IsInstanceOfType(srcVal))
                     {
                         property.SetValue(lResult, srcVal);
                     }
