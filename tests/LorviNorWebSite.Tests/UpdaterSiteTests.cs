@@ -119,6 +119,21 @@ namespace LorviNorWebSite.Tests
         }
 
         [Fact]
+        public void FirmwareUpdate_ExtractsFilesHeldInSubfolders()
+        {
+            string package = _root + "\\LorviNor_Version_1_50_8_2.upd";
+            using (ZipArchive zip = ZipFile.Open(package, ZipArchiveMode.Create))
+            using (StreamWriter w = new StreamWriter(zip.CreateEntry("LorviNor_Version_1_50_8_2/Files/SystemServices/Firmware/Board/images/main.bin").Open()))
+            {
+                w.Write("firmware");
+            }
+
+            waitForEnd(clsMngStat_LorviNorAPI.StartFirmwareUpdate(new clsAvailableUpdate { FullFilePath = package }, "Board"));
+
+            Assert.Equal("firmware", File.ReadAllText(_root + "\\prod\\SystemServices\\Firmware\\Board\\images\\main.bin"));
+        }
+
+        [Fact]
         public void Download_ChecksTheHashOfWhatTheMainSiteServes()
         {
             string package = buildPackage();

@@ -34,6 +34,8 @@ namespace LorviNor.WebSite.BL
 
         public static int C_CriticalLorviNorDeviceTypeID = 99;
 
+        private static readonly object upgradeStartLock = new object();
+
 
         #endregion
 
@@ -139,9 +141,11 @@ namespace LorviNor.WebSite.BL
 
         public static clsMngIns_LorviNorProgress StartFirmwareUpdate(LorviNor.Classes.clsAvailableUpdate prmSelectedUpdate, string prmFirmwareType)
         {
+            lock (upgradeStartLock)
+            {
             if ((null == CurrentLorviNorProgressObj) || (!(CurrentLorviNorProgressObj.IsUpgradeRunning)))
             {
-                CurrentLorviNorProgressObj = new clsMngIns_LorviNorProgress();
+                CurrentLorviNorProgressObj = new clsMngIns_LorviNorProgress { IsFirmwareUpdate = true, IsUpgradeRunning = true };
 
                 CurrentLorviNorProgressObj.LstUserLogLines = new List<LorviNor.Classes.clsLogLine>();
                 CurrentLorviNorProgressObj.LstUserLogLines.Add(new LorviNor.Classes.clsLogLine(
@@ -233,6 +237,8 @@ namespace LorviNor.WebSite.BL
                                             {
                                                 throw new Exception(string.Format("Invalid entry {0} in upd archive.", entry.FullName));
                                             }
+
+                                            Directory.CreateDirectory(Path.GetDirectoryName(extractFilePath));
 
                                             retriesCount = 0;
                                             do
@@ -328,6 +334,7 @@ namespace LorviNor.WebSite.BL
 
                 });
             }
+            }
 
             return CurrentLorviNorProgressObj;
         }
@@ -335,6 +342,8 @@ namespace LorviNor.WebSite.BL
 
         public static clsMngIns_LorviNorProgress StartLorviNor(LorviNor.Classes.clsAvailableUpdate prmSelectedUpgrade, bool prmIsRollBack)
         {
+            lock (upgradeStartLock)
+            {
             if (null == CurrentLorviNorProgressObj ||
                 !CurrentLorviNorProgressObj.IsUpgradeRunning)
             {
@@ -342,6 +351,7 @@ namespace LorviNor.WebSite.BL
                 CurrentLorviNorProgressObj = new clsMngIns_LorviNorProgress();
 
                 InitLorviNorAPIObject();
+                CurrentLorviNorProgressObj.IsUpgradeRunning = true;
 
                 //NOTE: wait 500 milliseconds after starting the upgrade task, so the upgrade has started before the current progress is returned to the calling client
                 int waitTimeBeforeStartingUpgradeThread = 500;
@@ -425,6 +435,7 @@ namespace LorviNor.WebSite.BL
                 });
 
                 System.Threading.Thread.Sleep(waitTimeBeforeStartingUpgradeThread);
+            }
             }
 
             GetCurrentLorviNorProgress();
