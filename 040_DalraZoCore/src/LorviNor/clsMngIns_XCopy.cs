@@ -40,11 +40,18 @@ namespace DalraZo.Core.LorviNor
             info.Arguments = argsStr;
 
             proc.StartInfo = info;
-            proc.Start();
+            try
+            {
+                proc.Start();
 
-            proc.BeginOutputReadLine();
-            proc.BeginErrorReadLine();
-            proc.WaitForExit();
+                proc.BeginOutputReadLine();
+                proc.BeginErrorReadLine();
+                proc.WaitForExit();
+            }
+            finally
+            {
+                proc.Dispose();
+            }
 
             return IsSucceed;
         }
