@@ -49,8 +49,11 @@ namespace DalraZo.Core
                         }
                         else
                         {
-                            item.BlockUntillDT = null;
-                            item.LstFailedLogins.Clear();
+                            lock (item)
+                            {
+                                item.BlockUntillDT = null;
+                                item.LstFailedLogins.Clear();
+                            }
                         }
                     }
                 }
@@ -69,16 +72,22 @@ namespace DalraZo.Core
             else
             {
                 item = new clsFailedUserLoginAttempts(prmUsername);
-                DicFailedLoginAttempt.TryAdd(prmUsername, item);
+                if (!DicFailedLoginAttempt.TryAdd(prmUsername, item))
+                {
+                    item = DicFailedLoginAttempt[prmUsername];
+                }
 
             }
 
             if (item != null)
             {
-                item.LstFailedLogins.Add(DateTime.Now);
-                if (item.LstFailedLogins.Where(ee => ee > DateTime.Now.AddMinutes(-AttemptsPeriodInMinutesUntilBlock)).ToList().Count >= MaxAttemptsUntilBlock)
+                lock (item)
                 {
-                    item.BlockUntillDT = DateTime.Now.AddMinutes(BlockUserNumMinutes);
+                    item.LstFailedLogins.Add(DateTime.Now);
+                    if (item.LstFailedLogins.Where(ee => ee > DateTime.Now.AddMinutes(-AttemptsPeriodInMinutesUntilBlock)).ToList().Count >= MaxAttemptsUntilBlock)
+                    {
+                        item.BlockUntillDT = DateTime.Now.AddMinutes(BlockUserNumMinutes);
+                    }
                 }
             }
 
