@@ -313,7 +313,9 @@ namespace DalraZo.Core
 
         public clsGatewayInfo Clone()
         {
-            return this.MemberwiseClone() as clsGatewayInfo;
+            clsGatewayInfo retVal = null;
+            UpdateUnifiedGatewayObj(ref retVal);
+            return retVal;
         }
 
         /// <summary>
