@@ -160,6 +160,7 @@ namespace DalraZo.Core
 
                 return res;
             }
+            private set { }
         }
 
         [DataMember(EmitDefaultValue = false)]
