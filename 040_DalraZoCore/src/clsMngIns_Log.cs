@@ -355,11 +355,11 @@ namespace DalraZo.Core
                 {
                     logMessage.Fields.TryAdd(eLogFieldType.GatewayName, prmGatewayInfo.GatewayName);
                 }
-                if (!string.IsNullOrWhiteSpace(prmGatewayInfo.GatewayName))
+                if (!string.IsNullOrWhiteSpace(prmGatewayInfo.GatewayAliasName))
                 {
                     logMessage.Fields.TryAdd(eLogFieldType.GatewayAliasName, prmGatewayInfo.GatewayAliasName);
                 }
-                if (!string.IsNullOrWhiteSpace(prmGatewayInfo.GatewayName))
+                if (!string.IsNullOrWhiteSpace(prmGatewayInfo.GatewayToken))
                 {
                     logMessage.Fields.TryAdd(eLogFieldType.GatewayToken, prmGatewayInfo.GatewayToken);
                 }
@@ -367,7 +367,7 @@ namespace DalraZo.Core
                 {
                     logMessage.Fields.TryAdd(eLogFieldType.GatewayType, prmGatewayInfo.GatewayType.ToString());
                 }
-                if (!string.IsNullOrWhiteSpace(prmGatewayInfo.GatewayName))
+                if (!string.IsNullOrWhiteSpace(prmGatewayInfo.GatewayVersion))
                 {
                     logMessage.Fields.TryAdd(eLogFieldType.GatewayVersion, prmGatewayInfo.GatewayVersion);
                 }
@@ -589,7 +589,7 @@ namespace DalraZo.Core
                     AddToLog(c_mainLoggerName, prmLogMessage);
                     break;
                 case eRuntimeModes.Gateway:
-                    if(clsMngStat_AppSettings.RuntimeMode != eRuntimeModes.Simulators || IsSqlLogsDataBaseReady)
+                    if(IsSqlLogsDataBaseReady)
                     {
                         AddToLog(c_mainLoggerName, prmLogMessage);
                     }                        
