@@ -74,6 +74,11 @@ namespace DalraZo.Core
 
       InstallNewLorviNorWebSiteVersionIfNeeded(prmUpdFileInfo);
 
+      if (prmUpdFileInfo == null)
+      {
+        upgradeResult = eStartUpgradeAppResult.UnableToFindUpgradeFilesOnFlashDrives;
+      }
+
 
 
       LogManagerObj.AddInfoMessageToAllLogs($"StartUpgradeApplication => After");
