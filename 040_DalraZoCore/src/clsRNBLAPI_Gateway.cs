@@ -65,6 +65,8 @@ namespace DalraZo.Core
     public static IRNBLEngine RNBLObj = null; //Singleton class model
     public static IRNBLEngine RNBLNextObj = null; //Singleton class model
     private static IRNBLEngine runComTestRNBLObj;
+    // hold true only if RNBLNextObj init was started
+    private static bool isRNBLNextObjInitialized = false;
     // hold true only if RNBLObj init is complete
     public static bool IsRNBLInitialized { get; set; } = false;
     private static eSystemStates _controllerStatus;
@@ -249,7 +251,8 @@ namespace DalraZo.Core
     /// </summary>
     public static bool CancelHouseScan()
     {
-      return RNBLObj.CancelHouseScan();
+      IRNBLEngine currRNBLEngineObj = RNBLObj ?? RNBLNextObj;
+      return currRNBLEngineObj != null && currRNBLEngineObj.CancelHouseScan();
     }
 
     /// <summary>
@@ -259,6 +262,7 @@ namespace DalraZo.Core
     {
       if (!IsInitControllerInProgress && prmDicHouseNumbersToScan != null && prmDicHouseNumbersToScan.Count > 0)
       {
+        IsInitControllerInProgress = true;
         Task.Factory.StartNew(async () =>
         {
           try
@@ -361,6 +365,7 @@ namespace DalraZo.Core
               {
                 RNBLNextObj = new RNBLNext.Interface.clsRNBLEngine(eInterfaceConfiguration.Unique, guiObjRNBLNext);
                 RNBLNextObj.OnSiteMappingChange += RNBLNextObj_OnSiteMappingChange;
+                isRNBLNextObjInitialized = false;
               }
               
               Dictionary<int, clsSiteMapItem> dicSiteMapping = await RNBLNextObj.GetSiteMapping();
@@ -380,8 +385,9 @@ namespace DalraZo.Core
               }
               if (dicHousesToScan.Count > 0)
               {
-                if (!IsRNBLInitialized)
+                if (!IsRNBLInitialized || !isRNBLNextObjInitialized)
                 {
+                  isRNBLNextObjInitialized = true;
                   initRNBLEngine(RNBLNextObj, guiObjRNBLNext, dicHousesToScan.Keys.ToList());
                 }
                 else
@@ -876,7 +882,10 @@ namespace DalraZo.Core
           CommandHelpers.DicHouseWorkSpaces[prmGetControllerMenuLayoutCallArguments.HouseNumber].Menu = result;
           CommandHelpers.DicHouseWorkSpaces[prmGetControllerMenuLayoutCallArguments.HouseNumber].DicMenuItemsForLayout = clsMngIns_CommandHelpers.CreateDicMenuItemsForLayout(result);
         }
-        result = setMenuPermissionsForUser(result, prmAccessType);
+        if (result != null)
+        {
+          result = setMenuPermissionsForUser(result, prmAccessType);
+        }
       }
 
       return result;
@@ -1037,7 +1046,7 @@ namespace DalraZo.Core
                     {
                       if (currHouseItem.DicBins[currDispalyName].FeedLevel > 0 && currHouseItem.DicBins[currDispalyName].MaxCapacity > 0)
                       {
-                        currRow["ParameterPrecent"] = Convert.ToInt32(currHouseItem.DicBins[currDispalyName].FeedLevel / currHouseItem.DicBins[currDispalyName].MaxCapacity);
+                        currRow["ParameterPrecent"] = Convert.ToInt32(currHouseItem.DicBins[currDispalyName].FeedLevel * 100 / currHouseItem.DicBins[currDispalyName].MaxCapacity);
                       }
                       else
                       {
@@ -1735,7 +1744,11 @@ namespace DalraZo.Core
     /// </summary>
     public static void ConfirmTempReminder(int prmHouseNumber)
     {
-      RNBLObj.ConfirmTempReminder(prmHouseNumber);
+      IRNBLEngine currRNBLEngine;
+      if (DicRNBLObjectsByHouseNumber != null && DicRNBLObjectsByHouseNumber.TryGetValue(prmHouseNumber, out currRNBLEngine))
+      {
+        currRNBLEngine.ConfirmTempReminder(prmHouseNumber);
+      }
     }
 
     /// <summary>
@@ -1743,7 +1756,11 @@ namespace DalraZo.Core
     /// </summary>
     public static void ConfirmWarning(int prmHouseNumber)
     {
-      RNBLObj.ConfirmWarning(prmHouseNumber);
+      IRNBLEngine currRNBLEngine;
+      if (DicRNBLObjectsByHouseNumber != null && DicRNBLObjectsByHouseNumber.TryGetValue(prmHouseNumber, out currRNBLEngine))
+      {
+        currRNBLEngine.ConfirmWarning(prmHouseNumber);
+      }
     }
 
     /// <summary>
