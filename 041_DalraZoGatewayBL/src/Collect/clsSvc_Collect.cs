@@ -240,16 +240,12 @@ namespace DalraZo.GatewayBL.Collect
                 {
                     // save settings in db
                     clsMngStat_GatewayDB.SaveCollectData(prmSettingsObj);
+                    SaveCollectDataInEncryptedFile(prmSettingsObj);
                 }
             }
             catch (Exception ex)
             {
                 LogManagerObj.AddExceptionMessageToLog(ex, "clsSvc_Collect.SaveCollect");
-            }
-            finally
-            {
-                SaveCollectDataInEncryptedFile(prmSettingsObj);
-
             }
             return lstErrors;
         }
@@ -456,7 +452,7 @@ namespace DalraZo.GatewayBL.Collect
                                                bool bConnectSuccess = false;
                                                ComManager.Initialize(LogManagerObj);
 
-                                               //repeat while connected.
+                                               //repeat until connected.
                                                do
                                                {
                                                    if(ComManager.ConnectToSerialPort(m_rootOpticFlockSettings.lstHouses[0].TTL.ComPort))
@@ -471,9 +467,10 @@ namespace DalraZo.GatewayBL.Collect
                                                             LogManagerObj.AddInfoMessageToLog("Optic flock error connecting to com port");
 
                                                             bConnectSuccess = false;
+                                                            Thread.Sleep(3000);
                                                     }
 
-                                               } while (!m_TaskOpticFlockCollect.IsCanceled && bConnectSuccess != false);
+                                               } while (!m_TaskOpticFlockCollect.IsCanceled && bConnectSuccess == false);
 
                                                Thread.Sleep(3000);
                                                return;
