@@ -35,6 +35,11 @@ namespace DalraZo.GatewayBL.Communicator
         /// </summary>
         static bool isSendEmailAlarmsPendingTask;
 
+        /// <summary>
+        /// guards the access to isSendEmailAlarmsPendingTask
+        /// </summary>
+        private static readonly object sendEmailAlarmsPendingTaskLock = new object();
+
         #endregion  --  Private Shared Fields  --
 
 
@@ -990,16 +995,19 @@ namespace DalraZo.GatewayBL.Communicator
                         if (webResponse != null && webResponse.reponseObj != null && webResponse.reponseObj.IsSuccess)
                         {
                             response = webResponse.reponseObj;
-                            if (!isSendEmailAlarmsPendingTask)
+                            lock (sendEmailAlarmsPendingTaskLock)
                             {
-                                isSendEmailAlarmsPendingTask = true;
-                                //once the email server sends the emails, try to get the sent results back from the web server
-                                Task.Factory.StartNew(() =>
+                                if (!isSendEmailAlarmsPendingTask)
                                 {
-                                    //wait until the email server sends all email alarms
-                                    System.Threading.Thread.Sleep(clsMngStat_AppSettings.SendEmailAlarmWaitInMilliseconds * (dtEmailAlarms.Rows.Count + 2));
-                                    StartGetGatewaysEmailAlarmsHistoryTask();
-                                });
+                                    isSendEmailAlarmsPendingTask = true;
+                                    //once the email server sends the emails, try to get the sent results back from the web server
+                                    Task.Factory.StartNew(() =>
+                                    {
+                                        //wait until the email server sends all email alarms
+                                        System.Threading.Thread.Sleep(clsMngStat_AppSettings.SendEmailAlarmWaitInMilliseconds * (dtEmailAlarms.Rows.Count + 2));
+                                        StartGetGatewaysEmailAlarmsHistoryTask();
+                                    });
+                                }
                             }
                         }
                     }
@@ -1017,7 +1025,10 @@ namespace DalraZo.GatewayBL.Communicator
         private static void StartGetGatewaysEmailAlarmsHistoryTask()
         {
             DataTable dtResult = GetGatewaysEmailAlarmsHistory();
-            isSendEmailAlarmsPendingTask = false;
+            lock (sendEmailAlarmsPendingTaskLock)
+            {
+                isSendEmailAlarmsPendingTask = false;
+            }
             if (dtResult != null && dtResult.Rows.Count > 0)
             {
                 System.Data.DataSet myDataset = new System.Data.DataSet();
