@@ -41,6 +41,7 @@ namespace DalraZo.GatewayBL.ExternalDevices.OpticFlock
                 }
             }
            );
+            mThreadOpticComPort.Start();
         }
 
         //create the event
@@ -52,8 +53,8 @@ namespace DalraZo.GatewayBL.ExternalDevices.OpticFlock
         {
 
             SettingsComPort(1200, 8, Parity.None, StopBits.One);
-            PortName(COMPort);
             closeConnection();
+            PortName(COMPort);
             mConnected = OpenConnection();
 
             return mConnected;
@@ -75,10 +76,9 @@ namespace DalraZo.GatewayBL.ExternalDevices.OpticFlock
                             ReceivedData(strToProcess);
                         }//if                            
                     }//loc  
-
-
-                    Thread.Sleep(100);
                 }
+
+                Thread.Sleep(100);
             }
         }
 
@@ -140,7 +140,14 @@ namespace DalraZo.GatewayBL.ExternalDevices.OpticFlock
         {
             if (_serialPort.IsOpen)
             {
-                mRead = _serialPort.ReadLine();
+                try
+                {
+                    mRead = _serialPort.ReadLine();
+                }
+                catch (TimeoutException)
+                {
+                    return;
+                }
 
                 lock (mLockBuffer)
                 {
