@@ -51,8 +51,8 @@ namespace DalraZo.GatewayBL
                 int posFirstDash = (prmStr.IndexOf("-"));
                 if (posFirstDash > -1)
                 {
-                    string prmFirstPart = prmStr.Substring(0, posFirstDash);
-                    int posSecondDash = (prmFirstPart.IndexOf("-"));
+                    string prmFirstPart = prmStr.Substring(posFirstDash + 1);
+                    int posSecondDash = (prmFirstPart.IndexOf(" - "));
                     if (posSecondDash > -1)
                         connectionId = prmFirstPart.Substring(0, posSecondDash).Trim();
                 }
