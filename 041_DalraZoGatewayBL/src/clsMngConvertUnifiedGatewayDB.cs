@@ -64,6 +64,13 @@ namespace DalraZo.GatewayBL
             catch (Exception Ex)
             {
                 clsMngStat_GatewayDB.LogManagerObj.AddExceptionMessageToLog(Ex, "Convert Process: : clsMngConvertUnifiedGatewayDB.ConvertUnifiedGatewayDataToThreeSeperatedObjects");
+
+                //reset the default database
+                clsMngStat_GatewayDB.ResetCommboxDatabase();
+                clsMngStat_GatewayDB.ResetCommboxUsers();
+
+                tmpGatewayDB = clsMngStat_GatewayDB.GatewayData;
+                retValue = false;
             }
 
             try
