@@ -434,7 +434,7 @@ namespace DalraZo.GatewayBL
                     {
                         DataTable dtCurInTable = prmResponseCommandData.dsData.Tables[strCurTableName];
                         Dictionary<string, string> curCompFields = dicComparisonFieldsBySourceTable[strCurTableName];
-                        bool bZeroExists = dtCurInTable.AsEnumerable().Any(row => row[c_ParameterKeyName].ToString() == string.Format("{0}0", StrTemperatureSensor));
+                        bool bZeroExists = dtCurInTable.Columns.Contains(c_ParameterKeyName) && dtCurInTable.AsEnumerable().Any(row => row[c_ParameterKeyName].ToString() == string.Format("{0}0", StrTemperatureSensor));
                         if (dtCurInTable.Columns.Contains(c_ParameterKeyName) && dtCurInTable.Columns.Contains(c_ParameterValue))
                         {
                             foreach (DataRow drCurRow in dtCurInTable.Rows)
