@@ -32,10 +32,19 @@ namespace DalraZo.GatewayBL
         {
             string strMessage;
 
-            if (!string.IsNullOrWhiteSpace(this.GatewayData.GatewayData_UserSettings.GatewayName) && clsMngStat_AppSettings.IsConnectToWeb && !isStartedInitSignalRConnection)
+            bool isInitStarted;
+            lock (HubConnectionLocker)
+            {
+                isInitStarted = !string.IsNullOrWhiteSpace(this.GatewayData.GatewayData_UserSettings.GatewayName) && clsMngStat_AppSettings.IsConnectToWeb && !isStartedInitSignalRConnection;
+                if (isInitStarted)
+                {
+                    isStartedInitSignalRConnection = true;
+                }
+            }
+
+            if (isInitStarted)
             {
 
-                isStartedInitSignalRConnection = true;
 
                 try
                 {
@@ -122,9 +131,9 @@ namespace DalraZo.GatewayBL
 
         public void CloseSignalRConnection()
         {
-            if (this.HubConnection != null)
+            lock (this.HubConnectionLocker)
             {
-                lock (this.HubConnectionLocker)
+                if (this.HubConnection != null)
                 {
 
                     #region remove Event handler
