@@ -924,7 +924,7 @@ namespace DalraZo.GatewayBL
                             if (eAlarmSystemDataTypes.tbl_User_Farm == 
                                 prmGatewayRequestObj.ParamsObj.prmAlarmSystemDataType)
                             {
-                                if (objConnectionAlarmSystemResponse.DsData.Tables.Count >= 1)
+                                if (objConnectionAlarmSystemResponse.DsData != null && objConnectionAlarmSystemResponse.DsData.Tables.Count >= 1)
                                 {
                                     objConnectionAlarmSystemResponse.lstContacts =
                                         clsMngStat_Communicator.
@@ -1190,6 +1190,8 @@ namespace DalraZo.GatewayBL
                     catch (Exception ex)
                     {
 
+                        objSvc_Gateway_Response.ErrorObj = new clsResponseError() { ErrorMessage = ex.ToString() };
+
                         clsSvc_Collect.LogManagerObj.AddExceptionMessageToLog(
                             ex, "clsMngIns_WebServerRequests_Gateway --> Collect_SaveCollect",
                             eLogActionType.COLLECT_SAVE_COLLECT_EXCEPTION,
@@ -1272,6 +1274,8 @@ namespace DalraZo.GatewayBL
                     }
                     catch (Exception ex)
                     {
+
+                        objSvc_Gateway_Response.ErrorObj = new clsResponseError() { ErrorMessage = ex.ToString() };
 
                         clsSvc_Collect.LogManagerObj.AddExceptionMessageToLog(
                             ex, "clsMngIns_WebServerRequests_Gateway --> Collect_GetCollect",
