@@ -321,11 +321,11 @@ namespace DalraZo.GatewayBL
 				{
 					if (_dataTable.Columns.Contains("key") && _dataTable.Columns.Contains("text"))
 					{
-						prmGetMinMaxCallArguments.ColumnNumber = (short)_dataTable.Columns.IndexOf("text");
 						for (int i = 0; i < _dataTable.Rows.Count; i++)
 						{
 							if (_dataTable.Rows[i]["key"].ToString() == prmFieldName)
 							{
+								prmGetMinMaxCallArguments.ColumnNumber = (short)_dataTable.Columns.IndexOf("text");
 								prmGetMinMaxCallArguments.RowNumber = (short)i;
 								break;
 							}
@@ -378,11 +378,11 @@ namespace DalraZo.GatewayBL
 				{
 					if (_dataTable.Columns.Contains("key") && _dataTable.Columns.Contains("text"))
 					{
-						prmCheckValidationCallArguments.ColumnNumber = (short)_dataTable.Columns.IndexOf("text");
 						for (int i = 0; i < _dataTable.Rows.Count; i++)
 						{
 							if (_dataTable.Rows[i]["key"].ToString() == prmFieldName)
 							{
+								prmCheckValidationCallArguments.ColumnNumber = (short)_dataTable.Columns.IndexOf("text");
 								prmCheckValidationCallArguments.RowNumber = (short)i;
 								break;
 							}
@@ -510,6 +510,10 @@ namespace DalraZo.GatewayBL
 			}
 			else
 			{
+				if (_checkLoginResult == null)
+				{
+					_checkLoginResult = new clsCheckLoginResult() { ResultCode = eCheckLoginResultCode.InvalidInput };
+				}
 				_checkLoginResult.ResultMessage = MultiLanguageManagerObj.GetValue(prmLanguageName, "AP_Login_Message_Invalid_UserName_Password");
 			}
 
@@ -617,6 +621,10 @@ namespace DalraZo.GatewayBL
 						if (!IsGatewayConnectedToTheInternet)
 						{
 							IsGatewayConnectedToTheInternet = true;
+							if (OnWebConnectionStatusChange != null)
+							{
+								OnWebConnectionStatusChange(IsGatewayConnectedToTheInternet);
+							}
 						}
 
 						_isConnected = true;
@@ -630,6 +638,10 @@ namespace DalraZo.GatewayBL
 				if (IsGatewayConnectedToTheInternet)
 				{
 					IsGatewayConnectedToTheInternet = false;
+					if (OnWebConnectionStatusChange != null)
+					{
+						OnWebConnectionStatusChange(IsGatewayConnectedToTheInternet);
+					}
 				}
 				LogManagerObj.AddExceptionMessageToLog(ex, "Gateway -> CheckGatewayInternetConnection -> Exception ", eLogActionType.EXCEPTION_MESSAGE);
 			}
@@ -1148,7 +1160,7 @@ namespace DalraZo.GatewayBL
 			clsSystemTimeInfo _systemTimeInfo = new clsSystemTimeInfo();
 			try
 			{
-				if (!string.IsNullOrWhiteSpace(clsMngStat_AppSettings.WebServerURL))
+				if (!string.IsNullOrWhiteSpace(clsMngStat_AppSettings.LorviNorServiceURL))
 				{
 					HttpWebRequest httpWebRequest = (HttpWebRequest)WebRequest.Create(clsMngStat_AppSettings.ParseUrl(clsMngStat_AppSettings.LorviNorServiceURL, "LorviNor_SetSystemTimeInfo"));
 					httpWebRequest.ContentType = "text/json";
@@ -1195,7 +1207,7 @@ namespace DalraZo.GatewayBL
 			bool _isMachineNameChanged = false;
 			try
 			{
-				if (!string.IsNullOrWhiteSpace(clsMngStat_AppSettings.WebServerURL))
+				if (!string.IsNullOrWhiteSpace(clsMngStat_AppSettings.LorviNorServiceURL))
 				{
 					HttpWebRequest httpWebRequest = (HttpWebRequest)WebRequest.Create(clsMngStat_AppSettings.ParseUrl(clsMngStat_AppSettings.LorviNorServiceURL, "LorviNor_SetMachineName"));
 					httpWebRequest.ContentType = "text/json";
@@ -1237,7 +1249,7 @@ namespace DalraZo.GatewayBL
 			bool _isCommboxSettingsChanged = false;
 			try
 			{
-				if (!string.IsNullOrWhiteSpace(clsMngStat_AppSettings.WebServerURL))
+				if (!string.IsNullOrWhiteSpace(clsMngStat_AppSettings.LorviNorServiceURL))
 				{
 					HttpWebRequest httpWebRequest = (HttpWebRequest)WebRequest.Create(clsMngStat_AppSettings.ParseUrl(clsMngStat_AppSettings.LorviNorServiceURL, "LorviNor_ChangeCommboxSettings"));
 					httpWebRequest.ContentType = "application/json";
@@ -1279,7 +1291,7 @@ namespace DalraZo.GatewayBL
 			Dictionary<string, string> _dicCommboxSettings = null;
 			try
 			{
-				if (!string.IsNullOrWhiteSpace(clsMngStat_AppSettings.WebServerURL))
+				if (!string.IsNullOrWhiteSpace(clsMngStat_AppSettings.LorviNorServiceURL))
 				{
 					var _methodName = "LorviNor_GetCommboxSettings";
 					HttpWebRequest httpWebRequest = (HttpWebRequest)WebRequest.Create(clsMngStat_AppSettings.ParseUrl(clsMngStat_AppSettings.LorviNorServiceURL, _methodName));

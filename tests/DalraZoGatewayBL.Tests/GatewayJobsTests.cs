@@ -92,6 +92,11 @@ namespace DalraZo.GatewayBL.Tests
             Assert.True(clsSvc_RNBL_Gateway.SetMachineName("FARM-2"));
             Assert.Contains(webSite.Requests, e => e.Key == "/LorviNor/Services/AllServices.svc/LorviNor_SetMachineName" && e.Value.Contains("\"prmNewMachineName\":\"FARM-2\""));
             Assert.False(clsSvc_RNBL_Gateway.SetMachineName("OTHER"));
+
+            // an offline gateway, with no central site's address, is renamed all the same
+            clsMngStat_AppSettings.WebServerURL = null;
+            Assert.True(clsSvc_RNBL_Gateway.SetMachineName("FARM-2"));
+            clsMngStat_AppSettings.WebServerURL = webSite.BaseUrl;
         }
 
         [Fact]
