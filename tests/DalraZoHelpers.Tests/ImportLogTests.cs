@@ -45,6 +45,13 @@ namespace DalraZoHelpers.Tests
                 import.OutDtLog.AsEnumerable().Select(r => (string)r["InfoMessage"]).ToArray());
             Assert.Equal(new[] { 1, 2, 3 }, import.OutDtLog.AsEnumerable().Select(r => (int)r["LogEventID"]).ToArray());
             Assert.Equal("01/05/2024 10:00:02.0000", import.OutDtLog.Rows[1]["TimeStampStr"]);
+
+            // a web log whose request lines name the gateway's connection only, not the gateway
+            var folder = Path.Combine(Path.GetTempPath(), "logs_" + Path.GetRandomFileName());
+            Directory.CreateDirectory(folder);
+            File.WriteAllText(Path.Combine(folder, "web.txt"), line(new DateTime(2024, 5, 1), "request").Replace("<L>", "<F>SignalR_Request_GatewayConnectionId<V>c-1<L>"));
+            import.LoadFiles(folder, "<F>", "<V>", "<L>", false, false, null, "Log", eLogView_OredrByType.LocalTimeStamp);
+            Assert.Equal("c-1", import.OutDtLog.Rows[0]["Union_GatewaySignalRConnectionId"]);
         }
 
         [Fact]

@@ -365,8 +365,8 @@ namespace DalraZo.Helpers.Logger
                         clsVelvonoGatewayName clsVelvonoGatewayName = new clsVelvonoGatewayName()
                         {
                             GatewaySignalRConnectionId = SignalR_Request_GatewayConnectionId,
-                            GatewayName = clsHelperMngStat_Convert.ChkNullStr(dataRow["GatewayName"]),
-                            GatewayAliasName = clsHelperMngStat_Convert.ChkNullStr(dataRow["GatewayAliasName"])
+                            GatewayName = sortedDtLog.Columns.Contains("GatewayName") ? clsHelperMngStat_Convert.ChkNullStr(dataRow["GatewayName"]) : string.Empty,
+                            GatewayAliasName = sortedDtLog.Columns.Contains("GatewayAliasName") ? clsHelperMngStat_Convert.ChkNullStr(dataRow["GatewayAliasName"]) : string.Empty
                         };
                         gatewayNamesByGatewayConnectionId.Add(clsVelvonoGatewayName.GatewaySignalRConnectionId, clsVelvonoGatewayName);
                     }
