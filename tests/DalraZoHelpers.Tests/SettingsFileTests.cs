@@ -19,5 +19,17 @@ namespace DalraZoHelpers.Tests
             Assert.Equal("9600", settings["Baudrate"]);
             Assert.Empty(clsMngStat_SettingFileToDictionary.CreateDictionaryFromSettingFile(file + ".missing"));
         }
+
+        [Fact]
+        public void AFileWithLineFeedEndingsIsRead()
+        {
+            var file = Path.Combine(Path.GetTempPath(), Path.GetRandomFileName() + ".txt");
+            File.WriteAllText(file, "ComPort==COM3\nBaudrate==9600\n");
+
+            var settings = clsMngStat_SettingFileToDictionary.CreateDictionaryFromSettingFile(file);
+
+            Assert.Equal("COM3", settings["ComPort"]);
+            Assert.Equal("9600", settings["Baudrate"]);
+        }
     }
 }

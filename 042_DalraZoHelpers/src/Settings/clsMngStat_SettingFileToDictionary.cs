@@ -19,7 +19,7 @@ namespace DalraZo.Helpers.Settings
             string[] strLines;
             string[] strParams;
             string strContent;
-            string[] lineSeparator = new string[] { "\r\n" };
+            string[] lineSeparator = new string[] { "\r\n", "\n" };
             string[] paramSeparator = new string[] { _settingsDelimiter };
 
             //validation
