@@ -34,6 +34,8 @@ namespace DalraZo.Helpers
                 int numWorkSheet = 0;
 
                 XLWorkbook workBook = new XLWorkbook(prmExcelFilePath);
+                try
+                {
                 if (workBook.Worksheets.Count > 0)
                 {
                     numWorkSheet = 1;
@@ -85,7 +87,7 @@ namespace DalraZo.Helpers
                                         drNewRow = dtCurrentTableRef.NewRow();
                                         for (int c = 0; c < dtCurrentTableRef.Columns.Count; c++)
                                         {
-                                            drNewRow[c] = worksheet.Cell(r, c + 1).Value.ToString();
+                                            drNewRow[c] = worksheet.Cell(r, lstValidColInMaxRange[c]).Value.ToString();
                                             if (isNullRow && clsHelperMngStat_Convert.ChkNullStr(drNewRow[c]) != string.Empty)
                                             {
                                                 isNullRow = false;
@@ -117,7 +119,11 @@ namespace DalraZo.Helpers
                     }
                 }
 
-                workBook.Dispose();
+                }
+                finally
+                {
+                    workBook.Dispose();
+                }
             }
         }
 
@@ -138,6 +144,8 @@ namespace DalraZo.Helpers
                     int numCurrentFile = 1;
 
                     XLWorkbook workBook = new XLWorkbook();
+                    try
+                    {
                     foreach (string strFilePath in files)
                     {
                         SendJsonToExcelStatus(string.Format("staring to convert file {0} of {1}", numCurrentFile, files.Length));
@@ -183,6 +191,11 @@ namespace DalraZo.Helpers
                     }
 
                     workBook.SaveAs(prmTargetExcelFile);
+                    }
+                    finally
+                    {
+                        workBook.Dispose();
+                    }
                 }
             }
         }

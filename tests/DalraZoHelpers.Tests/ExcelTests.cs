@@ -52,5 +52,29 @@ namespace DalraZoHelpers.Tests
                 Assert.Equal("75", sheet.Cell(4, 2).GetString());
             }
         }
+
+        [Fact]
+        public void AnEmptyHeaderCellIsSkippedWithItsColumn()
+        {
+            var folder = Path.Combine(Path.GetTempPath(), "excel_" + Path.GetRandomFileName());
+            Directory.CreateDirectory(folder);
+            var source = Path.Combine(folder, "source.xlsx");
+            using (var workBook = new XLWorkbook())
+            {
+                var sheet = workBook.Worksheets.Add("Ventilation");
+                sheet.Cell(1, 1).Value = "Table";
+                sheet.Cell(1, 2).Value = "Fans";
+                sheet.Cell(2, 1).Value = "FanID";
+                sheet.Cell(2, 3).Value = "Speed";
+                sheet.Cell(3, 1).Value = "1";
+                sheet.Cell(3, 3).Value = "40";
+                workBook.SaveAs(source);
+            }
+
+            new clsHelperMngStat_Excel().ConvertExcelFileToJsonFiles(source, folder);
+
+            var fans = JsonConvert.DeserializeObject<clsDataFile>(File.ReadAllText(Path.Combine(folder, "Ventilation_Data.txt"))).dsData.Tables["Fans"];
+            Assert.Equal("40", fans.Rows[0]["Speed"]);
+        }
     }
 }
