@@ -53,6 +53,7 @@ namespace DalraZo.Helpers
 
                 HttpWebResponse response = request.GetResponse() as HttpWebResponse;
                 int reponseCode = ((int)response.StatusCode);
+                response.Close();
 
                 if (reponseCode >= 100 && reponseCode < 400)
                 {
@@ -68,6 +69,7 @@ namespace DalraZo.Helpers
             {
                 if (webex.Status == WebExceptionStatus.ProtocolError)
                 {
+                    outErrorMessage = string.Format("The remote server returned an error status ({0}). Url is not valid: {1}", webex.Message, prmUrl);
                     return false;
                 }
                 outErrorMessage = string.Format("Unhandled status [{0}] returned for url: {1}", webex.Status, prmUrl);
@@ -123,7 +125,10 @@ namespace DalraZo.Helpers
             string strReturned = "";
             HttpWebRequest req = WebRequest.Create(prmUrl) as HttpWebRequest;
 
-            req.Credentials = CredentialCache.DefaultCredentials;
+            if (prmUseCradential)
+            {
+                req.Credentials = CredentialCache.DefaultCredentials;
+            }
 
             if (prmCookieContainer != null)
             {
