@@ -185,6 +185,7 @@ namespace DalraZo.TestCommbox.BL
                 testObj.OutIsPass = null;
             }
 
+            this.IsAllTestsCompleted = false;
             Task.Factory.StartNew(() =>
             {
                 this.IsAllTestsCompleted = false;
