@@ -62,7 +62,7 @@ namespace DalraZo.TestCommbox.BL
 
                     var json = JsonConvert.DeserializeObject<clsHelper_ServiceResponse<clsHelper_ServiceSaveReponse>>(jsonStr);
 
-                    prmIsRegistered = json.reponseObj.isValid;
+                    prmIsRegistered = json != null && json.reponseObj != null && json.reponseObj.isValid;
                 }
             }
 
