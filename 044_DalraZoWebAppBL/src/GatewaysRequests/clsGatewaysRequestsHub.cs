@@ -477,7 +477,7 @@ namespace DalraZo.WebAppBL.GatewaysRequests
 
                     clsMngIns_GatewaysRequests_Web.LogManagerObj.AddFullRequestInfoMessageToLog(
                         string.Format("ComBox Date: '{0}' -> SetOnUnifiedDashboardDataChangedReponse in web side",
-                        prmResponseObj.ResultsObj.LastUpdateDT), eLogActionType.SetOnUnifiedDashboardDataChangedReponse_InWebSide, prmResponseObj);
+                        (prmResponseObj.ResultsObj != null) ? (object)prmResponseObj.ResultsObj.LastUpdateDT : null), eLogActionType.SetOnUnifiedDashboardDataChangedReponse_InWebSide, prmResponseObj);
 
                     clsMngIns_GatewaysRequests_Web.Instace.RaiseOnUnifiedDashboardDataChanged(prmResponseObj.ResultsObj,
                                                                                               currGatewayConnectionObj.CommandHelpers, 
@@ -520,7 +520,7 @@ namespace DalraZo.WebAppBL.GatewaysRequests
 
                     clsMngIns_GatewaysRequests_Web.LogManagerObj.AddFullRequestInfoMessageToLog(
                         string.Format("ComBox Date: '{0}' -> SetOnHouseDashboardDataChangedReponse in web side",
-                        prmResponseObj.ResultsObj.LastUpdateDT), eLogActionType.SetOnHouseDashboardDataChangedReponse_InWebSide, prmResponseObj);
+                        (prmResponseObj.ResultsObj != null) ? (object)prmResponseObj.ResultsObj.LastUpdateDT : null), eLogActionType.SetOnHouseDashboardDataChangedReponse_InWebSide, prmResponseObj);
 
                     clsMngIns_GatewaysRequests_Web.Instace.RaiseOnHouseDashboardDataChanged(prmResponseObj.ResultsObj,
                                                                                             currGatewayConnectionObj.CommandHelpers, 
