@@ -62,6 +62,7 @@ namespace DalraZo.WebAppBL.GatewaysRequests
         private Dictionary<string, string> dicGatewaysHostingUrls;
         private Dictionary<string, string> dicServerRegionsUrls;
         private Dictionary<string, string> dicHostingSites;
+        private readonly object lockServerNavigationUrls = new object();
         private void initGatewaysServerNavigationUrls()
         {
             try
@@ -71,7 +72,7 @@ namespace DalraZo.WebAppBL.GatewaysRequests
                     var lsRegions = base.WebDBObj.GetRegions();
                     var lstGatewaysServerNavigationUrl = base.WebDBObj.GetGatewaysServerNavigationUrls();                    
 
-                    dicServerRegionsUrls = new Dictionary<string, string>();
+                    var serverRegionsUrls = new Dictionary<string, string>();
                     dicGatewaysServerNavigationUrls = new Dictionary<string, string>();
                     dicGatewaysHostingUrls = base.WebDBObj.GetGatewaysHostingUrls();
                     dicHostingSites = base.WebDBObj.GetHostingSites();
@@ -80,8 +81,8 @@ namespace DalraZo.WebAppBL.GatewaysRequests
                     {
                         foreach (var region in lsRegions)
                         {
-                            if (!string.IsNullOrWhiteSpace(region.RegionCode) && !string.IsNullOrWhiteSpace(region.URL) && !dicServerRegionsUrls.ContainsKey(region.RegionCode))
-                                dicServerRegionsUrls.Add(region.RegionCode, region.URL);
+                            if (!string.IsNullOrWhiteSpace(region.RegionCode) && !string.IsNullOrWhiteSpace(region.URL) && !serverRegionsUrls.ContainsKey(region.RegionCode))
+                                serverRegionsUrls.Add(region.RegionCode, region.URL);
                         }
                     }
 
@@ -97,6 +98,8 @@ namespace DalraZo.WebAppBL.GatewaysRequests
                             }
                         }
                     }
+
+                    dicServerRegionsUrls = serverRegionsUrls;
                 }
             }
             catch (Exception ex)
@@ -153,14 +156,17 @@ namespace DalraZo.WebAppBL.GatewaysRequests
                         base.WebDBObj.TryGetGatewayConnectionObj(currGatewayName, out currGatewayObj);
 
                         #region Remove Expired Gateway Connections
-                        foreach (string conToken in currUserObj.DicFarmsConnections.Keys.ToList())
+                        lock (currUserObj.DicFarmsConnections)
                         {
-                            if (conToken != currFarmConnectionToken && currUserObj.DicFarmsConnections.ContainsKey(conToken))
+                            foreach (string conToken in currUserObj.DicFarmsConnections.Keys.ToList())
                             {
-                                clsFarmConnection con = currUserObj.DicFarmsConnections[conToken];
-                                if ((DateTime.Now - con.LastAccessDT).TotalMinutes >= clsMngStat_AppSettings.UserSessionTimeoutInMinutes)
+                                if (conToken != currFarmConnectionToken && currUserObj.DicFarmsConnections.ContainsKey(conToken))
                                 {
-                                    currUserObj.DicFarmsConnections.Remove(conToken);
+                                    clsFarmConnection con = currUserObj.DicFarmsConnections[conToken];
+                                    if ((DateTime.Now - con.LastAccessDT).TotalMinutes >= clsMngStat_AppSettings.UserSessionTimeoutInMinutes)
+                                    {
+                                        currUserObj.DicFarmsConnections.Remove(conToken);
+                                    }
                                 }
                             }
                         }
@@ -385,6 +391,7 @@ namespace DalraZo.WebAppBL.GatewaysRequests
             {
                 clsMngIns_GatewaysRequests_Web.LogManagerObj.AddExceptionMessageToLog(ex, "clsMngIns_GatewaysRequests_Web.ConnectToGateway -> WebDBObj.GetBlockedUsers");
                 checkLoginObj.ResultMessage = string.Format(MultiLanguageManagerObj.GetValue(prmLanguageName, "AP_Login_Message_Farm_ConnectError"), prmGatewayAliasName);
+                return checkLoginObj;
             }
 
             if (!isUserBlocked)
@@ -445,12 +452,18 @@ namespace DalraZo.WebAppBL.GatewaysRequests
                                         {
                                             checkLoginObj.FarmConnectionInfo.IsConnectedToPreviousVersionServer = true;
                                             checkLoginObj.FarmConnectionInfo.WebServerUrl = gatewayConnection.CommandHelpers.GatewayInfo.WebServerUrl;                                            
-                                            connectGatewayToPreviousVersionServer(gatewayConnection.CommandHelpers.GatewayInfo, checkLoginObj.FarmConnectionInfo, prmRefFarmUser, prmLanguageName);
+                                            clsCheckLoginResult prevServerLoginObj = connectGatewayToPreviousVersionServer(gatewayConnection.CommandHelpers.GatewayInfo, checkLoginObj.FarmConnectionInfo, prmRefFarmUser, prmLanguageName);
+                                            if (prevServerLoginObj == null || prevServerLoginObj.ResultCode != eCheckLoginResultCode.Success)
+                                            {
+                                                checkLoginObj.ResultCode = eCheckLoginResultCode.Error;
+                                                checkLoginObj.ResultMessage = prevServerLoginObj != null ? prevServerLoginObj.ResultMessage : null;
+                                            }
                                         }
                                     }
                                     catch (Exception ex)
                                     {
                                         clsMngIns_GatewaysRequests_Web.LogManagerObj.AddExceptionMessageToLog(ex, "clsMngIns_GatewaysRequests_Web.ConnectToGateway -> Login");
+                                        checkLoginObj.ResultCode = eCheckLoginResultCode.Error;
                                         checkLoginObj.ResultMessage = string.Format(MultiLanguageManagerObj.GetValue(prmLanguageName, "AP_Login_Message_Farm_ConnectError"), currRegisteredGatewayObj.GatewayAliasName);
                                     }
                                     #endregion
@@ -595,6 +608,8 @@ namespace DalraZo.WebAppBL.GatewaysRequests
                                 clsMngIns_GatewaysRequests_Web.LogManagerObj.AddRequestInfoMessageToLog("Web -> SaveGatewayInfo -> Before call gateway method", eLogActionType.WEB_OUT_GatewayConnection_SaveGatewayInfo_BeforeCallingMethod, gatewaySaveRequest);
                                 clsMngIns_GatewaysRequests_Web.Instace.CurrUser_ConnectedGatewayClient.SaveGatewayInfo(gatewaySaveRequest);
                                 var serviceReponse = clsMngIns_GatewaysRequests_Web.Instace.WaitForGatewayReponse<clsHelper_ServiceSaveReponse>(clsMngIns_GatewaysRequests_Web.Instace.CurrUser_ConnectedGatewayObj, gatewaySaveRequest.GatewayRequestMetadata.SpecificGatewayRequestID);
+                                if (serviceReponse == null || serviceReponse.ErrorObj != null)
+                                    throw new Exception("SaveGatewayInfo failed in gateway");
                                 clsMngIns_GatewaysRequests_Web.LogManagerObj.AddRequestInfoMessageToLog("Web -> SaveGatewayInfo -> Complete Process", eLogActionType.WEB_OUT_GatewayConnection_SaveGatewayInfo_Success, gatewaySaveRequest);
                             }
                         }
@@ -615,6 +630,8 @@ namespace DalraZo.WebAppBL.GatewaysRequests
                 clsMngIns_GatewaysRequests_Web.LogManagerObj.AddRequestInfoMessageToLog("Web -> SaveAlarmSettings -> Before call gateway method", eLogActionType.WEB_OUT_GatewayConnection_SaveGatewayInfo_BeforeCallingMethod, gatewaySaveRequest);
                 clsMngIns_GatewaysRequests_Web.Instace.CurrUser_ConnectedGatewayClient.SaveAlarmSettings(gatewaySaveRequest);
                 var serviceReponse = clsMngIns_GatewaysRequests_Web.Instace.WaitForGatewayReponse<clsHelper_ServiceSaveReponse>(clsMngIns_GatewaysRequests_Web.Instace.CurrUser_ConnectedGatewayObj, gatewaySaveRequest.GatewayRequestMetadata.SpecificGatewayRequestID);
+                if (serviceReponse == null || serviceReponse.ErrorObj != null)
+                    throw new Exception("SaveAlarmSettings failed in gateway");
                 clsMngIns_GatewaysRequests_Web.LogManagerObj.AddRequestInfoMessageToLog("Web -> SaveAlarmSettings -> Complete Process", eLogActionType.WEB_OUT_GatewayConnection_SaveGatewayInfo_Success, gatewaySaveRequest);
             }
 
@@ -693,7 +710,7 @@ namespace DalraZo.WebAppBL.GatewaysRequests
 
                 if (!currGatewayObj.IsConnected)
                 {
-                    clsMngIns_GatewaysRequests_Web.LogManagerObj.AddGatewayInfoMessageToLog("Gateway SignalR Communication Status Is ON While On The Server Its OFF", eLogActionType.WEB_IN_GatewayConnection_Disconnected, currGatewayObj.CommandHelpers.GatewayInfo);
+                    clsMngIns_GatewaysRequests_Web.LogManagerObj.AddGatewayInfoMessageToLog("Gateway SignalR Communication Status Is ON While On The Server Its OFF", eLogActionType.WEB_IN_GatewayConnection_Disconnected, currGatewayObj.CommandHelpers != null ? currGatewayObj.CommandHelpers.GatewayInfo : null);
 
                     LogManagerObj.AddInfoMessageToAllLogs("Unrecognized SignalR Connection At The Server, Reconnecting ...");
                 }
@@ -710,7 +727,13 @@ namespace DalraZo.WebAppBL.GatewaysRequests
             }
 
             if (dicServerRegionsUrls == null)
-                initGatewaysServerNavigationUrls();
+            {
+                lock (lockServerNavigationUrls)
+                {
+                    if (dicServerRegionsUrls == null)
+                        initGatewaysServerNavigationUrls();
+                }
+            }
 
             string gatewayServerUrl = clsMngStat_AppSettings.GetLatestVersionWebServerUrl(clsMngStat_AppSettings.RegionUrl);
             string currIterationServerUrl = gatewayServerUrl;
