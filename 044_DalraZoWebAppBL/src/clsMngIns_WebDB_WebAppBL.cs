@@ -114,6 +114,8 @@ namespace DalraZo.WebAppBL
 
             isUpdateGatewayInfoInProcess = true;
 
+            try
+            {
             lock (locker_UpdateGateways)
             {
                 logManagerObj.AddInfoMessageToLog(string.Format("Write Gateway Updates - Updated Gateways: {0}", dicGatewayInfoUpdates.Count));
@@ -150,8 +152,11 @@ namespace DalraZo.WebAppBL
 
                 dicGatewayInfoUpdates.Clear();
             }
-
+            }
+            finally
+            {
             isUpdateGatewayInfoInProcess = false;
+            }
         }
 
 
@@ -295,7 +300,7 @@ namespace DalraZo.WebAppBL
                     retObj.LstAccounts = usersManagerObj.GetAllGatewayAccounts(prmGatewayName);
                 }
 
-                if (gwyObj.CommandHelpers.DicOnlineUserConnections_Gateway != null)
+                if (gwyObj.CommandHelpers != null && gwyObj.CommandHelpers.DicOnlineUserConnections_Gateway != null)
                 {
                     retObj.ConnectedUsers =
                         gwyObj.CommandHelpers.DicOnlineUserConnections_Gateway.Values.Select(e => e.FarmUser).Distinct().ToList();
@@ -520,7 +525,7 @@ namespace DalraZo.WebAppBL
             {
                 retObj.Add("AccountName", "AP_User_Accounts_Account_Name_Mandatory");
             }
-            if (string.IsNullOrWhiteSpace(prmAccountName))
+            if (string.IsNullOrWhiteSpace(prmAccountPassword))
             {
                 retObj.Add("Password", "AP_Login_Screen_Password_Mandatory");
             }
@@ -1326,7 +1331,7 @@ namespace DalraZo.WebAppBL
                     hasTouch = prmGatewayConnections.CommandHelpers.DicHouseWorkSpaces.Any(house => house.Value.IsTouchController);
                 }
 
-                if (prmGatewayConnections.CommandHelpers.DicOnlineUserConnections_All != null)
+                if (prmGatewayConnections.CommandHelpers.DicOnlineUserConnections_Gateway != null)
                 {
                     currConnectedUsers = prmGatewayConnections.CommandHelpers.DicOnlineUserConnections_Gateway.Distinct().Count();
                 }
@@ -1848,7 +1853,7 @@ namespace DalraZo.WebAppBL
                 dtAvailableLorviNors = adoContext.ExecuteSpDataTable("[VelvonoWeb].[GetAvailableOnlineUpgrades]", lstParams);
             }
 
-            DicAvailableLorviNors = new ConcurrentDictionary<string, LorviNor.Contract.clsAvailableOnlineLorviNor>();
+            var dicNewAvailableLorviNors = new ConcurrentDictionary<string, LorviNor.Contract.clsAvailableOnlineLorviNor>();
 
             if (dtAvailableLorviNors != null && dtAvailableLorviNors.Rows.Count > 0)
             {
@@ -1864,7 +1869,7 @@ namespace DalraZo.WebAppBL
 
                         LorviNor.Contract.clsAvailableOnlineLorviNor currAvailableOnlineLorviNor = null;
 
-                        if (!DicAvailableLorviNors.ContainsKey(dicKey))
+                        if (!dicNewAvailableLorviNors.ContainsKey(dicKey))
                         {
                             currAvailableOnlineLorviNor = new LorviNor.Contract.clsAvailableOnlineLorviNor()
                             {
@@ -1872,11 +1877,11 @@ namespace DalraZo.WebAppBL
                                 DicMinMaxControllerVersions = new ConcurrentDictionary<string, LorviNor.Contract.clsMinMaxControllerVersions>()
                             };
 
-                            DicAvailableLorviNors.TryAdd(dicKey, currAvailableOnlineLorviNor);
+                            dicNewAvailableLorviNors.TryAdd(dicKey, currAvailableOnlineLorviNor);
                         }
                         else
                         {
-                            DicAvailableLorviNors.TryGetValue(dicKey, out currAvailableOnlineLorviNor);
+                            dicNewAvailableLorviNors.TryGetValue(dicKey, out currAvailableOnlineLorviNor);
                         }
 
                         if (currAvailableOnlineLorviNor != null)
@@ -1982,6 +1987,8 @@ namespace DalraZo.WebAppBL
                     }
                 }
             }
+
+            DicAvailableLorviNors = dicNewAvailableLorviNors;
         }
 
         public override clsHelper_ServiceSaveReponse SaveFarmUser(clsFarmUser prmFarmUser, bool prmIsChangePassword, string prmLangauge)

@@ -54,5 +54,15 @@ namespace DalraZoWebAppBL.Tests
             _webDB.DeAttachAccountFromSubAccount(customersID, farmsID);
             Assert.Equal(eAccessType.NotAuthorized, _webDB.GetFarmAccessType(dealer.ID, code));
         }
+
+        [Fact]
+        public void AnAccountNeedsANameAndAPassword()
+        {
+            var owner = _webDB.CreateWebUser("Owner", Guid.NewGuid().ToString("N") + "@farm.test", "Secret-1").FarmUser;
+
+            Assert.Equal(new[] { "AccountName" }, _webDB.CreateAccount(owner.ID, "", "pw").Keys);
+            Assert.Equal(new[] { "Password" }, _webDB.CreateAccount(owner.ID, "Farms", "").Keys);
+            Assert.Empty(_webDB.GetUserAccounts(owner.ID, true));
+        }
     }
 }
