@@ -90,7 +90,7 @@ namespace DalraZo.WebSite
             {
                 DalraZo.WebSite.clsGlobals.InitWebMode();
                 Newtonsoft.Json.JsonSerializer jsonSerializer = (Newtonsoft.Json.JsonSerializer)Microsoft.AspNet.SignalR.GlobalHost.DependencyResolver.GetService(typeof(Newtonsoft.Json.JsonSerializer));
-                jsonSerializer.TypeNameHandling = Newtonsoft.Json.TypeNameHandling.All;
+                jsonSerializer.TypeNameHandling = Newtonsoft.Json.TypeNameHandling.None;
                 jsonSerializer.DateTimeZoneHandling = Newtonsoft.Json.DateTimeZoneHandling.Unspecified;
                 jsonSerializer.ReferenceLoopHandling = Newtonsoft.Json.ReferenceLoopHandling.Ignore;
                 DalraZo.Core.BaseClasses.clsMngIns_GatewaysRequests_Web.Instace.InitSignalr(app);
