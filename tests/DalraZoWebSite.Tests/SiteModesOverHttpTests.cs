@@ -261,6 +261,8 @@ namespace DalraZoWebSite.Tests
 
                 // the gateway's farm users, asked through the central site
                 Assert.Equal("admin", (string)post(central + "GetFarmUsers", "{}", userToken, farmConnectionToken)["reponseObj"][0]["UserName"]);
+                // a collected file asked through the central site: the gateway's answer comes back
+                Assert.NotNull(post(central + "Collect_DownloadFile", new JObject { ["prmFileName"] = "collect.txt" }.ToString(), userToken, farmConnectionToken)["reponseObj"]);
 
                 // the farm's rescan asked through the central site, and its scan status from the gateway
                 post(central + "InitializeVelvonoNet", new JObject { ["prmMaxHousesToScan"] = 2, ["prmListOfHousesToRescan"] = new JArray(2) }.ToString(), userToken, farmConnectionToken);

@@ -212,6 +212,7 @@ namespace DalraZo.WebSite.Services
 
 									dynamic lstValidationNotifications =  gatewayResponseObj.ResultsObj;
 									clsMngIns_GatewaysRequests_Web.LogManagerObj.AddCommandDataMessageToLog("Web -> Collect_SaveCollect -> Complete Process", eLogActionType.Collect_SaveCollect, gatewayResponseObj);
+									response = responseFactoryObj.CreateResponse(new clsHelper_ServiceSaveReponse(0, lstValidationNotifications));
 								}
 							}
 
