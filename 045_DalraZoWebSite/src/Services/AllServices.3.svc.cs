@@ -129,6 +129,9 @@ namespace DalraZo.WebSite.Services
                         break;
                 }
 
+                if (retServiceResponse == null)
+                    retServiceResponse = fctResponse.CreateResponse(rspnAdmFrmDtls);
+
 
 
             }
@@ -309,7 +312,9 @@ namespace DalraZo.WebSite.Services
             }
             catch (Exception e)
             {
-                clsGlobals.LogManagerObj.AddExceptionMessageToLog(e, "AllServices.RegisterGatewayToWeb");
+                string strMessageDetails = clsGlobals.LogManagerObj.AddExceptionMessageToLog(e, "AllServices.RegisterGatewayToWeb");
+                response = new clsHelper_ServiceSaveReponse(0, new List<clsValidationNotification>());
+                response.lstValidationNotifications.Add(new clsValidationNotification() { Message = strMessageDetails });
             }
 
             return response;
@@ -324,7 +329,7 @@ namespace DalraZo.WebSite.Services
         public clsHelper_ServiceResponse<bool> Logout()
         {
             clsHelper_ServiceResponse<bool>.Factory fctResponse = new clsHelper_ServiceResponse<bool>.Factory();
-            clsHelper_ServiceResponse<bool> retServiceResponse;
+            clsHelper_ServiceResponse<bool> retServiceResponse = null;
             string strMessageDetails = "";
             try
             {
@@ -374,8 +379,11 @@ namespace DalraZo.WebSite.Services
                         break;
                 }
 
-                retServiceResponse = fctResponse.CreateResponse(callResponse);
-                retServiceResponse.ErrorObj = resError;
+                if (retServiceResponse == null)
+                {
+                    retServiceResponse = fctResponse.CreateResponse(callResponse);
+                    retServiceResponse.ErrorObj = resError;
+                }
             }
             catch (Exception e)
             {
