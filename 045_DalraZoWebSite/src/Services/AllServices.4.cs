@@ -92,6 +92,11 @@ namespace DalraZo.WebSite.Services {
                     //-----------------------------
                     case Contract.Enums.eRuntimeModes.WCF_Local:
                         Core.clsFarmUser currFarmUser = Core.BaseClasses.clsMngIns_GatewaysRequests_Web.Instace.CurrUser;
+                        if (currFarmUser == null)
+                        {
+                            svcRes = svcResponseFactory.CreateNotInSessionResponse(string.Empty);
+                            break;
+                        }
                         foreach (string accountName in prmLstNewAccountsNames)
                         {
                             Dictionary<string, string> newAccountResponse = clsGlobals.WebDBObj.CreateAccount(currFarmUser.ID,
