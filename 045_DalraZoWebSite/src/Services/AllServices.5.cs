@@ -242,7 +242,12 @@ namespace DalraZo.WebSite.Services
                                                                                            objConnectedGatewayObj,
                                                                                            objGatewayRequest.GatewayRequestMetadata.SpecificGatewayRequestID);
 
-                                objResultsResponse = objGatewayResponse.ResultsObj;
+                                if (objGatewayResponse != null)
+                                {
+                                    objResponseError = objGatewayResponse.ErrorObj;
+
+                                    objResultsResponse = objGatewayResponse.ResultsObj;
+                                }
 
                                 clsMngIns_GatewaysRequests_Web.LogManagerObj.AddRequestInfoMessageToLog("Web -> RNBL_GetMenu -> Complete Process", eLogActionType.Web_GetMenu_CompleteProcess, objGatewayResponse);
                             }
