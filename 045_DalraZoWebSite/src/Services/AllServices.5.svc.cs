@@ -137,6 +137,10 @@ namespace DalraZo.WebSite.Services
                         //I did not use NEW object because the main Issue that need to be handled, is
                         //  to be able to see the Sub Account.
                         //  All the other settings do not matter!
+                        if (clsMngIns_GatewaysRequests_Web.Instace.CurrUser == null)
+                        {
+                            return respFactory.CreateNotInSessionResponse(string.Empty);
+                        }
                         var lstValidationsCode = clsGlobals.WebDBObj.DeAttachAccountFromSubAccount(prmAccountID, prmSubAccountID);
                         results = new clsHelper_ServiceSaveReponse(0, lstValidationsCode);
                         break;
@@ -178,6 +182,10 @@ namespace DalraZo.WebSite.Services
                         //I did not use NEW object because the main Issue that need to be handled, is
                         //  to be able to see the Sub Account.
                         //  All the other settings do not matter!
+                        if (clsMngIns_GatewaysRequests_Web.Instace.CurrUser == null)
+                        {
+                            return respFactory.CreateNotInSessionResponse(string.Empty);
+                        }
                         var lstValidationsCode = clsGlobals.WebDBObj.AttachAccountToSubAccount(prmAccountID, prmSubAccountID, prmAccessTypeID);
                         results = new clsHelper_ServiceSaveReponse(0, lstValidationsCode);
                         break;
@@ -214,6 +222,10 @@ namespace DalraZo.WebSite.Services
                 switch (clsMngStat_AppSettings.RuntimeMode)
                 {
                     case eRuntimeModes.Web:
+                        if (clsMngIns_GatewaysRequests_Web.Instace.CurrUser == null)
+                        {
+                            return respFactory.CreateNotInSessionResponse(string.Empty);
+                        }
                         results = clsGlobals.WebDBObj.GetUserByEmail(prmUserEmail);
                         break;
 
