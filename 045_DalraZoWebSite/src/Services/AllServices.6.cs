@@ -107,6 +107,7 @@ namespace DalraZo.WebSite.Services
                 if ((clsMngStat_AppSettings.RuntimeMode == eRuntimeModes.Simulator) || (CurrUser != null))
                 {
                     ServiceResponse = ResponseFactory.CreateResponse(ResultsObj);
+                    ServiceResponse.ErrorObj = ResponseError;
                 }
                 else
                 {
