@@ -101,7 +101,7 @@ namespace DalraZo.WebSite.Services
                     if (CurrFarmUser.IsFarmAdmin || CurrFarmUser.ID == prmFarmUser.ID)
                     {
                         ResultObj = ResponseFactObj.CreateResponse(SaveResponseObj);
-                        if (SaveResponseObj.isValid && CurrFarmUser.ID == prmFarmUser.ID)
+                        if (SaveResponseObj != null && SaveResponseObj.isValid && CurrFarmUser.ID == prmFarmUser.ID)
                         {
                             prmFarmUser.UserToken = CurrFarmUser.UserToken;
                             clsFarmUser.SetUserSession(prmFarmUser);
