@@ -24,6 +24,8 @@ namespace DalraZo.WebSite.Services
 
         public static ConcurrentDictionary<String, ConcurrentDictionary<String, clsUserConnection>> DicUserConnectionsByUserToken = new ConcurrentDictionary<String, ConcurrentDictionary<String, clsUserConnection>>();
 
+        private static readonly object m_objUserConnectionsLock = new object();
+
         #endregion
 
         #region Operations
@@ -87,11 +89,14 @@ namespace DalraZo.WebSite.Services
                     //1. Insert connection to general connections diction
                     if (objFarmUser != null)
                     {
-                        if (DicUserConnectionsByUserToken.ContainsKey(objUserConnection.FarmUser.UserToken) == false)
+                        lock (m_objUserConnectionsLock)
                         {
-                            DicUserConnectionsByUserToken.TryAdd(objUserConnection.FarmUser.UserToken, new ConcurrentDictionary<string, clsUserConnection>());
+                            if (DicUserConnectionsByUserToken.ContainsKey(objUserConnection.FarmUser.UserToken) == false)
+                            {
+                                DicUserConnectionsByUserToken.TryAdd(objUserConnection.FarmUser.UserToken, new ConcurrentDictionary<string, clsUserConnection>());
+                            }
+                            DicUserConnectionsByUserToken[objUserConnection.FarmUser.UserToken].TryAdd(Context.ConnectionId, objUserConnection);
                         }
-                        DicUserConnectionsByUserToken[objUserConnection.FarmUser.UserToken].TryAdd(Context.ConnectionId, objUserConnection);
 
                         if (objUserConnection.FarmUser.IsMarkedForRemove == true)
                         {
@@ -182,17 +187,20 @@ namespace DalraZo.WebSite.Services
                 }
 
                 ///1. Remove UserIDConnection
-                if (DicUserConnectionsByUserToken.ContainsKey(sUserToken) && DicUserConnectionsByUserToken[sUserToken].ContainsKey(Context.ConnectionId))
+                lock (m_objUserConnectionsLock)
                 {
-                    clsUserConnection objUserConnection;
-
-                    DicUserConnectionsByUserToken[sUserToken].TryRemove(Context.ConnectionId, out objUserConnection);
-
-                    if (DicUserConnectionsByUserToken[sUserToken].Count == 0)
+                    if (DicUserConnectionsByUserToken.ContainsKey(sUserToken) && DicUserConnectionsByUserToken[sUserToken].ContainsKey(Context.ConnectionId))
                     {
-                        ConcurrentDictionary<String, clsUserConnection> dicConnection;
+                        clsUserConnection objUserConnection;
 
-                        DicUserConnectionsByUserToken.TryRemove(sUserToken, out dicConnection);
+                        DicUserConnectionsByUserToken[sUserToken].TryRemove(Context.ConnectionId, out objUserConnection);
+
+                        if (DicUserConnectionsByUserToken[sUserToken].Count == 0)
+                        {
+                            ConcurrentDictionary<String, clsUserConnection> dicConnection;
+
+                            DicUserConnectionsByUserToken.TryRemove(sUserToken, out dicConnection);
+                        }
                     }
                 }
 
