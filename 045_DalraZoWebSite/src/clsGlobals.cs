@@ -359,6 +359,7 @@ namespace DalraZo.WebSite
                     clsMngIns_GatewaysRequests_Web.Instace.OnSystemNotification += DalraZo.WebSite.Services.clsGatewayAndWebNotifications.OnSystemNotification;
                     clsMngIns_GatewaysRequests_Web.Instace.OnSystemStateChanged += DalraZo.WebSite.Services.clsGatewayAndWebNotifications.OnSystemStateChanged;
                     clsMngIns_GatewaysRequests_Web.Instace.OnTempReminderMsgShow += DalraZo.WebSite.Services.clsGatewayAndWebNotifications.OnTempReminderMsgShow;
+                    clsMngIns_GatewaysRequests_Web.Instace.OnWarningMsgShow += DalraZo.WebSite.Services.clsGatewayAndWebNotifications.OnWarningMsgShow;
                     clsMngIns_GatewaysRequests_Web.Instace.OnSendToAllStatus += DalraZo.WebSite.Services.clsGatewayAndWebNotifications.OnSendToAllStatus;
                     clsMngIns_GatewaysRequests_Web.Instace.OnGatewayDisconnected += DalraZo.WebSite.Services.clsGatewayAndWebNotifications.OnGatewayDisconnected;
                     clsMngIns_GatewaysRequests_Web.Instace.OnGatewayConnected += DalraZo.WebSite.Services.clsGatewayAndWebNotifications.OnGatewayConnected;
@@ -399,6 +400,7 @@ namespace DalraZo.WebSite
                 clsRNBLAPI_Gateway.OnSystemNotification += DalraZo.WebSite.Services.clsGatewayAndWebNotifications.OnSystemNotification;
                 clsRNBLAPI_Gateway.OnSystemStateChanged += DalraZo.WebSite.Services.clsGatewayAndWebNotifications.OnSystemStateChanged;
                 clsRNBLAPI_Gateway.OnTempReminderMsgShow += DalraZo.WebSite.Services.clsGatewayAndWebNotifications.OnTempReminderMsgShow;
+                clsRNBLAPI_Gateway.OnWarningMsgShow += DalraZo.WebSite.Services.clsGatewayAndWebNotifications.OnWarningMsgShow;
                 clsRNBLAPI_Gateway.OnSendToAllStatus += DalraZo.WebSite.Services.clsGatewayAndWebNotifications.OnSendToAllStatus;
                 clsMngIns_WebServerRequests_Gateway.OnUnifiedDashboardDataChanged += DalraZo.WebSite.Services.clsGatewayAndWebNotifications.OnUnifiedDashboardDataChanged;
                 clsMngIns_WebServerRequests_Gateway.OnHouseDashboardDataChanged += DalraZo.WebSite.Services.clsGatewayAndWebNotifications.OnHouseDashboardDataChanged;

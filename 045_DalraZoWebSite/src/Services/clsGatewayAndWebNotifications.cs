@@ -454,7 +454,7 @@ namespace DalraZo.WebSite.Services
                     {
                         if (prmRoomNumber == 0 || lConUser.ConnectedRoomNumber == prmRoomNumber)
                         {
-                            lHub.Clients.Client(lConUser.SignalrConnectionId).onTempReminderMsgShow(prmWarningMsgClone, prmHouseNumber);
+                            lHub.Clients.Client(lConUser.SignalrConnectionId).onWarningMsgShow(prmWarningMsgClone, prmHouseNumber);
                         }
                     }
                 }
