@@ -721,9 +721,10 @@ namespace DalraZo.WebAppBL.GatewaysRequests
 
         public override string GetGatewayServerUrl(clsGatewayInfo prmGatewayInfo)
         {
-            if (string.IsNullOrWhiteSpace(clsMngStat_AppSettings.RegionUrl) && HttpContext.Current != null && HttpContext.Current.Request != null)
+            string regionUrl = clsMngStat_AppSettings.RegionUrl;
+            if (string.IsNullOrWhiteSpace(regionUrl) && HttpContext.Current != null && HttpContext.Current.Request != null)
             {
-                clsMngStat_AppSettings.RegionUrl = HttpContext.Current.Request.Url.GetLeftPart(UriPartial.Authority) + HttpContext.Current.Request.ApplicationPath;                
+                regionUrl = HttpContext.Current.Request.Url.GetLeftPart(UriPartial.Authority) + HttpContext.Current.Request.ApplicationPath;                
             }
 
             if (dicServerRegionsUrls == null)
@@ -735,7 +736,7 @@ namespace DalraZo.WebAppBL.GatewaysRequests
                 }
             }
 
-            string gatewayServerUrl = clsMngStat_AppSettings.GetLatestVersionWebServerUrl(clsMngStat_AppSettings.RegionUrl);
+            string gatewayServerUrl = clsMngStat_AppSettings.GetLatestVersionWebServerUrl(regionUrl);
             string currIterationServerUrl = gatewayServerUrl;
             if (prmGatewayInfo != null && !string.IsNullOrWhiteSpace(prmGatewayInfo.GatewayVersion) && dicServerRegionsUrls != null && dicGatewaysServerNavigationUrls != null)
             {

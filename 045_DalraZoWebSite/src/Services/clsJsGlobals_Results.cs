@@ -508,12 +508,11 @@ namespace DalraZo.WebSite.Services
                 string ret = null;
                 if (clsMngStat_AppSettings.RuntimeMode == DalraZo.Contract.Enums.eRuntimeModes.Central_Farm_Web)
                 {
-                    if (string.IsNullOrWhiteSpace(clsMngStat_AppSettings.RegionUrl) && HttpContext.Current != null && HttpContext.Current.Request != null)
-                    {
-                        clsMngStat_AppSettings.RegionUrl = HttpContext.Current.Request.Url.GetLeftPart(UriPartial.Authority) + HttpContext.Current.Request.ApplicationPath;
-                    }
-
                     ret = clsMngStat_AppSettings.RegionUrl;
+                    if (string.IsNullOrWhiteSpace(ret) && HttpContext.Current != null && HttpContext.Current.Request != null)
+                    {
+                        ret = HttpContext.Current.Request.Url.GetLeftPart(UriPartial.Authority) + HttpContext.Current.Request.ApplicationPath;
+                    }
                 }
                 return ret;
             }
