@@ -21,6 +21,8 @@ namespace UpdateFirmare
         private string m_strFirmWareUpdateExeFile = String.Empty;
         private string m_strPowerFolder = String.Empty;
         private ManualResetEvent EventTaskFinished = new ManualResetEvent(false);
+        private FileSystemWatcher m_watcher;
+        private FileSystemWatcher m_watcherDump;
 
 
         #endregion
@@ -30,7 +32,7 @@ namespace UpdateFirmare
         {
             Directory.CreateDirectory("c:\\temp");
             MyString = "FirmwareUpdate";
-            tw = new StreamWriter(m_strDebugFile, false);
+            tw = TextWriter.Synchronized(new StreamWriter(m_strDebugFile, false));
             tw.WriteLine("Starting the proccess !");
         }
 
@@ -63,6 +65,8 @@ namespace UpdateFirmare
             }
             finally
             {
+                if (m_watcher != null) m_watcher.Dispose();
+                if (m_watcherDump != null) m_watcherDump.Dispose();
                 tw.Close();
             }
         }
@@ -116,13 +120,15 @@ namespace UpdateFirmare
         public static bool SafeWrite(string fileName, string content)
         {
             bool bRetVal = false;
+            string tempFileName = null;
             try
             {
-                var tempFileName = Path.GetTempFileName();
+                tempFileName = Path.GetTempFileName();
                 File.WriteAllText(tempFileName, content);
 
                 if (!SafeDelete(fileName))
                 {
+                    SafeDelete(tempFileName);
                     return false; //just safty as we dont really care if we have deleted
                 }
                 
@@ -131,6 +137,7 @@ namespace UpdateFirmare
             }
             catch (Exception)
             {
+                if (tempFileName != null) SafeDelete(tempFileName);
                 bRetVal = false;
             }
             return bRetVal;
@@ -172,7 +179,7 @@ namespace UpdateFirmare
                 string strReqestFullPowerFile = String.Empty;
                 strReqestFullPowerFile = Path.Combine(m_strPowerFolder, "powerfolder_InBox");
                 strReqestFullPowerFile = Path.Combine(strReqestFullPowerFile, sFileRequest);
-                FileSystemWatcher watcher = new FileSystemWatcher();
+                FileSystemWatcher watcher = m_watcher = new FileSystemWatcher();
                 //Set file system watcher to wait to complete that is the file should complete on path powerfolder_Complete
                 string strFilePathWait = Path.Combine(m_strPowerFolder, "powerfolder_Complete");
                 watcher.Path = strFilePathWait;
@@ -188,7 +195,7 @@ namespace UpdateFirmare
                 }
 
                 //Set file system watcher to wait while firmware can be update and ended with dump contact the ups
-                FileSystemWatcher watcherDump = new FileSystemWatcher();
+                FileSystemWatcher watcherDump = m_watcherDump = new FileSystemWatcher();
                 string strFilePathWaitDump = Path.Combine(m_strPowerFolder, "powerfolder_Dumped");
                 watcherDump.Path = strFilePathWaitDump;
                 watcherDump.Created += OnDumped;
@@ -243,7 +250,13 @@ namespace UpdateFirmare
             }
             catch (Exception ex)
             {
-                tw.WriteLine(ex.ToString());
+                try
+                {
+                    tw.WriteLine(ex.ToString());
+                }
+                catch (Exception)
+                {
+                }
             }
         }
 
@@ -313,13 +326,19 @@ namespace UpdateFirmare
             }
             catch (Exception ex)
             {
-                tw.WriteLine(ex.ToString());
+                try
+                {
+                    tw.WriteLine(ex.ToString());
+                }
+                catch (Exception)
+                {
+                }
             }
 
         }
 
 
-        private async void MoveFile(string sourceFile, string destinationFile)
+        private void MoveFile(string sourceFile, string destinationFile)
         {
             try
             {
@@ -327,7 +346,7 @@ namespace UpdateFirmare
                 {
                     using (FileStream destinationStream = File.Create(destinationFile))
                     {
-                        await sourceStream.CopyToAsync(destinationStream);
+                        sourceStream.CopyTo(destinationStream);
                         sourceStream.Close();
                         File.Delete(sourceFile);
                     }
