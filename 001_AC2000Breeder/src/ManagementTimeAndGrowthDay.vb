@@ -79,6 +79,7 @@ Public Class ManagementTimeAndGrowthDay
             strError = strError & " Failed to transmit  Day Cycle table"
         End If
 
+        blnTransmitRes = (strError = "")
         If Not blnTransmitRes Then
             Utilities.WriteErrorToFile("ManagementTimeAndGrowth", "TransmitData", 0, 0, strError)
         End If
