@@ -84,10 +84,10 @@ Public Class MortalityManagement
         m_objFemaleMortalityUpdate.CopyData(DataDirection.Write)
 
         ' Both are sent to m_intControllerID at offset 0 whatever Primery and offset are. The
-        ' female send runs even if the male one returns True, and the result is True if either
+        ' female send runs whatever the male one returns, and the result is True only if both
         ' returned True.
         CommandFailure = m_objMaleMortalityUpdate.TransmitData(m_intControllerID, 0)
-        CommandFailure = m_objFemaleMortalityUpdate.TransmitData(m_intControllerID, 0) Or CommandFailure
+        CommandFailure = m_objFemaleMortalityUpdate.TransmitData(m_intControllerID, 0) And CommandFailure
 
         Return CommandFailure
 

@@ -308,9 +308,8 @@ Public Class BirdsInventory
     End Sub
 
     ''' <summary>
-    ''' Sends the initial counts, then male mortality, then female mortality. Each send overwrites
-    ''' result, so the return reflects only the female send. An exception returns False after any
-    ''' sends already made.
+    ''' Sends the initial counts, then male mortality, then female mortality. The return is True
+    ''' only if every send succeeded. An exception returns False after any sends already made.
     ''' </summary>
     Public Overrides Function TransmitData(Primery As Byte, offset As UShort) As Boolean
         Try
@@ -318,9 +317,9 @@ Public Class BirdsInventory
             m_objInitiatePoultry.CopyData(0)
             result = m_objInitiatePoultry.TransmitData(Primery, offset)
             m_objMaleMortalityUpdate.CopyData(DataDirection.WriteToBuffer)
-            result = m_objMaleMortalityUpdate.TransmitData(Primery, offset)
+            result = m_objMaleMortalityUpdate.TransmitData(Primery, offset) And result
             m_objFemaleMortalityUpdate.CopyData(DataDirection.WriteToBuffer)
-            result = m_objFemaleMortalityUpdate.TransmitData(Primery, offset)
+            result = m_objFemaleMortalityUpdate.TransmitData(Primery, offset) And result
             Return result
         Catch ex As Exception
             Return False

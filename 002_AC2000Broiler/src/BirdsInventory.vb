@@ -266,7 +266,8 @@ Public Class BirdsInventory
             Dim Res = m_obj_MortalityUpdate.TransmitData(Primery, offset)
 
             m_obj_InitiatePoultry.CopyData(DataDirection.StructToData)
-            Res = m_obj_InitiatePoultry.TransmitData(Primery, offset)
+            Res = m_obj_InitiatePoultry.TransmitData(Primery, offset) And Res
+            If Not Res Then Return False
         Catch ex As Exception
             Return False
         End Try

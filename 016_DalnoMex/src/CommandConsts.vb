@@ -1180,7 +1180,7 @@ Public Enum DataDirection
     DIR_SET = DATA_TO_CONTROLLER
     eFromControllerToDataGrid = DATA_TO_PC
     eFromDataGridToController = DATA_TO_CONTROLLER
-    enDataToTable = DATA_TO_PC
+    enDataToTable = DATA_TO_CONTROLLER
     enTableToData = DATA_TO_CONTROLLER
     eReadFromLocalBuffer = DATA_TO_PC
     FROM_METHOD_RETURN = DATA_TO_PC
@@ -1251,7 +1251,7 @@ Public Enum DataDirection
     SendToController = DATA_TO_CONTROLLER
     SetData = DATA_TO_CONTROLLER
     SHORT_TO_WORD = DATA_TO_CONTROLLER
-    StructToData = DATA_TO_PC
+    StructToData = DATA_TO_CONTROLLER
     StructToTable = DATA_TO_PC
     TableToStruct = DATA_TO_CONTROLLER
     TO_CONTROLLER = DATA_TO_CONTROLLER

@@ -182,4 +182,142 @@ Public Class BroilerTablesTests
         Assert.Equal(SensorsTemperatureLimits.ST_LIMIT_0_TO_50, objComm.DefSensorTemperatureLimit)
         Assert.Equal(1, CInt(objComm.DefMinMax))
     End Sub
+
+    ''' <summary>
+    ''' Version 2 configuration (18): seven bytes, five open and five close Int16, empty house last.
+    ''' </summary>
+    <Fact>
+    Public Sub AConfigurationSavedUneditedGoesBackAsItWasRead()
+        Dim buf(27) As Byte
+        buf(0) = 1 : buf(6) = 2 : buf(7) = 30 : buf(27) = 1
+        m_objController.Tables(18) = CType(buf.Clone(), Byte())
+        Dim objTable As New Configuration
+        objTable.InitializeTable(Prefs(Command(18, 28, 2)))
+        Assert.True(objTable.ReadData(5))
+        objTable.CopyData(DataDirection.DATA_TO_PC)
+
+        objTable.UpdateStruct(Grid(objTable))
+        objTable.CopyData(DataDirection.DATA_TO_CONTROLLER)
+        Assert.True(objTable.TransmitData(5))
+        Assert.Equal(buf, m_objController.Tables(18))
+    End Sub
+
+    ''' <summary>
+    ''' Vent levels (19): 20 records of fan mask (Int16), on, off, diff (Single), speed and, from
+    ''' version 3, speed2; the curtain openings come from the curtain levels (20).
+    ''' </summary>
+    <Theory, InlineData(2, 15), InlineData(3, 16)>
+    Public Sub TheVentLevelsKeepTwentyLevelsAcrossReadsAndSends(ByVal intVersion As Integer, ByVal intRecordSize As Integer)
+        Dim buf(20 * intRecordSize - 1) As Byte
+        Array.Copy(Bytes(5S, 20.0F, 19.0F, 1.0F), buf, 14)
+        m_objController.Tables(19) = CType(buf.Clone(), Byte())
+        Dim objTable As New InstVentLevels
+        objTable.InitializeTable(Prefs(Command(19, buf.Length, intVersion), Command(20, 100)))
+        Assert.True(objTable.ReadData(5))
+        objTable.CopyData(DataDirection.DATA_TO_PC)
+        objTable.CopyData(DataDirection.DATA_TO_PC)
+
+        Dim dg = Grid(objTable)
+        Assert.Equal(20, dg.TheDataTable.Rows.Count)
+        Assert.Equal({"1", "3", "0"}, {1, 2, 3}.Select(Function(c) dg(0, c).ToString).ToArray())
+        ' Diff allows up to 20 levels and the first curtain, the column after it, up to 100%.
+        Dim intDiff = 12 + If(intVersion = 3, 5, 4)
+        Assert.Equal({"20", "100"}, {intDiff, intDiff + 1}.Select(Function(c) objTable.GetMinMaxValue(0, c, dg.TheDataTable, Nothing).MaxValue.ToString).ToArray())
+
+        objTable.UpdateStruct(dg)
+        objTable.CopyData(DataDirection.DATA_TO_CONTROLLER)
+        Assert.True(objTable.TransmitData(5, 0))
+        Assert.Equal(buf, m_objController.Tables(19))
+        Assert.Equal(20, Grid(objTable).TheDataTable.Rows.Count)
+    End Sub
+
+    ''' <summary>
+    ''' Feed inventory (54), one Single: a supply entered on row 0 raises the inventory row, and
+    ''' that row is what goes out.
+    ''' </summary>
+    <Fact>
+    Public Sub AFeedSupplyIsAddedToTheInventoryOnce()
+        m_objController.Tables(54) = Bytes(120.0F)
+        Dim objTable As New ManagementFeedInventory
+        objTable.InitializeTable(Prefs(Command(54, 4)))
+        Assert.True(objTable.ReadData(5))
+        objTable.CopyData(DataDirection.DATA_TO_PC)
+        Dim dg = Grid(objTable)
+        dg.TheDataTable = objTable.CheckValidation("30", 0, 1, dg.TheDataTable).CheckValidationChanges
+        Assert.Equal("150", dg(1, 1).ToString)
+
+        objTable.UpdateStruct(dg)
+        objTable.CopyData(DataDirection.DATA_TO_CONTROLLER)
+        Assert.True(objTable.TransmitData(5))
+        Assert.Equal(150.0F, BitConverter.ToSingle(m_objController.Tables(54), 0))
+    End Sub
+
+    ''' <summary>
+    ''' Mortality history (66) of versions 8 to 13, eight bytes a day: day, dead, culled, removed.
+    ''' </summary>
+    <Fact>
+    Public Sub TheCulledBirdsAddUpDayByDayInTheMortalityHistory()
+        m_objController.Tables(66) = Bytes(1S, 4S, 2S, 0S, 2S, 1S, 3S, 0S)
+        Dim objHistory As New NewHistoryMortalityVer8_13
+        objHistory.InitializeTable(Prefs(Command(66, 0)))
+
+        Dim dt = ReadHistory(objHistory, 2, 0)
+        Assert.Equal({"2", "5"}, dt.AsEnumerable().Select(Function(r) r("CulledAccumulate").ToString).ToArray())
+    End Sub
+
+    ''' <summary>
+    ''' Last weighings (76): 128 Int16 and a pointer byte for each scale; a house weighing on one
+    ''' scale leaves the other's pointer at 0.
+    ''' </summary>
+    <Fact>
+    Public Sub TheLastWeighingsOfOneScaleAreShownWhenTheOtherHasNone()
+        Dim buf(513) As Byte
+        Array.Copy(Bytes(2125S, 2250S, 2500S), buf, 6)
+        buf(256) = 3
+        m_objController.Tables(76) = buf
+        Dim objTable As New NewLast100Weights
+        objTable.InitializeTable(Prefs(Command(76, 514)))
+        Assert.True(objTable.ReadData(5))
+        objTable.CopyData(DataDirection.DATA_TO_PC)
+
+        Dim dg = Grid(objTable)
+        Assert.Equal({"3", "2.5", "1", "2.125"}, {dg(0, 0), dg(0, 1), dg(2, 0), dg(2, 1)}.Select(Function(o) o.ToString).ToArray())
+    End Sub
+
+    ''' <summary>
+    ''' Scale history (75), versions 1 and 2: weight, count and deviation (Int16) of each scale, a
+    ''' spare Int16, then a uniformity byte each; the common column weighs each scale by its count.
+    ''' </summary>
+    <Fact>
+    Public Sub TheCommonUniformityWeighsEachScaleByItsCount()
+        m_objController.Tables(75) = Bytes(2000S, 2100S, 50S, 150S, 100S, 120S, 0S, CByte(80), CByte(60))
+        Dim objHistory As New NewScaleHistory
+        objHistory.InitializeTable(Prefs(Command(75, 0)))
+
+        Dim dt = ReadHistory(objHistory, 1, 0)
+        Assert.Equal("65.00", dt.Rows(0)("Common_Uniformity").ToString)
+    End Sub
+
+    ''' <summary>
+    ''' Birds inventory (12): the day's dead and culled birds go out in the mortality update (68),
+    ''' two UInt16.
+    ''' </summary>
+    <Fact>
+    Public Sub TheInventorysDailyMortalityIsSent()
+        Dim objTable As New BirdsInventory
+        objTable.InitializeTable(Prefs(Command(12, 0), Command(68, 4), Command(24, 4)))
+        ' The grid's columns in the order of the metadata's fields (029's AC2000 grids metadata).
+        Dim dtMDT As New DataTable
+        dtMDT.Columns.Add("FieldName") : dtMDT.Columns.Add("FromCol", GetType(Integer))
+        For Each strField In {"birds_placed", "deadbirds_update", "deadbirds_daily", "culledbirds_update", "culledbirds_daily", "birdcount"}
+            dtMDT.Rows.Add("bird_inventory_" & strField, dtMDT.Rows.Count)
+        Next
+        objTable.MetadataTable = dtMDT
+        Dim dg = Grid(objTable)
+        dg(0, 2) = "4" : dg(0, 4) = "2"
+
+        objTable.UpdateStruct(dg)
+        objTable.TransmitData(5, 0)
+        Assert.Equal(Bytes(4US, 2US), m_objController.Tables(68))
+    End Sub
 End Class
