@@ -127,12 +127,12 @@ Public Class MaleFemaleCurve
 
     Public Overrides Function TransmitData(ByVal Primery As Byte, ByVal offset As UShort) As Boolean
 
-        ' The female curve is sent first and its result is not returned; only the male send
-        ' decides the return value.
-        MyBase.TransmitData(Primery, offset)
+        ' The female curve is sent first. The returned value is True only if both the female and
+        ' the male transmissions succeed.
+        Dim boolFemaleSent As Boolean = MyBase.TransmitData(Primery, offset)
         ' The male buffer is refilled from its curve before it is sent.
         m_objCurveMale.CopyData(DataDirection.Write)
-        Return m_objCurveMale.TransmitData(Primery, offset)
+        Return m_objCurveMale.TransmitData(Primery, offset) AndAlso boolFemaleSent
 
     End Function
 End Class

@@ -359,12 +359,13 @@ Public Class MaleFemaleCurve
 #Region "2. Protected"
     Public Overrides Function TransmitData(ByVal Primery As Byte, ByVal offset As UInt16) As Boolean
 
-        ' The female curve is sent first. Its result is not checked, so the returned value
-        ' reflects only the male transmission.
-        MyBase.TransmitData(Primery, offset)
+        ' The female curve is sent first. The returned value is True only if both the female and
+        ' the male transmissions succeed.
+        Dim boolFemaleSent As Boolean = MyBase.TransmitData(Primery, offset)
         ' The male buffer is refilled from the edited values just before sending.
         Me.m_objCurveMale.CopyData(DataDirection.ToDevice)
-        Return Me.m_objCurveMale.TransmitData(Primery, offset)
+        Dim boolMaleSent As Boolean = Me.m_objCurveMale.TransmitData(Primery, offset)
+        Return boolFemaleSent AndAlso boolMaleSent
 
     End Function
 #End Region
