@@ -55,9 +55,10 @@ Public Class Configuration
     End Sub
     ''' <summary>
     ''' The version 2 layout has a single speed row at 3 instead of the two analog output rows, so
-    ''' every following row is one lower than in version 3. Row 0 is not written here.
+    ''' every following row is one lower than in version 3.
     ''' </summary>
     Public Overrides Sub UpdateDataGridVer2(ByRef dg_table As DalnoMex.datagridTable)
+        dg_table(0, 1, ) = m_structConfig.empty_house
         dg_table(1, 1, ) = m_structConfig.measure
         dg_table(2, 1, ) = m_structConfig.levels
         dg_table(3, 1, ) = m_structConfig.speed
@@ -89,11 +90,13 @@ Public Class Configuration
 
 #Region "Private sub"
     Private Sub UpdateStructVer2(ByVal dg_table As DalnoMex.datagridTable)
-        ' Any text other than "Yes", including "No", stores 0.
+        ' "Yes" stores 1 and "No" 0; otherwise the cell holds the byte itself.
         If dg_table(0, 1, ).ToString = "Yes" Then
             m_structConfig.empty_house = CByte("1")
-        Else
+        ElseIf dg_table(0, 1, ).ToString = "No" Then
             m_structConfig.empty_house = CByte("0")
+        Else
+            m_structConfig.empty_house = CByte(dg_table(0, 1, ))
         End If
         ' CByte throws when a cell is not numeric or is outside 0-255. CShort below throws outside
         ' -32768 to 32767.

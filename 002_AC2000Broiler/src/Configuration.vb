@@ -405,8 +405,10 @@ Public Class Configuration
         'Update empty_house Spec: Line 1
         If (dg_table.Item(0, 1).ToString = "Yes") Then
             m_structConfig.empty_house = CByte("1")
-        Else
+        ElseIf (dg_table.Item(0, 1).ToString = "No") Then
             m_structConfig.empty_house = CByte("0")
+        Else
+            m_structConfig.empty_house = CByte(dg_table.Item(0, 1))
         End If
 
         'Update measure Spec: Line 2

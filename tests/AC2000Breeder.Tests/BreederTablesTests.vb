@@ -114,4 +114,24 @@ Public Class BreederTablesTests
         Assert.True(objTable.TransmitData(5, 0))
         Assert.Equal(Bytes(6000, 400), m_objController.Tables(24))
     End Sub
+
+    ''' <summary>
+    ''' Version 2 configuration (18), the broiler's layout with the breeder's rows: a save of the
+    ''' table as shown keeps every byte, the empty house flag (last) too.
+    ''' </summary>
+    <Fact>
+    Public Sub AConfigurationSavedUneditedGoesBackAsItWasRead()
+        Dim buf(27) As Byte
+        buf(0) = 1 : buf(6) = 2 : buf(7) = 30 : buf(27) = 1
+        m_objController.Tables(18) = CType(buf.Clone(), Byte())
+        Dim objTable As New Configuration
+        objTable.InitializeTable(Prefs(Command(18, 28, 2)))
+        Assert.True(objTable.ReadData(5))
+        objTable.CopyData(DataDirection.DATA_TO_PC)
+
+        objTable.UpdateStruct(Grid(objTable))
+        objTable.CopyData(DataDirection.DATA_TO_CONTROLLER)
+        Assert.True(objTable.TransmitData(5))
+        Assert.Equal(buf, m_objController.Tables(18))
+    End Sub
 End Class
