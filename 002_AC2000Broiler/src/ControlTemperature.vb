@@ -128,7 +128,7 @@ Public Class ControlTemperature
     ''' <remarks></remarks>
     Private Sub UpdateStructVer1(ByVal dg_table As datagridTable)
         Dim _shortDayVal As Short
-        Dim _shortSumDaysterm As Short
+        Dim _shortSumDaysterm As Single
 
         For int As Integer = 0 To m_intTableTotalRows - 1
             _shortDayVal = CUShort(dg_table(int, 0))
