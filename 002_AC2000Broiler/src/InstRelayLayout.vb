@@ -49,12 +49,12 @@ Public Class InstRelayLayout
     End Property
 
     ''' <summary>
-    ''' A relay counts as present when its function code is nonzero. Indexes above 28 report False
-    ''' without reading the array.
+    ''' A relay counts as present when its function code is nonzero. Indexes above 31 on a brood
+    ''' controller, or above 28 otherwise, report False without reading the array.
     ''' </summary>
     Public ReadOnly Property RelayExist(index As Integer) As Boolean
         Get
-            If index > 28 Then
+            If index > If(Me.ControllerType = DalnoMex.enumControllerType.BroodController, 31, 28) Then
                 Return False
             Else
                 Return If(m_structP_Relay_Layout(index).Func = 0, False, True)
@@ -93,8 +93,7 @@ Public Class InstRelayLayout
     End Property
 
     ''' <summary>
-    ''' Each CopyData call appends one function code per slot copied, so entries accumulate across
-    ''' calls.
+    ''' Each CopyData call rebuilds this list with the nonzero function code of each slot copied.
     ''' </summary>
     Protected m_listIntInstalledRelaysFunc As New List(Of Byte)
 
@@ -126,6 +125,7 @@ Public Class InstRelayLayout
 
         Try
             total_bytes = Me.m_intTotalTableDataSize
+            m_listIntInstalledRelaysFunc.Clear()
             ' A structure of two Byte fields gives 2, so each slot spans two buffer bytes.
             tmp_p = Len(m_structP_Relay_Layout(1))
 
@@ -137,7 +137,9 @@ Public Class InstRelayLayout
                 ElementConverter(conv_buf, Me.m_structP_Relay_Layout(count).Func, data_direction, i)
                 ElementConverter(conv_buf, Me.m_structP_Relay_Layout(count).Mode, data_direction, i + 1)
 
-                m_listIntInstalledRelaysFunc.Add(Me.m_structP_Relay_Layout(count).Func)
+                If Me.m_structP_Relay_Layout(count).Func <> 0 Then
+                    m_listIntInstalledRelaysFunc.Add(Me.m_structP_Relay_Layout(count).Func)
+                End If
 
                 count = count + 1
             Next
