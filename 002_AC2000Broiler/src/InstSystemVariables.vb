@@ -218,7 +218,7 @@ Public Class InstSystemVariables
         Next
 
         ' With 58 rows the loop stops at row 56, and row 57 is written later through CByte.
-        If Me.Table_Version >= 5 And Me.ACType <> DalnoMex.AC2000Type.AC2000_BROODER Then
+        If Me.Table_Version >= 5 And Me.ACType <> DalnoMex.AC2000Type.AC2000_BROODER And Me.Vars.Length >= 58 Then
             For l As Integer = 43 To m_intTableTotalRows - 2
                 Me.Vars(l) = dg_table(l, 1)
             Next
