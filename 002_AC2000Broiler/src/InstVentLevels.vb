@@ -108,6 +108,10 @@ Public Class InstVentLevels
     Private Sub CopyDataVer1(ByVal data_direction As DataDirection)
         Dim i, index As Int32
 
+        If data_direction <> DataDirection.SetData Then
+            m_objVentLevelData.Clear()
+        End If
+
         index = 1
         For i = 0 To MAX_LEVEL - 1
             ' An exception for one level is only written to debug output and the loop goes on with
@@ -130,7 +134,9 @@ Public Class InstVentLevels
                 ElementConverter(conv_buf, objVentLevelElement.Vent_speed, data_direction, index, IsBigEndian)
 
 
-                m_objVentLevelData.Add(objVentLevelElement)
+                If data_direction <> DataDirection.SetData Then
+                    m_objVentLevelData.Add(objVentLevelElement)
+                End If
 
             Catch ex As Exception
                 Debug.WriteLine(ex.ToString())
@@ -142,6 +148,10 @@ Public Class InstVentLevels
 
     Private Sub CopyDataVer2(ByVal data_direction As DataDirection)
         Dim i, index As Int32
+
+        If data_direction <> DataDirection.SetData Then
+            m_objVentLevelData.Clear()
+        End If
 
         index = 1
         For i = 0 To MAX_LEVEL - 1
@@ -160,7 +170,9 @@ Public Class InstVentLevels
                 ElementConverter(conv_buf, objVentLevelElement.Vent_speed, data_direction, index, IsBigEndian)
 
 
-                m_objVentLevelData.Add(objVentLevelElement)
+                If data_direction <> DataDirection.SetData Then
+                    m_objVentLevelData.Add(objVentLevelElement)
+                End If
 
             Catch ex As Exception
                 Debug.WriteLine(ex.ToString())
@@ -172,6 +184,10 @@ Public Class InstVentLevels
 
     Private Sub CopyDataVer3(ByVal data_direction As DataDirection)
         Dim i, index As Int32
+
+        If data_direction <> DataDirection.SetData Then
+            m_objVentLevelData.Clear()
+        End If
 
         index = 1
         For i = 0 To MAX_LEVEL - 1
@@ -190,7 +206,9 @@ Public Class InstVentLevels
                 ElementConverter(conv_buf, objVentLevelElement.Vent_speed, data_direction, index, IsBigEndian)
                 ElementConverter(conv_buf, objVentLevelElement.Vent_speed2, data_direction, index, IsBigEndian)
 
-                m_objVentLevelData.Add(objVentLevelElement)
+                If data_direction <> DataDirection.SetData Then
+                    m_objVentLevelData.Add(objVentLevelElement)
+                End If
 
             Catch ex As Exception
                 Debug.WriteLine(ex.ToString())
@@ -368,8 +386,12 @@ Public Class InstVentLevels
         m_objNumricMinMaxValue.MinValue = 0
         m_objNumricMinMaxValue.Message = ""
 
-        ' Ranges follow the layout with speed2 at n+4 and Diff at n+5. Columns matched by no case
+        ' Ranges follow the layout with speed2 at n+4 and Diff at n+5. Without speed2 the columns
+        ' after speed are shifted one place so they meet the same ranges. Columns matched by no case
         ' return 0 for both limits.
+        If Not CheckVentSpeedTwoCompatible() AndAlso col_num > m_intTotaFans + 3 Then
+            col_num += 1
+        End If
         Select Case col_num
             Case 1 To m_intTotaFans
                 m_objNumricMinMaxValue.MinValue = 0
@@ -418,7 +440,7 @@ Public Class InstVentLevels
             Return m_objCheckValidationResult
         End If
 
-        Dim StbFanGroup(7) As Byte
+        Dim StbFanGroup(m_intTotaFans - 1) As Byte
         Dim bytTemp As Byte
         Dim j, i As Int32
 
@@ -462,13 +484,13 @@ Public Class InstVentLevels
 
 
                 '⁠⁠ ע״י בועה לפי סדר עולה StbFanGroup 1 לוקח את הנתונים לתוך 2
-                For j = 0 To 7
+                For j = 0 To m_intTotaFans - 1
                     StbFanGroup(j) = m_objCheckValidationResult.CheckValidationChanges.Rows(row_num).Item(j + 1)
                 Next
 
                 ' יש גם מספר בין 0 ל 6
-                For i = 0 To 7
-                    For j = 0 To 6
+                For i = 0 To m_intTotaFans - 1
+                    For j = 0 To m_intTotaFans - 2
                         ' Sorting descending first moves every 0 behind the non-zero fan numbers.
                         If StbFanGroup(j) < StbFanGroup(j + 1) Then
                             bytTemp = StbFanGroup(j)
@@ -482,8 +504,8 @@ Public Class InstVentLevels
                 ' This pass swaps only when the right-hand value is non-zero. The fan numbers come
                 ' out ascending and the zeros stay at the end. Example: 0, 3, 1 becomes 3, 1, 0
                 ' after the first sort and 1, 3, 0 after this one.
-                For i = 0 To 7
-                    For j = 0 To 6
+                For i = 0 To m_intTotaFans - 1
+                    For j = 0 To m_intTotaFans - 2
 
                         ' 1 ב StbFanGroup(j) הוא גדול יותר מאשר StbFanGroup(j+1) ⁠⁠
 
@@ -499,25 +521,25 @@ Public Class InstVentLevels
                     Next
                 Next
                 ' ⁠עכשיו מוחק את המספר הכפול⁠⁠
-                For i = 0 To 6
+                For i = 0 To m_intTotaFans - 2
                     ' An entry equal to its right neighbour is dropped by shifting the rest one
                     ' place left. Example: 1, 3, 3, 0 becomes 1, 3, 0, 0.
                     If StbFanGroup(i) = StbFanGroup(i + 1) Then
-                        For j = i To 6
+                        For j = i To m_intTotaFans - 2
                             StbFanGroup(j) = StbFanGroup(j + 1)
                         Next
                     End If
                 Next
                 ' אם מספר שמינה ריק אז ימלא בר⁠אפס⁠⁠
-                If StbFanGroup(6) = StbFanGroup(7) Then
+                If StbFanGroup(m_intTotaFans - 2) = StbFanGroup(m_intTotaFans - 1) Then
                     ' The shift leaves the last slot holding its old value, which then equals the
                     ' slot before it. Clearing it removes that copy.
-                    StbFanGroup(7) = 0
+                    StbFanGroup(m_intTotaFans - 1) = 0
                 End If
 
                 'לדגרם7 בתים תחזיר אותו StbFanGroup(j) אם ב
                 'אם לא תשים ⁠⁠ 0בו 
-                For i = 0 To 7
+                For i = 0 To m_intTotaFans - 1
                     ' The cleaned group is written back over the row's fan columns, replacing what
                     ' was typed.
                     If StbFanGroup(i) = 0 Then
