@@ -143,6 +143,8 @@ Public Class Last_100_Weights
                 If m_objWeightPointer(scale_index) > 100 Then
                     row_addition(scale_index) = m_objWeightPointer(scale_index) Mod 100
                     new_weight_pointer(scale_index) = 100 - row_addition(scale_index)
+                Else
+                    new_weight_pointer(scale_index) = 0
                 End If
                 ' An exact multiple above 100, such as 200, becomes 100, so all 100 slots are
                 ' shown.
