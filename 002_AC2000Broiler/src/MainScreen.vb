@@ -214,10 +214,13 @@ Public Class MainScreen
         ' Each byte passes through the Byte local and is then widened into the Short field.
         ' Converting into the Short field directly would consume a different width from the
         ' buffer.
+        disposable = CByte(main_screen.humidity And &HFF)
         DalnoMex.Utilities.ElementConverter(conv_buf, disposable, data_direction, j, IsBigEndian)
         main_screen.humidity = disposable
+        disposable = CByte(main_screen.humidity_out And &HFF)
         DalnoMex.Utilities.ElementConverter(conv_buf, disposable, data_direction, j, IsBigEndian)
         main_screen.humidity_out = disposable
+        disposable = CByte(main_screen.target_humidity And &HFF)
         DalnoMex.Utilities.ElementConverter(conv_buf, disposable, data_direction, j, IsBigEndian)
         main_screen.target_humidity = disposable
         DalnoMex.Utilities.ElementConverter(conv_buf, main_screen.growth_day, data_direction, j, IsBigEndian)
@@ -279,7 +282,7 @@ Public Class MainScreen
         ''' VBFixedArray(27) describes bounds 0 to 27, which is 28 elements. No CopyData routine
         ''' transfers this array.
         ''' </summary>
-        <VBFixedArray(27)> Public Outputs() As Byte
+        <VBFixedArray(27)> Public Outputs(27) As Byte
     End Class
 
     Public Class MainScreen_StructForWindChill
