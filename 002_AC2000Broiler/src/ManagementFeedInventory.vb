@@ -62,9 +62,9 @@ Public Class ManagementFeedInventory
     End Sub
 
     Private Sub UpdateStructVer1(dg_table As datagridTable)
-        ' Sends inventory plus supply. Each cell is first rounded to an integer by
-        ' Convert.ToInt32. Example: inventory 120 and supply 30 send 150.
-        m_structFeed.f = Convert.ToInt32(dg_table(1, 1)) + Convert.ToInt32(dg_table(0, 1))
+        ' Sends the inventory row, which validation has already raised by the supply. The cell is
+        ' first rounded to an integer by Convert.ToInt32. Example: inventory 120 and supply 30 send 150.
+        m_structFeed.f = Convert.ToInt32(dg_table(1, 1))
     End Sub
 
     Public Overrides Function CheckValidation(value As String, row_num As Integer, col_num As Integer, TableDataBeforeChange As DataTable) As CheckValidationResult
