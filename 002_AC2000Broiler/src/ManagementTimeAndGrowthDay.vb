@@ -59,11 +59,10 @@ Public Class ManagementTimeAndGrowthDay
         res = m_objTimeTable.TransmitData(Primery, 0)
         If res = False Then error_msg = error_msg & " Failed to transmit time table"
 
-        ' res holds only the time table's result. A growth-day failure on its own is neither
-        ' logged nor returned. When both fail, error_msg carries both texts.
-        If res = False Then WriteErrorToFile("ManagementTimeAndGrowth", "TransmitData", 0, 0, error_msg)
+        ' error_msg is non-empty when either table failed, and carries the text of each failure.
+        If error_msg <> "" Then WriteErrorToFile("ManagementTimeAndGrowth", "TransmitData", 0, 0, error_msg)
 
-        Return res
+        Return error_msg = ""
     End Function
 
     Public Overrides Sub SetRowsAndColsNum()
