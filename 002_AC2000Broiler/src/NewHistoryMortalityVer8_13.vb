@@ -206,8 +206,8 @@ Public Class NewHistoryMortalityVer8_13
 
     ''' <summary>
     ''' Both daily counts must be set before this runs. The running totals must be worked out before
-    ''' the percentages, which read them. Culled gets no running total here, so its Accumulate
-    ''' values stay 0.
+    ''' the percentages, which read them. Culled gets its running total here in the same way as
+    ''' Mortality.
     ''' </summary>
     Private Sub SetCalculatedData()
         Dim objData As Object
@@ -216,6 +216,10 @@ Public Class NewHistoryMortalityVer8_13
             objData = m_objHistoryRecord.MortalityData(MortalityTypes.Mortality).MortalityForDay + m_intAccumulateForDay(MortalityTypes.Mortality)
             m_objHistoryRecord.UpdateData(MortalityTypes.Mortality, StructMember.MortalityAccumulate, objData)
             m_intAccumulateForDay(MortalityTypes.Mortality) = CType(objData, Integer)
+
+            objData = m_objHistoryRecord.MortalityData(MortalityTypes.Culled).MortalityForDay + m_intAccumulateForDay(MortalityTypes.Culled)
+            m_objHistoryRecord.UpdateData(MortalityTypes.Culled, StructMember.MortalityAccumulate, objData)
+            m_intAccumulateForDay(MortalityTypes.Culled) = CType(objData, Integer)
 
             'Total # :: [Calculated Value]
             objData = m_objHistoryRecord.MortalityData(MortalityTypes.Mortality).MortalityForDay + m_objHistoryRecord.MortalityData(MortalityTypes.Culled).MortalityForDay
