@@ -100,12 +100,12 @@ Public Class NewHistoryWater
     End Property
 
     ''' <summary>
-    ''' Returns -1 when the previous day is zero, since no percentage can be formed; -1 is later
+    ''' Returns NaN when the previous day is zero, since no percentage can be formed; NaN is later
     ''' shown as LANG_KEY_NA. Example: previous 200, current 230 gives (230-200)/200*100 = 15.0.
     ''' </summary>
     Protected Function CalulateWaterDiffData(ReferenceValue As Single, CurrentValue As Single) As Single
         If ReferenceValue = 0 Then
-            Return -1
+            Return Single.NaN
         End If
         Dim sngResult As Single = (CurrentValue - ReferenceValue) / ReferenceValue * 100
         Return sngResult
@@ -138,10 +138,10 @@ Public Class NewHistoryWater
 
         End If
 
-        ' A value of -1 is shown as LANG_KEY_NA; other values are rounded to whole units, and the
-        ' percent change to one decimal.
+        ' An Accumulated of -1 or a DiffPercent of NaN is shown as LANG_KEY_NA; other values are
+        ' rounded to whole units, and the percent change to one decimal.
         Me.m_objTableRecordToAdd("Accumulated") = IIf(Me.m_objQueueRecord.CalculatedData.Accumulated = -1, LANG_KEY_NA, String.Format("{0:0}", Me.m_objQueueRecord.CalculatedData.Accumulated))
-        Me.m_objTableRecordToAdd("DiffPercent") = IIf(Me.m_objQueueRecord.CalculatedData.DiffPercent = -1, LANG_KEY_NA, String.Format("{0:0.0}", Me.m_objQueueRecord.CalculatedData.DiffPercent))
+        Me.m_objTableRecordToAdd("DiffPercent") = IIf(Single.IsNaN(Me.m_objQueueRecord.CalculatedData.DiffPercent), LANG_KEY_NA, String.Format("{0:0.0}", Me.m_objQueueRecord.CalculatedData.DiffPercent))
 
 
         Me.m_dtObjTableDB.Rows.Add(Me.m_objTableRecordToAdd)

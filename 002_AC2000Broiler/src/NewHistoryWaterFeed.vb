@@ -81,10 +81,10 @@ Public Class NewHistoryWaterFeed
     Protected Function CalulateWaterDiffData(ReferenceValue As Single, CurrentValue As Single) As Single
 
         Dim sngDiffPercent As Single
-        ' A zero reference has no defined percentage. -1 marks it, and the row then shows the
+        ' A zero reference has no defined percentage. NaN marks it, and the row then shows the
         ' not-available text.
         If (ReferenceValue = 0) Then
-            sngDiffPercent = -1
+            sngDiffPercent = Single.NaN
         Else
             ' For example, a reference of 200 and a current value of 230 give 15.
             sngDiffPercent = ((CurrentValue - ReferenceValue) / ReferenceValue) * 100
@@ -117,7 +117,7 @@ Public Class NewHistoryWaterFeed
 
         m_objTableRecordToAdd = m_dtObjTableDB.NewRow()
         m_objTableRecordToAdd.Item("GrowthDay") = m_objQueueRecord.ControllerData.GrowthDay
-        m_objTableRecordToAdd.Item("RecordIndex") = (m_objQueueRecord.CalculatedData.GrowthDay * m_intRecordSize)
+        m_objTableRecordToAdd.Item("RecordIndex") = (m_objQueueRecord.ControllerData.GrowthDay * m_intRecordSize)
         m_intListAddedIndexes.Add(Val(m_objTableRecordToAdd("RecordIndex")))
         If (m_strTableName = "Water") Then
             ' Stored rounded to a whole number.
@@ -130,7 +130,7 @@ Public Class NewHistoryWaterFeed
                                                         String.Format("{0:0}", m_objQueueRecord.CalculatedData.Accumulated))
 
         ' Stored with one decimal place.
-        m_objTableRecordToAdd.Item("DiffPercent") = IIf(m_objQueueRecord.CalculatedData.DiffPercent = -1, Utilities.LANG_KEY_NA,
+        m_objTableRecordToAdd.Item("DiffPercent") = IIf(Single.IsNaN(m_objQueueRecord.CalculatedData.DiffPercent), Utilities.LANG_KEY_NA,
                                                         String.Format("{0:0.0}", m_objQueueRecord.CalculatedData.DiffPercent))
 
         m_dtObjTableDB.Rows.Add(m_objTableRecordToAdd)
