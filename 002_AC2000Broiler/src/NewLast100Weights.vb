@@ -146,7 +146,7 @@ Public Class NewLast100Weights
             dg_table(scale, 1) = 0
             dg_table(scale, 2) = 0
             dg_table(scale, 3) = 0
-        Else
+        ElseIf m_listIntWeightsReads.ContainsKey(scale) Then
             ' Rows are numbered down from the count. With 37 readings, the newest row shows 37 and
             ' the last row shows 1.
             intWeightCounter = CShort(m_listIntWeightsReads(scale).Count)
