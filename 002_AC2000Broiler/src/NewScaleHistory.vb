@@ -246,10 +246,10 @@ Public Class NewScaleHistory
         scale_value = (m_objHistoryRecord.ScalesData(ScalesTypes.Scale1).Uniformity * m_objHistoryRecord.ScalesData(ScalesTypes.Scale1).NumOfWeights)
         scale_value2 = (m_objHistoryRecord.ScalesData(ScalesTypes.Scale2).Uniformity * m_objHistoryRecord.ScalesData(ScalesTypes.Scale2).NumOfWeights)
         If m_objHistoryRecord.ScalesData(ScalesTypes.Scale1).NumOfWeights > 0 And m_objHistoryRecord.ScalesData(ScalesTypes.Scale1).NumOfWeights <= 100 Then
-            scale_value = m_objHistoryRecord.ScalesData(ScalesTypes.Scale1).Uniformity / m_objHistoryRecord.ScalesData(ScalesTypes.Scale1).NumOfWeights * 100
+            scale_value = m_objHistoryRecord.ScalesData(ScalesTypes.Scale1).Uniformity * m_objHistoryRecord.ScalesData(ScalesTypes.Scale1).NumOfWeights
         End If
         If m_objHistoryRecord.ScalesData(ScalesTypes.Scale2).NumOfWeights > 0 And m_objHistoryRecord.ScalesData(ScalesTypes.Scale2).NumOfWeights <= 100 Then
-            scale_value2 = m_objHistoryRecord.ScalesData(ScalesTypes.Scale2).Uniformity / m_objHistoryRecord.ScalesData(ScalesTypes.Scale2).NumOfWeights * 100
+            scale_value2 = m_objHistoryRecord.ScalesData(ScalesTypes.Scale2).Uniformity * m_objHistoryRecord.ScalesData(ScalesTypes.Scale2).NumOfWeights
         End If
         common_value = scale_value + scale_value2
 
