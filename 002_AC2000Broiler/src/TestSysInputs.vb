@@ -28,7 +28,7 @@ Public Class RelaysStatus
             Utilities.ElementConverter(Me.conv_buf, Me.Relays_Status, data_direction, ixConvBuf, Me.IsBigEndian)
 
         Catch ex As Exception
-
+            Throw
         End Try
     End Sub
 
@@ -165,7 +165,10 @@ Public Class TestPulse
         ' bytes requested.
         ReDim conv_buf(2)
         ' Two bytes per day, so day 5 gives offset 8. The passed offset is overwritten. Day 0
-        ' makes the value -2, and CUShort then throws OverflowException.
+        ' would make the value -2, so no read is made for it.
+        If m_intGrowthDay < 1 Then
+            Return False
+        End If
         offset = CUShort((m_intGrowthDay - 1) * 2)
         If MyBase.ReadData(conv_buf, Primary, m_intTableCommandID, 2, offset, CType(Me.Table_Version, TableVersion)) = True Then
             Return True
@@ -188,7 +191,7 @@ Public Class TestPulse
             Utilities.ElementConverter(Me.conv_buf, Me.Pulse, data_direction, ixConvBuf, Me.IsBigEndian)
 
         Catch ex As Exception
-
+            Throw
         End Try
     End Sub
 
@@ -240,7 +243,7 @@ Public Class TestPulseNew
             Utilities.ElementConverter(Me.conv_buf, Me.Pulse, data_direction, ixConvBuf, Me.IsBigEndian)
 
         Catch ex As Exception
-
+            Throw
         End Try
     End Sub
 
@@ -360,7 +363,7 @@ Public Class TestDisplayVersion
                 Utilities.ElementConverter(Me.conv_buf, Me.cVersion(ix), data_direction, ixConvBuf, Me.IsBigEndian)
             Next
         Catch ex As Exception
-
+            Throw
         End Try
 
     End Sub
