@@ -17,7 +17,9 @@ Public Class TestTemperatureHelper
     End Sub
     Public Overrides Function ReadData(ByVal Primary As Byte, ByVal offset As UInt16) As Boolean
         m_objCalibrationTemperature = CreateObjectReference("CalibrationTemperature", True, True)
-        m_objCalibrationTemperature.ReadData(Primary, offset)
+        If Not m_objCalibrationTemperature.ReadData(Primary, offset) Then
+            Return False
+        End If
         m_objCalibrationTemperature.CopyData(DataDirection.DataToStruct)
         Return True
     End Function
