@@ -212,7 +212,7 @@ Public Class cDeviceGroup : Implements IDisposable
     End Property
     Friend ReadOnly Property TotalActiveDevices As Int16
         Get
-            Return CShort(m_listActiveDevicesIds.Count)
+            Return CShort(m_listActiveDevicesNumbers.Count)
         End Get
     End Property
     ''' <value>The connected devices in the this group</value>
@@ -328,7 +328,10 @@ Public Class cDeviceGroup : Implements IDisposable
     Friend Sub ConnectDevice(DeviceNumber As Int16, ConfigData As DalnoMex.DeviceConfigData)
         Dim bListConnected As SortedSet(Of Int16)
         ' The set is taken out and re-added under the same card kind, and a new kind gets a new
-        ' set. Sets of other card kinds are left unchanged.
+        ' set. The number is first removed from the sets of every card kind.
+        For Each connectedNumbers As SortedSet(Of Int16) In m_listIntConnectedDevicesNumbers.Values
+            connectedNumbers.Remove(DeviceNumber)
+        Next
         If Not m_listIntConnectedDevicesNumbers.Keys.Contains(ConfigData.CardKind) Then
             bListConnected = New SortedSet(Of Int16)
         Else
@@ -353,7 +356,7 @@ Public Class cDeviceGroup : Implements IDisposable
         For Each connectedNumbers As SortedSet(Of Int16) In m_listIntConnectedDevicesNumbers.Values
             connectedNumbers.Remove(DeviceNumber)
         Next
-        m_listIntFreeDevicesNumbers.Add(DeviceNumber)
+        If Not m_listIntFreeDevicesNumbers.Contains(DeviceNumber) Then m_listIntFreeDevicesNumbers.Add(DeviceNumber)
         UpdateDeviceCardData(DeviceNumber, Nothing)
     End Sub
     ''' <summary>
