@@ -197,7 +197,9 @@ Public Class cDevicesGroupsManager
                 Else
                     ' When the child element is missing, AllTypesElement becomes Nothing and the
                     ' group reads below throw and return False.
-                    AllTypesElement = AllTypesElement.Element("AC_2000")
+                    If m_boolNewGroupDefinition Then
+                        AllTypesElement = AllTypesElement.Element("AC_2000")
+                    End If
                 End If
             Catch ex As Exception
                 '
@@ -564,20 +566,20 @@ Public Class cDevicesGroupsManager
             '   
             ' Connect output devices to groups based on map
             '
-            Try
-                ' The Try wraps the whole loop, so one failing device leaves all later devices
-                ' unconnected while the method still returns True.
-                For Each DeviceLoop In m_objIOMap.OutputDevicesMap
+            ' The Try sits inside the loop, so one failing device is skipped and later devices
+            ' are still connected.
+            For Each DeviceLoop In m_objIOMap.OutputDevicesMap
+                Try
                     ' Besides reading the name, this call picks the list from the IO type inside
                     ' the ID and loads the parser, and ConnectDevice below uses that list. An ID
-                    ' whose group the list lacks throws here, which ends the loop.
+                    ' whose group the list lacks throws here, which skips that device.
                     key = Me.GroupKeyName(DeviceLoop.DeviceID.DeviceID)
                     devNumb = DeviceLoop.DeviceID.DeviceNumber + 1
                     ConnectDevice(DeviceLoop.DeviceID.DeviceID, DeviceLoop)
-                Next
-            Catch ex As Exception
-                '
-            End Try
+                Catch ex As Exception
+                    '
+                End Try
+            Next
             '
             ' Create Global Output collection count for display
             '
@@ -593,16 +595,16 @@ Public Class cDevicesGroupsManager
             '
             SetWorkingList(TypeOfIO.INPUT)
             '
-            Try
-                For Each DeviceLoop In m_objIOMap.InoutDevicesMap
+            For Each DeviceLoop In m_objIOMap.InoutDevicesMap
+                Try
                     key = Me.GroupKeyName(DeviceLoop.DeviceID.DeviceID)
                     devNumb = DeviceLoop.DeviceID.DeviceNumber + 1
 
                     ConnectDevice(DeviceLoop.DeviceID.DeviceID, DeviceLoop)
-                Next
-            Catch ex As Exception
-                '
-            End Try
+                Catch ex As Exception
+                    '
+                End Try
+            Next
             '
             Return True
         Catch ex As Exception
@@ -661,7 +663,7 @@ Public Class cDevicesGroupsManager
         '
         Me.SetWorkingList(CardAttrib.InputOrOutput)
         m_objDeviceIDParser.DeviceID = DeviceID
-        Me.DisconnectDevice(m_objDeviceIDParser.GroupID, m_objDeviceIDParser.DeviceNumber, CardAttrib.InputOrOutput)
+        Me.DisconnectDevice(m_objDeviceIDParser.GroupID, CShort(m_objDeviceIDParser.DeviceNumber + 1), CardAttrib.InputOrOutput)
     End Sub
     '
     '
@@ -1537,6 +1539,7 @@ Public Class cDevicesGroupsManager
     '
     '
     Public Function GroupLastDeviceID(ByVal GroupName As String, ByVal TypeOfIO As TypeOfIO) As Integer
+        SetWorkingList(GroupName, TypeOfIO)
         Return m_objWorkingList.Item(GroupName).LastDeviceID
     End Function
     '

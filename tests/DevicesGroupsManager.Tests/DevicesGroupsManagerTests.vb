@@ -52,6 +52,30 @@ Public Class DevicesGroupsManagerTests
     End Sub
 
     <Fact>
+    Public Sub AnAC2000DefinitionSavedUnderItsSignatureIsReadBack()
+        Dim house As ControllerInfo = NewHouse()
+        Dim first As cDevicesGroupsManager = NewManager(house, "SIG1", ControllerType.AC2000_BROILER)
+        Assert.True(first.LoadDevicesGroupsDefinition(GroupMap(), Names()))
+        Assert.True(first.SaveDeviceDefinition())
+
+        Dim again As cDevicesGroupsManager = NewManager(house, "SIG1", ControllerType.AC2000_BROILER)
+        Assert.False(again.NewGroupDefinition)
+        Assert.Equal(4S, again.MaxDevicesInGroup("TunnelFan", TypeOfIO.Output))
+    End Sub
+
+    <Fact>
+    Public Sub ADeviceOfAGroupNotDefinedIsSkippedAndAnIDDisconnectsItsOwnDevice()
+        ' Group 99 is not defined: its relay is passed over and the relays after it are connected.
+        Dim manager As cDevicesGroupsManager = LoadedManager(Relay(99, 1, 5), Relay(TUNNEL_FAN, 2, 7), Relay(TUNNEL_FAN, 3, 8))
+        Assert.True(manager.IsDeviceConnected("TunnelFan", 3, TypeOfIO.Output))
+
+        manager.DisconnectDevice(CUInt(manager.ToDeviceID(TUNNEL_FAN, 2, DeviceIOType.OUTPUT)), New CardAttribute With {.CardKind = CARD_KIND.RELAY_CARD})
+
+        Assert.False(manager.IsDeviceConnected("TunnelFan", 2, TypeOfIO.Output))
+        Assert.True(manager.IsDeviceConnected("TunnelFan", 3, TypeOfIO.Output))
+    End Sub
+
+    <Fact>
     Public Sub MaximumByGroupNameAloneLooksInInputsThenOutputs()
         Dim manager As cDevicesGroupsManager = NewManager(NewHouse(), "SIG1")
         Assert.True(manager.LoadDevicesGroupsDefinition(GroupMap(), Names()))

@@ -33,8 +33,8 @@ Public Module TestHouse
         Return New ControllerInfo With {.ControllerID = 4}
     End Function
 
-    Public Function NewManager(House As ControllerInfo, Signature As String) As cDevicesGroupsManager
-        Return New cDevicesGroupsManager(ControllerType.PLATINUM_PLUS_PRO_BROILER_PRECISION, "", House, modConsts.DBFolder, DB_FILE, Signature)
+    Public Function NewManager(House As ControllerInfo, Signature As String, Optional Kind As ControllerType = ControllerType.PLATINUM_PLUS_PRO_BROILER_PRECISION) As cDevicesGroupsManager
+        Return New cDevicesGroupsManager(Kind, "", House, modConsts.DBFolder, DB_FILE, Signature)
     End Function
 
     ''' <summary>
