@@ -116,7 +116,7 @@ Public Class ControlFeedTime
                 MaxValue = 99
             Case 4
                 MinValue = 0
-                MaxValue = 999
+                MaxValue = Byte.MaxValue
         End Select
 
         If (Not Utilities.CheckMinMaxValue(value, MinValue, MaxValue)) Then

@@ -94,4 +94,19 @@ Public Class RSW2TablesTests
         Dim dtRest = ReadHistory(objAgain, 5, 3)
         Assert.Equal({"3", "4", "5"}, dtRest.AsEnumerable().Select(Function(r) r("RecordIndex").ToString).ToArray())
     End Sub
+
+    ''' <summary>
+    ''' The off time (column 4) is a Byte on the controller: 300 is refused and the old value kept.
+    ''' </summary>
+    <Fact>
+    Public Sub AFeedOffTimeTheByteCannotHoldIsRefused()
+        m_objController.Tables(56) = New Byte(59) {}
+        Dim objTable As New ControlFeedTime
+        objTable.InitializeTable(Prefs(Command(56, 60)))
+        Assert.True(objTable.ReadData(5))
+        objTable.CopyData(DataDirection.DATA_TO_PC)
+        Dim objResult = objTable.CheckValidation("300", 0, 4, Grid(objTable).TheDataTable)
+        Assert.Equal(CheckValidErrorCodes.ERROR_OUT_OF_RANGE, CType(objResult.ErrorCode, CheckValidErrorCodes))
+        Assert.Equal("0", objResult.CheckValidationChanges.Rows(0)(4).ToString)
+    End Sub
 End Class
