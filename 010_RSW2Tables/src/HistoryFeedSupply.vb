@@ -121,11 +121,11 @@ Public Class HistoryFeedSupply
     End Sub
 
     Structure FeedSupply_Struct
-        Public Shared Ddate As UInt16
-        Public Shared RecordIndex As UInt16
-        Public Shared Qty1 As Int16
-        Public Shared Qty2 As Int16
-        Public Shared Inventory1 As Int16
-        Public Shared Inventory2 As Int16
+        Public Ddate As UInt16
+        Public RecordIndex As UInt16
+        Public Qty1 As Int16
+        Public Qty2 As Int16
+        Public Inventory1 As Int16
+        Public Inventory2 As Int16
     End Structure
 End Class
