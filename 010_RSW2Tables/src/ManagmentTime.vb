@@ -91,6 +91,7 @@ Public Class ManagmentTime
 
     Private m_deviceTime As UInt16
     Private m_objDate As New ManagmentDate
+    Private m_blnUpdateFailed As Boolean
 
     Public Sub New()
         MyBase.New()
@@ -204,7 +205,9 @@ Public Class ManagmentTime
 
     Public Overrides Sub UpdateStruct(ByRef dg_table As datagridTable, Optional ByRef AbortTransmit As Boolean = False)
 
+        m_blnUpdateFailed = False
         If Table_Version = 1 Then UpdateStructVer1(dg_table, dg_table)
+        If m_blnUpdateFailed Then AbortTransmit = True
 
     End Sub
 
@@ -219,16 +222,19 @@ Public Class ManagmentTime
             ' A cell that does not convert to a date throws here, before any field changes.
             temp_time = dg_display(0, 1, -1)
 
+            ' A year outside 2000 to 2255 overflows the Byte before any field changes.
+            Dim year_offset As Byte = temp_time.Year - 2000
+            Dim new_time As UInt16 = FromTimeToNum(dg_display(1, 1, -1))
+
             m_objDate.dd = temp_time.Day
             m_objDate.MM = temp_time.Month
-            ' A year outside 2000 to 2255 overflows the Byte after day and month were already set.
-            ' The date is then only partly updated and the time is unchanged.
-            m_objDate.yy = temp_time.Year - 2000
+            m_objDate.yy = year_offset
             m_objDate.CopyData(0)
 
-            m_deviceTime = FromTimeToNum(dg_display(1, 1, -1))
+            m_deviceTime = new_time
 
         Catch ex As Exception
+            m_blnUpdateFailed = True
             WriteErrorToFile("ManagmentTime", "UpdateStructVer1", 0, 0, ex.Message, 0, False, "", Nothing, 0, Nothing)
         End Try
     End Sub
