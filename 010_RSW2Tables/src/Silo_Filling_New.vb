@@ -74,10 +74,11 @@ Public Class HistorySiloFillingNew
             For i = 0 To m_intNofRecordsInBlock - 1
                 m_objHistoryRecord = New FeedFilling_Struct()
 
-                ' The fields are read in this order: Clock, RecordIndex, Feed, Inventory.
-                ' GrowthDay is never read here, matching its removal from the columns.
+                ' The fields are read in this order: Clock, RecordIndex, GrowthDay, Feed, Inventory.
+                ' GrowthDay is read only to keep the offset aligned; it is never shown in the columns.
                 Utilities.ElementConverter(conv_buf, m_objHistoryRecord.Clock, data_direction, offset, MyBase.IsBigEndian)
                 Utilities.ElementConverter(conv_buf, m_objHistoryRecord.RecordIndex, data_direction, offset, MyBase.IsBigEndian)
+                Utilities.ElementConverter(conv_buf, m_objHistoryRecord.GrowthDay, data_direction, offset, MyBase.IsBigEndian)
                 Utilities.ElementConverter(conv_buf, m_objHistoryRecord.Feed, data_direction, offset, MyBase.IsBigEndian)
                 Utilities.ElementConverter(conv_buf, m_objHistoryRecord.Inventory, data_direction, offset, MyBase.IsBigEndian)
 

@@ -109,4 +109,30 @@ Public Class RSW2TablesTests
         Assert.Equal(CheckValidErrorCodes.ERROR_OUT_OF_RANGE, CType(objResult.ErrorCode, CheckValidErrorCodes))
         Assert.Equal("0", objResult.CheckValidationChanges.Rows(0)(4).ToString)
     End Sub
+
+    ''' <summary>
+    ''' Silo filling history, 12 bytes a record (clock UInt32, index, growth day, feed, inventory as
+    ''' UInt16), in one block of two records: each record is read from its own bytes.
+    ''' </summary>
+    <Fact>
+    Public Sub TheSiloFillingHistoryReadsEachRecordFromItsOwnBytes()
+        m_objController.Tables(26) = Bytes(0UI, 1US, 21US, 100US, 1000US, 0UI, 2US, 22US, 200US, 2000US)
+        m_objController.ProtocolBlockSize = 24
+        Dim objHistory As New HistorySiloFillingNew
+        objHistory.InitializeTable(Prefs(Command(26, 0)))
+        Dim dt As DataTable = Nothing
+        objHistory.SaveHistoryTableDatabaseFunction = Sub(d) dt = d
+        objHistory.PrepareForRead(2, 0)
+        objHistory.StartReadProcess()
+        Assert.True(objHistory.ReadData(5))
+        objHistory.ProcessReceivedBlockOfData()
+        ' The PC index has reached the controller's, so the next read ends the process.
+        objHistory.ReadData(5)
+        Assert.True(objHistory.DoneReadProcess())
+        objHistory.DequeueData()
+
+        Assert.Equal({"1", "2"}, dt.AsEnumerable().Select(Function(r) r("RecordIndex").ToString).ToArray())
+        Assert.Equal({"100", "200"}, dt.AsEnumerable().Select(Function(r) r("SiloFilling_Filled").ToString).ToArray())
+        Assert.Equal({"1000", "2000"}, dt.AsEnumerable().Select(Function(r) r("SiloFilling_Inventory").ToString).ToArray())
+    End Sub
 End Class
