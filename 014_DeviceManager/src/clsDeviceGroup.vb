@@ -135,6 +135,7 @@ Partial Public Class clsDeviceGroup
     ''' </summary>
     Friend Sub ConnectDevice(ByVal DeviceID As Integer, ByVal IONumber As Integer, Optional ByVal IOState As IO_STATE = IO_STATE.IO_Off)
         m_listObjDevices.Item(DeviceID).IONumber = IONumber
+        DeviceState(DeviceID) = IOState
         If Not m_intNumberOfConnectedDevices.Contains(DeviceID) Then
             m_intNumberOfConnectedDevices.Add(DeviceID)
         End If
