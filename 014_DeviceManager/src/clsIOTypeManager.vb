@@ -37,14 +37,14 @@ Public Class clsIOTypeManager
         End Get
     End Property
     ''' <summary>
-    ''' False when the last group info had zero devices, when the group is absent, or when the
+    ''' False when the group is absent, when the group has zero devices, or when the
     ''' device is not connected.
     ''' </summary>
     Friend ReadOnly Property DeviceExist(ByVal GroupID As Byte, ByVal DeviceNumber As Short) As Boolean
         Get
-            If m_objGroupInfo.TotalDevicesInGroup = 0 Then
+            If Not m_listObjGroups.ContainsKey(GroupID) Then
                 Return False
-            ElseIf Not m_listObjGroups.ContainsKey(GroupID) Then
+            ElseIf m_listObjGroups(GroupID).Count = 0 Then
                 Return False
             Else
                 Return m_listObjGroups(GroupID).DeviceExist(DeviceNumber)

@@ -81,6 +81,17 @@ Public Class DeviceManagerTests
     End Sub
 
     <Fact>
+    Public Sub ConnectedDevicesAreStillFoundAfterAGroupWithNoDevicesIsOffered()
+        Dim objManager = NewManager(Of clsIOTypeManager)()
+        objManager.ConnectDeviceToIO(ID(1, 2), 7)
+
+        objManager.AddGroup(New structDeviceGroupAttribute(3, 0, enumIOType.Relay))
+
+        Assert.True(objManager.DeviceExist(1, 2))
+        Assert.False(objManager.DeviceExist(3, 0))
+    End Sub
+
+    <Fact>
     Public Sub DeviceAndIOMapsListTheGroupsDevices()
         Dim objManager = NewManager(Of clsIOTypeManager)()
         objManager.ConnectDeviceToIO(ID(2, 1), 12)
