@@ -51,6 +51,8 @@ Public Class ControllerInfo
     End Sub
 
     Public Sub New(ControllerType As ControllerType, ControlelrMajor As Integer, ControlelrMinor As Integer, ControlelrRevision As Integer, MainScreenIndex As Byte, MemoryVersion As Integer)
+        Me.ControllerType = ControllerType
+        Me.MainScreenIndex = MainScreenIndex
         strControllerType = ControllerType.ToString
         ControllerVersionMajor = ControlelrMajor
         ControllerVersionMinor = ControlelrMinor
