@@ -13,6 +13,7 @@ Public Class IOMap
         Set(value As List(Of DeviceConfigData))
             ' The setter copies the items rather than keeping the caller's list, so earlier
             ' references from the getter see the new contents.
+            If Object.ReferenceEquals(value, m_listObjOutputsMap) Then Return
             m_listObjOutputsMap.Clear()
             m_listObjOutputsMap.AddRange(value)
         End Set
@@ -22,6 +23,7 @@ Public Class IOMap
             Return m_listObjSensorsMap
         End Get
         Set(value As List(Of DeviceConfigData))
+            If Object.ReferenceEquals(value, m_listObjSensorsMap) Then Return
             Me.m_listObjSensorsMap.Clear()
             m_listObjSensorsMap.AddRange(value)
         End Set
