@@ -62,6 +62,7 @@ Partial Public Class Utilities
         Dim Reading As Boolean = False
         Dim ParameterIndex As Integer = 0
         Dim Encoding As System.Text.Encoding = System.Text.Encoding.Default
+        If Not My.Computer.FileSystem.FileExists(file_path) Then Exit Sub
 
         ' Any byte-order mark selects Encoding.Unicode; without one the system default code page
         ' is used.
