@@ -584,7 +584,7 @@ r3:
                         count = sizeof(obj1)
                     ElseIf field.FieldType.IsAnsiClass Then
                         Dim obj1 = field.GetValue(obj)
-                        count = sizeof(obj1)
+                        count = If(field.IsStatic AndAlso field.FieldType Is objType, 0, sizeof(obj1))
 
                     End If
                     objsize += count
