@@ -20,7 +20,10 @@ Partial Public Class Utilities
         ' handled.
         Select Case Len(Value)
             Case 1
-                Value = "00:00:" & String.Format(Value, "00")
+                If Not Char.IsDigit(CStr(Value), 0) Then
+                    GoTo err_
+                End If
+                Value = "00:00:0" & Value
             Case 2
                 'check that no colon sign
                 cont_b = InStr(Value, ":")
@@ -162,7 +165,7 @@ Partial Public Class Utilities
                         GoTo err_
                     End If
                     hour = Left(Value, 1)
-                    minute = Mid(2, 2)
+                    minute = Mid(Value, 2, 2)
                     second = Right(Value, 2)
                     'checks
                     If hour > 23 Then
@@ -208,6 +211,7 @@ Partial Public Class Utilities
                     If cont_b Then
                         GoTo err_
                     End If
+                    cont_b = True
                 End If
             ' An unsupported length restores OldValue without any message.
             Case Else
@@ -234,7 +238,8 @@ Partial Public Class Utilities
     ''' </summary>
     Public Shared Function curr_time_in_mili() As Long
         Dim output As Long
-        output = Now.Millisecond + (Now.Second * 1000) + (Now.Minute * 60000) + Now.Hour * 60 * 60000
+        Dim t As Date = Now
+        output = t.Millisecond + (t.Second * 1000) + (t.Minute * 60000) + t.Hour * 60 * 60000
         Return output
     End Function
     ''' <summary>
@@ -243,7 +248,8 @@ Partial Public Class Utilities
     ''' </summary>
     Public Shared Function curr_time_mili_resolution() As String
         Dim output As String
-        output = Now.Hour & ":" & Now.Minute & ":" & Now.Second & ":" & Now.Millisecond
+        Dim t As Date = Now
+        output = t.Hour & ":" & t.Minute & ":" & t.Second & ":" & t.Millisecond
 
         Return output
     End Function

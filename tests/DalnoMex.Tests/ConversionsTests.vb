@@ -24,6 +24,9 @@ Public Class ConversionsTests
         ' Seconds-based clock text used by the irrigation and platinum tables.
         Assert.Equal({"01:02", "01:02:05", "62:05", "120:00"}, {Utilities.FromSecondsToHHMM(3725), Utilities.FromSecondsToHHMMSS(3725), Utilities.FromSecondsToMM99SS59(3725), Utilities.FromSecondsToHH99MM59(432000)})
         Assert.Equal({3720, 3725, 45045}, {Utilities.FromTimeHHMMToNum("01:02"), Utilities.FromTimeMMSSToNum("62:05"), Utilities.FromTimeHHMMSS_ToNumNew(Utilities.FromNumToTimesecNew(45045))})
+        ' Eight typed digits are no time, so the old value comes back.
+        Dim typed As Object = "12345678", old As Object = "01:00:00"
+        Assert.Equal("01:00:00", Utilities.Check_Time_HH_MM_SS(typed, old))
     End Sub
 
     <Fact>
