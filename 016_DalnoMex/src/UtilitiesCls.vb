@@ -82,7 +82,7 @@ Partial Public Class Utilities
                 Select Case referenceTime
                     Case REFERENCE_TIME.Customize
                         result = Nothing
-                        If Not IsNothing(selectTime) Then
+                        If selectTime <> Nothing Then
                             result = DateAdd(DateInterval.Second, Seconds, selectTime)
                         End If
                     Case REFERENCE_TIME.Midnight
@@ -146,7 +146,7 @@ Partial Public Class Utilities
 
         ' An impossible month or day is logged rather than thrown. The caller receives 1 January
         ' 1900, converted to universal time, as the result.
-        If iMonth > 12 Or iMonth = 0 Or iDay = 0 Then
+        If iMonth > 12 OrElse iMonth = 0 OrElse iDay = 0 OrElse iDay > Date.DaysInMonth(iYear, iMonth) Then
             WriteErrorToFile("Utilities", "FromIntToDate_DosFormat", 0, 0, String.Format("Error in converting int date to dos format. The int date value is: {0}. Day: {1}, Month: {2}, Year: {3}.", Num, iDay, iMonth, iYear), 0, False, "", Nothing, RNBL_ERRORS_CODES.ERROR_GENERAL_PROGRAM, Nothing)
             iDay = 1
             iMonth = 1
@@ -239,11 +239,11 @@ Partial Public Class Utilities
     End Function
     'this function convert sign short to unsign integer
     Public Shared Function Sign_to_Unsign_Int(ByRef Sign As Short) As Integer
-        Dim temp As Short
+        Dim temp As Integer
         Dim dif As Integer = 65536
 
         If Sign < 0 Then
-            temp = Math.Abs(Sign)
+            temp = Math.Abs(CInt(Sign))
             Return (dif - temp)
         Else
             Return (Sign)

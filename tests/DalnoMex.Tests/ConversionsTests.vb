@@ -36,8 +36,11 @@ Public Class ConversionsTests
         Assert.Equal(New Date(2024, 3, 15), Utilities.FromIntToDate_DosFormat(CUShort(22639)))
         Assert.Equal(22639S, Utilities.Convert_Date_To_DOS(New Date(2024, 3, 15)))
         Assert.Equal(1900, Utilities.FromIntToDate_DosFormat(CUShort(22528)).ToLocalTime.Year)
+        ' 31 April 2024 is no date either.
+        Assert.Equal(1900, Utilities.FromIntToDate_DosFormat(CUShort((44 << 9) + (4 << 5) + 31)).ToLocalTime.Year)
         Assert.Equal({CShort(-56), CShort(0)}, {Utilities.UnSign_to_Sign_Byte(200), Utilities.UnSign_to_Sign_Byte(0)})
         Assert.Equal({200, 65535}, {Utilities.Sign_to_Unsign_Byte(-56S), Utilities.Sign_to_Unsign_Int(-1S)})
+        Assert.Equal(32768, Utilities.Sign_to_Unsign_Int(Short.MinValue))
     End Sub
 
     <Fact>
