@@ -591,9 +591,10 @@ Public Class cVelvonoDB : Implements IDisposable
   ''' <remarks></remarks>
   Public Function DeleteTable(ByVal TableName As String) As Boolean
     Try
-      ' The file is not rewritten here, so the table stays on disk until a later call saves.
+      ' The file is rewritten here, so the removal is kept on disk.
       m_objDSCollectDB.Tables.Remove(TableName)
       Utilities.DisposeObject(m_dtWorkingTable)
+      Save()
       Return True
 
     Catch Ex As Exception
@@ -683,7 +684,9 @@ Public Class cVelvonoDB : Implements IDisposable
 
       If ByQuery <> "" Then
         m_objDv = New DataView(m_dtWorkingTable.Copy)
+        m_objDv.RowFilter = ByQuery
         m_dtWorkingTable = m_objDv.ToTable(False, {RequestedColumnName})
+        If GetAllRows Then ToRow = m_dtWorkingTable.Rows.Count - 1
       End If
 
       'Collect data

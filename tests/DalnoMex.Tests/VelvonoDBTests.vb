@@ -20,6 +20,12 @@ Public Class VelvonoDBTests
             Assert.Equal({"South", "collecting"}, {CStr(found.Rows(0)("Name")), CStr(found.Rows(0)("State"))})
             Assert.Equal(2, reopened.GetTable("Houses").Rows.Count)
             Assert.Equal(New List(Of String) From {"Houses"}, reopened.GetDBTablesNames())
+            Assert.Equal(New List(Of Object) From {"South"}, reopened.GetOneColumnDataFromTable("Houses", "Name", 0, 0, True, "State = 'collecting'"))
+            Assert.True(reopened.DeleteTable("Houses"))
+        End Using
+        ' The deleted table stays deleted in the file.
+        Using again As New cVelvonoDB(folder, "collect.xml")
+            Assert.Empty(again.GetDBTablesNames())
         End Using
     End Sub
 
