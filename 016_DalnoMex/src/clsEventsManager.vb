@@ -536,7 +536,7 @@ Public Class clsEventsManager
         RaiseEvent ScanProgress(EventParam)
     End Sub
     Private Sub RaiseSiteControllersInfoProgressEvent(EventParam As Object)
-        RaiseEvent ScanProgress(EventParam)
+        RaiseEvent SiteControllersInfoProgress(EventParam)
     End Sub
     Private Sub RaisePingEvents(ByVal RequestedEvent As Events, EventParam As Object)
         'PING PROCESS EVENTS

@@ -39,18 +39,20 @@ Public Class EventsManagerTests
         Dim received As New List(Of String)
         AddHandler hub.PingOK, Sub(data) received.Add("PingOK:" & data(0))
         AddHandler hub.ScanProgress, Sub(data) received.Add("ScanProgress:" & data)
+        AddHandler hub.SiteControllersInfoProgress, Sub(data) received.Add("SiteInfo:" & data)
         AddHandler hub.DoneReadingHistoryTable, Sub(controller) received.Add("DoneReading:" & controller)
         AddHandler hub.DoneUpdatingControllerHistoryTables, Sub(controller) received.Add("DoneUpdating:" & controller)
         AddHandler hub.LoadControllersProcessDone, Sub() received.Add("LoadDone")
 
         hub.Raise_Event(clsEventsManager.Events.FORM_PING_SUCCESS, New List(Of Object) From {4, True, 0})
         hub.Raise_Event(clsEventsManager.Events.Update_ScanProgress, "house 4")
+        hub.Raise_Event(clsEventsManager.Events.SITE_CONTROLLERS_INFO_PROGRESS, "2 of 5")
         hub.Raise_Event(clsEventsManager.Events.History_Table_Read_Finished, 4)
         hub.Raise_Event(clsEventsManager.Events.SetHistoryTable, 4)
         hub.Raise_Event(clsEventsManager.Events.FINISH_INITIALIZE_COMPONENTS)
         ' No listener in the program: dropped without error.
         hub.Raise_Event(clsEventsManager.Events.UpdateSystemLoadingFinishState)
 
-        Assert.Equal({"PingOK:4", "ScanProgress:house 4", "DoneReading:4", "DoneUpdating:4", "LoadDone"}, received)
+        Assert.Equal({"PingOK:4", "ScanProgress:house 4", "SiteInfo:2 of 5", "DoneReading:4", "DoneUpdating:4", "LoadDone"}, received)
     End Sub
 End Class
