@@ -87,9 +87,9 @@ Partial Public Class Utilities
                         End If
                     Case REFERENCE_TIME.Midnight
                         ' Midnight and Noon refer to today's date, taken when the call runs.
-                        result = DateAdd(DateInterval.Second, Seconds, New Date(Now.Year, Now.Month, Now.Day, 0, 0, 0))
+                        result = DateAdd(DateInterval.Second, Seconds, New Date(dtNow.Year, dtNow.Month, dtNow.Day, 0, 0, 0))
                     Case REFERENCE_TIME.Noon
-                        result = DateAdd(DateInterval.Second, Seconds, New Date(Now.Year, Now.Month, Now.Day, 12, 0, 0))
+                        result = DateAdd(DateInterval.Second, Seconds, New Date(dtNow.Year, dtNow.Month, dtNow.Day, 12, 0, 0))
                     Case REFERENCE_TIME.Now
                         result = DateAdd(DateInterval.Second, Seconds, Now)
                 End Select

@@ -26,8 +26,9 @@ Public Structure structControllerDate
     ''' Uses the local clock. Day_Of_Week is left unchanged.
     ''' </summary>
     Public Sub Init()
-        Me.Day = Now.Day
-        Me.Month = Now.Month
-        Me.Year = Now.Year - 2000
+        Dim current As DateTime = Now
+        Me.Day = current.Day
+        Me.Month = current.Month
+        Me.Year = current.Year - 2000
     End Sub
 End Structure
