@@ -313,10 +313,10 @@ Partial Public MustInherit Class BaseTransport
 
     Protected Function CurrentTimeInMilisecends() As Long
 
-        ' Returns milliseconds since local midnight, from 0 to 86,399,999. For example,
-        ' 01:02:03.004 gives 4 + 3000 + 120000 + 3600000 = 3723004. The count restarts at
-        ' midnight, so an interval measured across midnight comes out negative.
-        Return Now.Millisecond + (Now.Second * 1000) + (Now.Minute * ONE_MINUTE) + (Now.Hour * 60 * ONE_MINUTE)
+        ' Returns the current local time as a count of milliseconds, read from a single clock
+        ' sample. The count does not restart at midnight, so intervals measured across it stay
+        ' correct.
+        Return Now.Ticks \ TimeSpan.TicksPerMillisecond
 
     End Function
 
@@ -375,9 +375,8 @@ Partial Public MustInherit Class BaseTransport
 
         Next
 
-        ' The header accumulates across StartLog calls on the same instance, and the whole
-        ' accumulated text is written again after every rotation.
-        m_strLogHeader &= logText
+        ' The header holds the latest session block, and it is written again after every rotation.
+        m_strLogHeader = logText
 
         ' With IsHeader True, the block is written without the message-type and date prefix.
         Log(m_strLogHeader, True, True)
