@@ -555,7 +555,7 @@ Partial Public Class CommunicationManager
             End If
 
         Catch ex As Exception
-
+            SetError("CommunicationManager", "Connect", CommunicationErrorCodes.CE_General, ex.ToString)
         End Try
 
     End Sub
