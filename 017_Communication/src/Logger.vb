@@ -1,7 +1,7 @@
 Imports System.IO
 
 Public Class Logger
-    Public Property LoggerFileName As String = "Communication.log"
+    Public Property LoggerFileName As String = Path.Combine(My.Application.Info.DirectoryPath, "Communication.log")
     Public Property m_strLoggerPath As String = My.Application.Info.DirectoryPath
     Public Property LoggerMaxSize As Integer = 5000000  ' 5 MG
     Private m_objTextEncoding As System.Text.Encoding = System.Text.Encoding.Default
@@ -19,19 +19,13 @@ Public Class Logger
             LoggerPath = m_strLoggerPath
         End Get
         Set(ByVal value As String)
-            ' While the file name is still the default, value is put in front of it unchanged, so
-            ' it must already end with a backslash: "C:\Logs\" gives "C:\Logs\Communication.log".
-            If LoggerFileName = "Communication.log" Then
-                LoggerFileName = value & LoggerFileName
-            Else
-                ' Once a custom name is set, any custom name is replaced by Communication.log in
-                ' the new folder.
-                If value.LastIndexOf("\"c) <> value.Length - 1 Then 'Add the "\" char if missing
-                    value = value & "\"
-                End If
-
-                LoggerFileName = value & "Communication.log"                        'set the file name
+            ' The file name, the default or a custom one, is kept in the new folder, with or
+            ' without a trailing backslash: "C:\Logs" gives "C:\Logs\Communication.log".
+            If value.LastIndexOf("\"c) <> value.Length - 1 Then 'Add the "\" char if missing
+                value = value & "\"
             End If
+
+            LoggerFileName = value & Path.GetFileName(LoggerFileName)           'set the file name
 
             m_strLoggerPath = value                                                ' Set the logging file location
         End Set
@@ -130,8 +124,9 @@ Public Class Logger
                 My.Computer.FileSystem.CreateDirectory(m_strLoggerArchive)
             End If
 
-            ' The next archive number is one more than the count of files named with
-            ' "Communication_". With two archives the next is Communication_3.Log.
+            ' The next archive number starts at one more than the count of files named with
+            ' "Communication_", and is raised past any number already taken. With two archives
+            ' the next is Communication_3.Log.
             Dim objFileList As System.Collections.ObjectModel.ReadOnlyCollection(Of String) = My.Computer.FileSystem.GetFiles(m_strLoggerArchive)
             Dim intFileCounter As Integer = 1
             For Each strFile As String In objFileList
@@ -140,8 +135,11 @@ Public Class Logger
                 End If
             Next
 
-            ' If that name already exists, MoveTo throws and the function returns False. The next
-            ' write then starts a new file at LoggerFileName.
+            Do While My.Computer.FileSystem.FileExists(m_strLoggerArchive + "\Communication_" & intFileCounter & ".Log")
+                intFileCounter += 1
+            Loop
+
+            ' If the move fails, the function returns False and the log file stays where it is.
             objLoggerFileInfo.MoveTo(m_strLoggerArchive + "\Communication_" & intFileCounter & ".Log")
             Return True
 
