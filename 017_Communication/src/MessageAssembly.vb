@@ -32,6 +32,7 @@ Public Class MessageAssembly
     Private m_intArrayBytesToRead() As Int32
     Private _EventsFireIntervals As Int32
     Private _ProtocolObj As Object
+    Private _HandlerProtocolObj As Object
     Private _Offset As Int32
     Private _EventManager As clsEventsManager
     Private _AbortTableRead As Boolean = False
@@ -71,6 +72,7 @@ Public Class MessageAssembly
                    EventManagerObj As clsEventsManager,
                    DemoMode As Boolean)
         _ProtocolObj = ProtocolObj
+        _HandlerProtocolObj = ProtocolObj
         _EventManager = EventManagerObj
         ' A block size of exactly 256 is stored as 255; any other value is kept. The
         ' ProtocolBlockSize setter does not apply this rule.
@@ -451,6 +453,8 @@ Public Class MessageAssembly
                 m_intRecordLength = MessageRecordSize
 
 
+                If _AbortTableRead Or m_boolRequestToDisconnect Then Return False
+
                 ' DirectCast needs a VelvonoNetAPI. With a clsRNP it throws InvalidCastException,
                 ' which the Catch turns into False.
                 If DirectCast(_ProtocolObj, VelvonoNetAPI).ReadMessage(xData, ControllerID, RoomNumber, MessageCommand, MessageName, m_intMessageSize, MessageOffset, MessageVersion) = False Then
@@ -575,6 +579,7 @@ Public Class MessageAssembly
                 Return boolGetData
 
             Catch ex As Exception
+                m_boolAccumulateByte = False
                 Utilities.WriteErrorToFile("MessageAssembly", "ReadHistoryMessage", ControllerID, MessageCommand, _
                                     "{" & ex.ToString & "},[MeesageSize:" & MessageBlockSize & ", Block: " & (intBlockIndex + 1).ToString & " Offset:" & (intBlockIndex * m_intCalculatedBlockSize).ToString & " BytesToread:" & m_intArrayBytesToRead(intBlockIndex).ToString & "]",
                                     0, False, "", Nothing, Nothing, Nothing)
@@ -659,6 +664,8 @@ Public Class MessageAssembly
 
 
             Try
+                If _AbortTableRead Or m_boolRequestToDisconnect Then Return False
+
                 ' This needs a VelvonoNetAPI object. Any other type throws here, and the Catch
                 ' returns False.
                 If DirectCast(_ProtocolObj, VelvonoNetAPI).TransmitMessage(xData, ControllerID, RoomNumber, MessageCommand, MessageName, m_intMessageSize, MessageOffset, MessageVersion) = False Then
@@ -849,14 +856,14 @@ Public Class MessageAssembly
     ''' constructor added.
     ''' </summary>
     Protected Overridable Sub Dispose(disposing As Boolean)
-        If Not disposedValue Then
+        If Not disposedValue AndAlso _EventManager IsNot Nothing Then
             RemoveHandler _EventManager.AbortControllerTableReading, AddressOf AbortTableRead
-            If TypeOf _ProtocolObj Is VelvonoNetAPI Then
-                RemoveHandler DirectCast(_ProtocolObj, VelvonoNetAPI).BytesReceived, AddressOf ReceiveDataFromProtocol
-                RemoveHandler DirectCast(_ProtocolObj, VelvonoNetAPI).RNPError, AddressOf ReceiveErrorFromProtocol
+            If TypeOf _HandlerProtocolObj Is VelvonoNetAPI Then
+                RemoveHandler DirectCast(_HandlerProtocolObj, VelvonoNetAPI).BytesReceived, AddressOf ReceiveDataFromProtocol
+                RemoveHandler DirectCast(_HandlerProtocolObj, VelvonoNetAPI).RNPError, AddressOf ReceiveErrorFromProtocol
             Else
-                RemoveHandler DirectCast(_ProtocolObj, clsRNP).BytesReceived, AddressOf ReceiveDataFromProtocol
-                RemoveHandler DirectCast(_ProtocolObj, clsRNP).RNPError, AddressOf ReceiveErrorFromProtocol
+                RemoveHandler DirectCast(_HandlerProtocolObj, clsRNP).BytesReceived, AddressOf ReceiveDataFromProtocol
+                RemoveHandler DirectCast(_HandlerProtocolObj, clsRNP).RNPError, AddressOf ReceiveErrorFromProtocol
             End If
             RemoveHandler _EventManager.DisconnectRequestByUser, AddressOf AbortTableReadDueToDisconnectRequest
             RemoveHandler _EventManager.FreezeRNPBytesReceiveEventHandler, AddressOf FreezeRNPBytesReceiveEventHandler
