@@ -66,7 +66,7 @@ Friend Class Serial : Inherits BaseTransport
     Public Overrides ReadOnly Property PortStatus(ByVal PortName As String) As Integer
         Get
             Dim enumPortStatus As Port_Status = Port_Status.PORT_CLOSE
-            If m_objWindowsSerialPort.IsOpen = True Then
+            If m_objWindowsSerialPort IsNot Nothing AndAlso m_objWindowsSerialPort.IsOpen = True Then
                 If PortName <> "" Then  'check if the specific port is open
                     If PortName = m_objWindowsSerialPort.PortName Then
                         enumPortStatus = Port_Status.PORT_OPEN
@@ -217,9 +217,8 @@ ReOpen:
             If Device Is Nothing Then
                 Return False
             End If
-            ' Returns True once Read returns, whatever count Read reports.
-            Device.Read(Data, 0, NumberOfBytesToRead)
-            Return True
+            ' Returns True only when Read reports the full requested count.
+            Return (Device.Read(Data, 0, NumberOfBytesToRead) = NumberOfBytesToRead)
         Catch ex As Exception
             Log("[ReceiveData],[" & ex.ToString & "]", True, False)
             Return False
@@ -275,9 +274,10 @@ ReOpen:
                 End If
 
                 Try
-                    Device.Read(m_tempBuffe, 0, m_BytesToRead)
+                    m_BytesToRead = Device.Read(m_tempBuffe, 0, m_BytesToRead)
                 Catch ex As Exception
                     Log("[ReadDataFromBufer],[" & ex.ToString & "]", True, False)
+                    m_BytesToRead = 0
                 End Try
 
                 For i As Integer = 0 To m_BytesToRead - 1
@@ -397,12 +397,11 @@ ReOpen:
     ''' Checks to see if a minimum number of bytes (NumberOfBytes) are available to read the NumberOfBytes can be different then NumberOfBytesToRead because the top layers can request differnt amount of buytes the the one that he actualy receives.
     ''' </summary>
     ''' <param name="MessageSize">Specifies the length of the receive buffer to check for</param>
-    ''' <returns>Returns the value of the ReceiveExpectedByteComplete() function</returns>
+    ''' <returns>True if m_objFifo or the driver buffer holds at least MessageSize bytes</returns>
     ''' <remarks></remarks>
     Public Overrides Function DoneReceiveMessage(ByVal MessageSize As Integer) As Boolean
-        ' This checks the driver buffer while BytesToRead counts m_objFifo, so the two can
-        ' disagree about how much has arrived.
-        Return Me.ReceiveExpectedByteComplete(MessageSize)
+        ' Bytes already moved to m_objFifo count as received, as do bytes still in the driver buffer.
+        Return Me.BytesToRead() >= MessageSize OrElse Me.ReceiveExpectedByteComplete(MessageSize)
     End Function
 
     ''' <summary>
