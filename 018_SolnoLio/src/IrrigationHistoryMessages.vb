@@ -129,7 +129,7 @@ Public Class IrrigationHistoryMessages
     Public Overrides Property PCTableIndex() As Long
         Get
             If Not m_intTotalNofRecordsToComplete = 0 Then
-                m_intCurrentPCIndex = CLng(m_intCalcIndexA / m_intRecordSize)
+                m_intCurrentPCIndex = CLng(m_intCalcIndexA)
             End If
             Return m_intCurrentPCIndex
         End Get
