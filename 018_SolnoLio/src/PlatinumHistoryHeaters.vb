@@ -80,12 +80,12 @@ Public Class PlatinumHistoryHeaters
         struct_size = sizeof(m_objHistoryRecord.ControllerData)
         DisposeObject(m_objHistoryRecord)
         m_strTableName = TableName
-        If DuelHeater Then
-            For i = 1 To TOTAL_HEATERS
-                m_strListDBTableColumnsNames.Add("Low_" & i)
+        For i = 1 To TOTAL_HEATERS
+            m_strListDBTableColumnsNames.Add("Low_" & i)
+            If DuelHeater Then
                 m_strListDBTableColumnsNames.Add("High_" & i)
-            Next
-        End If
+            End If
+        Next
         Call CreateHistoryDBTable()
         m_intRecordSize = struct_size
         m_intControllersHistoryBufferSizeInBytes = 80 * m_intRecordSize

@@ -49,6 +49,28 @@ Public Class HistoryTests
         Assert.True(objHistory.DoneSavingData())
     End Sub
 
+    <Fact>
+    Public Sub SingleHeaterHistoryIsSavedInItsLowColumns()
+        Dim objController As New ControllerMemory
+        Dim objHistory As New PlatinumHistoryHeaters("Heaters", False)
+        objHistory.TableCmd = 40
+        objController.Tables(40) = HeaterRecords(2)
+        Dim dtSaved As DataTable = Nothing
+        objHistory.InitializeTable(Preferences(objController))
+        objHistory.SaveHistoryTableDatabaseFunction = Sub(dt) dtSaved = dt
+        objHistory.PrepareForRead(2, 1)
+        objHistory.StartReadProcess()
+        While Not objHistory.DoneReadProcess()
+            Assert.True(objHistory.ReadData(5))
+            objHistory.ProcessReceivedBlockOfData()
+        End While
+        objHistory.DequeueData()
+
+        Assert.Equal(2, dtSaved.Rows.Count)
+        Assert.Equal(FromNumToTimeText(60), dtSaved.Rows(0)("Low_1").ToString)
+        Assert.False(dtSaved.Columns.Contains("High_1"))
+    End Sub
+
     Private Shared Function FromNumToTimeText(ByVal Minutes As Short) As String
         Return Utilities.FromNumToTime(Minutes).ToString
     End Function
