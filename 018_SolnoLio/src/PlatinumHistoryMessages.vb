@@ -133,7 +133,7 @@ Public Class PlatinumHistoryMessages
             ' While records are still outstanding, the index is derived from the running byte
             ' position m_intCalcIndexA.
             If m_intTotalNofRecordsToComplete <> 0 Then
-                m_intCurrentPCIndex = m_intCalcIndexA / m_intRecordSize
+                m_intCurrentPCIndex = m_intCalcIndexA
             End If
 
             Return m_intCurrentPCIndex
