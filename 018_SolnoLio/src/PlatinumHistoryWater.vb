@@ -13,6 +13,7 @@ Public Class PlatinumHistoryWater
     ''' </summary>
     Private m_sngPreviousWater1 As Single
     Private m_sngPreviousWater2 As Single
+    Private m_blnPreviousFromStoredRows As Boolean
     Private m_objDeviceTime As Object
 
     Protected Structure WaterHistoryRecordData
@@ -150,6 +151,7 @@ Public Class PlatinumHistoryWater
 
                         m_sngPreviousWater1 = .Item("Water_1Daily")
                         m_sngPreviousWater2 = .Item("Water_2Daily")
+                        m_blnPreviousFromStoredRows = True
 
                     End With
 
@@ -163,7 +165,7 @@ Public Class PlatinumHistoryWater
 
     ''' <summary>
     ''' Returns the percentage change from ReferenceValue to CurrentValue. A zero reference returns
-    ''' -1, which the table shows as not available.
+    ''' Single.NaN, which the table shows as not available.
     ''' </summary>
     Private Function CalulateWaterDiffData(ReferenceValue As Single, CurrentValue As Single) As Single
 
@@ -171,7 +173,7 @@ Public Class PlatinumHistoryWater
 
         If ReferenceValue = 0 Then
 
-            Return -1
+            Return Single.NaN
 
         Else
 
@@ -204,9 +206,9 @@ Public Class PlatinumHistoryWater
 
     Protected Sub SetWaterDiffData()
 
-        ' The first record of a read only seeds the previous values. Its change fields keep their
-        ' default of 0.
-        If m_intCalcIndexA = 0 Then
+        ' Unless the previous values were seeded from stored rows, the first record of a read only
+        ' seeds the previous values. Its change fields keep their default of 0.
+        If m_intCalcIndexA = 0 AndAlso Not m_blnPreviousFromStoredRows Then
 
             ' first record
             m_sngPreviousWater1 = m_objHistoryRecord.ControllerData.Water_1
@@ -226,6 +228,7 @@ Public Class PlatinumHistoryWater
             m_objHistoryRecord.UpdateData(WaterStructMember.ChangeWater_2, sngWaterDiffData)
             m_sngPreviousWater1 = m_objHistoryRecord.ControllerData.Water_1
             m_sngPreviousWater2 = m_objHistoryRecord.ControllerData.Water_2
+            m_blnPreviousFromStoredRows = False
 
         End If
 
@@ -239,15 +242,15 @@ Public Class PlatinumHistoryWater
         m_objTableRecordToAdd(GrowthDayColumn) = m_objQueueRecord.GrowthDay
         m_objTableRecordToAdd(RecordIndex) = m_objQueueRecord.RecordIndex
         m_intListAddedIndexes.Add(Val(m_objTableRecordToAdd(RecordIndex)))
-        ' The -1 from CalulateWaterDiffData is shown as the not-available text instead of a
+        ' The NaN from CalulateWaterDiffData is shown as the not-available text instead of a
         ' number. Changes are rounded to whole percent.
-        m_objTableRecordToAdd("TotalDrinkChange") = IIf(m_objQueueRecord.CalculatedData.ChangeTotalDrink = -1, _
+        m_objTableRecordToAdd("TotalDrinkChange") = IIf(Single.IsNaN(m_objQueueRecord.CalculatedData.ChangeTotalDrink), _
                                                         Utilities.LANG_KEY_NA, _
                                                         RoundNumberForDisplay(m_objQueueRecord.CalculatedData.ChangeTotalDrink, 0))
-        m_objTableRecordToAdd("Water_1Change") = IIf(m_objQueueRecord.CalculatedData.ChangeWater_1 = -1, _
+        m_objTableRecordToAdd("Water_1Change") = IIf(Single.IsNaN(m_objQueueRecord.CalculatedData.ChangeWater_1), _
                                                      Utilities.LANG_KEY_NA, _
                                                      RoundNumberForDisplay(m_objQueueRecord.CalculatedData.ChangeWater_1, 0))
-        m_objTableRecordToAdd("Water_2Change") = IIf(m_objQueueRecord.CalculatedData.ChangeWater_2 = -1, _
+        m_objTableRecordToAdd("Water_2Change") = IIf(Single.IsNaN(m_objQueueRecord.CalculatedData.ChangeWater_2), _
                                                      Utilities.LANG_KEY_NA, _
                                                      RoundNumberForDisplay(m_objQueueRecord.CalculatedData.ChangeWater_2, 0))
         ' Daily amounts are shown rounded to whole units.
