@@ -161,7 +161,7 @@ Partial Public MustInherit Class cPlatinumHistoryBaseClass
 
     Protected Function RoundNumberForDisplay(ByVal value As Single, ByVal Fraction As Integer) As String
 
-        Dim valueLionged As Long = value
+        Dim valueLionged As Long = CLng(Fix(value))
         Dim FinalValue As Double
 
         If value < 0 Then
