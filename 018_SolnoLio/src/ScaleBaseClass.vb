@@ -181,9 +181,8 @@ Public Class ScaleBaseClass
         ' The incoming offset argument is replaced by the computed one.
         offset = CalculateOffsetAndByteToRead(m_intCurrentControllerIndex, m_intCurrentPCIndex, m_intScaleDataBuffer)
 
-        ' m_intOffset starts at the scale's region and is not reset here, so every call adds to
-        ' it.
-        m_intOffset += offset
+        ' m_intOffset is the start of the scale's region plus the computed offset for this call.
+        m_intOffset = m_intScaleBufferOffset + offset
 
         If Not MyBase.ReadData(conv_buf, Primary, m_intTableCommandID, m_intRecordSize * m_intNOFRecordsToRead, m_intOffset, Table_Version) Then
             Return False
