@@ -434,10 +434,10 @@ Partial Public MustInherit Class cHistoryTable
         For Each Row As DataRow In MetadataTable.Rows
             Dim columnIndex As String = Row("FieldName").ToString
             If String.IsNullOrEmpty(columnIndex) Then Continue For
-            ' Removes everything before the first occurrence of the second "_" segment. For
+            ' Removes the first "_" segment together with its "_". For
             ' example, "T_Temp_Avg" becomes "Temp_Avg". A non-empty FieldName without "_" throws
             ' here, outside the Try.
-            columnIndex = columnIndex.Remove(0, columnIndex.IndexOf(columnIndex.Split("_"c)(1)))
+            columnIndex = columnIndex.Remove(0, columnIndex.Split("_"c)(0).Length + 1)
             ' The ignore list is compared with the upper-cased name, so its entries must be upper
             ' case.
             If m_strListOrganiseColumnsToIgnore.Contains(columnIndex.ToUpper) Then Continue For
