@@ -496,6 +496,7 @@ Partial Public MustInherit Class cTable
     ''' </summary>
     Protected Sub CreateRelatedObjectsList()
         ' 2017.10.31 - The order of the related objects in the list is very important so please do not change it!!
+        If _RelatedObjects Is Nothing Then _RelatedObjects = New List(Of Object)
         For Each Item As String In m_listStrRelatedObjectsClassName
             _RelatedObjects.Add(CreateObjectReference(Item))
         Next
@@ -591,7 +592,7 @@ Partial Public MustInherit Class cTable
 
         'Get data from the related classes (if any)
         If (RelatedObjects Is Nothing AndAlso m_listStrRelatedObjectsClassName.Count = 0) OrElse _
-            (RelatedObjects.Count = 0 AndAlso m_listStrRelatedObjectsClassName.Count = 0) Then
+            (RelatedObjects IsNot Nothing AndAlso RelatedObjects.Count = 0 AndAlso m_listStrRelatedObjectsClassName.Count = 0) Then
             GoTo FinalLine
         ElseIf m_listStrRelatedObjectsClassName.Count > 0 Then
             Dim intRelatedObjectIndex As Integer
@@ -1292,6 +1293,9 @@ FinalLine:
 
             Return m_objCheckValidationResult.ErrorCode
         End If
+
+        m_objCheckValidationResult.ErrorMsg = ""
+        m_objCheckValidationResult.ErrorCode = CheckValidErrorCodes.EC_NoError
 
         Return m_objCheckValidationResult.ErrorCode
     End Function

@@ -217,6 +217,18 @@ Public Class TableTests
     End Sub
 
     <Fact>
+    Public Sub ATableGivenNoRelatedTablesCreatesTheOnesItNames()
+        Dim objTable As New TwoValuesTable
+        objTable.RelatedObjectsNames.Add("TwoValuesTable")
+        objTable.FuncCreateReferenceToTableObject = Function(strName) New TwoValuesTable
+        objTable.GetTableSizeAndVersion = Sub(intCmd As Short, ByRef intVersion As Integer, ByRef intSize As Integer) intSize = 4
+
+        objTable.InitializeTable(Preferences())
+
+        Assert.IsType(Of TwoValuesTable)(Assert.Single(objTable.RelatedObjects))
+    End Sub
+
+    <Fact>
     Public Sub UnitsFollowThePreferencesTemperatureUnit()
         Dim objPrefs = Preferences()
         objPrefs.TemperatureUnit = TempUnits.Fahrenheit
