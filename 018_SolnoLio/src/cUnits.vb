@@ -320,9 +320,9 @@ Public Class cUnits
             dumdum = temp / 100
             If temp_unit = DalnoMex.TempUnits.Fahrenheit Then
                 dummy = (1.8 * dumdum) + 32
-                ' Fahrenheit results that are exactly 32 (raw 0) or below zero show as 0, e.g. raw
-                ' -2000 gives -4 F and then 0. Celsius negatives pass through.
-                If dummy = 32 Or dummy < 0 Then dummy = 0
+                ' Fahrenheit results that are exactly 32 (raw 0) show as 0. Negative results, e.g.
+                ' raw -2000 giving -4 F, pass through as in Celsius.
+                If dummy = 32 Then dummy = 0
             Else
                 dummy = dumdum
 

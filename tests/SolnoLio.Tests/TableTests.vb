@@ -229,6 +229,13 @@ Public Class TableTests
     End Sub
 
     <Fact>
+    Public Sub ATemperatureBelowZeroFahrenheitIsShownAsItIs()
+        Dim objPrefs = Preferences()
+        objPrefs.TemperatureUnit = TempUnits.Fahrenheit
+        Assert.Equal("-4", NewTable(objPrefs).TempToView_Int(-2000))
+    End Sub
+
+    <Fact>
     Public Sub UnitsFollowThePreferencesTemperatureUnit()
         Dim objPrefs = Preferences()
         objPrefs.TemperatureUnit = TempUnits.Fahrenheit
