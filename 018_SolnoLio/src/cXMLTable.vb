@@ -254,11 +254,11 @@ Public Class cXMLTable
                                 dg_table.AddData(datDevice.DeviceNumber, rowIndex, m_dicNameToOrder(String.Format("{0}_Number", TableClassName)))
                             ElseIf Not m_lstTablesWithDeviceNumber.Contains(TableClassName) Then
                                 If m_lstTablesWithDeviceNameFormat.Contains(TableClassName) Then
-                                    ' This cuts at the first space, not at " Close". For example,
+                                    ' This cuts at " Close". For example,
                                     ' "Curtain Close" becomes "Curtain", and device number 3 then
                                     ' gives "Curtain 3".
                                     If strGroupName.IndexOf(" Close", StringComparison.Ordinal) > -1 Then
-                                        strGroupName = strGroupName.Substring(0, strGroupName.IndexOf(" ", StringComparison.Ordinal))
+                                        strGroupName = strGroupName.Substring(0, strGroupName.IndexOf(" Close", StringComparison.Ordinal))
                                     End If
                                 End If
 
@@ -450,9 +450,8 @@ Public Class cXMLTable
 
                     For Each objXMLFilter As XElement In objXMLFilters.Descendants
                         Dim strFilterValues As String() = objXMLFilter.Value.Split(";"c)
-                        ' A filter name with no stored value throws KeyNotFoundException, which is
-                        ' not caught here and leaves SetRowsAndColsNum.
-                        If Not strFilterValues.Contains(m_dicFilters(objXMLFilter.Name.ToString)) Then
+                        ' A filter name with no stored value does not remove the row.
+                        If m_dicFilters.ContainsKey(objXMLFilter.Name.ToString) AndAlso Not strFilterValues.Contains(m_dicFilters(objXMLFilter.Name.ToString)) Then
                             lstMDTFiltersToRemove.Add(objMDTRow)
                             Exit For
                         End If
@@ -776,14 +775,18 @@ Public Class cXMLTable
 
     Private Function ConvertTemplateColumnsValuesToXmlValues(ByVal dg_table As datagridTable, ByVal rowIndex As Integer, ByVal fieldName As String) As String
         Dim returnValue As String = String.Empty 'This variable works as helper
-        ' Gathers every order key that begins with the field name and joins their cells. Cells
-        ' holding 10, 20 and 30 give ",10,20,30", and the trim then gives "10,20,30".
+        ' Gathers every order key that begins with the field name and "Template_" and joins their
+        ' cells. Cells holding 10, 20 and 30 give ",10,20,30", and the trim then gives "10,20,30".
         Dim lstOrder = (From key As String In m_dicNameToOrder.Keys
-                        Where key.StartsWith(fieldName)).ToList()
+                        Where key.StartsWith(fieldName & "Template_", StringComparison.OrdinalIgnoreCase)).ToList()
 
         For j = 0 To lstOrder.Count - 1
 
-            returnValue = String.Format("{0},{1}", returnValue, dg_table.Item(rowIndex, m_dicNameToOrder(lstOrder(j))))
+            If ScreenTemplate = MDT_ScreenTemplate.SetPointTemplate Then
+                returnValue = String.Format("{0},{1}", returnValue, dg_table.Item(m_dicNameToOrder(lstOrder(j)), 1))
+            Else
+                returnValue = String.Format("{0},{1}", returnValue, dg_table.Item(rowIndex, m_dicNameToOrder(lstOrder(j))))
+            End If
 
         Next j
 
