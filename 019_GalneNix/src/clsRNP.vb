@@ -156,6 +156,8 @@ Public Class clsRNP
 
         _TransporterDelayTime = TransporterDelayTime
 
+        _WriteToLog = WriteLogToDisk
+
 
         If LoggerPath <> "" Then
             _LoggerPath = LoggerPath
@@ -786,7 +788,8 @@ Public Class clsRNP
 
                         ' Read retries send no EOT before starting over. The stopwatch restarts,
                         ' so SendRequest can go ahead after the configured delay.
-                        SendEOT(True)
+                        ' A caller's raw request stays in _OutBuffer so the retry sends it again.
+                        If CreateMessage Then SendEOT(True)
                         _CommReceiveState = Comm_State.Start
                         m_objStopwatch.Start()
 
@@ -808,7 +811,7 @@ Public Class clsRNP
                             m_strMessage = "CHECKSUM FAILURE"
                         End If
 
-                        If _Attempt >= _MaxAttempt Or _Status.Answer = 128 Then
+                        If _CommReceiveState = Comm_State.Restart And (_Attempt >= _MaxAttempt Or _Status.Answer = 128) Then
                             If m_strMessage = "CHECKSUM FAILURE" Then
                                 m_strMessage = "TIMEOUT FAILURE"
                             End If
@@ -853,6 +856,7 @@ Public Class clsRNP
             m_objStopwatch.Start()
 
         Catch ex As Exception
+            m_objStopwatch.Start()
             Log(_TargetPlatform & vbCrLf & ex.ToString, True, True)
         End Try
 
@@ -1034,6 +1038,15 @@ Public Class clsRNP
                         ' Write retries send _MAC before starting over, where reads send nothing.
                         SendMAC()
                         _CommReceiveState = Comm_State.Start
+
+                    Case Comm_State.CommErrorIgnore
+                        ' Waits for the rest of the answer or its timeout, then retries; Start
+                        ' flushes the input.
+                        If DoneReceivMessage(_ExpectedBytesToRead) OrElse TimerExpire("DATA") Then
+                            _CommReceiveState = Comm_State.Restart
+                        Else
+                            System.Threading.Thread.Sleep(1)
+                        End If
 
                     Case Comm_State.CommError
                         If InputBufferEmpty() Then
@@ -1477,8 +1490,8 @@ Public Class clsRNP
     End Function
     Private Function CurrentTimeInMiliSecond() As Long
 
-        ' Milliseconds since midnight, from the wall clock.
-        CurrentTimeInMiliSecond = Now.Millisecond + Now.Second * 1000 + Now.Minute * 60000 + Now.Hour * 60 * 60000
+        ' Milliseconds from the monotonic high-resolution timer, read once.
+        CurrentTimeInMiliSecond = Stopwatch.GetTimestamp() * 1000 \ Stopwatch.Frequency
 
     End Function
     ''' <summary>
@@ -1690,7 +1703,7 @@ Public Class clsRNP
                 Debug.WriteLine(msg)
             End If
 
-            If IsError Or LogAll Then My.Computer.FileSystem.WriteAllText(_LoggerPath & "\RNP_Logger.log", msg & vbCrLf, True)
+            If _WriteToLog And (IsError Or LogAll) Then My.Computer.FileSystem.WriteAllText(_LoggerPath & "\RNP_Logger.log", msg & vbCrLf, True)
 
         Catch ex As Exception
             Throw New Exception(ex.ToString)

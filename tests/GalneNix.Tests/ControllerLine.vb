@@ -85,12 +85,22 @@ End Class
 ''' </summary>
 Public Class SerialLine
     Private ReadOnly m_port As SerialPort
+    ''' <summary>What was sent; how many sends the line loses; which receive (from 1) has its last byte spoilt.</summary>
+    Public ReadOnly Sent As New List(Of Byte())
+    Public DropSends As Integer
+    Public SpoilReceive As Integer
+    Private m_intReceives As Integer
 
     Public Sub New(port As SerialPort)
         m_port = port
     End Sub
 
     Public Function Send(data As Byte()) As Boolean
+        Sent.Add(data)
+        If DropSends > 0 Then
+            DropSends -= 1
+            Return True
+        End If
         m_port.DiscardInBuffer()
         m_port.Write(data, 0, data.Length)
         Return True
@@ -101,6 +111,8 @@ Public Class SerialLine
         While read < count
             read += m_port.Read(data, read, count - read)
         End While
+        m_intReceives += 1
+        If m_intReceives = SpoilReceive Then data(count - 1) = CByte(data(count - 1) Xor &HFF)
         Return True
     End Function
 

@@ -6,12 +6,14 @@ Public Class clsRNPTests
 
     Private ReadOnly m_line As ControllerLine
     Private ReadOnly m_rnp As clsRNP
+    Private ReadOnly m_serial As SerialLine
     Private ReadOnly m_errors As New List(Of ProtocolErrorObject)
 
     Public Sub New(line As ControllerLine)
         m_line = line
         ' 128-byte blocks, 200 ms transporter delay, logs in the test folder.
-        m_rnp = New clsRNP(128, New SerialLine(line.Port), 200, "Serial", line.Port.PortName, 9600, line.Folder, True)
+        m_serial = New SerialLine(line.Port)
+        m_rnp = New clsRNP(128, m_serial, 200, "Serial", line.Port.PortName, 9600, line.Folder, True)
         AddHandler m_rnp.RNPError, Sub(e) m_errors.Add(DirectCast(e, ProtocolErrorObject))
     End Sub
 
@@ -50,6 +52,27 @@ Public Class clsRNPTests
         Assert.Equal(data, buffer.Take(200).ToArray())
         Assert.Empty(m_errors)
         Assert.Equal(data, File.ReadAllBytes(Path.Combine(m_line.FarmFolder, "1", "6.bin")))
+    End Sub
+
+    <Fact>
+    Public Sub TransmitMessage_SendsABlockAgainWhenItsAcknowledgementIsSpoilt()
+        ' A write's second answer acknowledges its block.
+        m_serial.SpoilReceive = 2
+        Dim data As Byte() = Enumerable.Range(1, 20).Select(Function(i) CByte(i)).ToArray()
+        Assert.True(m_rnp.TransmitMessage(data, 1, 6, 20, 0, 1, True, 0))
+        Assert.Equal(data, File.ReadAllBytes(Path.Combine(m_line.FarmFolder, "1", "6.bin")).Take(20).ToArray())
+    End Sub
+
+    <Fact>
+    Public Sub ReadMessage_SendsACallersRequestAgainWhenItIsLost()
+        Dim buffer(20) As Byte
+        Assert.True(m_rnp.ReadMessage(buffer, 1, 5, 20, 0, 1))
+        Dim request As Byte() = m_serial.Sent(0)
+
+        m_serial.DropSends = 1
+        Dim answer As Byte() = Nothing
+        Assert.True(m_rnp.ReadMessage(request, answer, 20))
+        Assert.Equal(ControllerLine.Command5.Take(20).ToArray(), answer.Take(20).ToArray())
     End Sub
 
     <Fact>
