@@ -17,7 +17,7 @@ Friend Class clsCardsHardwareConfiguration : Inherits clsConfiguration
     Private m_objCardAttribute As CardAttribute
     Private m_listEnumInstalledCard As List(Of CARD_KIND)
     ''' <summary>
-    ''' Holds the cache for ExtensionAbsChannelsPerCard.
+    ''' Holds the last result of ExtensionAbsChannelsPerCard.
     ''' </summary>
     Private m_ExtensionList As New Dictionary(Of Integer, String)
     Private Enum Attribs
@@ -92,14 +92,14 @@ Friend Class clsCardsHardwareConfiguration : Inherits clsConfiguration
     End Property
 
     ''' <summary>
-    ''' This returns every card in the map, not just those of CardType. The kind only decides
-    ''' whether Nothing is returned.
+    ''' This returns only the cards of CardType, or Nothing when no card of that kind is
+    ''' installed.
     ''' </summary>
     Friend ReadOnly Property GetCardAttributeList(CardType As CARD_KIND) As List(Of CardAttribute)
         '------------------------------------------------------------------------------------------
         Get
             If m_listIntNofCardsForType.ContainsKey(CardType) Then
-                Return m_ObjCardsMap.CardsMap
+                Return m_ObjCardsMap.CardsMap.Where(Function(x) x.CardKind = CardType).ToList
             End If
             Return Nothing
         End Get
@@ -309,9 +309,9 @@ Friend Class clsCardsHardwareConfiguration : Inherits clsConfiguration
 
     Friend ReadOnly Property ExtensionAbsChannelsPerCard(NumberOfChannelsPerCard As Integer) As Dictionary(Of Integer, String)
         Get
-            ' The result is built once and then reused, so later calls ignore
-            ' NumberOfChannelsPerCard, and UpdateConfiguration does not clear it.
-            If m_ExtensionList.Count > 0 Then Return m_ExtensionList
+            ' The result is built anew on each call from the current map and
+            ' NumberOfChannelsPerCard.
+            m_ExtensionList = New Dictionary(Of Integer, String)
             Dim CurrentExtension, CardChannel As Integer
             CurrentExtension = 0
             For i As Integer = 0 To m_ObjCardsMap.CardsMap.Count - 1
@@ -442,12 +442,12 @@ Friend Class clsCardsHardwareConfiguration : Inherits clsConfiguration
             Dim EmergencyCardsRelaysList As New Dictionary(Of Short, List(Of Short))
             Dim Reloysperslot As List(Of Short)
             Dim RelayNo As Short
-            Dim RelaysPerCard As Short = TotalRelayCards(RelayCardType:=CType(4, RelayCardType))
+            Dim RelaysPerCard As Short = NumberOfChannelsPerCard(CARD_KIND.RelayCard)
             For Each slnum As Short In EmergencyCardsSlots
                 Reloysperslot = New List(Of Short)
                 For relcnt As Integer = 1 To RelaysPerCard
-                    ' Slot s gets the block (s-1)*R+1 to s*R, where R is the TotalRelayCards
-                    ' value for sub type 4. For example, R = 2 and slot 3 give relays 5 and 6.
+                    ' Slot s gets the block (s-1)*R+1 to s*R, where R is the channel count
+                    ' of one relay card. For example, R = 8 and slot 3 give relays 17 to 24.
                     RelayNo = CShort((slnum - 1) * RelaysPerCard + relcnt)
                     Reloysperslot.Add(RelayNo)
                 Next
@@ -494,11 +494,10 @@ Friend Class clsCardsHardwareConfiguration : Inherits clsConfiguration
             For Each TypeOfCard In m_listEnumInstalledCard
                 m_listIntNofCardsForType.Add(key:=TypeOfCard, value:=CShort(m_ObjCardsMap.CardsMap.Where(Function(x) x.CardKind = TypeOfCard).ToList.Count))
                 ' Kind None has no channel count of its own and borrows the relay card count.
-                ' That count is only there if RelayCard comes before None in the Distinct
-                ' list, which follows the order of first appearance in CardsMap; otherwise it
-                ' is 0.
+                ' That count is taken from the first relay card in CardsMap, wherever it
+                ' appears; with no relay card it is 0.
                 If TypeOfCard = CARD_KIND.None Then
-                    Dim x As Integer = Me.NumberOfChannelsPerCard(CARD_KIND.RelayCard)
+                    Dim x As Integer = m_ObjCardsMap.CardsMap.Where(Function(c) c.CardKind = CARD_KIND.RelayCard).Select(Function(c) CInt(c.CardTotalChannels)).FirstOrDefault()
                     m_listIntNofChannelsInOneCard.Add(key:=TypeOfCard, value:=CShort(x))
                 Else
                     ' Every card of a kind is taken to have the channel count of the first

@@ -134,6 +134,24 @@ Public Class ControllerConfigurationTests
     End Sub
 
     <Fact>
+    Public Sub EmergencyRelaysAndExtensionChannelsFollowTheCurrentCardMap()
+        Dim manager As clsControllerConfiguratorManager = NewManager(NewSettingFolder(), Signatures)
+        manager.UpdateConfiguration(ConfigurationType.Hardware, WithExtensionCard(1))
+        ' The emergency card in the second slot switches that slot's eight relays.
+        Assert.Equal(Enumerable.Range(9, 8).Select(Function(i) CShort(i)), manager.EmergencyCardsSlotsAndRelaysNumber(2S))
+        Assert.Equal("E1 1", manager.ExtensionAbsChannelsPerCard(8)(17))
+
+        manager.UpdateConfiguration(ConfigurationType.Hardware, WithExtensionCard(2))
+        Assert.Equal("E2 1", manager.ExtensionAbsChannelsPerCard(8)(17))
+    End Sub
+
+    Private Shared Function WithExtensionCard(Box As Byte) As CardsConfigData
+        Dim map As CardsConfigData = TwoRelayCards()
+        map.CardsMap.Add(New CardAttribute With {.CardKind = CARD_KIND.RELAY_CARD, .CardBox = Box, .CardFirstAbsChannel = 17, .CardTotalChannels = 8})
+        Return map
+    End Function
+
+    <Fact>
     Public Sub IOMapSavedUnderItsSignatureGivesTheChannelsSpecialData()
         Dim strFolder As String = NewSettingFolder()
         Dim map As New IOMap
