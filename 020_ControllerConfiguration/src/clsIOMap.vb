@@ -61,7 +61,7 @@ Friend Class clsIOMap
     End Property
     Friend ReadOnly Property TotalAnalogOutput As Short
         Get
-            Return Me.m_ObjIOMap.OutputDevicesMap.Count()
+            Return (From m_objDevcieAttribute As DeviceConfigData In Me.m_ObjIOMap.OutputDevicesMap Where m_objDevcieAttribute.CardKind = CARD_KIND.ANALOG_OUTPUT).Count()
         End Get
     End Property
 
