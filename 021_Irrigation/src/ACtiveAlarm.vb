@@ -46,7 +46,7 @@ Public Class ActiveAlarm
             ' Calculate the max Active Alarms number
             If m_boolReadTableSizeFromController = True And m_intRecordSize > 0 Then
                 ' For example, 60 bytes of table data with 6-byte records gives 10 alarms.
-                m_intMaxActiveAlarmsParameter = m_intTotalTableDataSize / m_intRecordSize
+                m_intMaxActiveAlarmsParameter = m_intTotalTableDataSize \ m_intRecordSize
             End If
         End Set
     End Property
