@@ -172,8 +172,8 @@ Public Class AlarmAlarmDefinition
 
         Try
             ' Fields are assigned in row order. If one conversion throws, the fields before it are
-            ' already updated and the fields after it keep their old values; the error is only
-            ' logged.
+            ' already updated and the fields after it keep their old values; the error is
+            ' logged and the transmit is aborted.
             m_objStructData.water_fillup = dg_table.Item(0, 1)
             m_objStructData.water_leak_imp = IrrigationViewConverters.WaterToTransmit(dg_table.Item(1, 1))
             m_objStructData.water_leak_time = FromTimeHHMMToNum(dg_table.Item(2, 1))
@@ -192,6 +192,7 @@ Public Class AlarmAlarmDefinition
             m_objStructData.short_output_level_ext3 = dg_table.Item(ROW_Short_Output_Exp3, 1)
         Catch ex As Exception
             WriteErrorToFile("Alarm Definition", "UpdateStruct", m_intControllerID, m_intTableCommandID, ex.ToString)
+            AbortTransmit = True
         End Try
     End Sub
 
@@ -205,10 +206,13 @@ Public Class AlarmAlarmDefinition
 
             If value.ToString = vbNullString Then
                 m_objCheckValidationResult.CheckValidationChanges.Rows(row_num).Item(col_num) = help_array(row_num, col_num)
+                Return m_objCheckValidationResult
             End If
 
-            If Not Utilities.CheckMinus(value) <> 0 Or Not IsNumeric(value) Then
+            ' Row 2 holds the leak time as HH:MM text.
+            If Not Utilities.CheckMinus(value) <> 0 Or (row_num <> 2 And Not IsNumeric(value)) Then
                 m_objCheckValidationResult.CheckValidationChanges.Rows(row_num).Item(col_num) = help_array(row_num, col_num)
+                Return m_objCheckValidationResult
             End If
 
 

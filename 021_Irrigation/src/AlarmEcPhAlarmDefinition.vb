@@ -106,8 +106,9 @@ Public Class AlarmEcPhAlarmDefinition
     Public Overrides Sub UpdateStruct(ByRef dg_table As datagridTable, Optional ByRef AbortTransmit As Boolean = False)
         Try
 
-            ' Each grid cell is converted to Single. A non-numeric cell throws, and the exception
-            ' is logged. Fields assigned before the failure keep their new values.
+            ' Each grid cell is converted to Single. A non-numeric cell throws, the exception is
+            ' logged and the transmit is aborted. Fields assigned before the failure keep their
+            ' new values.
             m_objStructData.ec_low = dg_table.Item(0, 1)
             ' ec_high is passed through WaterToTransmit before it is stored. The other rows are
             ' stored as entered.
@@ -121,6 +122,7 @@ Public Class AlarmEcPhAlarmDefinition
 
         Catch ex As Exception
             Utilities.WriteErrorToFile("Alarm Definition", "UpdateStruct", m_intControllerID, m_intTableCommandID, ex.ToString())
+            AbortTransmit = True
         End Try
     End Sub
 
@@ -139,11 +141,13 @@ Public Class AlarmEcPhAlarmDefinition
         'special hadnle when value is empty
         If value.ToString = "" Then
             m_objCheckValidationResult.CheckValidationChanges.Rows(row_num).Item(col_num) = help_array(row_num, col_num)
+            Return m_objCheckValidationResult
         End If
 
         ' Or does not short-circuit, so CheckMinus and IsNumeric both always run.
         If Utilities.CheckMinus(value) = False Or IsNumeric(value) = False Then
             m_objCheckValidationResult.CheckValidationChanges.Rows(row_num).Item(col_num) = help_array(row_num, col_num)
+            Return m_objCheckValidationResult
         End If
 
         m_objCheckValidationResult.CheckValidationChanges.Rows(row_num).Item(col_num) = value

@@ -39,6 +39,24 @@ Public Class AlarmTests
     End Sub
 
     <Fact>
+    Public Sub NonNumericEditsKeepTheCellAndTimeEditsAreTaken()
+        Dim objController As New ControllerMemory
+        objController.Tables(32) = AlarmSettingBlock()
+        objController.Tables(31) = New Byte(28) {}
+        Dim objSetting As New AlarmAlarmSetting
+        Dim dgSetting = ProgramTests.ReadIntoGrid(objSetting, objController)
+        Dim objDefinition As New AlarmAlarmDefinition
+        Dim dgDefinition = ProgramTests.ReadIntoGrid(objDefinition, objController)
+
+        ' A bad entry in a number cell puts the cell back; the short-output row compared it as a number.
+        Assert.Equal("1", objSetting.CheckValidation("abc", 0, 1, dgSetting.TheDataTable).CheckValidationChanges.Rows(0)(1).ToString)
+        Assert.Equal("0", objDefinition.CheckValidation("abc", 12, 1, dgDefinition.TheDataTable).CheckValidationChanges.Rows(12)(1).ToString)
+        ' Delays and the leak time are entered as time text.
+        Assert.Equal("02:00", objSetting.CheckValidation("02:00", 0, 3, dgSetting.TheDataTable).CheckValidationChanges.Rows(0)(3).ToString)
+        Assert.Equal("00:20", objDefinition.CheckValidation("00:20", 2, 1, dgDefinition.TheDataTable).CheckValidationChanges.Rows(2)(1).ToString)
+    End Sub
+
+    <Fact>
     Public Sub ActiveAlarmsAreReadFromTheirSlots()
         Dim objController As New ControllerMemory
         Dim lst As New List(Of Byte)
