@@ -153,6 +153,7 @@ Public Class AlarmAlarmSetting
 
         Catch ex As Exception
             Utilities.WriteErrorToFile("AlarmSettings", "UpdateStruct", m_intControllerID, m_intTableCommandID, ex.ToString())
+            AbortTransmit = True
         End Try
     End Sub
 
@@ -170,15 +171,17 @@ Public Class AlarmAlarmSetting
         'special hadnle when value is empty
         If value.ToString = "" Then
             m_objCheckValidationResult.CheckValidationChanges.Rows(row_num).Item(col_num) = help_array(row_num, col_num)
+            Return m_objCheckValidationResult
         End If
 
         Select Case col_num
 
             Case Else
                 ' Or does not short-circuit, so CheckMinus and IsNumeric are both always
-                ' evaluated.
-                If Utilities.CheckMinus(value) = False Or IsNumeric(value) = False Then
+                ' evaluated. The delay column holds minutes and seconds as text.
+                If Utilities.CheckMinus(value) = False Or (col_num <> DELAY_COL And IsNumeric(value) = False) Then
                     m_objCheckValidationResult.CheckValidationChanges.Rows(row_num).Item(col_num) = help_array(row_num, col_num)
+                    Return m_objCheckValidationResult
                 End If
 
         End Select
