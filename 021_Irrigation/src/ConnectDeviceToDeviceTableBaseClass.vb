@@ -92,6 +92,9 @@ Public Class ConnectDeviceToDeviceTableBaseClass
         ' Data starts at buffer index 1, and CopyDataForTransmit uses the same start so both
         ' directions share one layout.
         Dim indx As Integer = 1  ' Current index in the byte array
+        m_listStructTableSetup.Clear()
+        m_listintSelecteSelaveDeviceNumbers.Clear()
+        m_listAvailbleSlaveDevicesNumber = New SortedSet(Of Short)(m_listExistSlaveDevicesNumber)
         For row = 0 To m_intTableTotalRows - 1
             ' Reset so a row without a slave keeps mSlaveDeviceNumber = 0 instead of the previous
             ' row's number.
@@ -260,8 +263,8 @@ Public Class ConnectDeviceToDeviceTableBaseClass
         m_objCheckValidationResult.ErrorCode = CheckValidErrorCodes.NoError
         m_objCheckValidationResult.ErrorMsg = ""
         If col_num = SLAVE_DEVICE_SELECT_COLUMN Then
-            ' Handled before the default check, and CByte throws for a non-numeric value.
-            ValidateSlaveComboSelection(row_num, col_num, m_objCheckValidationResult, CByte(value))
+            ' Handled before the default check, and the value is passed on as received.
+            ValidateSlaveComboSelection(row_num, col_num, m_objCheckValidationResult, value)
             Return m_objCheckValidationResult
         End If
         If col_num = SLAVE_DEVICE_FEED_TYPE_COLUMN Then
