@@ -596,6 +596,7 @@ Public Class DashBoard
     Protected Sub ReadDeviceData(ByRef index As Integer)
         Try
 
+            m_StringExc = Nothing
             m_structDashBoard.m_listObjDevicesValues.Clear()
             ReadRelaysPart(index)
             ReadSensorsPart(index)
