@@ -98,7 +98,7 @@ Public Class HK_FilterFlushingStatus
     End Property
     Public ReadOnly Property Main_Filter_Delay_View As String
         Get
-            If m_structFilterFlushingStatus.Time_Delay = &HFFFFFFFF Then
+            If m_structFilterFlushingStatus.Main_Filter_Delay = &HFFFFFFFF Then
                 Return "- - -"
             Else
                 Return FromSecondsToHHMMSS(m_structFilterFlushingStatus.Main_Filter_Delay)

@@ -39,6 +39,21 @@ Public Class StatusTests
         Assert.Equal(Utilities.DASHBOARD_NONE_STRING, dg(1, 1).ToString)
     End Sub
 
+    <Fact>
+    Public Sub HotKeyFilterFlushingShowsEachDelayFromItsOwnField()
+        Dim objController As New ControllerMemory
+        ' Six bytes (one main filter first), then Time, Time_Delay (no value), Main_Filter_Delay, pressure.
+        Dim raw(21) As Byte
+        raw(0) = 1
+        BitConverter.GetBytes(-1).CopyTo(raw, 10)
+        BitConverter.GetBytes(90).CopyTo(raw, 14)
+        objController.Tables(61) = raw
+        Dim dg = ProgramTests.ReadIntoGrid(New HK_FilterFlushingStatus, objController)
+
+        Assert.Equal("- - -", dg(6, 1).ToString)
+        Assert.Equal("00:01:30", dg(8, 1).ToString)
+    End Sub
+
     ''' <summary>
     ''' The dashboard block (command 12) in the controller's field order.
     ''' </summary>
