@@ -550,12 +550,16 @@ Public Class HistoryViewItemsDefinition
     End Sub
     Private Sub ConvertDBToDataStructure()
         Dim strColumnNameIndex As Int32
+        Dim previousDefinitions As New SortedList(Of String, SensorsLogItemsDefinition_Struct)(m_objHistoryViewItemsDefinition)
         m_objHistoryViewItemsDefinition.Clear()
         For strColumnNameIndex = 0 To m_dtObjTableDB.Columns.Count - 1
             m_objHistoryRecord = New SensorsLogItemsDefinition_Struct
+            If previousDefinitions.ContainsKey(m_strListDBTableColumnsNames(strColumnNameIndex)) Then
+                m_objHistoryRecord = previousDefinitions(m_strListDBTableColumnsNames(strColumnNameIndex))
+            End If
             m_objHistoryRecord.ItemName = m_dtObjTableDB.Columns(strColumnNameIndex).ColumnName
-            ' Needs row 0. Entries rebuilt here carry only the name and the selection, with no
-            ' group, divider or language name.
+            ' Needs row 0. Entries already defined keep their group, divider and language name;
+            ' new entries carry only the name and the selection.
             m_objHistoryRecord.ItemSelected = Val([Enum].Parse(GetType(YES_NO), CStr(m_dtObjTableDB.Rows(0).Item(strColumnNameIndex))))
             ' The key comes from m_strListDBTableColumnsNames by position, so the table's columns
             ' must follow that list's order.

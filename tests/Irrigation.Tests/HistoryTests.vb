@@ -142,4 +142,21 @@ Public Class HistoryTests
         Assert.Equal("3", dtSaved.Rows(1)("Valve_Num").ToString)
     End Sub
 
+    <Fact>
+    Public Sub ItemDefinitionsKeepTheirGroupsWhenTheStoredTableIsLoaded()
+        Dim objController = SensorsLogController(1, 1)
+        Dim objItems As New HistoryViewItemsDefinition
+        objItems.InitializeTable(Preferences(objController))
+        Assert.True(objItems.ReadData(5, 0))
+        objItems.CopyData(DataDirection.Receive)
+
+        ' The engine loads the stored selections, then sends the definitions back.
+        objItems.TableDB = objItems.TableDB.Copy()
+        objItems.CopyData(DataDirection.Transmit)
+        Assert.True(objItems.TransmitData(5))
+
+        Assert.Equal(CByte(HISTORY_VIEW_ITEMS_GROUP.HUMIDITY), objController.Tables(36)(22))
+        Assert.Equal(CByte(YES_NO.Yes), objController.Tables(36)(23))
+    End Sub
+
 End Class
