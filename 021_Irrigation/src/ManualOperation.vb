@@ -219,6 +219,7 @@ Public Class ManualOperation
             End If
         Catch ex As Exception
             Utilities.WriteErrorToFile("Dosing Pump", "UpdateStruct", m_intControllerID, m_intTableCommandID, ex.ToString())
+            AbortTransmit = True
         End Try
     End Sub
 
@@ -239,6 +240,7 @@ Public Class ManualOperation
 
         If Not CheckMinus(value) Or Not IsNumeric(value) Then
             m_objCheckValidationResult.CheckValidationChanges.Rows(row_num)(col_num) = help_array(row_num, col_num)
+            Return m_objCheckValidationResult
         End If
 
         m_objCheckValidationResult.CheckValidationChanges.Rows(row_num)(col_num) = value
