@@ -96,7 +96,7 @@ Private Const TotalDosing As Integer = 2
   Public Overrides Sub UpdateStruct(ByRef dg_table As datagridTable, Optional ByRef AbortTransmit As Boolean = False)
     Try
       ' On an exception, fields assigned before the failing cell keep their new values and later
-      ' fields keep their old ones. The error is only logged.
+      ' fields keep their old ones. The error is logged and the transmit is aborted.
       m_objStructData.Dosing_On(0) = CInt(Utilities.FromTimeMMSSToNum(dg_table(0, 1)))
       m_objStructData.Dosing_Off(0) = CInt(Utilities.FromTimeMMSSToNum(dg_table(1, 1)))
       m_objStructData.Dosing_On(1) = CInt(Utilities.FromTimeMMSSToNum(dg_table(2, 1)))
@@ -105,6 +105,7 @@ Private Const TotalDosing As Integer = 2
 
     Catch ex As Exception
       Utilities.WriteErrorToFile("Dosing Pump", "UpdateStruct", CByte(m_intControllerID), m_intTableCommandID, ex.ToString)
+      AbortTransmit = True
     End Try
 
   End Sub
@@ -129,10 +130,13 @@ Private Const TotalDosing As Integer = 2
 
     If CStr(value.ToString) = "" Then
       m_objCheckValidationResult.CheckValidationChanges.Rows(row_num).Item(col_num) = CType(help_array(row_num, col_num), Object)
+      Return m_objCheckValidationResult
     End If
 
-    If Not Utilities.CheckMinus(value) Or (Not IsNumeric(value)) Then
+    ' Rows 0 to 3 hold minutes and seconds as text; only the mode row must be a number.
+    If Not Utilities.CheckMinus(value) Or (row_num = 4 And Not IsNumeric(value)) Then
       m_objCheckValidationResult.CheckValidationChanges.Rows(row_num).Item(col_num) = CType(help_array(row_num, col_num), Object)
+      Return m_objCheckValidationResult
     End If
 
     m_objCheckValidationResult.CheckValidationChanges.Rows(row_num).Item(col_num) = CType(value, Object)
