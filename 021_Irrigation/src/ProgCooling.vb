@@ -63,11 +63,11 @@ Public Class ProgCooling
     End Sub
     Public Overrides Sub CopyData(ByVal data_direction As DataDirection)
         Dim start_index As Integer = 1
-        ' The list is rebuilt on each call as eight fresh programs with arrays sized by the
-        ' constants.
-        m_listStructCooling.Clear()
+        ' The list is rebuilt as eight fresh programs with arrays sized by the constants only
+        ' when it does not already hold eight programs.
+        If m_listStructCooling.Count <> MAX_COOLING_PROG Then m_listStructCooling.Clear()
         For idx As Integer = 0 To MAX_COOLING_PROG - 1
-            m_listStructCooling.Add(New ProgCoolingData(0))
+            If m_listStructCooling.Count <= idx Then m_listStructCooling.Add(New ProgCoolingData(0))
             ' The list indexer returns a copy of the structure. The copy shares its arrays, so
             ' converting array elements in place reaches the stored program.
             For i As Integer = 0 To VALVES_QTY - 1

@@ -64,4 +64,38 @@ Public Class ProgramTests
         Assert.Equal(3725UI, BitConverter.ToUInt32(sent, 13))
     End Sub
 
+    ''' <summary>Reads a table from the controller memory into a fresh grid, as the engine shows it.</summary>
+    Friend Shared Function ReadIntoGrid(ByVal objTable As cTable, ByVal objController As ControllerMemory) As datagridTable
+        objTable.InitializeTable(objController.Preferences())
+        Assert.True(objTable.ReadData(5))
+        objTable.CopyData(DataDirection.ReadFromDevice)
+        Dim dg As New datagridTable
+        dg.Initialize(New DataTable)
+        objTable.SetRowsAndColsNum()
+        objTable.AddRowsAndColumnsToDatatable(dg)
+        objTable.ConvertDataFromStructureToDataTable(dg, Lang.ENGLISH)
+        Return dg
+    End Function
+
+    <Fact>
+    Public Sub CoolingProgramsEditedInTheGridAreSent()
+        Dim objController As New ControllerMemory
+        ' Eight 59-byte programs: ten valves, two T and two RH sensors, then priority at byte 14.
+        Dim raw(471) As Byte
+        raw(0) = 3 : raw(14) = 2
+        objController.Tables(27) = raw
+        Dim objTable As New ProgCooling
+        Dim dg = ReadIntoGrid(objTable, objController)
+        Dim json As String = CStr(dg(0, 0))
+        Assert.Contains("""priority"":2", json)
+
+        dg(0, 0) = json.Replace("""priority"":2", """priority"":5")
+        objTable.UpdateStruct(dg)
+        objTable.CopyData(DataDirection.WriteToDevice)
+        Assert.True(objTable.TransmitData(5))
+
+        Assert.Equal(5, objController.Tables(27)(14))
+        Assert.Equal(3, objController.Tables(27)(0))
+    End Sub
+
 End Class
