@@ -203,6 +203,7 @@ Public Class ProgDosing
             ' The JSON must keep 10 programs with 8 entries in each array. CopyData indexes by the
             ' constants, not by the lengths that come from the JSON.
             m_structDosing = objSerializer.Deserialize(Of ProgDosingData)(obj_str)
+            m_objStructData = m_structDosing
 
         Catch ex As Exception
             Utilities.WriteErrorToFile("Dosing Pump", _

@@ -98,4 +98,51 @@ Public Class ProgramTests
         Assert.Equal(3, objController.Tables(27)(0))
     End Sub
 
+    <Fact>
+    Public Sub MistingRowsFollowTheOneInstalledCount()
+        Dim objController As New ControllerMemory
+        ' The installed count, then 40 rows of a sprinkler byte and four times (17 bytes each).
+        Dim raw(680) As Byte
+        raw(0) = 12
+        raw(1 + 17) = 7
+        BitConverter.GetBytes(3600UI).CopyTo(raw, 1 + 17 + 1)
+        raw(1 + 39 * 17) = 9
+        objController.Tables(28) = raw
+        Dim objTable As New ProgMisting
+        Dim dg = ReadIntoGrid(objTable, objController)
+
+        Assert.Equal("7", dg(1, 1).ToString)
+        Assert.Equal("01:00", dg(1, 2).ToString)
+        Assert.Equal("9", dg(39, 1).ToString)
+        Assert.Equal("12", objTable.GetMinMaxValue(0, 1, dg.TheDataTable, Nothing).MaxValue.ToString)
+    End Sub
+
+    <Fact>
+    Public Sub SelectorCellThatDoesNotFitStopsTheTransmit()
+        Dim objController As New ControllerMemory
+        ' Ten programs of seven selector bytes.
+        objController.Tables(30) = New Byte(69) {}
+        Dim objTable As New ProgSelector
+        Dim dg = ReadIntoGrid(objTable, objController)
+
+        dg(0, 1) = "300"
+        Dim abort As Boolean = False
+        objTable.UpdateStruct(dg, abort)
+        Assert.True(abort)
+    End Sub
+
+    <Fact>
+    Public Sub DosingGridShowsTheUpdatedPrograms()
+        Dim objController As New ControllerMemory
+        objController.Tables(24) = New Byte(1089) {}
+        Dim objTable As New ProgDosing
+        Dim dg = ReadIntoGrid(objTable, objController)
+
+        dg(0, 0) = CStr(dg(0, 0)).Replace("""EC"":0", """EC"":2.5")
+        objTable.UpdateStruct(dg)
+        objTable.ConvertDataFromStructureToDataTable(dg, Lang.ENGLISH)
+
+        Assert.Contains("""EC"":2.5", CStr(dg(0, 0)))
+    End Sub
+
 End Class
