@@ -189,7 +189,7 @@ Public Class ProgFilterFlushing : Inherits cIrrigationTable
   Public Overrides Sub UpdateStruct(ByRef dg_table As datagridTable, Optional ByRef AbortTransmit As Boolean = False)
     Try
       ' CUInt throws on a negative or oversized result. The exception is logged, fields already
-      ' assigned keep their new values, and the rest keep their old ones.
+      ' assigned keep their new values, the rest keep their old ones, and the transmit is aborted.
       m_objStructData.Time_Between_Flushing = CUInt(Utilities.FromHH99MM59ToSeconds(CStr(dg_table(0, 1))))
       m_objStructData.Flushing_Duration = CUInt(Utilities.FromTimeToNum(CStr(dg_table(1, 1))))
       m_objStructData.Delay_Between_Filters = CUInt(Utilities.FromTimeToNum(CStr(dg_table(2, 1))))
@@ -204,6 +204,7 @@ Public Class ProgFilterFlushing : Inherits cIrrigationTable
 
     Catch ex As Exception
       Utilities.WriteErrorToFile("Dosing Pump", "UpdateStruct", CByte(m_intControllerID), m_intTableCommandID, ex.ToString)
+      AbortTransmit = True
     End Try
 
   End Sub
@@ -228,10 +229,13 @@ Public Class ProgFilterFlushing : Inherits cIrrigationTable
 
     If CStr(value.ToString) = "" Then
       m_objCheckValidationResult.CheckValidationChanges.Rows(row_num).Item(col_num) = CType(help_array(row_num, col_num), Object)
+      Return m_objCheckValidationResult
     End If
 
-    If Not Utilities.CheckMinus(value) Or (Not IsNumeric(value)) Then
+    ' Rows 3, 4 and 6 hold numbers; the other rows hold times as text.
+    If Not Utilities.CheckMinus(value) Or ((row_num = 3 Or row_num = 4 Or row_num = 6) And Not IsNumeric(value)) Then
       m_objCheckValidationResult.CheckValidationChanges.Rows(row_num).Item(col_num) = CType(help_array(row_num, col_num), Object)
+      Return m_objCheckValidationResult
     End If
 
     m_objCheckValidationResult.CheckValidationChanges.Rows(row_num).Item(col_num) = CType(value, Object)
