@@ -75,10 +75,11 @@ Public Class ProgMisting
         bytVersion = 0
 
         '' byte variables
+        ' Both directions run these calls in the same order, so this order is the buffer
+        ' layout. Moving or adding a call shifts every later field.
+        Utilities.ElementConverter(conv_buf, m_structMisting.sprinklers_installed, data_direction, bytUnitNum, IsBigEndian)
+
         For i = 0 To 39
-            ' Both directions run these calls in the same order, so this order is the buffer
-            ' layout. Moving or adding a call shifts every later field.
-            Utilities.ElementConverter(conv_buf, m_structMisting.sprinklers_installed, data_direction, bytUnitNum, IsBigEndian)
 
             ' BYTES
             Utilities.ElementConverter(conv_buf, m_structMisting.sprinkler_N(i), data_direction, bytUnitNum, IsBigEndian)
@@ -168,8 +169,9 @@ Public Class ProgMisting
 
         Catch ex As Exception
             ' Errors are logged and not rethrown, so rows before the failing one may already be
-            ' updated.
+            ' updated; the transmit is aborted.
             Utilities.WriteErrorToFile("Selector", "UpdateStruct", CByte(m_intControllerID), m_intTableCommandID, ex.ToString)
+            AbortTransmit = True
         End Try
 
     End Sub
@@ -192,11 +194,13 @@ Public Class ProgMisting
 
         If value.ToString = "" Then
             m_objCheckValidationResult.CheckValidationChanges.Rows(CInt(row_num))(CInt(col_num)) = help_array(CInt(row_num), CInt(col_num))
+            Return m_objCheckValidationResult
         End If
 
-        'Check if it is numeric
-        If Not Utilities.CheckMinus(value) Or Not IsNumeric(value) Then
+        'Check if it is numeric; the time columns hold their times as text
+        If Not Utilities.CheckMinus(value) Or (col_num < START_VALUE_COL And Not IsNumeric(value)) Then
             m_objCheckValidationResult.CheckValidationChanges.Rows(CInt(row_num))(CInt(col_num)) = help_array(CInt(row_num), CInt(col_num))
+            Return m_objCheckValidationResult
         End If
 
         m_objCheckValidationResult.CheckValidationChanges.Rows(CInt(row_num))(CInt(col_num)) = value
