@@ -36,7 +36,7 @@ Public Class ProgSelector : Inherits cIrrigationTable
 
     MyBase.InitializeTable(TablePreferncesSet, RelatedObjects)
 
-    struct_size = Utilities.SizeOf(m_objStruct)
+    struct_size = PROGRAM * MAX_SELECTOR
 
     m_intRecordSize = struct_size
 
@@ -95,7 +95,7 @@ Public Class ProgSelector : Inherits cIrrigationTable
 
       For r = 0 To m_intTableTotalRows - 1
         ' Grid column c maps to structure column c - 1.
-        For c = 1 To m_intTableTotalColumns
+        For c = 1 To m_intTableTotalColumns - 1
           dg_table.AddData(m_objStruct(r, c - 1), r, c)
         Next
       Next
@@ -124,6 +124,7 @@ Public Class ProgSelector : Inherits cIrrigationTable
 
     Catch ex As Exception
       Utilities.WriteErrorToFile("Selector", "UpdateStruct", CByte(m_intControllerID), m_intTableCommandID, ex.ToString)
+      AbortTransmit = True
     End Try
 
 
@@ -148,10 +149,12 @@ Public Class ProgSelector : Inherits cIrrigationTable
 
     If CStr(value.ToString) = "" Then
       m_objCheckValidationResult.CheckValidationChanges.Rows(row_num).Item(col_num) = CType(help_array(row_num, col_num), Object)
+      Return m_objCheckValidationResult
     End If
 
     If Not Utilities.CheckMinus(value) Or (Not IsNumeric(value)) Then
       m_objCheckValidationResult.CheckValidationChanges.Rows(row_num).Item(col_num) = CType(help_array(row_num, col_num), Object)
+      Return m_objCheckValidationResult
     End If
 
     m_objCheckValidationResult.CheckValidationChanges.Rows(row_num).Item(col_num) = CType(value, Object)
