@@ -102,7 +102,7 @@ Public Class ProgWaterHeating
 
         Try
             ' Column 1 holds the values. If a conversion throws, fields already assigned keep
-            ' their new values and the rest keep their old ones. The error is only logged.
+            ' their new values and the rest keep their old ones. The error is logged and the transmit is aborted.
             m_objStructData.from_time = Utilities.FromTimeHHMMToNum(dg_table.Item(0, 1, -1))
             m_objStructData.to_time = Utilities.FromTimeHHMMToNum(dg_table.Item(1, 1, -1))
 
@@ -117,6 +117,7 @@ Public Class ProgWaterHeating
 
         Catch ex As Exception
             Utilities.WriteErrorToFile("Water Heating", "UpdateStruct", m_intControllerID, m_intTableCommandID, ex.ToString, 0, False, "", Nothing, Nothing, Nothing)
+            AbortTransmit = True
         End Try
     End Sub
     Public Overrides Function CheckValidation(ByVal value As String, ByVal row_num As Integer, ByVal col_num As Integer, ByVal TableDataBeforeChange As Data.DataTable) As CheckValidationResult
@@ -132,10 +133,13 @@ Public Class ProgWaterHeating
 
         If value.ToString = "" Then
             m_objCheckValidationResult.CheckValidationChanges.Rows(row_num).Item(col_num) = help_array(row_num, col_num)
+            Return m_objCheckValidationResult
         End If
-        If Utilities.CheckMinus(value) = False Or IsNumeric(value) = False Then
+        ' The from and to rows hold HH:MM text.
+        If Utilities.CheckMinus(value) = False Or (row_num >= WATER_TEMP_INDEX And IsNumeric(value) = False) Then
 
             m_objCheckValidationResult.CheckValidationChanges.Rows(row_num).Item(col_num) = help_array(row_num, col_num)
+            Return m_objCheckValidationResult
 
         End If
 
