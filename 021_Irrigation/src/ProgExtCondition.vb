@@ -162,6 +162,7 @@ Public Class ProgExtCondition : Inherits cIrrigationTable
             Next
         Catch ex As System.Exception
             Utilities.WriteErrorToFile("Selector", "UpdateStruct", m_intControllerID, m_intTableCommandID, ex.ToString,, False)
+            AbortTransmit = True
         End Try
     End Sub
 

@@ -124,6 +124,7 @@ Public Class ProgWaterRunTime : Inherits cIrriProTable
             Next
 
         Catch ex As Exception
+            AbortTransmit = True
             WriteErrorToFile("Selector", "UpdateStruct", m_intControllerID, m_intTableCommandID, ex.ToString())
         End Try
     End Sub
@@ -135,14 +136,14 @@ Public Class ProgWaterRunTime : Inherits cIrriProTable
             Return m_objCheckValidationResult
         End If
 
-        ' Empty input is not returned here. It also fails IsNumeric below, which restores the
+        ' Empty input is not returned here. It is also rejected below, which restores the
         ' previous value and returns.
         If value.ToString = "" Then
             m_objCheckValidationResult.CheckValidationChanges.Rows(row_num).Item(col_num) = help_array(row_num, col_num)
         End If
 
         ' Rejected input puts back the last accepted value from help_array.
-        If CheckMinus(value) = False Or IsNumeric(value) = False Then
+        If CheckMinus(value) = False Or value.ToString = "" Or (col_num < WATER_TIME_COL And IsNumeric(value) = False) Then
             m_objCheckValidationResult.CheckValidationChanges.Rows(row_num).Item(col_num) = help_array(row_num, col_num)
             Return m_objCheckValidationResult
         End If
