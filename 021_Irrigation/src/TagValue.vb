@@ -109,7 +109,8 @@ Public Class AlarmEcPhAlarmSetting
         Try
 
             ' The column numbers here are the same as the *_COL constants. If a cell throws,
-            ' the rows before it have already been written, and the error is only logged.
+            ' the rows before it have already been written, the error is logged and the
+            ' transmit is aborted.
             For i1 As Int32 = 0 To ALARM_SETTING_ITEMS - 1
                 m_structAlarmSettings.stop_irri(i1) = dg_table.item(i1, 1)
                 m_structAlarmSettings.stop_fert(i1) = dg_table.item(i1, 2)
@@ -121,6 +122,7 @@ Public Class AlarmEcPhAlarmSetting
 
         Catch ex As Exception
             Utilities.WriteErrorToFile("EcPhAlarmSettings", "UpdateStruct", m_intControllerID, m_intTableCommandID, ex.ToString, Nothing, Nothing, "", Nothing)
+            AbortTransmit = True
         End Try
     End Sub
 
@@ -137,9 +139,12 @@ Public Class AlarmEcPhAlarmSetting
         End If
         If value.ToString = "" Then
             m_objCheckValidationResult.CheckValidationChanges.Rows(row_num)(col_num) = help_array(row_num, col_num)
+            Return m_objCheckValidationResult
         End If
-        If Not (Utilities.CheckMinus(value)) Or Not IsNumeric(value) Then
+        ' The delay column holds minutes and seconds as text.
+        If Not (Utilities.CheckMinus(value)) Or (col_num <> DELAY_COL And Not IsNumeric(value)) Then
             m_objCheckValidationResult.CheckValidationChanges.Rows(row_num)(col_num) = help_array(row_num, col_num)
+            Return m_objCheckValidationResult
         End If
 
         m_objCheckValidationResult.CheckValidationChanges.Rows(row_num)(col_num) = value
