@@ -97,7 +97,7 @@ Public Class HistoryAlarms
 
     Me.m_objTableRecordToAdd = Me.m_dtObjTableDB.NewRow
     Me.m_objTableRecordToAdd.Item("RecordIndex") = Me.m_objQueueRecord.RecordIndex
-    Me.m_objTableRecordToAdd.Item("Day") = Me.m_objQueueRecord.RecordIndex
+    Me.m_objTableRecordToAdd.Item("Day") = Me.m_objQueueRecord.Day
     DirectCast(Me.m_intListAddedIndexes, List(Of Object)).Add(Val(Me.m_objQueueRecord.RecordIndex))
 
     Me.m_objTableRecordToAdd.Item("Valve_Num") = Me.m_objQueueRecord.Valve_Num
