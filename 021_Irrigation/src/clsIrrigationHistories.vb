@@ -162,7 +162,7 @@ Public Class HistorySystemLog
 
 
         m_objTableRecordToAdd.Item("RecordIndex") = m_objQueueRecord.RecordIndex
-        m_objTableRecordToAdd.Item("Day") = m_objQueueRecord.RecordIndex
+        m_objTableRecordToAdd.Item("Day") = m_objQueueRecord.Day
 
 
         m_intListAddedIndexes.Add(Val(m_objQueueRecord.RecordIndex))
@@ -389,7 +389,7 @@ Public Class HistoryEventsLog
 
 
         m_objTableRecordToAdd.Item("RecordIndex") = m_objQueueRecord.RecordIndex
-        m_objTableRecordToAdd.Item("Day") = m_objQueueRecord.RecordIndex
+        m_objTableRecordToAdd.Item("Day") = m_objQueueRecord.Day
 
 
         m_intListAddedIndexes.Add(Val(m_objQueueRecord.RecordIndex))
