@@ -123,8 +123,8 @@ Public Class HistorySensors
 		m_objTableRecordToAdd("Temp1") = IIf(m_objQueueRecord.Temp1 / 100 = 100 Or m_objQueueRecord.Temp1 / 100 = 101, "SM_NOT_DEFINE", String.Format("{0:0.0}", TempToView(m_objQueueRecord.Temp1 / 100, False)))
 		m_objTableRecordToAdd("Temp2") = IIf(m_objQueueRecord.Temp2 / 100 = 100 Or m_objQueueRecord.Temp2 / 100 = 101, "SM_NOT_DEFINE", String.Format("{0:0.0}", TempToView(m_objQueueRecord.Temp2 / 100, False)))
 		m_objTableRecordToAdd("Temp3") = IIf(m_objQueueRecord.Temp3 / 100 = 100 Or m_objQueueRecord.Temp3 / 100 = 101, "SM_NOT_DEFINE", String.Format("{0:0.0}", TempToView(m_objQueueRecord.Temp3 / 100, False)))
-		' Unlike the other temperatures, this one is formatted without TempToView.
-		m_objTableRecordToAdd("Out Temp") = IIf(m_objQueueRecord.Out_Temp / 100 = 100 Or m_objQueueRecord.Out_Temp / 100 = 101, "SM_NOT_DEFINE", String.Format("{0:0.0}", m_objQueueRecord.Out_Temp / 100))
+		' Like the other temperatures, this one is formatted with TempToView.
+		m_objTableRecordToAdd("Out Temp") = IIf(m_objQueueRecord.Out_Temp / 100 = 100 Or m_objQueueRecord.Out_Temp / 100 = 101, "SM_NOT_DEFINE", String.Format("{0:0.0}", TempToView(m_objQueueRecord.Out_Temp / 100, False)))
 		' Water and feed are stored unscaled.
 		m_objTableRecordToAdd("Water") = m_objQueueRecord.Water
 		m_objTableRecordToAdd("Feed") = m_objQueueRecord.Feed
