@@ -471,7 +471,7 @@ Public Class MainScreen
 
             Select Case Exist
                 Case True
-                    Return m_structMainScreen.AnalogOutput(VAR_HEAT_INDEX)
+                    Return m_structMainScreen.AnalogOutput(INLET_INDEX)
                 Case Else
                     Return "- - -"
             End Select
