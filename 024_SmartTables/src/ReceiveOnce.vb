@@ -68,7 +68,7 @@ Public Class ReceiveOnce
 
     Public ReadOnly Property RelaysDevicesID As List(Of Integer)
         Get
-            Return New List(Of Integer)(m_structReceiveOnce.RelaysDevicesID)
+            Return New List(Of Integer)(m_structReceiveOnce.RelaysDevicesID.Select(Function(d) CInt(d.GroupID)))
         End Get
     End Property
 
