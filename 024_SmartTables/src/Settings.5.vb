@@ -93,6 +93,7 @@ Partial Public Class Settings
             ' ones. A cell that does not convert, or a CShort value outside the Short range, lands
             ' here.
             DalnoMex.Utilities.WriteErrorToFile("", "", CByte(Me.m_intControllerID), Me.m_intTableCommandID, ex.ToString(), 0, False, "", Nothing, Nothing, Nothing)
+            AbortTransmit = True
         Finally
 
 
