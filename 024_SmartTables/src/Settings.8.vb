@@ -83,32 +83,32 @@ Partial Public Class Settings
                 ' If TempOn reaches or passes the TempOff value in the next row, TempOff is pushed
                 ' to one_diff above the new value. This keeps Off strictly above On. The pushed
                 ' value is not range-checked.
-                If value >= Val(m_objCheckValidationResult.CheckValidationChanges.Rows(row_num + 1)(col_num)) Then
-                    m_objCheckValidationResult.CheckValidationChanges.Rows(row_num + 1)(col_num) = value + one_diff
+                If DalnoMex.Utilities.CheckMinMaxValue(value, min_val, max_val) AndAlso value >= Val(m_objCheckValidationResult.CheckValidationChanges.Rows(row_num + 1)(col_num)) Then
+                    m_objCheckValidationResult.CheckValidationChanges.Rows(row_num + 1)(col_num) = Val(value) + one_diff
                     ' help_array is updated too, so a later rejected edit of the neighbour reverts
                     ' to the pushed value, not to the old one.
-                    help_array(row_num + 1, col_num) = value + one_diff
+                    help_array(row_num + 1, col_num) = Val(value) + one_diff
                 End If
             Case "SetFloorHeatTempOff"
                 min_val = DiffToView(-9.7)
                 max_val = DiffToView(9.9)
                 ' This mirrors the TempOn case. If TempOff reaches or drops below TempOn in the
                 ' previous row, TempOn is pulled to one_diff below the new value.
-                If value <= Val(m_objCheckValidationResult.CheckValidationChanges.Rows(row_num - 1)(col_num)) Then
+                If DalnoMex.Utilities.CheckMinMaxValue(value, min_val, max_val) AndAlso value <= Val(m_objCheckValidationResult.CheckValidationChanges.Rows(row_num - 1)(col_num)) Then
                     m_objCheckValidationResult.CheckValidationChanges.Rows(row_num - 1)(col_num) = value - one_diff
                     help_array(row_num - 1, col_num) = value - one_diff
                 End If
             Case "SetRoomHeatTempOn"
                 min_val = DiffToView(-9.9)
                 max_val = DiffToView(9.7)
-                If value >= Val(m_objCheckValidationResult.CheckValidationChanges.Rows(row_num + 1)(col_num)) Then
-                    m_objCheckValidationResult.CheckValidationChanges.Rows(row_num + 1)(col_num) = value + one_diff
-                    help_array(row_num + 1, col_num) = value + one_diff
+                If DalnoMex.Utilities.CheckMinMaxValue(value, min_val, max_val) AndAlso value >= Val(m_objCheckValidationResult.CheckValidationChanges.Rows(row_num + 1)(col_num)) Then
+                    m_objCheckValidationResult.CheckValidationChanges.Rows(row_num + 1)(col_num) = Val(value) + one_diff
+                    help_array(row_num + 1, col_num) = Val(value) + one_diff
                 End If
             Case "SetRoomHeatTempOff"
                 min_val = DiffToView(-9.7)
                 max_val = DiffToView(9.9)
-                If value <= Val(m_objCheckValidationResult.CheckValidationChanges.Rows(row_num - 1)(col_num)) Then
+                If DalnoMex.Utilities.CheckMinMaxValue(value, min_val, max_val) AndAlso value <= Val(m_objCheckValidationResult.CheckValidationChanges.Rows(row_num - 1)(col_num)) Then
                     m_objCheckValidationResult.CheckValidationChanges.Rows(row_num - 1)(col_num) = value - one_diff
                     help_array(row_num - 1, col_num) = value - one_diff
                 End If
@@ -161,7 +161,7 @@ Partial Public Class Settings
                 ' Raising Pos2 or Pos4 to or past the next row drags that row up to the same
                 ' value. This keeps Pos3 and Pos5 from ever lying below their lower bound, which
                 ' is the previous row.
-                If value >= Val(m_objCheckValidationResult.CheckValidationChanges.Rows(row_num + 1)(col_num)) Then
+                If DalnoMex.Utilities.CheckMinMaxValue(value, min_val, max_val) AndAlso value >= Val(m_objCheckValidationResult.CheckValidationChanges.Rows(row_num + 1)(col_num)) Then
                     m_objCheckValidationResult.CheckValidationChanges.Rows(row_num + 1)(col_num) = value
                     help_array(row_num + 1, col_num) = value
                 End If
@@ -202,7 +202,7 @@ Partial Public Class Settings
             Case "Curt2_Min_Vent_Pos2", "Curt2_Min_Vent_Pos4"
                 min_val = 0
                 max_val = 100
-                If value >= Val(m_objCheckValidationResult.CheckValidationChanges.Rows(row_num + 1)(col_num)) Then
+                If DalnoMex.Utilities.CheckMinMaxValue(value, min_val, max_val) AndAlso value >= Val(m_objCheckValidationResult.CheckValidationChanges.Rows(row_num + 1)(col_num)) Then
                     m_objCheckValidationResult.CheckValidationChanges.Rows(row_num + 1)(col_num) = value
                     help_array(row_num + 1, col_num) = value
                 End If
@@ -246,6 +246,7 @@ Partial Public Class Settings
             Case "SetNaturalFromTime", "SetNaturalToTime"
                 m_objCheckValidationResult.CheckValidationChanges.Rows(row_num)(col_num) = value
                 help_array(row_num, col_num) = value
+                Return m_objCheckValidationResult
             Case "SetNaturalLowTempDiff", "SetNaturalLowTempOutDiff"
                 min_val = DiffToView(-30)
                 max_val = DiffToView(0)
@@ -270,7 +271,7 @@ Partial Public Class Settings
                 max_val = 100
                 ' The check is strict because the next row may equal this one; its lower bound is
                 ' this row. Only a larger value drags it up.
-                If value > Val(m_objCheckValidationResult.CheckValidationChanges.Rows(row_num + 1)(col_num)) Then
+                If DalnoMex.Utilities.CheckMinMaxValue(value, min_val, max_val) AndAlso value > Val(m_objCheckValidationResult.CheckValidationChanges.Rows(row_num + 1)(col_num)) Then
                     m_objCheckValidationResult.CheckValidationChanges.Rows(row_num + 1)(col_num) = value
                     help_array(row_num + 1, col_num) = value
                 End If

@@ -70,4 +70,37 @@ Public Class SettingsTests
         Assert.Equal(New Byte() {3, 5, 9}, objController.Tables(26).Where(Function(b) b <> 0).OrderBy(Function(b) b).ToArray())
     End Sub
 
+    ''' <summary>
+    ''' A floor heater's rows, under the names the engine writes in column 0: an on value above its
+    ''' maximum is refused and leaves the off value below it as it was, one within range pushes it;
+    ''' a natural ventilation time is taken as typed.
+    ''' </summary>
+    <Fact>
+    Public Sub ARefusedHeatOnValueMovesNoOtherRowAndNaturalTimesAreTaken()
+        Dim objController As New ControllerMemory
+        objController.Tables(26) = New Byte(599) {}
+        Dim objSettings As New Settings
+        objSettings.InitializeTable(objController.Preferences())
+        objSettings.SmartType = SmartType.Controller_Smart_8C
+        objSettings.AnalogOutputsFunctions = New List(Of Analog_Outputs)({Analog_Outputs.NONE, Analog_Outputs.NONE, Analog_Outputs.NONE, Analog_Outputs.NONE})
+        objSettings.Devices = New SortedList(Of SmartExtendedRelay, Short) From {{SmartExtendedRelay.FLOOR_HEAT, 1}}
+        Assert.True(objSettings.ReadData(5))
+        objSettings.CopyData(DataDirection.ReadFromDevice)
+        Dim dg As New datagridTable
+        dg.Initialize(New DataTable)
+        dg.AddColumns(2)
+        objSettings.SetRowsAndColsNum()
+        objSettings.ConvertDataFromStructureToDataTable(dg, Lang.ENGLISH)
+        dg(0, 0) = "SetFloorHeatTempOn"
+        dg(1, 0) = "SetFloorHeatTempOff"
+        dg(2, 0) = "SetNaturalFromTime"
+
+        Dim objOn = objSettings.CheckValidation("15", 0, 1, dg.TheDataTable)
+        Assert.NotEqual(0, objOn.ErrorCode)
+        Assert.Equal(dg.TheDataTable.Rows(1)(1), objOn.CheckValidationChanges.Rows(1)(1))
+        ' An on value within range at or above the off value pushes the off value 0.2 above it.
+        Assert.Equal(5.2, Val(objSettings.CheckValidation("5", 0, 1, dg.TheDataTable).CheckValidationChanges.Rows(1)(1)))
+        Assert.Equal(0, objSettings.CheckValidation("06:00", 2, 1, dg.TheDataTable).ErrorCode)
+    End Sub
+
 End Class
