@@ -472,7 +472,9 @@ Public Class SmartCurve
     Public Overrides Sub CopyData(ByVal data_direction As DataDirection)
 
         ' The curve mode travels as one byte, so Smart_Curve values must fit in 0..255.
-        ElementConverter(conv_buf, CByte(m_enumSmartCurve), data_direction, 1)
+        Dim curve_byte As Byte = CByte(m_enumSmartCurve)
+        ElementConverter(conv_buf, curve_byte, data_direction, 1)
+        m_enumSmartCurve = CType(curve_byte, Smart_Curve)
 
     End Sub
 
