@@ -169,7 +169,7 @@ Public Class ActiveAlarm
             UpdateHelpArray(dg_table)
 
         Catch ex As Exception
-
+            Utilities.WriteErrorToFile("ActiveAlarm", "ConvertDataFromStructureToDataTable", 0, 0, ex.ToString)
         End Try
     End Sub
 
