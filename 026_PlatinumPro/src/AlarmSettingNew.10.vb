@@ -55,10 +55,10 @@ Partial Public Class AlarmSettingNew
                                     Case EnumAlarmSettingTableVer9_Layers.USER_TEMP_DIFF, EnumAlarmSettingTableVer9_Layers.USER_PROBE_ADR3
                                         .Item(intLoop1, 1, -1) = WeightToView(MListStructAlarmSetting(intLoop).Value, True)
                                     Case EnumAlarmSettingTableVer9_Layers.AIR_SPEED
-                                        .Item(intLoop1, 1, -1) = String.Format(MListStructAlarmSetting(intLoop).Value, "0")
+                                        .Item(intLoop1, 1, -1) = String.Format("{0:0}", MListStructAlarmSetting(intLoop).Value)
                                     Case EnumAlarmSettingTableVer9_Layers.RIGHT_TEMP_DIFF_AFTER_ALARM, EnumAlarmSettingTableVer9_Layers.LEFT_HEATING_RELEASE_PER, _
                                         EnumAlarmSettingTableVer9_Layers.RIGHT_HEATING_RELEASE_PER, EnumAlarmSettingTableVer9_Layers.FLOOR_COOLING_VALVE_LIMIT
-                                        .Item(intLoop1, 1, -1) = String.Format(MListStructAlarmSetting(intLoop).Value, "0:0.0")
+                                        .Item(intLoop1, 1, -1) = String.Format("{0:0.0}", MListStructAlarmSetting(intLoop).Value)
                                     Case EnumAlarmSettingTableVer9_Layers.TARGET_HUMID_SUB_SUMMER, EnumAlarmSettingTableVer9_Layers.TARGET_HUMID_SUB_WINTER
                                         .Item(intLoop1, 1, -1) = PsiToView(MListStructAlarmSetting(intLoop).Value)
                                     ' On other controller models these entries still take a
@@ -67,10 +67,10 @@ Partial Public Class AlarmSettingNew
                                     Case EnumAlarmSettingTableVer9_Layers.G_TIMER_AI1, EnumAlarmSettingTableVer9_Layers.NAKED_ALARM_RESET_TIME
                                         Select Case m_enumPlatinumType
                                             Case ControllerType.PlatinumPro_10_Layers, ControllerType.PlatinumPro_5_Layers
-                                                .Item(intLoop1, 1, -1) = String.Format(MListStructAlarmSetting(intLoop).Value, "0")
+                                                .Item(intLoop1, 1, -1) = String.Format("{0:0}", MListStructAlarmSetting(intLoop).Value)
                                         End Select
                                     Case Else
-                                        .Item(intLoop1, 1, -1) = String.Format(MListStructAlarmSetting(intLoop).Value, "0")
+                                        .Item(intLoop1, 1, -1) = String.Format("{0:0}", MListStructAlarmSetting(intLoop).Value)
                                 End Select
                             ' A header records the current row index as an insert point and
                             ' does not advance intLoop1, so the next shown parameter gets that
