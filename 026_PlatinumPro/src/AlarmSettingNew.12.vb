@@ -39,9 +39,9 @@ Partial Public Class AlarmSettingNew
                                     Case EnumAlarmSettingTableVer10_Layers.LOW_ALARM, EnumAlarmSettingTableVer10_Layers.HIGH_ALARM
                                         .Item(intRow, 1) = WeightToView(MListStructAlarmSetting(Index).Value, True)
                                     Case EnumAlarmSettingTableVer10_Layers.KG_CONE
-                                        .Item(intRow, 1) = String.Format(MListStructAlarmSetting(Index).Value, "0")
+                                        .Item(intRow, 1) = String.Format("{0:0}", MListStructAlarmSetting(Index).Value)
                                     Case EnumAlarmSettingTableVer10_Layers.TRANSFER_SPEED, EnumAlarmSettingTableVer10_Layers.HEIGHT_FROM_CELLAR, EnumAlarmSettingTableVer10_Layers.TRANSFER_SPEED_BIS, EnumAlarmSettingTableVer10_Layers.CONE_CORRECTION_FACTOR
-                                        .Item(intRow, 1) = String.Format(MListStructAlarmSetting(Index).Value, "0:0.0")
+                                        .Item(intRow, 1) = String.Format("{0:0.0}", MListStructAlarmSetting(Index).Value)
                                     Case EnumAlarmSettingTableVer10_Layers.EXIT_STATION_1_HZ, EnumAlarmSettingTableVer10_Layers.EXIT_STATION_2_HZ
                                         .Item(intRow, 1) = PsiToView(MListStructAlarmSetting(Index).Value)
                                     Case EnumAlarmSettingTableVer10_Layers.A1, EnumAlarmSettingTableVer10_Layers.A2
@@ -49,10 +49,10 @@ Partial Public Class AlarmSettingNew
                                         ' but column 1 of that row is left unset.
                                         Select Case m_enumPlatinumType
                                             Case ControllerType.Platinum_5, ControllerType.SMT_Platinum_5
-                                                .Item(intRow, 1) = String.Format(MListStructAlarmSetting(Index).Value, "0")
+                                                .Item(intRow, 1) = String.Format("{0:0}", MListStructAlarmSetting(Index).Value)
                                         End Select
                                     Case Else
-                                        .Item(intRow, 1) = String.Format(MListStructAlarmSetting(Index).Value, "0")
+                                        .Item(intRow, 1) = String.Format("{0:0}", MListStructAlarmSetting(Index).Value)
 
                                 End Select
                             Case DEVICE_TITLE.HEADER
