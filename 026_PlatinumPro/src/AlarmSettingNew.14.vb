@@ -35,7 +35,7 @@ Partial Public Class AlarmSettingNew
                                         DalnoMex.EnumAlarmSettingTableVer12.AS_SPRAY_ALARM_LOW_PRESSURE_ALERT
                                         .Item(row, 1) = Me.WeightToView(MListStructAlarmSetting(i).Value, True)
                                     Case DalnoMex.EnumAlarmSettingTableVer12.AS_SPRAY_ALARM_DELAY_TIME
-                                        .Item(row, 1) = String.Format(MListStructAlarmSetting(i).Value, "0")
+                                        .Item(row, 1) = String.Format("{0:0}", MListStructAlarmSetting(i).Value)
                                     Case DalnoMex.EnumAlarmSettingTableVer12.AS_IGU_ALARM_TEMP_LOW, DalnoMex.EnumAlarmSettingTableVer12.AS_IGU_ALARM_TEMP_HIGH, _
                                         DalnoMex.EnumAlarmSettingTableVer12.AS_IGU_ALARM_DELAY_TIME, DalnoMex.EnumAlarmSettingTableVer12.AS_MULTY_PURPOSE_DELAY_ALARM_DY_TIME, _
                                         DalnoMex.EnumAlarmSettingTableVer12.AS_IGU_PROTECTION_DELAY
@@ -43,7 +43,7 @@ Partial Public Class AlarmSettingNew
                                         Select Case m_enumPlatinumType
                                             Case ControllerType._2100V2, ControllerType._2200V2
                                             Case Else
-                                                .Item(row, 1) = String.Format(MListStructAlarmSetting(i).Value, "0")
+                                                .Item(row, 1) = String.Format("{0:0}", MListStructAlarmSetting(i).Value)
                                         End Select
 
                                     Case DalnoMex.EnumAlarmSettingTableVer12.AS_IGU_MIN_VALUE_OF_TEMP_FOR_HOTTING, DalnoMex.EnumAlarmSettingTableVer12.AS_IGU_MAX_VALUE_OF_TEMP_FOR_HOTTING, _
@@ -54,13 +54,13 @@ Partial Public Class AlarmSettingNew
                                         Select Case m_enumPlatinumType
                                             Case ControllerType._2100V2, ControllerType._2200V2
                                             Case Else
-                                                .Item(row, 1) = String.Format(MListStructAlarmSetting(i).Value, "0:0.0")
+                                                .Item(row, 1) = String.Format("{0:0.0}", MListStructAlarmSetting(i).Value)
                                         End Select
 
                                     Case DalnoMex.EnumAlarmSettingTableVer12.RH_HIGH_LIMIT, DalnoMex.EnumAlarmSettingTableVer12.RH_LOW_LIMIT
                                         .Item(row, 1) = Me.PsiToView(MListStructAlarmSetting(i).Value)
                                     Case Else
-                                        .Item(row, 1) = String.Format(MListStructAlarmSetting(i).Value, "0")
+                                        .Item(row, 1) = String.Format("{0:0}", MListStructAlarmSetting(i).Value)
                                 End Select
 
                             Case DEVICE_TITLE.HEADER
