@@ -32,14 +32,14 @@ Partial Public Class AlarmSettingNew
                             Case DEVICE_TITLE.TYPE
                                 Select Case MListStructAlarmSetting(ii).Type
                                     Case EnumAlarmSettingTableVer12_Layers.AL_PASS_HIGH_TEMP, EnumAlarmSettingTableVer12_Layers.AL_HIGH_TEMP
-                                        .Item(i, 1) = WeightToView(MListStructAlarmSetting(ii).Value, True)
+                                        .Item(i, 1) = TempToView(MListStructAlarmSetting(ii).Value, False)
 
                                     Case EnumAlarmSettingTableVer12_Layers.LOW_SUPER_HEAT
 
-                                        .Item(i, 1) = String.Format(MListStructAlarmSetting(ii).Value, "0")
+                                        .Item(i, 1) = String.Format("{0:0}", MListStructAlarmSetting(ii).Value)
 
                                     Case EnumAlarmSettingTableVer12_Layers.HIGH_SUPER_HEAT, EnumAlarmSettingTableVer12_Layers.AL_SMART_DEFROST_MAX_TIME, EnumAlarmSettingTableVer12_Layers.AL_HEAD_PRESSURE_DIFF_MAX_TIME, EnumAlarmSettingTableVer12_Layers.AL_PASS_HEAD_PRESSURE_DIFF_MAX_TIME
-                                        .Item(i, 1) = String.Format(MListStructAlarmSetting(ii).Value, "0:0.0")
+                                        .Item(i, 1) = String.Format("{0:0.0}", MListStructAlarmSetting(ii).Value)
 
                                     Case EnumAlarmSettingTableVer12_Layers.AL_AIR_DEFROST_MAX_TEMP, EnumAlarmSettingTableVer12_Layers.AL_AIR_DEFROST_RETURN_TEMP
                                         .Item(i, 1) = PsiToView(MListStructAlarmSetting(ii).Value)
@@ -50,11 +50,11 @@ Partial Public Class AlarmSettingNew
                                         ' whatever it held.
                                         Select Case m_enumPlatinumType
                                             Case ControllerType.PlatinumPro_4_Layer, ControllerType.PlatinumPro_5_IP_Layer
-                                                .Item(i, 1) = String.Format(MListStructAlarmSetting(ii).Value, "0")
+                                                .Item(i, 1) = String.Format("{0:0}", MListStructAlarmSetting(ii).Value)
                                         End Select
 
                                     Case Else
-                                        .Item(i, 1) = String.Format(MListStructAlarmSetting(ii).Value, "0")
+                                        .Item(i, 1) = String.Format("{0:0}", MListStructAlarmSetting(ii).Value)
                                 End Select
 
                             Case DEVICE_TITLE.HEADER
