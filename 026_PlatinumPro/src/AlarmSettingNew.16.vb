@@ -66,6 +66,7 @@ Partial Public Class AlarmSettingNew
         Catch ex As Exception
             ' All three versions log under the same names, so the log entry does not show which
             ' table version was running.
+            AbortTransmit = True
             Utilities.WriteErrorToFile("NewAlaramSetting", "UpdateStruct", m_intControllerID, 0, ex.ToString, 0)
         End Try
     End Sub
@@ -119,6 +120,7 @@ Partial Public Class AlarmSettingNew
                 MListStructAlarmSetting(i) = _mObjAlarmSettingParameters
             Next
         Catch ex As Exception
+            AbortTransmit = True
             Utilities.WriteErrorToFile("NewAlaramSetting", "UpdateStruct", m_intControllerID, 0, ex.ToString, 0)
         End Try
     End Sub
@@ -172,6 +174,7 @@ Partial Public Class AlarmSettingNew
                 MListStructAlarmSetting(i) = _mObjAlarmSettingParameters
             Next
         Catch ex As Exception
+            AbortTransmit = True
             Utilities.WriteErrorToFile("NewAlaramSetting", "UpdateStruct", m_intControllerID, 0, ex.ToString, 0)
         End Try
     End Sub

@@ -10,7 +10,7 @@ Partial Public Class AlarmSettingNew
 
         Dim Step_Update_ErrorNumber As Int32 = 0
         ' One failure ends the whole loop. Records before it keep their new values, records after
-        ' it keep their old ones, and the error is only logged, never raised to the caller.
+        ' it keep their old ones, and the error is logged and reported through AbortTransmit.
         Try
             ' The index is Int16, so the list must hold no more than 32767 records. An empty list
             ' leaves everything unchanged.
@@ -67,6 +67,7 @@ Partial Public Class AlarmSettingNew
                 MListStructAlarmSetting.Item(i) = _mObjAlarmSettingParameters
             Next
         Catch ex As Exception
+            AbortTransmit = True
             ' All three variants log under the same class and method names. The log entry does not
             ' show which table version failed.
             DalnoMex.Utilities.WriteErrorToFile("NewAlaramSetting", "UpdateStruct", m_intControllerID, Step_Update_ErrorNumber, ex.ToString)
@@ -124,6 +125,7 @@ Partial Public Class AlarmSettingNew
                 MListStructAlarmSetting.Item(i) = _mObjAlarmSettingParameters
             Next
         Catch ex As Exception
+            AbortTransmit = True
             DalnoMex.Utilities.WriteErrorToFile("NewAlaramSetting", "UpdateStruct", m_intControllerID, Step_Update_ErrorNumber, ex.ToString)
         End Try
 
@@ -178,6 +180,7 @@ Partial Public Class AlarmSettingNew
                 MListStructAlarmSetting.Item(i) = _mObjAlarmSettingParameters
             Next
         Catch ex As Exception
+            AbortTransmit = True
             DalnoMex.Utilities.WriteErrorToFile("NewAlaramSetting", "UpdateStruct", m_intControllerID, Step_Update_ErrorNumber, ex.ToString)
         End Try
 
