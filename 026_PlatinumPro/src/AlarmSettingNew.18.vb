@@ -8,8 +8,8 @@ Partial Public Class AlarmSettingNew
 
     ''' <summary>
     ''' Copies each displayed grid value into its entry, converted to controller units by title or
-    ''' type. Any exception stops the loop and is only logged, so entries already processed keep
-    ''' their new values and the rest keep their old ones.
+    ''' type. Any exception stops the loop, is logged and sets AbortTransmit, so entries already
+    ''' processed keep their new values and the rest keep their old ones.
     ''' </summary>
     Public Sub UpdateStructVer8(ByRef dg_table As DalnoMex.datagridTable, Optional ByRef AbortTransmit As Boolean = False) ''  ver8
         Dim _mTmpInt As Short
@@ -53,6 +53,7 @@ Partial Public Class AlarmSettingNew
         Catch ex As Exception
             ' All three versions log under the same names, so the log does not show which table
             ' version failed.
+            AbortTransmit = True
             Utilities.WriteErrorToFile("NewAlaramSetting", "UpdateStruct", m_intControllerID, 0, ex.ToString(),,,,,)
         End Try
     End Sub
@@ -92,6 +93,7 @@ Partial Public Class AlarmSettingNew
             Next
 
         Catch ex As Exception
+            AbortTransmit = True
             Utilities.WriteErrorToFile("NewAlaramSetting", "UpdateStruct", m_intControllerID, 0, ex.ToString(),,,,,)
         End Try
 
@@ -132,6 +134,7 @@ Partial Public Class AlarmSettingNew
             Next
 
         Catch ex As Exception
+            AbortTransmit = True
             Utilities.WriteErrorToFile("NewAlaramSetting", "UpdateStruct", m_intControllerID, 0, ex.ToString(),,,,,)
         End Try
 
