@@ -52,6 +52,7 @@ Partial Public Class AlarmSettingNew
             Next
         Catch ex As Exception
             WriteErrorToFile("NewAlaramSetting", "UpdateStruct", m_intControllerID, 0, ex.ToString, 0, False, "", Nothing, Nothing, Nothing)
+            AbortTransmit = True
         End Try
     End Sub
     ''' <summary>
@@ -87,6 +88,7 @@ Partial Public Class AlarmSettingNew
                 MListStructAlarmSetting.Item(Irow) = _mObjAlarmSettingParameters
             Next
         Catch ex As Exception
+            AbortTransmit = True
             WriteErrorToFile("NewAlaramSetting", "UpdateStruct", m_intControllerID, 0, ex.ToString, 0, False, "", Nothing, Nothing, Nothing)
         End Try
     End Sub
@@ -131,6 +133,7 @@ Partial Public Class AlarmSettingNew
             Next
         Catch ex As Exception
             WriteErrorToFile("NewAlaramSetting", "UpdateStruct", m_intControllerID, 0, ex.ToString, 0, False, "", Nothing, Nothing, Nothing)
+            AbortTransmit = True
         End Try
     End Sub
 #End Region
