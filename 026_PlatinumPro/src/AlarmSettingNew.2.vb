@@ -41,13 +41,13 @@ Partial Public Class AlarmSettingNew
                                 Case EnumAlarmSetting.MAX_ALARM_HUM_VALUE
                                     .Item(TempRowIndex, 1, -1) = WeightToView(MListStructAlarmSetting(Index).Value, True)
                                 Case EnumAlarmSetting.MAX_RH_SETPOINT
-                                    .Item(TempRowIndex, 1, -1) = String.Format(MListStructAlarmSetting(Index).Value, "0")
+                                    .Item(TempRowIndex, 1, -1) = String.Format("{0:0}", MListStructAlarmSetting(Index).Value)
                                 Case EnumAlarmSetting.MAX_QTY_SETPOINT, EnumAlarmSetting.MIN_QTY_SETPOINT, EnumAlarmSetting.QTY_ALERT_OFFSET, EnumAlarmSetting.CLOSE_IN_QTY_OFFSET, EnumAlarmSetting.QTY_POINT_LOADED
-                                    .Item(TempRowIndex, 1, -1) = String.Format(MListStructAlarmSetting(Index).Value, "0:0.0")
+                                    .Item(TempRowIndex, 1, -1) = String.Format("{0:0.0}", MListStructAlarmSetting(Index).Value)
                                 Case EnumAlarmSetting.MIN_TEMP_DIFFERENCE, EnumAlarmSetting.TEMP_DIFFERENCE
                                     .Item(TempRowIndex, 1, -1) = PsiToView(MListStructAlarmSetting(Index).Value)
                                 Case Else
-                                    .Item(TempRowIndex, 1, -1) = String.Format(MListStructAlarmSetting(Index).Value, "0")
+                                    .Item(TempRowIndex, 1, -1) = String.Format("{0:0}", MListStructAlarmSetting(Index).Value)
                             End Select
                         Case modConsts.DEVICE_TITLE.HEADER
                             ' A header takes no grid row of its own. Its recorded index is the row
@@ -117,13 +117,13 @@ Partial Public Class AlarmSettingNew
                                 Case EnumAlarmSettingTableVer3.MAX_ALARM_HUM_VALUE
                                     .Item(TempRowIndex, 1, -1) = WeightToView(MListStructAlarmSetting(Index).Value, True)
                                 Case EnumAlarmSettingTableVer3.MAX_RH_SETPOINT
-                                    .Item(TempRowIndex, 1, -1) = String.Format(MListStructAlarmSetting(Index).Value, "0")
+                                    .Item(TempRowIndex, 1, -1) = String.Format("{0:0}", MListStructAlarmSetting(Index).Value)
                                 Case EnumAlarmSettingTableVer3.MAX_QTY_SETPOINT, EnumAlarmSettingTableVer3.MIN_QTY_SETPOINT, EnumAlarmSettingTableVer3.QTY_ALERT_OFFSET, EnumAlarmSettingTableVer3.CLOSE_IN_QTY_OFFSET, EnumAlarmSettingTableVer3.QTY_POINT_LOADED
-                                    .Item(TempRowIndex, 1, -1) = String.Format(MListStructAlarmSetting(Index).Value, "0:0.0")
+                                    .Item(TempRowIndex, 1, -1) = String.Format("{0:0.0}", MListStructAlarmSetting(Index).Value)
                                 Case EnumAlarmSettingTableVer3.MIN_TEMP_DIFFERENCE, EnumAlarmSettingTableVer3.TEMP_DIFFERENCE
                                     .Item(TempRowIndex, 1, -1) = PsiToView(MListStructAlarmSetting(Index).Value)
                                 Case Else
-                                    .Item(TempRowIndex, 1, -1) = String.Format(MListStructAlarmSetting(Index).Value, "0")
+                                    .Item(TempRowIndex, 1, -1) = String.Format("{0:0}", MListStructAlarmSetting(Index).Value)
                             End Select
                         Case modConsts.DEVICE_TITLE.HEADER
                             _headerRowsList.Insert(Utilities.increase(_mIntRowIndexForHeader), TempRowIndex)

@@ -58,4 +58,33 @@ Public Class AlarmSettingNewTests
         Assert.Equal(12.0F, BitConverter.ToSingle(sent, 8))
         Assert.Equal(9.0F, BitConverter.ToSingle(sent, 40))
     End Sub
+
+    ''' <summary>
+    ''' Memory version 11 (version 2 records): a quantity shows with one decimal, and a cell that does
+    ''' not convert on save aborts the send.
+    ''' </summary>
+    <Fact>
+    Public Sub AQuantityShowsOneDecimalAndAnUnreadableCellAbortsTheSend()
+        Dim objController As New ControllerMemory
+        Dim data As Byte() = Record(EnumAlarmSetting.MAX_QTY_SETPOINT, 12.34, 0, 1).Concat(Record(EnumAlarmSetting.GLOBAL_DELAY, 7, 0, 1)).ToArray()
+        objController.Tables(59) = data
+        Dim objTable As New AlarmSettingNew
+        objTable.MemoryVersion = 11
+        objTable.InitializeTable(Preferences(objController, "AlarmSetting", 59, data.Length))
+        objTable.TableSize = data.Length
+        Assert.True(objTable.ReadData(5))
+        objTable.CopyData(DataDirection.DATA_TO_PC)
+
+        Dim dg As New datagridTable
+        dg.Initialize(New DataTable)
+        objTable.SetRowsAndColsNum()
+        objTable.AddRowsAndColumnsToDatatable(dg)
+        objTable.ConvertDataFromStructureToDataTable(dg, Lang.ENGLISH)
+        Assert.Equal("12.3", dg(0, 1).ToString)
+
+        dg(1, 1) = "x"
+        Dim blnAbort As Boolean
+        objTable.UpdateStruct(dg, blnAbort)
+        Assert.True(blnAbort)
+    End Sub
 End Class
