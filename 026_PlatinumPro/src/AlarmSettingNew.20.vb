@@ -66,6 +66,7 @@ Partial Public Class AlarmSettingNew
             ' converted values and later rows keep their old ones; the list can be left partly
             ' updated.
             Utilities.WriteErrorToFile("NewAlaramSetting", "UpdateStruct", CByte(m_intControllerID), 0, ex.ToString())
+            AbortTransmit = True
         End Try
     End Sub
     '--------------------------------------------------------------------------------------
@@ -114,6 +115,7 @@ Partial Public Class AlarmSettingNew
             Next
 
         Catch ex As Exception
+            AbortTransmit = True
             Utilities.WriteErrorToFile("NewAlaramSetting", "UpdateStruct", CByte(m_intControllerID), 0, ex.ToString())
         End Try
     End Sub
@@ -161,6 +163,7 @@ Partial Public Class AlarmSettingNew
 
 
         Catch ex As Exception
+            AbortTransmit = True
             Utilities.WriteErrorToFile("NewAlaramSetting", "UpdateStruct", CByte(m_intControllerID), 0, ex.ToString())
         End Try
     End Sub
