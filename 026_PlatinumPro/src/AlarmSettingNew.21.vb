@@ -59,6 +59,7 @@ Partial Public Class AlarmSettingNew : Inherits cPlatinumProTable
                 MListStructAlarmSetting.Item(b) = _mObjAlarmSettingParameters
             Next
         Catch ex As Exception
+            AbortTransmit = True
             ' CByte raises an OverflowException for a controller ID outside 0–255. Because this
             ' call sits inside the Catch, that exception leaves the method.
             Utilities.WriteErrorToFile("NewAlaramSetting", "UpdateStruct", CByte(m_intControllerID), 0, ex.ToString)
@@ -103,6 +104,7 @@ Partial Public Class AlarmSettingNew : Inherits cPlatinumProTable
                 MListStructAlarmSetting.Item(b) = _mObjAlarmSettingParameters
             Next
         Catch ex As Exception
+            AbortTransmit = True
             Utilities.WriteErrorToFile("NewAlaramSetting", "UpdateStruct", CByte(m_intControllerID), 0, ex.ToString)
         End Try
     End Sub
@@ -147,6 +149,7 @@ Partial Public Class AlarmSettingNew : Inherits cPlatinumProTable
                 MListStructAlarmSetting.Item(b) = _mObjAlarmSettingParameters
             Next
         Catch ex As Exception
+            AbortTransmit = True
             Utilities.WriteErrorToFile("NewAlaramSetting", "UpdateStruct", CByte(m_intControllerID), 0, ex.ToString)
         End Try
     End Sub

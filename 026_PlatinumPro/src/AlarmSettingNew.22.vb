@@ -239,8 +239,9 @@ Partial Public Class AlarmSettingNew
             Next
 
         Catch ex As Exception
-            ' The error is only logged. Records after the failing one are left unchanged, and
-            ' those before it stay updated.
+            ' The error is logged and sets AbortTransmit. Records after the failing one are left
+            ' unchanged, and those before it stay updated.
+            AbortTransmit = True
             Utilities.WriteErrorToFile("NewAlaramSetting", "UpdateStruct", m_intControllerID, 0, ex.ToString)
 
         End Try
