@@ -32,13 +32,13 @@ Partial Public Class AlarmSettingNew
                                 Case EnumAlarmSettingTableVer4.LAYINGGRID_WEIGHT 'Laying weight
                                     w.Item(_mIntRowIndex, CONST_COLUMN_ONE) = WeightToView(MListStructAlarmSetting(i).Value, True)
                                 Case EnumAlarmSettingTableVer4.LAYINGGRID_HYSTERESIS 'Laying Alarm Hysteresis
-                                    w.Item(_mIntRowIndex, CONST_COLUMN_ONE) = String.Format(MListStructAlarmSetting(i).Value, "0")
+                                    w.Item(_mIntRowIndex, CONST_COLUMN_ONE) = String.Format("{0:0}", MListStructAlarmSetting(i).Value)
                                 Case EnumAlarmSettingTableVer4.LAYINGGRID_MOTORPAUSE_VENTMOTORON, EnumAlarmSettingTableVer4.LAYINGGRID_MOTORPAUSE_VENTMOTOROFF, EnumAlarmSettingTableVer4.LAYINGGRID_MOTORPAUSE_VENTMOTORON_FSMIN, EnumAlarmSettingTableVer4.LAYINGGRID_MOTORPAUSE_VENTMOTOROFF_FSMIN, EnumAlarmSettingTableVer4.LAYINGFS_MINSPEED
-                                    w.Item(_mIntRowIndex, CONST_COLUMN_ONE) = String.Format(MListStructAlarmSetting(i).Value, "0:0.0")
+                                    w.Item(_mIntRowIndex, CONST_COLUMN_ONE) = String.Format("{0:0.0}", MListStructAlarmSetting(i).Value)
                                 Case EnumAlarmSettingTableVer4.LAYINGGRID_VACUMALARMLIMIT, EnumAlarmSettingTableVer4.LAYINGGRID_EQRATIO_VACUMALARMLIMIT
                                     w.Item(_mIntRowIndex, CONST_COLUMN_ONE) = PsiToView(MListStructAlarmSetting(i).Value)
                                 Case Else
-                                    w.Item(_mIntRowIndex, CONST_COLUMN_ONE) = String.Format(MListStructAlarmSetting(i).Value, "0")
+                                    w.Item(_mIntRowIndex, CONST_COLUMN_ONE) = String.Format("{0:0}", MListStructAlarmSetting(i).Value)
                             End Select
                         Case modConsts.DEVICE_TITLE.HEADER
                             ' A header takes no grid row of its own. The value stored is the row
@@ -111,13 +111,13 @@ Partial Public Class AlarmSettingNew
                                 Case EnumAlarmSettingTableVer5_Layers.LAYINGGRID_WEIGHT 'Laying weight
                                     w.Item(_mIntRowIndex, CONST_COLUMN_ONE) = WeightToView(MListStructAlarmSetting(i).Value, True)
                                 Case EnumAlarmSettingTableVer5_Layers.LAYINGGRID_HYSTERESIS 'Laying Alarm Hysteresis
-                                    w.Item(_mIntRowIndex, CONST_COLUMN_ONE) = String.Format(MListStructAlarmSetting(i).Value, "0")
+                                    w.Item(_mIntRowIndex, CONST_COLUMN_ONE) = String.Format("{0:0}", MListStructAlarmSetting(i).Value)
                                 Case EnumAlarmSettingTableVer5_Layers.LAYINGGRID_MOTORPAUSE_VENTMOTORON, EnumAlarmSettingTableVer5_Layers.LAYINGGRID_MOTORPAUSE_VENTMOTOROFF, EnumAlarmSettingTableVer5_Layers.LAYINGGRID_MOTORPAUSE_VENTMOTORON_FSMIN, EnumAlarmSettingTableVer5_Layers.LAYINGGRID_MOTORPAUSE_VENTMOTOROFF_FSMIN, EnumAlarmSettingTableVer5_Layers.LAYINGFS_MINSPEED
-                                    w.Item(_mIntRowIndex, CONST_COLUMN_ONE) = String.Format(MListStructAlarmSetting(i).Value, "0:0.0")
+                                    w.Item(_mIntRowIndex, CONST_COLUMN_ONE) = String.Format("{0:0.0}", MListStructAlarmSetting(i).Value)
                                 Case EnumAlarmSettingTableVer5_Layers.LAYINGGRID_VACUMALARMLIMIT, EnumAlarmSettingTableVer5_Layers.LAYINGGRID_EQRATIO_VACUMALARMLIMIT
                                     w.Item(_mIntRowIndex, CONST_COLUMN_ONE) = PsiToView(MListStructAlarmSetting(i).Value)
                                 Case Else
-                                    w.Item(_mIntRowIndex, CONST_COLUMN_ONE) = String.Format(MListStructAlarmSetting(i).Value, "0")
+                                    w.Item(_mIntRowIndex, CONST_COLUMN_ONE) = String.Format("{0:0}", MListStructAlarmSetting(i).Value)
                             End Select
                         Case modConsts.DEVICE_TITLE.HEADER
                             _headerRowsList.Insert(Utilities.increase(_mIntRowIndexForHeader), _mIntRowIndex)
