@@ -31,7 +31,7 @@ Partial Public Class AlarmSettingNew
                                         ' advance, so the next shown item overwrites this cell.
                                         .Item(intRowIndex, 1, -1) = MyBase.WeightToView(MListStructAlarmSetting(i).Value, True)
                                     Case enumAlarmSettingTableVer6.PreTareMainHopper_Weight
-                                        .Item(intRowIndex, 1, -1) = String.Format(MListStructAlarmSetting(i).Value, "0")
+                                        .Item(intRowIndex, 1, -1) = String.Format("{0:0}", MListStructAlarmSetting(i).Value)
                                     Case enumAlarmSettingTableVer6.Lag_Time, enumAlarmSettingTableVer6.Ballance_Error_Delay, enumAlarmSettingTableVer6.Donnor_Time_Out, enumAlarmSettingTableVer6.Recipe_Weight_Compare_Inpulse,
                                          enumAlarmSettingTableVer6.Compare_Alarm_Delay, enumAlarmSettingTableVer6.SetTime
                                         ' On Platinum_IM and PlatinumPlus no value is written
@@ -42,7 +42,7 @@ Partial Public Class AlarmSettingNew
                                                 bln_ShowDataOnlyForNotPlatinumIM = True
                                             Case Else
                                                 bln_ShowDataOnlyForNotPlatinumIM = True
-                                                .Item(intRowIndex, 1, -1) = String.Format(MListStructAlarmSetting(i).Value, "0")
+                                                .Item(intRowIndex, 1, -1) = String.Format("{0:0}", MListStructAlarmSetting(i).Value)
                                         End Select
                                     Case enumAlarmSettingTableVer6.Short_Dosing_TimeOut,
                                          enumAlarmSettingTableVer6.Long_Dosing_TimeOut,
@@ -54,12 +54,12 @@ Partial Public Class AlarmSettingNew
                                                 bln_ShowDataOnlyForNotPlatinumIM = True
                                             Case Else
                                                 bln_ShowDataOnlyForNotPlatinumIM = True
-                                                .Item(intRowIndex, 1, -1) = String.Format(MListStructAlarmSetting(i).Value, "0:0.0")
+                                                .Item(intRowIndex, 1, -1) = String.Format("{0:0.0}", MListStructAlarmSetting(i).Value)
                                         End Select
                                     Case enumAlarmSettingTableVer6.Max_Input_Pressure, enumAlarmSettingTableVer6.Min_Input_Pressure
                                         .Item(intRowIndex, 1, -1) = PsiToView(MListStructAlarmSetting(i).Value)
                                     Case Else
-                                        .Item(intRowIndex, 1, -1) = String.Format(MListStructAlarmSetting(i).Value, "0")
+                                        .Item(intRowIndex, 1, -1) = String.Format("{0:0}", MListStructAlarmSetting(i).Value)
                                 End Select
 
                             Case modConsts.DEVICE_TITLE.HEADER

@@ -31,13 +31,13 @@ Partial Public Class AlarmSettingNew
                                     Case DalnoMex.EnumAlarmSettingTableVer6_Layers.ALARM_SET_ANALOG_SENSOR_START_ALARM, DalnoMex.EnumAlarmSettingTableVer6_Layers.ALARM_SET_ANALOG_SENSOR_START_FAIL
                                         .Item(rowindex_table, 1) = WeightToView(MListStructAlarmSetting.Item(Ind).Value, True)
                                     Case DalnoMex.EnumAlarmSettingTableVer6_Layers.ALARM_SET_STATUS_SENSOR_AIR_VOL_TIME_TO_AIR_VOL_ALARM
-                                        .Item(rowindex_table, 1) = String.Format(MListStructAlarmSetting.Item(Ind).Value, "0")
+                                        .Item(rowindex_table, 1) = String.Format("{0:0}", MListStructAlarmSetting.Item(Ind).Value)
                                     Case DalnoMex.EnumAlarmSettingTableVer6_Layers.ALARM_SET_STATUS_SENSOR_STATUS_SET_PERCENT, DalnoMex.EnumAlarmSettingTableVer6_Layers.ALARM_SET_STATUS_SENSOR_PID_SET_DIFF_SETTING, DalnoMex.EnumAlarmSettingTableVer6_Layers.ALARM_SET_STATUS_SENSOR_PID_DEFROST_TIME, DalnoMex.EnumAlarmSettingTableVer6_Layers.ALARM_SET_STATUS_SENSOR_PID_DEFROST_STEP_2_TIME, DalnoMex.EnumAlarmSettingTableVer6_Layers.ALARM_SET_STATUS_SENSOR_DEFROST_MINIMUM_TIME
-                                        .Item(rowindex_table, 1) = String.Format(MListStructAlarmSetting.Item(Ind).Value, "0:0.0")
+                                        .Item(rowindex_table, 1) = String.Format("{0:0.0}", MListStructAlarmSetting.Item(Ind).Value)
                                     Case DalnoMex.EnumAlarmSettingTableVer6_Layers.ALARM_SET_STATUS_SENSOR_AIR_PRESSURE_SETTINGS, DalnoMex.EnumAlarmSettingTableVer6_Layers.ALARM_SET_STATUS_SENSOR_DO_SET
                                         .Item(rowindex_table, 1) = PsiToView(MListStructAlarmSetting.Item(Ind).Value)
                                     Case Else
-                                        .Item(rowindex_table, 1) = String.Format(MListStructAlarmSetting.Item(Ind).Value, "0")
+                                        .Item(rowindex_table, 1) = String.Format("{0:0}", MListStructAlarmSetting.Item(Ind).Value)
                                 End Select
                             Case DEVICE_TITLE.HEADER
                                 ' A header record takes no grid row of its own. Its position is

@@ -39,19 +39,19 @@ Partial Public Class AlarmSettingNew
                                         .Item(rowIndex, 1) = WeightToView(MListStructAlarmSetting(j).Value, True)
 
                                     Case EnumAlarmSettingTableVer7_Layers.DelayHeating
-                                        .Item(rowIndex, 1) = String.Format(MListStructAlarmSetting(j).Value, "0")
+                                        .Item(rowIndex, 1) = String.Format("{0:0}", MListStructAlarmSetting(j).Value)
                                     Case EnumAlarmSettingTableVer7_Layers.ManualStep,
                                         EnumAlarmSettingTableVer7_Layers.HighPresCutIn,
                                         EnumAlarmSettingTableVer7_Layers.HighPresCutOut,
                                         EnumAlarmSettingTableVer7_Layers.LowPresCutIn,
                                         EnumAlarmSettingTableVer7_Layers.LowPresCutOut
-                                        .Item(rowIndex, 1) = String.Format(MListStructAlarmSetting(j).Value, "0:0.0")
+                                        .Item(rowIndex, 1) = String.Format("{0:0.0}", MListStructAlarmSetting(j).Value)
 
                                     Case EnumAlarmSettingTableVer7_Layers.SHDelta,
                                         EnumAlarmSettingTableVer7_Layers.VanHexValue
                                         .Item(rowIndex, 1) = PsiToView(MListStructAlarmSetting(j).Value)
                                     Case Else
-                                        .Item(rowIndex, 1) = String.Format(MListStructAlarmSetting(j).Value, "0")
+                                        .Item(rowIndex, 1) = String.Format("{0:0}", MListStructAlarmSetting(j).Value)
                                 End Select
 
                             Case DEVICE_TITLE.HEADER

@@ -34,14 +34,14 @@ Partial Public Class AlarmSettingNew
                                     Case EnumAlarmSettingTableVer8.MAX_WEIGHT_YEAR, EnumAlarmSettingTableVer8.MAX_WEIGHT_MONTH
                                         .Item(intRowIndex, 1) = WeightToView(MListStructAlarmSetting(intDeviceIndex).Value, True)
                                     Case EnumAlarmSettingTableVer8.INIT_SETTING_YEAR
-                                        .Item(intRowIndex, 1) = String.Format(MListStructAlarmSetting(intDeviceIndex).Value, "0")
+                                        .Item(intRowIndex, 1) = String.Format("{0:0}", MListStructAlarmSetting(intDeviceIndex).Value)
                                     Case EnumAlarmSettingTableVer8.ADJUSTED_DENSITY, EnumAlarmSettingTableVer8.AVG_DENSITY, _
                                         EnumAlarmSettingTableVer8.TYPE_A_COR, EnumAlarmSettingTableVer8.TYPE_B_COR, _
                                         EnumAlarmSettingTableVer8.TYPE_UL_FACTOR
                                         Select Case m_enumPlatinumType
                                             Case ControllerType.ASTRA_W_SC2, ControllerType.VERSUS_W_SC2
                                             Case Else
-                                                .Item(intRowIndex, 1) = String.Format(MListStructAlarmSetting(intDeviceIndex).Value, "0")
+                                                .Item(intRowIndex, 1) = String.Format("{0:0}", MListStructAlarmSetting(intDeviceIndex).Value)
                                         End Select
                                     Case EnumAlarmSettingTableVer8.PERCENT_DENSITY_LOW_DEV, EnumAlarmSettingTableVer8.PERCENT_DENSITY_HIGH_DEV, _
                                           EnumAlarmSettingTableVer8.HYSTERESIS, EnumAlarmSettingTableVer8.LOW_TEMPERATURE, _
@@ -49,12 +49,12 @@ Partial Public Class AlarmSettingNew
                                         Select Case m_enumPlatinumType
                                             Case ControllerType.ASTRA_W_SC2, ControllerType.VERSUS_W_SC2
                                             Case Else
-                                                .Item(intRowIndex, 1) = String.Format(MListStructAlarmSetting(intDeviceIndex).Value, "0:0.0")
+                                                .Item(intRowIndex, 1) = String.Format("{0:0.0}", MListStructAlarmSetting(intDeviceIndex).Value)
                                         End Select
                                     Case EnumAlarmSettingTableVer8.MAX_PRESSURE, EnumAlarmSettingTableVer8.TANK_MAX
                                         .Item(intRowIndex, 1) = PsiToView(MListStructAlarmSetting(intDeviceIndex).Value)
                                     Case Else
-                                        .Item(intRowIndex, 1) = String.Format(MListStructAlarmSetting(intDeviceIndex).Value, "0")
+                                        .Item(intRowIndex, 1) = String.Format("{0:0}", MListStructAlarmSetting(intDeviceIndex).Value)
                                 End Select
                             Case DEVICE_TITLE.HEADER
                                 _headerRowsList.Insert(Utilities.increase(_mIntRowIndexForHeader), intRowIndex)

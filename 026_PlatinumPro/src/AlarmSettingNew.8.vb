@@ -31,13 +31,13 @@ Partial Public Class AlarmSettingNew
                      EnumAlarmSettingTableVer8_Layers.STEP_SIZE_AFTER_HOMING_IN_STEPS
                                         .Item(iRowIndx, 1) = WeightToView(CType(MListStructAlarmSetting(iRowCount), Object).Value, True)
                                     Case EnumAlarmSettingTableVer8_Layers.ALARMS_SPEED_TYPE
-                                        .Item(iRowIndx, 1) = String.Format(MListStructAlarmSetting(iRowCount).Value, "0")
+                                        .Item(iRowIndx, 1) = String.Format("{0:0}", MListStructAlarmSetting(iRowCount).Value)
                                     Case EnumAlarmSettingTableVer8_Layers.RATIO,
                      EnumAlarmSettingTableVer8_Layers.PRESSURE_COEFF_A_CCC,
                      EnumAlarmSettingTableVer8_Layers.PRESSURE_COEFF_B_VCC,
                      EnumAlarmSettingTableVer8_Layers.PRESSURE_COEFF_C_DCC,
                      EnumAlarmSettingTableVer8_Layers.PRESSURE_CALIBRATION_NOMINAL_READING_IN_PSIA
-                                        .Item(iRowIndx, 1) = String.Format(MListStructAlarmSetting(iRowCount).Value, "0:0.0")
+                                        .Item(iRowIndx, 1) = String.Format("{0:0.0}", MListStructAlarmSetting(iRowCount).Value)
                                     Case EnumAlarmSettingTableVer8_Layers.PRESSURE_LIMITS_LEVELS,
                      EnumAlarmSettingTableVer8_Layers.PRESSURE_RANGE_IN_PSIA
                                         .Item(iRowIndx, 1) = PsiToView(CType(MListStructAlarmSetting(iRowCount), Object).Value)
@@ -47,10 +47,10 @@ Partial Public Class AlarmSettingNew
                                         ' unset but still take a grid row.
                                         Select Case m_enumPlatinumType
                                             Case ControllerType.ControllerCC, ControllerType.ControllerCCPlus
-                                                .Item(iRowIndx, 1) = String.Format(MListStructAlarmSetting(iRowCount).Value, "0")
+                                                .Item(iRowIndx, 1) = String.Format("{0:0}", MListStructAlarmSetting(iRowCount).Value)
                                         End Select
                                     Case Else
-                                        .Item(iRowIndx, 1) = String.Format(MListStructAlarmSetting(iRowCount).Value, "0")
+                                        .Item(iRowIndx, 1) = String.Format("{0:0}", MListStructAlarmSetting(iRowCount).Value)
                                 End Select
                             Case DEVICE_TITLE.HEADER
                                 ' A header writes no cell. The index recorded is the grid row that

@@ -39,7 +39,7 @@ Partial Public Class AlarmSettingNew
                                     OrElse lType = EnumAlarmSettingTableVer9.WEIGHT_FRAK_CULTURE_L Then
                                     .Item(iterator, 1, -1) = WeightToView(MListStructAlarmSetting.Item(i).Value, True)
                                 ElseIf lType = EnumAlarmSettingTableVer9.TIMER_ALARM Then
-                                    .Item(iterator, 1, -1) = String.Format(MListStructAlarmSetting.Item(i).Value, "0")
+                                    .Item(iterator, 1, -1) = String.Format("{0:0}", MListStructAlarmSetting.Item(i).Value)
                                 ElseIf lType = EnumAlarmSettingTableVer9.ID_ALARM_CAN_SYSTEM_NUM _
                                 OrElse lType = EnumAlarmSettingTableVer9.CURRENT_HOPER_NUM_ON _
                                 OrElse lType = EnumAlarmSettingTableVer9.CURRENT_HOPER_NUM_OFF _
@@ -53,7 +53,7 @@ Partial Public Class AlarmSettingNew
                                         Case ControllerType.NA0106, ControllerType.NA0216
                                             Exit Select
                                         Case Else
-                                            .Item(iterator, 1, -1) = String.Format(MListStructAlarmSetting.Item(i).Value, "0")
+                                            .Item(iterator, 1, -1) = String.Format("{0:0}", MListStructAlarmSetting.Item(i).Value)
                                     End Select
 
                                 ElseIf lType = EnumAlarmSettingTableVer9.DELAY_MOTOR_ALARM_ACTIVE_W _
@@ -66,7 +66,7 @@ Partial Public Class AlarmSettingNew
                                         Case ControllerType.NA0106, ControllerType.NA0216
                                             Exit Select
                                         Case Else
-                                            .Item(iterator, 1, -1) = String.Format(MListStructAlarmSetting.Item(i).Value, "0:0.0")
+                                            .Item(iterator, 1, -1) = String.Format("{0:0.0}", MListStructAlarmSetting.Item(i).Value)
                                     End Select
 
                                 ElseIf lType = EnumAlarmSettingTableVer9.PRESS_LIMITER_HI_HI _
@@ -74,7 +74,7 @@ Partial Public Class AlarmSettingNew
                                     .Item(iterator, 1, -1) = PsiToView(MListStructAlarmSetting.Item(i).Value)
 
                                 Else
-                                    .Item(iterator, 1, -1) = String.Format(MListStructAlarmSetting.Item(i).Value, "0")
+                                    .Item(iterator, 1, -1) = String.Format("{0:0}", MListStructAlarmSetting.Item(i).Value)
                                 End If
 
                             Case DEVICE_TITLE.HEADER

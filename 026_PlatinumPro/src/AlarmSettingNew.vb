@@ -330,7 +330,7 @@ Partial Public Class AlarmSettingNew
                             ElseIf PsiTypes.Cast(Of Object).Any(Function(t) CInt(t) = intType) Then
                                 dg_table.Item(intRowIndex, CONST_COLUMN_ONE) = PsiToView(_mObjAlarmSettingParameters.Value)
                             Else
-                                dg_table.Item(intRowIndex, CONST_COLUMN_ONE) = String.Format(_mObjAlarmSettingParameters.Value, "0")
+                                dg_table.Item(intRowIndex, CONST_COLUMN_ONE) = String.Format("{0:0}", _mObjAlarmSettingParameters.Value)
                             End If
                         Case modConsts.DEVICE_TITLE.HEADER
                             _headerRowsList.Insert(Utilities.increase(_mIntRowIndexForHeader), intRowIndex)
