@@ -43,6 +43,7 @@ Public Class datagridDisplay
                 TheCaption.Font = New Font(CaptionFontName, CaptionFontSize, CaptionFontStyle)
             End If
         Else
+            TheCaption = New Label
             TheCaption.Font = New Font(CaptionFontName, CaptionFontSize, CaptionFontStyle)
         End If
         ' The per-column sample texts and widths start over, so a refilled grid is not sized by
@@ -125,7 +126,7 @@ Public Class datagridDisplay
         End Get
         Set(ByVal value As String)
             Dim TheFormat As String
-            Dim TheFormatedValueAsSingle As Single
+            Dim TheFormatedValueAsSingle As Double
             Try
                 ' A Boolean passes IsNumeric, so without this exit a checkbox value would be
                 ' replaced by formatted text.
@@ -141,8 +142,7 @@ Public Class datagridDisplay
                 ' keeps its format in datagridFormat.
                 m_objDataFridFormat.CellFormat(rownum, colnum) = TheFormat
                 If IsNumeric(TheDataGrid.Rows(rownum).Cells(colnum).Value) Then
-                    ' The value passes through Single, which keeps about seven significant digits.
-                    ' For example, 123456789 is shown as "123456792".
+                    ' The value passes through Double, which keeps about fifteen significant digits.
                     TheFormatedValueAsSingle = TheDataGrid.Rows(rownum).Cells(colnum).Value
                     TheDataGrid.Rows(rownum).Cells(colnum).Value = String.Format(TheFormat.ToString, TheFormatedValueAsSingle)
                 End If
@@ -242,7 +242,7 @@ Public Class datagridDisplay
                                         dt.Rows(i).Item(colnum) = False
                                     End If
                                 Else
-                                    If dt.Rows(i).Item(colnum) = "True" Then
+                                    If dt.Rows(i).Item(colnum).ToString = "True" Then
                                         dt.Rows(i).Item(colnum) = True
                                     Else
                                         dt.Rows(i).Item(colnum) = False
@@ -439,10 +439,9 @@ Public Class datagridDisplay
                 objGridCellCombo.Items.Add(Value)
                 Try
                     m_intCellValueWidthInPixel = GetStringLengthInPixel(Value, m_objDataGridView.Font)
-                    ' A width entry is only created while the list is empty for every column. For
-                    ' any other unseen column the lookup below throws, but Value has already been
-                    ' added to the combo.
-                    If m_intMaxCellWidthInPixel.Count = 0 Then
+                    ' A width entry is created the first time a column is seen. Value has already
+                    ' been added to the combo.
+                    If m_intMaxCellWidthInPixel.ContainsKey(colnum) = False Then
                         m_intMaxCellWidthInPixel.Add(colnum, m_intCellValueWidthInPixel)
                     End If
                     If m_intMaxCellWidthInPixel.Item(colnum) < m_intCellValueWidthInPixel Then

@@ -51,4 +51,22 @@ Public Class GridHelpersTests
         Assert.Equal("none", Utilities.GetValueFromGridByName(grid, "Missing", DefaultValue:="none"))
         Assert.Equal(1, Utilities.GetRowNumFromGridByName(grid, "O'Hara"))
     End Sub
+
+    <Fact>
+    Public Sub GridDisplay_FormatsLargeNumbersWhole_AndMakesItsCaption()
+        Dim dt As New DataTable
+        dt.Columns.Add("value")
+        dt.Rows.Add("123456789")
+        Dim grid As New System.Windows.Forms.DataGridView
+        grid.Columns.Add("value", "value")
+        grid.Rows.Add("123456789")
+        Dim format As New datagridFormat
+        format.Initialize(dt)
+        Dim display As New datagridDisplay(grid, Nothing, format)
+        display.CellFormat(0, 0) = "{0:0}"
+        Assert.Equal("123456789", grid.Rows(0).Cells(0).Value)
+        ' Without a caption label, Initialize makes one in the font asked for.
+        display.Initialize("Arial", 12, System.Drawing.FontStyle.Bold)
+        Assert.Equal(12.0F, display.TheCaption.Font.Size)
+    End Sub
 End Class
