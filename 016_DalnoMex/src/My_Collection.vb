@@ -170,9 +170,10 @@ Public Class MyCol
 
     Public Function update(Item As Object, Key As String) As Boolean
         Try
-            ' Only Key_Col is changed here and Col keeps its old item. A key already present
-            ' throws, is logged, and True is still returned.
-            Key_Col.Add(Key, Key)
+            ' Col gets the new item and Key_Col gets the key, whether or not the key is
+            ' already present. Any error is logged, and True is still returned.
+            Col(Key) = Item
+            Key_Col(Key) = Key
             Return True
         Catch ex As Exception
             Utilities.WriteErrorToFile("MyCol", "update", 0, 0, "key: " & Key & "  item: " & Item.ToString & vbTab & ex.ToString, 0, False, "", Nothing, RNBL_ERRORS_CODES.ERROR_GENERAL_PROGRAM, Nothing)
@@ -213,10 +214,10 @@ Public Class MyCol
     End Function
 
     Public Function GetKey(index As Integer) As String
-        ' Index 0 yields an empty string. Other values go to ElementAt, which counts from zero
-        ' over Key_Col's enumeration order.
+        ' Index 0 yields an empty string. Other values count from one over Key_Col's
+        ' enumeration order.
         If index = 0 Then Return ""
-        Return Key_Col.ElementAt(index).Value
+        Return Key_Col.ElementAt(index - 1).Value
     End Function
 
 
@@ -227,12 +228,12 @@ Public Class MyCol
     ''' <returns></returns>
     ''' <remarks></remarks>
     Public Function GetIndex(key As String) As String
-        ' Assumes keys are the strings "1" to Count. If one of those is absent, the lookup throws
-        ' KeyNotFoundException. For keys "1","2","3", GetIndex("2") returns "2", and a key not
+        ' Assumes keys are the strings "1" to Count. If one of those is absent, it is skipped.
+        ' For keys "1","2","3", GetIndex("2") returns "2", and a key not
         ' found returns "-1".
         Dim NumOfItems As Integer = Key_Col.Count
         For KioskNumber As Integer = 1 To NumOfItems
-            If Key_Col(CStr(KioskNumber)) = key Then
+            If Key_Col.ContainsKey(CStr(KioskNumber)) AndAlso Key_Col(CStr(KioskNumber)) = key Then
                 Return CStr(KioskNumber)
             End If
         Next

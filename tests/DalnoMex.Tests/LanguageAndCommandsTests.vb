@@ -8,6 +8,8 @@ Public Class LanguageAndCommandsTests
         Assert.Equal("Yes", texts(Utilities.LANG_KEY_YES_NO(1)))
         Assert.Equal("Manual", texts(Utilities.LANG_KEY_MODE(1)))
         Assert.Equal("", texts("NoSuchKey"))
+        ' Keys are texts, not the numbers 1 to Count.
+        Assert.True(texts.Contains(Utilities.LANG_KEY_ON_OFF(1)))
     End Sub
 
     <Fact>
