@@ -350,10 +350,14 @@ Partial Public Class Utilities
         ' Every *.xml file in the folder counts, not only earlier copies.
         Dim fil() As FileInfo = DirExcInfo.GetFiles("*.xml")
         If File.Exists(My.Application.Info.DirectoryPath & "\VelvonoNet_History\EfficeincyDB.xml") Then
-            ' The new number is the file count plus one, so with 3 files present the copy is named
-            ' EfficeincyDB_4.xml. CopyFile does not overwrite by default, so an existing file with
-            ' that name makes it throw.
-            My.Computer.FileSystem.CopyFile(My.Application.Info.DirectoryPath & "\VelvonoNet_History\EfficeincyDB.xml", path & "\EfficeincyDB" & "_" & (fil.Length + 1).ToString & ".xml")
+            ' The new number starts at the file count plus one, so with 3 files present the copy is
+            ' named EfficeincyDB_4.xml. If that name is taken, the number moves up to the next free
+            ' one.
+            Dim num As Integer = fil.Length + 1
+            While File.Exists(path & "\EfficeincyDB" & "_" & num.ToString & ".xml")
+                num += 1
+            End While
+            My.Computer.FileSystem.CopyFile(My.Application.Info.DirectoryPath & "\VelvonoNet_History\EfficeincyDB.xml", path & "\EfficeincyDB" & "_" & num.ToString & ".xml")
         End If
     End Sub
 
