@@ -24,7 +24,7 @@ Partial Public Class Utilities
                 ' Array progress is recorded as the field name plus the index held before this
                 ' call, so a caller starting NextIndexToReturn at -1 gets element 0 first and
                 ' records "name-1,".
-                If Not LastReturnedFields.Contains(member.Name & NextIndexToReturn.ToString & ",") Then
+                If Not ("," & LastReturnedFields).Contains("," & member.Name & NextIndexToReturn.ToString & ",") Then
                     Dim arr
                     arr = CType(member, FieldInfo).GetValue(objRecord)
                     If NextIndexToReturn < arr.length - 1 Then
@@ -41,7 +41,7 @@ Partial Public Class Utilities
             End If
             ' When nothing new was found, AddToLast still holds an earlier field name or "", and
             ' "" is always contained, so the loop moves on instead of returning.
-            If Not LastReturnedFields.Contains(AddToLast) Then
+            If Not ("," & LastReturnedFields).Contains("," & AddToLast) Then
                 LastReturnedFields &= AddToLast
                 Return objRet
             End If
@@ -75,10 +75,11 @@ Partial Public Class Utilities
                 Dim arr_start As Object
 
                 ' The first element decides the layout, so the array needs at least one element.
-                ' Value-type elements are expanded into their own fields with a 1-based prefix,
-                ' e.g. "Temp_1_Max"; other elements get one String column each, e.g. "Names_3".
+                ' Structure elements are expanded into their own fields with a 1-based prefix,
+                ' e.g. "Temp_1_Max"; other elements, numbers too, get one String column each, e.g.
+                ' "Names_3".
                 arr_start = arr(0)
-                If arr_start.GetType.IsValueType Then
+                If arr_start.GetType.IsValueType AndAlso Not arr_start.GetType.IsPrimitive Then
                     For i As Integer = 0 To arr.length - 1
                         newColumnName = member.Name & "_" & (i + 1).ToString
                         AddColumnsFromRecordMembersToDataTable(arr(i), EmptyDataTable, newColumnName)
@@ -239,9 +240,8 @@ Partial Public Class Utilities
     End Function
 
     Public Shared Function GetGegionalDateFormat() As String
-        ' The pattern comes from a newly constructed DateTimeFormatInfo, not from the current
-        ' thread's culture.
-        Dim dateTimeFormatsInfo As New System.Globalization.DateTimeFormatInfo
+        ' The pattern comes from the current thread's culture.
+        Dim dateTimeFormatsInfo As System.Globalization.DateTimeFormatInfo = System.Globalization.DateTimeFormatInfo.CurrentInfo
         If dateTimeFormatsInfo.ShortDatePattern.ToLower.Contains("m/d") Then
             Return "MM/dd/yyyy"
         End If

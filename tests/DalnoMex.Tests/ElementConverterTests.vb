@@ -44,4 +44,29 @@ Public Class ElementConverterTests
         Assert.Equal(ControllerType.RSW2, card)
         Assert.Equal(5, index)
     End Sub
+
+    Private Class WeighingRecord
+        Public GrowthDay As Short = 7
+        Public MaxTemp As Short = 30
+        Public Temp As Short = 20
+        Public Weights() As Integer = {500, 510}
+    End Class
+
+    <Fact>
+    Public Sub RecordFields_GiveOneColumnAndOneValueEach()
+        Dim rec As New WeighingRecord
+        Dim dt As New DataTable
+        Utilities.AddColumnsFromRecordMembersToDataTable(rec, dt)
+        Assert.Equal({"GrowthDay", "MaxTemp", "Temp", "Weights_1", "Weights_2"}, dt.Columns.Cast(Of DataColumn).Select(Function(c) c.ColumnName).ToArray)
+
+        Dim returned As String = "", index As Integer = -1, name As String = ""
+        Dim values As New List(Of Object)
+        Dim v As Object = Utilities.GetNextValueFromRecord(rec, returned, index, name)
+        While v IsNot Nothing
+            values.Add(v)
+            v = Utilities.GetNextValueFromRecord(rec, returned, index, name)
+        End While
+        ' Temp is returned although MaxTemp ends with its name.
+        Assert.Equal(New Object() {7S, 30S, 20S, 500, 510}, values.ToArray)
+    End Sub
 End Class
