@@ -846,8 +846,10 @@ Public Class clsDeviceScanner
                 Utilities.WriteLoggerFile("clsDevicesScanner", "CheckPortStatusByAPI", 0, 0, "Add SKIPED port : " & port, 0, _LogMe, False, "", False, False, "")
             Else
                 Utilities.WriteLoggerFile("clsDevicesScanner", "CheckPortStatusByAPI", 0, 0, "Check port : " & port & " status", 0, _LogMe, False, "", False, False, "")
-                Me.m_listSerialPorts.Add(port)
-                Utilities.WriteLoggerFile("clsDevicesScanner", "CheckPortStatusByAPI", 0, 0, "port : " & port & " Status is OK and added to list", 0, _LogMe, False, "", False, False, "")
+                If PortExist(port) Then
+                    Me.m_listSerialPorts.Add(port)
+                    Utilities.WriteLoggerFile("clsDevicesScanner", "CheckPortStatusByAPI", 0, 0, "port : " & port & " Status is OK and added to list", 0, _LogMe, False, "", False, False, "")
+                End If
             End If
         Next
     End Sub
@@ -1332,8 +1334,8 @@ Public Class clsDeviceScanner
             ' reported as absent.
             If Not modem_return Then
                 Utilities.WriteErrorToFile("clsDeviceScanner", "WriteCommandToModem", 0, 0, "Timeout (" & Me.m_intTimeoutWaitForModemResponse & "ms) Waiting for modem to response to Command: " + cmd + ", comm port: " + Me.m_objSerialComm.PortName, 0, False, "", Nothing, RNBL_ERRORS_CODES.ERROR_GENERAL_PROGRAM, Nothing)
-                m_objMre.Close()
             End If
+            m_objMre.Close()
 
             Utilities.WriteLoggerFile("clsDeviceScanner", "WriteCommandToModem", 0, 0, "Modem At Command return result: " + modem_return.ToString, 0, modem_alive, True, "", False, False, "")
             Return modem_return
