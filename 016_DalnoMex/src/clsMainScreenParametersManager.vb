@@ -374,7 +374,7 @@ Public Class clsMainScreenParametersManager
                         m_structItem.IndexInGrid = value
                     Case MainScreenParameterDefinitionStructMembers.DisplayStatus
                         If m_structItem.AllwayDisplay And (value = False) Then
-                            Exit Sub '"Can't change the displaymode for AllwayDispaly member"
+                            Exit Select '"Can't change the displaymode for AllwayDispaly member"
                         Else
                             m_structItem.DisplayStatus = value
                         End If
@@ -831,6 +831,7 @@ Public Class clsMainScreenParametersManager
                 _TempBuffer = [Enum].Parse(_TempBuffer.GetType, strtmp)
             Catch ex As Exception
                 WriteErrorToFile("clsMainScreenParameterManager", "ParameterReleventForDisplay", 0, 0, $"ReleventTypes(i): {ReleventTypes(i)}, i = {i}", 0, False, "", Nothing, RNBL_ERRORS_CODES.ERROR_GENERAL_PROGRAM, Nothing)
+                Continue For
             End Try
 
             ' Group tokens never check the version part. The other cases pass it to CheckVersion
@@ -1024,6 +1025,9 @@ Public Class clsMainScreenParametersManager
 
             ' Marking waits until both passes are done because UpdateItemData removes and
             ' reinserts items and moves the shared search index.
+            For i = 0 To ParametersToDisplay.Count - 1
+                UpdateItemData(CType(ParametersToDisplay(i), MainScreenParametersKeys), MainScreenParameterDefinitionStructMembers.IsRelevent, True, 0)
+            Next
             For i = 0 To ParametersNotRelevents.Count - 1
                 UpdateItemData(ParametersNotRelevents(i), MainScreenParameterDefinitionStructMembers.IsRelevent, False, 0)
             Next

@@ -34,6 +34,7 @@ Public Class MainScreenParametersTests
             row("Growth_Day", "", "[PLATINUM_PRO],[5.2.1]"),
             row("Siren", "", "[ALL_P],[]"),
             row("Stage", "", "#"),
+            row("Mode", "", "[PLATINUM_PRO;NoSuchType],[9.0;xx]"),
             row("NotAKey", "", "[ALL],[xx]")}))
 
         Dim exact As New clsMainScreenParametersManager(file, Lang.SPANISH)
@@ -43,6 +44,8 @@ Public Class MainScreenParametersTests
         Assert.False(exact.ItemRelevant(MainScreenParametersKeys.Growth_Day))
         Assert.True(exact.ItemRelevant(MainScreenParametersKeys.Siren))
         Assert.False(exact.ItemRelevant(MainScreenParametersKeys.Stage))
+        ' An unknown type token is skipped, not judged as the token before it.
+        Assert.False(exact.ItemRelevant(MainScreenParametersKeys.Mode))
         ' A row whose key is no MainScreenParametersKeys name is skipped.
         Assert.Equal(-1, exact.GetItemIndex(MainScreenParametersKeys.Cycle))
         ' Names come from the language column; an empty one falls back to English.
@@ -61,6 +64,9 @@ Public Class MainScreenParametersTests
         ac.LoadControllerType(New ControllerInfo(ControllerType.AC2000_BROILER, 1, 0, 0))
         Assert.True(ac.ItemRelevant(MainScreenParametersKeys.Alarm))
         Assert.False(ac.ItemRelevant(MainScreenParametersKeys.Siren))
+        ' Loading another controller brings back what the first one hid.
+        ac.LoadControllerType(New ControllerInfo(ControllerType.PLATINUM_PRO, 5, 3, 2))
+        Assert.True(ac.ItemRelevant(MainScreenParametersKeys.Siren))
     End Sub
 
     <Fact>
