@@ -141,9 +141,9 @@ Public Class clsPerformanceDataManager
         Dim mStr As String
 
         SyncLock _syncLockWritterObject
-            ' "hh" is the 12-hour clock with no AM/PM marker. The last column is the TimeSpan
+            ' "HH" is the 24-hour clock. The last column is the TimeSpan
             ' text, such as "00:00:01.2500000".
-            mStr = ActionName & COMMA & ActionStartTime.ToString("hh:mm:ss.fff") & COMMA & ActionEndTime.ToString("hh:mm:ss.fff") & COMMA & (ActionEndTime.Subtract(ActionStartTime)).ToString
+            mStr = ActionName & COMMA & ActionStartTime.ToString("HH:mm:ss.fff") & COMMA & ActionEndTime.ToString("HH:mm:ss.fff") & COMMA & (ActionEndTime.Subtract(ActionStartTime)).ToString
 
             SystemLoadingPerformanceActivityLog.Info(mStr)
         End SyncLock

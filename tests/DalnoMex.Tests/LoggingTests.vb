@@ -35,6 +35,7 @@ Public Class LoggingTests
         Utilities.InitPerformanceLogger(True)
         Dim t0 As New Date(2026, 1, 2, 3, 4, 5, 250)
         Utilities.WriteSystemLoadingActionToPerformanceLog("LoadSite", t0, t0.AddMilliseconds(1500))
+        Utilities.WriteSystemLoadingActionToPerformanceLog("LoadFarm", t0.AddHours(12), t0.AddHours(12).AddSeconds(1))
         ' Menu "0" is complete on its first call.
         Utilities.WriteToPerformanceLog("0", "12")
         ' Menu "45" waits for the UI receipt, start and delivery times; the first size given stays.
@@ -47,6 +48,8 @@ Public Class LoggingTests
         Dim loading As String = ReadShared(modConsts.LogsFolder & "SystemLoadingPerformanceActivityLog.csv")
         Assert.Contains("Action Name, Action Start Time, Action End Time, Total Time", loading)
         Assert.Contains("LoadSite,03:04:05.250,03:04:06.750,00:00:01.5000000", loading)
+        ' Afternoon times are on the 24-hour clock.
+        Assert.Contains("LoadFarm,15:04:05.250,15:04:06.250,", loading)
         Dim perf As String = ReadShared(modConsts.LogsFolder & "PerformanceActivityLog.csv")
         Assert.StartsWith("Date, MenuID, CommandSizeInByte", perf)
         Assert.Contains(",0,12,,,,,,0,", perf)
