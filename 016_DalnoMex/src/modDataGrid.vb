@@ -69,8 +69,9 @@ Public Class DateTimePickerCell
         Dim width As Integer = datagrid.Rows(row).Cells(column).Size.Width
         Dim height As Integer = datagrid.Rows(row).Cells(column).Size.Height
 
-        ' The same picker instance is reused on every call. Only the tag, counter and recorded
-        ' cell change.
+        ' A new picker is made once the current one sits in a grid, so each call places its own
+        ' picker with its own tag.
+        If combo.Parent IsNot Nothing Then combo = New DateTimePicker
         combo.Tag = "c" + combocount.ToString
         ' comboCellRow and comboCellColumn are indexed by the number in the tag, so initialize
         ' must have run first.
