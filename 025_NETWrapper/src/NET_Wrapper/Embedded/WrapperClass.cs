@@ -323,15 +323,19 @@ namespace NET_Wrapper.Embedded
             public static int MaxTimeout = 2000;
             static List<MyRequest> _requests = new List<MyRequest>();
             static Object _syncRequests = new Object();
+            static void removeRequest(MyRequest prmRequest)
+            {
+                lock (_syncRequests)
+                {
+                    _requests.Remove(prmRequest);
+                }
+            }
             public static void RemoveRequestFromRequrstsList(MyRequest requestToRemove)
             {
                 try
                 {
                     WrapperClass.Logger.Debug("Remove the requst because of time out " + requestToRemove.Signature);
-                    lock (_syncRequests)
-                    {
-                        _requests.Remove(requestToRemove);
-                    }
+                    removeRequest(requestToRemove);
                 }
                 catch (Exception)
                 {
@@ -376,10 +380,7 @@ namespace NET_Wrapper.Embedded
                 }
                 catch (Exception)
                 {
-                    lock (_syncRequests)
-                    {
-                        _requests.Remove(request);
-                    }
+                    removeRequest(request);
                     throw;
                 }
                 Thread.Sleep(MinTimeout);
@@ -411,10 +412,7 @@ namespace NET_Wrapper.Embedded
                         WrapperClass.Logger.Debug("ReceiveUncompleted: " + eventArgs.FullPath);
                         request.Failed(eventArgs.FullPath);
                         WrapperClass.Logger.Debug("Remove the requst " + request.Signature);
-                        lock (_syncRequests)
-                        {
-                            _requests.Remove(request);
-                        }
+                        removeRequest(request);
                     }
                     else if (sender == _watcherComplete)
                     {
@@ -423,10 +421,7 @@ namespace NET_Wrapper.Embedded
                         if (request.Ret == GwResult.Ok)
                         {
                             WrapperClass.Logger.Debug("Remove the requst " + request.Signature);
-                            lock (_syncRequests)
-                            {
-                                _requests.Remove(request);
-                            }
+                            removeRequest(request);
                         }
                     }
                     else if (sender == _watcherDumped)
@@ -435,10 +430,7 @@ namespace NET_Wrapper.Embedded
                         request.Ret = WrapperClass.NetQueue.ConvertErrFileNameToGWResult(eventArgs.Name);
                         request.Failed(eventArgs.FullPath);
                         WrapperClass.Logger.Debug("Remove the requst " + request.Signature);
-                        lock (_syncRequests)
-                        {
-                            _requests.Remove(request);
-                        }
+                        removeRequest(request);
                     }
                     else if (sender == _watcherOutBox)
                     {
@@ -447,10 +439,7 @@ namespace NET_Wrapper.Embedded
                         if (request.Ret == GwResult.Ok)
                         {
                             WrapperClass.Logger.Debug("Remove the requst " + request.Signature);
-                            lock (_syncRequests)
-                            {
-                                _requests.Remove(request);
-                            }
+                            removeRequest(request);
                         }
                     }
                 }
