@@ -374,14 +374,7 @@ namespace LorviNor.Helpers.Logger
 
         private void increaceMessageTypeCounter(eMessageType prmMessageType)
         {
-            if (_MessageTypeCounter.ContainsKey(prmMessageType))
-            {
-                _MessageTypeCounter.AddOrUpdate(prmMessageType, 1, (key, count) => count + 1);
-            }
-            else
-            {
-                _MessageTypeCounter.AddOrUpdate(prmMessageType, 1, (key, count) => count + 1);
-            }
+            _MessageTypeCounter.AddOrUpdate(prmMessageType, 1, (key, count) => count + 1);
         }
 
         public int GetMessageTypeCounter(eMessageType prmMessageType)
