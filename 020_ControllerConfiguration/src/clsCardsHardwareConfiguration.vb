@@ -16,10 +16,6 @@ Friend Class clsCardsHardwareConfiguration : Inherits clsConfiguration
     ''' </summary>
     Private m_objCardAttribute As CardAttribute
     Private m_listEnumInstalledCard As List(Of CARD_KIND)
-    ''' <summary>
-    ''' Holds the last result of ExtensionAbsChannelsPerCard.
-    ''' </summary>
-    Private m_ExtensionList As New Dictionary(Of Integer, String)
     Private Enum Attribs
         CardEnumNumber = 0
         CardBox = 1
@@ -311,7 +307,7 @@ Friend Class clsCardsHardwareConfiguration : Inherits clsConfiguration
         Get
             ' The result is built anew on each call from the current map and
             ' NumberOfChannelsPerCard.
-            m_ExtensionList = New Dictionary(Of Integer, String)
+            Dim ExtensionList As New Dictionary(Of Integer, String)
             Dim CurrentExtension, CardChannel As Integer
             CurrentExtension = 0
             For i As Integer = 0 To m_ObjCardsMap.CardsMap.Count - 1
@@ -325,7 +321,7 @@ Friend Class clsCardsHardwareConfiguration : Inherits clsConfiguration
                     CurrentExtension = m_ObjCardsMap.CardsMap(i).CardBox
                     For channelIndex As Integer = 0 To NumberOfChannelsPerCard - 1
                         CardChannel += 1
-                        m_ExtensionList.Add(m_ObjCardsMap.CardsMap(i).CardFirstAbsChannel + channelIndex, String.Format("E{0} {1}", m_ObjCardsMap.CardsMap(i).CardBox, CardChannel))
+                        ExtensionList.Add(m_ObjCardsMap.CardsMap(i).CardFirstAbsChannel + channelIndex, String.Format("E{0} {1}", m_ObjCardsMap.CardsMap(i).CardBox, CardChannel))
                     Next
 
                 End If
@@ -333,7 +329,7 @@ Friend Class clsCardsHardwareConfiguration : Inherits clsConfiguration
             Next
 
 
-            Return m_ExtensionList
+            Return ExtensionList
         End Get
     End Property
 
