@@ -4261,7 +4261,6 @@ namespace DalnoMex
             using (FileStream file = new FileStream(file_name, FileMode.Open, FileAccess.Read))
             {
                 obj = reader.Deserialize(file);
-                file.Close();
             }
             return true;
         }

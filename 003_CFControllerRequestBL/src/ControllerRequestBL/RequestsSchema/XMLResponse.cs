@@ -42,7 +42,6 @@ namespace ControllerRequestBL.RequestsSchema
             using (StreamWriter textWriter = new StreamWriter(fileName))
             {
                 xmlSerializer.Serialize(textWriter, this);
-                textWriter.Close(); 
             }
         }
         #endregion
