@@ -47,10 +47,10 @@ Public Class ActiveAlarm
             m_intTotalTableDataSize = value
 
             If (m_boolReadTableSizeFromController And m_intRecordSize > 0) Then
-                ' The quotient is rounded on assignment to Integer, for example 64 bytes of 8-byte
-                ' records gives 8 alarms. It is derived only after InitializeTable has set
-                ' m_intRecordSize.
-                m_intMaxActiveAlarmsParameter = m_intTotalTableDataSize / m_intRecordSize
+                ' Integer division drops any partial record, for example 64 bytes of 8-byte
+                ' records gives 8 alarms and 68 bytes also 8. It is derived only after
+                ' InitializeTable has set m_intRecordSize.
+                m_intMaxActiveAlarmsParameter = m_intTotalTableDataSize \ m_intRecordSize
             End If
         End Set
     End Property

@@ -40,9 +40,9 @@ Partial Public Class AlarmSettingNew
             ' default, and nothing is read.
             m_intTotalTableDataSize = value
             If m_boolReadTableSizeFromController And m_intRecordSize > 0 Then
-                ' CInt rounds to nearest instead of truncating. For example, 600 bytes / 12 = 50
-                ' records, and 610 / 12 = 50.83 gives 51.
-                _mIntMaxAlarmsParameter = CInt(CDbl(m_intTotalTableDataSize) / CDbl(m_intRecordSize))
+                ' Integer division drops any partial record. For example, 600 bytes / 12 = 50
+                ' records, and 610 / 12 = 50.83 gives 50.
+                _mIntMaxAlarmsParameter = m_intTotalTableDataSize \ m_intRecordSize
             End If
             m_intTotalTableDataSize = value
         End Set
