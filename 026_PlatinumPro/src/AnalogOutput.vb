@@ -326,8 +326,8 @@ Public Class AnalogOutput
         m_objNumricMinMaxValue.MinValue = 0
         m_objNumricMinMaxValue.Message = ""
 
-        ' Columns above 3 get the range 0 to 10; columns up to 2 use the base class ranges.
-        If col_num > MIN_VALUE_COLUMM Then
+        ' Columns from 3 up get the range 0 to 10; columns up to 2 use the base class ranges.
+        If col_num >= MIN_VALUE_COLUMM Then
             m_objNumricMinMaxValue.MinValue = 0
             m_objNumricMinMaxValue.MaxValue = 10
             Return m_objNumricMinMaxValue
