@@ -57,6 +57,7 @@ Public Class AnalogSensorsTest
         Dim intElementNumber As Integer = 1
 
         Dim sensorValue As Int16
+        m_listStructanalog.Clear()
         Try
             For temp_index = 0 To m_objConfigurator.TotalAnalogInChannels - 1
 
@@ -176,6 +177,7 @@ Public Class AnalogSensorsTest
             Dim cardsAttributes As IEnumerable(Of CardAttribute) = m_objHardwareSetup.GetCardsAttributes(CARD_KIND.IO)
 
             Dim intCardLastChannel As Byte
+            Dim intCardFirstChannel As Integer = 0
             CleanSecondaryMDTTable()
 
             For intCardIndex = 0 To cardsAttributes.Count - 1
@@ -203,9 +205,10 @@ Public Class AnalogSensorsTest
 
                     intCardLastChannel = cardAttribute.CardTotalChannels - 1
 
-                    AddRowToSecondaryMDTTable(intCardIndex, intCardIndex + intCardLastChannel, _
+                    AddRowToSecondaryMDTTable(intCardFirstChannel, intCardFirstChannel + intCardLastChannel, _
                      SetLanguageKey("LangKey_Card", New List(Of String)({intPreCardEnumNum.ToString, String.Empty, strBoxName, strBoxNum, "$LangKey_Slot", intCardSlotNumber.ToString})))
                 End If
+                intCardFirstChannel += cardAttribute.CardTotalChannels
 
             Next intCardIndex
 
