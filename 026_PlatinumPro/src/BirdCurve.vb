@@ -208,21 +208,21 @@ Public Class BirdCurve
             Select Case m_enumScaleMode
                 ' Writes back only the selected curve, so the other curves keep their values.
                 Case ScaleMode.Mode1, ScaleMode.Mode2
-                    For count = 1 To m_intTableTotalRows
+                    For count = 1 To Math.Min(m_intTableTotalRows, bird_curve.Length)
                         bird_curve(count - 1).Day = dg_table(count - 1, 0)
                         bird_curve(count - 1).Weight(m_objGlobalSetting.CurveSelector, 0) = Me.WeightToTransmit(dg_table(count - 1, 1))
                         bird_curve(count - 1).Weight(m_objGlobalSetting.CurveSelector, 1) = Me.WeightToTransmit(dg_table(count - 1, 2))
                     Next
                 Case ScaleMode.Mode3
 
-                    For count = 1 To m_intTableTotalRows
+                    For count = 1 To Math.Min(m_intTableTotalRows, bird_curve.Length)
                         bird_curve(count - 1).Day = dg_table(count - 1, 0)
                         bird_curve(count - 1).Weight(m_objGlobalSetting.CurveSelector, 0) = Me.WeightToTransmit(dg_table(count - 1, 1))
                     Next
                 ' Mode4 shows the second weight index in column 1, so column 1 goes to Weight(...,
                 ' 1).
                 Case ScaleMode.Mode4
-                    For count = 1 To m_intTableTotalRows
+                    For count = 1 To Math.Min(m_intTableTotalRows, bird_curve.Length)
                         bird_curve(count - 1).Day = dg_table(count - 1, 0)
                         bird_curve(count - 1).Weight(m_objGlobalSetting.CurveSelector, 1) = Me.WeightToTransmit(dg_table(count - 1, 1))
                     Next
@@ -378,6 +378,7 @@ Public Class BirdCurve
                 Loop
             End If
         Catch ex As Exception
+            Utilities.WriteErrorToFile("BirdCurve", "UpdateDownGrid", 0, 0, ex.Message, 0, False, "", Nothing, Nothing, Nothing)
         End Try
     End Sub
     Public Overrides Sub UpdateVariables(ByRef param As Byte)
