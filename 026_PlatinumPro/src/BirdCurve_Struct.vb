@@ -61,8 +61,6 @@ Public Class ReferenceWeight
                         Reference_Size = 4
                         P_Type = True
                 End Select
-                m_structReference = New Reference(3)
-                Reference_Size = 4
         End Select
     End Sub
 
@@ -154,8 +152,6 @@ Public Class ReferenceWeightNew
                 End Select
 
 
-                m_structReference = New Reference(3)
-                Reference_Size = 4
         End Select
     End Sub
 
