@@ -203,11 +203,11 @@ Public Class BirdInventory
         m_objNumricMinMaxValue.MinValue = UPDATE_DEFAULT_NUM
         m_objNumricMinMaxValue.Message = ""
 
-        ' Cases 1 and 2 are literal column numbers. They follow COLMN_BIRDS_PLACED and
-        ' COLMN_MORTALITY_UPDATE only while those fields keep their values. Every other column
-        ' keeps the 0 to 0 range set above.
+        ' Cases 1, 2, 4 and 6 are literal column numbers. They follow COLMN_BIRDS_PLACED,
+        ' COLMN_MORTALITY_UPDATE, COLMN_CULLED_UPDATE and COLMN_MOVED_UPDATE only while those
+        ' fields keep their values. Every other column keeps the 0 to 0 range set above.
         Select Case col_num
-            Case 1, 2
+            Case 1, 2, 4, 6
                 Select Case row_num
                     Case 0, 1, 2
                         m_objNumricMinMaxValue.MaxValue = 9999
