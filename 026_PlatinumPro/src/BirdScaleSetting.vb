@@ -124,9 +124,10 @@ Public Class BirdScaleSetting
             Case Else
                 m_intTableTotalRows = 4
                 Select Case m_enumScaleMode
-                    Case ScaleMode.SexedMode,
-                         ScaleMode.MixedMode
+                    Case ScaleMode.SexedMode
                         m_intTableTotalRows += 4
+                    Case ScaleMode.MixedMode
+                        m_intTableTotalRows += 2
                 End Select
 
         End Select
