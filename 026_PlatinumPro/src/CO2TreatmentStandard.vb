@@ -33,8 +33,9 @@ Public Class CO2TreatmentStandard : Inherits cPlatinumProTable
         ' divFactor is fixed at 1 and is not taken from TableSize.
         Dim divFactor As Integer = 1
 
-        ' New lines are appended to the list and it is not cleared, so the list must be empty
-        ' before a receive for indexes 0 to 9 to hold this buffer.
+        ' The list is cleared and new lines are appended to it, so indexes 0 to 9 hold
+        ' this buffer.
+        _co2TreatmentList.Clear()
         For i As Integer = 0 To NumberOfLines - 1
             _co2TreatmentObj = New CO2TreatmentStruct
             Utilities.ElementConverterA(conv_buf, _co2TreatmentObj.Day, m_enumDataDirection, divFactor)
