@@ -571,14 +571,15 @@ Public Class FeedLineCalibration
     End Sub
 
     ''' <summary>
-    ''' Every value is accepted with no range check. It is written into a copy of the previous table
-    ''' data and into help_array when that exists.
+    ''' A value that is not a number in the Int16 range is not applied. Otherwise it is written into a
+    ''' copy of the previous table data and into help_array when that exists.
     ''' </summary>
     Public Overrides Function CheckValidation(ByVal value As String, ByVal row_num As Integer, ByVal col_num As Integer, TableDataBeforeChange As DataTable) As CheckValidationResult
         m_objCheckValidationResult.CheckValidationChanges = TableDataBeforeChange.Copy
         m_objCheckValidationResult.ErrorCode = CheckValidErrorCodes.clean_exit_with_no_error
         m_objCheckValidationResult.ErrorMsg = ""
 
+        If Not IsNumeric(value) OrElse Math.Round(CDbl(value)) < Int16.MinValue OrElse Math.Round(CDbl(value)) > Int16.MaxValue Then Return m_objCheckValidationResult
         If help_array IsNot Nothing Then help_array(row_num, col_num) = value
         m_objCheckValidationResult.CheckValidationChanges.Rows(row_num)(col_num) = value
         Return m_objCheckValidationResult

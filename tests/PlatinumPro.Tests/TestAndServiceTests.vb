@@ -130,6 +130,14 @@ Public Class TestAndServiceTests
     End Sub
 
     <Fact>
+    Public Sub AFeedLineValueBeyondAShortKeepsTheCell()
+        m_farm.Write(235, New Short() {10, 20, 30, 40}.SelectMany(Function(v) BitConverter.GetBytes(v)).ToArray())
+        Dim data As DataSet = m_farm.Read(235)
+        Dim check = m_farm.Engine.CheckValidition(New CheckValidationCallArguments("test", 1, 235, "40000", 2, 1, data, 1))
+        Assert.Equal("30", check.CheckValidationChanges.Rows(2)(1).ToString)
+    End Sub
+
+    <Fact>
     Public Sub TheTemperatureCalibrationShowsEachSensorsReadingAndFactor()
         ' Device, reading in hundredths and factor in thousandths (10 bytes) of each of the two
         ' temperature sensors; a reading of 10000 is a sensor that is not connected.
