@@ -29,10 +29,10 @@ Public Class ConfigurationData
         Set(value As Integer)
             m_intTotalTableDataSize = value
             If m_intRecordSize > 0 Then
-                ' "/" yields a Double, which is rounded to the nearest even whole number when
-                ' stored in a Short. For example, 40 / 4 gives 10 and 10 / 4 gives 2. A record
+                ' "\" discards any partial trailing record, so only whole records are
+                ' counted. For example, 40 \ 4 gives 10 and 10 \ 4 gives 2. A record
                 ' size of zero leaves the count unchanged.
-                m_intTotalElements = value / m_intRecordSize
+                m_intTotalElements = value \ m_intRecordSize
             End If
         End Set
     End Property
