@@ -118,11 +118,11 @@ Public Class Time
 
         m_intControllerID = Primery
 
-        ' Time is sent first through the base transmit. This method's result is the date table's
-        ' result only.
-        MyBase.TransmitData(conv_buf, Primery, m_intTableCommandID, Table_Version, m_intTotalTableDataSize, offset, 2)
+        ' Time is sent first through the base transmit. This method's result is True only when
+        ' both the time and the date are sent.
+        Dim timeSent As Boolean = MyBase.TransmitData(conv_buf, Primery, m_intTableCommandID, Table_Version, m_intTotalTableDataSize, offset, 2)
         ' The date is always sent at offset 0, whatever offset was passed in.
-        Return m_objDeviceDate.TransmitData(Primery, 0)
+        Return m_objDeviceDate.TransmitData(Primery, 0) AndAlso timeSent
 
     End Function
 
@@ -187,7 +187,7 @@ Public Class Time
 
             m_intDeviceTime = DalnoMex.Utilities.FromTimeToNum(dg_table(0, 1))
         Catch ex As Exception
-
+            AbortTransmit = True
         End Try
 
     End Sub
@@ -208,9 +208,12 @@ Public Class Time
         Select Case CStr(TableDataBeforeChange.Rows(row_num)(0))
             Case "TimeAndDate_Date"
                 Dim date1 As DateTime
-                ' Parsing uses the current culture, and there is no handler here if the text does
-                ' not parse.
-                date1 = DateTime.Parse(value)
+                ' Parsing uses the current culture. If the text does not parse, the previous value
+                ' is restored from help_array.
+                If Not DateTime.TryParse(value, date1) Then
+                    m_objCheckValidationResult.CheckValidationChanges.Rows(row_num)(col_num) = help_array(row_num, col_num)
+                    Return m_objCheckValidationResult
+                End If
                 m_objCheckValidationResult.CheckValidationChanges.Rows(2)(col_num) = DalnoMex.Utilities.LANG_KEY_NAME_OF_DAYS_OF_WEEK(date1.DayOfWeek)
         End Select
 
