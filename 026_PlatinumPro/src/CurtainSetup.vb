@@ -282,7 +282,7 @@ Public Class CurtainSetup
     Public Overrides Sub SetRowsAndColsNum()
         ' The five base columns are master, flag, sensor number, open time and close time.
         ' Platinum_RV1 adds one column only outside versions 1 to 2, for stop fan. Other types
-        ' add one column at version 2 (wind direction) and two at every other version.
+        ' add none at version 1, one at version 2 (wind direction) and two at every other version.
         m_intTableTotalColumns = 5
 
         Select Case PlatinumType
@@ -293,7 +293,7 @@ Public Class CurtainSetup
             Case Else
                 If Table_Version = 2 Then
                     m_intTableTotalColumns += 1
-                Else
+                ElseIf Table_Version <> 1 Then
                     m_intTableTotalColumns += 2
                 End If
         End Select
@@ -433,6 +433,7 @@ Public Class CurtainSetup
             End If
         Catch ex As Exception
             WriteErrorToFile("Install", "UpdateStruct", 0, 0, ex.Message, 0, False, "", Nothing, RNBL_ERRORS_CODES.NO_ERROR, Nothing)
+            AbortTransmit = True
         End Try
     End Sub
     Public Sub UpdateStructVer1(ByRef dg_table As datagridTable, _
@@ -440,15 +441,15 @@ Public Class CurtainSetup
 
         For idx As Integer = 0 To m_intTableTotalRows - 1
             m_structCurtainSetup = m_listStructCurtainSetup(idx)
-            ' Removing and reinserting at the same index keeps the list in the row order
-            ' CopyData writes.
-            m_listStructCurtainSetup.RemoveAt(idx)
             UpdateStructWithChaneData(m_structCurtainSetup.mStructCurtainData, dg_table, idx)
 
             ' Columns 3 and 4 are TIME_OPEN_COLUMN and TIME_CLOSE_COLUMN, and they must match
             ' the display side.
             m_structCurtainSetup.mOpenTime = dg_table.Item(idx, 3)
             m_structCurtainSetup.mCloseTime = dg_table.Item(idx, 4)
+            ' Removing and reinserting at the same index keeps the list in the row order
+            ' CopyData writes.
+            m_listStructCurtainSetup.RemoveAt(idx)
             m_listStructCurtainSetup.Insert(idx, m_structCurtainSetup)
         Next
     End Sub
@@ -457,12 +458,12 @@ Public Class CurtainSetup
 
         For idx As Integer = 0 To m_intTableTotalRows - 1
             m_structCurtainSetup = m_listStructCurtainSetup(idx)
-            m_listStructCurtainSetup.RemoveAt(idx)
             UpdateStructWithChaneData(m_structCurtainSetup.mStructCurtainData, dg_table, idx)
 
             m_structCurtainSetup.mOpenTime = dg_table.Item(idx, 3)
             m_structCurtainSetup.mCloseTime = dg_table.Item(idx, 4)
             CType(m_structCurtainSetup, structCurtainSetup_Ver2).mWindDir = dg_table.Item(idx, 5)
+            m_listStructCurtainSetup.RemoveAt(idx)
             m_listStructCurtainSetup.Insert(idx, m_structCurtainSetup)
         Next
     End Sub
@@ -471,7 +472,6 @@ Public Class CurtainSetup
 
         For idx As Integer = 0 To m_intTableTotalRows - 1
             m_structCurtainSetup = m_listStructCurtainSetup(idx)
-            m_listStructCurtainSetup.RemoveAt(idx)
             UpdateStructWithChaneData(m_structCurtainSetup.mStructCurtainData, dg_table, idx)
 
             m_structCurtainSetup.mOpenTime = dg_table.Item(idx, 3)
@@ -486,6 +486,7 @@ Public Class CurtainSetup
                     CType(m_structCurtainSetup, structCurtainSetup_Ver3).StopFan = dg_table.Item(idx, 6)
             End Select
 
+            m_listStructCurtainSetup.RemoveAt(idx)
             m_listStructCurtainSetup.Insert(idx, m_structCurtainSetup)
         Next
     End Sub
