@@ -647,9 +647,9 @@ Public Class DashBoard
             If m_structDashBoard.m_IntSiloInventory.Count = 0 Then
                 Return "0"
             End If
-            ' Keys run 1..n only when every silo parsed, so this count check does not replace the
-            ' ContainsKey test below.
-            If m_structDashBoard.m_IntSiloInventory.Count < DeviceNumber Then
+            ' Keys can have gaps when a silo did not parse, so this check on the highest key does
+            ' not replace the ContainsKey test below.
+            If m_structDashBoard.m_IntSiloInventory.Keys.Max() < DeviceNumber Then
                 Return "0"
             End If
             If m_structDashBoard.m_IntSiloInventory.ContainsKey(DeviceNumber) = False Then
@@ -666,7 +666,7 @@ Public Class DashBoard
             If m_structDashBoard.m_IntSiloInventory.Count = 0 Then
                 Return "0"
             End If
-            If m_structDashBoard.m_IntSiloInventory.Count < DeviceNumber Then
+            If m_structDashBoard.m_IntSiloInventory.Keys.Max() < DeviceNumber Then
                 Return "0"
             End If
             If m_structDashBoard.m_IntSiloInventory.ContainsKey(DeviceNumber) = False Then
@@ -1229,6 +1229,7 @@ Public Class DashBoard
             Dim SensorValueEggCounter As UInt32
             For DeviceNumber As Integer = 0 To (Count_Without_Scale_Card - 1)
                 tempControllerSensor = Nothing
+                tmpKey = Nothing
                 Utilities.ElementConverterA(conv_buf, tempControllerSensor.SensorID, DataDirection.ControllerToCAB, index)
                 If tempControllerSensor.SensorID > 0 Then
                     Try
@@ -1282,16 +1283,16 @@ Public Class DashBoard
             For DeviceNumber As Integer = 0 To (m_objDevicesGroupsManager.MaxDevicesInGroup("Silo", TypeOfIO.Input_Device) - 1)
                 tempControllerSilo = New ControllerSiloStatus()
                 Utilities.ElementConverterA(conv_buf, tempControllerSilo.SiloID, DataDirection.ControllerToCAB, index)
+                Utilities.ElementConverterA(conv_buf, tempControllerSilo.Value, DataDirection.ControllerToCAB, index)
+                Utilities.ElementConverterA(conv_buf, tempControllerSilo.MaxValue, DataDirection.ControllerToCAB, index)
                 Try
 
                     Dim GroupKeyNem = m_objDevicesGroupsManager.GroupKeyName(tempControllerSilo.SiloID)
-                    Utilities.ElementConverterA(conv_buf, tempControllerSilo.Value, DataDirection.ControllerToCAB, index)
-                    Utilities.ElementConverterA(conv_buf, tempControllerSilo.MaxValue, DataDirection.ControllerToCAB, index)
                     ' Keys are the 1-based record position, not the SiloID. Silo_Current_N and
                     ' SiloValue depend on that.
                     m_structDashBoard.m_IntSiloInventory.Add(DeviceNumber + 1, tempControllerSilo)
                 Catch ex As Exception
-
+                    Utilities.WriteErrorToFile("DashBoard", "ReadSiloPart", Me.m_intControllerID, 0, "Failed To Parse the Follow Silo ID:" & tempControllerSilo.SiloID & " " & ex.Message, 0, False, "", Nothing, Nothing, Nothing)
                     tempControllerSilo.Value = -100
                 End Try
 
@@ -1315,10 +1316,16 @@ Public Class DashBoard
         Utilities.ElementConverterA(conv_buf, m_structDashBoard.m_objDashBoardStatusAndInfoData.m_intDailyFeed, DataDirection.ControllerToCAB, index)
         Utilities.ElementConverterA(conv_buf, m_structDashBoard.m_objDashBoardStatusAndInfoData.m_intDailyWater, DataDirection.ControllerToCAB, index)
         Utilities.ElementConverterA(conv_buf, m_structDashBoard.m_objDashBoardStatusAndInfoData.m_intAverageWeight, DataDirection.ControllerToCAB, index)
-        Utilities.ElementConverterA(conv_buf, m_structDashBoard.m_objDashBoardStatusAndInfoData.m_intWindSpeed, DataDirection.ControllerToCAB, index)
+        If table_version <> TableVersion.ticky_V1 Then
+            Utilities.ElementConverterA(conv_buf, m_structDashBoard.m_objDashBoardStatusAndInfoData.m_intWindSpeed, DataDirection.ControllerToCAB, index)
+        End If
 
         Utilities.ElementConverterA(conv_buf, m_structDashBoard.m_objDashBoardStatusAndInfoData.m_intFeedConsumption, DataDirection.ControllerToCAB, index)
-        Utilities.ElementConverterA(conv_buf, m_structDashBoard.m_objDashBoardStatusAndInfoData.m_intWodPressure, DataDirection.ControllerToCAB, index)
+        Select Case table_version
+            Case TableVersion.ticky_V1, TableVersion.ticky_V2, TableVersion.ticky_V3, TableVersion.ticky_V4, TableVersion.ticky_V5, TableVersion.ticky_V1_BigMemory
+            Case Else
+                Utilities.ElementConverterA(conv_buf, m_structDashBoard.m_objDashBoardStatusAndInfoData.m_intWodPressure, DataDirection.ControllerToCAB, index)
+        End Select
         Utilities.ElementConverterA(conv_buf, m_structDashBoard.m_objDashBoardStatusAndInfoData.m_intFeedConsumptionRate, DataDirection.ControllerToCAB, index)
         Utilities.ElementConverterA(conv_buf, m_structDashBoard.m_objDashBoardStatusAndInfoData.m_intCurrentBirdsCountInHouse, DataDirection.ControllerToCAB, index)
         Utilities.ElementConverterA(conv_buf, m_structDashBoard.m_objDashBoardStatusAndInfoData.m_intCFMPercentage, DataDirection.ControllerToCAB, index)
@@ -1327,7 +1334,9 @@ Public Class DashBoard
         Utilities.ElementConverterA(conv_buf, m_structDashBoard.m_objDashBoardStatusAndInfoData.m_intTargetPressure, DataDirection.ControllerToCAB, index)
         Utilities.ElementConverterA(conv_buf, m_structDashBoard.m_objDashBoardStatusAndInfoData.m_intFlock, DataDirection.ControllerToCAB, index)
         Utilities.ElementConverterA(conv_buf, m_structDashBoard.m_objDashBoardStatusAndInfoData.m_intDay, DataDirection.ControllerToCAB, index)
-        Utilities.ElementConverterA(conv_buf, m_structDashBoard.m_objDashBoardStatusAndInfoData.m_intWindDir, DataDirection.ControllerToCAB, index)
+        If table_version <> TableVersion.ticky_V1 Then
+            Utilities.ElementConverterA(conv_buf, m_structDashBoard.m_objDashBoardStatusAndInfoData.m_intWindDir, DataDirection.ControllerToCAB, index)
+        End If
         Utilities.ElementConverterA(conv_buf, m_structDashBoard.m_objDashBoardStatusAndInfoData.m_intTime, DataDirection.ControllerToCAB, index)
         Utilities.ElementConverterA(conv_buf, m_structDashBoard.m_objDashBoardStatusAndInfoData.m_intCycleTime, DataDirection.ControllerToCAB, index)
         Utilities.ElementConverterA(conv_buf, m_structDashBoard.m_objDashBoardStatusAndInfoData.m_intNumberOfWeights, DataDirection.ControllerToCAB, index)
@@ -1357,7 +1366,9 @@ Public Class DashBoard
         Utilities.ElementConverterA(conv_buf, m_structDashBoard.m_objDashBoardStatusAndInfoData.m_intVentStagePrecition, DataDirection.ControllerToCAB, index)
         Utilities.ElementConverterA(conv_buf, m_structDashBoard.m_objDashBoardStatusAndInfoData.m_intCycle, DataDirection.ControllerToCAB, index)
         Utilities.ElementConverterA(conv_buf, m_structDashBoard.m_objDashBoardStatusAndInfoData.m_intHumidityAverage, DataDirection.ControllerToCAB, index)
-        Utilities.ElementConverterA(conv_buf, m_structDashBoard.m_objDashBoardStatusAndInfoData.m_IsRaining, DataDirection.ControllerToCAB, index)
+        If table_version <> TableVersion.ticky_V1 Then
+            Utilities.ElementConverterA(conv_buf, m_structDashBoard.m_objDashBoardStatusAndInfoData.m_IsRaining, DataDirection.ControllerToCAB, index)
+        End If
         Utilities.ElementConverterA(conv_buf, m_structDashBoard.m_objDashBoardStatusAndInfoData.m_boolSignatureHasChanged, DataDirection.ControllerToCAB, index)
         Utilities.ElementConverterA(conv_buf, m_structDashBoard.m_objDashBoardStatusAndInfoData.m_intAlarmFlag, DataDirection.ControllerToCAB, index)
         Utilities.ElementConverterA(conv_buf, m_structDashBoard.m_objDashBoardStatusAndInfoData.m_boolIsControllerLocked, DataDirection.ControllerToCAB, index)
