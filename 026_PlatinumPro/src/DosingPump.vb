@@ -254,6 +254,7 @@ Public Class DosingPump
             m_objStructData.Dosing_amount(3) = WaterToTransmit(CSng(dg_table.Item(19, 1)))
 
         Catch ex As Exception
+            AbortTransmit = True
             Utilities.WriteErrorToFile("Dosing Pump", "UpdateStruct", m_intControllerID, m_intTableCommandID, ex.ToString)
         End Try
     End Sub
@@ -289,6 +290,7 @@ Public Class DosingPump
 
         If Utilities.CheckMinus(value) = False Or IsNumeric(value) = False Then
             m_objCheckValidationResult.CheckValidationChanges.Rows(row_num)(col_num) = help_array(row_num, col_num)
+            Return m_objCheckValidationResult
         End If
 
         Select Case row_num
