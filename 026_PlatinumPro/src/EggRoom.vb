@@ -74,7 +74,14 @@ Public Class EggRoom
                 m_objNumricMinMaxValue.MinValue = CStr(0)
             Case 9
                 m_objNumricMinMaxValue.MaxValue = CStr(100)
-                m_objNumricMinMaxValue.MinValue = CStr(0)
+                m_objNumricMinMaxValue.MinValue = CStr(2)
+            ' Each temperature row leaves room for the 0.2 gap so the partner stays in range.
+            Case 0, 3, 5, 7
+                m_objNumricMinMaxValue.MinValue = TempToView(0.2)
+                m_objNumricMinMaxValue.MaxValue = TempToView(49.8)
+            Case 1, 2, 4, 6
+                m_objNumricMinMaxValue.MinValue = TempToView(0.4)
+                m_objNumricMinMaxValue.MaxValue = TempToView(50.0)
             Case Else
                 ' Temperature limits are kept in controller units and converted for display, so
                 ' the range follows the user's temperature unit.
