@@ -224,6 +224,7 @@ Public Class EmergencySetting
         m_objNumricMinMaxValue.MaxValue = 0
         m_objNumricMinMaxValue.MinValue = 0
         m_objNumricMinMaxValue.Message = ""
+        m_structRowsData = m_listStructRowsData(row_num)
         Select Case col_num
             Case DIFF_COLUMN            'Diff
                 If m_structRowsData.mRelayGroup = RelayGroup.HEAT Then
