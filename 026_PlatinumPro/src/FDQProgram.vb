@@ -185,7 +185,8 @@ Public Class FDQProgram
     ''' <summary>
     ''' If a cell cannot be converted, the exception is logged and the loop stops there. Fields
     ''' assigned before the failing row keep their new values, and the rest keep their old ones.
-    ''' CInt rounds halves to even, so 2.5 becomes 2 and 3.5 becomes 4.
+    ''' AbortTransmit is then set, so the half-updated record is not sent. CInt rounds halves to
+    ''' even, so 2.5 becomes 2 and 3.5 becomes 4.
     ''' </summary>
     Public Overrides Sub UpdateStruct(ByRef dg_table As DalnoMex.datagridTable, Optional ByRef AbortTransmit As Boolean = False)
         Try
@@ -234,6 +235,7 @@ Public Class FDQProgram
                 .ENVIRONMENTAL_COLLECTION.GrowthDay = CInt(dg_table.Item(34, 1))
             End With
         Catch ex As Exception
+            AbortTransmit = True
             DalnoMex.Utilities.WriteErrorToFile("FDQ", "UpdateStructCondition", CByte(Me.m_intControllerID), Me.m_intTableCommandID, ex.ToString)
         End Try
     End Sub

@@ -188,11 +188,11 @@ Public Class FDQProgramTab1
     ''' throw.
     ''' </summary>
     Public Overrides Sub UpdateStruct(ByRef dg_table As datagridTable, Optional ByRef AbortTransmit As Boolean = False)
+        Dim previousProgram As FDQ_PROGRAM = m_structProgram
         Try
             With m_structProgram
-                ' If a cast fails partway, fields assigned before it keep their new values and the
-                ' rest keep their old ones. The error is only logged, and AbortTransmit is left as
-                ' the caller passed it.
+                ' If a cast fails partway, every field is restored to its previous value, the
+                ' error is logged and AbortTransmit is set.
                 .EGGS_COLLECTION.FloorEggs = CInt(dg_table(0, 1))
                 .EGGS_COLLECTION.CrackedEggs = CInt(dg_table(1, 1))
                 .EGGS_COLLECTION.DoubleYolks = CInt(dg_table(2, 1))
@@ -234,6 +234,8 @@ Public Class FDQProgramTab1
 
 
         Catch ex As Exception
+            m_structProgram = previousProgram
+            AbortTransmit = True
             ' The table command ID is logged so the entry can be traced to this table.
             WriteErrorToFile("FDQ", "UpdateStructCondition", CByte(m_intControllerID), m_intTableCommandID, ex.ToString, 0, False)
         End Try

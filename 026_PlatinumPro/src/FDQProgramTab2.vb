@@ -310,7 +310,7 @@ Public Class FDQProgramTab2
             m_structProgram.ENVIRONMENTAL_COLLECTION.FlockNumber = CInt(dg_table.Item(32, 1, -1))
 
         Catch ex As Exception
-
+            AbortTransmit = True
             WriteErrorToFile("FDQ", "UpdateStructCondition", m_intControllerID, m_intTableCommandID, ex.ToString, 0, False, "", Nothing, 0, Nothing)
         End Try
 
