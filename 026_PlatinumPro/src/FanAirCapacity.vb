@@ -94,6 +94,7 @@ Public Class FanAirCapacity
     Protected Overrides Sub CopyDataForReceive()
         Dim general_del As Integer = 1
 
+        m_listStructFanCapacity.Clear()
         For count As Integer = 0 To m_intTableTotalRows - 1
             Try
                 m_StructFanCapacity = New FanAirCapacityBroilerStruct
@@ -261,7 +262,7 @@ Public Class FanAirCapacity
         If (Me.CapacityUnit = 0) Then
             maxValue = 999999
         Else
-            maxValue = 588581
+            maxValue = 588580
         End If
 
         minValue = 0
