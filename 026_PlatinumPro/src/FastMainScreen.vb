@@ -100,7 +100,7 @@ Public Class FastMainScreen
         Dim shtAcurualLength As Short = m_objDevicesGroupsManager.TotalOutputDevicesConnectedForDisplay
         Dim intCounterSum As Integer = 0
         Try
-            m_listObjDevicesValuesHelper.Clear()
+            m_listObjDevicesValues.Clear()
             If m_objDevicesGroupsManager.IsDeviceConnected("RDT5", TypeOfIO.eOutput) Then
                 shtAcurualLength -= 1
             End If
@@ -141,6 +141,7 @@ Public Class FastMainScreen
                 End Try
             Next
         Catch ex As Exception
+            m_StringExc = ex
             Utilities.WriteErrorToFile("FastMainScreen", "ReadRelaysPart", CByte(m_intControllerID), 0, "Error In Reading Relays Part:" & objDeviceStatus.DeviceID, 0, False, "")
         End Try
     End Sub
