@@ -75,15 +75,16 @@ Public Class FeedInventoryBase
     Public Overrides Sub UpdateStruct(ByRef dg_table As datagridTable, Optional ByRef AbortTransmit As Boolean = False)
         Try
             Dim i As Integer
-            ' 99 rows, matching m_intTableTotalRows.
-            For i = 0 To 98
+            ' Rows 0 to 97 hold the days; FeedInventoryNew shows its totals in row 98, which is
+            ' no record.
+            For i = 0 To 97
                 Dim date1 As Date = Nothing
                 ' Rows still showing the empty marker are skipped, so their slots keep
                 ' whatever they held before.
                 If dg_table(i, 0) <> EMPTY_CELL Then
                     date1 = DateTime.Parse(dg_table(i, 0)).Date
-                    ' Grid row i lands in slot i + 1, so rows 0 to 98 fill slots 1 to 99 and
-                    ' slot 0 is never written here. ARRAY_SIZE must stay above 99.
+                    ' Grid row i lands in slot i + 1, so rows 0 to 97 fill slots 1 to 98 and
+                    ' slot 0 is never written here. ARRAY_SIZE must stay above 98.
                     Me.m_objArrayFeedInv(i + 2 - 1).D_Date = Utilities.Convert_Date_To_Unsign(date1)   'From day
                     ' From version 3.01 the controller expects a DOS-format date, which
                     ' replaces the unsigned day value written just above.
@@ -98,6 +99,7 @@ Public Class FeedInventoryBase
             Next
         Catch ex As Exception
             Utilities.WriteErrorToFile(Me.GetType.Name, "UpdateStruct", 0, 0, ex.Message)
+            AbortTransmit = True
         End Try
     End Sub
 
@@ -117,19 +119,19 @@ Public Class FeedInventoryBase
         End If
         Try
 
-            If CStr(Me.m_objCheckValidationResult.CheckValidationChanges.Rows(row_num)(col_num).ToString()) = String.Empty Then
+            If CStr(value) = String.Empty Then
                 Me.m_objCheckValidationResult.CheckValidationChanges.Rows(row_num)(col_num) = DirectCast(Me.help_array, Object(,))(row_num, col_num)
                 Return Me.m_objCheckValidationResult
             End If
 
             ' Only whole numbers are accepted, so any value containing a decimal point is
             ' rejected.
-            If InStr(1, Me.m_objCheckValidationResult.CheckValidationChanges.Rows(row_num)(col_num), ".") <> 0 Then
+            If InStr(1, value, ".") <> 0 Then
                 Me.m_objCheckValidationResult.CheckValidationChanges.Rows(row_num)(col_num) = DirectCast(Me.help_array, Object(,))(row_num, col_num)
                 Return Me.m_objCheckValidationResult
             End If
             If (col_num <> 0) Then
-                If (Not Utilities.CheckMinus(Me.m_objCheckValidationResult.CheckValidationChanges.Rows(row_num)(col_num)) Or Not IsNumeric(Me.m_objCheckValidationResult.CheckValidationChanges.Rows(row_num)(col_num))) Then
+                If (Not Utilities.CheckMinus(value) Or Not IsNumeric(value)) Then
                     Me.m_objCheckValidationResult.CheckValidationChanges.Rows(row_num)(col_num) = DirectCast(Me.help_array, Object(,))(row_num, col_num)
                     Return Me.m_objCheckValidationResult
                 End If
@@ -141,7 +143,7 @@ Public Class FeedInventoryBase
                     Me.m_objNumricMinMaxValue.MinValue = 0
             End Select
             If col_num <> 0 Then
-                If Utilities.CheckMinMaxValue(Me.m_objCheckValidationResult.CheckValidationChanges.Rows(row_num)(col_num), min_val, max_val) Then
+                If Utilities.CheckMinMaxValue(value, min_val, max_val) Then
                     Me.m_objCheckValidationResult.CheckValidationChanges.Rows(row_num)(col_num) = value
                     ' The total row moves by the difference, not by a recount. For example,
                     ' changing 200 to 350 adds 150 to that silo's total.

@@ -121,7 +121,7 @@ Public Class FeedInventoryNew
 
         Try
             ' An emptied cell is put back to its previous value rather than treated as zero.
-            If m_objCheckValidationResult.CheckValidationChanges.Rows(row_num).Item(col_num).ToString = "" Then
+            If value = "" Then
                 m_objCheckValidationResult.CheckValidationChanges.Rows(row_num).Item(col_num) = help_array(row_num, col_num)
                 Return m_objCheckValidationResult
             End If
@@ -129,7 +129,7 @@ Public Class FeedInventoryNew
             'general validation 
             If col_num <> 0 Then
                 ' the column is string. it must contain only numbers
-                If Not Utilities.CheckMinus(m_objCheckValidationResult.CheckValidationChanges.Rows(row_num).Item(col_num)) Or Not IsNumeric(m_objCheckValidationResult.CheckValidationChanges.Rows(row_num).Item(col_num)) Then
+                If Not Utilities.CheckMinus(value) Or Not IsNumeric(value) Then
                     m_objCheckValidationResult.CheckValidationChanges.Rows(row_num).Item(col_num) = help_array(row_num, col_num)
                     Return m_objCheckValidationResult
                 End If
@@ -145,7 +145,7 @@ Public Class FeedInventoryNew
 
             'do general min-max switch
             If col_num <> 0 Then
-                If Utilities.CheckMinMaxValue(m_objCheckValidationResult.CheckValidationChanges.Rows(row_num).Item(col_num), decTempValue, decMaxValue) Then
+                If Utilities.CheckMinMaxValue(value, decTempValue, decMaxValue) Then
                     Dim old_val As Object
                     m_objCheckValidationResult.CheckValidationChanges.Rows(row_num).Item(col_num) = value
                     ' old_val is the change, not the old value. Changing 120 to 150 gives 30. That

@@ -123,6 +123,17 @@ Public Class ScaleAndFeedTests
     End Sub
 
     <Fact>
+    Public Sub AFeedInventoryAmountAboveTheLimitKeepsTheCellsAmount()
+        ' Empty records and silos: every amount shows 0, and 99999 is the most a silo takes.
+        m_farm.Write(10, New Byte(1859) {})
+        m_farm.Write(128, New Byte(43) {})
+        Dim data As DataSet = m_farm.Read(10)
+        Dim shown As String = data.Tables("Data").Rows(0)(1).ToString
+        Dim check = m_farm.Engine.CheckValidition(New CheckValidationCallArguments("test", 1, 10, "100000", 0, 1, data, 1))
+        Assert.Equal(shown, check.CheckValidationChanges.Rows(0)(1).ToString)
+    End Sub
+
+    <Fact>
     Public Sub TheScaleCalibrationShowsEachScaleChannelsDeviceFactorAndOffset()
         ' A record a channel of the scale card: the device, its offset, factor and channel (sent from
         ' 0): silo 17's first scale with offset 12 and factor 1.5, then no device.
