@@ -80,7 +80,7 @@ Public Class FeedInventoryNew
                     Utilities.ElementConverterA(conv_buf, m_structFeedInventorySilo.DeviceID, data_direction, temp_time)
                     Utilities.ElementConverterA(conv_buf, m_structFeedInventorySilo.SiloChannel, data_direction, temp_time)
                     Utilities.ElementConverterA(conv_buf, m_structFeedInventorySilo.SiloWeight, data_direction, temp_time)
-                    m_listObjSiloData.Add(j, m_structFeedInventorySilo)
+                    m_listObjSiloData(j) = m_structFeedInventorySilo
                 Next
             Else
                 ' Each pending entry replaces only the weight of the record under its key.
@@ -151,7 +151,11 @@ Public Class FeedInventoryNew
                     ' old_val is the change, not the old value. Changing 120 to 150 gives 30. That
                     ' 30 is queued and added to the totals row.
                     old_val = value - TableDataBeforeChange.Rows(row_num).Item(col_num)
-                    m_listTotalFeedInventorySilo.Add(totalCounter, old_val)
+                    If m_listTotalFeedInventorySilo.ContainsKey(col_num - 1) Then
+                        m_listTotalFeedInventorySilo(col_num - 1) += CSng(old_val)
+                    Else
+                        m_listTotalFeedInventorySilo.Add(col_num - 1, old_val)
+                    End If
                     totalCounter += 1
                     ' CInt rounds the current total to a whole number before the change is added.
                     m_objCheckValidationResult.CheckValidationChanges.Rows(m_intTotalFeedRowIdx).Item(col_num) = (CInt(m_objCheckValidationResult.CheckValidationChanges.Rows(m_intTotalFeedRowIdx).Item(col_num)) + old_val).ToString
@@ -312,6 +316,9 @@ Public Class FeedInventoryNew
                 If (Not FeedScaleFlag And Not Me.m_objDevicesGroupsManager.AtLeastOneDeviceInGroupIsConnected("Silo")) Then
                     ' The active bin is mapped to a device number, and that number is used
                     ' directly as the column index.
+                    For j = 1 To m_objDtForDownGrid.Columns.Count - 1
+                        m_objDtForDownGrid.Rows(1).Item(j) = 0
+                    Next
                     DeviceNumber = m_objDevicesGroupsManager.DeviceNumber(m_intActiveFeedBin)
                     m_objDtForDownGrid.Rows(1).Item(DeviceNumber) = 1
                 End If
