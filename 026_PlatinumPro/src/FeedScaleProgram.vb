@@ -169,6 +169,7 @@ Public Class FeedScaleProgram
     Public Sub CopyDataVer1(ByVal data_direction As DalnoMex.DataDirection)
         Dim counter As Integer = 1
         DalnoMex.Utilities.ElementConverterA(conv_buf, TotalBirds, data_direction, counter)
+        If data_direction = DalnoMex.DataDirection.FromControlToWindows Then _feedScaleProgramStructList.Clear()
         For Tx As Integer = 0 To 19
             If data_direction = DalnoMex.DataDirection.FromControlToWindows Then
                 _feedScaleProgramStructObj = New FeedScaleProgramStruct()
@@ -194,7 +195,7 @@ Public Class FeedScaleProgram
     ''' </summary>
     Public Sub CopyDataVer4(ByVal data_direction As DalnoMex.DataDirection)
         Dim counter As Integer = 1
-        _FeedScaleProgram_Struct_MEM23_Obj = New FeedScaleProgram_Struct_MEM23
+        If data_direction = DalnoMex.DataDirection.FromControlToWindows OrElse _FeedScaleProgram_Struct_MEM23_Obj Is Nothing Then _FeedScaleProgram_Struct_MEM23_Obj = New FeedScaleProgram_Struct_MEM23
         DalnoMex.Utilities.ElementConverterA(conv_buf, _FeedScaleProgram_Struct_MEM23_Obj.TotalBirdNew, data_direction, counter)
         DalnoMex.Utilities.ElementConverterA(conv_buf, _FeedScaleProgram_Struct_MEM23_Obj.TargetDailyFeed, data_direction, counter)
         DalnoMex.Utilities.ElementConverterA(conv_buf, _FeedScaleProgram_Struct_MEM23_Obj.TargetPercentAuger1, data_direction, counter)
@@ -202,6 +203,7 @@ Public Class FeedScaleProgram
         DalnoMex.Utilities.ElementConverterA(conv_buf, _FeedScaleProgram_Struct_MEM23_Obj.TargetPercentAuger3, data_direction, counter)
         DalnoMex.Utilities.ElementConverterA(conv_buf, _FeedScaleProgram_Struct_MEM23_Obj.TargetPercentAuger4, data_direction, counter)
 
+        If data_direction = DalnoMex.DataDirection.FromControlToWindows Then _feedScaleProgramStructList.Clear()
         For Tx As Integer = 0 To 19
             If data_direction = DalnoMex.DataDirection.FromControlToWindows Then
                 _feedScaleProgramStructObj = New FeedScaleProgramStruct()
@@ -299,8 +301,9 @@ Public Class FeedScaleProgram
     End Sub
 
     Public Sub UpdateStructVer4(ByRef dg_table As DalnoMex.datagridTable, Optional ByRef AbortTransmit As Boolean = False)
-        ' Stops one row short so the current-day row is never written back into the entries.
-        For Tx As Integer = 0 To m_intTableTotalRows - 2
+        ' Only the twenty entry rows are read, so the current-day row is never written back into
+        ' the entries.
+        For Tx As Integer = 0 To NumberOfLines - 1
             _feedScaleProgramStructList.Item(Tx).Day = dg_table.Item(Tx, DAY_COLUMN)
             _feedScaleProgramStructList.Item(Tx).FeedPerBird = WeightToTransmit(dg_table.Item(Tx, FeedPerBird_COLUMN))
             _feedScaleProgramStructList.Item(Tx).Percent1 = dg_table.Item(Tx, PERSENT1_COLUMN)
@@ -404,7 +407,7 @@ Public Class FeedScaleProgram
         m_objDtForDownGrid.Rows(0).Item(PERSENT2_COLUMN) = _FeedScaleProgram_Struct_MEM23_Obj.TargetPercentAuger2
         m_objDtForDownGrid.Rows(0).Item(PERSENT3_COLUMN) = _FeedScaleProgram_Struct_MEM23_Obj.TargetPercentAuger3
         m_objDtForDownGrid.Rows(0).Item(PERSENT4_COLUMN) = _FeedScaleProgram_Struct_MEM23_Obj.TargetPercentAuger4
-        m_objDtForDownGrid.Rows(0).Item(TOTAL_COLUMN) = _FeedScaleProgram_Struct_MEM23_Obj.TargetDailyFeed
+        m_objDtForDownGrid.Rows(0).Item(TOTAL_COLUMN) = WeightToView(_FeedScaleProgram_Struct_MEM23_Obj.TargetDailyFeed)
 
     End Sub
 

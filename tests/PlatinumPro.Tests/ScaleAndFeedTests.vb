@@ -134,6 +134,32 @@ Public Class ScaleAndFeedTests
     End Sub
 
     <Fact>
+    Public Sub TheFeedScaleProgramOfTableVersion4KeepsItsHeaderSavesTheTwentiethDayAndRereads()
+        ' Memory version 22, table version 4: 200 birds, a daily target of 12.5 and the augers'
+        ' targets 40, 30, 20, 10; then twenty entries of day, four shares and feed per bird.
+        Dim program = Function(feed As Single) BitConverter.GetBytes(200).Concat(BitConverter.GetBytes(12.5F)).Concat(New Short() {40, 30, 20, 10}.SelectMany(Function(v) BitConverter.GetBytes(v))) _
+            .Concat(Enumerable.Range(0, 20).SelectMany(Function(i) BitConverter.GetBytes(7 * i).Concat({100.0F, 0.0F, 0.0F, 0.0F, feed}.SelectMany(Function(v) BitConverter.GetBytes(v))))).ToArray()
+        Dim objController As New ControllerMemory
+        objController.Tables(194) = program(0.1F)
+        Dim objTable As New FeedScaleProgram
+        objTable.InitializeTable(InstallationTests.Installed(objTable, objController, 194, 496, 4, New cProgramConfigData(22)))
+        objTable.TableSize = 496
+        Assert.True(objTable.ReadData(5))
+        objTable.CopyData(DataDirection.DATA_TO_PC)
+        Dim dg = ClimateProgramTests.Grid(objTable)
+        dg(19, 1) = "0.2"
+        ClimateProgramTests.Send(objTable, dg)
+        Assert.Equal(program(0.1F).Take(16 + 19 * 24 + 20).ToArray(), objController.Tables(194).Take(16 + 19 * 24 + 20).ToArray())
+        Assert.Equal(0.2F, BitConverter.ToSingle(objController.Tables(194), 16 + 19 * 24 + 20))
+
+        ' A second read shows what the controller holds now.
+        objController.Tables(194) = program(0.3F)
+        Assert.True(objTable.ReadData(5))
+        objTable.CopyData(DataDirection.DATA_TO_PC)
+        Assert.Equal(0.3, CDbl(ClimateProgramTests.Grid(objTable)(0, 1)), 3)
+    End Sub
+
+    <Fact>
     Public Sub TheScaleCalibrationShowsEachScaleChannelsDeviceFactorAndOffset()
         ' A record a channel of the scale card: the device, its offset, factor and channel (sent from
         ' 0): silo 17's first scale with offset 12 and factor 1.5, then no device.
