@@ -305,7 +305,7 @@ Public Class FeedScaleProgramAdvBreeder
 
         Select Case col_num
 
-            Case 3 To 11 'Silos
+            Case 3 To 10 'Silos
 
                 For i As Integer = 0 To 7 'Silo index
                     If m_ListFeedScaleProgramAdvBreeder(row_num).siloList(i).firstAvailable Then
@@ -426,7 +426,7 @@ Public Class FeedScaleProgramAdvBreeder
                     help_array(row_num, col_num) = value
                 End If
 
-            Case 3 To 11 'Silos
+            Case 3 To 10 'Silos
 
                 For i As Integer = 0 To 7 'Silo index
                     If m_ListFeedScaleProgramAdvBreeder(row_num).siloList(i).firstAvailable Then
