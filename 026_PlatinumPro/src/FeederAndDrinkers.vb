@@ -148,6 +148,9 @@ Public Class FeederAndDrinkers
 
         m_intTableTotalRows = ARRAY_SIZE
         m_intTableTotalColumns = 0
+        feeder_position = False
+        feeder_line = False
+        drinker_line = False
 
         'PlatinumPro software creates for feeder    FeederWindowOpen(Do) & FeederWindowClose(Do) relay for feeder_position symbol and FeedLineUp(Do) & FeedLineDown(Do) for feeder_line symbol 
         'CipherLab creates for feeder    FeederWindowOpen(Do) & FeederWindowClose(Do) relay for feeder_position symbol and FeedLineUp(Do)  for feeder_line symbol 
@@ -155,8 +158,8 @@ Public Class FeederAndDrinkers
             enable = m_objDevicesGroupsManager.AtLeastOneDeviceInGroupIsConnected("FeederWindowOpen", DalnoMex.TypeOfIO.iduDo)
             enable = enable And m_objDevicesGroupsManager.AtLeastOneDeviceInGroupIsConnected("FeederWindowClose", DalnoMex.TypeOfIO.iduDo)
             If enable Then
-                ' The flags are only ever set True here, never cleared, so a column stays enabled
-                ' for this object once its relays have been seen.
+                ' The flags are cleared at the start of each recount and set True here only when
+                ' the column's relays are connected.
                 m_intTableTotalColumns += 1
                 feeder_position = True
             End If
