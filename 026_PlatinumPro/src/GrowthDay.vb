@@ -138,13 +138,13 @@ Public Class GrowthDay
 
 
     Public Overrides Function GetMinMaxValue(row_num As Integer, col_num As Integer, dt_table As DataTable, UserUnitSettings As Object) As DalnoMex.NumricMinMaxValueObject
-        ' The shared limits object is reset on every call. Any column other than 0 or 1 gets the
+        ' The shared limits object is reset on every call. Any row other than 0, 1 or 2 gets the
         ' range 0 to 0.
         m_objNumricMinMaxValue.MaxValue = 0
         m_objNumricMinMaxValue.MinValue = 0
         m_objNumricMinMaxValue.Message = ""
 
-        Select Case col_num
+        Select Case row_num
             Case 0
                 m_objNumricMinMaxValue.MinValue = 0
                 m_objNumricMinMaxValue.MaxValue = 999999
@@ -157,6 +157,9 @@ Public Class GrowthDay
                     m_objNumricMinMaxValue.MinValue = -2
                 End If
                 m_objNumricMinMaxValue.MaxValue = 999
+            Case 2
+                m_objNumricMinMaxValue.MinValue = 0
+                m_objNumricMinMaxValue.MaxValue = 1
         End Select
 
         Return m_objNumricMinMaxValue
