@@ -146,9 +146,9 @@ Public Class HK_BirdsScales
                     Else
                         dg_table(3, 0) = String.Format("LangKey_ParametersOnly_3{0}$LangKey_Active{1}{2}{3}$Ac2_Yes_No1", "||", "||", "-", "||")
                     End If
-                    ' The loop stops at m_intTableTotalRows - 2, so with 3 rows only the female
-                    ' and male rows get weights.
-                    For i = 0 To m_intTableTotalRows - 2
+                    ' The loop runs to m_intTableTotalRows - 1, so with 3 rows the female, male
+                    ' and averages rows get weights.
+                    For i = 0 To m_intTableTotalRows - 1
                         ScaleNumber = i
                         ' On four-scale controllers, rows past 1 skip scales 2 and 3. For example,
                         ' row 2 maps to slot 4, the slot after the last scale.
