@@ -398,7 +398,7 @@ Public Class HK_BirdsScalesNew
                         Me.RemoveRowMDTByFieldName("HK_BirdsScales_TotalCount1")
                         Me.RemoveRowMDTByFieldName("HK_BirdsScales_TotalLast1")
 
-                        Me.RemoveRowMDTByFieldName("HK_BirdsScales_TotalAvg1")
+                        Me.RemoveRowMDTByFieldName("HK_BirdsScales_TotalAvg2")
                         Me.RemoveRowMDTByFieldName("HK_BirdsScales_TotalCount2")
                         Me.RemoveRowMDTByFieldName("HK_BirdsScales_TotalLast2")
 
