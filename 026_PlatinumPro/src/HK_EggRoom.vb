@@ -89,8 +89,8 @@ Public Class HK_EggRoom
             .Item(12, 1) = IIf(m_structHK.EggRommDevices(3).OffTemperature = 1000, "-9999", TempToView(m_structHK.EggRommDevices(3).OffTemperature / 100))
             .Item(13, 1) = Utilities.LANG_KEY_ON_OFF(m_structHK.EggRommDevices(3).Status)
 
-            .Item(14, 1) = m_structHK.EggRommDevices(4).OnTemperature
-            .Item(15, 1) = m_structHK.EggRommDevices(4).OffTemperature
+            .Item(14, 1) = IIf(m_structHK.EggRommDevices(4).OnTemperature = 1000, "-9999", TempToView(m_structHK.EggRommDevices(4).OnTemperature / 100))
+            .Item(15, 1) = IIf(m_structHK.EggRommDevices(4).OffTemperature = 1000, "-9999", TempToView(m_structHK.EggRommDevices(4).OffTemperature / 100))
             .Item(16, 1) = Utilities.LANG_KEY_ON_OFF(m_structHK.EggRommDevices(4).Status)
 
 
