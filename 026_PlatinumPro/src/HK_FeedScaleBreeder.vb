@@ -62,9 +62,8 @@ Public Class HK_FeedScaleBreeder
         dg_table(3, 1) = WeightToViewForHKFeedScale(m_structHK.InterHopperWeight, False)
         dg_table(4, 1) = m_structHK.Stage_Primary & " / " & m_structHK.Stage_Secondary
 
-        ' Both 0 and 255 are shown as "- - -" here, unlike the other fields, where only 255 means
-        ' none.
-        If m_structHK.ActiveLineHopperValveForFilling = 0 Or m_structHK.ActiveLineHopperValveForFilling = 255 Then
+        ' 255 is shown as "- - -" here. Any other value is zero-based and is shown one-based.
+        If m_structHK.ActiveLineHopperValveForFilling = 255 Then
             dg_table(5, 1) = "- - -"
         Else
             dg_table(5, 1) = m_structHK.ActiveLineHopperValveForFilling + 1
