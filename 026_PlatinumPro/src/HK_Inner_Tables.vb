@@ -72,11 +72,11 @@ Public Class WebWeight
 
         Public Sub New(NumberofWeight As Integer)
 
-            ' ReDim takes the upper bound, so NUM_WEIGHT = 128 gives indexes 0 to 128.
-            ReDim Weight1(NumberofWeight)
-            ReDim Weight2(NumberofWeight)
-            ReDim Weight3(NumberofWeight)
-            ReDim Weight4(NumberofWeight)
+            ' ReDim takes the upper bound, so NUM_WEIGHT = 128 gives indexes 0 to 127.
+            ReDim Weight1(NumberofWeight - 1)
+            ReDim Weight2(NumberofWeight - 1)
+            ReDim Weight3(NumberofWeight - 1)
+            ReDim Weight4(NumberofWeight - 1)
         End Sub
 
     End Structure
@@ -229,9 +229,9 @@ Public Class HK_HeathersWorkingTime
 
 
         Public Sub New(Dummy As UInteger)
-            ReDim HeatDuration(16)
-            ReDim RadiantLowDuration(24)
-            ReDim RadiantHighDuration(24)
+            ReDim HeatDuration(HeathersDuration - 1)
+            ReDim RadiantLowDuration(RadiantsDuration - 1)
+            ReDim RadiantHighDuration(RadiantsDuration - 1)
         End Sub
 
     End Structure
