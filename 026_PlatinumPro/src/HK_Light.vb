@@ -239,6 +239,10 @@ Public Class HK_LightBase
 
             Dim intTotalLights As Int16 = m_objDevicesGroupsManager.MaxDevicesInGroup(strGroupName, TypeOfIO.Command)
 
+            ' Same memory-version test as InitializeTable, which decided how the arrays were sized.
+            Dim intSlotOffset As Integer = TOTAL_LIGHT_COMM - intTotalLights
+            If m_intMemoryVersion >= 1 AndAlso m_intMemoryVersion <= 16 Then intSlotOffset = 0
+
             For Index As Integer = 0 To m_strListLightMultiLang.Count - 1
 
                 dg_table.Item(Index, 0) = m_strListLightMultiLang(Index)
@@ -257,11 +261,11 @@ Public Class HK_LightBase
                     dg_table.Item(Index, 3) = ""
 
                 Else
-                    ' Rows map onto the last intTotalLights slots of a TOTAL_LIGHT_COMM-sized
-                    ' array. With 10 slots and 4 lights, row 0 reads element 7 and row 3 reads
-                    ' element 10.
-                    dg_table.Item(Index, 2) = IIf(m_structHKVer5.LightTarget((TOTAL_LIGHT_COMM - intTotalLights) + 1 + Index) = 255, "---", CStr(m_structHKVer5.LightTarget((TOTAL_LIGHT_COMM - intTotalLights) + 1 + Index)) + "%")
-                    dg_table.Item(Index, 3) = IIf(m_structHKVer5.LightCurrent((TOTAL_LIGHT_COMM - intTotalLights) + 1 + Index) = 255, "---", CStr(m_structHKVer5.LightCurrent((TOTAL_LIGHT_COMM - intTotalLights) + 1 + Index)) + "%")
+                    ' With a TOTAL_LIGHT_COMM-sized array, rows map onto the last intTotalLights
+                    ' slots. With 10 slots and 4 lights, row 0 reads element 7 and row 3 reads
+                    ' element 10. With dimmer-count-sized arrays, row 0 reads element 1.
+                    dg_table.Item(Index, 2) = IIf(m_structHKVer5.LightTarget(intSlotOffset + 1 + Index) = 255, "---", CStr(m_structHKVer5.LightTarget(intSlotOffset + 1 + Index)) + "%")
+                    dg_table.Item(Index, 3) = IIf(m_structHKVer5.LightCurrent(intSlotOffset + 1 + Index) = 255, "---", CStr(m_structHKVer5.LightCurrent(intSlotOffset + 1 + Index)) + "%")
                 End If
 
             Next
