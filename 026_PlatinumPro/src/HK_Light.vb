@@ -42,6 +42,8 @@ Public Class HK_LightBase
                 ' Any other memory version uses the fixed TOTAL_LIGHT_COMM length.
                 If m_intMemoryVersion >= 1 AndAlso m_intMemoryVersion <= 16 Then
                     m_structHKVer5 = New HK_Light_StructVer5(m_objDevicesGroupsManager.MaxDevicesInGroup("LightDimmer", TypeOfIO.Command))
+                    ' CopyData5 reads one relay per "Light" device, which may outnumber the dimmers.
+                    ReDim m_structHKVer5.LightRelay(Math.Max(m_objDevicesGroupsManager.MaxDevicesInGroup("Light", TypeOfIO.Command), m_objDevicesGroupsManager.MaxDevicesInGroup("LightDimmer", TypeOfIO.Command)))
                 Else
                     m_structHKVer5 = New HK_Light_StructVer5(TOTAL_LIGHT_COMM)
                 End If

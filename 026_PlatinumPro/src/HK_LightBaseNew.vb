@@ -163,23 +163,32 @@ Public Class HK_LightBaseNew
 
             Case Else
 
-                ' From table version 4 on, the memory version decides the array size. Versions
-                ' 1 to 16 use the LightDimmer group count, 17 to 26 use the fixed
-                ' TOTAL_LIGHT_COMM count, and any other value builds the version 7 struct.
+                ' Table version 7 and later builds the version 7 struct with the fixed
+                ' TOTAL_LIGHT_COMM count. For versions 4 to 6 the memory version decides the
+                ' array size: versions 1 to 16 use the LightDimmer group count for target and
+                ' current, with relays sized for the larger of the Light group (which CopyData5
+                ' reads) and the LightDimmer group (one relay cell per row), and any other value
+                ' uses the fixed TOTAL_LIGHT_COMM count.
                 ' CopyData picks its routine by Table_Version alone, so the struct built here
                 ' must be the one that routine fills.
-                Select Case m_intMemoryVersion
-                    Case 1 To 16
-                        Me.m_structHKVer5 = New HK_Light_StructVer5(m_objDevicesGroupsManager.MaxDevicesInGroup("LightDimmer", TypeOfIO.Virtual))
-                        Me.struct_size = Utilities.sizeof(m_structHKVer5)
-                    Case 17 To 26
-                        Me.m_structHKVer5 = New HK_Light_StructVer5(TOTAL_LIGHT_COMM)
-                        Me.struct_size = Utilities.sizeof(m_structHKVer5)
-                    Case Else
-                        Me.m_structHKVer7 = New HK_Light_StructVer7(TOTAL_LIGHT_COMM)
-                        Me.struct_size = Utilities.sizeof(m_structHKVer7)
+                If Table_Version >= 7 Then
+                    Me.m_structHKVer7 = New HK_Light_StructVer7(TOTAL_LIGHT_COMM)
+                    Me.struct_size = Utilities.sizeof(m_structHKVer7)
+                Else
+                    Select Case m_intMemoryVersion
+                        Case 1 To 16
+                            Me.m_structHKVer5 = New HK_Light_StructVer5(m_objDevicesGroupsManager.MaxDevicesInGroup("LightDimmer", TypeOfIO.Virtual))
+                            ReDim Me.m_structHKVer5.LightRelay(Math.Max(m_objDevicesGroupsManager.MaxDevicesInGroup("Light", TypeOfIO.Virtual), m_objDevicesGroupsManager.MaxDevicesInGroup("LightDimmer", TypeOfIO.Virtual)))
+                            Me.struct_size = Utilities.sizeof(m_structHKVer5)
+                        Case 17 To 26
+                            Me.m_structHKVer5 = New HK_Light_StructVer5(TOTAL_LIGHT_COMM)
+                            Me.struct_size = Utilities.sizeof(m_structHKVer5)
+                        Case Else
+                            Me.m_structHKVer5 = New HK_Light_StructVer5(TOTAL_LIGHT_COMM)
+                            Me.struct_size = Utilities.sizeof(m_structHKVer5)
 
-                End Select
+                    End Select
+                End If
 
 
         End Select
@@ -505,12 +514,13 @@ Public Class HK_LightBaseNew
                     dg_table(i, 2) = ""
                     dg_table(i, 3) = ""
                 Else
-                    ' Target and current are read right-aligned in the TOTAL_LIGHT_COMM slot
-                    ' array, so the last row always maps to slot 10. With TotalDevices = 4,
-                    ' row 0 reads slot 7 and row 3 reads slot 10. Changing TOTAL_LIGHT_COMM or
-                    ' the slot count the struct was built with moves every row.
-                    dg_table(i, 2) = IIf(Me.m_structHKVer5.LightTarget(TOTAL_LIGHT_COMM - TotalDevices + 1 + i) = &HFF, "---", CStr(Me.m_structHKVer5.LightTarget(TOTAL_LIGHT_COMM - TotalDevices + 1 + i)) & "%")
-                    dg_table(i, 3) = IIf(Me.m_structHKVer5.LightCurrent(TOTAL_LIGHT_COMM - TotalDevices + 1 + i) = &HFF, "---", CStr(Me.m_structHKVer5.LightCurrent(TOTAL_LIGHT_COMM - TotalDevices + 1 + i)) & "%")
+                    ' Target and current are read right-aligned in the slot array the struct
+                    ' was built with, so the last row always maps to its last slot. With ten
+                    ' slots and TotalDevices = 4, row 0 reads slot 7 and row 3 reads slot 10.
+                    ' Changing the slot count the struct was built with moves every row.
+                    Dim LastSlot As Integer = UBound(Me.m_structHKVer5.LightTarget)
+                    dg_table(i, 2) = IIf(Me.m_structHKVer5.LightTarget(LastSlot - TotalDevices + 1 + i) = &HFF, "---", CStr(Me.m_structHKVer5.LightTarget(LastSlot - TotalDevices + 1 + i)) & "%")
+                    dg_table(i, 3) = IIf(Me.m_structHKVer5.LightCurrent(LastSlot - TotalDevices + 1 + i) = &HFF, "---", CStr(Me.m_structHKVer5.LightCurrent(LastSlot - TotalDevices + 1 + i)) & "%")
                 End If
             Next
 
@@ -592,13 +602,19 @@ Public Class HK_LightBaseNew
                 dg_table(0, 2, -1) = LANG_KEY_ON_OFF(Me.m_structHKVer3.NaturalLight)
 
 
-            Case Else
+            Case 4 To 6
 
 
                 dg_table(0, 0, -1) = LANG_KEY_ON_OFF(Me.m_structHKVer5.SignalLight)
                 dg_table(0, 1, -1) = LANG_KEY_ON_OFF(Me.m_structHKVer5.LightSpike)
                 dg_table(0, 2, -1) = LANG_KEY_ON_OFF(Me.m_structHKVer5.NaturalLight)
                 dg_table(0, 3, -1) = LANG_KEY_FEED_NO_FEED(Me.m_structHKVer5.LightTable)
+
+            Case Else
+                dg_table(0, 0, -1) = LANG_KEY_ON_OFF(Me.m_structHKVer7.SignalLight)
+                dg_table(0, 1, -1) = LANG_KEY_ON_OFF(Me.m_structHKVer7.LightSpike)
+                dg_table(0, 2, -1) = LANG_KEY_ON_OFF(Me.m_structHKVer7.NaturalLight)
+                dg_table(0, 3, -1) = LANG_KEY_FEED_NO_FEED(Me.m_structHKVer7.LightTable)
 
         End Select
 
