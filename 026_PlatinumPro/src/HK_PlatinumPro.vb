@@ -77,7 +77,7 @@ Public Class HK_Curtains
 
 
         For i = 0 To m_objDevicesGroupsManager.MaxDevicesInGroup("TunnelOpen") - 1
-            dg_table(i + m_objDevicesGroupsManager.MaxDevicesInGroup("TunnelOpen"), 0, -1) = String.Format("LangKey_ParametersOnly_2{0}${1}{2}{3}", "||", "LangKey_Tunnel", "||", (i + 1).ToString)
+            dg_table(i + CInt(CurtainsDevices.Tunnel_Curtain_1), 0, -1) = String.Format("LangKey_ParametersOnly_2{0}${1}{2}{3}", "||", "LangKey_Tunnel", "||", (i + 1).ToString)
         Next
 
         dg_table(8, 0, -1) = "FirstVent"
