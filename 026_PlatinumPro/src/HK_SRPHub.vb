@@ -26,6 +26,7 @@ Public Class HK_SRPHub
         MyBase.InitializeTable(TablePreferncesSet, RelatedObjects)
         ' The buffer size is 8 hub records.
         m_intTotalTableDataSize = HUB_TOTAL_CARDS * sizeof(m_structHK)
+        MyBase.struct_size = sizeof(m_structHK)
         m_intRecordSize = MyBase.struct_size
     End Sub
     Public Overrides Sub SetRowsAndColsNum()
