@@ -72,7 +72,7 @@ Public Class HK_TempAndHumidity
         If Me.Table_Version < 2 Then
 
             If (m_enumPlatinumType = PlatinumProHardware.PlatinumPro_Horizontal_Steel Or m_enumPlatinumType = PlatinumProHardware.PlatinumPro_With4_Fans) Then
-                m_intTableTotalRows = 11
+                m_intTableTotalRows = 9
             Else
                 m_intTableTotalRows = 14
             End If
