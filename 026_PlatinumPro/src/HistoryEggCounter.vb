@@ -46,7 +46,8 @@ Public Class HistoryEggCounter
         End With
         Me.CreateHistoryDBTable()
 
-        m_intTableTotalColumns = 5
+        ' GrowthDay and the counters are shown and RecordIndex is not, as in SetRowsAndColsNum.
+        m_intTableTotalColumns = m_strListDBTableColumnsNames.Count - 1
 
         m_intRecordSize = struct_size
         Utilities.DisposeObject(m_objHistoryRecord)
