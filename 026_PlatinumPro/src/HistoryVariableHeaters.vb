@@ -210,9 +210,10 @@ Public Class HistoryVariableHeaters
         For i = 1 To dataTable.Columns.Count - 1
             Dim columnIsEmptyFlag As Boolean = True
             For rowIndex As Integer = 0 To dataTable.Rows.Count - 1
-                'A table with rows keeps its columns
-                columnIsEmptyFlag = False
-                Exit For
+                If dataTable.Rows(rowIndex)(i - removedColumnCount).ToString <> FromNumToTime(0).ToString Then
+                    columnIsEmptyFlag = False
+                    Exit For
+                End If
             Next
             If columnIsEmptyFlag Then 'No data in column
                 ' Subtracting removedColumnCount accounts for columns shifting left after each
