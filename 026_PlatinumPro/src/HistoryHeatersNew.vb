@@ -211,8 +211,10 @@ Public Class HistoryHeatersNew
         For i As Integer = 1 To dataTable.Columns.Count - 1
             Dim columnIsEmty As Boolean = True
             For j As Integer = 0 To dataTable.Rows.Count - 1
-                columnIsEmty = False
-                Exit For
+                If dataTable.Rows(j)(i - indexRemovedCount).ToString() <> FromNumToTime(0).ToString() Then
+                    columnIsEmty = False
+                    Exit For
+                End If
             Next
 
             If columnIsEmty Then
