@@ -642,6 +642,13 @@ Public Class HistoryScales
         End If
     End Sub
 
+    Private Function WeightColumnPrefix(ByVal scale As ScalesTypesNew) As String
+        If m_enumScaleMode = ScaleMode.Sexed OrElse m_enumScaleMode = ScaleMode.Male_Female Then
+            Return scale.ToString
+        End If
+        Return CType(scale, FemaleMaleTypes).ToString
+    End Function
+
     ''' <summary>
     ''' For each scale up to m_enumToScale, plus Common, this seeds the last raw weight from the
     ''' final row. Where a Weight column is missing, it adds one after CV and then recomputes the
@@ -686,24 +693,38 @@ Public Class HistoryScales
         If weight_column_not_exist = True Then
             'Calc First Daily Gain
 
-            last_weights(0) = m_dtObjTableDB.Rows(0)(ScalesTypes.Scale1Female1.ToString & "_Weight")
-            last_weights(1) = m_dtObjTableDB.Rows(0)(ScalesTypes.Scale2Male1.ToString & "_Weight")
-            last_weights(2) = m_dtObjTableDB.Rows(0)(ScalesTypes.Female2.ToString & "_Weight")
-            last_weights(3) = m_dtObjTableDB.Rows(0)(ScalesTypes.Male2.ToString & "_Weight")
-            last_weights(4) = m_dtObjTableDB.Rows(0)(ScalesTypes.Common.ToString & "_Weight")
+            If Not IsDBNull(m_dtObjTableDB.Rows(0)(ScalesTypes.Scale1Female1.ToString & "_Weight")) Then
+                last_weights(0) = m_dtObjTableDB.Rows(0)(ScalesTypes.Scale1Female1.ToString & "_Weight")
+            End If
+            If Not IsDBNull(m_dtObjTableDB.Rows(0)(ScalesTypes.Scale2Male1.ToString & "_Weight")) Then
+                last_weights(1) = m_dtObjTableDB.Rows(0)(ScalesTypes.Scale2Male1.ToString & "_Weight")
+            End If
+            If m_dtObjTableDB.Columns.Contains(ScalesTypes.Female2.ToString & "_Weight") AndAlso Not IsDBNull(m_dtObjTableDB.Rows(0)(ScalesTypes.Female2.ToString & "_Weight")) Then
+                last_weights(2) = m_dtObjTableDB.Rows(0)(ScalesTypes.Female2.ToString & "_Weight")
+            End If
+            If m_dtObjTableDB.Columns.Contains(ScalesTypes.Male2.ToString & "_Weight") AndAlso Not IsDBNull(m_dtObjTableDB.Rows(0)(ScalesTypes.Male2.ToString & "_Weight")) Then
+                last_weights(3) = m_dtObjTableDB.Rows(0)(ScalesTypes.Male2.ToString & "_Weight")
+            End If
+            If Not IsDBNull(m_dtObjTableDB.Rows(0)(ScalesTypes.Common.ToString & "_Weight")) Then
+                last_weights(4) = m_dtObjTableDB.Rows(0)(ScalesTypes.Common.ToString & "_Weight")
+            End If
 
             ' Row 0 keeps its gain. Each later row gets its weight minus the previous row's
             ' weight, in display units. For example, 2.450 then 2.510 gives "0.060".
             For row_index As Integer = 1 To m_dtObjTableDB.Rows.Count - 1
                 For col_index As ScalesTypes = ScalesTypes.Scale1Female1 To m_enumToScale
-                    temp_diff = (m_dtObjTableDB.Rows(row_index).Item(col_index.ToString & "_Weight") - last_weights(col_index))
-                    m_dtObjTableDB.Rows(row_index).Item(col_index.ToString & "_DailyGain") = String.Format("{0:0.000}", temp_diff)
-                    last_weights(col_index) = m_dtObjTableDB.Rows(row_index).Item(col_index.ToString & "_Weight")
+                    If Not IsDBNull(m_dtObjTableDB.Rows(row_index).Item(col_index.ToString & "_Weight")) Then
+                        temp_diff = (m_dtObjTableDB.Rows(row_index).Item(col_index.ToString & "_Weight") - last_weights(col_index))
+                        m_dtObjTableDB.Rows(row_index).Item(col_index.ToString & "_DailyGain") = String.Format("{0:0.000}", temp_diff)
+                        last_weights(col_index) = m_dtObjTableDB.Rows(row_index).Item(col_index.ToString & "_Weight")
+                    End If
                 Next
 
-                temp_diff = (m_dtObjTableDB.Rows(row_index).Item(ScalesTypes.Common.ToString & "_Weight") - last_weights(ScalesTypes.Common))
-                m_dtObjTableDB.Rows(row_index).Item(ScalesTypes.Common.ToString & "_DailyGain") = String.Format("{0:0.000}", temp_diff)
-                last_weights(ScalesTypes.Common) = m_dtObjTableDB.Rows(row_index).Item(ScalesTypes.Common.ToString & "_Weight")
+                If Not IsDBNull(m_dtObjTableDB.Rows(row_index).Item(ScalesTypes.Common.ToString & "_Weight")) Then
+                    temp_diff = (m_dtObjTableDB.Rows(row_index).Item(ScalesTypes.Common.ToString & "_Weight") - last_weights(ScalesTypes.Common))
+                    m_dtObjTableDB.Rows(row_index).Item(ScalesTypes.Common.ToString & "_DailyGain") = String.Format("{0:0.000}", temp_diff)
+                    last_weights(ScalesTypes.Common) = m_dtObjTableDB.Rows(row_index).Item(ScalesTypes.Common.ToString & "_Weight")
+                End If
             Next
         End If
     End Sub
@@ -721,9 +742,9 @@ Public Class HistoryScales
         Dim LastRow As DataRow = m_dtObjTableDB.Rows(m_dtObjTableDB.Rows.Count - 1)
 
         For index As ScalesTypesNew = ScalesTypesNew.Scale1Female1 To m_enumToScaleNew
-            If m_dtObjTableDB.Columns.Contains(index.ToString & "_Weight") = True Then
-                If LastRow(index.ToString & "_Weight") IsNot DBNull.Value Then
-                    m_ListSngLastWeightValueNew(index) = WeightToTransmit(LastRow(index.ToString & "_Weight") * 1000)
+            If m_dtObjTableDB.Columns.Contains(WeightColumnPrefix(index) & "_Weight") = True Then
+                If LastRow(WeightColumnPrefix(index) & "_Weight") IsNot DBNull.Value Then
+                    m_ListSngLastWeightValueNew(index) = WeightToTransmit(LastRow(WeightColumnPrefix(index) & "_Weight") * 1000)
                 End If
             ElseIf m_enumScaleMode = ScaleMode.Male_Female Then
                 weight_column_not_exist = True
@@ -748,19 +769,19 @@ Public Class HistoryScales
         If weight_column_not_exist = True Then
             'Calc First Daily Gain
 
-            If Not IsDBNull(m_dtObjTableDB.Rows(0)(ScalesTypesNew.Scale1Female1.ToString & "_Weight")) Then
-                last_weights(0) = m_dtObjTableDB.Rows(0)(ScalesTypesNew.Scale1Female1.ToString & "_Weight")
+            If m_dtObjTableDB.Columns.Contains(WeightColumnPrefix(ScalesTypesNew.Scale1Female1) & "_Weight") AndAlso Not IsDBNull(m_dtObjTableDB.Rows(0)(WeightColumnPrefix(ScalesTypesNew.Scale1Female1) & "_Weight")) Then
+                last_weights(0) = m_dtObjTableDB.Rows(0)(WeightColumnPrefix(ScalesTypesNew.Scale1Female1) & "_Weight")
             End If
 
-            If Not IsDBNull(m_dtObjTableDB.Rows(0)(ScalesTypesNew.Scale2Male1.ToString & "_Weight")) Then
-                last_weights(1) = m_dtObjTableDB.Rows(0)(ScalesTypesNew.Scale2Male1.ToString & "_Weight")
+            If m_dtObjTableDB.Columns.Contains(WeightColumnPrefix(ScalesTypesNew.Scale2Male1) & "_Weight") AndAlso Not IsDBNull(m_dtObjTableDB.Rows(0)(WeightColumnPrefix(ScalesTypesNew.Scale2Male1) & "_Weight")) Then
+                last_weights(1) = m_dtObjTableDB.Rows(0)(WeightColumnPrefix(ScalesTypesNew.Scale2Male1) & "_Weight")
             End If
 
-            If Not IsDBNull(m_dtObjTableDB.Rows(0)(ScalesTypesNew.Female2.ToString & "_Weight")) Then
+            If m_dtObjTableDB.Columns.Contains(ScalesTypesNew.Female2.ToString & "_Weight") AndAlso Not IsDBNull(m_dtObjTableDB.Rows(0)(ScalesTypesNew.Female2.ToString & "_Weight")) Then
                 last_weights(2) = m_dtObjTableDB.Rows(0)(ScalesTypesNew.Female2.ToString & "_Weight")
             End If
 
-            If Not IsDBNull(m_dtObjTableDB.Rows(0)(ScalesTypesNew.Male2.ToString & "_Weight")) Then
+            If m_dtObjTableDB.Columns.Contains(ScalesTypesNew.Male2.ToString & "_Weight") AndAlso Not IsDBNull(m_dtObjTableDB.Rows(0)(ScalesTypesNew.Male2.ToString & "_Weight")) Then
                 last_weights(3) = m_dtObjTableDB.Rows(0)(ScalesTypesNew.Male2.ToString & "_Weight")
             End If
 
@@ -796,16 +817,18 @@ Public Class HistoryScales
                 For col_index As ScalesTypesNew = ScalesTypesNew.Scale1Female1 To m_enumToScaleNew
                     ' A row with a null weight is skipped and leaves last_weights unchanged. The
                     ' next filled row's gain then spans the gap.
-                    If m_dtObjTableDB.Columns.Contains(col_index.ToString & "_Weight") And Not IsDBNull(m_dtObjTableDB.Rows(row_index).Item(col_index.ToString & "_Weight")) Then
+                    If m_dtObjTableDB.Columns.Contains(col_index.ToString & "_Weight") AndAlso Not IsDBNull(m_dtObjTableDB.Rows(row_index).Item(col_index.ToString & "_Weight")) Then
                         temp_diff = (m_dtObjTableDB.Rows(row_index).Item(col_index.ToString & "_Weight") - last_weights(col_index))
                         m_dtObjTableDB.Rows(row_index).Item(col_index.ToString & "_DailyGain") = String.Format("{0:0.000}", temp_diff)
                         last_weights(col_index) = m_dtObjTableDB.Rows(row_index).Item(col_index.ToString & "_Weight")
                     End If
                 Next
 
-                temp_diff = (m_dtObjTableDB.Rows(row_index).Item(ScalesTypesNew.Common.ToString & "_Weight") - last_weights(ScalesTypesNew.Common))
-                m_dtObjTableDB.Rows(row_index).Item(ScalesTypesNew.Common.ToString & "_DailyGain") = String.Format("{0:0.000}", temp_diff)
-                last_weights(ScalesTypesNew.Common) = m_dtObjTableDB.Rows(row_index).Item(ScalesTypesNew.Common.ToString & "_Weight")
+                If Not IsDBNull(m_dtObjTableDB.Rows(row_index).Item(ScalesTypesNew.Common.ToString & "_Weight")) Then
+                    temp_diff = (m_dtObjTableDB.Rows(row_index).Item(ScalesTypesNew.Common.ToString & "_Weight") - last_weights(ScalesTypesNew.Common))
+                    m_dtObjTableDB.Rows(row_index).Item(ScalesTypesNew.Common.ToString & "_DailyGain") = String.Format("{0:0.000}", temp_diff)
+                    last_weights(ScalesTypesNew.Common) = m_dtObjTableDB.Rows(row_index).Item(ScalesTypesNew.Common.ToString & "_Weight")
+                End If
             Next
         End If
     End Sub
