@@ -105,7 +105,7 @@ Public Class HistoryScalesBreNew
         If MemoryVersion < 26 Then 'old controllers - 4 scales
             Select Case m_enumPlatinumType
                 Case CType(1102, ControllerType), CType(1107, ControllerType), CType(1109, ControllerType), CType(1118, ControllerType)
-                    m_objHistoryRecord = New ScaleHistoryRecordData(4)
+                    m_objHistoryRecord = New ScaleHistoryRecordData(3)
 
                     ' There are three columns per scale plus one. That is 3 * 4 + 1 = 13 here and
                     ' 3 * 6 + 1 = 19 in the six-scale branches.
@@ -123,7 +123,7 @@ Public Class HistoryScalesBreNew
                     ' and the columns written in AddReceivedRecordToDB.
                     PP_Typt5 = True
                 Case Else
-                    m_objHistoryRecord = New ScaleHistoryRecordData(6)
+                    m_objHistoryRecord = New ScaleHistoryRecordData(5)
 
                     m_listIntNOFColumnsPerScaleMode.Add(m_listStrScaleTableColumnsSuffix.Count * ScalesTypesBre.TotalScales + 1)
 
@@ -138,7 +138,7 @@ Public Class HistoryScalesBreNew
                     PP_Typt5 = False
             End Select
         Else
-            m_objHistoryRecord = New ScaleHistoryRecordData(6)
+            m_objHistoryRecord = New ScaleHistoryRecordData(5)
 
             m_listIntNOFColumnsPerScaleMode.Add(m_listStrScaleTableColumnsSuffix.Count * ScalesTypesBre.TotalScales + 1)
 
