@@ -163,8 +163,7 @@ Public Class HistoryScalesBroBreAsBro
             Case Else
                 m_listIntNOFColumnsPerScaleModeBre.Clear()
                 Select Case m_enumPlatinumType
-                    Case ControllerType.newAlizaPro, ControllerType.newPlatinum,
-                                ControllerType.PRO2,
+                    Case ControllerType.newAlizaPro,
                                 ControllerType.PlatinumOldTwoScales
                         m_objHistoryRecord = New ScaleHistoryRecordData(4)
                         'NOF rows + record index
