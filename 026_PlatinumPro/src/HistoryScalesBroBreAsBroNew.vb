@@ -183,7 +183,11 @@ Public  Class HistoryScalesBroBreAsBroNew
                 Me.m_listIntNOFColumnsPerScaleMode.Clear()
                 Select Case Me.m_enumPlatinumType
                     Case ControllerType.PRO_PLATINUM, ControllerType.PRO_PLATINUM_T4
-                        Me.m_objHistoryRecord = New ScaleHistoryRecordData(2)
+                        ' Sized as the record CopyData reads on this path: broiler slots 0 to 2
+                        ' and breeder slots 0 to 3 (Female to Scale2).
+                        Dim objRecordT5 As New ScaleHistoryRecordData(2)
+                        ReDim objRecordT5.ControllerScaleDataBre(ScalesTypesBreOldPlatinum.Scale2)
+                        Me.m_objHistoryRecord = objRecordT5
                         ' Older broiler table: 6 suffixes × 3 scales (Common, Scale1, Scale2) + 1
                         ' = 19 columns. SetRowsAndColsNum reads index 0 of this list.
                         Me.m_listIntNOFColumnsPerScaleMode.Add((Me.m_listStrScaleTableColumnsSuffix.Count * 3) + 1) ' +1 for GrowthDay column

@@ -207,8 +207,11 @@ Public Class HistoryScalesBroBreAsBroNewVer33
 
 				Select Case m_enumPlatinumType
 					Case Is = ControllerType.PlatinumProT5, ControllerType.PlatinumProT5Upgrade
-						' New(2) gives broiler slots 0 to 2: Common, Scale1, Scale2.
-						m_objHistoryRecord = New ScaleHistoryRecordData(2)
+						' Sized as the record CopyData reads for T5: broiler slots 0 to 2 (Common,
+						' Scale1, Scale2) and breeder slots 0 to 3 (Female to Scale2).
+						Dim objRecordT5 As New ScaleHistoryRecordData(2)
+						ReDim objRecordT5.ControllerScaleDataBre(ScalesTypesBreOldPlatinum.Scale2)
+						m_objHistoryRecord = objRecordT5
 
 						' 6 * 3 + 1 = 19 columns for the T5 broiler layout.
 						m_listIntNOFColumnsPerScaleMode.Add(

@@ -35,6 +35,24 @@ Public Class HistoryTests
     End Sub
 
     <Fact>
+    Public Sub AT5BroilerScaleHistoryIsReadRecordByRecord()
+        ' A T5 record: growth day, index, then seven scale blocks of six UInt16s (uniformity, count,
+        ' weight, daily gain, deviation, CV): broiler Scale1, Scale2, Common, breeder Scale1, Scale2,
+        ' Male, Female; 88 bytes, one to a block. Record n has growth day 10 + n, Common uniformity 80 + n
+        ' and 500 in every other field.
+        Dim objController As New ControllerMemory With {.ProtocolBlockSize = 88}
+        objController.Tables(336) = Enumerable.Range(1, 2).SelectMany(Function(n) New Short() {CShort(10 + n), CShort(n)}.Concat(
+            Enumerable.Range(0, 42).Select(Function(k) If(k = 12, CShort(80 + n), 500S)))).SelectMany(Function(v) BitConverter.GetBytes(v)).ToArray()
+        Dim objHistory As New HistoryScalesBroBreAsBroNewVer33
+        Dim objPrefs = InstallationTests.Installed(objHistory, objController, 336, 176, 1, New cProgramConfigData(11) With {.AsBroBre = BroAsBre.PlatinumBroAsBroNewVer33})
+        objPrefs.PlatinumType = ControllerType.PlatinumProT5
+        objHistory.InitializeTable(objPrefs)
+        Dim dtSaved As DataTable = ReadHistory(objHistory, 2, 0)
+
+        Assert.Equal(New String() {"11 81", "12 82"}, dtSaved.AsEnumerable().Select(Function(r) r("GrowthDay").ToString & " " & r("Common_Uniformity").ToString).ToArray())
+    End Sub
+
+    <Fact>
     Public Sub AnAlarmRecordInTheActiveStateIsMarkedActive()
         ' Two 12-byte records (growth day, index, source, state, time): state 1 is active, 0 is not.
         Dim objController As New ControllerMemory
