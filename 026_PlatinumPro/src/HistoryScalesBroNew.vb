@@ -125,10 +125,12 @@ Public Class HistoryScalesBroNew
     End Sub
 
     Dim PP_Typt5 As Boolean
+    Dim m_scaleDataDirection As DataDirection
 
     Public Overrides Sub CopyData(data_direction As DataDirection)
         'I want to put all scales separatly under the same date.
         Dim z As Integer
+        Me.m_scaleDataDirection = data_direction
         For z = 0 To Me.m_intNofRecordsInBlock - 1 Step 1
             ' ParamIndex has no initializer, so VB does not reset it on each pass; it keeps
             ' advancing through the buffer across every record of the block.
@@ -184,10 +186,10 @@ Public Class HistoryScalesBroNew
         Try
             ' Buffer field order is Uniformity, NumOfWeights, Weight, DailyGain, which is not the
             ' column suffix order; keep both orders when changing either.
-            Utilities.ElementConverterA(conv_buf, OutputRecordData.Uniformity, DataDirection.DataTableToBuffer, index)
-            Utilities.ElementConverterA(conv_buf, OutputRecordData.NumOfWeights, DataDirection.DataTableToBuffer, index)
-            Utilities.ElementConverterA(conv_buf, OutputRecordData.Weight, DataDirection.DataTableToBuffer, index)
-            Utilities.ElementConverterA(conv_buf, OutputRecordData.DailyGain, DataDirection.DataTableToBuffer, index)
+            Utilities.ElementConverterA(conv_buf, OutputRecordData.Uniformity, Me.m_scaleDataDirection, index)
+            Utilities.ElementConverterA(conv_buf, OutputRecordData.NumOfWeights, Me.m_scaleDataDirection, index)
+            Utilities.ElementConverterA(conv_buf, OutputRecordData.Weight, Me.m_scaleDataDirection, index)
+            Utilities.ElementConverterA(conv_buf, OutputRecordData.DailyGain, Me.m_scaleDataDirection, index)
         Catch ex As Exception
             Utilities.WriteErrorToFile("HistoryScale", "GetScaleData", Me.m_intControllerID, Me.m_intTableCommandID, ex.ToString)
         End Try
