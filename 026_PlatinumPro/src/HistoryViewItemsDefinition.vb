@@ -403,17 +403,17 @@ Public Class HistoryViewItemsDefinition
             For index = 0 To m_listStrHistoryViewItems.Count - 1
 
                 deviceStructure = m_objHistoryViewItemsDefinition.Item(m_listStrHistoryViewItems.Item(index))
-                m_objHistoryViewItemsDefinition.Remove(m_listStrHistoryViewItems.Item(index))
                 ' Only the selected flag changes. The entry is removed and added again under the
                 ' same key so the stored item is the changed one. The selected-item lists are
                 ' rebuilt only in CopyData_ForReceive.
                 deviceStructure.ItemSelected = dg_table(index, 1)
+                m_objHistoryViewItemsDefinition.Remove(m_listStrHistoryViewItems.Item(index))
                 m_objHistoryViewItemsDefinition.Add(m_listStrHistoryViewItems.Item(index), deviceStructure)
 
 
             Next
         Catch ex As Exception
-
+            AbortTransmit = True
         End Try
 
 
@@ -437,6 +437,8 @@ Public Class HistoryViewItemsDefinition
     End Sub
 
     Private Sub ConvertDBToDataStructure()
+        Dim previousItems As New SortedList(Of String, HistoryViewItemsDefinition_Struct)(m_objHistoryViewItemsDefinition)
+        Dim previousItem As HistoryViewItemsDefinition_Struct
 
         m_objHistoryViewItemsDefinition.Clear()
 
@@ -446,10 +448,15 @@ Public Class HistoryViewItemsDefinition
             m_objHistoryRecord = New HistoryViewItemsDefinition_Struct
             m_objHistoryRecord.ItemName = m_dtObjTableDB.Columns(index).ColumnName
             m_objHistoryRecord.ItemSelected = Val([Enum].Parse(GetType(YES_NO), m_dtObjTableDB.Rows(0)(index)))
+            If previousItems.TryGetValue(m_strListDBTableColumnsNames(index), previousItem) Then
+                m_objHistoryRecord.ItemTypeGroup = previousItem.ItemTypeGroup
+                m_objHistoryRecord.ItemLanguageName = previousItem.ItemLanguageName
+                m_objHistoryRecord.SetDivider()
+            End If
 
             ' The key comes from m_strListDBTableColumnsNames but ItemName comes from the table,
-            ' so both must list the columns in the same order. Group and language name are not set
-            ' here, and the selected-item lists are not rebuilt.
+            ' so both must list the columns in the same order. Group and language name are kept
+            ' from an earlier entry of the same key, and the selected-item lists are not rebuilt.
             m_objHistoryViewItemsDefinition.Add(m_strListDBTableColumnsNames(index), m_objHistoryRecord)
             DisposeObject(m_objHistoryRecord)
 
