@@ -152,7 +152,7 @@ Public Class HistoryWater
                 addingDeviceRowChange("ToCol") = intTableHeaderFromColumnIndex + intInsertedRowsCount
                 addingDeviceRowChange("GroupName") = "Water " + (i + 1).ToString
                 detail = rowWaterChange("LangKey")
-                detail = detail.Replace("WaterHistoryColumnHeader_Water_Daily", "WaterHistoryColumnHeader_Water_Daily" & i + 1)
+                detail = detail.Replace("WaterHistoryColumnHeader_Water_Change", "WaterHistoryColumnHeader_Water_Change" & i + 1)
                 addingDeviceRowChange("LangKey") = detail
                 Me.MetadataTable.Rows.InsertAt(addingDeviceRowChange, intTableHeaderFromColumnIndex + increase(intInsertedRowsCount))
             Catch ex As Exception

@@ -168,7 +168,7 @@ Public Class HistoryWaterVer28
                 newMDTRow("ToCol") = initialColumn + newMDTRowIndex
                 newMDTRow("GroupName") = "Water " & (i + 1).ToString
                 strKey = changeRow("LangKey")
-                strKey = strKey.Replace("WaterHistoryColumnHeader_Water_Daily", "WaterHistoryColumnHeader_Water_Daily" & (i + 1))
+                strKey = strKey.Replace("WaterHistoryColumnHeader_Water_Change", "WaterHistoryColumnHeader_Water_Change" & (i + 1))
                 newMDTRow("LangKey") = strKey
                 MetadataTable.Rows.InsertAt(newMDTRow, initialColumn + increase(newMDTRowIndex))
             Catch ex As Exception
