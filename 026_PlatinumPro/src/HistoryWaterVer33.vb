@@ -156,7 +156,7 @@ Public Class HistoryWaterVer33
                 newRow("GroupName") = "Water " & (intIndex + 1).ToString
 
                 strLang = WaterChangeRow("LangKey")
-                strLang = strLang.Replace("WaterHistoryColumnHeader_Water_Daily", "WaterHistoryColumnHeader_Water_Daily" & CType(intIndex + 1, String))
+                strLang = strLang.Replace("WaterHistoryColumnHeader_Water_Change", "WaterHistoryColumnHeader_Water_Change" & CType(intIndex + 1, String))
                 newRow("LangKey") = strLang
                 MetadataTable.Rows.InsertAt(newRow, intColNumber + increase(shtColumnIncreaseIndex))
             Catch ex As Exception
