@@ -26,6 +26,7 @@ Public Class HumidityTreatment
 
     Protected m_listStructHumidityTreatment As List(Of HumidityTreatment_Struct) = New List(Of HumidityTreatment_Struct)
     Protected m_structHumidityTreatment As HumidityTreatment_Struct
+    Private m_structLeadingRecord As HumidityTreatment_Struct
 
     Public Sub New()
         m_intTableCommandID = 34
@@ -44,6 +45,8 @@ Public Class HumidityTreatment
         ElementConverterA(conv_buf, m_structHumidityTreatment.Target, m_enumDataDirection, num_of_elements)
         ElementConverterA(conv_buf, m_structHumidityTreatment.Duration, m_enumDataDirection, num_of_elements)
         ElementConverterA(conv_buf, m_structHumidityTreatment._On, m_enumDataDirection, num_of_elements)
+        m_structLeadingRecord = m_structHumidityTreatment
+        m_listStructHumidityTreatment.Clear()
 
         For i = 0 To m_intTableTotalRows - 1
             m_structHumidityTreatment = New HumidityTreatment_Struct
@@ -63,7 +66,11 @@ Public Class HumidityTreatment
         Dim num_of_elements As Integer = 1
 
         ' Writes a leading record ahead of the rows so the layout matches CopyDataForReceive. It
-        ' takes whatever m_structHumidityTreatment holds at this point.
+        ' takes the received leading record when there is one, else whatever
+        ' m_structHumidityTreatment holds at this point.
+        If m_structLeadingRecord IsNot Nothing Then
+            m_structHumidityTreatment = m_structLeadingRecord
+        End If
         ElementConverterA(conv_buf, m_structHumidityTreatment.Day, m_enumDataDirection, num_of_elements)
         ElementConverterA(conv_buf, m_structHumidityTreatment.Target, m_enumDataDirection, num_of_elements)
         ElementConverterA(conv_buf, m_structHumidityTreatment.Duration, m_enumDataDirection, num_of_elements)
@@ -250,6 +257,7 @@ Public Class HumidityTreatment_STD
         Dim i As Integer
         Dim num_of_elements As Integer = 1
         'receive data here
+        m_listStructHumidityTreatment.Clear()
         For i = 0 To m_intTableTotalRows - 1
 
             ' Rows must be created as HumidityTreatment_StructSTD, or the casts to it in this

@@ -46,6 +46,16 @@ Public Class ClimateProgramTests
     End Function
 
     <Fact>
+    Public Sub TheHumidityTreatmentIsSentBackWithTheLeadingRecordItCameWith()
+        ' A leading record, then 20 rows, each of day, target, duration and on (Shorts).
+        Dim data As Byte() = Enumerable.Range(1, 21 * 4).SelectMany(Function(v) BitConverter.GetBytes(CShort(v))).ToArray()
+        Dim objTable As New HumidityTreatment
+        Dim objController = Open(objTable, 34, data, 1)
+        Send(objTable, Grid(objTable))
+        Assert.Equal(data, objController.Tables(34))
+    End Sub
+
+    <Fact>
     Public Sub TheLevelsOfVentilationShowTheFansStatesAndAirCapacityAndSendTheEditedLevels()
         ' Two exhaust fans (group 6) and one tunnel fan (group 5) on relays, of 1000, 1000 and 5000;
         ' the tunnel starts at level 3.
