@@ -86,6 +86,7 @@ Public Class JalberaDrive
 
         ' There is one row per channel on the UNI_IO card.
         m_intTableTotalRows = m_objConfigurator.TotalCardChannels(CARD_KIND.UNI_IO_CARD)
+        m_listStructJalberaDrive.Clear()
         For i = 0 To m_intTableTotalRows - 1
             'Getting the fan id
             m_structMDF = New JalberaDriveStruct()
@@ -169,7 +170,7 @@ Public Class JalberaDrive
                 ' The kind is read from the copy that the last GetMinMaxValue or CheckValidation
                 ' call kept, not from dg_table.
                 Dim fan_kind As JalberaDriveDevice = CType(Convert.ToInt32(m_objCheckValidationResult.CheckValidationChanges.Rows(i).Item(1)), JalberaDriveDevice)
-                device_id.GroupID = CType(m_objDevicesGroupsManager.GetGroupID(fan_kind.ToString & "Fan", TypeOfIO.Output), Byte)
+                device_id.GroupID = CType(m_objDevicesGroupsManager.GetGroupID(fan_kind.ToString, TypeOfIO.Output), Byte)
 
                 ' The grid shows fan numbers from 1, and the stored number is one lower. For
                 ' example, 3 in the grid is stored as 2.
