@@ -306,6 +306,7 @@ Public Class LevelsOfVentilation : Inherits VentilationTable
         Dim i, j, DeviceData As Integer
         Dim FanNewState As FanCycleState
         Dim ind As Integer = 1
+        m_objListAllLevelsData.Clear()
         Try
             ' The read order here is the controller record layout and must stay identical to
             ' CopyDataForTransmitVer1.
@@ -338,6 +339,7 @@ Public Class LevelsOfVentilation : Inherits VentilationTable
                 SetLevelDevicesData()
                 m_objListAllLevelsData.Add(m_structLevelCompleteInfo)
             Next i
+            m_objListAllLevelsDataClone = DeepClone(m_objListAllLevelsData)
         Catch ex As Exception
             Utilities.WriteErrorToFile("LevelsOfVentilation", "CopyDataForReceiveVer1", m_intControllerID, m_intTableCommandID, ex.ToString)
         End Try
@@ -348,6 +350,7 @@ Public Class LevelsOfVentilation : Inherits VentilationTable
         Dim varssPercentage As Byte
         Dim ind As Integer = 1
         m_objListAllLevelsDataClone.Clear()
+        m_objListAllLevelsData.Clear()
         Try
             Utilities.ElementConverterA(conv_buf, m_intCycleTime, DataDirection.DataReceived, ind)
             Utilities.ElementConverterA(conv_buf, m_sngHouseDimention, DataDirection.DataReceived, ind)
@@ -485,18 +488,19 @@ Public Class LevelsOfVentilation : Inherits VentilationTable
         m_intTableTotalColumns = NON_DEVICES_COLUMNS + ExhFanNum + TunnelFanNum
         If ByWeight() Then
             m_intTableTotalColumns -= 2
-            START_EXH_COL = 2
+            START_EXH_COL = 4
             CFM_COLUMN = 1
             DIFF_COLUMN = 2
         Else
             If m_intCycleTime > 0 Then
                 m_boolIsOffColumnDisplayed = False
                 m_intTableTotalColumns -= 1
-                START_EXH_COL = 3
+                START_EXH_COL = 5
                 CFM_COLUMN = 2
                 DIFF_COLUMN = 3
             Else
-                START_EXH_COL = 4
+                m_boolIsOffColumnDisplayed = True
+                START_EXH_COL = 6
                 CFM_COLUMN = 3
                 DIFF_COLUMN = 4
             End If
@@ -598,11 +602,13 @@ Public Class LevelsOfVentilation : Inherits VentilationTable
     Public Overrides Sub UpdateStruct(ByRef dg_table As DalnoMex.datagridTable, Optional ByRef AbortTransmit As Boolean = False)
         Dim i, j, FanIndex As Integer
         For i = 0 To MyBase.m_intTableTotalRows - 1
+            Dim IsLevelRemoved As Boolean = False
             Try
                 ' Removing and reinserting at the same index keeps list order. It is the same
                 ' instance, so edits land on it directly.
                 m_structLevelCompleteInfo = m_objListAllLevelsData.Item(i)
                 m_objListAllLevelsData.RemoveAt(i)
+                IsLevelRemoved = True
                 ' A non-numeric difference keeps the stored value.
                 If IsNumeric(dg_table.Item(i, "LevelCompleteInfo_LevelDiffTemperature")) Then
                     m_structLevelCompleteInfo.LevelDiffTemperature = DiffToTransmit(CSng(dg_table.Item(i, "LevelCompleteInfo_LevelDiffTemperature")))
@@ -622,6 +628,9 @@ Public Class LevelsOfVentilation : Inherits VentilationTable
                 Next
                 m_objListAllLevelsData.Insert(i, m_structLevelCompleteInfo)
             Catch ex As Exception
+                If IsLevelRemoved Then
+                    m_objListAllLevelsData.Insert(i, m_structLevelCompleteInfo)
+                End If
                 WriteErrorToFile("LevelsOfVentilation", "UpdateStruct", m_intControllerID, m_intTableCommandID, ex.ToString)
             End Try
         Next
@@ -811,12 +820,14 @@ Public Class LevelsOfVentilation : Inherits VentilationTable
                     CheckDIFF(value, row_num, col_num, m_objCheckValidationResult.CheckValidationChanges)
                 Case ON_COLUMN
                     MaxVal = ON_MAX_VAL
-                    CheckOnOFF(value, row_num, col_num, m_objCheckValidationResult.CheckValidationChanges, MaxVal)
-                    m_structLevelCompleteInfo.LevelOnSeconds = CShort(value)
+                    If CheckOnOFF(value, row_num, col_num, m_objCheckValidationResult.CheckValidationChanges, MaxVal).ErrorCode = CheckValidErrorCodes.NO_ERROR Then
+                        m_structLevelCompleteInfo.LevelOnSeconds = CShort(value)
+                    End If
                 Case OFF_COLUMN
                     MaxVal = OFF_MAX_VAL
-                    CheckOnOFF(value, row_num, col_num, m_objCheckValidationResult.CheckValidationChanges, MaxVal)
-                    m_structLevelCompleteInfo.LevelOffSeconds = CShort(value)
+                    If CheckOnOFF(value, row_num, col_num, m_objCheckValidationResult.CheckValidationChanges, MaxVal).ErrorCode = CheckValidErrorCodes.NO_ERROR Then
+                        m_structLevelCompleteInfo.LevelOffSeconds = CShort(value)
+                    End If
             End Select
             ' Fan columns carry the cycle state code. The slot index is the column minus the first
             ' fan column.
