@@ -248,7 +248,7 @@ Public Class MinMaxLevelDay
                             ' If even the source row has min 0, this row is seeded with level 1.
                             If Val(m_objCheckValidationResult.CheckValidationChanges.Rows(i).Item(1)) = 0 Then
                                 For i = 1 To 2
-                                    m_objCheckValidationResult.CheckValidationChanges.Rows(row_num).Item(1) = 1
+                                    m_objCheckValidationResult.CheckValidationChanges.Rows(row_num).Item(i) = 1
                                     help_array(row_num, i) = 1
                                 Next
                             ElseIf Val(m_objCheckValidationResult.CheckValidationChanges.Rows(row_num).Item(col_num)) <> help_array(row_num, col_num) Then
