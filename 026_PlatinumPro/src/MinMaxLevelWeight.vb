@@ -64,16 +64,18 @@ Public Class MinMaxLevelWeight  'Version 1
 
     Protected Overrides Sub CopyDataForReceive()
         Dim sizeof_len As Integer
+        m_listObjMinMaxLevel.Clear()
         For i = 0 To NUMBER_OF_TABLE_ROWS - 1
 
             m_objMinMaxLevel = New MinMaxLevelWeight_Struct_Ver2
 
-            ' Version 1 records have no middle value, so a version 1 object is used for them.
+            ' Version 1 records have no middle value, so a version 1 object is used to measure them.
             If Table_Version = 1 Then m_objMinMaxLevel = New MinMaxLevelWeight_Struct
 
             ' The record size is taken from the first record only, since every row in a table uses
             ' the same version layout.
             If i = 0 Then sizeof_len = sizeof(m_objMinMaxLevel) + 1
+            If Table_Version = 1 Then m_objMinMaxLevel = New MinMaxLevelWeight_Struct_Ver2
 
             ' The order of these calls is the record's byte order: min, max, Day, cold, middle
             ' (version 2 and up), warm. Transmit must use the same order, and the middle value

@@ -56,6 +56,17 @@ Public Class ClimateProgramTests
     End Sub
 
     <Fact>
+    Public Sub AVersion1MinMaxLevelByWeightShowsEachRecordsDayAndLevels()
+        ' Version 1: 12 bytes before the records, then 10 records of min and max level (bytes), day
+        ' (a Short) and the cold and warm air (Singles); record r has levels r and r + 5 from day 7 * r.
+        Dim data As Byte() = New Byte(11) {}.Concat(Enumerable.Range(1, 10).SelectMany(Function(r) Bytes(CByte(r), CByte(r + 5), CShort(7 * r), 0.0F, 0.0F))).ToArray()
+        Dim objTable As New MinMaxLevelWeight
+        Open(objTable, 154, data, 1)
+        Dim dg = Grid(objTable)
+        Assert.Equal("14 2 7", String.Join(" ", dg(1, 0), dg(1, 1), dg(1, 4)))
+    End Sub
+
+    <Fact>
     Public Sub TheLevelsOfVentilationShowTheFansStatesAndAirCapacityAndSendTheEditedLevels()
         ' Two exhaust fans (group 6) and one tunnel fan (group 5) on relays, of 1000, 1000 and 5000;
         ' the tunnel starts at level 3.
