@@ -206,7 +206,12 @@ Public Class NaturalProgram
                 ' Max_Curtain_Position.
                 m_objNumricMinMaxValue.MaxValue = GetValueFromGridByName(dt_table, "NaturalProgram_NATURAL_OPERATIONS_Max_Curtain_Position")
             Case "NaturalProgram_NATURAL_OPERATIONS_Max_Curtain_Position"
-                m_objNumricMinMaxValue.MinValue = GetValueFromGridByName(dt_table, "NaturalProgram_NATURAL_OPERATIONS_To_Day_Min_Curtain_Position")
+                Select Case Table_Version
+                    Case 1, 2, 66
+                        m_objNumricMinMaxValue.MinValue = GetValueFromGridByName(dt_table, "NaturalProgram_NATURAL_OPERATIONS_Min_Curtain_Position")
+                    Case Else
+                        m_objNumricMinMaxValue.MinValue = GetValueFromGridByName(dt_table, "NaturalProgram_NATURAL_OPERATIONS_To_Day_Min_Curtain_Position")
+                End Select
                 m_objNumricMinMaxValue.MaxValue = 100
             Case "NaturalProgram_NATURAL_OPERATIONS_From_Day_Min_Curtain_Position"
                 m_objNumricMinMaxValue.MinValue = 0
