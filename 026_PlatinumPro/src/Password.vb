@@ -121,7 +121,7 @@ Public Class Password
         Utilities.ElementConverterA(conv_buf, m_intVisitorPassword, data_direction, elementSize)
         '     Copied from received data from controller.
         If data_direction = DataDirection.Retrieve Then
-            ' Keeps the received values by row position (0 owner, 1 to 5 users, 6 visitor) so that
+            ' Keeps the received values by position (0 owner, 1 to 5 user numbers, 6 visitor) so that
             ' masked cells can be sent back unchanged in UpdateStruct.
             control_pass(0) = MasterPassword
             control_pass(1) = UserPassword(1)
@@ -267,7 +267,7 @@ Public Class Password
                 pass_list(i) = dg_table(i, 1)
             Else
                 If (dg_table(i, 1) = PASSROWD) Then
-                    pass_list(i) = control_pass(i)
+                    pass_list(i) = ReceivedPassword(i, pass_list.Length)
                 Else
                     pass_list(i) = 0
                 End If
@@ -303,6 +303,21 @@ Public Class Password
             End If
         End If
     End Sub
+
+    ''' <summary>
+    ''' Received value for a masked cell on the given grid row.
+    ''' </summary>
+    Private Function ReceivedPassword(row As Integer, rowCount As Integer) As Short
+        If rowCount = 1 Then
+            Return control_pass(CInt(cm_enumCrrentUserPasswordLevel))
+        End If
+        For Each pair As KeyValuePair(Of Integer, Integer) In m_dicUserToRow
+            If pair.Value = row Then
+                Return control_pass(pair.Key)
+            End If
+        Next
+        Return control_pass(row)
+    End Function
 
     ''' <summary>
     ''' If the passwords is default the min value is 1 but when a user has a password between [1,9999] and the owner changes him password

@@ -14,12 +14,12 @@ Public Class PasswordTests
     ''' <summary>
     ''' Reads the passwords owner 1234, users 1111, 0, 3333, 0, 5555 and visitor 0.
     ''' </summary>
-    Private Function ReadPasswords(enumLevel As PasswordLevel) As Password
+    Private Function ReadPasswords(enumLevel As PasswordLevel, Optional strRow1 As String = "UsersPaswwords_1", Optional strRow2 As String = "UsersPaswwords_2") As Password
         m_objController.Tables(18) = Bytes(1234, 1111, 0, 3333, 0, 5555, 0)
         Dim objTable As New Password
         objTable.TableSize = 0
         objTable.InitializeTable(Preferences(m_objController, "Password", 18, 14, "OwnerPassword",
-                                             "UsersPaswwords_1", "UsersPaswwords_2", "UsersPaswwords_3",
+                                             strRow1, strRow2, "UsersPaswwords_3",
                                              "UsersPaswwords_4", "UsersPaswwords_5", "VisitorPassword"))
         Assert.True(objTable.ReadData(5))
         objTable.CopyData(DataDirection.DATA_TO_PC)
@@ -67,6 +67,17 @@ Public Class PasswordTests
         Assert.True(objTable.TransmitData(5))
 
         Assert.Equal(Bytes(1234, 1111, 2222, 0, 0, 5555, 0), m_objController.Tables(18))
+    End Sub
+
+    <Fact>
+    Public Sub AMaskedUserKeepsHisOwnPasswordWhenTheMetadataShowsTheUsersInAnotherOrder()
+        ' User 2 (no password) is shown on row 1 and user 1 (masked) on row 2.
+        Dim objTable = ReadPasswords(PasswordLevel.OWNER, "UsersPaswwords_2", "UsersPaswwords_1")
+        objTable.UpdateStruct(Grid(objTable))
+        objTable.CopyData(DataDirection.DATA_TO_CONTROLLER)
+        Assert.True(objTable.TransmitData(5))
+
+        Assert.Equal(Bytes(1234, 1111, 0, 3333, 0, 5555, 0), m_objController.Tables(18))
     End Sub
 
     <Fact>
