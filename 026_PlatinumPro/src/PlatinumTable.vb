@@ -203,6 +203,7 @@ Public Class SpeedFanLevelsSTD
                 ' entered with max 50 gives both 60.
                 If m_objCheckValidationResult.CheckValidationChanges.Rows(row_num).Item(col_num + 1) = 100 Then
                     m_objCheckValidationResult.CheckValidationChanges.Rows(row_num).Item(col_num) = value
+                    help_array(row_num, col_num) = value
                 Else
                     If value > m_objCheckValidationResult.CheckValidationChanges.Rows(row_num).Item(col_num + 1) Then
                         m_objCheckValidationResult.CheckValidationChanges.Rows(row_num).Item(col_num + 1) = value
