@@ -105,15 +105,16 @@ Public Class RelayLayout
             _mStructRelayDataForTransmit = _mListObjRelayDataForTransmit(indexOffset)
 
             DeviceID.DeviceID = _mStructRelayDataForTransmit.DeviceID
+            Dim rowIndex As Integer = _mStructRelayDataForTransmit.ChannelNumber
 
-            m_dtTempForCancel(indexOffset)(1) = DeviceID.GroupID
+            m_dtTempForCancel(rowIndex)(1) = DeviceID.GroupID
             ' The grid shows device numbers one-based, the reverse of the -1 in UpdateStruct.
-            m_dtTempForCancel(indexOffset)(2) = DeviceID.DeviceNumber + 1
+            m_dtTempForCancel(rowIndex)(2) = DeviceID.DeviceNumber + 1
 
             ' Header rows carry no NC value. The configurator is indexed from 1.
-            If Not header_rows_list.Contains(indexOffset) Then
-                NC = m_objConfigurator.DeviceSpecailDataValue(indexOffset + 1, DeviceSpecailData.NC)
-                m_dtTempForCancel(indexOffset)(NcColumm) = NC
+            If Not header_rows_list.Contains(rowIndex) Then
+                NC = m_objConfigurator.DeviceSpecailDataValue(rowIndex + 1, DeviceSpecailData.NC)
+                m_dtTempForCancel(rowIndex)(NcColumm) = NC
             End If
 
         Next
@@ -198,7 +199,7 @@ Public Class RelayLayout
 
             UpdateChangesMonitorTracker(dg_table)
         Else
-            dg_table.TheDataTable = m_dtTempForCancel
+            dg_table.TheDataTable = m_dtTempForCancel.Copy()
         End If
     End Sub
 
