@@ -103,8 +103,9 @@ Public Class ScaleTestVer3
 
         End If
 
-        ' Version 1 fills m_liststrCardStatus. Later versions fill the map read when building
-        ' rows, where CardError is shown as LANG_KEY_NA.
+        ' Version 1 fills m_liststrCardStatus. Later versions fill
+        ' m_liststrCardStatusFromController, where CardError is shown as LANG_KEY_NA. Rows
+        ' read the map for the active version.
         If Table_Version = 1 Then
             m_liststrCardStatus.Clear()
             m_liststrCardStatus.Add(CardStatus.CardError, "LangKey_Error")
@@ -212,13 +213,13 @@ Public Class ScaleTestVer3
 
                 ' ScaleStatus is used directly as a CardStatus key. A value that is not in the
                 ' map throws, and the catch below then ends filling for all remaining rows.
-                dg_table.AddData(m_liststrCardStatusFromController(m_listObjScalesTestData(i).ScaleStatus), i, ColumnNames.Status)
+                dg_table.AddData(If(Table_Version = 1, m_liststrCardStatus, m_liststrCardStatusFromController)(m_listObjScalesTestData(i).ScaleStatus), i, ColumnNames.Status)
 
             Next
 
 
         Catch ex As Exception
-
+            WriteErrorToFile("ScaleTestVer3", "ConvertDataFromStructureToDataTable", m_intControllerID, m_intTableCommandID, ex.ToString)
         End Try
 
     End Sub
