@@ -200,6 +200,7 @@ Public Class ScaleTest
                     End If
                 Else
                     m_intTotalTableDataSize = m_objConfigurator.TotalCardChannels(CARD_KIND.SCALE_CARD) * sizeof(m_structScaleTest)
+                    TotalChannel = m_objConfigurator.TotalCardChannels(CARD_KIND.SCALE_CARD)
                 End If
         End Select
 
@@ -327,7 +328,7 @@ Public Class ScaleTest
 
             Next
         Catch ex As Exception
-
+            WriteErrorToFile("ScaleTest", "CopyDataForReceiveVer3", m_intControllerID, m_intTableCommandID, ex.ToString)
         End Try
 
     End Sub
