@@ -368,6 +368,7 @@ Public Class Setup
         dg_table.AddData(CType(m_objProgramSetup.WeightUnit, Short), m_intWeightUnitRow, 1)
         dg_table.AddData(CType(m_objProgramSetup.GrowingZone, Short), m_intGrowingZonesRow, 1)
         dg_table.AddData(CType(m_objProgramSetup.MinimumVentilation, Short), m_intMinimumVentRow, 1)
+        dg_table.AddData(CType(m_objProgramSetup.NaturalVentilation, Short), m_intNaturalVentilationRow, 1)
         dg_table.AddData(CType(m_objProgramSetup.TunnelVentilation, Short), m_intTunnelRow, 1)
         dg_table.AddData(CType(m_objProgramSetup.HistoryResolution, Short), m_intHistoryResolutionRow, 1)
 
@@ -419,7 +420,7 @@ Public Class Setup
                     dg_table.AddData(CType(m_objProgramSetup.MinimumVentilation, Short), m_intMinimumVentRow, 1)
                     dg_table.AddData(CType(m_objProgramSetup.TunnelVentilation, Short), m_intTunnelRow, 1)
                 End If
-            Case ControllerType.C_063
+            Case ControllerType.C_063, ControllerType.HotCat
                 dg_table.AddData(m_objProgramSetup.VentMode, 0, 1)
                 dg_table.AddData(CType(m_objProgramSetup.TemperatureUnit, Short), m_intTemperatureUnitRow, 1)
                 dg_table.AddData(CType(m_objProgramSetup.PressureUnit, Short), m_intStaticPressureUnitRow, 1)
@@ -496,7 +497,7 @@ Public Class Setup
 
     Public Sub UpdateStructVer(ByRef dg_table As datagridTable, Optional ByRef AbortTransmit As Boolean = False)
         Select Case Me.PlatinumType
-            Case ControllerType.PM_050, ControllerType.PM_052
+            Case ControllerType.PM_022, ControllerType.PM_050, ControllerType.PM_052
                 ' These assignments convert the cell value implicitly, unlike the CType calls
                 ' in UpdateStructVer_1. They compile only with Option Strict Off.
                 m_objProgramSetup.TemperatureUnit = dg_table.item(m_intTemperatureUnitRow, 1)
@@ -536,8 +537,8 @@ Public Class Setup
                     m_objProgramSetup.WeightUnit = dg_table.item(m_intWeightUnitRow, 1)
                     m_objProgramSetup.SpeedUnit = dg_table.item(m_intWindSpeedRow, 1)
                 End If
-            ' C_063 has no wind-speed row, so SpeedUnit keeps its previous value.
-            Case ControllerType.C_063
+            ' C_063 and HotCat have no wind-speed row, so SpeedUnit keeps its previous value.
+            Case ControllerType.C_063, ControllerType.HotCat
                 m_objProgramSetup.TemperatureUnit = dg_table.item(m_intTemperatureUnitRow, 1)
                 m_objProgramSetup.PressureUnit = dg_table.item(m_intStaticPressureUnitRow, 1)
                 m_objProgramSetup.CapacityUnit = dg_table.item(m_intFanAirCapacityUnitRow, 1)

@@ -123,4 +123,22 @@ Public Class InstallationTests
         objTable.UpdateVariables(New List(Of Object))
         Assert.Equal(6000.0F, objProgram.FanCapacity(lstFans(1).v))
     End Sub
+
+    <Fact>
+    Public Sub ThePM022SetupSendsItsGrowingZoneAndNotTheVentilationMode()
+        ' A PM_022 (table version 2, memory 17) has no growing zone row; row 0 shows the vent mode.
+        Dim objProgram As New cProgramConfigData(Memory_Version.VER17) With {.VentMode = CType(2, VentMode), .GrowingZone = 3}
+        Dim objController As New ControllerMemory
+        Dim objTable As New Setup
+        Dim objPrefs = Installed(objTable, objController, 49, objProgram.ControllerSetupTableSize, 2, objProgram)
+        objPrefs.PlatinumType = ControllerType.PM_022
+        objTable.InitializeTable(objPrefs)
+        ' The engine sets the size the controller reports.
+        objTable.TableSize = objProgram.ControllerSetupTableSize
+        Dim dg = ClimateProgramTests.Grid(objTable)
+        dg(1, 1) = CShort(TempUnits.F)
+        ClimateProgramTests.Send(objTable, dg)
+        ' The temperature unit, the pressure unit, then the growing zone.
+        Assert.Equal(New Byte() {TempUnits.F, 0, 3}, objController.Tables(49).Take(3).ToArray())
+    End Sub
 End Class
