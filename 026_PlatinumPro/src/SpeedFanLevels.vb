@@ -232,7 +232,7 @@ Public Class SpeedFanLevels
         Try
             ' Pressure bytes go ahead of all fan records. m_listPressureList must hold at least 30
             ' entries here or indexing throws.
-            If m_objConfigurator.CardExist(PTSOM) Then
+            If m_enumTableVersion >= EnumTableVersion.Version3 AndAlso m_objConfigurator.CardExist(PTSOM) Then
                 For j As Integer = 0 To 29
                     CurrentPressureValue = CByte(m_listPressureList(j))
                     Utilities.ElementConverterA(conv_buf, CurrentPressureValue, DataDirection.Transmit, Index)
