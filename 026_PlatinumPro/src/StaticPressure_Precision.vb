@@ -15,7 +15,7 @@ Public Class StaticPressure_Precision
         Me.m_intTableCommandID = &H2A
         _ShowColumnsHeader = False
         enable_send_to = True
-        Me.m_listIntTitleRows.AddRange(New Integer() {0, 6, 8})
+        Me.m_listIntTitleRows.AddRange(New Integer() {11, 12, 13})
     End Sub
 
     Private m_structStaticPressure As StaticPressure_Struct
@@ -221,12 +221,14 @@ Public Class StaticPressure_Precision
         If value.ToString() = "" Then
 
             Me.m_objCheckValidationResult.CheckValidationChanges.Rows(row_num)(col_num) = help_array(row_num, col_num)
+            Return Me.m_objCheckValidationResult
 
         End If
 
         If Not Utilities.CheckMinus(value) Or Not IsNumeric(value) Then
 
             Me.m_objCheckValidationResult.CheckValidationChanges.Rows(row_num)(col_num) = help_array(row_num, col_num)
+            Return Me.m_objCheckValidationResult
         End If
 
         Select Case row_num
