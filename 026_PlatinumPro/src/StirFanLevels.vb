@@ -79,6 +79,7 @@ Public Class StirFanLevels
         j = m_intTotalFans
         m_objStirDataType = StirDataType.SpeedPrecent
         m_intColumnCounter = 1
+        m_listStructStirDeviceData.Clear()
 
         Try
             For i = 1 To j
