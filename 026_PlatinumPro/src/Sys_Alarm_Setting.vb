@@ -84,8 +84,10 @@ Public Class Sys_Alarm_Setting : Inherits cPlatinumProTable
         m_objCheckValidationResult.ErrorMsg = ""
 
         If CheckDefaultValidation(value) <> CheckValidErrorCodes.NoError Then
-            m_objCheckValidationResult.CheckValidationChanges.Rows(row_num).Item(col_num) =
-            CType(help_array, Object(,))(row_num, col_num)
+            If help_array IsNot Nothing Then
+                m_objCheckValidationResult.CheckValidationChanges.Rows(row_num).Item(col_num) =
+                CType(help_array, Object(,))(row_num, col_num)
+            End If
             Return m_objCheckValidationResult
         End If
 
