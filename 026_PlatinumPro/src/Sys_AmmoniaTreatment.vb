@@ -77,9 +77,10 @@ Public Class Sys_AmmoniaTreatment
         Dim index As Integer
         dg_table(0, 1) = m_structAmmonia.Treatment_Below
         ' With no exhaust fans the tunnel option sits at position 2, so a stored 3 is shown as 2.
-        ' In that branch the device row gets 0.
+        ' In that branch the device row gets the position in the tunnel fan list.
         If m_structAmmonia.Ammonia_Treatment > 1 AndAlso m_objDevicesGroupsManager.NumberOfDevicesConnectedInGroup("ExhaustFan", TypeOfIO.LOGICAL_DEVICES) = 0 Then
             dg_table(1, 1) = m_structAmmonia.Ammonia_Treatment - 1
+            index = m_intComboListTunnelFan.IndexOf(m_objSelectedFanId.DeviceID)
         Else
 
             dg_table(1, 1) = m_structAmmonia.Ammonia_Treatment
@@ -112,8 +113,8 @@ Public Class Sys_AmmoniaTreatment
     Public Overrides Sub InsertDataToTableRows(ByRef dg_table As datagridTable, ByRef row_num As Integer, ByRef combo_row_index As Integer, ByRef header_row_index As Integer, ByRef Decimal_row_index As Integer, Optional combo_strings As List(Of String) = Nothing)
         Dim index As Integer
         Dim dg_table_alias As datagridTable = dg_table
-        ' Unlike ConvertDataFromStructureToDataTable, this method writes the stored treatment code
-        ' without the shift.
+        ' Like ConvertDataFromStructureToDataTable, this method writes the treatment code with the
+        ' display shift.
         If m_structAmmonia.Ammonia_Treatment = 2 Then
             index = m_intComboListExFan.IndexOf(m_objSelectedFanId.DeviceID)
         End If
@@ -127,7 +128,11 @@ Public Class Sys_AmmoniaTreatment
         dg_table_alias(increase(row_num), 1) = m_structAmmonia.Treatment_Below
         dg_table.AddRow()
         dg_table_alias(row_num, 0) = "SysPar_AmmoniaTreatment_Treatment"
-        dg_table_alias(increase(row_num), 1) = m_structAmmonia.Ammonia_Treatment
+        If m_structAmmonia.Ammonia_Treatment > 1 AndAlso m_objDevicesGroupsManager.NumberOfDevicesConnectedInGroup("ExhaustFan", TypeOfIO.LOGICAL_DEVICES) = 0 Then
+            dg_table_alias(increase(row_num), 1) = m_structAmmonia.Ammonia_Treatment - 1
+        Else
+            dg_table_alias(increase(row_num), 1) = m_structAmmonia.Ammonia_Treatment
+        End If
         dg_table.AddRow()
         dg_table_alias(row_num, 0) = "SysPar_AmmoniaTreatment_TreatmentDeviceNum"
         dg_table_alias(increase(row_num), 1) = index
@@ -244,7 +249,7 @@ Public Class Sys_AmmoniaTreatment
                 ' indexes. A position outside that list throws.
                 Dim FanType As Object = m_objCheckValidationResult.CheckValidationChanges.Rows(row_num - 1).Item(1)
                 m_objCheckValidationResult.CheckValidationChanges.Rows(row_num).Item(col_num) = value
-                If FanType = 2 Then
+                If CInt(FanType) = 2 AndAlso m_objDevicesGroupsManager.NumberOfDevicesConnectedInGroup("ExhaustFan", TypeOfIO.LOGICAL_DEVICES) > 0 Then
                     m_objSelectedFanId.DeviceID = m_intComboListExFan(CInt(value))
                 Else
                     m_objSelectedFanId.DeviceID = m_intComboListTunnelFan(CInt(value))
@@ -270,7 +275,11 @@ Public Class Sys_AmmoniaTreatment
                         ' Choosing a fan treatment resets the device row to the first fan in its
                         ' list. An empty list throws here.
                         m_objCheckValidationResult.CheckValidationChanges.Rows(row_num + 1).Item(col_num) = 0
-                        m_objSelectedFanId.DeviceID = m_intComboListExFan(CByte(m_objCheckValidationResult.CheckValidationChanges.Rows(row_num + 1).Item(col_num)))
+                        If m_objDevicesGroupsManager.NumberOfDevicesConnectedInGroup("ExhaustFan", TypeOfIO.LOGICAL_DEVICES) > 0 Then
+                            m_objSelectedFanId.DeviceID = m_intComboListExFan(CByte(m_objCheckValidationResult.CheckValidationChanges.Rows(row_num + 1).Item(col_num)))
+                        Else
+                            m_objSelectedFanId.DeviceID = m_intComboListTunnelFan(CByte(m_objCheckValidationResult.CheckValidationChanges.Rows(row_num + 1).Item(col_num)))
+                        End If
 
                     Case 3
                         If help_array IsNot Nothing Then

@@ -200,7 +200,11 @@ Public Class Sys_CO2
                 If CType(m_structCO2, CO2Treatment_ExtVer2).CO2_Treatment = 3 Then i = m_intComboListTunnelFan.IndexOf(m_objSelectedFanId.DeviceID)
                 dg_table.AddRow()
                 .item(row_num, 0) = "SysPar_CO2_Treatment"
-                .item(Utilities.increase(row_num), 1) = CObj(CType(m_structCO2, CO2Treatment_ExtVer2).CO2_Treatment)
+                If CType(m_structCO2, CO2Treatment_ExtVer2).CO2_Treatment > 1 AndAlso m_objDevicesGroupsManager.NumberOfDevicesConnectedInGroup("ExhaustFan", TypeOfIO.Output) = 0 Then
+                    .item(Utilities.increase(row_num), 1) = CObj(CType(m_structCO2, CO2Treatment_ExtVer2).CO2_Treatment - 1)
+                Else
+                    .item(Utilities.increase(row_num), 1) = CObj(CType(m_structCO2, CO2Treatment_ExtVer2).CO2_Treatment)
+                End If
                 dg_table.AddRow()
                 .item(row_num, 0) = "SysPar_CO2_TreatmentDeviceNum"
                 .item(Utilities.increase(row_num), 1) = CObj(i)
