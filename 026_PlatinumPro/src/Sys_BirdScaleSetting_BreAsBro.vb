@@ -181,7 +181,7 @@ Public Class Sys_BirdScaleSetting_BreAsBro
 
     End Sub
     ''' <summary>
-    ''' This returns 5 to 50 for every row, including the range method row.
+    ''' This returns 5 to 50 for every row except the range method row, which gets 0 to 1.
     ''' </summary>
     Public Overrides Function GetMinMaxValue(ByVal row_num As Integer, ByVal col_num As Integer, ByVal dt_table As DataTable, ByVal UserUnitSettings As Object) As NumricMinMaxValueObject
         m_objNumricMinMaxValue.MaxValue = 50
@@ -189,6 +189,10 @@ Public Class Sys_BirdScaleSetting_BreAsBro
         m_objNumricMinMaxValue.Message = ""
 
         Dim row_name As String = dt_table.Rows(row_num).Item(0).ToString.Split(".")(0)
+        If row_name = "SysBirdScaleSetting_BreRangeMethod" OrElse row_name = "SysBirdScaleSetting_BroRangeMethod" Then
+            m_objNumricMinMaxValue.MaxValue = 1
+            m_objNumricMinMaxValue.MinValue = 0
+        End If
 
         Return m_objNumricMinMaxValue
 
