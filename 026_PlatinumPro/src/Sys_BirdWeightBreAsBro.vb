@@ -192,7 +192,9 @@ Public Class Sys_BirdWeightBreAsBro
 
                 ' In broiler mode only Offset changes. The breeder fields keep their last read
                 ' values and go back to the device unchanged.
-                Sys_BirdWeigh.Offset = WeightToTransmit(CSng(dg_table(0, 1) * 1000))
+                If ScaleModeBro <> ScaleModeBro.Off Then
+                    Sys_BirdWeigh.Offset = WeightToTransmit(CSng(dg_table(0, 1) * 1000))
+                End If
 
             Case Else 'breeder/as broiler
 
