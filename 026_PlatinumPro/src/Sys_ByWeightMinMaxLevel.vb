@@ -22,7 +22,7 @@ Public Class Sys_ByWeightMinMaxLevel
                           "MinMaxLevelByWeightAirChangeByHumidity", "MinMaxLevelByWeightAirPerWeight", "MinMaxLevelByLevelsSetTitle"}
 
     Protected m_listStrParamsNamesVer3 As New List(Of String) From {"MinMaxLevelByWeightSetTitle",
-                      "MinMaxLevelByWeightSetPointMed", "MinMaxLevelByWeightSetPointWarm", "MinMaxLevelByWeightSetPointCold",
+                      "MinMaxLevelByWeightSetPointWarm", "MinMaxLevelByWeightSetPointMed", "MinMaxLevelByWeightSetPointCold",
                       "MinMaxLevelByWeightSetPointAirChange",
                       "MinMaxLevelByWeightSetPointCycleTime", "MinMaxLevelByWeightSetPointOnTime", "MinMaxLevelByWeightSetPointOffTime",
                       "MinMaxLevelByWeightAirChangeByHumidity", "MinMaxLevelByWeightAirPerWeight", "MinMaxLevelByLevelsSetTitle"}
