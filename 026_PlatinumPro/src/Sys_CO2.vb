@@ -143,9 +143,9 @@ Public Class Sys_CO2
                     dg_table.item(1, 1) = CObj(CType(m_structCO2, CO2Treatment_ExtVer3).CO2_Treatment - 1)
                 Else
                     dg_table.item(1, 1) = CObj(CType(m_structCO2, CO2Treatment_ExtVer3).CO2_Treatment)
-                    If CType(m_structCO2, CO2Treatment_ExtVer3).CO2_Treatment = 2 Then i = m_intComboListExFan.IndexOf(m_objSelectedFanId.DeviceID)
-                    If CType(m_structCO2, CO2Treatment_ExtVer3).CO2_Treatment = 3 Then i = m_intComboListTunnelFan.IndexOf(m_objSelectedFanId.DeviceID)
                 End If
+                If CType(m_structCO2, CO2Treatment_ExtVer3).CO2_Treatment = 2 Then i = m_intComboListExFan.IndexOf(m_objSelectedFanId.DeviceID)
+                If CType(m_structCO2, CO2Treatment_ExtVer3).CO2_Treatment = 3 Then i = m_intComboListTunnelFan.IndexOf(m_objSelectedFanId.DeviceID)
                 dg_table.item(2, 1) = CObj(i)
 
                 Select Case m_enumPlatinumType
@@ -390,12 +390,12 @@ Public Class Sys_CO2
 
             Case "SysPar_CO2_TreatmentDeviceNum"
                 ' Row above the device number holds the treatment code, which decides which fan
-                ' list the index is read from: 2 reads the exhaust list, anything else reads the
-                ' tunnel list.
+                ' list the index is read from: 2 reads the exhaust list when an exhaust fan is
+                ' connected, anything else reads the tunnel list.
                 Dim TempValueObj As Object = CObj(m_objCheckValidationResult.CheckValidationChanges.Rows(row_num - 1).Item(1))
 
                 m_objCheckValidationResult.CheckValidationChanges.Rows(row_num).Item(col_num) = CObj(value)
-                If TempValueObj = 2 Then
+                If TempValueObj = 2 AndAlso m_objDevicesGroupsManager.NumberOfDevicesConnectedInGroup("ExhaustFan", TypeOfIO.Output) > 0 Then
                     ' Value is used as a list index; an index outside the list throws
                     ' ArgumentOutOfRangeException.
                     m_objSelectedFanId.DeviceID = m_intComboListExFan.Item(value)
@@ -421,7 +421,7 @@ Public Class Sys_CO2
                         ' the first fan of that list; Item(0) on an empty list throws
                         ' ArgumentOutOfRangeException.
                         m_objCheckValidationResult.CheckValidationChanges.Rows(row_num + 1).Item(col_num) = CObj(0)
-                        m_objSelectedFanId.DeviceID = m_intComboListExFan.Item(CByte(m_objCheckValidationResult.CheckValidationChanges.Rows(row_num + 1).Item(col_num)))
+                        m_objSelectedFanId.DeviceID = If(m_objDevicesGroupsManager.NumberOfDevicesConnectedInGroup("ExhaustFan", TypeOfIO.Output) = 0, m_intComboListTunnelFan, m_intComboListExFan).Item(CByte(m_objCheckValidationResult.CheckValidationChanges.Rows(row_num + 1).Item(col_num)))
                     Case CStr(3)
                         If help_array IsNot Nothing Then help_array(row_num, col_num) = value
                         m_objCheckValidationResult.CheckValidationChanges.Rows(row_num).Item(col_num) = CObj(value)

@@ -109,4 +109,26 @@ Public Class ClimateProgramTests
         Assert.Equal(0, sent(12 + 26 + 8 + 6 + 4))
         Assert.Equal(data.Skip(12 + 26 * 3).ToArray(), sent.Skip(12 + 26 * 3).ToArray())
     End Sub
+
+    <Fact>
+    Public Sub WithOnlyTunnelFansTheCO2TreatmentByTunnelFanIsChosenAndSent()
+        ' Two tunnel fans (group 5) on relays and no exhaust fan, so the treatment list offers the
+        ' tunnel fan as 2. Version 2: below heat, treatment (0, none), then the fan's ID.
+        Dim lstFans = {New DeviceID With {.GroupID = 5, .DeviceNumber = 0, .IOType = DeviceIOType.Relay},
+                       New DeviceID With {.GroupID = 5, .DeviceNumber = 1, .IOType = DeviceIOType.Relay}}
+        Dim objDevices = InstallationTests.Devices(New Dictionary(Of Short, Short) From {{5, 2}, {6, 4}}, lstFans)
+        Dim data As Byte() = {CByte(4), CByte(0)}.Concat(BitConverter.GetBytes(0)).ToArray()
+        Dim objController As New ControllerMemory
+        objController.Tables(134) = data
+        Dim objTable As New Sys_CO2
+        objTable.InitializeTable(InstallationTests.Installed(objTable, objController, 134, data.Length, 2, New cProgramConfigData(11), objDevices))
+        Assert.True(objTable.ReadData(5))
+        objTable.CopyData(DataDirection.DATA_TO_PC)
+        Dim dg = Grid(objTable)
+        dg(1, 0) = "SysPar_CO2_Treatment"
+        dg(1, 1) = objTable.CheckValidation("2", 1, 1, dg.TheDataTable).CheckValidationChanges.Rows(1)(1)
+        Send(objTable, dg)
+        ' Stored as 3 (tunnel fan) with the first tunnel fan.
+        Assert.Equal(New Byte() {4, 3}.Concat(BitConverter.GetBytes(lstFans(0).v)).ToArray(), objController.Tables(134))
+    End Sub
 End Class
