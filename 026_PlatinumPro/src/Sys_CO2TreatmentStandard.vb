@@ -111,7 +111,8 @@ Public Class Sys_CO2TreatmentStandard
 
    
     ''' <summary>
-    ''' Every edit is accepted as given. The new value goes into a copy of the pre-change data, and
+    ''' A value that is not a number, or a below-heat value outside 0 to 255, is dropped and the copy
+    ''' keeps the pre-change data. Any other new value goes into a copy of the pre-change data, and
     ''' the result always reports NO_ERROR.
     ''' </summary>
     Public Overrides Function CheckValidation(ByVal value As String, ByVal row_num As Integer, ByVal col_num As Integer, ByVal TableDataBeforeChange As System.Data.DataTable) As CheckValidationResult
@@ -121,6 +122,9 @@ Public Class Sys_CO2TreatmentStandard
         m_objCheckValidationResult.CheckValidationChanges = TableDataBeforeChange.Copy
         m_objCheckValidationResult.ErrorCode = CheckValidErrorCodes.NO_ERROR
         m_objCheckValidationResult.ErrorMsg = ""
+        If col_num = 1 AndAlso (Not Double.TryParse(value, cdt_value) OrElse (row_num = 2 AndAlso (Math.Round(cdt_value) < 0 OrElse Math.Round(cdt_value) > 255))) Then
+            Return m_objCheckValidationResult
+        End If
         m_objCheckValidationResult.CheckValidationChanges.Rows(row_num)(col_num) = value
 
         Return m_objCheckValidationResult
