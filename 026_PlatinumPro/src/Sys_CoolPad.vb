@@ -1165,15 +1165,20 @@ Public Class Sys_CoolPad
     Public Overrides Sub UpdateStructFromDataTable(ByRef dg_table As datagridTable)
         Select Case Table_Version
             Case 1
-                ' Version 1 reads every field by name, whatever the vent mode.
-                CoolTempHyst = DiffToTransmit(CType(Utilities.GetValueFromGridByName(dg_table, "SysPar_CoolPad_TempBand", 0), Single))
+                ' Version 1 reads every field by name. TempBand, pad diff and min level rows exist
+                ' only in minimum vent mode.
+                If m_enumVentMode = DalnoMex.VentMode.VENTMODE_MIN Then
+                    CoolTempHyst = DiffToTransmit(CType(Utilities.GetValueFromGridByName(dg_table, "SysPar_CoolPad_TempBand", 0), Single))
+                End If
                 CoolHumHyst = CType(Utilities.GetValueFromGridByName(dg_table, "SysPar_CoolPad_HumBand", 0), Single)
                 CoolFlushTime = CType(Utilities.FromTimeToNum(CType(Utilities.GetValueFromGridByName(dg_table, "SysPar_CoolPad_FlushCoolPadAt", 0), String)), Short)
                 CoolFlushDuration = CType(Utilities.GetValueFromGridByName(dg_table, "SysPar_CoolPad_CoolPadFlashDur", 0), Byte)
-                ' The unnumbered name matches the label InsertDataToTableRows gives the single
-                ' version-1 pad row.
-                CoolMinLevel = CType(Utilities.GetValueFromGridByName(dg_table, "SysPar_CoolPad_MinLvlEnableOper", 0), Byte)
-                CoolPadDiff = DiffToTransmit(CType(Utilities.GetValueFromGridByName(dg_table, "SysPar_CoolPad_DifBetCoolPadsStage", 0), Single))
+                If m_enumVentMode = DalnoMex.VentMode.VENTMODE_MIN Then
+                    ' The unnumbered name matches the label InsertDataToTableRows gives the single
+                    ' version-1 pad row.
+                    CoolMinLevel = CType(Utilities.GetValueFromGridByName(dg_table, "SysPar_CoolPad_MinLvlEnableOper", 0), Byte)
+                    CoolPadDiff = DiffToTransmit(CType(Utilities.GetValueFromGridByName(dg_table, "SysPar_CoolPad_DifBetCoolPadsStage", 0), Single))
+                End If
             Case 2
                 ' Fields read only inside this If keep their previous values in non-minimum mode.
                 ' CopyDataVer2 still packs them.
