@@ -258,11 +258,13 @@ Public Class Sys_CurtainCalibration
                 minValue = objCloseBelowOutTempRange.MinValue
                 maxValue = objCloseBelowOutTempRange.MaxValue
 
-            ' Times, power-up calibration and position accuracy are accepted without a range
-            ' check.
+            Case "SysPar_Curts_VentCalobratePowerUp", "CurtainCalib_PowerUp", "CurtainCalib_PositionAccuracy"
+                minValue = 0
+                maxValue = 255
+
+            ' Times are accepted without a range check.
             Case "SysPar_Curts_FromTime", "SysPar_Curts_ToTime", _
-            "CurtainCalib_ToTime", "CurtainCalib_FromTime", _
-            "SysPar_Curts_VentCalobratePowerUp", "CurtainCalib_PowerUp", "CurtainCalib_PositionAccuracy"
+            "CurtainCalib_ToTime", "CurtainCalib_FromTime"
                 If help_array IsNot Nothing Then
                     help_array(row_num, col_num) = value
                 End If
