@@ -205,7 +205,7 @@ Public Class Sys_FeedScaleProgram
 
          .AddRow()
          .Item(row_num, 0) = "SysPar_FeedScaleProgram_MaxPortionWeight"
-         .Item(Utilities.increase(row_num), 1) = MaxPortion
+         .Item(Utilities.increase(row_num), 1) = WeightToView(MaxPortion, True)
 
          .AddRow()
          .Item(row_num, 0) = "SysPar_FeedScaleProgram_MaxAugerTime"
@@ -218,19 +218,19 @@ Public Class Sys_FeedScaleProgram
 
          .AddRow()
          .Item(row_num, 0) = "SysPar_FeedScaleProgram_StopDiff1Weight"
-         .Item(Utilities.increase(row_num), 1) = StopDiff1
+         .Item(Utilities.increase(row_num), 1) = WeightToView(StopDiff1, False)
 
          .AddRow()
          .Item(row_num, 0) = "SysPar_FeedScaleProgram_StopDiff2Weight"
-         .Item(Utilities.increase(row_num), 1) = StopDiff2
+         .Item(Utilities.increase(row_num), 1) = WeightToView(StopDiff2, False)
 
          .AddRow()
          .Item(row_num, 0) = "SysPar_FeedScaleProgram_StopDiff3Weight"
-         .Item(Utilities.increase(row_num), 1) = StopDiff3
+         .Item(Utilities.increase(row_num), 1) = WeightToView(StopDiff3, False)
 
          .AddRow()
          .Item(row_num, 0) = "SysPar_FeedScaleProgram_StopDiff4Weight"
-         .Item(Utilities.increase(row_num), 1) = StopDiff4
+         .Item(Utilities.increase(row_num), 1) = WeightToView(StopDiff4, False)
 
          .AddRow()
          .Item(row_num, 0) = "SysPar_FeedScaleProgram_Optimizer"

@@ -306,7 +306,7 @@ Public Class Sys_FeedScaleProgramVer29
 
             .AddRow()
             dg_table(row_num, 0) = "SysPar_FeedScaleProgram_MaxPortionWeight"
-            dg_table(increase(row_num), 1) = MaxPortion
+            dg_table(increase(row_num), 1) = WeightToView(MaxPortion, True)
 
             .AddRow()
             dg_table(row_num, 0) = "SysPar_FeedScaleProgram_MaxAugerTime"
@@ -318,19 +318,19 @@ Public Class Sys_FeedScaleProgramVer29
 
             .AddRow()
             dg_table(row_num, 0) = "SysPar_FeedScaleProgram_StopDiff1Weight"
-            dg_table(increase(row_num), 1) = StopDiff1
+            dg_table(increase(row_num), 1) = WeightToView(StopDiff1)
 
             .AddRow()
             dg_table(row_num, 0) = "SysPar_FeedScaleProgram_StopDiff2Weight"
-            dg_table(increase(row_num), 1) = StopDiff2
+            dg_table(increase(row_num), 1) = WeightToView(StopDiff2)
 
             .AddRow()
             dg_table(row_num, 0) = "SysPar_FeedScaleProgram_StopDiff3Weight"
-            dg_table(increase(row_num), 1) = StopDiff3
+            dg_table(increase(row_num), 1) = WeightToView(StopDiff3)
 
             .AddRow()
             dg_table(row_num, 0) = "SysPar_FeedScaleProgram_StopDiff4Weight"
-            dg_table(increase(row_num), 1) = StopDiff4
+            dg_table(increase(row_num), 1) = WeightToView(StopDiff4)
 
             .AddRow()
             dg_table(row_num, 0) = "SysPar_FeedScaleProgram_Optimizer"
@@ -354,19 +354,19 @@ Public Class Sys_FeedScaleProgramVer29
 
             .AddRow()
             dg_table(row_num, 0) = "SysPar_FeedScaleProgram_FeedRate1"
-            dg_table(increase(row_num), 1) = FeedRate1
+            dg_table(increase(row_num), 1) = WeightToView(FeedRate1)
 
             .AddRow()
             dg_table(row_num, 0) = "SysPar_FeedScaleProgram_FeedRate2"
-            dg_table(increase(row_num), 1) = FeedRate2
+            dg_table(increase(row_num), 1) = WeightToView(FeedRate2)
 
             .AddRow()
             dg_table(row_num, 0) = "SysPar_FeedScaleProgram_FeedRate3"
-            dg_table(increase(row_num), 1) = FeedRate3
+            dg_table(increase(row_num), 1) = WeightToView(FeedRate3)
 
             .AddRow()
             dg_table(row_num, 0) = "SysPar_FeedScaleProgram_FeedRate4"
-            dg_table(increase(row_num), 1) = FeedRate4
+            dg_table(increase(row_num), 1) = WeightToView(FeedRate4)
         End With
     End Sub
 
