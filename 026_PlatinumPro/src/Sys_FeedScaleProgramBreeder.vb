@@ -56,7 +56,7 @@ Public Class Sys_FeedScaleProgramBreeder
         ' 1, so the arrays hold indices 0 and 1, the two auger blocks shown in grid rows 7 to 14.
         Me.m_intTotalHopperAuger = Me.m_objDevicesGroupsManager.MaxDevicesInGroup("InterHopperAuger", CType(1, TypeOfIO)) - 1
 
-        Me.m_structMixingFilling = New MixingFilling(Me.m_intTotalHopperAuger)
+        Me.m_structMixingFilling = New MixingFilling(Math.Max(Me.m_intTotalHopperAuger, CByte(1)))
 
     End Sub
 
