@@ -302,7 +302,7 @@ Public Class Sys_FeedScaleProgramVer29
         With dg_table
             .AddRow()
             dg_table(row_num, 0) = "SysPar_FeedScaleProgram_Time"
-            dg_table(increase(row_num), 1) = Time
+            dg_table(increase(row_num), 1) = FromNumToTime(Time)
 
             .AddRow()
             dg_table(row_num, 0) = "SysPar_FeedScaleProgram_MaxPortionWeight"
@@ -375,7 +375,7 @@ Public Class Sys_FeedScaleProgramVer29
     ''' matter here.
     ''' </summary>
     Public Overrides Sub UpdateStructFromDataTable(ByRef dg_table As datagridTable)
-        Time = GetValueFromGridByName(dg_table, "SysPar_FeedScaleProgram_Time")
+        Time = FromTimeToNum(GetValueFromGridByName(dg_table, "SysPar_FeedScaleProgram_Time"))
         MaxPortion = WeightToTransmit(GetValueFromGridByName(dg_table, "SysPar_FeedScaleProgram_MaxPortionWeight"))
         MaxAugerTime = GetValueFromGridByName(dg_table, "SysPar_FeedScaleProgram_MaxAugerTime")
         NotEmptyTime = GetValueFromGridByName(dg_table, "SysPar_FeedScaleProgram_NotEmptyTime")
