@@ -57,10 +57,15 @@ Public Class Sys_FloorHeater
 
     Public Property ResponseTime As Short
         Get
+            If Table_Version = 1 Then Return m_structFloorHeater.Response_Time
             Return m_structFloorHeater.ResponseTime
         End Get
         Set(value As Short)
-            m_structFloorHeater.ResponseTime = value
+            If Table_Version = 1 Then
+                m_structFloorHeater.Response_Time = value
+            Else
+                m_structFloorHeater.ResponseTime = value
+            End If
         End Set
     End Property
 
