@@ -157,14 +157,18 @@ Public Class Sys_Foggers
 
 
     Private Sub UpdateStructVer2(dg_table As DalnoMex.datagridTable)
-        ' Row positions must match UpdateDataGridVer2 with VentMode = 0. CByte throws for values
+        ' Row positions must match UpdateDataGridVer2. CByte throws for values
         ' outside 0..255.
-        m_structFoggers_New.Foog_Temp_Hyst = DiffToTransmit(CSng(dg_table(0, 1)))
-        m_structFoggers_New.Foog_Hum_Hyst = CSng(dg_table(1, 1))
-        m_structFoggers_New.FoggMinLevel = CByte(dg_table(2, 1))
-        m_structFoggers_New.FoggMaxLevel = CByte(dg_table(3, 1))
-        m_structFoggers_New.EnableRotation = CByte(dg_table(4, 1))
-        m_structFoggers_New.Fogg_Diff = DiffToTransmit(CSng(dg_table(5, 1)))
+        If VentMode = 0 Then
+            m_structFoggers_New.Foog_Temp_Hyst = DiffToTransmit(CSng(dg_table(0, 1)))
+            m_structFoggers_New.Foog_Hum_Hyst = CSng(dg_table(1, 1))
+            m_structFoggers_New.FoggMinLevel = CByte(dg_table(2, 1))
+            m_structFoggers_New.FoggMaxLevel = CByte(dg_table(3, 1))
+            m_structFoggers_New.EnableRotation = CByte(dg_table(4, 1))
+            m_structFoggers_New.Fogg_Diff = DiffToTransmit(CSng(dg_table(5, 1)))
+        Else
+            m_structFoggers_New.Foog_Hum_Hyst = CSng(dg_table(0, 1))
+        End If
     End Sub
 
     Public Overrides Function GetMinMaxValue(row_num As Integer, col_num As Integer, dt_table As System.Data.DataTable, ByVal UserUnitSettings As Object) As DalnoMex.NumricMinMaxValueObject
