@@ -90,7 +90,15 @@ Public Class Sys_HardwareChecklist
             ConvertDataFromCardAttributeToDataTable("LangKey_Alarm", dg_table, objCardObj, rowIndex)
         Next
 
-        AddRowToSecondaryMDTTable(rowIndex, rowIndex + m_listObjCardsData(CARD_KIND.RELAY).Count - 1, "LangKey_Relays", m_dtMDTTable.Rows(4)(12) & "=" & m_objConfigurator.TotalRelays, "", "", "", "", False)
+        ' Only relay cards of the five subtypes handled below add a row, so only those are counted.
+        Dim intRelayRows As Integer = 0
+        For Each objCardObj As CardAttribute In m_listObjCardsData(CARD_KIND.RELAY)
+            Select Case objCardObj.CardSubType
+                Case RelayCardType.NORMALLY_CLOSE, RelayCardType.OK_CURR_NO, RelayCardType.OK_EMER_NC, RelayCardType.NORMALLY_OPEN, RelayCardType.Vent_NO
+                    intRelayRows += 1
+            End Select
+        Next
+        AddRowToSecondaryMDTTable(rowIndex, rowIndex + intRelayRows - 1, "LangKey_Relays", m_dtMDTTable.Rows(4)(12) & "=" & m_objConfigurator.TotalRelays, "", "", "", "", False)
         ' A relay card adds a row only when its subtype is one of the five below; any other
         ' subtype adds none and does not move rowIndex.
         For Each objCardObj As CardAttribute In m_listObjCardsData(CARD_KIND.RELAY)
