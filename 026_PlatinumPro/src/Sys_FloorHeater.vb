@@ -226,9 +226,9 @@ Public Class Sys_FloorHeater
         Else
             m_structFloorHeater.Diff_Above_Heat = DiffToTransmit(GetValueFromGridByName(dg_table, "SysPar_VarHeat_Floor_LowOutputTemperatureDiff", 0, 0, Nothing))
             m_structFloorHeater.Diff_Below_Heat = DiffToTransmit(GetValueFromGridByName(dg_table, "SysPar_VarHeat_Floor_HighOutputTemperatureDiff", 0, 0, Nothing))
-            ' CByte rounds to the nearest whole number and throws OverflowException outside 0
-            ' to 255.
-            m_structFloorHeater.ResponseTime = CByte(GetValueFromGridByName(dg_table, "SysPar_VarFloorHeat_ResponseTime", 0, 0, Nothing))
+            ' CShort rounds to the nearest whole number and throws OverflowException outside the
+            ' Short range of the field.
+            m_structFloorHeater.ResponseTime = CShort(GetValueFromGridByName(dg_table, "SysPar_VarFloorHeat_ResponseTime", 0, 0, Nothing))
         End If
 
 

@@ -176,7 +176,7 @@ Public Class Sys_VariabletHeaters
                     If Me.Table_Version = 2 Then
                         dg_table.AddRow()
                         .Item(row_num, 0) = "SysPar_VarHeat_ResponseTime"
-                        .Item(Utilities.increase(row_num), 1) = Me.DiffToView(Me.ResponseTime)
+                        .Item(Utilities.increase(row_num), 1) = Me.ResponseTime
                     End If
                 Case Else
                     ' This mode test is repeated in UpdateStructFromDataTable and PrepareMDT. The
@@ -210,14 +210,13 @@ Public Class Sys_VariabletHeaters
             Case 1, 2
                 LowOutputTemperatureDiff = DiffToTransmit(Utilities.GetValueFromGridByName(dg_table, "SysPar_VarHeat_LowOutputTemperatureDiff", 0, 0, Nothing))
                 HighOutputTemperatureDiff = DiffToTransmit(Utilities.GetValueFromGridByName(dg_table, "SysPar_VarHeat_HighOutputTemperatureDiff", 0, 0, Nothing))
-                ' The heat mode is read back with GetRowNumFromGridByName, not with the value
-                ' lookup used for the other fields.
-                Me.HeatMode = CByte(Utilities.GetRowNumFromGridByName(dg_table, "SysPar_VarHeat_HeatMode", 0, Nothing))
+                ' The heat mode is read back with the same value lookup used for the other fields.
+                Me.HeatMode = CByte(Utilities.GetValueFromGridByName(dg_table, "SysPar_VarHeat_HeatMode", 0, 0, Nothing))
                 If Me.Table_Version = 2 Then
-                    ' CByte rounds to the nearest even whole number and throws OverflowException
-                    ' outside 0 to 255, so the grid value for ResponseTime is held to that range
-                    ' although the field is a Short.
-                    ResponseTime = CByte(Utilities.GetValueFromGridByName(dg_table, "SysPar_VarHeat_ResponseTime", 0, 0, Nothing))
+                    ' CShort rounds to the nearest even whole number and throws OverflowException
+                    ' outside the Short range, so the grid value for ResponseTime is held to the
+                    ' range of the field.
+                    ResponseTime = CShort(Utilities.GetValueFromGridByName(dg_table, "SysPar_VarHeat_ResponseTime", 0, 0, Nothing))
                 End If
             Case Else
                 ' Only the current mode's fields are read back. The other mode's fields keep the
@@ -228,7 +227,7 @@ Public Class Sys_VariabletHeaters
                 Else
                     DiffAboveHeat = DiffToTransmit(Utilities.GetValueFromGridByName(dg_table, "SysPar_VarHeat_Proportional_DiffAboveHeat", 0, 0, Nothing))
                     DiffBelowHeat = DiffToTransmit(Utilities.GetValueFromGridByName(dg_table, "SysPar_VarHeat_Proportional_DiffBelowHeat", 0, 0, Nothing))
-                    ResponseTime = CByte(Utilities.GetValueFromGridByName(dg_table, "SysPar_VarHeat_ResponseTime", 0, 0, Nothing))
+                    ResponseTime = CShort(Utilities.GetValueFromGridByName(dg_table, "SysPar_VarHeat_ResponseTime", 0, 0, Nothing))
                 End If
         End Select
     End Sub
