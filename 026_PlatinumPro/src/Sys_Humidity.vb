@@ -124,7 +124,7 @@ Public Class Sys_Humidity
                      ControllerType.Platinum_Pro_V4,
                      ControllerType.Platinum_Pro_Vip,
                      ControllerType.Platinum_Pro_Vip_SE
-                    m_intTableTotalRows = 8
+                    m_intTableTotalRows = 7
                 Case Else
                     m_intTableTotalRows = 4
             End Select
@@ -298,11 +298,11 @@ Public Class Sys_Humidity
                 Return m_objCheckValidationResult
             Case "SysPar_Hum_TreatmentDeviceNum"
                 ' The row above is the treatment row. A value of 2 selects from the exhaust list
-                ' and anything else from the tunnel list. The cell value is used directly as an
-                ' index into that list.
+                ' when exhaust fans are connected, and anything else from the tunnel list. The cell
+                ' value is used directly as an index into that list.
                 Dim isExhaust As Object = m_objCheckValidationResult.CheckValidationChanges.Rows(row_num - 1)(1)
                 m_objCheckValidationResult.CheckValidationChanges.Rows(row_num)(col_num) = value
-                If isExhaust = 2 Then
+                If isExhaust = 2 AndAlso m_objDevicesGroupsManager.NumberOfDevicesConnectedInGroup(DeviceGroupsNames.ExhaustFan, TypeOfIO.Relay) > 0 Then
                     m_objSelectedFanId.DeviceID = m_intComboListExFan(value)
                 Else
                     m_objSelectedFanId.DeviceID = m_intComboListTunnelFan(value)
@@ -325,11 +325,15 @@ Public Class Sys_Humidity
                             CType(help_array, Object(,))(row_num, col_num) = value
                         End If
                         m_objCheckValidationResult.CheckValidationChanges.Rows(row_num)(col_num) = value
-                        ' Choosing exhaust resets the device combo to index 0 and selects the
-                        ' first exhaust fan. The exhaust list must hold at least one fan,
-                        ' otherwise indexing it throws.
+                        ' Grid value 2 resets the device combo to index 0 and selects the first
+                        ' exhaust fan, or the first tunnel fan when no exhaust fan is connected.
+                        ' The chosen list must hold at least one fan, otherwise indexing it throws.
                         m_objCheckValidationResult.CheckValidationChanges.Rows(row_num + 1)(col_num) = 0 'Need to set to choose index 0 here as Self changing Combo relates to the other Combo and is not notised by UpdateSelectedDeviceID() event
-                        m_objSelectedFanId.DeviceID = m_intComboListExFan(CByte(m_objCheckValidationResult.CheckValidationChanges.Rows(row_num + 1)(col_num)))
+                        If m_objDevicesGroupsManager.NumberOfDevicesConnectedInGroup(DeviceGroupsNames.ExhaustFan, TypeOfIO.Relay) = 0 Then
+                            m_objSelectedFanId.DeviceID = m_intComboListTunnelFan(CByte(m_objCheckValidationResult.CheckValidationChanges.Rows(row_num + 1)(col_num)))
+                        Else
+                            m_objSelectedFanId.DeviceID = m_intComboListExFan(CByte(m_objCheckValidationResult.CheckValidationChanges.Rows(row_num + 1)(col_num)))
+                        End If
                     Case 3
                         If CType(help_array, Object(,)) IsNot Nothing Then
                             CType(help_array, Object(,))(row_num, col_num) = value
