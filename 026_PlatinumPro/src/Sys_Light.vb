@@ -332,7 +332,9 @@ Public Class Sys_Light
         If CheckDefaultValidation(value) <> CheckValidErrorCodes.OK Then
             ' help_array holds the last accepted value of each cell and is updated on every
             ' accepted edit below.
-            m_objCheckValidationResult.CheckValidationChanges.Rows(row_num).Item(col_num) = help_array(row_num, col_num)
+            If help_array IsNot Nothing Then
+                m_objCheckValidationResult.CheckValidationChanges.Rows(row_num).Item(col_num) = help_array(row_num, col_num)
+            End If
             Return m_objCheckValidationResult
         End If
         Dim field_name() As String = TableDataBeforeChange.Rows(row_num)(0).ToString.Split(".")
