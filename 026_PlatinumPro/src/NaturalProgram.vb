@@ -329,14 +329,13 @@ Public Class NaturalProgram
     End Sub
 
     Public Overrides Sub UpdateStruct(ByRef dg_table As datagridTable, Optional ByRef AbortTransmit As Boolean = False)
-        UpdateStructCondition(dg_table)
-        UpdateStructOperation(dg_table)
+        UpdateStructCondition(dg_table, AbortTransmit)
+        UpdateStructOperation(dg_table, AbortTransmit)
     End Sub
 
-    Protected Overridable Sub UpdateStructCondition(ByRef dg_table As datagridTable)
-        ' An exception is logged and swallowed. Fields assigned before the failing cell keep
-        ' their new values, and the rest keep their old ones. Conditions and operations are
-        ' updated in separate calls, so a bad cell in one part does not stop the other.
+    Protected Overridable Sub UpdateStructCondition(ByRef dg_table As datagridTable, ByRef AbortTransmit As Boolean)
+        ' An exception is logged and AbortTransmit is set, so the partly updated structure is
+        ' not sent. Conditions and operations are updated in separate calls.
         Try
 
             m_structNaturalProgram.NATURAL_CONDITIONS.From_Day = CShort(dg_table(0, 1))
@@ -353,11 +352,12 @@ Public Class NaturalProgram
             m_structNaturalProgram.NATURAL_CONDITIONS.Min_Speed_For_Tunnel_Temp = WindSpeedTransmit(CSng(dg_table(8, 1)))
         Catch ex As Exception
             WriteErrorToFile("NaturalProgram", "UpdateStructCondition", CByte(m_intControllerID), m_intTableCommandID, ex.ToString)
+            AbortTransmit = True
         End Try
 
     End Sub
 
-    Protected Overridable Sub UpdateStructOperation(ByRef dg_table As datagridTable)
+    Protected Overridable Sub UpdateStructOperation(ByRef dg_table As datagridTable, ByRef AbortTransmit As Boolean)
         Try
 
             m_structNaturalProgram.NATURAL_OPERATIONS.Low_Temp_Target_Diff = DiffToTransmit(CSng(dg_table(9, 1)))
@@ -381,6 +381,7 @@ Public Class NaturalProgram
 
         Catch ex As Exception
             WriteErrorToFile("NaturalProgram", "UpdateStructOperation", CByte(m_intControllerID), m_intTableCommandID, ex.ToString)
+            AbortTransmit = True
         End Try
 
     End Sub

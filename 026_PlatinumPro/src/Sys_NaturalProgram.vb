@@ -236,7 +236,7 @@ Public Class Sys_NaturalProgram
 
     Public Overrides Sub UpdateStruct(ByRef dg_table As datagridTable, Optional ByRef AbortTransmit As Boolean = False)
         ' On an exception, fields assigned before the failing line keep their new values and later
-        ' fields keep their old ones. The error is only logged.
+        ' fields keep their old ones. The error is logged and AbortTransmit is set.
         Try
             ' Convert.ToByte throws for values outside 0..255.
             m_structNaturalSet.NaturalInTunnel = Convert.ToByte(DalnoMex.Utilities.GetValueFromGridByName(dg_table, "SysPar_NaturalEnt_EnableNaturaleTun", 0, 0))
@@ -253,6 +253,7 @@ Public Class Sys_NaturalProgram
             m_structNaturalSet.WindRainHighSpd = WindSpeedTransmit(Convert.ToSingle(DalnoMex.Utilities.GetValueFromGridByName(dg_table, "SysPar_WindRain_HighWindSpeedRain", 0, 0)))
         Catch ex As Exception
             Utilities.WriteErrorToFile("SysNaturalProgram", "UpdateStruct", m_intControllerID, m_intTableCommandID, ex.ToString(), 0, )
+            AbortTransmit = True
         End Try
 
     End Sub
