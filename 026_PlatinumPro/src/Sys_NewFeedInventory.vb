@@ -42,7 +42,10 @@ Public Class Sys_NewFeedInventory
 
     Public Property ActiveFeedBin() As ActiveFeedBin
         Get
-            Return CByte(m_intActiveSilo)
+            If m_intActiveSilo = 0 OrElse m_intActiveSilo = m_objDevicesGroupsManager.NONE_DEVICE_ID Then
+                Return ActiveFeedBin.None
+            End If
+            Return CType(m_objDevicesGroupsManager.DeviceNumber(m_intActiveSilo), ActiveFeedBin)
         End Get
         Set(ByVal value As ActiveFeedBin)
             Dim objDeviceID As DeviceID
@@ -128,6 +131,7 @@ Public Class Sys_NewFeedInventory
 
     Protected Overrides Sub CopyDataForReceive()
         Dim index As Short = 1
+        m_listObjSiloData.Clear()
         For num As Short = 1 To m_intNumberOfSilos
             ' Each record starts from default values so that nothing from the previous silo
             ' carries over.
