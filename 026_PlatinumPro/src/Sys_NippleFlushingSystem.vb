@@ -79,8 +79,8 @@ Public Class Sys_NippleFlushingSystem
         End If
 
         ' Ranges: temperature 20 to 70 in display units, flushing time 0 to 250, delay 1 to 999.
-        ' Row 3 (before sunrise) is taken without a range check. Any other row is checked against
-        ' 0 to 0.
+        ' Row 3 (before sunrise) is checked only against the Short range it is stored in. Any other
+        ' row is checked against 0 to 0.
         Select Case row_num
             Case 0
                 min_value = TempToView(20)
@@ -92,9 +92,8 @@ Public Class Sys_NippleFlushingSystem
                 min_value = 1
                 max_value = 999
             Case 3
-                m_objCheckValidationResult.CheckValidationChanges.Rows(row_num).Item(col_num) = value
-                help_array(row_num, col_num) = value
-                Return m_objCheckValidationResult
+                min_value = Short.MinValue
+                max_value = Short.MaxValue
         End Select
 
 
