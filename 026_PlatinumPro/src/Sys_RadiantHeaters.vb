@@ -357,7 +357,7 @@ Public Class Sys_RadiantHeaters
 
                 ' Capture the previous setting before the grid value overwrites RadLowSet below;
                 ' the check on heaters 2 to 24 depends on this order.
-                RadLowSet_Temp = (m_structRadiantHeaters.RadLowSet <> 0)
+                RadLowSet_Temp = (m_structRadiantHeaters.RadLowSet = 1)
                 m_structRadiantHeaters.High_Rad_Diff = DiffToTransmit(GetValueFromGridByName(dg_table, "SysPar_RadHeat_High_Rad_Diff"))
                 m_structRadiantHeaters.Ignition_Rad_Time = GetValueFromGridByName(dg_table, "SysPar_RadHeat_Ignition_Rad_Time")
                 ' Stored as read from the grid. The check below compares it with 1, and the same
@@ -365,7 +365,7 @@ Public Class Sys_RadiantHeaters
                 m_structRadiantHeaters.RadLowSet = GetValueFromGridByName(dg_table, "SysPar_RadHeat_Individual")
                 m_structRadiantHeaters.Rad_Diff_New(0) = DiffToTransmit(GetValueFromGridByName(dg_table, "Rad_Diff_1"))
 
-                ' Rows 2 to 24 are read only when the setting was already nonzero before this
+                ' Rows 2 to 24 are read only when the setting was already 1 before this
                 ' update and is 1 now. InsertDataToTableRows adds those rows only when RadLowSet
                 ' was 1, so after a switch from 0 to 1 the struct keeps its stored values for
                 ' heaters 2 to 24. After a switch from 1 to 0 those values are also kept and are
