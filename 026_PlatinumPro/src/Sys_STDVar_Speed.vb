@@ -162,7 +162,7 @@ Public Class Sys_STDVar_Speed
                     m_objNumricMinMaxValue.MinValue = DiffToView(-20.0F)
                 ElseIf tmp_string = "SysPar_STDVar_Speed_MV_Day_New" OrElse tmp_string = "Sys_SpeedFan_struct_MV_Day" Then
                     m_objNumricMinMaxValue.MaxValue = CInt(999)
-                    m_objNumricMinMaxValue.MinValue = CInt(-7)
+                    m_objNumricMinMaxValue.MinValue = CInt(0)
                 End If
         End Select
         Return m_objNumricMinMaxValue
