@@ -540,12 +540,30 @@ Public Class Sys_StaticPressure
 			m_structSysPressure.EmergecyOpen = dg_table.Item(5, 1)
 			m_structSysPressure.STD_MinTunLevel = dg_table.Item(6, 1)
 			m_structSysPressure.TR_Start_Fan = dg_table.Item(7, 1)
-			' Row 8 holds an index into m_listTunnelFan. An index outside 0 to Count - 1 throws
-			' ArgumentOutOfRangeException instead of storing a device id.
-			m_structSysPressure.SecondPressureFanVer2 = m_listTunnelFan(dg_table.Item(8, 1))
+			If Table_Version = DalnoMex.TableVersion.Ver_1 Then
+				' VER_1 rows 8 to 10 hold the motor key text, produce time and second fan text.
+				m_structSysPressure.Motor = CByte(CStr(dg_table.Item(8, 1)).Replace("LangKey_SlowFast", ""))
+				m_structSysPressure.Press_Produce_Time = dg_table.Item(9, 1)
+				m_structSysPressure.SecondPressureFan = Parse2ndPressureString(CStr(dg_table.Item(10, 1)))
+			Else
+				' Row 8 holds an index into m_listTunnelFan. An index outside 0 to Count - 1 throws
+				' ArgumentOutOfRangeException instead of storing a device id.
+				m_structSysPressure.SecondPressureFanVer2 = m_listTunnelFan(dg_table.Item(8, 1))
+			End If
 		End If
 
 	End Sub
+
+	''' <summary>
+	''' Reads back the text written by Get2ndPressureString, or a plain number. Other text keeps the
+	''' current value.
+	''' </summary>
+	Private Function Parse2ndPressureString(ByVal text As String) As Byte
+		If text = "LangKey_NONE" Then Return 0
+		If text IsNot Nothing AndAlso text.Contains("||") Then text = text.Substring(text.LastIndexOf("||") + 2)
+		If IsNumeric(text) Then Return CByte(text)
+		Return m_structSysPressure.SecondPressureFan
+	End Function
 
 	''' <summary>
 	''' Update a structure according to the data table
@@ -626,7 +644,7 @@ Public Class Sys_StaticPressure
 					'We get the max number of rows for combox box from the number of options in MDT
 
 					'Used to get the maximum number of options for a drop down list.  rows start at 0 therefore we have to take 1 from the number of options to get the maximum number of options for the drop down list.
-					m_objNumricMinMaxValue.MaxValue = dt_table(row_num - 1)(col_num)
+					m_objNumricMinMaxValue.MaxValue = dt_table.Rows(row_num - 1)(col_num)
 
 					'Used to get the first option of the dropdown list.
 

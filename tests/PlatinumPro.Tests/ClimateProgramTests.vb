@@ -131,4 +131,25 @@ Public Class ClimateProgramTests
         ' Stored as 3 (tunnel fan) with the first tunnel fan.
         Assert.Equal(New Byte() {4, 3}.Concat(BitConverter.GetBytes(lstFans(0).v)).ToArray(), objController.Tables(134))
     End Sub
+
+    <Fact>
+    Public Sub TheVersion1StaticPressureSavesTheMotorAndTheSecondFanItShowsAsText()
+        ' Version 1, not in V mode: twelve bytes from the side vent to the attic opening, the second
+        ' pressure fan (22, an exhaust fan), a spare byte, the emergency delay (a Short) and two
+        ' temperatures. Rows 8 to 10 show the motor and the second fan as text, the produce time between.
+        Dim data As Byte() = New Byte() {0, 1, 2, 3, 4, 5, 6, 7, 8, 9, 10, 11, 22, 0, 30, 0}.Concat(New Byte(7) {}).ToArray()
+        Dim objController As New ControllerMemory
+        objController.Tables(105) = data
+        Dim objTable As New Sys_StaticPressure
+        objTable.InitializeTable(InstallationTests.Installed(objTable, objController, 105, data.Length, 1, New cProgramConfigData(11), InstallationTests.Devices(New Dictionary(Of Short, Short) From {{5, 2}, {6, 4}})))
+        objTable.TableSize = data.Length
+        Assert.True(objTable.ReadData(5))
+        objTable.CopyData(DataDirection.DATA_TO_PC)
+        Dim dg = Grid(objTable)
+        Assert.Equal("LangKey_SlowFast1", dg(8, 1))
+        dg(9, 1) = "12"
+        Send(objTable, dg)
+        data(10) = 12
+        Assert.Equal(data, objController.Tables(105))
+    End Sub
 End Class
