@@ -237,44 +237,44 @@ Public Class Sys_StirFanProgram
             For sensorProgIndex As Integer = 0 To m_structSensorPropgram.Length - 1
 
                 .AddRow()
-                .Item(i, 0) = "Sys_StirFanProgram_C_TempDiffToOper"
+                .Item(i, 0) = "Sys_StirFanProgram_" & m_strArraySensorProgramHeaderLetters(sensorProgIndex) & "_TempDiffToOper"
                 .Item(increase(i), 1) = DiffToView(m_structSensorPropgram(sensorProgIndex).TempDiffToOperate)
 
                 .AddRow()
-                .Item(i, 0) = "Sys_StirFanProgram_C_DiffBetweenSensorNumber"
+                .Item(i, 0) = "Sys_StirFanProgram_" & m_strArraySensorProgramHeaderLetters(sensorProgIndex) & "_DiffBetweenSensorNumber"
                 .Item(increase(i), 1) = m_structSensorPropgram(sensorProgIndex).DiffBetweenSensorNumber(0)
                 .AddRow()
-                .Item(i, 0) = "Sys_StirFanProgram_C_DiffBetweenSensorNumber2"
+                .Item(i, 0) = "Sys_StirFanProgram_" & m_strArraySensorProgramHeaderLetters(sensorProgIndex) & "_DiffBetweenSensorNumber2"
                 .Item(increase(i), 1) = m_structSensorPropgram(sensorProgIndex).DiffBetweenSensorNumber(1)
                 .AddRow()
-                .Item(i, 0) = "Sys_StirFanProgram_C_CycleOnTime"
+                .Item(i, 0) = "Sys_StirFanProgram_" & m_strArraySensorProgramHeaderLetters(sensorProgIndex) & "_CycleOnTime"
                 .Item(increase(i), 1) = m_structSensorPropgram(sensorProgIndex).CycleOnTime
                 .AddRow()
-                .Item(i, 0) = "Sys_StirFanProgram_C_CycleOffTime"
+                .Item(i, 0) = "Sys_StirFanProgram_" & m_strArraySensorProgramHeaderLetters(sensorProgIndex) & "_CycleOffTime"
                 .Item(increase(i), 1) = m_structSensorPropgram(sensorProgIndex).CycleOffTime
                 .AddRow()
 
                 ' ToLvl must stay the next row, because validation reads row_num + 1 from here.
-                .Item(i, 0) = "Sys_StirFanProgram_C_FromLvl"
+                .Item(i, 0) = "Sys_StirFanProgram_" & m_strArraySensorProgramHeaderLetters(sensorProgIndex) & "_FromLvl"
                 .Item(increase(i), 1) = m_structSensorPropgram(sensorProgIndex).FromLevel
                 .AddRow()
-                .Item(i, 0) = "Sys_StirFanProgram_C_ToLvl"
+                .Item(i, 0) = "Sys_StirFanProgram_" & m_strArraySensorProgramHeaderLetters(sensorProgIndex) & "_ToLvl"
                 .Item(increase(i), 1) = m_structSensorPropgram(sensorProgIndex).ToLevel
                 .AddRow()
-                .Item(i, 0) = "Sys_StirFanProgram_C_FromTime"
+                .Item(i, 0) = "Sys_StirFanProgram_" & m_strArraySensorProgramHeaderLetters(sensorProgIndex) & "_FromTime"
                 .Item(increase(i), 1) = FromNumToTime(CInt(m_structSensorPropgram(sensorProgIndex).FromTime))
                 .AddRow()
-                .Item(i, 0) = "Sys_StirFanProgram_C_ToTime"
+                .Item(i, 0) = "Sys_StirFanProgram_" & m_strArraySensorProgramHeaderLetters(sensorProgIndex) & "_ToTime"
                 .Item(increase(i), 1) = FromNumToTime(CInt(m_structSensorPropgram(sensorProgIndex).ToTime))
                 .AddRow()
-                .Item(i, 0) = "Sys_StirFanProgram_C_StopDurFanOper"
+                .Item(i, 0) = "Sys_StirFanProgram_" & m_strArraySensorProgramHeaderLetters(sensorProgIndex) & "_StopDurFanOper"
                 .Item(increase(i), 1) = m_structSensorPropgram(sensorProgIndex).StopDuringFanOperation
                 .AddRow()
                 ' MaxVarStirFanSpd must stay the next row for the same reason.
-                .Item(i, 0) = "Sys_StirFanProgram_C_MinVarStirFanSpd"
+                .Item(i, 0) = "Sys_StirFanProgram_" & m_strArraySensorProgramHeaderLetters(sensorProgIndex) & "_MinVarStirFanSpd"
                 .Item(increase(i), 1) = m_structSensorPropgram(sensorProgIndex).MinStirFanSpeed
                 .AddRow()
-                .Item(i, 0) = "Sys_StirFanProgram_C_MaxVarStirFanSpd"
+                .Item(i, 0) = "Sys_StirFanProgram_" & m_strArraySensorProgramHeaderLetters(sensorProgIndex) & "_MaxVarStirFanSpd"
                 .Item(increase(i), 1) = m_structSensorPropgram(sensorProgIndex).MaxStirFanSpeed
 
             Next

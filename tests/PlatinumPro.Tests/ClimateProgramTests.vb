@@ -152,4 +152,20 @@ Public Class ClimateProgramTests
         data(10) = 12
         Assert.Equal(data, objController.Tables(105))
     End Sub
+
+    <Fact>
+    Public Sub TheStirFanSensorProgramsAreSavedEachUnderItsOwnLetter()
+        ' Five 30-byte records: heater, minimum ventilation, then sensor programs C, D and E. A record
+        ' holds 10 bytes, then the cycle on and off times (Shorts) and the rest.
+        Dim data(149) As Byte
+        data(2 * 30 + 10) = 40 : data(3 * 30 + 10) = 50 : data(4 * 30 + 10) = 60
+        Dim objTable As New Sys_StirFanProgram
+        Dim objController = Open(objTable, 164, data, 1)
+        Dim dg = Grid(objTable)
+        dg.ColumnName(0) = "key"
+        dg(GetRowNumFromGridByName(dg, "Sys_StirFanProgram_D_CycleOnTime"), 1) = "55"
+        Send(objTable, dg)
+        data(3 * 30 + 10) = 55
+        Assert.Equal(data, objController.Tables(164))
+    End Sub
 End Class
