@@ -388,7 +388,7 @@ Public Class Sys_VentAndCurtainLevels
         Utilities.ElementConverterA(conv_buf, m_structSysCurtain.Curtain_Step, data_direction, index)
         Utilities.ElementConverterA(conv_buf, m_structSysCurtain.Stage_Delay, data_direction, index)
 
-        Utilities.ElementConverterA(conv_buf, m_structSysCurtain.CurtRelayLock, data_direction, index)
+        Utilities.ElementConverterA(conv_buf, m_structSysCurtain.Curt_Relay_Lock, data_direction, index)
         Utilities.ElementConverterA(conv_buf, m_structSysCurtain.Attic_To_Level, data_direction, index)
         Utilities.ElementConverterA(conv_buf, m_structSysCurtain.Inlet2_Level, data_direction, index)
         Utilities.ElementConverterA(conv_buf, m_structSysCurtain.Inlet2_Calib, data_direction, index)
@@ -777,8 +777,8 @@ Public Class Sys_VentAndCurtainLevels
             Case 1, 65
 
                 m_structSysCurtain.Curtain_Step = CByte(dg_table.GetValueFromGridByName("SysPar_Curts_NumStepsCurtsCalibration", 0))
-                m_structSysCurtain.TR_Curt_Stop_Fan = CByte(dg_table.GetValueFromGridByName("SysPar_Curts_StopFansCurtMove", 0))
-                m_structSysCurtain.Inlet2_Day = CByte(dg_table.GetValueFromGridByName("SysPar_Curts_FirstDaySecDayOpen", 0))
+                m_structSysCurtain.TR_Curt_Stop_Fan = CShort(dg_table.GetValueFromGridByName("SysPar_Curts_StopFansCurtMove", 0))
+                m_structSysCurtain.Inlet2_Day = CShort(dg_table.GetValueFromGridByName("SysPar_Curts_FirstDaySecDayOpen", 0))
                 m_structSysCurtain.Inlet2_Level = CByte(dg_table.GetValueFromGridByName("SysPar_Curts_FirstLvlSecDayOpen", 0))
                 m_structSysCurtain.Inlet2_Calib = CByte(dg_table.GetValueFromGridByName("SysPar_Curts_NumStepsVentCalibration", 0))
                 m_structSysCurtain.Power_Up_Calib = CByte(dg_table.GetValueFromGridByName("SysPar_Curts_VentCalobratePowerUp", 0))
@@ -794,10 +794,10 @@ Public Class Sys_VentAndCurtainLevels
                     ' TR_Curt_Stop_Fan is read only for memory versions below v17, and Temp_Choice
                     ' only from v18.
                     If m_intMemoryVersion < MemoryVersions.v17 Then
-                        m_structSysCurtain.TR_Curt_Stop_Fan = CByte(dg_table.GetValueFromGridByName("SysPar_Curts_StopFansCurtMove", 0))
+                        m_structSysCurtain.TR_Curt_Stop_Fan = CShort(dg_table.GetValueFromGridByName("SysPar_Curts_StopFansCurtMove", 0))
                     End If
 
-                    m_structSysCurtain.Inlet2_Day = CByte(dg_table.GetValueFromGridByName("SysPar_Curts_FirstDaySecDayOpen", 0))
+                    m_structSysCurtain.Inlet2_Day = CShort(dg_table.GetValueFromGridByName("SysPar_Curts_FirstDaySecDayOpen", 0))
                     m_structSysCurtain.Inlet2_Level = CByte(dg_table.GetValueFromGridByName("SysPar_Curts_FirstLvlSecDayOpen", 0))
                     m_structSysCurtain.Attic_Min_Temp = MyBase.TempToTransmit(CSng(dg_table.GetValueFromGridByName("SysPar_Att_MinAtticTempOperate", 0)))
                     m_structSysCurtain.Attic_To_Level = CByte(dg_table.GetValueFromGridByName("SysPar_Att_OperateToLevel", 0))
@@ -830,7 +830,7 @@ Public Class Sys_VentAndCurtainLevels
             Case 1, 65
 
                 m_structSysCurtain.Curtain_Step = CByte(dg_table.GetValueFromGridByName("SysPar_Curts_NumStepsCurtsCalibration", 0))
-                m_structSysCurtain.TR_Curt_Stop_Fan = CByte(dg_table.GetValueFromGridByName("SysPar_Curts_StopFansCurtMove", 0))
+                m_structSysCurtain.TR_Curt_Stop_Fan = CShort(dg_table.GetValueFromGridByName("SysPar_Curts_StopFansCurtMove", 0))
                 m_structSysCurtain.Inlet2_Day = CShort(dg_table.GetValueFromGridByName("SysPar_Curts_FirstDaySecDayOpen", 0))
                 m_structSysCurtain.Inlet2_Level = CByte(dg_table.GetValueFromGridByName("SysPar_Curts_FirstLvlSecDayOpen", 0))
                 m_structSysCurtain.Inlet2_Calib = CByte(dg_table.GetValueFromGridByName("SysPar_Curts_NumStepsVentCalibration", 0))
@@ -883,7 +883,7 @@ Public Class Sys_VentAndCurtainLevels
 
     Private Sub UpdateStructStandard(dg_table As DalnoMex.datagridTable)
 
-        m_structSysCurtain.Inlet2_Calib = CByte(dg_table.GetValueFromGridByName("SysPar_Curts_NumStepsCurtsCalibration", 0))
+        m_structSysCurtain.Inlet2_Calib = CByte(dg_table.GetValueFromGridByName("Sys_CurtainsSetup_Struct.Inlet2_Calib", 0))
         m_structSysCurtain.Power_Up_Calib = dg_table.Item(DalnoMex.Utilities.GetRowNumFromGridByName(dg_table, "Sys_CurtainsSetup_Struct.Power_Up_Calib", 0), 1)
 
         Me.m_structSysCurtain.Attic_Min_Temp = MyBase.TempToTransmit(CSng(dg_table.GetValueFromGridByName("Sys_CurtainsSetup_Struct.AtticMinTemp_STD", 0)))

@@ -21,4 +21,23 @@ Public Class CurtainSettingTests
         Assert.Equal(New Byte() {44, 1, 15, 7}, objController.Tables(162))
     End Sub
 
+    <Fact>
+    Public Sub TheVersion2CurtainSetupIsReadAndSentBackUnchanged()
+        ' One version 2 record (its size as InitializeTable gives it): the zone inlet block, then
+        ' the attic and curtain fields, the relay lock among them.
+        Dim objController As New ControllerMemory
+        Dim objTable As New Sys_VentAndCurtainLevels
+        Dim objDevices = InstallationTests.Devices(New Dictionary(Of Short, Short) From {{5, 2}, {6, 4}})
+        objTable.InitializeTable(InstallationTests.Installed(objTable, objController, &H6E, 0, 2, New cProgramConfigData(Memory_Version.VER17), objDevices))
+        Dim data As Byte() = Enumerable.Range(1, objTable.TableSize).Select(Function(i) CByte(i)).ToArray()
+        objController.Tables(&H6E) = data
+        objTable.TableSize = data.Length
+
+        Assert.True(objTable.ReadData(5))
+        objTable.CopyData(DataDirection.DATA_TO_PC)
+        objTable.CopyData(DataDirection.DATA_TO_CONTROLLER)
+        Assert.True(objTable.TransmitData(5))
+        Assert.Equal(data, objController.Tables(&H6E))
+    End Sub
+
 End Class
