@@ -121,19 +121,19 @@ Public Class Sys_VentAndCurtainLevelsTableVer7
 
     Public Property AbsMinPosition() As Byte
         Get
-            Return m_structSysCurtain.[AbsMinPosition]
+            Return m_structZoneInletSet.AbsMinPosition
         End Get
         Set(ByVal value As Byte)
-            m_structSysCurtain.[AbsMinPosition] = value
+            m_structZoneInletSet.AbsMinPosition = value
         End Set
     End Property
 
     Public Property MotorDelay() As UInteger
         Get
-            Return m_structSysCurtain.MotorDelay
+            Return m_structZoneInletSet.MotorDelay
         End Get
         Set(ByVal value As UInteger)
-            m_structSysCurtain.MotorDelay = value
+            m_structZoneInletSet.MotorDelay = value
         End Set
     End Property
 
@@ -410,10 +410,9 @@ Public Class Sys_VentAndCurtainLevelsTableVer7
     Protected Overridable Function GetAtticStopFanDeviceString() As String
         Dim FanNumber As UInt32 = 0
         ' A zero id skips the device lookup and yields GetRelayLanguageString(0).
-        If m_structSysCurtain.[Attic_Stop_Fan] > 0 Then
-            FanNumber = m_objDevicesGroupsManager.DeviceNumber(m_structSysCurtain.[Attic_Stop_Fan])
+        If m_structSysCurtain.[Attic_Stop_Fan_New] > 0 Then
+            FanNumber = m_objDevicesGroupsManager.DeviceNumber(m_structSysCurtain.[Attic_Stop_Fan_New])
         End If
-        FanNumber += m_structSysCurtain.[Attic_Stop_Fan]
         Return GetRelayLanguageString(FanNumber)
     End Function
     Protected Overridable Sub UpdateCurtainSetInGrid(ByRef dg_table As DalnoMex.datagridTable, ByRef row_num As Integer, ByRef combo_row_index As Integer, ByRef header_row_index As Integer, ByRef Decimal_row_index As Integer)
@@ -545,8 +544,15 @@ Public Class Sys_VentAndCurtainLevelsTableVer7
         ' Row 8 is the ninth row built by UpdateCurtainSetInGridStandard, the attic stop-fan row,
         ' with its two blank rows counted. Adding or removing a row above it there moves this read
         ' onto a different field.
-        m_structSysCurtain.[Attic_Stop_Fan_New] = dg_table.Item(8, 1, -1)
+        m_structSysCurtain.[Attic_Stop_Fan_New] = FanIdFromKeyName(dg_table.Item(8, 1, -1))
     End Sub
+
+    Private Function FanIdFromKeyName(ByVal keyName As Object) As Integer
+        For Each id As Integer In m_listFans
+            If CStr(m_objDevicesGroupsManager.GroupKeyName(id)) = CStr(keyName) Then Return id
+        Next
+        Return m_structSysCurtain.[Attic_Stop_Fan_New]
+    End Function
 
     Protected Overridable Sub SetAtticStopFanDeviceCombo(ByVal AtticStopFanRow As Integer, ByRef dg_display As DalnoMex.datagridDisplay)
         Dim j As UInt32
@@ -628,12 +634,10 @@ Public Class Sys_VentAndCurtainLevelsTableVer7
         ' example, a maximum of 30 with DiffToView(0.5) = 0.5 gives 29.5. In Precision mode the
         ' limit equals the maximum.
         If m_enumVentMode = DalnoMex.VentMode.Standard Then
-            row(1) -= DiffToView(0.5)
+            objNumricMinMaxValue.MaxValue = row(1) - DiffToView(0.5)
         Else
-            row(1) = row(1)
+            objNumricMinMaxValue.MaxValue = row(1)
         End If
-
-        objNumricMinMaxValue.MaxValue = row(1)
         Return objNumricMinMaxValue
     End Function
 
@@ -738,7 +742,9 @@ Public Class Sys_VentAndCurtainLevelsTableVer7
 
         ' Values that fail the base check are reverted before any range check is made.
         If Not MyBase.CheckDefaultValidation(value) = DalnoMex.CheckValidErrorCodes.ValidSuccess Then
-            m_objCheckValidationResult.CheckValidationChanges.Rows(row_num).Item(col_num) = help_array(row_num, col_num)
+            If Not help_array Is Nothing Then
+                m_objCheckValidationResult.CheckValidationChanges.Rows(row_num).Item(col_num) = help_array(row_num, col_num)
+            End If
             Return m_objCheckValidationResult
         End If
 
