@@ -136,6 +136,7 @@ Public Class Sys_WaterAndFeed
         End If
         m_intSelectedFeedDays(0) = m_structWaterAndFeed.FeedWeek
         m_intSelectedFeedDays(1) = m_structWaterAndFeed.FeedDays
+        m_intSelectedDays.Clear()
         SetSelectedCycleMode()
         ' These snapshots let SetRowsAndColsNum and ConvertDataFromStructureToDataTable restore
         ' the received state. They must be taken after SetSelectedCycleMode has filled
@@ -428,7 +429,7 @@ Public Class Sys_WaterAndFeed
         Dim field_name As String = CType(TableDataBeforeChange.Rows(row_num)(0), String).ToString.Split(".")(0)
         If field_name = "SysPar_WaterFeed_DayCycle" Then
             m_enumCycleDays = CDbl(value) + 1
-            m_structWaterAndFeed.FeedCycle = CDbl(value) + 1
+            m_structWaterAndFeed.FeedCycle = CDbl(value)
             m_objCheckValidationResult.CheckValidationChanges.Rows(row_num).Item(1) = value
             Dim tmp_val As String = value
             ' Matching is on the raw text. "2" selects a 3-day cycle, but "2.0" or "02" matches no
@@ -447,9 +448,9 @@ Public Class Sys_WaterAndFeed
                     Next
                 Case CStr(CycleDays._2_Days - 1), CStr(CycleDays._3_Days - 1), CStr(CycleDays._4_Days - 1),
                      CStr(CycleDays._5_Days - 1), CStr(CycleDays._6_Days - 1)
-                    ' Rows are rebuilt only when the new day count equals the count held before
-                    ' this edit.
-                    If tmpday = m_enumCycleDays Then
+                    ' Rows are rebuilt only when the new day count differs from the count held
+                    ' before this edit.
+                    If tmpday <> m_enumCycleDays Then
                         haschanged = True
                         m_enumCycleMode = FeedCycleModes.DAY_CYCLE
                         m_intSelectedDays.Clear()
@@ -498,7 +499,7 @@ Public Class Sys_WaterAndFeed
 
                     End If
                 Case CStr(CycleDays.Week - 1)
-                    If tmpday = m_enumCycleDays Then
+                    If tmpday <> m_enumCycleDays Then
                         m_enumCycleMode = FeedCycleModes.WEEK_CYCLE
                         haschanged = True
                         m_intSelectedDays.Clear()
