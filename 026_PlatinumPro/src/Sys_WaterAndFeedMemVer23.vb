@@ -246,12 +246,13 @@ Public Class Sys_WaterAndFeedMemVer23
 
         End Select
 
+        m_intSelectedDays.Clear()
         If m_enumCycleMode <> FeedCycleModes.Daily Then
 
             Dim daySelected As Integer
             For i As Integer = 1 To m_enumCycleDays
                 ' Bit i - 1 of the mask is day i. For example, a mask of 5 (binary 101) on a 3-day
-                ' cycle gives 1, 0, 1. Values are appended, and the list is not cleared here.
+                ' cycle gives 1, 0, 1. The list is cleared above and then filled in day order.
                 daySelected = (m_intSelectedFeedDays(m_enumCycleMode) >> (i - 1)) And 1
                 m_intSelectedDays.Add(daySelected)
             Next
