@@ -287,6 +287,7 @@ Public Class Sys_WaterAndFeed_Breeder
             End If
 		Catch ex As Exception
 			WriteErrorToFile("Sys_WaterAndFeed_Breeder", "UpdateStruct", m_intControllerID, m_intTableCommandID, ex.ToString)
+			AbortTransmit = True
 		End Try
 	End Sub
 	Public Overrides Sub UpdateStructFromDataTable(ByRef dg_table As datagridTable)
