@@ -100,7 +100,7 @@ Public Class Sys_WaterOnDemand
 
     Public Overrides Sub ConvertDataFromStructureToDataTable(ByRef dg_table As datagridTable, SelectedLanguage As DalnoMex.Lang)
         dg_table.Item(0, 1) = Format(Convert.ToSingle(PressureToView(m_structSysWaterOnDemand.FlushPressure)), "0.00")
-        dg_table.Item(1, 1) = m_objDevicesGroupsManager.DeviceNumber(m_structSysWaterOnDemand.DeviceId)
+        dg_table.Item(1, 1) = m_listWOD.IndexOf(CInt(m_structSysWaterOnDemand.DeviceId))
         UpdateHelpArray(dg_table)
     End Sub
 
