@@ -342,14 +342,14 @@ Partial Public Class SystemParameters
                     ' Cuts the trailing ':'. If no fan is a tunnel or exhaust fan, this cuts back
                     ' to the ':' after LangKey_NONE, leaving "<ListOfValues>LangKey_NONE".
                     ListOfFanString = ListOfFanString.Substring(0, ListOfFanString.LastIndexOf(":"))
-                    ' Both rows are built from the StopFanNew row's LangKey, so the pressure-fan
-                    ' row takes that row's description text.
+                    ' Each row is built from its own LangKey, so each keeps its own
+                    ' description text.
                     oldFanNewDataRow("LangKey") = str.Replace("<ListOfValues>", ListOfFanString)
-                    oldFanPressureDataRow("LangKey") = str.Replace("<ListOfValues>", ListOfFanString)
+                    oldFanPressureDataRow("LangKey") = CStr(oldFanPressureDataRow("LangKey")).Replace("<ListOfValues>", ListOfFanString)
                 Else
                     str.Replace("<ListOfValues>", "<ListOfValues>LangKey_NONE")
                     oldFanNewDataRow("LangKey") = str.Replace("<ListOfValues>", "<ListOfValues>LangKey_NONE")
-                    oldFanPressureDataRow("LangKey") = str.Replace("<ListOfValues>", "<ListOfValues>LangKey_NONE")
+                    oldFanPressureDataRow("LangKey") = CStr(oldFanPressureDataRow("LangKey")).Replace("<ListOfValues>", "<ListOfValues>LangKey_NONE")
                 End If
                 'Insert new rows 
                 MetadataTable.Rows.InsertAt(oldFanNewDataRow, FanNewIndex + 1)
