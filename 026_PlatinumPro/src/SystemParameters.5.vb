@@ -175,8 +175,13 @@ Partial Public Class SystemParameters
 
     End Sub
 
+    ' Set by UpdateStructPrecision or UpdateStructStandard when a table cannot be read back from the
+    ' grid.
+    Private m_blnReadBackFailed As Boolean = False
+
     Public Overrides Sub UpdateStruct(ByRef dg_table As DalnoMex.datagridTable, Optional ByRef AbortTransmit As Boolean = False)
 
+        m_blnReadBackFailed = False
         Select Case m_intMemoryVersion
             Case 0 To 7
                 ' Memory versions 0 to 7 dispatch on vent mode for every controller type.
@@ -201,6 +206,10 @@ Partial Public Class SystemParameters
                 End Select
 
         End Select
+
+        If m_blnReadBackFailed Then
+            AbortTransmit = True
+        End If
 
     End Sub
 
@@ -312,10 +321,12 @@ Partial Public Class SystemParameters
 
 
         Catch ex As Exception
-            ' Errors are only logged here and never rethrown, so the caller sees no failure.
+            ' Errors are logged here and never rethrown; UpdateStruct reports the failure through
+            ' AbortTransmit.
             ' Tables read before the failing one keep their new values, and the tables after it
             ' are not read at all.
             DalnoMex.Utilities.WriteErrorToFile("", "", m_intControllerID, m_intTableCommandID, ex.ToString())
+            m_blnReadBackFailed = True
         End Try
 
     End Sub

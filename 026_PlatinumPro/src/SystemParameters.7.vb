@@ -127,6 +127,7 @@ Partial Public Class SystemParameters
 
         Catch ex As Exception
             Utilities.WriteErrorToFile("SystemParameters", "UpdateStructStandard", CByte(m_intControllerID), m_intTableCommandID, ex.ToString())
+            m_blnReadBackFailed = True
         End Try
     End Sub
     '**************************************************************************************
