@@ -167,9 +167,8 @@ Partial Public Class SystemParameters
             ' The index picks one match among rows that share the key, so param_index must be
             ' below the number of matches.
             res = rows(param_index).Item(1)
-            ' The parameter's name says row number, but it is set from the same column-1 value
-            ' that is returned, converted to Integer.
-            param_row_number = CType(rows(param_index).Item(1), Integer)
+            ' The row number is the position of the matched row within the table.
+            param_row_number = dg_table.Rows.IndexOf(rows(param_index))
         End If
 
         Return res
