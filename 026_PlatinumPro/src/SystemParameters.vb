@@ -368,7 +368,7 @@ Partial Public Class SystemParameters
         m_objSys_VariabletHeaters.InsertDataToTableRows(dg_table, RowNum, ComboRowIndex, HeaderRowIndex, DecimalRowIndex, Nothing)
         ' The floor heater table is only created from memory version 11, and only for Concept and
         ' Res.
-        If PlatinumType = MCL_TYPE.MCL_CONCEPT Or PlatinumType = MCL_TYPE.MCL_RES Then
+        If m_intMemoryVersion >= 11 AndAlso (PlatinumType = MCL_TYPE.MCL_CONCEPT Or PlatinumType = MCL_TYPE.MCL_RES) Then
             m_objSysFloorHeater.InsertDataToTableRows(dg_table, RowNum, ComboRowIndex, HeaderRowIndex, DecimalRowIndex, Nothing)
         End If
         m_objSys_Humidity.InsertDataToTableRows(dg_table, RowNum, ComboRowIndex, HeaderRowIndex, DecimalRowIndex, Nothing)
