@@ -54,8 +54,8 @@ Public Class TempDefinition
         from_arr = 1
         For utmpDeviceId = 1 To m_intTableTotalRows
             m_structTempDefinition = New structTempDefinition
-            ' A row that fails to parse is left out without notice. The list can then be shorter
-            ' than m_intTableTotalRows, which the transmit and display loops index up to.
+            ' A row that fails to parse is logged and kept with its missing sensors set to 0, so
+            ' the list always holds m_intTableTotalRows rows.
             Try
                 ElementConverterA(conv_buf, m_structTempDefinition.DeviceId, DataDirection.FromConverterBuffer, from_arr)
                 For jj = 0 To m_objDevicesGroupsManager.MaxDevicesInGroup("Temperature", TypeOfIO.Numbers) - 1
@@ -65,7 +65,14 @@ Public Class TempDefinition
                 Next
                 m_listStructTempDefinition.Add(m_structTempDefinition)
             Catch ex As Exception
-
+                WriteErrorToFile("TempDefinition", "CopyDataForReceive", _
+                     m_intControllerID, m_intTableCommandID, ex.ToString)
+                If m_structTempDefinition.TemperatureSensors Is Nothing Then m_structTempDefinition.TemperatureSensors = New List(Of Byte)
+                While m_structTempDefinition.TemperatureSensors.Count < m_objDevicesGroupsManager.MaxDevicesInGroup("Temperature", TypeOfIO.Numbers)
+                    m_structTempDefinition.TemperatureSensors.Add(0)
+                End While
+                m_listStructTempDefinition.Add(m_structTempDefinition)
+                from_arr = 1 + CInt(utmpDeviceId) * m_intRecordSize
             End Try
         Next utmpDeviceId
         SetTempDefinitionStructForDisplay()
@@ -120,9 +127,8 @@ Public Class TempDefinition
     ''' first.
     ''' </summary>
     Public Overrides Function PrepareMDT(ByVal SelectedLanguage As Lang, Optional isWeb As Boolean = False) As Boolean
-        AddDevicesRowsToMDT(TypeOfIO.Numbers)
         Try
-            Return True
+            Return AddDevicesRowsToMDT(TypeOfIO.Numbers)
         Catch ex As Exception
             Return False
         End Try
