@@ -125,6 +125,8 @@ Public Class TemperatureCurve
     Protected Overrides Sub CopyDataForReceive()
         Dim p As Integer = 1
 
+        m_listStructTemperatureCurve.Clear()
+        m_listStructTemperatureCurve_Ver3.Clear()
         ' Runs 16 times (0 To 15 inclusive) although the grid has 15 rows. List index 0 holds a
         ' record that is never shown, and grid row r maps to list index r + 1.
         For x As Integer = 0 To m_intTableTotalRows
@@ -282,7 +284,7 @@ Public Class TemperatureCurve
                         dg_table.AddData(TempToView(m_objTemperatureCurve.Lo_Alarm, IsNightMode), rowIndex, LOW_ALARM_COL)
                         dg_table.AddData(TempToView(m_objTemperatureCurve.Hi_Alarm, IsNightMode), rowIndex, HI_ALARM_COL)
 
-                        If Table_Version >= 2 And m_enumPlatinumType = 1106 Then
+                        If Table_Version >= 2 And m_enumPlatinumType = 1117 Then
 
                             Select Case m_objDevicesGroupsManager.NumberOfDevicesConnectedInGroup("FloorHeat", DalnoMex.TypeOfIO.Output)
                                 Case 1
@@ -375,7 +377,7 @@ Public Class TemperatureCurve
                         m_objTemperatureCurve.Lo_Alarm = TempToTransmit(dg_table.Item(rowIndex, LOW_ALARM_COL))
                         m_objTemperatureCurve.Hi_Alarm = TempToTransmit(dg_table.Item(rowIndex, HI_ALARM_COL))
 
-                        If Table_Version >= 2 And (m_enumPlatinumType = 1106 Or m_enumPlatinumType = 1117) Then
+                        If Table_Version >= 2 And m_enumPlatinumType = 1117 Then
 
                             Select Case m_objDevicesGroupsManager.NumberOfDevicesConnectedInGroup("FloorHeat", DalnoMex.TypeOfIO.Output)
                                 Case 1
