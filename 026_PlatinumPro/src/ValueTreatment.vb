@@ -35,8 +35,9 @@ Public Class AmmoniaTreatment : Inherits cPlatinumProTable
         ' "/" divides as floating point and CInt rounds to the nearest whole number. For example,
         ' a TableSize of 200 gives 9.52 + 1 = 10.52, so divFactor is 11.
         Dim divFactor As Integer = CInt(((Me.TableSize) / NumberOfLines) + 1)
-        ' New lines are appended to the list and it is not cleared here. The grid and transmit
+        ' The list is cleared here and new lines are appended to it. The grid and transmit
         ' read indexes 0 to 20, so the list must be empty before a receive.
+        _ammoniaTreatmentList.Clear()
         For i As Integer = 0 To NumberOfLines - 1
             _ammoniaTreatmentObj = New AmmoniaTreatmentStruct
             ' The field order (Day, StartVal, StopVal, Delay, Duration) must match
@@ -177,6 +178,7 @@ Public Class AmmoniaTreatmentStandard : Inherits cPlatinumProTable
     End Sub
 
     Protected Overrides Sub CopyDataForReceive()
+        _ammoniaTreatmentList.Clear()
         For i As Integer = 0 To NumberOfLines - 1
             _ammoniaTreatmentObj = New AmmoniaTreatmentStruct
             ' No divFactor is passed here, unlike AmmoniaTreatment.
