@@ -80,7 +80,7 @@ Public Class VentAndCurtain
     ''' </summary>
     ''' <remarks></remarks>
     Public Overrides Function PrepareMDT(SelectedLanguage As DalnoMex.Lang, Optional isWeb As Boolean = False) As Boolean
-        Return m_objActiveObject.PrepareMDT(SelectedLanguage, False)
+        Return m_objActiveObject.PrepareMDT(SelectedLanguage, isWeb)
     End Function
 
     ''' <summary>
