@@ -8,6 +8,8 @@ Public Class VentAndCurtainLevelsBro
 #Region "AC7000 power constructor"
     Inherits VentAndCurtainLevelsLayers
 
+    Private m_intFirstAtticDeviceNumber As Integer
+
     Public Sub New()
         MyBase.New()   
     End Sub
@@ -151,8 +153,8 @@ Public Class VentAndCurtainLevelsBro
 
                     Case "AtticOpen"
 
-                        If m_intFirstZoneDeviceNumber = 0 Then
-                            m_intFirstZoneDeviceNumber = m_objDevicesGroupsManager.DeviceNumber(objStruct.VentType)
+                        If m_intFirstAtticDeviceNumber = 0 Then
+                            m_intFirstAtticDeviceNumber = m_objDevicesGroupsManager.DeviceNumber(objStruct.VentType)
                         End If
 
                 End Select
@@ -214,7 +216,11 @@ Public Class VentAndCurtainLevelsBro
                     OffsetIndex += 1
 
                 Case "AtticOpen"  'AMount of colums that alwayse exists (Target and inlet avg)
-                    ColumnIndex = 2
+                    If m_objDevicesGroupsManager.DeviceNumber(ChoosenVent.VentType) = m_intFirstAtticDeviceNumber Then
+                        OffsetIndex = 0
+                    End If
+                    ColumnIndex = 2 + OffsetIndex
+                    OffsetIndex += 1
 
                 Case "InletOpen"
                     ColumnIndex = 2 + m_intNumberOfAttic
@@ -258,7 +264,11 @@ Public Class VentAndCurtainLevelsBro
                     OffsetIndex += 1
 
                 Case "AtticOpen"  'Amount of columns that alwayse exists (Target and inlet avg)
-                    ColumnIndex = 2 + m_intNumberOfZoneInlet
+                    If m_objDevicesGroupsManager.DeviceNumber(ChoosenVent.VentType) = m_intFirstAtticDeviceNumber Then
+                        OffsetIndex = 0
+                    End If
+                    ColumnIndex = 2 + m_intNumberOfZoneInlet + OffsetIndex
+                    OffsetIndex += 1
 
                 Case "InletOpen"
                     ColumnIndex = 2 + m_intNumberOfZoneInlet + m_intNumberOfAttic
