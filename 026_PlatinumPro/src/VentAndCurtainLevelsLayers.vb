@@ -237,6 +237,7 @@ Public Class VentAndCurtainLevelsLayers
     ''' </summary>
     Protected Overridable Sub SetDevicesColumnIndex()
         Dim count As Byte
+        Dim atticCount As Byte = 0
         Dim colIndex As Byte = 1
         Dim strKeyName As String = ""
 
@@ -258,7 +259,8 @@ Public Class VentAndCurtainLevelsLayers
                     colIndex = DEVICES_START_COLUMN + 1 + count
                     count += 1
                 Case "AtticOpen"
-                    colIndex = DEVICES_START_COLUMN + m_intNumberOfZoneInlet  'Don't move the colindex in the Attic
+                    colIndex = DEVICES_START_COLUMN + m_intNumberOfZoneInlet + atticCount  'Each attic device takes its own column
+                    atticCount += 1
                 Case "InletOpen"
                     colIndex = DEVICES_START_COLUMN + m_intNumberOfZoneInlet + m_intNumberOfAttic
                 Case "TunnelOpen"
