@@ -73,19 +73,21 @@ Public Class WaterAndFeedVer24
                         If Not m_objProgramSetup.FeedScaleFlag Then
                             m_listStrTableDevicesGroup.Insert(m_intIndex, "Auger")
                             m_listenumTableDevicesGroup.Insert(m_intIndex, COLUMN_TYPE.AUGER)
+                            m_listenumTableGroupsTypeOfIO.Insert(m_intIndex, TypeOfIO.OUTPUT)
+                            m_listenumTableGroupsCardsKind.Insert(m_intIndex, CARD_KIND.RBP_DC)
                         End If
                     Case Else
                         m_listStrTableDevicesGroup.Insert(m_intIndex, "Auger")
                         m_listenumTableDevicesGroup.Insert(m_intIndex, COLUMN_TYPE.AUGER)
+                        m_listenumTableGroupsTypeOfIO.Insert(m_intIndex, TypeOfIO.OUTPUT)
+                        m_listenumTableGroupsCardsKind.Insert(m_intIndex, CARD_KIND.RBP_DC)
                 End Select
             Else
                 m_listStrTableDevicesGroup.Insert(m_intIndex, "Auger")
                 m_listenumTableDevicesGroup.Insert(m_intIndex, COLUMN_TYPE.AUGER)
+                m_listenumTableGroupsTypeOfIO.Insert(m_intIndex, TypeOfIO.OUTPUT)
+                m_listenumTableGroupsCardsKind.Insert(m_intIndex, CARD_KIND.RBP_DC)
             End If
-
-
-            m_listenumTableGroupsTypeOfIO.Insert(m_intIndex, TypeOfIO.OUTPUT)
-            m_listenumTableGroupsCardsKind.Insert(m_intIndex, CARD_KIND.RBP_DC)
         End If
 
         m_intTableTotalRows = 50
@@ -418,7 +420,9 @@ Public Class LightForNoFeedDaysVer24
 
 
         Try
-            MyBase.PrepareMDT(SelectedLanguage, isWeb)
+            If Not MyBase.PrepareMDT(SelectedLanguage, isWeb) Then
+                Return False
+            End If
             ' Without cycle-in-cycle feeding, every metadata row is marked read-only, so the
             ' no-feed light program cannot be edited.
             If Not m_objProgramSetup.FeedCycleInCycle Then
@@ -426,7 +430,7 @@ Public Class LightForNoFeedDaysVer24
                     objRow("IsReadOnly") = "TRUE"
                 Next
             End If
-            ' Returns True whenever no exception is thrown, whatever the base call returned.
+            ' Returns True when the base call succeeded and no exception is thrown.
             Return True
         Catch ex As Exception
             Utilities.WriteErrorToFile("LightForNoFeedDayVer24", "PrepareMDT", 0, 0, ex.Message, 0, False, "", Nothing, Nothing, Nothing)

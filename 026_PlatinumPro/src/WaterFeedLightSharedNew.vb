@@ -293,8 +293,9 @@ Public Class LightForNoFeedDaysNew
 
     Public Overrides Function PrepareMDT(ByVal SelectedLanguage As Lang, ByVal Optional isWeb As Boolean = False) As Boolean
         Try
-            ' The base result is ignored. Only an exception makes this method return False.
-            MyBase.PrepareMDT(SelectedLanguage, isWeb)
+            If Not MyBase.PrepareMDT(SelectedLanguage, isWeb) Then
+                Return False
+            End If
             ' With FeedCycleInCycle off, every metadata row is marked read-only. This runs after
             ' the base call, so it overrides any IsReadOnly value already set.
             If m_objProgramSetup.FeedCycleInCycle = False Then
