@@ -117,6 +117,7 @@ Public Class WaterDosing
             m_objStruct.Dosing_Amount = WaterToTransmit(dg_table(3, 1))
         Catch ex As Exception
             Utilities.WriteErrorToFile("Water Dosing", "UpdateStruct", m_intControllerID, m_intTableCommandID, ex.ToString())
+            AbortTransmit = True
         End Try
 
     End Sub
@@ -142,6 +143,9 @@ Public Class WaterDosing
         Select Case row_num
             ' Pump type and additive are accepted without a range check.
             Case 0, 1
+                If value.ToString() = "" Or Not Utilities.CheckMinus(value) Or Not IsNumeric(value) Then
+                    Return m_objCheckValidationResult
+                End If
 
                 m_objCheckValidationResult.CheckValidationChanges.Rows.Item(row_num).Item(col_num) = value
                 help_array(row_num, col_num) = value
