@@ -255,16 +255,16 @@ Public Class WaterFeedLightBaseClass
         ''' Repacks the group's bit array into its integer after an edit.
         ''' </summary>
         Private Sub ParseDeviceLayoutOutputData()
-            Dim bTotalLayout As Int16 = 0
+            Dim bTotalLayout As Int32 = 0
             mbyteGroupDevicesLayoutAndValue = mlistRawParsedGroupsLayout(mColumnData.mDeviceName)
 
             For iDevice As Int32 = 0 To mbyteGroupDevicesLayoutAndValue.Length - 1
                 ' Bit i is worth 2^i. For example, [1,0,1] gives 1 + 4 = 5.
-                bTotalLayout = CShort(bTotalLayout + 2 ^ iDevice * mbyteGroupDevicesLayoutAndValue(iDevice))
+                bTotalLayout = CInt(bTotalLayout + 2 ^ iDevice * mbyteGroupDevicesLayoutAndValue(iDevice))
             Next
             ' Remove then Add replaces the stored packed value for this group.
             mlistRawGroupsLayout.Remove(mColumnData.mDeviceName)
-            mlistRawGroupsLayout.Add(mColumnData.mDeviceName, bTotalLayout)
+            mlistRawGroupsLayout.Add(mColumnData.mDeviceName, CShort(If(bTotalLayout > Short.MaxValue, bTotalLayout - 65536, bTotalLayout)))
         End Sub
 
         ''' <summary>
