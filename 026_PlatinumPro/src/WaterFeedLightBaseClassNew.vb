@@ -290,11 +290,11 @@ Public Class WaterFeedLightBaseClassNew
             ' Start time
             m_structDeviceData.StartTime = FromTimeToNum(CStr(m_structRowLayout.GetColumsData("FROM_TIME", FROM_TIME_COLUMN)))
             If (m_objProgramSetup.FeedByQuantity = 1) Then
-                If (Not m_intTableCommandID = Command_For_Table.WATER_AND_FEED) And (Not m_intTableCommandID = Command_For_Table.LIGHT_FOR_NO_FEED_DAYS) Then
+                If (Me.GetType().Name <> "LightForFeedDaysNew" And Me.GetType().Name <> "LightForNoFeedDaysNew" And Me.GetType().Name <> "WaterAndFeedNew") Then
                     ' End time
                     m_structDeviceData.EndTime = FromTimeToNum(CStr(m_structRowLayout.GetColumsData("TO_TIME", m_intEndTimeColumn)))
                 Else
-                    ' These two tables still send an end time of 0 so the row keeps its fixed
+                    ' These tables still send an end time of 0 so the row keeps its fixed
                     ' layout.
                     m_structDeviceData.EndTime = 0
                 End If
