@@ -276,8 +276,8 @@ Public Class WaterFeedLightBaseClassNew
         Dim i As Integer
         Dim iColumnIndex As Short = 1
         m_intIndex = 1 'May be changed !!
-        ' end time present
-        If (Me.GetType().Name <> "LightForFeedDaysNew" And Me.GetType().Name <> "LightForNoFeedDaysNew" And Me.GetType().Name <> "WaterAndFeedNew") Then
+        ' end time present, under the same condition as in CopyDataForReceive
+        If (m_objProgramSetup.FeedByQuantity = 1 AndAlso (Me.GetType().Name <> "LightForFeedDaysNew" And Me.GetType().Name <> "LightForNoFeedDaysNew" And Me.GetType().Name <> "WaterAndFeedNew")) Then
             m_structDeviceData.EndTime = FromTimeToNum(CStr(m_structRowLayout.GetColumsData("TO_TIME", m_intEndTimeColumn)))
             iColumnIndex += 1
         End If

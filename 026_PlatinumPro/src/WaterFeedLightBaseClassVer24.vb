@@ -426,12 +426,12 @@ Public Class WaterFeedLightBaseClassVer24
 
         Dim iIndexColumm As Integer
         Dim lRow As Integer
-        For lRow = 0 To m_listRowsData.Count - 1
+        For lRow = 0 To TABLE_TOTAL_ROWS - 1
             ' A failing row is logged and the remaining rows still load.
             Try
                 m_structRowLayout = m_listRowsData(CShort(lRow))
 
-                For iIndexColumm = 0 To m_structRowLayout.mRowColumnsData.Count - 1
+                For iIndexColumm = 0 To m_intTableTotalColumns - 1
                     ' Keys are column numbers, and a number this row lacks is skipped.
                     If (m_structRowLayout.mRowColumnsData.ContainsKey(CShort(iIndexColumm))) Then
                         m_structColumnTemplate = m_structRowLayout.mRowColumnsData(CShort(iIndexColumm))
@@ -547,8 +547,9 @@ Public Class WaterFeedLightBaseClassVer24
         Dim intDataNotEmpty As Short = 1
 
         m_intIndex = 1
-        ' Only the increment carries into the loop. EndTime is set again for every row below.
-        If (Me.GetType.Name <> "LightForFeedDaysVer24" And Me.GetType.Name <> "LightForNoFeedDaysVer24" And Me.GetType.Name <> "WaterAndFeedVer24") Then
+        ' Only the increment carries into the loop. EndTime is set again for every row below. The
+        ' TO_TIME column exists under the same condition as in CopyDataForReceive.
+        If (m_objProgramSetup.FeedByQuantity <> 0) And (Me.GetType.Name <> "LightForFeedDaysVer24" And Me.GetType.Name <> "LightForNoFeedDaysVer24" And Me.GetType.Name <> "WaterAndFeedVer24") Then
             m_structDeviceData.EndTime = CInt(Utilities.FromTimeToNum(CStr(m_structRowLayout.GetColumsData("TO_TIME", m_intEndTimeColumn))))
             intDataNotEmpty += 1
         End If
