@@ -57,17 +57,21 @@ Public Class WaterAndFeedNew
                         If m_objProgramSetup.FeedScaleFlag = False Then
                             m_listStrTableDevicesGroup.Insert(m_intIndex, "Auger")
                             m_listenumTableDevicesGroup.Insert(m_intIndex, COLUMN_TYPE.TIME)
+                            m_listenumTableGroupsTypeOfIO.Insert(m_intIndex, TypeOfIO.Output)
+                            m_listenumTableGroupsCardsKind.Insert(m_intIndex, CARD_KIND.AUGER)
                         End If
                     Case Else
                         m_listStrTableDevicesGroup.Insert(m_intIndex, "Auger")
                         m_listenumTableDevicesGroup.Insert(m_intIndex, COLUMN_TYPE.TIME)
+                        m_listenumTableGroupsTypeOfIO.Insert(m_intIndex, TypeOfIO.Output)
+                        m_listenumTableGroupsCardsKind.Insert(m_intIndex, CARD_KIND.AUGER)
                 End Select
             Else
                 m_listStrTableDevicesGroup.Insert(m_intIndex, "Auger")
                 m_listenumTableDevicesGroup.Insert(m_intIndex, COLUMN_TYPE.TIME)
+                m_listenumTableGroupsTypeOfIO.Insert(m_intIndex, TypeOfIO.Output)
+                m_listenumTableGroupsCardsKind.Insert(m_intIndex, CARD_KIND.AUGER)
             End If
-            m_listenumTableGroupsTypeOfIO.Insert(m_intIndex, TypeOfIO.Output)
-            m_listenumTableGroupsCardsKind.Insert(m_intIndex, CARD_KIND.AUGER)
         End If
         ' 50 rows, matching the 50 records counted in m_intTotalTableDataSize.
         m_intTableTotalRows = 50
