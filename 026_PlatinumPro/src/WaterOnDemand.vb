@@ -308,7 +308,7 @@ Partial Public Class WaterOnDemand : Inherits cPlatinumProTable
 
   Overrides Sub UpdateStruct(ByRef dg_table As datagridTable, Optional ByRef AbortTransmit As Boolean = False)
     Select Case Me.Table_Version
-      Case 1, 2
+      Case 1
         UpdateStructVer1(dg_table, AbortTransmit)
       Case Else
         UpdateStructVer3(dg_table, AbortTransmit)

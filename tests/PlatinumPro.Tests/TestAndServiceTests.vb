@@ -199,4 +199,23 @@ Public Class TestAndServiceTests
         Assert.Equal(480S, BitConverter.ToInt16(m_farm.Table(165), 14))
         Assert.Equal(New String() {"0 06:00 07:00 1", "1 06:01 08:00 2"}, Rows(m_farm.Read(165), 2))
     End Sub
+
+    <Fact>
+    Public Sub AVersionTwoWaterOnDemandIsSavedFromItsOwnRows()
+        ' Version 2, the water-on-demand group (22) with no output connected: 50 rows of day and from
+        ' time.
+        Dim bytes = Function(from As Short) Enumerable.Range(0, 50).SelectMany(Function(i) New Short() {CShort(i), If(i = 1, from, CShort(360 + i))}).SelectMany(Function(v) BitConverter.GetBytes(v)).ToArray()
+        Dim objController As New ControllerMemory
+        objController.Tables(165) = bytes(361)
+        Dim objTable As New WaterOnDemand
+        objTable.InitializeTable(InstallationTests.Installed(objTable, objController, 165, 200, 2, New cProgramConfigData(11), InstallationTests.Devices(New Dictionary(Of Short, Short) From {{22, 1}})))
+        objTable.TableSize = 200
+        Assert.True(objTable.ReadData(5))
+        objTable.CopyData(DataDirection.DATA_TO_PC)
+        Dim dg = ClimateProgramTests.Grid(objTable)
+        Assert.Equal("1 06:01", dg(1, 0) & " " & dg(1, 1))
+        dg(1, 1) = "08:00"
+        ClimateProgramTests.Send(objTable, dg)
+        Assert.Equal(bytes(480), objController.Tables(165))
+    End Sub
 End Class
