@@ -81,10 +81,11 @@ Partial Public Class WebOverview
         End Get
     End Property
     ''' <summary>
-    ''' Has no empty check, unlike Silo_Current and Silo_Max.
+    ''' Returns 0 when no low-feed data is held, like Silo_Current and Silo_Max.
     ''' </summary>
     Public ReadOnly Property Silo_LowFeedAlarm_1() As Integer
         Get
+            If m_IntSiloLowFeedAlarm.Count = 0 Then Return 0
             Return m_IntSiloLowFeedAlarm.Item(1)
         End Get
     End Property
@@ -102,6 +103,7 @@ Partial Public Class WebOverview
     End Property
     Public ReadOnly Property Silo_LowFeedAlarm_2() As Integer
         Get
+            If m_IntSiloLowFeedAlarm.Count = 0 Then Return 0
             Return m_IntSiloLowFeedAlarm.Item(2)
         End Get
     End Property
@@ -119,6 +121,7 @@ Partial Public Class WebOverview
     End Property
     Public ReadOnly Property Silo_LowFeedAlarm_3() As Integer
         Get
+            If m_IntSiloLowFeedAlarm.Count = 0 Then Return 0
             Return m_IntSiloLowFeedAlarm.Item(3)
         End Get
     End Property
@@ -136,6 +139,7 @@ Partial Public Class WebOverview
     End Property
     Public ReadOnly Property Silo_LowFeedAlarm_4() As Integer
         Get
+            If m_IntSiloLowFeedAlarm.Count = 0 Then Return 0
             Return m_IntSiloLowFeedAlarm.Item(4)
         End Get
     End Property
