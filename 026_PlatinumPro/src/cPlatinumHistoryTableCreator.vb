@@ -108,9 +108,9 @@ Public Class cPlatinumHistoryTableCreator
             Return m_objActiveObject.PCTableIndex
         End Get
         Set(ByVal value As Long)
-            ' The stored index is one lower than the value set, so setting 5 and reading back
-            ' gives 4.
-            m_objActiveObject.PCTableIndex = value - 1
+            ' The stored index is the value set, so setting 5 and reading back
+            ' gives 5.
+            m_objActiveObject.PCTableIndex = value
         End Set
     End Property
 
@@ -190,8 +190,8 @@ Public Class cPlatinumHistoryTableCreator
     End Function
 
     Public Overrides Function PrepareMDT(ByVal SelectedLanguage As Lang, Optional ByVal isWeb As Boolean = False) As Boolean
-        ' The active object is always called with isWeb False.
-        Return DirectCast(m_objActiveObject, cTable).PrepareMDT(SelectedLanguage, False)
+        ' The active object is called with the given isWeb.
+        Return DirectCast(m_objActiveObject, cTable).PrepareMDT(SelectedLanguage, isWeb)
     End Function
 
     Public Overrides Sub LoadAlarmsFile(ByVal SelectedLanguage As DalnoMex.Lang, ByVal FullFileName As String)
