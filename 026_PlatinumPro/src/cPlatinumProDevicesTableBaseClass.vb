@@ -317,7 +317,11 @@ Public MustInherit Class cPlatinumProDevicesTableBaseClass
                     If (CardKind = 4 AndAlso m_intMemoryVersion >= 23 AndAlso PRO_Controllers) Then
                         ' On scale cards the label is the channel within its scale or RSU card,
                         ' taken from the list built in InitializeTable.
-                        temp_string = String.Format("{0}", ScaleCardSublist(m_intChannelNumber - 1).Channel)
+                        If (ScaleCardSublist.Count >= m_intChannelNumber) Then
+                            temp_string = String.Format("{0}", ScaleCardSublist(m_intChannelNumber - 1).Channel)
+                        Else
+                            temp_string = String.Format("{0}", m_intChannelNumber)
+                        End If
                     Else
                         temp_string = String.Format("{0}", m_intChannelNumber)
                     End If
@@ -425,8 +429,7 @@ Public MustInherit Class cPlatinumProDevicesTableBaseClass
     Public Overrides Function CheckValidation(ByVal value As String, ByVal row_num As Integer, ByVal col_num As Integer, ByVal TableDataBeforeChange As DataTable) As CheckValidationResult
         Dim strSelectedGroupKeyName As String = ""
         Dim intSelectedGroupId As Short = 0
-        ' Channels are 1-based here, so grid row 0 is channel 1; SpecailDeviceValidate uses the
-        ' row index itself as the channel number.
+        ' Channels are 1-based here, so grid row 0 is channel 1, as in SpecailDeviceValidate.
         Dim ChannelNumber As Short = row_num + 1
         ' All edits go to a copy of the pre-change table, so returning early leaves the caller's
         ' data untouched and the copy decides what the row becomes.
@@ -552,7 +555,7 @@ Public MustInherit Class cPlatinumProDevicesTableBaseClass
         Dim strSelectedGroupKeyName As String = ""
 
         Dim ChannelNumber As New Short
-        ChannelNumber = row_num
+        ChannelNumber = row_num + 1
         Dim Str_new_Number As Short
 
         ' A non-numeric number, or one too large for a Short, is put back from help_array and
