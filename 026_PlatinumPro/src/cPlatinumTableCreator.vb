@@ -157,7 +157,7 @@ Public Class cPlatinumTableCreator
     End Function
 
     Public Overrides Function PrepareMDT(ByVal SelectedLanguage As DalnoMex.Lang, Optional ByVal isWeb As Boolean = False) As Boolean
-        Return DirectCast(m_objActiveObject, SolnoLio.cTable).PrepareMDT(SelectedLanguage, False)
+        Return DirectCast(m_objActiveObject, SolnoLio.cTable).PrepareMDT(SelectedLanguage, isWeb)
     End Function
 
     Public Overrides Function PrepareSecondaryMDT() As Boolean
