@@ -312,11 +312,14 @@ Public Structure lost_controller_ID_Number
                 Continue For
             End If
 
-            ' The array is never grown here. The ID only fills the first empty slot, so after
-            ' Initialize it holds one ID, and once no slot is empty a new ID is not stored.
+            ' The ID fills the first empty slot. Once no slot is empty, the array grows by one
+            ' below to hold the new ID.
             lost_controller_IDs(index) = id_number
             Exit Sub
         Next
+
+        ReDim Preserve lost_controller_IDs(lost_controller_IDs.Length)
+        lost_controller_IDs(lost_controller_IDs.Length - 1) = id_number
     End Sub
 
     Public Sub Clear()
