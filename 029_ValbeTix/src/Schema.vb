@@ -75,11 +75,15 @@ Public Structure SiteImage_Setting
             ' Types and versions are built from the copied attributes in the same order, one entry
             ' per controller.
             For Each info As ControllerInfo In HousesControllersAttribute
-                ' Enum.Parse throws on a type name that ControllerType does not contain. The
-                ' exception is caught and logged, and the lists stay only partly filled.
-                ControllersType.Add(CType([Enum].Parse(GetType(ControllerType), info.strControllerType), ControllerType))
-                ' The parts are joined with no separator. For example, 4, 7 and 10 give "4710".
-                ControllersVersions.Add(info.ControllerVersionMajor.ToString & info.ControllerVersionMinor.ToString & info.ControllerVersionRevision.ToString)
+                ' Enum.Parse throws on a type name that ControllerType does not contain. That
+                ' exception is logged, the type is skipped and the remaining controllers are still read.
+                Try
+                    ControllersType.Add(CType([Enum].Parse(GetType(ControllerType), info.strControllerType), ControllerType))
+                Catch ex As ArgumentException
+                    Utilities.WriteErrorToFile("clsXML", "SiteImage_Setting", 0, 0, ex.ToString)
+                End Try
+                ' The parts are joined with a dot. For example, 4, 7 and 10 give "4.7.10".
+                ControllersVersions.Add(info.ControllerVersionMajor.ToString & "." & info.ControllerVersionMinor.ToString & "." & info.ControllerVersionRevision.ToString)
             Next
         Catch ex As Exception
             Utilities.WriteErrorToFile("clsXML", "SiteImage_Setting", 0, 0, ex.ToString)
@@ -107,10 +111,10 @@ Public Structure SiteImage_Setting
 
     ''' <summary>
     ''' Needs at least three elements. It builds the same key as copy_exist_set, so {5, 10, 0}
-    ''' becomes "5100".
+    ''' becomes "5.10.0".
     ''' </summary>
     Public Function ControllerVersionExistInImage(ByVal ControllerVersion As Integer()) As Boolean
-        Dim version As String = ControllerVersion(0).ToString & ControllerVersion(1).ToString & ControllerVersion(2).ToString
+        Dim version As String = ControllerVersion(0).ToString & "." & ControllerVersion(1).ToString & "." & ControllerVersion(2).ToString
         Return ControllersVersions.Contains(version)
     End Function
 End Structure
