@@ -153,9 +153,9 @@ Class cControl_AC2000Breeder
             Else
                 m_objMainScreenParametersManager.UpdateItemValueByKey(MainScreenParametersKeys.Target_Humidity, Format(m_objMainScreen.MainScreen.target_humidity / 10, "##0"), Me.m_intControllerNumber)
             End If
-            ' Sensor levels need both major >= 8 and minor >= 12. Otherwise all six keys read
-            ' "N/A".
-            If Me.m_intControllerVerMajor >= 8 And Me.m_intControllerVerMinor >= 12 Then
+            ' Sensor levels need major above 8, or major 8 with minor >= 12. Otherwise all six
+            ' keys read "N/A".
+            If Me.m_intControllerVerMajor > 8 Or (Me.m_intControllerVerMajor = 8 And Me.m_intControllerVerMinor >= 12) Then
                 m_objMainScreenParametersManager.UpdateItemValueByKey(MainScreenParametersKeys.Temperature_Sensor_1, m_objMainScreen.MainScreen.TemperatureSensor_1, Me.m_intControllerNumber)
                 m_objMainScreenParametersManager.UpdateItemValueByKey(MainScreenParametersKeys.Temperature_Sensor_2, m_objMainScreen.MainScreen.TemperatureSensor_2, Me.m_intControllerNumber)
                 m_objMainScreenParametersManager.UpdateItemValueByKey(MainScreenParametersKeys.Temperature_Sensor_3, m_objMainScreen.MainScreen.TemperatureSensor_3, Me.m_intControllerNumber)

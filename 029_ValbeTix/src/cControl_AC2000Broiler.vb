@@ -273,9 +273,9 @@ Friend Class cControl_AC2000Broiler
                 Me.m_objMainScreenParametersManager.UpdateItemValueByKey(MainScreenParametersKeys.TARGET_HUMIDITY, Format(m_objMainScreen.MainScreen.target_humidity / 10, "##0"), Me.m_intControllerNumber)
             End If
 
-            ' Per-sensor temperatures exist only from the same version; older firmware shows "N/A"
-            ' for all six.
-            If ((Me.m_intControllerVerMajor >= 8) And (Me.m_intControllerVerMinor >= 12)) Then
+            ' Per-sensor temperatures exist from 8.12 on (any later major included); older
+            ' firmware shows "N/A" for all six.
+            If Me.m_intControllerVerMajor > 8 Or (Me.m_intControllerVerMajor = 8 And Me.m_intControllerVerMinor >= 12) Then
                 Me.m_objMainScreenParametersManager.UpdateItemValueByKey(MainScreenParametersKeys.TEMPERATURE_SENSOR_1, m_objMainScreen.MainScreen.TemperatureSensor_1, Me.m_intControllerNumber)
                 Me.m_objMainScreenParametersManager.UpdateItemValueByKey(MainScreenParametersKeys.TEMPERATURE_SENSOR_2, m_objMainScreen.MainScreen.TemperatureSensor_2, Me.m_intControllerNumber)
                 Me.m_objMainScreenParametersManager.UpdateItemValueByKey(MainScreenParametersKeys.TEMPERATURE_SENSOR_3, m_objMainScreen.MainScreen.TemperatureSensor_3, Me.m_intControllerNumber)
