@@ -216,9 +216,9 @@ Class cControl_Element
         Dim shortValues As List(Of Short) = (From number As String In m_activeAlarmGroups Where Short.TryParse(number, parsedValue) Select shortValue = parsedValue).ToList
         m_objAlarms.Alarm.Clear()
         m_objAlarms.Alarm.AddRange(shortValues)
-        ' The number of split group entries, including unparsed ones, goes in the high byte. For
+        ' The number of parsed group entries goes in the high byte. For
         ' example, 3 entries give 3 << 8 = 768, and 300 entries are cut to 44 by the mask.
-        m_objAlarms.Alarm_Info = (m_activeAlarmGroups.Count And &HFF) << 8
+        m_objAlarms.Alarm_Info = (shortValues.Count And &HFF) << 8
     End Sub
     Private Sub InitHouseMode()
         Try
