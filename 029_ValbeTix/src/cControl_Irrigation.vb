@@ -237,11 +237,11 @@ Public Class cControl_Irrigation
                 Signatures = m_objTablesSignatures
                 Return True
             Else
-                WriteErrorToFile("Irrigation", "ReadMenusSignaturesFromController", m_intControllerNumber, Signatures.TableCmd, "Failed reading table from controller.")
+                WriteErrorToFile("Irrigation", "ReadMenusSignaturesFromController", m_intControllerNumber, m_objTablesSignatures.TableCmd, "Failed reading table from controller.")
             End If
             Return False
         Catch ex As Exception
-            WriteErrorToFile("Irrigation", "ReadMenusSignaturesFromController", m_intControllerNumber, Signatures.TableCmd, ex.ToString())
+            WriteErrorToFile("Irrigation", "ReadMenusSignaturesFromController", m_intControllerNumber, 0, ex.ToString())
             Return False
         End Try
     End Function
@@ -485,7 +485,7 @@ Public Class cControl_Irrigation
 
     Protected Overridable Function ReadMainScreenTable() As Boolean
         Try
-            ReadMainScreen()
+            If Not ReadMainScreen() Then Return False
             ' EC/pH status is read only when the statuses table asks for it or on the first
             ' load. Otherwise the EC/pH values from the previous read stay on display.
             If Me.m_objMain_Screen.m_objMain_Screen_Statuses.ShouldReadEC_PH_Status Or isFirstLoad Then
@@ -529,6 +529,7 @@ Public Class cControl_Irrigation
 
         WriteLoggerFile("Irrigation", "ReadMainScreenTable", 0, 0, "START call to CopyData", 0, config_set.DebugSet.LogMainScreenThread, True, "", False, False)
         Me.m_objMain_Screen.CopyData(DataDirection.ReadFromDevice)
+        Return True
     End Function
 
     Protected Overridable Function ReadMainScreenStatusesTable() As Boolean
@@ -547,6 +548,8 @@ Public Class cControl_Irrigation
                 WriteLoggerFile("Irrigation", "ReadMainScreenStatusesTable", 0, 0, "START call to CopyData", 0, config_set.DebugSet.LogMainScreenThread, True, "", False, False)
                 Me.m_objMain_Screen.m_objMain_Screen_Statuses.CopyData(DataDirection.ReadFromDevice)
                 WriteLoggerFile("Irrigation", "ReadMainScreenStatusesTable", 0, 0, "END", 0, config_set.DebugSet.LogMainScreenThread, True, "", False, False)
+            Else
+                Return False
             End If
             Return True
         Catch ex As Exception
@@ -773,7 +776,7 @@ Public Class cControl_Irrigation
             m_objDevicesGroupsManager.LoadIOMap(m_objConfigurator.GetConfiguration(DalnoMex.ConfigurationType.IOMap))
         End If
 
-        If m_objConfigurator.SignatureHasChanged(SignatureType.ControllerProgram, "LoadIODevicesDefinition") Then
+        If Not m_objConfigurator.SignatureHasChanged(SignatureType.ControllerProgram, "LoadIODevicesDefinition") Then
             m_objProgramConfigData = DirectCast(m_objConfigurator.GetConfiguration(DalnoMex.ConfigurationType.ProgramData), cProgramConfigData)
 
         End If
@@ -845,7 +848,6 @@ Public Class cControl_Irrigation
         ' returned.
         If Not m_objConfigurator.SignatureHasChanged(SignatureType.ControllerSystem, "LoadDevicesGroupDefinition") And Not m_objDevicesGroupsManager.NewGroupDefinition Then Return m_boolLoadConfigProcessSucceded
 
-        m_objConfigurator.SaveSignature(SignatureType.ControllerSystem)
         Dim tempDef As New DevicesGroup()
         LoadOutputDevicesGroupDefinition(tempDef)
 
@@ -854,6 +856,7 @@ Public Class cControl_Irrigation
         If m_boolLoadConfigProcessSucceded = True Then LoadInputDevicesGroupDefinition(tempDef)
 
         If m_boolLoadConfigProcessSucceded = True Then
+            m_objConfigurator.SaveSignature(SignatureType.ControllerSystem)
             m_objDevicesGroupsDefinition = tempDef
             m_objDevicesGroupsManager.LoadDevicesGroupsDefinition(tempDef, m_listObjDevicesMultiLanguageNames)
         End If
@@ -937,10 +940,12 @@ Public Class cControl_Irrigation
 
             m_objDevicesGroupsManager.LoadIOMap(m_objConfigurator.GetConfiguration(DalnoMex.ConfigurationType.IOMap))
 
-            m_objConfigurator.SaveSignature(SignatureType.ControllerIOMap)
+            If m_boolLoadConfigProcessSucceded Then
+                m_objConfigurator.SaveSignature(SignatureType.ControllerIOMap)
+            End If
 
         End If
-        Return True
+        Return m_boolLoadConfigProcessSucceded
 
     End Function
 
@@ -1656,7 +1661,7 @@ Public Class cControl_Irrigation
 
         ' A successful read replaces this menu's cached entry, and the old entry is removed
         ' first.
-        If GetFromCacheIfAvaliable Then
+        If GetFromCacheIfAvaliable AndAlso CacheTableManager IsNot Nothing Then
             'OK, this can always replace the cached table with the new one (an option is to make sure that the cached and new table are identical)
             If MenuID <> -1 Then
                 CacheTableManager.RemoveCachedMenu(MenuID)

@@ -29,8 +29,6 @@ Partial Friend Class cControl_PlatinumPro
         ' already True.
         If Me.m_objConfigurator.SignatureHasChanged(SignatureType.Program, "LoadDevicesGroupDefinition") Or
            Me.m_objDevicesGroupsManager.NewGroupDefinition = True Then
-            ' The signature is saved before the group reads run, whether they succeed or not.
-            Me.m_objConfigurator.SaveSignature(SignatureType.Program)
             Dim objDevicesGroupsDefinition As New DevicesGroup
 
             'First, read output groups
@@ -44,8 +42,10 @@ Partial Friend Class cControl_PlatinumPro
             End If
 
             If Me.m_boolLoadConfigProcessSucceded = True Then
-                ' The new definition is kept and handed to the manager only when both reads
-                ' succeeded. After a failure, the previous definition stays in place.
+                ' The new definition is kept and handed to the manager, and the signature saved,
+                ' only when both reads succeeded. After a failure, the previous definition stays
+                ' in place and the next load reads the groups again.
+                Me.m_objConfigurator.SaveSignature(SignatureType.Program)
                 Me.m_objDevicesGroupsDefinition = objDevicesGroupsDefinition
                 'Load devices groups to DevicesGroupManager() object
                 Me.m_objDevicesGroupsManager.LoadDevicesGroupsDefinition(objDevicesGroupsDefinition, Me.m_listObjDevicesMultiLanguageNames)
@@ -158,13 +158,14 @@ Partial Friend Class cControl_PlatinumPro
             Me.m_objDevicesGroupsManager.LoadIOMap(CType(Me.m_objConfigurator.GetConfiguration(ConfigurationType.IOMap), IOMap))
             '# End 20/01/2011
 
-            Me.m_objConfigurator.SaveSignature(SignatureType.IO)
-            Me.m_objConfigurator.SaveSignature(SignatureType.Program)
+            ' The signatures are saved only after a successful read, so a failed one is read again.
+            If Me.m_boolLoadConfigProcessSucceded = True Then
+                Me.m_objConfigurator.SaveSignature(SignatureType.IO)
+                Me.m_objConfigurator.SaveSignature(SignatureType.Program)
+            End If
         End If
 
-        ' The result is True in every case. Read failures show only in
-        ' m_boolLoadConfigProcessSucceded.
-        Return True
+        Return Me.m_boolLoadConfigProcessSucceded
     End Function
 
 
