@@ -288,6 +288,7 @@ Partial Friend Class cControl_PlatinumPro
             ' For newer memories, silos are numbered 1..Max, and silo n goes to inventory slot n -
             ' 1.
             For iSilo As Byte = 1 To m_objDevicesGroupsManager.MaxDevicesInGroup(DevicesGroupsNames.Silo)
+                siloStatus = Nothing
                 With m_objMain_Screen
 
                     If m_objMain_Screen.SiloValue(CShort(iSilo)) <> "" Then
