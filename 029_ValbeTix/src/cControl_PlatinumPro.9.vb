@@ -254,9 +254,6 @@ Partial Friend Class cControl_PlatinumPro
                 dataRow.Item(DashboardHouseFields.Alarms_Silo4FeedAlarm.ToString) = NULL_EMPTY_VAL
             Else
                 dataRow.Item(DashboardHouseFields.Alarms_Silo1FeedAlarm.ToString) = dataRow.Item(DashboardHouseFields.Alarms_Silo1FeedAlarm.ToString)
-                dataRow.Item(DashboardHouseFields.Alarms_Silo2FeedAlarm.ToString) = dataRow.Item(DashboardHouseFields.Alarms_Silo1FeedAlarm.ToString)
-                dataRow.Item(DashboardHouseFields.Alarms_Silo3FeedAlarm.ToString) = dataRow.Item(DashboardHouseFields.Alarms_Silo1FeedAlarm.ToString)
-                dataRow.Item(DashboardHouseFields.Alarms_Silo4FeedAlarm.ToString) = dataRow.Item(DashboardHouseFields.Alarms_Silo1FeedAlarm.ToString)
             End If
         End If
 
