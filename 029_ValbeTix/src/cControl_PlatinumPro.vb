@@ -209,10 +209,10 @@ Partial Friend Class cControl_PlatinumPro
                 Signatures = m_objTablesSignatures
                 Return True
             End If
-            WriteErrorToFile("PlatinumPro", "ReadMenusSignaturesFromController", m_intControllerNumber, Signatures.TableCmd, "Failed reading table from controller.")
+            WriteErrorToFile("PlatinumPro", "ReadMenusSignaturesFromController", m_intControllerNumber, m_objTablesSignatures.TableCmd, "Failed reading table from controller.")
             Return False
         Catch ex As Exception
-            WriteErrorToFile("PlatinumPro", "ReadMenusSignaturesFromController", m_intControllerNumber, Signatures.TableCmd, ex.ToString)
+            WriteErrorToFile("PlatinumPro", "ReadMenusSignaturesFromController", m_intControllerNumber, 0, ex.ToString)
             Return False
         End Try
     End Function
