@@ -146,10 +146,11 @@ Public Class cControl_Rsw2
     Public Overrides Function ExportOverviewStatus(ByVal SelectedLanguage As Lang) As clsOverviewStatus
         Dim objOverviewStatus As New clsOverviewStatus()
         objOverviewStatus.GrowthDay = m_intGrowthDay
-        ' GetControllerTime returns an empty string when its read fails, and DateTime.Parse then
-        ' throws; nothing here catches it, so the caller gets the exception. Parse uses the
-        ' current culture, so the formatted time must be in a form that culture accepts.
-        m_controllerTime = DateTime.Parse(GetControllerTime())
+        ' GetControllerTime returns an empty string when its read fails; the last time read is
+        ' then kept. TryParse uses the current culture, so the formatted time must be in a form
+        ' that culture accepts.
+        Dim dtControllerTime As DateTime
+        If DateTime.TryParse(GetControllerTime(), dtControllerTime) Then m_controllerTime = dtControllerTime
         Dim ControllerDT As New structDT
         ControllerDT.Year = ControllerTime.Year
         ControllerDT.Month = ControllerTime.Month

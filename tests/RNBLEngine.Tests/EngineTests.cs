@@ -231,4 +231,43 @@ namespace RNBLEngine.Tests
             }
         }
     }
+
+    /// <summary>An RSW2 (house 6) that refuses its time table (43).</summary>
+    public class Rsw2TimeRefusedFarm : Farm
+    {
+        public Rsw2TimeRefusedFarm() : base(eInterfaceConfiguration.Unique, new System.Collections.Generic.List<int> { 6 })
+        {
+        }
+
+        protected override void LayMore() => Lay(6, "RSW2", new System.Collections.Generic.Dictionary<int, byte[]> { { 43, new byte[0] } });
+    }
+
+    /// <summary>The house's status (growth day and time) that a main-screen read raises, as the gateway hears it.</summary>
+    public class Rsw2OverviewTests : IClassFixture<Rsw2TimeRefusedFarm>
+    {
+        private readonly Rsw2TimeRefusedFarm m_farm;
+
+        public Rsw2OverviewTests(Rsw2TimeRefusedFarm farm)
+        {
+            m_farm = farm;
+        }
+
+        [Fact]
+        public void AMainScreenReadWhoseTimeReadIsRefusedStillSendsTheHousesStatus()
+        {
+            var houses = new System.Collections.Concurrent.BlockingCollection<int>();
+            OnControllerDTChangedEventHandler handler = (s, h, r, status) => houses.Add(h);
+            m_farm.Engine.OnControllerDTChanged += handler;
+            try
+            {
+                m_farm.GetTable(6, 0, out _);
+                Assert.True(houses.TryTake(out int house, 30000), "no OnControllerDTChanged");
+                Assert.Equal(6, house);
+            }
+            finally
+            {
+                m_farm.Engine.OnControllerDTChanged -= handler;
+            }
+        }
+    }
 }
