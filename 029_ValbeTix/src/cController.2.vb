@@ -62,6 +62,7 @@ Partial Public MustInherit Class cController
 
         Catch ex As Exception
             Utilities.WriteErrorToFile("cController", "ReadControllerSwitchChange", Me.m_intControllerNumber, 0, ex.ToString, 0, False)
+            Utilities.DisposeObject(objControllerSwitchesStatusTable)
 
             Return Nothing
 
