@@ -271,10 +271,10 @@ Partial Public MustInherit Class cController
         ' Every fast key is added; no ItemRelevant filter is applied here.
         lstMainScreenParameters = m_objMainScreenParametersManager.FastMainScreenParameters
 
-        ' One Try covers the whole loop, so the first failing key ends the fast rows and the
-        ' exception is dropped.
-        Try
-            For Each FastMainScreenParmaterKey As String In lstMainScreenParameters
+        ' Each key has its own Try, so a failing key is logged and the remaining fast rows
+        ' are still added.
+        For Each FastMainScreenParmaterKey As String In lstMainScreenParameters
+            Try
 
                 Dim ParamKeyEnum = CType([Enum].Parse(GetType(MainScreenParametersKeys), FastMainScreenParmaterKey), MainScreenParametersKeys)
 
@@ -295,9 +295,10 @@ Partial Public MustInherit Class cController
                     AddMainScreenParametersRows(m_dsFastMainScreenTouchData, ParamKeyEnum, "FAST")
 
                 End If
-            Next
-        Catch ex As Exception
-        End Try
+            Catch ex As Exception
+                DalnoMex.Utilities.WriteErrorToFile("cController", "CreateMainScreenDataHolder Fast", m_intControllerNumber, 0, ex.Message)
+            End Try
+        Next
 
     End Sub
 
@@ -576,7 +577,7 @@ Partial Public MustInherit Class cController
         Dim ParameterTable As ParameterTable = m_objMainScreenParametersManager.ItemTable(MainScreenParametersKeys.CycleStatus)
 
         ' The stored indexes are positions, valid only until the table is cleared and rebuilt.
-        RowIndex = m_objMainScreenParametersManager.MainScreenItemRowIndex("CycleStatus")
+        RowIndex = m_objMainScreenParametersManager.MainScreenItemRowIndex(MainScreenParametersKeys.CycleStatus.ToString + "Status")
         DSRow = m_dsMainScreenTouchData.Tables(ParameterTable.ToString).Rows(RowIndex)
         DSRow("ParameterValue") = Me.MainScreen.CycleStatus
 
@@ -587,7 +588,7 @@ Partial Public MustInherit Class cController
             DSRow("ParameterValue") = Me.FastMainScreen.CycleStatus
         End If
 
-        RowIndex = m_objMainScreenParametersManager.MainScreenItemRowIndex("CycleTime")
+        RowIndex = m_objMainScreenParametersManager.MainScreenItemRowIndex(MainScreenParametersKeys.CycleStatus.ToString + "Time")
 
         DSRow = m_dsMainScreenTouchData.Tables(ParameterTable.ToString).Rows(RowIndex)
         DSRow("ParameterValue") = Me.MainScreen.CycleTime
@@ -595,7 +596,7 @@ Partial Public MustInherit Class cController
             DSRow("ParameterValue") = Me.FastMainScreen.CycleTime
         End If
 
-        RowIndex = m_objMainScreenParametersManager.MainScreenItemRowIndex("CycleNext")
+        RowIndex = m_objMainScreenParametersManager.MainScreenItemRowIndex(MainScreenParametersKeys.CycleStatus.ToString + "Next")
         DSRow = m_dsMainScreenTouchData.Tables(ParameterTable.ToString).Rows(RowIndex)
         ' The cell holds a language key, not display text.
         DSRow("ParameterValue") = IIf(Me.MainScreen.IsCycleOn, "LangKey_NextOn", "LangKey_NextOff")
@@ -616,13 +617,13 @@ Partial Public MustInherit Class cController
         Dim RowIndex As Integer
         Dim ParameterTable As ParameterTable = m_objMainScreenParametersManager.ItemTable(MainScreenParametersKeys.CycleStatus)
 
-        RowIndex = m_objMainScreenParametersManager.FastMainScreenItemRowIndex("CycleStatus")
+        RowIndex = m_objMainScreenParametersManager.FastMainScreenItemRowIndex(MainScreenParametersKeys.CycleStatus.ToString + "Status")
         m_dsFastMainScreenTouchData.Tables(ParameterTable.ToString).Rows(RowIndex)("ParameterValue") = Me.FastMainScreen.CycleStatus
 
-        RowIndex = m_objMainScreenParametersManager.FastMainScreenItemRowIndex("CycleTime")
+        RowIndex = m_objMainScreenParametersManager.FastMainScreenItemRowIndex(MainScreenParametersKeys.CycleStatus.ToString + "Time")
         m_dsFastMainScreenTouchData.Tables(ParameterTable.ToString).Rows(RowIndex)("ParameterValue") = Me.FastMainScreen.CycleTime
 
-        RowIndex = m_objMainScreenParametersManager.FastMainScreenItemRowIndex("CycleNext")
+        RowIndex = m_objMainScreenParametersManager.FastMainScreenItemRowIndex(MainScreenParametersKeys.CycleStatus.ToString + "Next")
         m_dsFastMainScreenTouchData.Tables(ParameterTable.ToString).Rows(RowIndex)("ParameterValue") = IIf(Me.FastMainScreen.IsCycleOn, "LangKey_NextOn", "LangKey_NextOff")
 
         UpdateCycleParameter(True)
