@@ -261,10 +261,10 @@ Partial Public MustInherit Class cController
         drParameterRow("ParameterRoomNumber") = RoomNumber
         drParameterRow("ParameterKeyName") = ParameterKey.ToString
         drParameterRow("ParameterUnitType") = m_objMainScreenParametersManager.GetItemUnitTypeByKey(ParameterKey)
-        ' Heat and Cool keys keep the full English name. ParamName stays empty for them, so their
-        ' fast-table row gets an empty display name.
+        ' Heat and Cool keys keep the full English name in both tables.
         If ParameterKey.ToString.Contains("Heat") OrElse ParameterKey.ToString.Contains("Cool") Then
-            drParameterRow("ParameterDisplayName") = m_objMainScreenParametersManager.GetItemNameByKey(ParameterKey, Lang.English)
+            ParamName = m_objMainScreenParametersManager.GetItemNameByKey(ParameterKey, Lang.English)
+            drParameterRow("ParameterDisplayName") = ParamName
         Else
             ParamName = m_objMainScreenParametersManager.GetItemNameByKey(ParameterKey, Lang.English)
             ' Split always returns at least one element, so words(0) exists even for an empty
@@ -306,8 +306,8 @@ Partial Public MustInherit Class cController
     End Sub
     Private Sub UpdateTemperatureSensorParameter(ParameterKey As MainScreenParametersKeys, Optional UpdateFromFast As Boolean = False)
 
-        ' B_61 updates every key without the connection checks. Keys with no main row are skipped
-        ' by the RowIndex check in UpdateTempSensor, but the fast path has no such check.
+        ' B_61 updates every key without the connection checks. Keys with no row are skipped
+        ' by the RowIndex checks in UpdateTempSensor.
         If m_enumControllerType = ControllerType.B_61 Then
             UpdateTempSensor(ParameterKey, UpdateFromFast)
         Else
@@ -344,11 +344,12 @@ Partial Public MustInherit Class cController
             End If
             strParamValue = strParamValue.Replace("(", "").Replace(")", "")
             If UpdateFromFast Then
-                ' Unlike the main path, the fast index is used without checking for a negative
-                ' value. A missing row throws and is logged below.
+                ' As in the main path, a key with no fast row is ignored.
                 RowIndex = m_objMainScreenParametersManager.FastMainScreenItemRowIndex(ParameterKey.ToString)
-                dr = m_dsFastMainScreenTouchData.Tables(ParameterTable.TemperatureParametersList.ToString).Rows(RowIndex)
-                dr("ParameterValue") = strParamValue
+                If RowIndex >= 0 Then
+                    dr = m_dsFastMainScreenTouchData.Tables(ParameterTable.TemperatureParametersList.ToString).Rows(RowIndex)
+                    dr("ParameterValue") = strParamValue
+                End If
             Else
                 RowIndex = m_objMainScreenParametersManager.MainScreenItemRowIndex(ParameterKey.ToString)
                 If RowIndex >= 0 Then 'If group not exist - ignore
