@@ -239,7 +239,7 @@ Partial Public MustInherit Class cController
         Try
 
             WriteLoggerFile("cController", "ReadDataDone", 0, 0, "Start Convert Data", 0, config_set.DebugSet.LogStandardTableRead, True) '3.10.16
-            isSucceed = ConvertTableRawDataToGridView(TableObj, ResultDataSet)
+            isSucceed = ConvertTableRawDataToGridView(TableObj, ResultDataSet, False, ClientLanguage)
             If isSucceed Then
                 WriteLoggerFile("cController", "ReadDataDone", 0, 0, "Set GUI Layout", 0, config_set.DebugSet.LogStandardTableRead, True)   '4.10.16
             End If
