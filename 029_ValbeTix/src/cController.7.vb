@@ -67,8 +67,8 @@ Partial Public MustInherit Class cController
         Public Sub New(ByVal Activate As Boolean, ByVal AdvanceResulotion As Integer, ByVal Limit As Integer, Optional ByVal StartFrom As Integer = 100)
             m_boolAdvancedMortalityActive = Activate
             m_intAdvanceResulotion = AdvanceResulotion
-            m_intMortalityStartFrom = Limit
-            m_intMortalityLimit = StartFrom
+            m_intMortalityStartFrom = StartFrom
+            m_intMortalityLimit = Limit
         End Sub
 
         Public Sub New(ByVal src As DebugAdvanceMortalitySetting)
