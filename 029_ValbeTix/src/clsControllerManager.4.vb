@@ -127,9 +127,8 @@ Partial Public Class clsControllerManager
             End If
             For Each objUser As clsUser In m_lstUsers
                 If objUser.Equals(User) Then
-                    ' Dictionary.Add throws if TokenID is already mapped. That exception is not
-                    ' caught here.
-                    m_dicTokenUsers.Add(TokenID, User)
+                    ' A TokenID that is already mapped is mapped to User again.
+                    m_dicTokenUsers(TokenID) = User
                     boolFound = True
                     Exit For
                 End If
