@@ -327,6 +327,7 @@ Partial Public Class clsControllerManager
                                         WriteLoggerFile("clsControllerManager", "TRANSMIT_DATA_START_TRANSMIT_TABLE", m_intControllerNumber, cct.TableCmd, "TRANSMIT_DATA_START_TRANSMIT_TABLE OK", , config_set.DebugSet.LogStandardTableRead)
                                     Catch exp As Exception
                                         WriteErrorToFile("clsControllerManager", "TransmitTableToControllerMainThread", m_intControllerNumber, 0, exp.ToString, , , , m_dtErrorsForGUI, RNBL_ERRORS_CODES.GetData_TableFromCacheFailed)
+                                        m_enumTransmingTableProcessState = TransmitingTableProcessStates.CHECK_SIGNATURE
                                     End Try
 
                                 End If
@@ -413,6 +414,7 @@ Partial Public Class clsControllerManager
                 propHelperList.Clear()
                 CopySendToAllHousesToHelperList(Request)
                 numberOfHouses = Request.Properties.Count
+                Dim SavedDataSet = TryCast(Request.Properties(0).Value, DataSet)
                 With Me
                     ' The loop counter is the field propToSendToAll, not a local. A cancel
                     ' call sets it to numberOfHouses, which ends this loop after the current
@@ -427,12 +429,13 @@ Partial Public Class clsControllerManager
                             ' starts. The list then always holds only the houses not yet
                             ' begun, and those are the houses the cancel branch reports on.
                             propHelperList.Remove(HouseNum)
+                            If SavedDataSet IsNot Nothing Then Request.Properties(0).Value = SavedDataSet
                             TransmitTableToControllerMainThread(Request, HouseNum, True)
                             OnSendToAllStatus(HouseNum, m_listSendToAllResult.Keys(0), m_listSendToAllResult.Values(0))
                             ' A numeric value means a failure code (-22 or -23) replaced the
                             ' saved DataSet, so the cache refresh and signature check are
-                            ' skipped. Properties(0) is shared by every house: once a code is
-                            ' stored there, it stays numeric for the rest of the loop.
+                            ' skipped. Properties(0) is shared by every house, so the saved
+                            ' DataSet is put back there before each house's transmit.
                             If IsNumeric(Request.Properties(0).Value) Then Continue For
                             OnClearTableFromCache(HouseNum, Request.TokenID, m_intMenuInProcess, DirectCast(Request.Properties(0).Value, DataSet))
                             OnCheckSignatureAfterSendToAll(HouseNum, Request)
@@ -445,7 +448,7 @@ Partial Public Class clsControllerManager
             Else
                 Me.propToSendToAll = numberOfHouses
                 For i As Integer = 0 To propHelperList.Count - 1
-                    OnSendToAllStatus(propHelperList(i), m_listSendToAllResult.Keys(0), m_listSendToAllResult.Values(0))
+                    OnSendToAllStatus(propHelperList(i), SendToAllCancelResult.Keys(0), SendToAllCancelResult.Values(0))
                 Next
             End If
         Catch ex As Exception
