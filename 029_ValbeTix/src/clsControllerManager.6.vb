@@ -93,7 +93,7 @@ Partial Public Class clsControllerManager
 
         ' Active-alarm controllers check and display the object read in ReadAlarms. The other path
         ' checks m_structAlarm and passes Nothing to DisplayAlarm.
-        If IsPLatinumFamily(Controller.ControlType) Or Controller.ControlType = ControllerType.WNC Then
+        If IsPLatinumFamily(Controller.ControlType) Then
 
             Controller.CheckActiveAlarm(m_structActiveAlarm)
             DisplayAlarm(m_structActiveAlarm)
@@ -148,8 +148,8 @@ Partial Public Class clsControllerManager
 
                         Case FastMainScreenTableReadProcessStates.PREPARE_TO_READ_FAST_MAIN_SCREEN_TABLE
 
-                            PrepareToReadFastMainScreen(Request)
                             m_enumFastMainScreenProcessState = FastMainScreenTableReadProcessStates.WAIT_FOR_FAST_MAIN_SCREEN_TABLE
+                            PrepareToReadFastMainScreen(Request)
 
                         Case FastMainScreenTableReadProcessStates.WAIT_FOR_FAST_MAIN_SCREEN_TABLE
 
@@ -407,7 +407,7 @@ Partial Public Class clsControllerManager
         Catch ex As Exception
             WriteErrorToFile(NameOf(clsControllerManager), NameOf(PrepareToReadFastMainScreen), m_intControllerNumber, 0, "Failed preparing controller's fast main screen to read: " & ex.ToString)
             ' A failed prepare jumps to the done state, skipping the controller read. The caller
-            ' still sets the wait state afterwards.
+            ' sets the wait state before calling, so this state is kept.
             DONE_FAST_MAIN_SCREEN_PROCESS()
 
         End Try
@@ -609,6 +609,10 @@ Partial Public Class clsControllerManager
             Return True
         End If
         If swList Is Nothing Or swtempList Is Nothing Then
+            Return False
+        End If
+
+        If swList.Count <> swtempList.Count Then
             Return False
         End If
 
