@@ -392,11 +392,11 @@ Partial Public Class clsControllerManager
             ' The flag is true only on the first pass that sees the controller locked.
             ' IsControllerLockedEvent latches it, so the locked notification goes out once per
             ' lock.
-            overwViewStatusData.IsControllerLocked = False
+            If overwViewStatusData IsNot Nothing Then overwViewStatusData.IsControllerLocked = False
 
             If Controller.ControllerLocked AndAlso (Not Controller.IsControllerLockedEvent) Then
                 Controller.IsControllerLockedEvent = True
-                overwViewStatusData.IsControllerLocked = True
+                If overwViewStatusData IsNot Nothing Then overwViewStatusData.IsControllerLocked = True
                 Utilities.WriteLoggerFile("clsControllerManager", "UpdateFocusedControllerOverviewStatus", 0, 0, "Controller is locked. Event is raised.", 0, config_set.DebugSet.LogRequestsHandling)
                 OnSystemLockedOK(ControllerNumber, RoomNumber, True)
             End If
