@@ -387,9 +387,11 @@ Partial Public Class clsControllerManager
         Try
             ' Nothing is cancelled when no task exists or the task has already run to completion.
             If Not m_objTask Is Nothing AndAlso m_objTask.Status <> TaskStatus.RanToCompletion Then
-                Dim toto = String.Format("Cancelling the task processing request {0} with command id {1} for house {2}.", m_objCurrentRequestInProcess.Kind, m_objCurrentRequestInProcess.Properties(0).RequestedMenuID, m_objCurrentRequestInProcess.Properties(0).HouseNumber)
+                If Not m_objCurrentRequestInProcess Is Nothing Then
+                    Dim toto = String.Format("Cancelling the task processing request {0} with command id {1} for house {2}.", m_objCurrentRequestInProcess.Kind, m_objCurrentRequestInProcess.Properties(0).RequestedMenuID, m_objCurrentRequestInProcess.Properties(0).HouseNumber)
 
-                WriteLoggerFile("clsControllerManager", "AbortMainControllerTask", 0, 0, toto, 0, True, False, "", False, False, "", False)
+                    WriteLoggerFile("clsControllerManager", "AbortMainControllerTask", 0, 0, toto, 0, True, False, "", False, False, "", False)
+                End If
                 ' The old source is cancelled and then disposed. A new source and token replace it
                 ' so that later work does not start already cancelled.
                 Using (m_tokenSource)
