@@ -228,12 +228,13 @@ Partial Class clsSite
     End Sub
     Private Sub RunThread(ByVal ThreadSub As System.Threading.ParameterizedThreadStart, ByVal Parameter As Object)
         ' Only the most recent thread is kept. A thread started earlier keeps running and is
-        ' not joined.
-        m_objThread = Nothing
-        m_objThread = New System.Threading.Thread(ThreadSub)
+        ' not joined. The search thread and the requests worker both start threads here, so each
+        ' starts the thread it made, not whichever the field holds by then.
+        Dim objThread As New System.Threading.Thread(ThreadSub)
         ' A background thread does not keep the process alive at exit.
-        m_objThread.IsBackground = True
-        m_objThread.Start(Parameter)
+        objThread.IsBackground = True
+        m_objThread = objThread
+        objThread.Start(Parameter)
     End Sub
     Private Sub RegisterForEvents()
         ' Each call creates a new events manager. Calling this more than once would also
