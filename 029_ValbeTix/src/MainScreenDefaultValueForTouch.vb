@@ -11,15 +11,10 @@ Public Class MainScreenDefaultValueForTouch
             ' The file name is appended directly, so SettingFolder must end with a path
             ' separator.
             Dim sr As New StreamReader(SettingFolder & "MainScreenDefaultValueForTouch.xml")
-            Dim loaded As Object = ser.Deserialize(sr)
+            ' The class holds no settings of its own, so the file is read and nothing is copied.
+            ser.Deserialize(sr)
             sr.Close()
             Utilities.DisposeObject(sr)
-            For Each fi As System.Reflection.FieldInfo In Me.GetType.GetFields(System.Reflection.BindingFlags.Public Or System.Reflection.BindingFlags.Instance)
-                If Not fi.IsInitOnly AndAlso Not fi.IsLiteral Then fi.SetValue(Me, fi.GetValue(loaded))
-            Next
-            For Each pi As System.Reflection.PropertyInfo In Me.GetType.GetProperties(System.Reflection.BindingFlags.Public Or System.Reflection.BindingFlags.Instance)
-                If pi.CanRead AndAlso pi.CanWrite AndAlso pi.GetIndexParameters().Length = 0 Then pi.SetValue(Me, pi.GetValue(loaded, Nothing), Nothing)
-            Next
         Catch ex As Exception
             ' Errors are only logged and never rethrown, so the caller cannot tell whether
             ' this succeeded.

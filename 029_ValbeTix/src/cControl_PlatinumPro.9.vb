@@ -252,8 +252,6 @@ Partial Friend Class cControl_PlatinumPro
                 dataRow.Item(DashboardHouseFields.Alarms_Silo2FeedAlarm.ToString) = NULL_EMPTY_VAL
                 dataRow.Item(DashboardHouseFields.Alarms_Silo3FeedAlarm.ToString) = NULL_EMPTY_VAL
                 dataRow.Item(DashboardHouseFields.Alarms_Silo4FeedAlarm.ToString) = NULL_EMPTY_VAL
-            Else
-                dataRow.Item(DashboardHouseFields.Alarms_Silo1FeedAlarm.ToString) = dataRow.Item(DashboardHouseFields.Alarms_Silo1FeedAlarm.ToString)
             End If
         End If
 

@@ -261,12 +261,11 @@ Partial Public MustInherit Class cController
         drParameterRow("ParameterRoomNumber") = RoomNumber
         drParameterRow("ParameterKeyName") = ParameterKey.ToString
         drParameterRow("ParameterUnitType") = m_objMainScreenParametersManager.GetItemUnitTypeByKey(ParameterKey)
+        ParamName = m_objMainScreenParametersManager.GetItemNameByKey(ParameterKey, Lang.English)
         ' Heat and Cool keys keep the full English name in both tables.
         If ParameterKey.ToString.Contains("Heat") OrElse ParameterKey.ToString.Contains("Cool") Then
-            ParamName = m_objMainScreenParametersManager.GetItemNameByKey(ParameterKey, Lang.English)
             drParameterRow("ParameterDisplayName") = ParamName
         Else
-            ParamName = m_objMainScreenParametersManager.GetItemNameByKey(ParameterKey, Lang.English)
             ' Split always returns at least one element, so words(0) exists even for an empty
             ' name. The name is shortened to its first word plus a trailing number, e.g.
             ' "Temperature Sensor 3" gives "Temp. 3", "Temperature Sensor" gives "Temp.", and
