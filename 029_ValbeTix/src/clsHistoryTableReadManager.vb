@@ -66,6 +66,7 @@ Public Class clsHistoryTableReadManager
     Private GlobalHousesHistoryFolder As String
     Private controllerNumber As Integer
     Private mutexObj As System.Threading.Mutex
+    Private cacheLoadTask As System.Threading.Tasks.Task
     ''' <summary>
     ''' Set only when the controller signature differs from the stored one; read in the next
     ''' step to start the new store.
@@ -97,8 +98,8 @@ Public Class clsHistoryTableReadManager
             LoadedTableFilesDataMngObj = Nothing
             If m_objController.IsSupportHistoryDatabase Then
                 ' Loads the cache on a pool thread, so the constructor returns before the
-                ' dictionary is filled and SetTable can arrive while it is still loading.
-                System.Threading.Tasks.Task.Run(AddressOf LoadDBFilesToCache)
+                ' dictionary is filled; SetTable waits for the load to end.
+                cacheLoadTask = System.Threading.Tasks.Task.Run(AddressOf LoadDBFilesToCache)
             End If
 
         End If
@@ -222,6 +223,7 @@ Public Class clsHistoryTableReadManager
         ' The mutex is released in EndOfProccess, so it is held for the whole read; SetTable and
         ' LoadHistoryTable have to run on one thread.
         mutexObj.WaitOne()
+        If cacheLoadTask IsNot Nothing Then cacheLoadTask.Wait()
         Utilities.WriteLoggerFile("HistoryTableManager", "SetTable", controllerNumber, 0, vbTab & vbTab & "START THE PROCESS Of LOADING TABLE " & prmHistoryTableName, 0, m_boolLogProcess, False, "", False, False, "", m_boolLogProcess)
         m_boolAbortProcess = False
         prmHistoryTableName.Replace(" ", "")
@@ -478,7 +480,7 @@ Public Class clsHistoryTableReadManager
             controllerTableSignature = CType(CType(m_objPropertyTable, SolnoLio.HistoryPropertyBaseTable), SolnoLio.cSignature).GetSignature(SignatureType.TABLE_SIGNATURE)
             controllerHistoryIndex = CType(m_objPropertyTable, SolnoLio.HistoryPropertyBaseTable).CurrentControllerTableIndex
 
-            If m_objPropertyTable.TableCmd = 150 Then
+            If m_objPropertyTable.TableCmd = 150 AndAlso LoadedTableFilesDataMngObj IsNot Nothing Then
                 Utilities.WriteLoggerFile("HistoryTableManager", "ReadDBPropertyDone", controllerNumber, m_objPropertyTable.TableCmd, String.Format("History Table Current index (from {0}): {1}, PC Current Index: {2}", m_objPropertyTable.TableName, controllerHistoryIndex, LoadedTableFilesDataMngObj.LastIndex), 0, m_boolLogProcess)
             End If
 
@@ -642,7 +644,7 @@ Public Class clsHistoryTableReadManager
             End If
         Catch ex As Exception
             Utilities.WriteErrorToFile("HistoryTableManager", "LoadDataBaseToTableObject", controllerNumber, m_objTable.TableCmd, ex.ToString, 0, False)
-            SetError(HistorErrors.RelatedTablesReadError)
+            SetError(HistorErrors.LoadTableDataError)
         End Try
         ' Runs also after a caught error: the error is recorded, but the read goes on with the
         ' controller blocks.
@@ -735,7 +737,7 @@ Public Class clsHistoryTableReadManager
                 ' stopped, so that its dequeue thread saves the received rows and ends, and the read
                 ' ends with the error.
                 SetError(HistorErrors.HistoryTableReadFailed)
-                If DirectCast(m_objTable, SolnoLio.cHistoryTable).TableDB IsNot Nothing And DirectCast(m_objTable, SolnoLio.cHistoryTable).TableDB.Rows.Count > 0 Then
+                If DirectCast(m_objTable, SolnoLio.cHistoryTable).TableDB IsNot Nothing AndAlso DirectCast(m_objTable, SolnoLio.cHistoryTable).TableDB.Rows.Count > 0 Then
                     DirectCast(m_objTable, SolnoLio.cHistoryTable).StopProcess()
                     _WAIT_FOR_SAVING_DATA_TO_COMPLETE()
                 Else
