@@ -124,7 +124,7 @@ Public Class clsClassDefinition
                 ObjectCreated = False
                 Exit Sub
             End If
-            If Trim(strTmp2(PropValue)).Replace("""", "") = "" Then
+            If strTmp2.Length <= PropValue OrElse Trim(strTmp2(PropValue)).Replace("""", "") = "" Then
                 ObjectCreated = False
                 Exit Sub
             End If
