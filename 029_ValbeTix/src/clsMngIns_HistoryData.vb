@@ -89,7 +89,17 @@ Public Class clsMngIns_HistoryData
                 enumHistoryUpdateProcessState = HistoryUpdateStates.START
 
                 'Start controllers update
-                Task.Run(Sub() HistoryUpdateWorkingProcess())
+                Task.Run(Sub()
+                             Try
+                                 HistoryUpdateWorkingProcess()
+                             Catch ex As Exception
+                                 Utilities.WriteErrorToFile("HistoryDataUpdateManager", "HistoryUpdateWorkingProcess", 0, 0, "Error with updating history tables: " & ex.ToString, 0, False, "", Nothing, 0, Nothing)
+                                 stopwatchObj.Reset()
+                                 enumHistoryUpdateProcessState = HistoryUpdateStates.IDLE
+                                 timerObj.Enabled = True
+                                 timerObj.Start()
+                             End Try
+                         End Sub)
             End If
 
         Catch ex As Exception
@@ -120,8 +130,8 @@ Public Class clsMngIns_HistoryData
                     Utilities.WriteLoggerFile("HistoryDataUpdateManager", "HistoryUpdateWorkingProcess", currentControllerInProcess.ControllerNumber, 0, "Set History tables update Process For Controller.", 0, logHistoryProcess, False, "", False, False, "", logHistoryProcess)
 
                 Case HistoryUpdateStates.UPDATE_CONTROLLER
-                    currentControllerInProcess.StartHistoryTablesUpdate()
                     enumHistoryUpdateProcessState = HistoryUpdateStates.WAIT_FOR_CONTROLLER_TO_FINISH_UPDATE
+                    currentControllerInProcess.StartHistoryTablesUpdate()
                     Utilities.WriteLoggerFile("HistoryDataUpdateManager", "HistoryUpdateWorkingProcess", currentControllerInProcess.ControllerNumber, 0, "Start History tables update Process.", 0, logHistoryProcess, False, "", False, False, "", logHistoryProcess)
 
                 Case HistoryUpdateStates.SET_NEXT_CONTROLLER
