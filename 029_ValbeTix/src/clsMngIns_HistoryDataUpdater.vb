@@ -54,7 +54,15 @@ Public Class clsMngIns_HistoryDataUpdater
                 enumHistoryProcessState = HistoryTablesUpdateStates.START
 
                 'Start controllers update
-                Task.Run(Sub() HistoryTablesUpdateWorkingProcess())
+                Task.Run(Sub()
+                             Try
+                                 HistoryTablesUpdateWorkingProcess()
+                             Catch ex As Exception
+                                 Utilities.WriteErrorToFile("HistoryTablesUpdater", "HistoryTablesUpdateWorkingProcess", controllerNumber, 0, "Error with updating history tables: " & ex.ToString, 0, False, "", Nothing, 0, Nothing)
+                                 enumHistoryProcessState = HistoryTablesUpdateStates.IDLE
+                                 myControllerManager.DoneUpdateHistoryTables()
+                             End Try
+                         End Sub)
             End If
         Catch ex As Exception
             Utilities.WriteErrorToFile("HistoryTablesUpdater", "startHistoryTablesUpdate", controllerNumber, 0, "Error with updating history tables: " & ex.ToString, 0, False, "", Nothing, 0, Nothing)
@@ -91,8 +99,8 @@ Public Class clsMngIns_HistoryDataUpdater
                     Utilities.WriteLoggerFile("HistoryTablesUpdater", "HistoryTablesUpdateWorkingProcess", controllerNumber, 0, String.Format("History table: {0} update has started.", menuName), 0, logHistoryProcess, False, "", False, False, "", logHistoryProcess)
                     ' Completion is reported through DoneReadingHistoryTable, which moves the
                     ' state to SET_NEXT_TABLE.
-                    myControllerManager.UpdateHistoryTable(menuID)
                     enumHistoryProcessState = HistoryTablesUpdateStates.WAIT_FOR_TABLE_TO_FINISH_UPDATE
+                    myControllerManager.UpdateHistoryTable(menuID)
                 Case HistoryTablesUpdateStates.SET_NEXT_TABLE
                     ' menuName still holds the table that just finished.
                     Utilities.WriteLoggerFile("HistoryTablesUpdater", "HistoryTablesUpdateWorkingProcess", controllerNumber, 0, String.Format("History table: {0} update has Finished.", menuName), 0, logHistoryProcess, False, "", False, False, "", logHistoryProcess)
