@@ -177,8 +177,8 @@ Public Class clsMngIns_LoadedTableFilesData
                     result = False
                 Else
                     recordIndex = clsHelperMngStat_Convert.ChkNullInt(currRow("RecordIndex"))
-                    ' Rows whose RecordIndex is 0 or 999 are rejected.
-                    If recordIndex = 999 Or recordIndex = 0 Then
+                    ' Rows whose RecordIndex is 0 or the invalid data marker are rejected.
+                    If recordIndex = INVALID_DATA_VALUE Or recordIndex = 0 Then
                         result = False
                         errorLine = "An invalid Record Index value found in the file. The Data in the file will be ignored."
                     End If
@@ -230,7 +230,7 @@ Public Class clsMngIns_LoadedTableFilesData
                 result = True
             End If
 
-            Return result
+            Exit Try
         Catch ex As Exception
             errorLine = ex.ToString
             result = False
@@ -286,28 +286,32 @@ Public Class clsMngIns_LoadedTableFilesData
                         Directory.CreateDirectory(FilePath)
                     End If
 
-                    ' From here on dtData holds a copy, so later changes to the caller's table do
-                    ' not reach it.
-                    dtData = prmDtData.Copy
+                    If Not prmIsArchive Then
+                        ' Outside archive mode dtData then holds a copy, so later changes to the
+                        ' caller's table do not reach it.
+                        dtData = prmDtData.Copy
 
-                    LastTimeLoaded = Now()
+                        LastTimeLoaded = Now()
 
-                    ' The row count check above guarantees at least one row here. The last row's
-                    ' RecordIndex becomes the saved position.
-                    LastIndex = clsHelperMngStat_Convert.ChkNullInt(dtData.Rows(dtData.Rows.Count - 1)("RecordIndex"))
+                        ' The row count check above guarantees at least one row here. The last row's
+                        ' RecordIndex becomes the saved position.
+                        LastIndex = clsHelperMngStat_Convert.ChkNullInt(dtData.Rows(dtData.Rows.Count - 1)("RecordIndex"))
+                    End If
 
                     Utilities.WriteLoggerFile("clsMngIns_LoadedTableFilesData", "SaveDataToFile", 0, 0, $"Write XML to {Path.Combine(FilePath, $"{TableName}.{ext}")} file", 0, True, False, "", False, False, "", True)
 
                     ' The schema is written with the rows so that ReadXml can rebuild the columns
                     ' and their types on the next start.
-                    dtData.WriteXml(Path.Combine(FilePath, $"{TableName}.{ext}"), XmlWriteMode.WriteSchema)
+                    prmDtData.WriteXml(Path.Combine(FilePath, $"{TableName}.{ext}"), XmlWriteMode.WriteSchema)
 
-                    SaveInfoDataToFile()
+                    If Not prmIsArchive Then
+                        SaveInfoDataToFile()
+                    End If
                 Else
                     Utilities.WriteErrorToFile("clsMngIns_LoadedTableFilesData", "SaveDataToFile", 0, 0, "Invalid Data", 0, False, "", Nothing, 0, Nothing)
                     ' The second call passes the ignore flag, so validation is skipped there and
                     ' the recursion ends after one level.
-                    SaveDataToFile(Nothing, True, True)
+                    SaveDataToFile(prmDtData, True, True)
                 End If
 
             Catch ex As Exception
