@@ -294,6 +294,9 @@ Public Class clsMenuItem
         NewItem.TableRefreshRate = Me.TableRefreshRate
         NewItem.IsSendToAll = Me.IsSendToAll
         NewItem.IsHistoryTable = Me.IsHistoryTable
+        NewItem.CacheAvailability = Me.CacheAvailability
+        NewItem.AffectedMenus = If(Me.AffectedMenus Is Nothing, Nothing, CType(Me.AffectedMenus.Clone, String()))
+        NewItem.DependentTable = Me.DependentTable
         ' The page copy shares its listCommandID and AffectedMenus with this menu's page. See the
         ' clsPage copy constructor.
         NewItem.m_objPage = New clsPage(Me.m_objPage)
