@@ -256,9 +256,10 @@ Public Class clsRoomsManager
 					hasAlarms = controlGeneric.IsAlarmsExist
 				End If
 
-                   m_objRequestReturn = ControllerStatus
-                   NotifyRequestApplicant(Request, eRNBLResult.GotMainScreen)
                Next
+
+               m_objRequestReturn = ControllerStatus
+               NotifyRequestApplicant(Request, eRNBLResult.GotMainScreen)
 
 		Catch ex As Exception
 			WriteErrorToFile("clsRoomsManager", "GetControllerStatus", m_intControllerNumber, 0, "Error getting current controller status: " & ex.ToString())
