@@ -89,9 +89,8 @@ Partial Class clsSite
             m_intHousesFound += 1
             EventManagerObj.Raise_Event(DalnoMex.clsEventsManager.Events.OnHouseScanDone, New List(Of Object)({ControllerNumber, True, 0}), 0, Nothing, 0)
 
-            ' The scan report uses the ping target node, not the loop's controller number, so
-            ' m_intPingTargetControllerID must be set before simulation starts.
-            EventManagerObj.Raise_Event(DalnoMex.clsEventsManager.Events.OnHouseScan, New clsHouseScan(m_intPingTargetControllerID.Value, eScanUpdateType.PING, eScanUpdateResult.PASSED, eScanUpdateMessage.NONE, String.Empty, ""), 0, Nothing, 0)
+            ' The scan report names the controller simulated in this pass of the loop.
+            EventManagerObj.Raise_Event(DalnoMex.clsEventsManager.Events.OnHouseScan, New clsHouseScan(ControllerNumber, eScanUpdateType.PING, eScanUpdateResult.PASSED, eScanUpdateMessage.NONE, String.Empty, ""), 0, Nothing, 0)
         Next
         ' Waiting begins only after every simulated controller has been queued for
         ' initialization.
