@@ -321,8 +321,8 @@ Partial Public Class clsControllerManager
             Not m_objMainScreenWatchDogTimer Is Nothing Then
             SyncLock m_objMainScreenWatchDogTimerLock
                 ' Stop then Start resets the countdown to the full interval.
-                m_objMainScreenWatchDogTimer.Stop()
-                m_objMainScreenWatchDogTimer.Start()
+                m_objMainScreenWatchDogTimer?.Stop()
+                m_objMainScreenWatchDogTimer?.Start()
 
                 WriteLoggerFile(NameOf(clsControllerManager), NameOf(RestartMainScreenWatchDogTimer), 0, 0, String.Format("WatchDogTimer in clsControllerManager was reset. Thread id: {0}.", Thread.CurrentThread.ManagedThreadId), 0, config_set.DebugSet.LogRequestsHandling)
             End SyncLock
@@ -345,6 +345,7 @@ Partial Public Class clsControllerManager
 
                     m_objMainScreenWatchDogTimer?.Stop()
                     m_objMainScreenWatchDogTimer?.Dispose()
+                    m_objMainScreenWatchDogTimer = Nothing
 
                 End SyncLock
                 IsColdStart = True

@@ -97,7 +97,7 @@ Partial Friend Class clsSite
                                 String.Format("{0:00}", Assembly.GetExecutingAssembly().GetName().Version.Minor) + "." +
                            String.Format("{0:00}", Assembly.GetExecutingAssembly().GetName().Version.Revision)
         If Assembly.GetExecutingAssembly().GetName().Version.Build > 0 Then
-            strVersionNumbers &= " Build " + String.Format("{0:00}", Assembly.GetExecutingAssembly().GetName().Version.Build.ToString())
+            strVersionNumbers &= " Build " + String.Format("{0:00}", Assembly.GetExecutingAssembly().GetName().Version.Build)
         End If
         InitLogger(Assembly.GetExecutingAssembly().GetName().Name, strVersionNumbers, 4, config_set.DebugSet.ActivateLogger)
         Try
@@ -311,8 +311,8 @@ Partial Friend Class clsSite
             SyncLock (m_objCommandsRequestsWatchDogTimerLock)
                 ' Stop followed by Start restarts the countdown from the full interval. Each call
                 ' therefore pushes the cold start back by one whole period.
-                m_objCommandsRequestsWatchDogTimer.Stop()
-                m_objCommandsRequestsWatchDogTimer.Start()
+                m_objCommandsRequestsWatchDogTimer?.Stop()
+                m_objCommandsRequestsWatchDogTimer?.Start()
                 WriteLoggerFile("clsSite", "RestartCommandsRequestsWatchDogTimer", 0, 0,
                                 $"WatchDogTimer in clsSite was reset. Thread id: {Thread.CurrentThread.ManagedThreadId}.",
                                 0, config_set.DebugSet.LogRequestsHandling)
@@ -331,9 +331,10 @@ Partial Friend Class clsSite
         Else
             ' The timer is stopped and disposed before the cold start begins, so it cannot elapse
             ' again while the cold start is in progress.
-            SyncLock m_objCommandsRequestsWatchDogTimer
-                m_objCommandsRequestsWatchDogTimer.Stop()
-                m_objCommandsRequestsWatchDogTimer.Dispose()
+            SyncLock m_objCommandsRequestsWatchDogTimerLock
+                m_objCommandsRequestsWatchDogTimer?.Stop()
+                m_objCommandsRequestsWatchDogTimer?.Dispose()
+                m_objCommandsRequestsWatchDogTimer = Nothing
             End SyncLock
 
             WriteLoggerFile("clsSite", "RaiseColdStartEventDueNoNewCommands", 0, 0, "Before CancelControllersMainScreensProcesses", 0, True, False)
@@ -394,12 +395,12 @@ Partial Friend Class clsSite
             ' A folder is filled in only when it is Nothing, so an empty string from the GUI
             ' config is kept as it is.
             If m_objGUIConfig.ProtocolInboxFolder Is Nothing Then m_objGUIConfig.ProtocolInboxFolder = ApplicationDataFolder + "Parser_InBox\"
-            If m_objGUIConfig.ProtocolOutboxFolder Is Nothing Then m_objGUIConfig.ProtocolOutboxFolder = ProtocolOutboxFolder + "Parser_Outbox\"
-            If m_objGUIConfig.ProtocolErrorFolder Is Nothing Then m_objGUIConfig.ProtocolErrorFolder = ProtocolErrorFolder + "Parser_Dumped\"
+            If m_objGUIConfig.ProtocolOutboxFolder Is Nothing Then m_objGUIConfig.ProtocolOutboxFolder = ApplicationDataFolder + "Parser_Outbox\"
+            If m_objGUIConfig.ProtocolErrorFolder Is Nothing Then m_objGUIConfig.ProtocolErrorFolder = ApplicationDataFolder + "Parser_Dumped\"
             If m_objGUIConfig.ProtocolCompleteFolder Is Nothing Then m_objGUIConfig.ProtocolCompleteFolder = ApplicationDataFolder + "Parser_Complete\"
             If m_objGUIConfig.GatewayInboxFolder Is Nothing Then m_objGUIConfig.GatewayInboxFolder = ApplicationDataFolder + "GW_InBox\"
-            If m_objGUIConfig.GatewayOutboxFolder Is Nothing Then m_objGUIConfig.GatewayOutboxFolder = ProtocolOutboxFolder + "GW_Outbox\"
-            If m_objGUIConfig.GatewayErrorFolder Is Nothing Then m_objGUIConfig.GatewayErrorFolder = ProtocolErrorFolder + "GW_Dumped\"
+            If m_objGUIConfig.GatewayOutboxFolder Is Nothing Then m_objGUIConfig.GatewayOutboxFolder = ApplicationDataFolder + "GW_Outbox\"
+            If m_objGUIConfig.GatewayErrorFolder Is Nothing Then m_objGUIConfig.GatewayErrorFolder = ApplicationDataFolder + "GW_Dumped\"
             If m_objGUIConfig.GatewayCompleteFolder Is Nothing Then m_objGUIConfig.GatewayCompleteFolder = ApplicationDataFolder + "GW_Complete\"
             ' The global Protocol* folders take the gateway folders, and those are the ones
             ' created below. The parser folders are not created here.

@@ -231,7 +231,7 @@ Partial Friend Class clsSite
 
     Private Sub StopCommandsRequestsWatchDog()
         If m_objCommandsRequestsWatchDogTimer IsNot Nothing Then
-            m_objCommandsRequestsWatchDogTimer.Stop()
+            m_objCommandsRequestsWatchDogTimer?.Stop()
         End If
 
     End Sub
