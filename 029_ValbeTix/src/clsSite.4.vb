@@ -103,7 +103,7 @@ Partial Friend Class clsSite : Implements IDisposable
                         If MainHouse.m_objDevicesGroupsManager.NumberOfDevicesConnectedInGroup("ExhaustFan", TypeOfIO.Relay) <> SecondaryHouse.m_objDevicesGroupsManager.NumberOfDevicesConnectedInGroup("ExhaustFan", TypeOfIO.Relay) Then Return False
                         lstMain = MainHouse.m_objDevicesGroupsManager.GroupDevicesIDs("ExhaustFan", TypeOfIO.Relay, True)
                         lstSecondary = SecondaryHouse.m_objDevicesGroupsManager.GroupDevicesIDs("ExhaustFan", TypeOfIO.Relay, True)
-                        bResults = lstMain.SequenceEqual(lstSecondary)
+                        Return lstMain.SequenceEqual(lstSecondary)
                     Else
                         Return False
                     End If
@@ -121,17 +121,18 @@ Partial Friend Class clsSite : Implements IDisposable
                             ' In Regular mode the zone-inlet relays are compared by count and
                             ' by ID list, in the same way as the other groups.
                             If MainHouse.ZoneInletOpMode = ZoneInletOperationMode.Regular Then
-                                If MainHouse.m_objDevicesGroupsManager.NumberOfDevicesConnectedInGroup("ZoneInletOpen", TypeOfIO.Relay) <> SecondaryHouse.m_objDevicesGroupsManager.NumberOfDevicesConnectedInGroup("InletOpen", TypeOfIO.Relay) Then Return False
+                                If MainHouse.m_objDevicesGroupsManager.NumberOfDevicesConnectedInGroup("ZoneInletOpen", TypeOfIO.Relay) <> SecondaryHouse.m_objDevicesGroupsManager.NumberOfDevicesConnectedInGroup("ZoneInletOpen", TypeOfIO.Relay) Then Return False
                                 lstMain = MainHouse.m_objDevicesGroupsManager.GroupDevicesIDs("ZoneInletOpen", TypeOfIO.Relay, True)
                                 lstSecondary = SecondaryHouse.m_objDevicesGroupsManager.GroupDevicesIDs("ZoneInletOpen", TypeOfIO.Relay, True)
                                 bResults = lstMain.SequenceEqual(lstSecondary)
+                                If bResults = False Then Return False
                             Else
 
                                 ' In any mode other than Regular, no IDs are compared. Both
                                 ' AtLeastOneDeviceInGroupIsConnected calls must return True to
                                 ' go on to the shared inlet checks. If either returns False,
                                 ' the table is rejected.
-                                If Not (MainHouse.m_objDevicesGroupsManager.AtLeastOneDeviceInGroupIsConnected("ZoneInletOpen", TypeOfIO.Relay) = False Or SecondaryHouse.m_objDevicesGroupsManager.AtLeastOneDeviceInGroupIsConnected("InletOpen", TypeOfIO.Relay) = False) Then
+                                If Not (MainHouse.m_objDevicesGroupsManager.AtLeastOneDeviceInGroupIsConnected("ZoneInletOpen", TypeOfIO.Relay) = False Or SecondaryHouse.m_objDevicesGroupsManager.AtLeastOneDeviceInGroupIsConnected("ZoneInletOpen", TypeOfIO.Relay) = False) Then
                                     GoTo VTunnelInControllerNone
                                 Else
                                     Return False
@@ -163,7 +164,7 @@ VTunnelInControllerNone:
                                 If MainHouse.m_objDevicesGroupsManager.NumberOfDevicesConnectedInGroup("TunnelOpen", TypeOfIO.Relay) <> SecondaryHouse.m_objDevicesGroupsManager.NumberOfDevicesConnectedInGroup("TunnelOpen", TypeOfIO.Relay) Then Return False
                                 lstMain = MainHouse.m_objDevicesGroupsManager.GroupDevicesIDs("TunnelOpen", TypeOfIO.Relay, True)
                                 lstSecondary = SecondaryHouse.m_objDevicesGroupsManager.GroupDevicesIDs("TunnelOpen", TypeOfIO.Relay, True)
-                                bResults = lstMain.SequenceEqual(lstSecondary)
+                                Return lstMain.SequenceEqual(lstSecondary)
                             Else
                                 Return False
                             End If
@@ -185,7 +186,7 @@ VTunnelInControllerNone:
                         If MainHouse.m_objDevicesGroupsManager.NumberOfDevicesConnectedInGroup("VariableStirFan", TypeOfIO.Relay) <> SecondaryHouse.m_objDevicesGroupsManager.NumberOfDevicesConnectedInGroup("VariableStirFan", TypeOfIO.Relay) Then Return False
                         lstMain = MainHouse.m_objDevicesGroupsManager.GroupDevicesIDs("VariableStirFan", TypeOfIO.Relay, True)
                         lstSecondary = SecondaryHouse.m_objDevicesGroupsManager.GroupDevicesIDs("VariableStirFan", TypeOfIO.Relay, True)
-                        bResults = lstMain.SequenceEqual(lstSecondary)
+                        Return lstMain.SequenceEqual(lstSecondary)
                     Else
                         Return False
                     End If
@@ -202,7 +203,7 @@ VTunnelInControllerNone:
                         If MainHouse.m_objDevicesGroupsManager.NumberOfDevicesConnectedInCardByGroup("ExhaustFan", CARD_KIND.rCARD_STIR_FAN) <> SecondaryHouse.m_objDevicesGroupsManager.NumberOfDevicesConnectedInCardByGroup("ExhaustFan", CARD_KIND.rCARD_STIR_FAN) Then Return False
                         lstMain = MainHouse.m_objDevicesGroupsManager.GroupDevicesIDs("ExhaustFan", CARD_KIND.rCARD_STIR_FAN, True)
                         lstSecondary = SecondaryHouse.m_objDevicesGroupsManager.GroupDevicesIDs("ExhaustFan", CARD_KIND.rCARD_STIR_FAN, True)
-                        bResults = lstMain.SequenceEqual(lstSecondary)
+                        Return lstMain.SequenceEqual(lstSecondary)
                     Else
                         Return False
                     End If
@@ -337,7 +338,7 @@ VTunnelInControllerNone:
                                     If MainHouse.m_objDevicesGroupsManager.NumberOfDevicesConnectedInGroup("ZoneInletOpen", TypeOfIO.Relay) <> SecondaryHouse.m_objDevicesGroupsManager.NumberOfDevicesConnectedInGroup("ZoneInletOpen", TypeOfIO.Relay) Then Return False
                                     lstMain = MainHouse.m_objDevicesGroupsManager.GroupDevicesIDs("ZoneInletOpen", TypeOfIO.Relay, True)
                                     lstSecondary = SecondaryHouse.m_objDevicesGroupsManager.GroupDevicesIDs("ZoneInletOpen", TypeOfIO.Relay, True)
-                                    bResults = lstMain.SequenceEqual(lstSecondary)
+                                    Return lstMain.SequenceEqual(lstSecondary)
                                 Else
                                     Return False
                                 End If
@@ -368,7 +369,7 @@ VTunnelInControllerNone:
                             If MainHouse.m_objDevicesGroupsManager.NumberOfDevicesConnectedInCardByGroup("VariableSpeedFan", CARD_KIND.rCARD_AC_TUNNEL) <> SecondaryHouse.m_objDevicesGroupsManager.NumberOfDevicesConnectedInCardByGroup("VariableSpeedFan", CARD_KIND.rCARD_AC_TUNNEL) Then Return False
                             lstMain = MainHouse.m_objDevicesGroupsManager.GroupDevicesIDs("VariableSpeedFan", TypeOfIO.Relay, True)
                             lstSecondary = SecondaryHouse.m_objDevicesGroupsManager.GroupDevicesIDs("VariableSpeedFan", TypeOfIO.Relay, True)
-                            bResults = lstMain.SequenceEqual(lstSecondary)
+                            Return lstMain.SequenceEqual(lstSecondary)
                         Else
                             Return False
                         End If
@@ -393,7 +394,7 @@ VTunnelInControllerNone:
                             If MainHouse.m_objDevicesGroupsManager.NumberOfDevicesConnectedInCardByGroup("DrinkLineDown", CARD_KIND.rCARD_AC_TUNNEL) <> SecondaryHouse.m_objDevicesGroupsManager.NumberOfDevicesConnectedInCardByGroup("DrinkLineDown", CARD_KIND.rCARD_AC_TUNNEL) Then Return False
                             lstMain = MainHouse.m_objDevicesGroupsManager.GroupDevicesIDs("DrinkLineDown", TypeOfIO.Relay, True)
                             lstSecondary = SecondaryHouse.m_objDevicesGroupsManager.GroupDevicesIDs("DrinkLineDown", TypeOfIO.Relay, True)
-                            bResults = lstMain.SequenceEqual(lstSecondary)
+                            Return lstMain.SequenceEqual(lstSecondary)
                         Else
                             Return False
                         End If
@@ -487,7 +488,7 @@ VTunnelInControllerNone:
                         If MainHouse.m_objDevicesGroupsManager.NumberOfDevicesConnectedInGroup("ExhaustFan", TypeOfIO.Relay) <> SecondaryHouse.m_objDevicesGroupsManager.NumberOfDevicesConnectedInGroup("ExhaustFan", TypeOfIO.Relay) Then Return False
                         lstMain = MainHouse.m_objDevicesGroupsManager.GroupDevicesIDs("ExhaustFan", TypeOfIO.Relay, True)
                         lstSecondary = SecondaryHouse.m_objDevicesGroupsManager.GroupDevicesIDs("ExhaustFan", TypeOfIO.Relay, True)
-                        bResults = lstMain.SequenceEqual(lstSecondary)
+                        Return lstMain.SequenceEqual(lstSecondary)
                     Else
                         Return False
                     End If
@@ -498,7 +499,7 @@ VTunnelInControllerNone:
                     If MainHouse.m_objDevicesGroupsManager.NumberOfDevicesConnectedInGroup("LineHopperValve", TypeOfIO.Relay) <> SecondaryHouse.m_objDevicesGroupsManager.NumberOfDevicesConnectedInGroup("LineHopperValve", TypeOfIO.Relay) Then Return False
                     lstMain = MainHouse.m_objDevicesGroupsManager.GroupDevicesIDs("LineHopperValve", TypeOfIO.Relay, True)
                     lstSecondary = SecondaryHouse.m_objDevicesGroupsManager.GroupDevicesIDs("LineHopperValve", TypeOfIO.Relay, True)
-                    bResults = lstMain.SequenceEqual(lstSecondary)
+                    Return lstMain.SequenceEqual(lstSecondary)
 
                 ' Cool pad, fogger and nest tables each depend on one relay group. The ID
                 ' comparison is returned directly.
