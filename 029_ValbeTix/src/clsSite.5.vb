@@ -78,7 +78,7 @@ Partial Friend Class clsSite
             strErrMsg = $"LangKey_SendToAllErr_VersionDiff||{checkedHouse.ControlNumber}||$LangKey_Minor"
         End If
         If SourceHouse.ControllerInfo.ControllerType <> checkedHouse.ControllerInfo.ControllerType Then
-            strErrMsg = $"LangKey_SendToAllErr_TypeDiff||{checkedHouse.ControlNumber}||$LangKey_Minor"
+            strErrMsg = $"LangKey_SendToAllErr_TypeDiff||{checkedHouse.ControlNumber}"
         End If
         ' The house is recorded as failed only when at least one check produced a message; a house
         ' that passes leaves m_listValidationHouseFailed untouched.
