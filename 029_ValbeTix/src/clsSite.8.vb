@@ -59,7 +59,9 @@ Partial Friend Class clsSite
                 ' OfflineFolder is joined to the file name without a separator, so it must already
                 ' end with one. If the serializer failed to build, this throws, the error is
                 ' logged, and the dictionary stays Nothing.
-                dicOfflineControllersPreferences = serializer.Deserialize(File.OpenRead(OfflineFolder & "Controllers.xml"))
+                Using fsOfflineControllers As FileStream = File.OpenRead(OfflineFolder & "Controllers.xml")
+                    dicOfflineControllersPreferences = serializer.Deserialize(fsOfflineControllers)
+                End Using
 
             Catch ex As Exception
                 Utilities.WriteErrorToFile("clsSite", "SimulateOfflineControllersPing", 0, 0, "Error Dim dicOfflineControllersPreferences As CSharpLibraries.SerializableDictionary(Of Integer, DeviceProtocolPreferences): " & ex.Message)
@@ -298,8 +300,15 @@ Partial Friend Class clsSite
         RemoveHandler ControllerMgr.TempReminderMessage, AddressOf ControllerTempReminderStatusShowEventHandler
         RemoveHandler ControllerMgr.WarningMessage, AddressOf ControllerWarningStatusShowEventHandler
         RemoveHandler ControllerMgr.SendToAllStatus, AddressOf ControllerSendToAllStatusEventHandler
+        RemoveHandler ControllerMgr.ClearTableFromCache, AddressOf ControllerClearTableFromCacheEventHandler
+        RemoveHandler ControllerMgr.CheckSignatureAfterSendToAll, AddressOf ControllerCheckSignatureAfterSendToAllEventHandler
         RemoveHandler ControllerMgr.MenuUpdated, AddressOf ControllerMenuUpdatedEventHandler
         RemoveHandler ControllerMgr.TableEditModeEnded, AddressOf ControllerTableEditModeEndedEventHandler
+        RemoveHandler ControllerMgr.SwitchesChanged, AddressOf ControllerSwitchesChangedEventHandler
+        RemoveHandler ControllerMgr.SystemLockedOK, AddressOf ControllerSystemLockedOKEventHandler
+        RemoveHandler ControllerMgr.SystemUnLockedOK, AddressOf ControllerSystemUnLockedOKEventHandler
+        RemoveHandler ControllerMgr.ControllerLocked, AddressOf ControllerLockedEventHandler
+        RemoveHandler ControllerMgr.UnitsChanged, AddressOf ControllerUnitsChangedEventHandler
     End Sub
 
     ''' <summary>
