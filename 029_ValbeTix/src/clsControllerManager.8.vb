@@ -46,14 +46,13 @@ Partial Public Class clsControllerManager
             EventManagerObj.Raise_Event(clsEventsManager.Events.INIT_CACHE_PERCENT_CHANGED, New structLoadingHousePercentage(ControllerNumber, "100"), 0, Nothing, 0, "InitMainScreenCache")
             EventManagerObj.Raise_Event(clsEventsManager.Events.DEVICE_SCAN_UPDATE_STATUS, New clsHouseScan(ControllerNumber, eScanUpdateType.LOAD_CONTROLLER_DATA, eScanUpdateResult.PASSED, eScanUpdateMessage.NONE, String.Empty, ""), 0, Nothing, 0, "InitMainScreenCache")
 
-            ' The house is removed from the pending list only when every step above succeeded.
-            ' After an exception it stays in the list.
-            ListHousesCached.Remove(m_intControllerNumber)
-
         Catch ex As Exception
             WriteErrorToFile("clsControllerManager", "InitMainScreenCache", 0, 0, ex.Message, 0, False, "", Nothing, Nothing, Nothing)
 
         End Try
+        ' The house leaves the pending list even when the main screen failed, as in the touch and
+        ' web caches, so the site's wait for the cache ends.
+        ListHousesCached.Remove(m_intControllerNumber)
 
 
     End Sub

@@ -364,6 +364,7 @@ Partial Friend Class clsSite
 
           End If
         Catch ex As Exception
+          m_intListCachedControllers.Remove(oMngIns.Controller.ControlNumber)
           WriteErrorToFile("clsSite", "InitMenusCache", oMngIns.Controller.ControlNumber, 0,
                            $"Failed initializing controller's cache")
         End Try
