@@ -66,23 +66,35 @@ Public Class clsTablesManager
 
                 ' Keys are copied to a list first because removing from a dictionary while
                 ' enumerating it throws.
-                Dim deleteEntriesByToken = (From tokenEntry In m_dicTokenTable
+                Dim deleteEntriesByToken As List(Of String)
+                SyncLock m_dicTokenTable
+                    deleteEntriesByToken = (From tokenEntry In m_dicTokenTable
                                             Where (curTime - tokenEntry.Value.TimeStamp).TotalSeconds > config_set.comm_set.TimeToKeepTableAliveSeconds
                                             Select tokenEntry.Key).ToList()
+                End SyncLock
 
                 For Each TokenID As String In deleteEntriesByToken
-                    Dim curTable As TableHolder = m_dicTokenTable(TokenID)
+                    Dim curTable As TableHolder = Nothing
+                    SyncLock m_dicTokenTable
+                        If Not m_dicTokenTable.TryGetValue(TokenID, curTable) Then Continue For
+                        m_dicTokenTable.Remove(TokenID)
+                    End SyncLock
 
-                    ' The event fires only for locked tables, and the lock itself stays in place
-                    ' here.
-                    If m_dicLockedTables.ContainsKey(curTable.TableID) Then
+                    ' The event fires only for the token that holds the lock, and that lock is
+                    ' released here.
+                    Dim lockHolder As String = Nothing
+                    Dim ownedLock As Boolean
+                    SyncLock m_dicLockedTables
+                        ownedLock = m_dicLockedTables.TryGetValue(curTable.TableID, lockHolder) AndAlso lockHolder = TokenID
+                        If ownedLock Then m_dicLockedTables.Remove(curTable.TableID)
+                    End SyncLock
+                    If ownedLock Then
                         RaiseEvent TableEditModeEnded(TokenID, curTable.TableID)
                     End If
-                    m_dicTokenTable.Remove(TokenID)
                 Next
             Loop
 
-        Catch ex As TaskCanceledException
+        Catch ex As OperationCanceledException
             Utilities.WriteLoggerFile("clsTablesManager", "CheckTablesAliveProcess", 0, 0, "Check table alive process has been canceled.")
         End Try
     End Sub
@@ -94,23 +106,29 @@ Public Class clsTablesManager
 #Region "Tables Dictionary"
     Public Sub InsertNewTable(TokenID As String, TableID As Integer, TableObj As cTable)
         ' Replaces any table the token already held and restarts its time to live.
-        m_dicTokenTable(TokenID) = New TableHolder(TableObj, TableID, DateTime.Now)
+        SyncLock m_dicTokenTable
+            m_dicTokenTable(TokenID) = New TableHolder(TableObj, TableID, DateTime.Now)
+        End SyncLock
     End Sub
     ''' <summary>
     ''' Each read refreshes the timestamp, so a table in use keeps living. It returns Nothing for an
     ''' unknown or expired token.
     ''' </summary>
     Public Function GetTable(TokenID As String) As cTable
-        If m_dicTokenTable.ContainsKey(TokenID) Then
-            m_dicTokenTable(TokenID).TimeStamp = Date.Now
-            Return m_dicTokenTable(TokenID).TableObject
-        End If
+        SyncLock m_dicTokenTable
+            If m_dicTokenTable.ContainsKey(TokenID) Then
+                m_dicTokenTable(TokenID).TimeStamp = Date.Now
+                Return m_dicTokenTable(TokenID).TableObject
+            End If
+        End SyncLock
 
         Return Nothing
     End Function
 
     Public Sub ClearAllTables()
-        m_dicTokenTable.Clear()
+        SyncLock m_dicTokenTable
+            m_dicTokenTable.Clear()
+        End SyncLock
     End Sub
 #End Region
 
@@ -119,19 +137,24 @@ Public Class clsTablesManager
     ''' already holds it, until UnlockTable is called.
     ''' </summary>
     Public Function LockTable(TokenID As String, TableID As Integer) As Boolean
-        If m_dicLockedTables.ContainsKey(TableID) Then
-            Return False
-        End If
+        SyncLock m_dicLockedTables
+            If m_dicLockedTables.ContainsKey(TableID) Then
+                Return False
+            End If
 
-        m_dicLockedTables.Add(TableID, TokenID)
-        Return True
+            m_dicLockedTables.Add(TableID, TokenID)
+            Return True
+        End SyncLock
     End Function
 
     Public Sub UnlockTable(TokenID As String, TableID As Integer)
 
-        If m_dicLockedTables.ContainsKey(TableID) Then
-            m_dicLockedTables.Remove(TableID)
-        End If
+        ' Any token releases the lock: a page that reconnects comes back under a new token.
+        SyncLock m_dicLockedTables
+            If m_dicLockedTables.ContainsKey(TableID) Then
+                m_dicLockedTables.Remove(TableID)
+            End If
+        End SyncLock
 
     End Sub
 
@@ -144,15 +167,15 @@ Public Class clsTablesManager
 
     Public Function GetCacheMenuTableObjectIfAvailable(ByVal MenuID As Integer) As cTable
         ' check if table object exist in cache
-        If Not m_dicCachedTables.ContainsKey(MenuID) Then Return Nothing
+        Dim objTable As cTable = Nothing
+        If Not m_dicCachedTables.TryGetValue(MenuID, objTable) Then Return Nothing
         ' return table object
-        Return m_dicCachedTables(MenuID)
+        Return objTable
     End Function
 
     Public Sub RemoveCachedMenu(ByVal MenuID As Integer)
         If m_dicCachedTables.ContainsKey(MenuID) Then
             ' remove cached item
-            Utilities.DisposeObject(m_dicCachedTables(MenuID))
             Dim objTables As cTable = Nothing
             If m_dicCachedTables.TryRemove(MenuID, objTables) Then
                 Utilities.DisposeObject(objTables)
@@ -164,7 +187,6 @@ Public Class clsTablesManager
         For Each MenuID As Integer In IrreleventMenus
             If m_dicCachedTables.ContainsKey(MenuID) Then
                 ' remove cached item
-                Utilities.DisposeObject(m_dicCachedTables(MenuID))
                 Dim objTables As cTable = Nothing
                 If m_dicCachedTables.TryRemove(MenuID, objTables) Then
                     Utilities.DisposeObject(objTables)
