@@ -90,14 +90,17 @@ Imports DalnoMex.Utilities
     ''' not raised.
     ''' </summary>
     Public Sub Save()
+        Dim writer As StreamWriter = Nothing
         Try
             Dim serializer As New XmlSerializer(Me.GetType())
-            Dim writer As New StreamWriter(modConsts.SettingFolder & "Config.xml")
+            writer = New StreamWriter(modConsts.SettingFolder & "Config.xml")
             serializer.Serialize(writer, Me)
             writer.Close()
             DisposeObject(writer)
         Catch ex As Exception
             WriteErrorToFile("clsXml", "SerializeObjectToXMLFile", 0, 0, "In Saving " & modConsts.SettingFolder & "Config.xml in " & ex.ToString, 0, False)
+        Finally
+            If writer IsNot Nothing Then writer.Close()
         End Try
     End Sub
 
