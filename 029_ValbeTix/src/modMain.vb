@@ -31,17 +31,22 @@ Module modMain
 
             WriteLoggerFile("mfrmMain", "LoadApplicationConfig_Set", eFunctionGroup.Initialization, 0, "Load application config and setting data")
 
-            SupportVersion404ControlSetChange()
-            SupportVersion409FarmName()
-            SupportOLDSiteScanImage(OldImageHousesIDList)
-            SupportVersion415MainScreenCollectResolution()
+            ' The upgrades rewrite Config.xml, so they run only when that file is the one loaded.
+            If loadConfigFileName = SettingFolder & "Config.xml" Then
+                SupportVersion404ControlSetChange()
+                SupportVersion409FarmName()
+                SupportOLDSiteScanImage(OldImageHousesIDList)
+                SupportVersion415MainScreenCollectResolution()
+            End If
 
             'If the laod was succefull
             If (GetConfigData(loadConfigFileName)) Then
                 'If the file was loaded as Config.xml then backup it to the Archive\Config.xml
                 My.Computer.FileSystem.CreateDirectory(SettingFolder & "Archive")
-                My.Computer.FileSystem.CopyFile(loadConfigFileName, SettingFolder &
-                                                "Archive\Config.xml", True)
+                If loadConfigFileName = SettingFolder & "Config.xml" Then
+                    My.Computer.FileSystem.CopyFile(loadConfigFileName, SettingFolder &
+                                                    "Archive\Config.xml", True)
+                End If
 
                 If (OldImageHousesIDList.Count > 0) Then
                     config_set.SiteHousesImageForLocalConnection_Set.HousesIDs = OldImageHousesIDList
@@ -70,7 +75,11 @@ Module modMain
         If (My.Computer.FileSystem.FileExists(ConfigFileName) = False) Then
             Return False
         Else
-            configel = XElement.Load(ConfigFileName)
+            Try
+                configel = XElement.Load(ConfigFileName)
+            Catch ex As Exception
+                Return False
+            End Try
             If configel.IsEmpty Then
                 Return False
             End If
@@ -165,7 +174,7 @@ Module modMain
         Dim globalSetEl As XElement = configEl.Element("global_set")
         Dim FarmEl As XElement = globalSetEl.Element("CurrentFarmName")
 
-        If (FarmEl.Nodes().Count = 0) Then
+        If (Not FarmEl.HasElements) Then
             m_strCurrentFarmName = FarmEl.Value
         End If
 
@@ -272,7 +281,7 @@ Module modMain
         controller.ControlType = ControllerType.FNP4000 Or
         controller.ControlType = ControllerType.TNP2000SETunnel Or
         controller.ControlType = ControllerType.TNP3000SETunnel
-        Return False
+        Return isAC2000SE
     End Function
 
     Public Delegate Sub UpdateMainScreenMessangerDelegate()
