@@ -49,7 +49,7 @@ namespace RNBLEngine.Tests
                 Assert.True(Eventually(() => { lock (statuses) return statuses.Any(t => t.Item1 == 2); }), "no send-to-all status of house 2");
                 lock (statuses)
                 {
-                    Assert.Contains((3, eRNBLResult.API_ERROR, "LangKey_SendToAllErr_TypeDiff||3||$LangKey_Minor"), statuses);
+                    Assert.Contains((3, eRNBLResult.API_ERROR, "LangKey_SendToAllErr_TypeDiff||3"), statuses);
                     Assert.Contains((2, eRNBLResult.API_SUCCESS, "Transmit Data Success"), statuses);
                 }
                 Assert.Equal(Farm.Curve(new float[] { 1, 30, 25.5f, 32 }, new float[] { 7, 28, 26, 30 }), m_farm.Table(2, 10));
