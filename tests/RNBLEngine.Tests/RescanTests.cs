@@ -48,5 +48,27 @@ namespace RNBLEngine.Tests
             // the house that was read before the rescan is read again at once
             Assert.Equal(eRNBLResult.API_SUCCESS, ReadCurve());
         }
+
+        [Fact]
+        public void ARescanOfTheHousesAlreadyLoadedPingsThemAgain()
+        {
+            int before;
+            lock (m_farm.Scan) before = m_farm.Scan.Count;
+            var ready = new ManualResetEvent(false);
+            OnSiteControllersReadyEventHandler handler = (s, d) => ready.Set();
+            m_farm.Engine.OnSiteControllersReady += handler;
+            try
+            {
+                m_farm.Engine.ReScanFarm(new List<int> { 2 }, false);
+                Assert.True(ready.WaitOne(60000), "the rescan did not end");
+            }
+            finally
+            {
+                m_farm.Engine.OnSiteControllersReady -= handler;
+            }
+            lock (m_farm.Scan)
+                Assert.Contains(m_farm.Scan.Skip(before), s => s.intHouseNumber == 2 && s.eScanUpdateType == eScanUpdateType.PING);
+            Assert.Equal(eRNBLResult.API_SUCCESS, ReadCurve());
+        }
     }
 }
