@@ -230,9 +230,7 @@ Partial Friend Class clsSite
     End Sub
 
     Private Sub StopCommandsRequestsWatchDog()
-        If m_objCommandsRequestsWatchDogTimer IsNot Nothing Then
-            m_objCommandsRequestsWatchDogTimer?.Stop()
-        End If
+        m_objCommandsRequestsWatchDogTimer?.Stop()
 
     End Sub
 
