@@ -24,13 +24,21 @@ namespace LorviNorWebSite.Tests
             return new[] { "/usr/bin/", "/usr/sbin/", "/usr/local/bin/", "/usr/local/sbin/" }.Select(d => d + prmName).FirstOrDefault(File.Exists);
         }
 
+        private static readonly Random _portPicker = new Random();
+        private static readonly System.Collections.Generic.HashSet<int> _portsGiven = new System.Collections.Generic.HashSet<int>();
+
+        /// <summary>A port below the ephemeral range, given once: an outgoing connection can't take it before its server binds it (fastcgi-mono-server4 then exits).</summary>
         private static int freePort()
         {
-            var listener = new TcpListener(IPAddress.Loopback, 0);
-            listener.Start();
-            int port = ((IPEndPoint)listener.LocalEndpoint).Port;
-            listener.Stop();
-            return port;
+            while (true)
+            {
+                int port = _portPicker.Next(20000, 32000);
+                if (!_portsGiven.Add(port)) continue;
+                var listener = new TcpListener(IPAddress.Loopback, port);
+                try { listener.Start(); } catch (SocketException) { continue; }
+                listener.Stop();
+                return port;
+            }
         }
 
         private void write(string prmPath, string prmText)
