@@ -1,5 +1,5 @@
 // Stand-in for the farm controllers on the serial line (a device). It answers the RNP protocol
-// exactly as GalneNix.clsRNP (019) speaks it, on one end of a socat pseudo-terminal pair, and
+// exactly as GalneNix.clsRNP speaks it, on one end of a socat pseudo-terminal pair, and
 // keeps what is written to it in the farm folder.
 // Start: mono ControllerSimulator.exe <pty path> <farm folder>   (layout in Farm.cs)
 // Lay a farm: mono ControllerSimulator.exe lay <farm folder> <unit>=<family> ...   (Farm.Families)
@@ -23,7 +23,7 @@ namespace ControllerSimulator
 {
     public static class Program
     {
-        // Answer codes as ProtocolError in 017 and 033 names them.
+        // Answer codes as ProtocolError in Communication and VelvonoInterfaces names them.
         const byte AckOK = 0x01, NackAdd = 0x74, NackHeader = 0x7E, NackChecksum = 0x80;
         static readonly byte[] ATTE = RNPBytes._ATTE;
 

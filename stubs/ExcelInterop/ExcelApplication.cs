@@ -1,5 +1,5 @@
 // Stand-in for Microsoft Excel through its interop classes (Microsoft.Office.Interop.Excel: Application, Workbook,
-// Worksheet, Range): Excel is a host program that can't be had here. It is compiled into 023_SelleTor beside the
+// Worksheet, Range): Excel is a host program that can't be had here. It is compiled into SelleTor beside the
 // embedded-interop interfaces (Workbooks, Sheets, _Workbook) that the part holds, and hands the saving on to ClosedXML.
 using System.Collections;
 using System.Collections.Generic;

@@ -1,10 +1,10 @@
 // Stand-in for the gateway communication service (GWCM), a host program that is not in the repository.
-// It serves the request folders that 025's WrapperClass writes to, from farm controllers that it keeps as files:
+// It serves the request folders that NETWrapper's WrapperClass writes to, from farm controllers that it keeps as files:
 // controller C is connected when the folder {data}/C exists; its file F is {data}/C/F.bin and keeps what is written to it.
 // A request "PARSER_CLIENT$MESSAGE_ID_{ticks}${type}${ctrl}${file}${offset}${size}" in {name}_InBox is answered with
 // the data in {name}_OutBox and a mark in {name}_Complete, or with "{request}$ERR006" in {name}_Dumped when the controller is not connected.
 // The controller's cache signatures (command 17) are worked out from its files: for each command below 17, a checksum of its files' bytes.
-// 027's requests ("RNBL$...") in the same folders are served by MultiPortRequests.
+// RNMultiCommPortAdapter's requests ("RNBL$...") in the same folders are served by MultiPortRequests.
 using System;
 using System.IO;
 using System.Linq;

@@ -1,16 +1,16 @@
-// Stand-in for the gateway communication service's side of 027's request folders (MultiPortAPI):
+// Stand-in for the gateway communication service's side of RNMultiCommPortAdapter's request folders (MultiPortAPI):
 // GatewayStandIn hands it every "RNBL$..." file that appears in the InBox. It answers from the same
 // farm folder as the controller stand-in on the serial line (stubs/ControllerSimulator/Farm.cs):
 //   {farm}/{unit}/unit.txt "type subtype bigendian protocol", {farm}/{unit}/{cmd}.bin the tables,
 //   and here also {farm}/{unit}/rooms.txt, the house's room numbers (none when missing). The tables
-//   are answered as they lie: 027 reads every unit through the service little endian
+//   are answered as they lie: RNMultiCommPortAdapter reads every unit through the service little endian
 //   (VelvonoNetAPI.Ping), so a unit served here is laid so (unit.txt bigendian 0).
 // Request "RNBL${guid}{cmd_C}{ver_V}[{room_R}]${type}${unit}${C<<24|V<<16}${offset}${size}.req":
 //   raw types: device_type, mdt (11 bytes: type, sub-type, unit, status 3 = connected, serial),
 //   attribute (14 bytes: size, date, CRC, 0, 0), get, dbi (record {offset} of {size} bytes), set
 //   (the request's bytes at offset); answered with "{name}.resp" in the OutBox, then
 //   "{name}.complete" in the Complete folder.
-//   XML types (the request is an XMLRequest, see 027's GWCommAPI): COMMAND_ACTION on command 1
+//   XML types (the request is an XMLRequest, see RNMultiCommPortAdapter's GWCommAPI): COMMAND_ACTION on command 1
 //   lists the houses (the units with a unit.txt, whose type it gives; an Element's folder and the
 //   gateway's virtual table 0 have none), on command 0 the unit's rooms; GET answers the table as a hex "Data"
 //   property, SET writes such a property; answered with "{name}.resp" in the OutBox only.
@@ -126,7 +126,7 @@ namespace GatewayCommService
             }
         }
 
-        // A house or room as 029 reads it into cXMLController: one property per member.
+        // A house or room as ValbeTix reads it into cXMLController: one property per member.
         private static XElement Device(string kind, string unitFolder, int address)
         {
             string[] attributes = File.Exists(Path.Combine(unitFolder, "unit.txt")) ? File.ReadAllText(Path.Combine(unitFolder, "unit.txt")).Split((char[])null, StringSplitOptions.RemoveEmptyEntries) : new[] { "0", "0" };

@@ -1,5 +1,5 @@
 // Stand-in for the outside GSM-modem library's modem class (namespace FJR.Sms):
-// talks AT commands to a GSM modem over a serial port. Only what 036_SmsSenderService calls.
+// talks AT commands to a GSM modem over a serial port. Only what SmsSenderService calls.
 // Mono's SerialPort cannot open a pseudo-terminal (it sets the DTR line, which a pty refuses), so a port
 // that SerialPort refuses is opened as the plain device file it is; both are read by one reader thread.
 using System;

@@ -1,5 +1,5 @@
 // Stand-in for the outside GSM-modem library's signal helper (namespace SMSSender):
-// turns the modem's AT+CSQ strength into a level name. Only what 036_SmsSenderService calls.
+// turns the modem's AT+CSQ strength into a level name. Only what SmsSenderService calls.
 namespace SMSSender
 {
     public static class SignalQuality

@@ -1,6 +1,6 @@
 ' Stand-in for the drive maker's fan profile calculator (JalberaDriveFanAirCapCalc): outside code
 ' that holds the makers' fan curves, which no file or package here gives. It is compiled into
-' 026_PlatinumPro, whose LevelsOfVentilation asks it for the air capacity of a drive-controlled
+' PlatinumPro, whose LevelsOfVentilation asks it for the air capacity of a drive-controlled
 ' (butterfly) fan by its profile, the level's pressure step and its speed. Knowing no curve, it
 ' answers 0 (no capacity known), which the level's total then leaves out.
 Public Class JalberaDriveFanAirCapCalc

@@ -1,5 +1,5 @@
 // Stand-in for the power board and the line modem behind it (a device, with the parser that serves it): it answers the
-// XMLRequests that 004_CommunicatorII writes to the power folder ({power}/powerfolder_InBox/*.req) with an XMLResponse in
+// XMLRequests that CommunicatorII writes to the power folder ({power}/powerfolder_InBox/*.req) with an XMLResponse in
 // powerfolder_OutBox (*.resp) and a mark in powerfolder_Complete (*.complete), keeping what is written to it.
 // Tables: PowerStatus, Alarms, DigitalInput, PowerBoard (version), Leds, LineModemStatus, LineModemIncomingCall,
 // LineModemCall, LineModemEndCall, LineModemInitialParameters, ResetAlarms, TestBuzzerAndRelay.

@@ -1,5 +1,5 @@
 // Stand-in for the SnmpSharpNet library (not served by the registry): a real SNMP v1/v2c GET over UDP,
-// BER-encoded by hand, with only the members that 004_CommunicatorII calls (SimpleSnmp, Oid, AsnType, SnmpVersion).
+// BER-encoded by hand, with only the members that CommunicatorII calls (SimpleSnmp, Oid, AsnType, SnmpVersion).
 using System;
 using System.Collections.Generic;
 using System.IO;

@@ -1,5 +1,5 @@
 // Stand-in for System.Speech.Synthesis (not in Mono): speaks through Debian's espeak-ng on the default audio output.
-// Only the members that 004_CommunicatorII calls.
+// Only the members that CommunicatorII calls.
 using System;
 using System.Diagnostics;
 using System.Threading.Tasks;

@@ -306,7 +306,7 @@ Public Class BroilerTablesTests
     Public Sub TheInventorysDailyMortalityIsSent()
         Dim objTable As New BirdsInventory
         objTable.InitializeTable(Prefs(Command(12, 0), Command(68, 4), Command(24, 4)))
-        ' The grid's columns in the order of the metadata's fields (029's AC2000 grids metadata).
+        ' The grid's columns in the order of the metadata's fields (ValbeTix's AC2000 grids metadata).
         Dim dtMDT As New DataTable
         dtMDT.Columns.Add("FieldName") : dtMDT.Columns.Add("FromCol", GetType(Integer))
         For Each strField In {"birds_placed", "deadbirds_update", "deadbirds_daily", "culledbirds_update", "culledbirds_daily", "birdcount"}

@@ -1,5 +1,5 @@
 ''' <summary>
-''' What the engine (029) hands a table: preferences with the message assembly, the commands'
+''' What the engine (ValbeTix) hands a table: preferences with the message assembly, the commands'
 ''' sizes and versions, and the factory that finds a table class by name in the tables'
 ''' assemblies, the first assembly first; and the grid it shows a table in.
 ''' </summary>

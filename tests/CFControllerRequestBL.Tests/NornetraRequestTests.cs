@@ -17,7 +17,7 @@ namespace CFControllerRequestBL.Tests
             _fixture = fixture;
         }
 
-        // The request forms of 007's GetRequest and SetRequest.
+        // The request forms of ElementCommon's GetRequest and SetRequest.
         private static XDocument Request(string type, string controller, string table, params (string name, string value)[] properties)
         {
             var entity = new XElement("Entity", new XAttribute("ID", 0), new XAttribute("name", table));

@@ -1,8 +1,8 @@
 Imports DalnoMex
 
 ''' <summary>
-''' CommunicationManager's jobs over each protocol: RNP (019's clsRNP) on the serial line, and the
-''' request folders (027's VelvonoNetAPI) served by the gateway stand-in, both from one farm.
+''' CommunicationManager's jobs over each protocol: RNP (GalneNix's clsRNP) on the serial line, and the
+''' request folders (RNMultiCommPortAdapter's VelvonoNetAPI) served by the gateway stand-in, both from one farm.
 ''' </summary>
 Public Class CommunicationManagerTests
     Implements IClassFixture(Of Farm)

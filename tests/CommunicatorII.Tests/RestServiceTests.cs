@@ -86,7 +86,7 @@ namespace CommunicatorII.Tests
             farm.Rows.Add("FarmName", "Hill Farm");
             Rest(client =>
             {
-                // as 041's clsMngStat_Communicator.SetAlarmSystemNotification builds it
+                // as DalraZoGatewayBL's clsMngStat_Communicator.SetAlarmSystemNotification builds it
                 var response = JsonConvert.DeserializeObject<clsAlarmSystemResponse>(client.DownloadString(Url(
                     "SetAlarmSystemNotification?RequestedType=" + (int)eAlarmSystemDataTypes.FarmName + "&MyDataSet=" + Uri.EscapeDataString(Encrypted(farm)))));
                 Assert.True(response.IsSuccess);

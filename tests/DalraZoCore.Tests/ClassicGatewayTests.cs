@@ -10,7 +10,7 @@ using Xunit;
 namespace DalraZoCore.Tests
 {
     /// <summary>
-    /// The gateway's controller communication on the classic engine (028/029), with no communication service: the controller
+    /// The gateway's controller communication on the classic engine (RNBLEngine/ValbeTix), with no communication service: the controller
     /// stand-in on a serial line. The gateway keeps one engine of each kind, so the Element farm's scan comes first.
     /// </summary>
     [Collection("ElementFarm")]

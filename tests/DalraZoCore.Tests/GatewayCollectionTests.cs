@@ -13,7 +13,7 @@ using Xunit;
 
 namespace DalraZoCore.Tests
 {
-    /// <summary>The history collector (023) on the gateway's engines, as the gateway's collect service hands them over.</summary>
+    /// <summary>The history collector (SelleTor) on the gateway's engines, as the gateway's collect service hands them over.</summary>
     [Collection("ElementFarm")]
     public class GatewayCollectionTests : IClassFixture<LocalFtpServer>
     {

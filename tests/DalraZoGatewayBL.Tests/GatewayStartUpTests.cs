@@ -58,8 +58,8 @@ namespace DalraZo.GatewayBL.Tests
         {
             // the site's folder (its GeneralResources), as the web site hosts the gateway
             string site = AppDomain.CurrentDomain.BaseDirectory;
-            while (!Directory.Exists(Path.Combine(site, "045_DalraZoWebSite"))) site = Path.GetDirectoryName(site.TrimEnd('/'));
-            AppDomain.CurrentDomain.SetData(".appPath", Path.Combine(site, "045_DalraZoWebSite", "src") + "/");
+            while (!Directory.Exists(Path.Combine(site, "DalraZoWebSite"))) site = Path.GetDirectoryName(site.TrimEnd('/'));
+            AppDomain.CurrentDomain.SetData(".appPath", Path.Combine(site, "DalraZoWebSite", "src") + "/");
             Line.AddUnit(2, "AC2000Broiler");
             // house 1: a Platinum Pro whose main screen (261) has the alarm flag raised (byte 86) and whose active alarms (7) hold alarm 12 on day 5 at 14:05
             Line.AddUnit(1, "PlatinumPro");
@@ -125,7 +125,7 @@ namespace DalraZo.GatewayBL.Tests
         public void Dispose()
         {
             Gateway.CloseSignalRConnection();
-            // the engine shut down as the site's end does, and disposed as the gateway does before another (040)
+            // the engine shut down as the site's end does, and disposed as the gateway does before another (DalraZoCore)
             clsRNBLAPI_Gateway.Shutdown();
             clsRNBLAPI_Gateway.RNBLObj?.Dispose();
             pushHost.Close();

@@ -84,8 +84,8 @@ namespace DalraZoWebSite.Tests
         {
             string root = Path.Combine(_root, prmModeFolder);
             string source = AppDomain.CurrentDomain.BaseDirectory;
-            while (!Directory.Exists(Path.Combine(source, "045_DalraZoWebSite"))) source = Path.GetDirectoryName(source.TrimEnd('/'));
-            source = Path.Combine(source, "045_DalraZoWebSite");
+            while (!Directory.Exists(Path.Combine(source, "DalraZoWebSite"))) source = Path.GetDirectoryName(source.TrimEnd('/'));
+            source = Path.Combine(source, "DalraZoWebSite");
             string site = Path.Combine(root, "site");
             foreach (string folder in new[] { "bin", "GeneralResources", "HtmlEmailsTemplates" }) copyFolder(Path.Combine(source, "src", folder), Path.Combine(site, folder));
             Directory.CreateDirectory(Path.Combine(site, "Services"));

@@ -13,7 +13,7 @@ using Xunit;
 
 namespace Element.RNBLNext.Services.Tests
 {
-    /// <summary>031's engine over RnblService, as the gateway program drives it, against Element controllers behind the parser and gateway stand-in.</summary>
+    /// <summary>RNBLNextInterface's engine over RnblService, as the gateway program drives it, against Element controllers behind the parser and gateway stand-in.</summary>
     [Collection("Farm")]
     public class EngineTests
     {
@@ -56,7 +56,7 @@ namespace Element.RNBLNext.Services.Tests
                     File.WriteAllBytes(Path.Combine(_farm.Unit(address), ActiveAlarmsFile + ".bin"), new byte[] { 0, 0, 0, 0 });
                 }
                 _Engine = new clsRNBLEngine(eInterfaceConfiguration.None, null);
-                // the whole scan (031's InitializeFarm awaits it): a scan asked for while it is on would not start
+                // the whole scan (RNBLNextInterface's InitializeFarm awaits it): a scan asked for while it is on would not start
                 Assert.True(_farm.Engine.RnblService.InitializeFarm(3).Wait(TimeSpan.FromSeconds(60)));
                 return _Engine;
             }

@@ -81,7 +81,7 @@ End Class
 
 ''' <summary>
 ''' The transporter members clsRNP binds late (Send, Receive, BytesToRead, EmptyInputBuffer,
-''' OutputBufferIsEmpty, EmptyOutputBuffer), over a SerialPort as 017's Serial does.
+''' OutputBufferIsEmpty, EmptyOutputBuffer), over a SerialPort as Communication's Serial does.
 ''' </summary>
 Public Class SerialLine
     Private ReadOnly m_port As SerialPort

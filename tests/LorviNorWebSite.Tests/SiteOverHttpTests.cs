@@ -98,8 +98,8 @@ namespace LorviNorWebSite.Tests
         {
             // the site as shipped, with its data folders pointed here
             string source = AppDomain.CurrentDomain.BaseDirectory;
-            while (!Directory.Exists(Path.Combine(source, "039_LorviNorWebSite"))) source = Path.GetDirectoryName(source.TrimEnd('/'));
-            source = Path.Combine(source, "039_LorviNorWebSite");
+            while (!Directory.Exists(Path.Combine(source, "LorviNorWebSite"))) source = Path.GetDirectoryName(source.TrimEnd('/'));
+            source = Path.Combine(source, "LorviNorWebSite");
             string site = Path.Combine(_root, "site");
             foreach (string folder in new[] { "bin", "GeneralResources" }) copyFolder(Path.Combine(source, "src", folder), Path.Combine(site, folder));
             File.Copy(Path.Combine(source, "src", "Global.asax"), Path.Combine(site, "Global.asax"));
@@ -108,7 +108,7 @@ namespace LorviNorWebSite.Tests
             write("Prod/WebApps/DalraZo.WebSite/index.html", "old site");
             Process.Start("sh", $"{Path.Combine(source, "lay-lorvinor.sh")} {_root}").WaitForExit();
 
-            // an update package in 013's .upd form
+            // an update package in LorviNorContract's .upd form
             string package = Path.Combine(_root, "LorviNor_Version_1_50_8_2.upd");
             using (ZipArchive zip = ZipFile.Open(package, ZipArchiveMode.Create))
             {

@@ -1,6 +1,6 @@
 ''' <summary>
 ''' Hands a received buffer to the group-definition tables as ReadData leaves it (from index 1 on):
-''' the read itself waits for 016's TableVersion.Version_1/Version_2 to carry the numbers 1 and 2.
+''' the read itself waits for DalnoMex's TableVersion.Version_1/Version_2 to carry the numbers 1 and 2.
 ''' </summary>
 Public Class ReceivedGroups(Of T As {ControllerOutputDevicesGroupsDefinition, New})
     Public Shared Function Read(data As Byte()) As List(Of DeviceGroupDefinition)

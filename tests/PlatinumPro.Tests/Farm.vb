@@ -5,7 +5,7 @@ Imports RNBLEngine
 ''' <summary>
 ''' One Platinum Pro (house 1, type 20, sub type 4 in its version: virtual type 1104) on the controller
 ''' stand-in (stubs/ControllerSimulator, one folder a unit, one file a command) over a socat
-''' pseudo-terminal pair, scanned by 028's engine as its host starts it. Its folder and pty names are
+''' pseudo-terminal pair, scanned by RNBLEngine's engine as its host starts it. Its folder and pty names are
 ''' its own, so that it does not meet the engine tests' farm.
 ''' </summary>
 Public Class Farm
@@ -163,7 +163,7 @@ Public Class Farm
 
     Public Sub Dispose() Implements IDisposable.Dispose
         Try
-            ' Shut down and disposed as the gateway (040) does.
+            ' Shut down and disposed as the gateway (DalraZoCore) does.
             Engine?.Shutdown()
             Engine?.Dispose()
         Catch

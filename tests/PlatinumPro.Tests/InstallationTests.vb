@@ -54,7 +54,7 @@ Public Class InstallationTests
     End Sub
 
     ''' <summary>
-    ''' The engine's preferences for a Platinum Pro table (029's PP_Pro type), with a configurator in
+    ''' The engine's preferences for a Platinum Pro table (ValbeTix's PP_Pro type), with a configurator in
     ''' a folder of its own that holds the given installation data.
     ''' </summary>
     Friend Shared Function Installed(objTable As cTable, objController As ControllerMemory, intCommand As Short, intSize As Integer, intVersion As Integer, objProgram As cProgramConfigData, Optional objDevices As DevicesGroupsManager.cDevicesGroupsManager = Nothing) As PlatinumPreferences

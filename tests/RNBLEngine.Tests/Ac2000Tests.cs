@@ -63,7 +63,7 @@ namespace RNBLEngine.Tests
         }
     }
 
-    /// <summary>The AC2000's tables through 028's IRNBLEngine, as the web site calls it.</summary>
+    /// <summary>The AC2000's tables through RNBLEngine's IRNBLEngine, as the web site calls it.</summary>
     public class Ac2000Tests : IClassFixture<Ac2000Farm>
     {
         private readonly Ac2000Farm m_farm;
@@ -95,7 +95,7 @@ namespace RNBLEngine.Tests
                 Assert.Equal(new[] { "21.5", "21.6", "21.7" }, Column(history, "AverageValue"));
             }
 
-            // The broiler's flock grid's metadata, its columns named as the site (040) reads them.
+            // The broiler's flock grid's metadata, its columns named as the site (DalraZoCore) reads them.
             Assert.NotNull(m_farm.Read(2, 1025).Tables["MDT"].Columns["KeyPadTitle"]);
         }
 

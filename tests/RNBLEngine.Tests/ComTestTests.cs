@@ -8,7 +8,7 @@ using Xunit;
 namespace RNBLEngine.Tests
 {
     /// <summary>
-    /// The communication test as the gateway runs it (040's RunComTest): one engine of its own, kept for
+    /// The communication test as the gateway runs it (DalraZoCore's RunComTest): one engine of its own, kept for
     /// every test, on the port to check, whose callback tells whether the port opens.
     /// </summary>
     public class ComTestTests : IDisposable

@@ -9,7 +9,7 @@ using Xunit;
 namespace RNBLEngine.Tests
 {
     /// <summary>
-    /// The engine's jobs through 028's IRNBLEngine, as the web site calls them, on the farm of Farm.cs.
+    /// The engine's jobs through RNBLEngine's IRNBLEngine, as the web site calls them, on the farm of Farm.cs.
     /// </summary>
     public class EngineTests : IClassFixture<Farm>
     {

@@ -14,7 +14,7 @@ namespace RNBLEngine.Tests
 {
     /// <summary>
     /// A farm on the controller stand-in (stubs/ControllerSimulator, layout in its Farm.cs) on a socat
-    /// pseudo-terminal pair, scanned once by the engine as its host starts it: 028's clsRNBLEngine over
+    /// pseudo-terminal pair, scanned once by the engine as its host starts it: RNBLEngine's clsRNBLEngine over
     /// the serial line, InitializeFarm with the farm's houses, then OnSiteControllersReady.
     /// A touch panel starts it on its one house instead: InitializeTouch, then OnTouchReady.
     /// House 1: a Platinum Pro (type 20) whose version names its sub type 4, virtual type 1104. House 2: an AC2000 broiler (type 2) with its temperature curve
@@ -78,7 +78,7 @@ namespace RNBLEngine.Tests
             };
         }
 
-        // Made as the gateway (040's clsRNBLAPI_Gateway) makes it.
+        // Made as the gateway (DalraZoCore's clsRNBLAPI_Gateway) makes it.
         public Farm() : this(eInterfaceConfiguration.Unique, Houses)
         {
         }
@@ -130,7 +130,7 @@ namespace RNBLEngine.Tests
 
         string Box(string name) => Path.Combine(Folder, "parser_" + name) + Path.DirectorySeparatorChar;
 
-        // The gateway communication service's stand-in serves 027's request folders from the same farm.
+        // The gateway communication service's stand-in serves RNMultiCommPortAdapter's request folders from the same farm.
         void StartGateway()
         {
             File.WriteAllText(Path.Combine(Folder, GatewayCommService.GatewayStandIn.ConfigFileName), $"<gwcm_config><Directories><InboxDir>{Box("InBox")}</InboxDir></Directories></gwcm_config>");
@@ -196,7 +196,7 @@ namespace RNBLEngine.Tests
 
         public void Dispose()
         {
-            // Shut down and disposed as the gateway (040) does.
+            // Shut down and disposed as the gateway (DalraZoCore) does.
             try { Engine?.Shutdown(); Engine?.Dispose(); } catch { }
             m_gateway?.Dispose();
             foreach (var p in new[] { m_simulator, m_socat })

@@ -10,8 +10,8 @@ using Xunit;
 namespace RNBLEngine.Tests
 {
     /// <summary>
-    /// Send-to-all, the operator's confirmations, house info and languages, and shutdown, through 028's
-    /// IRNBLEngine as the gateway (040) calls them, on a farm of their own (Farm.cs).
+    /// Send-to-all, the operator's confirmations, house info and languages, and shutdown, through RNBLEngine's
+    /// IRNBLEngine as the gateway (DalraZoCore) calls them, on a farm of their own (Farm.cs).
     /// </summary>
     public class OperatorTests : IClassFixture<Farm>
     {

@@ -1,5 +1,5 @@
 ''' <summary>
-''' Test double of the message assembly that the tables call late bound (017's MessageAssembly): it serves
+''' Test double of the message assembly that the tables call late bound (Communication's MessageAssembly): it serves
 ''' reads from, and keeps writes in, a byte array per command, and answers a size request with that array's
 ''' length. A read of a command it lacks fails, and GetProtocolError then answers ReadError (&amp;H70, a
 ''' NACK, unless the test sets another). Requests lists what was asked: "read|write command size@offset",

@@ -3,7 +3,7 @@ Imports System.Threading
 Imports Communication
 
 ''' <summary>
-''' A table read and written the way the engine joins it: through 017's message assembly and 019's
+''' A table read and written the way the engine joins it: through Communication's message assembly and GalneNix's
 ''' RNP to the controller stand-in (stubs/ControllerSimulator) on a socat pseudo-terminal pair.
 ''' Unit 1 holds command 93 as {5, 0, 250, 255}.
 ''' </summary>

@@ -1,0 +1,7 @@
+namespace DalraZo.Helpers
+{
+    /// <summary>The null-safe conversions of SelveMex, under the name the DalraZo helpers call them by.</summary>
+    public class clsHelperMngStat_Convert : SelveMex.Classes.Core.clsHelperMngStat_Convert
+    {
+    }
+}
