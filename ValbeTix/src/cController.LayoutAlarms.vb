@@ -143,17 +143,17 @@ Partial Public MustInherit Class cController
         Try
             ' Filled by the layout parser, then handed to the preferences initiator as
             ' DeviceGroups below.
-            Dim employeedictionary As New Dictionary(Of Integer, Dictionary(Of Integer, String))
+            Dim deviceGroupsDictionary As New Dictionary(Of Integer, Dictionary(Of Integer, String))
             Dim controlTypeString As ControllerType = m_enumControllerType
 
             ' The BC controller family uses the BC_3010 layout
             If m_enumControllerType > 1100 And m_enumControllerType < 1121 And m_intControllerMemoryVersion > 0 Then
                 controlTypeString = ControllerType.BC_3010
-                m_objControllerLayout = New clsControllerLayoutParser(m_enumControllerType, m_intControllerMemoryVersion, m_intControllerVerMajor, m_intControllerVerMinor, LevelControl, New IO.DirectoryInfo(modConsts.MetadataFolder), controlTypeString.ToString(), Me.MetadataType, employeedictionary, IsRSW2Type, Nothing, AddressOf Me.IsTablesCanBeDispaly, AddressOf Me.BoxesNumber, m_boolIsFeedByQuantity, m_enumNaturalVentilation, m_objTablesPreferencesInitiator.Configurator, m_boolIsRestictedFeed)
+                m_objControllerLayout = New clsControllerLayoutParser(m_enumControllerType, m_intControllerMemoryVersion, m_intControllerVerMajor, m_intControllerVerMinor, LevelControl, New IO.DirectoryInfo(modConsts.MetadataFolder), controlTypeString.ToString(), Me.MetadataType, deviceGroupsDictionary, IsRSW2Type, Nothing, AddressOf Me.IsTablesCanBeDispaly, AddressOf Me.BoxesNumber, m_boolIsFeedByQuantity, m_enumNaturalVentilation, m_objTablesPreferencesInitiator.Configurator, m_boolIsRestictedFeed)
             ElseIf controlTypeString = ControllerType.RSW2 OrElse controlTypeString = ControllerType.SMART OrElse controlTypeString = ControllerType.IRRIGATION Then ' RSW2 controller; Smart and Irrigation the same way, from the RSW2 layout files
                 controlTypeString = ControllerType.RSW2
                 ' RSW2 is parsed without LevelControl.
-                m_objControllerLayout = New clsControllerLayoutParser(m_enumControllerType, m_intControllerMemoryVersion, m_intControllerVerMajor, m_intControllerVerMinor, Nothing, New IO.DirectoryInfo(modConsts.MetadataFolder), controlTypeString.ToString(), Me.MetadataType, employeedictionary, IsRSW2Type, Nothing, AddressOf Me.IsTablesCanBeDispaly, AddressOf Me.BoxesNumber, m_boolIsFeedByQuantity, m_enumNaturalVentilation, m_objTablesPreferencesInitiator.Configurator, m_boolIsRestictedFeed)
+                m_objControllerLayout = New clsControllerLayoutParser(m_enumControllerType, m_intControllerMemoryVersion, m_intControllerVerMajor, m_intControllerVerMinor, Nothing, New IO.DirectoryInfo(modConsts.MetadataFolder), controlTypeString.ToString(), Me.MetadataType, deviceGroupsDictionary, IsRSW2Type, Nothing, AddressOf Me.IsTablesCanBeDispaly, AddressOf Me.BoxesNumber, m_boolIsFeedByQuantity, m_enumNaturalVentilation, m_objTablesPreferencesInitiator.Configurator, m_boolIsRestictedFeed)
             End If
 
             ' If neither branch ran and no layout was built before, this line throws and the
@@ -171,7 +171,7 @@ Partial Public MustInherit Class cController
             End If
 
             m_objTablesPreferencesInitiator.AllTablesMetadata = Me.MDTTable
-            m_objTablesPreferencesInitiator.DeviceGroups = employeedictionary
+            m_objTablesPreferencesInitiator.DeviceGroups = deviceGroupsDictionary
 
             If m_objMenu IsNot Nothing Then m_structControllerInfo.TheMenu = m_objMenu
 

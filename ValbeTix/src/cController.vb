@@ -88,7 +88,7 @@ Partial Public MustInherit Class cController
     ''' </summary>
     Protected m_arraySngTotalFeedInventory(1) As Single
     Protected m_enumVentMode As VentMode
-    Protected bl As SmartType
+    Protected m_enumBaseSmartType As SmartType
     Protected _ScaleMode As ScaleMode = ScaleMode.None
     Protected m_enumEmptyHouse As YES_NO
     Protected m_boolArmControllerType As Boolean = False
@@ -449,7 +449,7 @@ Partial Public MustInherit Class cController
 
     Public Overridable ReadOnly Property SmartType() As SmartType
         Get
-            Return bl
+            Return m_enumBaseSmartType
         End Get
     End Property
 

@@ -113,7 +113,7 @@ Partial Class clsSite
                 ' below 1000.
                 RoomIdentifier = ControllerManager.ControllerNumber * 1000 + ControllerManager.RoomNumber
                 If m_listControllersLoading.ContainsKey(RoomIdentifier) Then
-                    RemoveControllerKUKU(RoomIdentifier)
+                    RemoveLoadingController(RoomIdentifier)
                 Else
                     WriteLoggerFile("clsSite", "ControllerDoneInitHandle", ControllerManager.ControllerNumber, 0, String.Format("identifier = {0}", RoomIdentifier) & ControllerManager.RoomNumber, 0, True, False, "", False, False, "", False)
                 End If
@@ -135,7 +135,7 @@ Partial Class clsSite
                 ' The loading entry is removed whether or not initialization succeeded, so the
                 ' controller no longer counts as loading either way.
                 If m_listControllersLoading.ContainsKey(ControllerManager.ControllerNumber) Then
-                    RemoveControllerKUKU(ControllerManager.ControllerNumber)
+                    RemoveLoadingController(ControllerManager.ControllerNumber)
                 Else
                     WriteLoggerFile("clsSite", "ControllerDoneInitHandle", ControllerManager.ControllerNumber, 0, String.Format("identifier = {0}", ControllerManager.ControllerNumber) & ControllerManager.RoomNumber, 0, True, False, "", False, False, "", False)
                 End If

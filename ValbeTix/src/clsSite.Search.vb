@@ -279,7 +279,7 @@ Partial Friend Class clsSite
         Next
 
         ' The loop ends only when the dictionary is empty. Entries leave either on timeout below
-        ' or through RemoveControllerKUKU, which takes the same lock.
+        ' or through RemoveLoadingController, which takes the same lock.
         While m_listControllersLoading.Count > 0
             SyncLock m_objListSync
                 Try
@@ -313,7 +313,7 @@ Partial Friend Class clsSite
         m_enumSreachProcessState = SearchProcessStates.READY
     End Sub
 
-    Private Sub RemoveControllerKUKU(ByVal key As Integer)
+    Private Sub RemoveLoadingController(ByVal key As Integer)
         SyncLock m_objListSync
             m_listControllersLoading.Remove(key)
         End SyncLock
