@@ -202,11 +202,11 @@ Partial Class clsSite
         ElseIf Not Request Is Nothing Then
             Select Case notificationType
                 Case NotificationType.NT_MESSAGE
-                    RaiseEvent ShowNotification(Request.Properties(0).HouseNumber, CInt(Request.Properties(0).RoomNumber), Request.TokenID, notificationMessage, eNotificationType.NT_Message)
+                    RaiseEvent ShowNotification(Request.Properties(0).HouseNumber, Request.Properties(0).RoomNumber, Request.TokenID, notificationMessage, eNotificationType.NT_Message)
                 Case NotificationType.NT_WARNING
-                    RaiseEvent ShowNotification(Request.Properties(0).HouseNumber, CInt(Request.Properties(0).RoomNumber), Request.TokenID, notificationMessage, eNotificationType.NT_Warning)
+                    RaiseEvent ShowNotification(Request.Properties(0).HouseNumber, Request.Properties(0).RoomNumber, Request.TokenID, notificationMessage, eNotificationType.NT_Warning)
                 Case NotificationType.NT_ERROR
-                    RaiseEvent ShowNotification(Request.Properties(0).HouseNumber, CInt(Request.Properties(0).RoomNumber), Request.TokenID, notificationMessage, eNotificationType.NT_Error)
+                    RaiseEvent ShowNotification(Request.Properties(0).HouseNumber, Request.Properties(0).RoomNumber, Request.TokenID, notificationMessage, eNotificationType.NT_Error)
             End Select
         End If
         ' This runs on every path, including a null Request, so the queue's in-process flag is

@@ -148,8 +148,7 @@ Module modMain
             Else
                 _controlSetEl = configEl.Element("control_set")
                 _controlSetEl.Remove()
-                Dim previouseNode As XElement = CType(_lastEl, XElement)
-                previouseNode.AddAfterSelf(_controlSetEl)
+                _lastEl.AddAfterSelf(_controlSetEl)
                 configEl.Save(SettingFolder & "Config.xml")
                 DisposeObject(_controlSetEl)
             End If
