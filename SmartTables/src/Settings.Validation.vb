@@ -25,7 +25,7 @@ Partial Public Class Settings
         End If
         ' Only the text before the first dot is matched, so "SetVarHeatMin.2" is handled as
         ' "SetVarHeatMin".
-        Setting = CStr(m_objCheckValidationResult.CheckValidationChanges.Rows(row_num)(0)).ToString.Split("."c)(0)
+        Setting = CStr(m_objCheckValidationResult.CheckValidationChanges.Rows(row_num)(0)).Split("."c)(0)
         Select Case Setting
             Case "SetVarHeatTempOn"
                 ' Temperature bounds pass through DiffToView, while percent, volt and count bounds
