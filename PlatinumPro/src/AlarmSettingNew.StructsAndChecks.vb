@@ -259,7 +259,7 @@ Partial Public Class AlarmSettingNew
         ' Keeps the text before the first '.' of the row's name cell, so
         ' "Alarmset_Advanced_HighLowPressureDiff.x" is matched as
         ' "Alarmset_Advanced_HighLowPressureDiff".
-        Dim FirstLevelLocation As String = CStr(m_objCheckValidationResult.CheckValidationChanges.Rows(row_num)(0)).ToString().Split(".")(0)
+        Dim FirstLevelLocation As String = CStr(m_objCheckValidationResult.CheckValidationChanges.Rows(row_num)(0)).Split(".")(0)
         Dim error_code As CheckValidErrorCodes = CheckDefaultValidation(value)
         ' Returns before anything is written to the copy or to help_array.
         If error_code <> CheckValidErrorCodes.Default Then

@@ -119,7 +119,7 @@ Public Class FeedInventoryBase
         End If
         Try
 
-            If CStr(value) = String.Empty Then
+            If value = String.Empty Then
                 Me.m_objCheckValidationResult.CheckValidationChanges.Rows(row_num)(col_num) = DirectCast(Me.help_array, Object(,))(row_num, col_num)
                 Return Me.m_objCheckValidationResult
             End If

@@ -239,12 +239,12 @@ Public Class HK_WaterAndFeed : Inherits cPlatinumProTable
         dg_table.AddData("PP_WOD_Request", numeric, 0)
         ' Pressures are shown as raw values without scaling.
         dg_table.AddData(m_structHK.WOD_Req_Pressure, numeric, 1)
-        dg_table.AddData(CStr("- - -"), numeric, 2)
+        dg_table.AddData("- - -", numeric, 2)
 
         numeric += 1
         dg_table.AddData("PP_WOD_Current", numeric, 0)
         dg_table.AddData(m_structHK.WOD_Cur_Pressure, numeric, 1)
-        dg_table.AddData(CStr("- - -"), numeric, 2)
+        dg_table.AddData("- - -", numeric, 2)
 
 
     End Sub

@@ -218,7 +218,7 @@ Public Class HardwareChecklist
             box_name = "LangKey_Extension"
             box_number = CStr(CardAttributes.CardBox)
         End If
-        dg_table.AddData(SetLanguageKey(box_name, New List(Of String)({CStr(box_number)})), row, ColumnNames.Box)
+        dg_table.AddData(SetLanguageKey(box_name, New List(Of String)({box_number})), row, ColumnNames.Box)
         ' Slots below 254 are shown 1-based, so slot 0 shows as 1; 254 and above show N/A.
         If CardAttributes.CardSlotNumber < 254 Then
             dg_table.AddData(CardAttributes.CardSlotNumber + 1, row, ColumnNames.Slot)

@@ -69,17 +69,17 @@ Public Class HistoryEventsVer30
                 ' "EvebtsLoadTableMessage3".
                 Dim msg_source As UInt16 = (row("MessageSource") >> 0) And &HFF
                 If msg_source >= 75 AndAlso msg_source <= 79 Then
-                    row("Message") = CStr("EvebtsLoadTableMessage") & Trim(CStr(((row("MessageSource") >> 8) And 255)))
+                    row("Message") = "EvebtsLoadTableMessage" & Trim(CStr(((row("MessageSource") >> 8) And 255)))
                 Else
                     ' Here the whole MessageSource value is the suffix, not only the low byte. Str
                     ' puts a leading space before positive numbers, and Trim removes it so the key
                     ' has no gap.
-                    row("Message") = CStr("PP_H_EventNew") & Trim(Str(row("MessageSource")))
+                    row("Message") = "PP_H_EventNew" & Trim(Str(row("MessageSource")))
                 End If
             Next
         Else
             For Each row As DataRow In dt.Rows
-                row("Message") = CStr("PP_H_Event") & Trim(Str(row("MessageSource")))
+                row("Message") = "PP_H_Event" & Trim(Str(row("MessageSource")))
             Next
         End If
       

@@ -93,7 +93,7 @@ Public Class Sys_Alarm_Setting : Inherits cPlatinumProTable
 
         ' Only the part of the label before the first dot is matched. For example,
         ' "SysPar_Alarm_AdvAlarm.1" gives "SysPar_Alarm_AdvAlarm".
-        temp_str = CStr(m_objCheckValidationResult.CheckValidationChanges.Rows(row_num).Item(0)).ToString.Split({"."c})(0)
+        temp_str = CStr(m_objCheckValidationResult.CheckValidationChanges.Rows(row_num).Item(0)).Split({"."c})(0)
 
         Select Case temp_str
             ' Once the default check passes, the alarm mode row is accepted without any min/max

@@ -235,7 +235,7 @@ Public Class Sys_AmmoniaTreatment
 
 
         ' The field key is the column 0 text of the row, up to the first ".".
-        temp = CStr(m_objCheckValidationResult.CheckValidationChanges.Rows(row_num).Item(0)).ToString.Split(".")(0)
+        temp = CStr(m_objCheckValidationResult.CheckValidationChanges.Rows(row_num).Item(0)).Split(".")(0)
         Select Case temp
             Case "SysPar_AmmoniaTreatment_BelowHeat"
                 If help_array IsNot Nothing Then

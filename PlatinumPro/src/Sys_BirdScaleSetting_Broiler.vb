@@ -109,7 +109,7 @@ Public Class Sys_BirdScaleSetting_Broiler
         Me.m_objNumricMinMaxValue.MaxValue = max_real_value
         Me.m_objNumricMinMaxValue.MinValue = min_real_value
         Me.m_objNumricMinMaxValue.Message = ""
-        row_name = CStr(dt_table.Rows(row_num).Item(0)).ToString().Split(".")(0)
+        row_name = CStr(dt_table.Rows(row_num).Item(0)).Split(".")(0)
 
         Return Me.m_objNumricMinMaxValue
     End Function
@@ -134,7 +134,7 @@ Public Class Sys_BirdScaleSetting_Broiler
         End If
 
         ' Text after the first dot in the label is ignored when matching the row.
-        row_name = CStr(TableDataBeforeChange.Rows(row_num).Item(0)).ToString().Split(".")(0)
+        row_name = CStr(TableDataBeforeChange.Rows(row_num).Item(0)).Split(".")(0)
 
         If row_name = "SysBirdScaleSetting_BroUpper" OrElse row_name = "SysBirdScaleSetting_BroLower" Then
             max_real_value = 50

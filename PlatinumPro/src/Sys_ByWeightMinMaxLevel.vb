@@ -473,7 +473,7 @@ Public Class Sys_ByWeightMinMaxLevel
         m_objNumricMinMaxValue.MaxValue = 0
         m_objNumricMinMaxValue.MinValue = 0
         m_objNumricMinMaxValue.Message = ""
-        Dim splitarr As String = CStr(dt_table.Rows(row_num)(0)).ToString.Split("."c)(0)
+        Dim splitarr As String = CStr(dt_table.Rows(row_num)(0)).Split("."c)(0)
         Select Case splitarr
             Case "SysPar_MinMaxLevelByWeightSetPointWarm"
                 m_objNumricMinMaxValue = GetWarmTemp()

@@ -356,7 +356,7 @@ Public Class Sys_CO2
         m_objCheckValidationResult.CheckValidationChanges = dt_table.Copy
         m_objCheckValidationResult.ErrorCode = CheckValidErrorCodes.NO_ERROR
         m_objCheckValidationResult.ErrorMsg = ""
-        Dim field_name As String = CStr(m_objCheckValidationResult.CheckValidationChanges.Rows(row_num).Item(0)).ToString().Split("."c)(0)
+        Dim field_name As String = CStr(m_objCheckValidationResult.CheckValidationChanges.Rows(row_num).Item(0)).Split("."c)(0)
         Select Case field_name
             Case "SysPar_CO2_OutsideTemp", "SysPar_CO2_DiffToStop"
                 ' Only the two heater temperature fields get limits, ±55 in transmit units
@@ -381,7 +381,7 @@ Public Class Sys_CO2
             Return m_objCheckValidationResult
         End If
 
-        Dim field_name As String = CStr(m_objCheckValidationResult.CheckValidationChanges.Rows(row_num).Item(0)).ToString().Split("."c)(0)
+        Dim field_name As String = CStr(m_objCheckValidationResult.CheckValidationChanges.Rows(row_num).Item(0)).Split("."c)(0)
         Select Case field_name
             Case "SysPar_CO2_BelowHeat", "SysPar_CO2_TreatmentByHeater", "SysPar_CO2_OutsideTemp", "SysPar_CO2_DiffToStop"
                 If help_array IsNot Nothing Then help_array(row_num, col_num) = value
@@ -406,8 +406,7 @@ Public Class Sys_CO2
 
             ' Ammonia and humidity treatment field names share this handling.
             Case "SysPar_CO2_Treatment", "SysPar_AmmoniaTreatment_Treatment", "SysPar_Hum_Treatment"
-                Dim tempValue As String = value
-                Select Case tempValue
+                Select Case value
                     Case CStr(0), CStr(1)
                         If help_array IsNot Nothing Then help_array(row_num, col_num) = value
                         m_objCheckValidationResult.CheckValidationChanges.Rows(row_num).Item(col_num) = CObj(value)

@@ -738,7 +738,7 @@ Public Class Sys_CoolPad
             ' The key is the row name up to the first dot, so "SysPar_CoolPad_TempBand.x" matches
             ' "SysPar_CoolPad_TempBand". Any row not listed returns 0 for both limits and an empty
             ' message.
-            Select Case CStr(dt_table.Rows(row_num)(0)).ToString.Split(CType(".", Char))(0)
+            Select Case CStr(dt_table.Rows(row_num)(0)).Split(CType(".", Char))(0)
                 Case "SysPar_CoolPad_TempBand"
                     ' This replaces the shared object, so the Min, Max and Message reset above
                     ' apply only to rows with no case.
@@ -773,7 +773,7 @@ Public Class Sys_CoolPad
         m_objCheckValidationResult.ErrorCode = CheckValidErrorCodes.NO_ERR
         m_objCheckValidationResult.ErrorMsg = ""
         ' The row name is matched only up to the first dot, as in GetMinMaxValue.
-        Select Case CStr(TableDataBeforeChange.Rows(row_num)(0)).ToString.Split(CType(".", Char))(0)
+        Select Case CStr(TableDataBeforeChange.Rows(row_num)(0)).Split(CType(".", Char))(0)
             Case "SysPar_CoolPad_TempBand"
                 Dim value_1 As NumricMinMaxValueObject = GetTempBandBoundaries()
                 max_value = value_1.MaxValue

@@ -58,7 +58,7 @@ Public Class Sys_DosingPump
         m_objNumricMinMaxValue.MaxValue = 9999
         m_objNumricMinMaxValue.MinValue = 0
         m_objNumricMinMaxValue.Message = ""
-        strValue = CStr(dt_table.Rows(row_num).Item(0)).ToString.Split(".")(0)
+        strValue = CStr(dt_table.Rows(row_num).Item(0)).Split(".")(0)
         Return m_objNumricMinMaxValue
     End Function
 
@@ -79,7 +79,7 @@ Public Class Sys_DosingPump
         End If
         ' Column 0 holds the row label and only the part before the first "." is compared. For any
         ' other label both bounds stay 0.
-        Dim strValue As String = CStr(TableDataBeforeChange.Rows(row_num).Item(0)).ToString.Split(".")(0)
+        Dim strValue As String = CStr(TableDataBeforeChange.Rows(row_num).Item(0)).Split(".")(0)
         If strValue = "DosingPump" Then
             DoseOnTime = 9999
             DoseOffTime = 0

@@ -288,7 +288,7 @@ Public Class Sys_FeedScaleProgram
       m_objNumricMinMaxValue.Message = ""
       ' Only the part of the key before the first "." is compared, so a key with a suffix after
       ' a dot still matches its case.
-      Select Case CStr(dt_table.Rows(row_num).Item(0)).ToString.Split(".")(0)
+      Select Case CStr(dt_table.Rows(row_num).Item(0)).Split(".")(0)
          Case "SysPar_FeedScaleProgram_MaxPortionWeight"
             m_objNumricMinMaxValue.MinValue = WeightToView(0, False)
             ' The limits 0 and 9999 are given in transmit units and converted with

@@ -418,7 +418,7 @@ Public Class Sys_FeedScaleProgramVer29
         m_objNumricMinMaxValue.Message = ""
         ' Matches on the column 0 text up to the first dot, so a name with a suffix after a dot
         ' still reaches its case. Rows not listed keep a range of 0 to 0.
-        Select Case CStr(dt_table.Rows(row_num)(0)).ToString.Split(".")(0)
+        Select Case CStr(dt_table.Rows(row_num)(0)).Split(".")(0)
             Case "SysPar_FeedScaleProgram_MaxPortionWeight"
 
                 ' Limits are written in transmit units and converted with WeightToView, as the

@@ -181,7 +181,7 @@ Public Class Sys_Foggers
 
         ' Only the part of the row key before the first dot is matched, so keys carrying a suffix
         ' still hit these cases.
-        Dim str_temp As String = CStr(dt_table.Rows(row_num)(0)).ToString().Split(".")(0)
+        Dim str_temp As String = CStr(dt_table.Rows(row_num)(0)).Split(".")(0)
 
         Select Case str_temp
 
@@ -278,7 +278,7 @@ Public Class Sys_Foggers
         End If
 
         ' Same key match as in GetMinMaxValue: text before the first dot.
-        Dim str_temp As String = CStr(TableDataBeforeChange.Rows(row_num)(0)).ToString().Split(".")(0)
+        Dim str_temp As String = CStr(TableDataBeforeChange.Rows(row_num)(0)).Split(".")(0)
 
         Select Case str_temp
 

@@ -147,7 +147,7 @@ Public Class Sys_Humidity
         ' The row key is the column 0 text before the first '.'. Only the two
         ' temperature-difference rows get a range, ±55 converted for display. Every other row
         ' returns 0 for both limits.
-        Select Case CStr(m_objCheckValidationResult.CheckValidationChanges.Rows(row_num)(0)).ToString.Split(".")(0)
+        Select Case CStr(m_objCheckValidationResult.CheckValidationChanges.Rows(row_num)(0)).Split(".")(0)
             Case "SysPar_Hum_OutsideTemp", "SysPar_Hum_DiffToStop"
                 ' Limits are converted to display units in the same way as the values in those
                 ' rows.
@@ -268,7 +268,7 @@ Public Class Sys_Humidity
             Return m_objCheckValidationResult
         End If
 
-        Select Case CStr(m_objCheckValidationResult.CheckValidationChanges.Rows(row_num)(0)).ToString.Split(".")(0)
+        Select Case CStr(m_objCheckValidationResult.CheckValidationChanges.Rows(row_num)(0)).Split(".")(0)
             Case "SysPar_Hum_Band".ToString
                 ' Hysteresis band accepts 1 to 10. An out-of-range value is rejected and the
                 ' previous value is restored.

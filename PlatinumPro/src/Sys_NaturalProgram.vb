@@ -286,7 +286,7 @@ Public Class Sys_NaturalProgram
         m_objNumricMinMaxValue.Message = ""
         ' Only the part before the first "." is matched, so "SysPar_WindRain_LowWindSpeed.x" is
         ' treated as "SysPar_WindRain_LowWindSpeed".
-        Dim field_name As String = CStr(dt_table.Rows(row_num)(0)).ToString().Split("."c)(0)
+        Dim field_name As String = CStr(dt_table.Rows(row_num)(0)).Split("."c)(0)
         Select Case field_name
             Case "SysPar_NaturalEnt_DisableStirFanWSpeed"
                 m_objNumricMinMaxValue.MaxValue = CStr(WindSpeedValidation(50F))

@@ -96,7 +96,7 @@ Public Class Sys_Nest
 
         ' The label before the first dot names the row. The result does not affect the limits,
         ' which are 0 to 999 for every row.
-        row_name = CStr(dt_table.Rows(row_num).Item(0)).ToString().Split(".")(0)
+        row_name = CStr(dt_table.Rows(row_num).Item(0)).Split(".")(0)
 
         Return Me.m_objNumricMinMaxValue
     End Function
@@ -120,7 +120,7 @@ Public Class Sys_Nest
             Return Me.m_objCheckValidationResult
         End If
 
-        row_name = CStr(TableDataBeforeChange.Rows(row_num).Item(0)).ToString().Split(".")(0)
+        row_name = CStr(TableDataBeforeChange.Rows(row_num).Item(0)).Split(".")(0)
 
         ' Open and close times take 0 to 999. Any other row keeps 0 to 0 from the declarations, so
         ' only zero passes.

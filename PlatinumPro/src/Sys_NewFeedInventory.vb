@@ -242,7 +242,7 @@ Public Class Sys_NewFeedInventory
         m_objNumricMinMaxValue.MinValue = 0
         m_objNumricMinMaxValue.Message = ""
 
-        Dim strFirstField As String = CStr(dt_table.Rows(row_num)(0)).ToString.Split(".")(0)
+        Dim strFirstField As String = CStr(dt_table.Rows(row_num)(0)).Split(".")(0)
 
         ' Only template rows 1 to 8 and the bare template name get a limit. Every other row
         ' keeps the 0/0 range set above.

@@ -140,7 +140,7 @@ Public Class Sys_NippleFlushingSystem
         ' The range is chosen from the row's name in column 0, up to the first dot. Names without
         ' a case here, such as the before-sunrise row, get 0 to 0. These limits must match
         ' CheckValidation.
-        Dim MinMaxName As String = CStr(m_objCheckValidationResult.CheckValidationChanges.Rows(row_num).Item(0)).ToString.Split(".")(0)
+        Dim MinMaxName As String = CStr(m_objCheckValidationResult.CheckValidationChanges.Rows(row_num).Item(0)).Split(".")(0)
         Select Case MinMaxName
             Case "Sys_NippleFlush_WaterTemp"
                 m_objNumricMinMaxValue.MaxValue = TempToView(70)

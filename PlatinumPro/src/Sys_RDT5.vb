@@ -136,7 +136,7 @@ Public Class Sys_RDT5
 
         ' Rows are matched by the text of column 0 up to the first dot, not by row index. Type
         ' rows fall to Case Else.
-        Select Case CStr(TableDataBeforeChange.Rows(row_num).Item(0)).ToString.Split(".")(0)
+        Select Case CStr(TableDataBeforeChange.Rows(row_num).Item(0)).Split(".")(0)
 
             Case "RDT_StageDiff1", "RDT_StageDiff2", "RDT_StageDiff3", "RDT_StageDiff4", "RDT_StageDiff5" 'steps in the stage
                 ' The range is -20 to 55.6 before DiffToView, which converts it to display units.

@@ -126,8 +126,8 @@ Public Class Sys_STDVar_Speed
         Dim keyvalue As Object = 0
 
         ' Rows that match no name below return 0 for both bounds and an empty message.
-        m_objNumricMinMaxValue.MaxValue = CInt(0)
-        m_objNumricMinMaxValue.MinValue = CInt(0)
+        m_objNumricMinMaxValue.MaxValue = 0
+        m_objNumricMinMaxValue.MinValue = 0
         m_objNumricMinMaxValue.Message = ""
 
         m_objCheckValidationResult.CheckValidationChanges = dt_table.Copy()
@@ -136,33 +136,33 @@ Public Class Sys_STDVar_Speed
 
         ' Matching uses the row name up to the first dot in column 0. Both the struct-style names
         ' and the SysPar names are accepted.
-        Dim tmp_string As String = CStr(m_objCheckValidationResult.CheckValidationChanges.Rows(row_num)(0)).ToString.Split(".")(0)
+        Dim tmp_string As String = CStr(m_objCheckValidationResult.CheckValidationChanges.Rows(row_num)(0)).Split(".")(0)
 
         Select Case Table_Version
             Case 1
                 ' MV_Off is limited to -20 through 0 in transmitted units, shown converted through
                 ' DiffToView. Version 1 sets no limit for the day value.
                 If tmp_string = "Sys_SpeedFan_struct_MV_Off" OrElse tmp_string = "SysPar_STDVar_Speed_MV_Off" Then
-                    m_objNumricMinMaxValue.MaxValue = CInt(0)
+                    m_objNumricMinMaxValue.MaxValue = 0
                     m_objNumricMinMaxValue.MinValue = DiffToView(-20.0F)
                 End If
 
             Case 2
                 If tmp_string = "Sys_SpeedFan_struct_MV_Off" OrElse tmp_string = "SysPar_STDVar_Speed_MV_Off" Then
-                    m_objNumricMinMaxValue.MaxValue = CInt(0)
+                    m_objNumricMinMaxValue.MaxValue = 0
                     m_objNumricMinMaxValue.MinValue = DiffToView(-20.0F)
                 ElseIf tmp_string = "Sys_SpeedFan_struct_MV_Day" Then
-                    m_objNumricMinMaxValue.MaxValue = CInt(255)
-                    m_objNumricMinMaxValue.MinValue = CInt(0)
+                    m_objNumricMinMaxValue.MaxValue = 255
+                    m_objNumricMinMaxValue.MinValue = 0
                 End If
 
             Case Else
                 If tmp_string = "Sys_SpeedFan_struct_MV_Off" OrElse tmp_string = "SysPar_STDVar_Speed_MV_Off" Then
-                    m_objNumricMinMaxValue.MaxValue = CInt(0)
+                    m_objNumricMinMaxValue.MaxValue = 0
                     m_objNumricMinMaxValue.MinValue = DiffToView(-20.0F)
                 ElseIf tmp_string = "SysPar_STDVar_Speed_MV_Day_New" OrElse tmp_string = "Sys_SpeedFan_struct_MV_Day" Then
-                    m_objNumricMinMaxValue.MaxValue = CInt(999)
-                    m_objNumricMinMaxValue.MinValue = CInt(0)
+                    m_objNumricMinMaxValue.MaxValue = 999
+                    m_objNumricMinMaxValue.MinValue = 0
                 End If
         End Select
         Return m_objNumricMinMaxValue

@@ -63,7 +63,7 @@ Public Class Sys_SoftMinMaxLevel
         m_objNumricMinMaxValue.Message = ""
 
         ' Only the text before the first "." in column 0 is matched.
-        Dim ParName As String = CStr(dt_table.Rows(row_num).Item(0)).ToString.Split(".")(0)
+        Dim ParName As String = CStr(dt_table.Rows(row_num).Item(0)).Split(".")(0)
 
         Select Case ParName
             Case "Sys_SoftMin_DiffBelowHeat"

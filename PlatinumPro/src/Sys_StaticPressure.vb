@@ -621,7 +621,7 @@ Public Class Sys_StaticPressure
 
 		' Only the text before the first "." is matched, so a name with a suffix still selects its
 		' rule. Any row not listed gets MinValue = MaxValue = 0 and an empty message.
-		Dim firstColumn As String = CStr(dt_table.Rows(row_num).Item(0)).ToString.Split(".")(0)
+		Dim firstColumn As String = CStr(dt_table.Rows(row_num).Item(0)).Split(".")(0)
 
 		If m_objConfigurator.GetConfiguration(ConfigurationType.Program).VentMode = DalnoMex.VentMode.VENT_MODE_V Then
 

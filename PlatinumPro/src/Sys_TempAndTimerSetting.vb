@@ -217,7 +217,7 @@ Public Class Sys_TempAndTimerSetting
         m_objCheckValidationResult.ErrorMsg = ""
         ' Column 0 holds the field name. Any text from the first dot onward is dropped before
         ' matching.
-        Dim s As String = CType(m_objCheckValidationResult.CheckValidationChanges.Rows(row_num)(0), String).ToString().Split("."c)(0)
+        Dim s As String = CType(m_objCheckValidationResult.CheckValidationChanges.Rows(row_num)(0), String).Split("."c)(0)
         Select Case s
             Case "Min_Attic_Temp"
                 If m_objProgramSetup.VentMode = DalnoMex.VentMode.Open Then

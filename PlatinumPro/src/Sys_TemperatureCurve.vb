@@ -818,7 +818,7 @@ Public Class Sys_TemperatureCurve
 
         ' Keys in column 0 may carry a suffix after the first "."; only the part before it selects
         ' the limits. An unlisted key leaves MinValue and MaxValue at 0 and Message empty.
-        key = CStr(dt_table.Rows(row_num)(0)).ToString.Split(".")(0)
+        key = CStr(dt_table.Rows(row_num)(0)).Split(".")(0)
 
         Select Case key
             Case "SysPar_TempCurv_Offset"
@@ -930,7 +930,7 @@ Public Class Sys_TemperatureCurve
 
         Dim key As String
 
-        key = CStr(m_objCheckValidationResult.CheckValidationChanges.Rows(row_num)(0)).ToString.Split(".")(0)
+        key = CStr(m_objCheckValidationResult.CheckValidationChanges.Rows(row_num)(0)).Split(".")(0)
         Select Case key
             Case "SysPar_TempCurv_Offset"
                 Dim numricMinMaxValueObject As DalnoMex.NumricMinMaxValueObject = GetOffsetBoundaries()

@@ -577,7 +577,7 @@ Public Class Sys_VentAndCurtainLevels
             ' utilities.increase returns the current row and then advances it, so each value lands
             ' on the row just added. Column 1 holds the value, column 2 its lookup key and column
             ' 3 the row index.
-            .Item(utilities.increase(row_num), 1) = CStr("")
+            .Item(utilities.increase(row_num), 1) = ""
 
             .AddRow()
             .Item(row_num, 1) = m_structSysCurtain.Inlet2_Calib
@@ -591,7 +591,7 @@ Public Class Sys_VentAndCurtainLevels
 
             ' VENTILATION temperature
             .AddRow()
-            .Item(utilities.increase(row_num), 1) = CStr("")
+            .Item(utilities.increase(row_num), 1) = ""
 
             .AddRow()
             .Item(row_num, 1) = MyBase.TempToView(CType(m_structSysCurtain.Attic_Min_Temp, Single))
@@ -932,7 +932,7 @@ Public Class Sys_VentAndCurtainLevels
 
         ' The row key is the column 0 text up to the first dot, so keys with a dotted suffix share
         ' a case.
-        Dim value_name = CStr(m_objCheckValidationResult.CheckValidationChanges.Rows(row_num)(0)).ToString.Split(New Char() {"."c})(0)
+        Dim value_name = CStr(m_objCheckValidationResult.CheckValidationChanges.Rows(row_num)(0)).Split(New Char() {"."c})(0)
 
         Select Case value_name
             Case "SysPar_Att_MinAtticTempOperate"
@@ -1060,7 +1060,7 @@ Public Class Sys_VentAndCurtainLevels
         End If
 
 
-        Dim value_name = CStr(m_objCheckValidationResult.CheckValidationChanges.Rows(row_num)(0)).ToString.Split(New Char() {"."c})(0)
+        Dim value_name = CStr(m_objCheckValidationResult.CheckValidationChanges.Rows(row_num)(0)).Split(New Char() {"."c})(0)
         Select Case value_name
 
             Case "SysPar_Curts_NumStepsCurtsCalibration", "SysPar_Curts_NumStepsVentCalibration"

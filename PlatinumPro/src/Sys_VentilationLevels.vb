@@ -352,7 +352,7 @@ Public Class Sys_VentilationLevels
 
         ' Only the part of the key before the first dot is matched, so a key with a dotted
         ' suffix still finds its case.
-        Dim strChkTbl() As String = CStr(dt_table.Rows(row_num).Item(0)).ToString.Split(CChar("."))
+        Dim strChkTbl() As String = CStr(dt_table.Rows(row_num).Item(0)).Split(CChar("."))
         Select Case strChkTbl(0)
 
             Case "SysPar_VentLvls_TunExitDifBelowTun"
@@ -373,7 +373,7 @@ Public Class Sys_VentilationLevels
         Me.m_objNumricMinMaxValue.MinValue = CStr(0)
         Me.m_objNumricMinMaxValue.Message = ""
 
-        Dim strChkTbl() As String = CStr(dt_table.Rows(row_num).Item(0)).ToString.Split(CChar("."))
+        Dim strChkTbl() As String = CStr(dt_table.Rows(row_num).Item(0)).Split(CChar("."))
         Select Case strChkTbl(0)
 
             Case "SysPar_VentLvls_TunExitDifBelowTun"
@@ -415,7 +415,7 @@ Public Class Sys_VentilationLevels
 
         ' The row key comes from column 0 of the copied table, not from row_num alone, so the
         ' limits follow the field wherever its row sits.
-        Select Case CStr(Me.m_objCheckValidationResult.CheckValidationChanges.Rows(row_num).Item(0)).ToString.Split(CChar("."))(0)
+        Select Case CStr(Me.m_objCheckValidationResult.CheckValidationChanges.Rows(row_num).Item(0)).Split(CChar("."))(0)
 
             Case "SysPar_VentLvls_MaxLvlVent".ToString
                 highLimit = 30
@@ -468,7 +468,7 @@ Public Class Sys_VentilationLevels
             ' in both the help array and the result.
             Case "SysPar_VentLvls_EnableWindChill"
                 If help_array IsNot Nothing Then help_array(row_num, col_num) = value
-                Me.m_objCheckValidationResult.CheckValidationChanges.Rows(row_num).Item(col_num) = CStr(value)
+                Me.m_objCheckValidationResult.CheckValidationChanges.Rows(row_num).Item(col_num) = value
                 Return Me.m_objCheckValidationResult
 
         End Select
@@ -480,7 +480,7 @@ Public Class Sys_VentilationLevels
             If help_array IsNot Nothing Then Me.m_objCheckValidationResult.CheckValidationChanges.Rows(row_num).Item(col_num) = help_array(row_num, col_num)
         Else
             If help_array IsNot Nothing Then help_array(row_num, col_num) = value
-            Me.m_objCheckValidationResult.CheckValidationChanges.Rows(row_num).Item(col_num) = CStr(value)
+            Me.m_objCheckValidationResult.CheckValidationChanges.Rows(row_num).Item(col_num) = value
         End If
 
         Return Me.m_objCheckValidationResult

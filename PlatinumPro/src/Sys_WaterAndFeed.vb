@@ -426,15 +426,14 @@ Public Class Sys_WaterAndFeed
         Dim tmpday As CycleDays = m_enumCycleDays
         Dim haschanged As Boolean = False
         ' The field name is the text in column 0 up to the first dot.
-        Dim field_name As String = CType(TableDataBeforeChange.Rows(row_num)(0), String).ToString.Split(".")(0)
+        Dim field_name As String = CType(TableDataBeforeChange.Rows(row_num)(0), String).Split(".")(0)
         If field_name = "SysPar_WaterFeed_DayCycle" Then
             m_enumCycleDays = CDbl(value) + 1
             m_structWaterAndFeed.FeedCycle = CDbl(value)
             m_objCheckValidationResult.CheckValidationChanges.Rows(row_num).Item(1) = value
-            Dim tmp_val As String = value
             ' Matching is on the raw text. "2" selects a 3-day cycle, but "2.0" or "02" matches no
             ' case, so no rows are rebuilt.
-            Select Case tmp_val
+            Select Case value
                 Case CStr(CycleDays.Daily)
                     haschanged = True
                     m_enumCycleMode = FeedCycleModes.DAILY

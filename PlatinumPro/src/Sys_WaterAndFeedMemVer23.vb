@@ -293,7 +293,7 @@ Public Class Sys_WaterAndFeedMemVer23
         m_objCheckValidationResult.CheckValidationChanges = dt_table.Copy
         m_objCheckValidationResult.ErrorCode = CheckValidErrorCodes.Changed_OK
         m_objCheckValidationResult.ErrorMsg = ""
-        Dim short_name As String = CStr(m_objCheckValidationResult.CheckValidationChanges.Rows(row_num).Item(0)).ToString.Split("."c)(0)
+        Dim short_name As String = CStr(m_objCheckValidationResult.CheckValidationChanges.Rows(row_num).Item(0)).Split("."c)(0)
 
         Select Case short_name
             Case "WaterAndFeed_TargetOffset"
@@ -584,7 +584,7 @@ Public Class Sys_WaterAndFeedMemVer23
             m_objCheckValidationResult.CheckValidationChanges.Rows(row_num)(col_num) = value
             Return m_objCheckValidationResult
         End If
-        Dim short_name As String = CStr(TableDataBeforeChange.Rows(row_num).Item(0)).ToString.Split("."c)(0)
+        Dim short_name As String = CStr(TableDataBeforeChange.Rows(row_num).Item(0)).Split("."c)(0)
         Select Case short_name
             Case "WaterAndFeed_TargetOffset"
 

@@ -29,7 +29,7 @@ Partial Public Class SystemParameters
         ' Only the text before the first "." is matched. For example, "SysPar_SP_HighInTemp.3" is
         ' matched as "SysPar_SP_HighInTemp", and a name with no dot is matched whole. A DBNull in
         ' column 0 makes CType throw, and a row_num outside the copied rows throws as well.
-        Dim objRowString As String = CType(m_objCheckValidationResult.CheckValidationChanges.Rows(row_num).Item(0), String).ToString.Split(".")(0)
+        Dim objRowString As String = CType(m_objCheckValidationResult.CheckValidationChanges.Rows(row_num).Item(0), String).Split(".")(0)
         Select Case objRowString
 
             Case "SysPar_SP_HighInTemp", "SysPar_SP_LowInTemp", "SysPar_SP_LowSPAlarmMinV", "SysPar_SP_LowSPAlarmTun", "SysPar_SP_AtticAdvOpenTime", "SysPar_SP_CurtPosEmergency", "SysPar_SP_SecondPressureFan", "SysPar_SP_WindGustTime", "SysPar_SP_EmergencySPressureDelay", "SysPar_SP_TimeToProduceSPressure", "SysPar_SP_STD_TRStartFan"

@@ -31,7 +31,7 @@ Partial Public Class SystemParameters
         ' "SysPar_Light_SpikeDur.2" gives "SysPar_Light_SpikeDur"; a name without a dot is used
         ' whole). A DBNull name makes CStr throw instead of reaching Case Else. Select Case takes
         ' only the first matching list.
-        Select Case CStr(m_objCheckValidationResult.CheckValidationChanges.Rows(row_num).Item(0)).ToString.Split(".")(0)
+        Select Case CStr(m_objCheckValidationResult.CheckValidationChanges.Rows(row_num).Item(0)).Split(".")(0)
             Case "SysPar_SP_HighInTemp", "SysPar_SP_LowInTemp", "SysPar_SP_LowSPAlarmMinV", "SysPar_SP_LowSPAlarmTun", "SysPar_SP_AtticAdvOpenTime", "SysPar_SP_CurtPosEmergency", "SysPar_SP_MinVentUse", "SysPar_SP_SecondPressureFan", "SysPar_SP_SPressureTunnel", "SysPar_SP_WindGustTime", "SysPar_SP_TransitionalTunnel", "SysPar_SP_EmergencySPressureDelay", "SysPar_SP_TimeToProduceSPressure"
                 ' Each group validator's result replaces m_objCheckValidationResult entirely, so
                 ' the copy made above is not what gets returned for these names.

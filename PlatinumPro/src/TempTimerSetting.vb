@@ -468,7 +468,7 @@ Public Class TempTimerSetting
         Me.m_objCheckValidationResult.ErrorMsg = ""
 
         Dim tempstring As String
-        tempstring = CStr(Me.m_objCheckValidationResult.CheckValidationChanges.Rows(row_num)(0)).ToString().Split("."c)(0)
+        tempstring = CStr(Me.m_objCheckValidationResult.CheckValidationChanges.Rows(row_num)(0)).Split("."c)(0)
         ' row_num indexes m_listObjTempTimer directly, so grid rows must stay in the order the
         ' records were read.
         Dim device_key_name As String = Me.m_listObjTempTimer(row_num).DeviceName

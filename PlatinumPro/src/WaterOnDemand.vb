@@ -420,7 +420,7 @@ Partial Public Class WaterOnDemand : Inherits cPlatinumProTable
     m_objCheckValidationResult.CheckValidationChanges = TableDataBeforeChange.Copy()
     m_objCheckValidationResult.ErrorCode = CheckValidErrorCodes.NO_ERROR_IN_CELL
     m_objCheckValidationResult.ErrorMsg = ""
-    Dim day = CStr(m_objCheckValidationResult.CheckValidationChanges.Rows(row_num).Item(0)).ToString.Split(".")(0)
+    Dim day = CStr(m_objCheckValidationResult.CheckValidationChanges.Rows(row_num).Item(0)).Split(".")(0)
 
     'by default check that value is not nothing and contais numbers
     If CheckDefaultValidation(value) <> CheckValidErrorCodes.NO_ERROR_IN_CELL Then
