@@ -150,17 +150,17 @@ Public Class ControllerInfo
             ' the majors must be equal or be 3 and 4. For example, 3.2.1 against 4.2.1 is True,
             ' and 4.2.1 against 5.2.1 is False. IDs are not compared.
             Case (ControllerInfoCheckLevel.CheckProcessTypeDiffOnly)
-                Dim a4soracl_exit1 As Boolean = False
-                Dim a4soracl_exit2 As Boolean = False
+                Dim eitherIsMajor4 As Boolean = False
+                Dim eitherIsMajor3 As Boolean = False
                 If Not Utilities.IsPLatinumFamily(ControllerType) And Not Utilities.IsPLatinumFamily(HouseData.ControllerType) Then
                     Return False
                 End If
                 If ControllerVersionMinor <> HouseData.ControllerVersionMinor Then Return False
                 If ControllerVersionRevision <> HouseData.ControllerVersionRevision Then Return False
                 If ControllerVersionMajor = HouseData.ControllerVersionMajor Then Return True
-                If ControllerVersionMajor = 4 Or HouseData.ControllerVersionMajor = 4 Then a4soracl_exit1 = True
-                If ControllerVersionMajor = 3 Or HouseData.ControllerVersionMajor = 3 Then a4soracl_exit2 = True
-                If a4soracl_exit1 And a4soracl_exit2 Then Return True
+                If ControllerVersionMajor = 4 Or HouseData.ControllerVersionMajor = 4 Then eitherIsMajor4 = True
+                If ControllerVersionMajor = 3 Or HouseData.ControllerVersionMajor = 3 Then eitherIsMajor3 = True
+                If eitherIsMajor4 And eitherIsMajor3 Then Return True
 
                 Return False
         End Select
