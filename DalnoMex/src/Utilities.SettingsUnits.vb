@@ -385,8 +385,7 @@ Partial Public Class Utilities
       End If
       ' Lowering first makes ToTitleCase also recase all-caps words: "FAN SPEED" becomes "Fan
       ' Speed".
-      Dim res As String = txtInfo.ToTitleCase(str.ToLower)
-      Return res
+      Return txtInfo.ToTitleCase(str.ToLower)
    End Function
 
    Public Shared Function TempToView(ByVal OriginalUnit As TempUnits, ByVal Unit As TempUnits, ByVal temp As Single, Optional ByVal ShowFZero As Boolean = False) As String

@@ -477,12 +477,10 @@ Partial Public Class Utilities
     End Function
     Public Shared Function FromTimeToHour(Time As String) As Byte
         ' Each part must be a whole number 0-255, or the conversion to Byte throws.
-        Dim retVal As Byte = CType(Time.Split(CType(":", [Char]))(0), Byte)
-        Return retVal
+        Return CType(Time.Split(CType(":", [Char]))(0), Byte)
     End Function
     Public Shared Function FromTimeToMinute(Time As String) As Byte
-        Dim retVal As Byte = CType(Time.Split(CType(":", [Char]))(1), Byte)
-        Return retVal
+        Return CType(Time.Split(CType(":", [Char]))(1), Byte)
     End Function
 
     Public Shared Function FromTimeToSeconds(Time As String) As Byte
@@ -490,8 +488,7 @@ Partial Public Class Utilities
 
         ' Without a third part the seconds read as 0.
         If Time.Split(CType(":", [Char])).Length = 3 Then
-            Dim _seconds As Byte = CType(Time.Split(CType(":", [Char]))(2), Byte)
-            retVal = _seconds
+            retVal = CType(Time.Split(CType(":", [Char]))(2), Byte)
         Else
 
         End If
@@ -517,17 +514,14 @@ Partial Public Class Utilities
         End Select
     End Function
     Public Shared Function FromDateToMonth(_Date As String) As Byte
-        Dim retVal As Byte = CType(_Date.Split(CType("/", [Char]))(0), Byte)
-        Return retVal
+        Return CType(_Date.Split(CType("/", [Char]))(0), Byte)
     End Function
     Public Shared Function FromDateToDay(_Date As String) As Byte
-        Dim retVal As Byte = CType(_Date.Split(CType("/", [Char]))(1), Byte)
-        Return retVal
+        Return CType(_Date.Split(CType("/", [Char]))(1), Byte)
     End Function
     Public Shared Function FromDateToYear(_Date As String) As Byte
         ' Only the last two characters of the year are kept, so "2024" gives 24.
-        Dim retVal As Byte = CByte(Microsoft.VisualBasic.Right(_Date.Split(CType("/", [Char]))(2), 2))
-        Return retVal
+        Return CByte(Microsoft.VisualBasic.Right(_Date.Split(CType("/", [Char]))(2), 2))
     End Function
     ''' <summary>
     ''' Writes typed text back into Value as "HH:mm"; rejected input or any runtime error puts

@@ -86,9 +86,7 @@ Public Class cVelvonoMessageBox
 
         ' MessageBox.Show blocks this thread. System.Timers.Timer raises Elapsed on a thread-pool
         ' thread, so the countdown runs while the box is open.
-        Dim result As DialogResult = MessageBox.Show(text, caption, buttons, icon, defaultButton)
-
-        Return result
+        Return MessageBox.Show(text, caption, buttons, icon, defaultButton)
 
     End Function
 

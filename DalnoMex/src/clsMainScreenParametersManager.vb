@@ -964,8 +964,7 @@ Public Class clsMainScreenParametersManager
     ''' Returns -1 when the column name is missing from the header.
     ''' </summary>
     Private Function FindColumnNumber(fields As String(), ColumnName As String) As Int16
-        Dim ResultInt16 As Short = [Array].IndexOf(fields, ColumnName)
-        Return ResultInt16
+        Return [Array].IndexOf(fields, ColumnName)
     End Function
     Private Sub SetMetaDataColumnsRefernce(fields As String())
         m_intReleventInfoColumn = FindColumnNumber(fields, "ParameterRelevent")
