@@ -354,13 +354,11 @@ Public Class cUnits
             Return 0
         End If
 
-        Dim dummy As Single = (temp - 32 * temp_unit) / (1 + 0.8 * temp_unit)
-        Return dummy
+        Return (temp - 32 * temp_unit) / (1 + 0.8 * temp_unit)
     End Function
     Public Function DiffToTransmit(ByVal temp As Single) As Single
         ' Differences only scale and take no 32 offset, e.g. a 9 F difference is sent as 5.
-        Dim dummy As Single = temp / (1 + 0.8 * temp_unit)
-        Return dummy
+        Return temp / (1 + 0.8 * temp_unit)
     End Function
     Public Function DiffToView(ByVal Diff As Single) As String
         Dim dummy As Single = Diff * (1 + 0.8 * temp_unit)
