@@ -1618,10 +1618,7 @@ Public Class clsRNP
 
         ' Ten bit times per byte. BaudRate must be non-zero: 0 gives an infinite quotient that
         ' cannot convert to Integer.
-        Dim ProcessTime As Integer = (DataSize * 10) / BaudRate * 1000
-
-
-        Return ProcessTime
+        Return (DataSize * 10) / BaudRate * 1000
 
     End Function
 #End Region
@@ -1930,8 +1927,7 @@ Public Class clsRNP
         Log("Check Config", True, False, True)
         ' The settings folder is found by replacing "Logs" with "Setting" anywhere in the log
         ' path. A path without "Logs" points at the log folder itself.
-        Dim temp As String = _LoggerPath.Replace("Logs", "Setting")
-        m_objConfig.LoadExistConfig(temp)
+        m_objConfig.LoadExistConfig(_LoggerPath.Replace("Logs", "Setting"))
 
     End Sub
 
