@@ -422,8 +422,7 @@ Public Class clsControllerConfiguratorManager
     ''' </summary>
     Private Function SignatureChange() As Boolean
 
-        Dim ReturnValue As Boolean = CBool(m_listBoolSignatureChange.Contains(True))
-        Return ReturnValue
+        Return m_listBoolSignatureChange.Contains(True)
 
     End Function
 
