@@ -216,7 +216,7 @@ Friend Class clsCardsHardwareConfiguration : Inherits clsConfiguration
     Friend ReadOnly Property InstalledExtensionCard(CardKind As CARD_KIND) As Integer
         Get
             Return (From x In m_ObjCardsMap.CardsMap
-                    Where Not x.CardKind = 0 And Not x.CardBox = 0).ToList().Count
+                    Where Not x.CardKind = CARD_KIND.NONE_CARD And Not x.CardBox = 0).ToList().Count
         End Get
     End Property
 
@@ -429,7 +429,7 @@ Friend Class clsCardsHardwareConfiguration : Inherits clsConfiguration
             ' The +1 turns the stored zero-based slot into the one-based slot number used by
             ' callers.
             Return (From x In m_ObjCardsMap.CardsMap
-                    Where (x.CardKind = CARD_KIND.RelayCard And x.CardSubType = 4)).Select(Function(x) CShort(x.CardSlotNumber + 1)).ToList
+                    Where (x.CardKind = CARD_KIND.RelayCard And x.CardSubType = DalnoMex.RelayCardType.EMERGENCY)).Select(Function(x) CShort(x.CardSlotNumber + 1)).ToList
         End Get
     End Property
 

@@ -85,7 +85,7 @@ Friend Class clsIOMap
     Friend ReadOnly Property AnalogOutMaxVoltValue(ChannelNumber As Short) As Single
         Get
             Dim Channel As DeviceConfigData = (From m_objDevcieAttribute As DeviceConfigData In Me.m_ObjIOMap.OutputDevicesMap Where m_objDevcieAttribute.CardKind = CARD_KIND.ANALOG_OUTPUT And m_objDevcieAttribute.AbsChannel = ChannelNumber).FirstOrDefault()
-            If Channel.CardKind = 0 Then Return 0 Else Return Channel.MaximumVolt_Out
+            If Channel.CardKind = CARD_KIND.NONE_CARD Then Return 0 Else Return Channel.MaximumVolt_Out
         End Get
     End Property
 
