@@ -78,7 +78,7 @@ Public Class MortalityManagement
     End Sub
 
     Public Overrides Function TransmitData(ByVal Primery As Byte, ByVal offset As UShort) As Boolean
-        Dim CommandFailure As Boolean = False
+        Dim CommandSuccess As Boolean = False
         ' Both buffers are filled before either is sent.
         m_objMaleMortalityUpdate.CopyData(DataDirection.Write)
         m_objFemaleMortalityUpdate.CopyData(DataDirection.Write)
@@ -86,10 +86,10 @@ Public Class MortalityManagement
         ' Both are sent to m_intControllerID at offset 0 whatever Primery and offset are. The
         ' female send runs whatever the male one returns, and the result is True only if both
         ' returned True.
-        CommandFailure = m_objMaleMortalityUpdate.TransmitData(m_intControllerID, 0)
-        CommandFailure = m_objFemaleMortalityUpdate.TransmitData(m_intControllerID, 0) And CommandFailure
+        CommandSuccess = m_objMaleMortalityUpdate.TransmitData(m_intControllerID, 0)
+        CommandSuccess = m_objFemaleMortalityUpdate.TransmitData(m_intControllerID, 0) And CommandSuccess
 
-        Return CommandFailure
+        Return CommandSuccess
 
     End Function
 
