@@ -128,16 +128,16 @@ Public Class ControlTemperature
     ''' <remarks></remarks>
     Private Sub UpdateStructVer1(ByVal dg_table As datagridTable)
         Dim _shortDayVal As Short
-        Dim _shortSumDaysterm As Single
+        Dim _sngSumDaysterm As Single
 
         For int As Integer = 0 To m_intTableTotalRows - 1
             _shortDayVal = CUShort(dg_table(int, 0))
-            _shortSumDaysterm = 0
+            _sngSumDaysterm = 0
             For int_terms As Short = 1 To 3
-                _shortSumDaysterm += CSng(dg_table(int, int_terms))
+                _sngSumDaysterm += CSng(dg_table(int, int_terms))
             Next
             ' When columns 1 to 3 add up to zero, the row's day is stored as 0.
-            If _shortSumDaysterm = 0 Then
+            If _sngSumDaysterm = 0 Then
                 _shortDayVal = 0
             End If
             temp(int).day = _shortDayVal
