@@ -59,8 +59,7 @@ Public Class Curve
     End Sub
 
     Public Overrides Function TransmitData(ByVal Primery As Byte, ByVal offset As UShort) As Boolean
-        Dim Result As Boolean = MyBase.TransmitData(MyBase.conv_buf, Primery, m_intTableCommandID, MyBase.Table_Version, m_intTotalTableDataSize, offset, 2)
-        Return Result
+        Return MyBase.TransmitData(MyBase.conv_buf, Primery, m_intTableCommandID, MyBase.Table_Version, m_intTotalTableDataSize, offset, 2)
 
     End Function
 
