@@ -314,7 +314,7 @@ Public Class BirdsInventory
     Public Overrides Function TransmitData(Primery As Byte, offset As UShort) As Boolean
         Try
             Dim result As Boolean = False
-            m_objInitiatePoultry.CopyData(0)
+            m_objInitiatePoultry.CopyData(DataDirection.WriteToBuffer)
             result = m_objInitiatePoultry.TransmitData(Primery, offset)
             m_objMaleMortalityUpdate.CopyData(DataDirection.WriteToBuffer)
             result = m_objMaleMortalityUpdate.TransmitData(Primery, offset) And result
