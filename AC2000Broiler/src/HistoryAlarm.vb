@@ -117,7 +117,7 @@ Public Class NewHistoryAlarm
 
                 m_intCurrentPCIndex += m_intRecordSize
                 m_intTotalNofRecordsToComplete -= 1
-                m_objHistoryRecord.RecordIndex = CInt(m_intRecordsCounter)
+                m_objHistoryRecord.RecordIndex = m_intRecordsCounter
                 m_objRecordsQueue.Enqueue(m_objHistoryRecord)
                 Utilities.DisposeObject(m_objHistoryRecord)
 
@@ -206,7 +206,7 @@ Public Class NewHistoryAlarmVer813
                 m_intCurrentPCIndex += m_intRecordSize
                 m_intTotalNofRecordsToComplete -= 1
 
-                m_objHistoryRecord.RecordIndex = CInt(m_intRecordsCounter)
+                m_objHistoryRecord.RecordIndex = m_intRecordsCounter
                 m_objRecordsQueue.Enqueue(m_objHistoryRecord)
                 Utilities.DisposeObject(m_objHistoryRecord)
 

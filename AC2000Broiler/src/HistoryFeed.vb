@@ -107,15 +107,13 @@ Public Class NewHistoryWater
         If ReferenceValue = 0 Then
             Return Single.NaN
         End If
-        Dim sngResult As Single = (CurrentValue - ReferenceValue) / ReferenceValue * 100
-        Return sngResult
+        Return (CurrentValue - ReferenceValue) / ReferenceValue * 100
     End Function
 
     Protected Sub SetWaterDiffData()
         ' Must run after DailyValue is set for this record. It then makes today's value the
         ' reference, so the next record is compared with this day.
-        Dim sngDiff As Single = CalulateWaterDiffData(Me.m_sngPreviousValue, Me.m_objHistoryRecord.ControllerData.DailyValue)
-        Me.m_objHistoryRecord.UpdateData(StructMember.DiffPercent, sngDiff)
+        Me.m_objHistoryRecord.UpdateData(StructMember.DiffPercent, CalulateWaterDiffData(Me.m_sngPreviousValue, Me.m_objHistoryRecord.ControllerData.DailyValue))
         m_sngPreviousValue = Me.m_objHistoryRecord.ControllerData.DailyValue
     End Sub
 

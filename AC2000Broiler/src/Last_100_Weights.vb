@@ -45,7 +45,6 @@ Public Class Last_100_Weights
     ''' </summary>
     Public Overrides Function ReadData(Primary As Byte, offset As UInt16) As Boolean
 
-        Dim blnSuccess As Boolean
         Dim blnTempSucc As Boolean = False
 
         Try
@@ -63,8 +62,7 @@ Public Class Last_100_Weights
             ' Any exception is swallowed, and the function then returns False.
             ReDim conv_buf(m_intTotalTableDataSize)
 
-            blnSuccess = MyBase.ReadData(conv_buf, Primary, m_intTableCommandID, m_intTotalTableDataSize, offset, Table_Version)
-            Return blnSuccess
+            Return MyBase.ReadData(conv_buf, Primary, m_intTableCommandID, m_intTotalTableDataSize, offset, Table_Version)
         Catch ex As Exception
 
         End Try

@@ -191,21 +191,15 @@ Public Class NewHistoryMortality
         End Try
     End Sub
     Private Function CalcPercent(ByVal MortalityType As MortalityTypes) As Single
-        Dim ReturnValue As Single
-
         ' A zero flock size would divide by zero. Returning 0 also covers days with no losses.
         If m_objHistoryRecord.MortalityData(MortalityType).MortalityForDay = 0 Or m_objInitiatePoultry.InitPoultry = 0 Then Return 0
         ' Percent of the initial flock. Example: 30 birds out of 20000 gives 0.15. VB "/" divides
         ' as floating point, so small counts do not truncate to 0.
-        ReturnValue = (m_objHistoryRecord.MortalityData(MortalityType).MortalityForDay / m_objInitiatePoultry.InitPoultry) * 100
-        Return ReturnValue
+        Return (m_objHistoryRecord.MortalityData(MortalityType).MortalityForDay / m_objInitiatePoultry.InitPoultry) * 100
     End Function
     Private Function CalcAccumulatePercent(ByVal MortalityType As MortalityTypes) As Single
-        Dim ReturnValue As Single
-
         If m_objHistoryRecord.MortalityData(MortalityType).MortalityAccumulate = 0 Or m_objInitiatePoultry.InitPoultry = 0 Then Return 0
-        ReturnValue = (m_objHistoryRecord.MortalityData(MortalityType).MortalityAccumulate / m_objInitiatePoultry.InitPoultry) * 100
-        Return ReturnValue
+        Return (m_objHistoryRecord.MortalityData(MortalityType).MortalityAccumulate / m_objInitiatePoultry.InitPoultry) * 100
     End Function
     Public Overloads Overrides Sub InitializeTable(ByVal TablePreferncesSet As Object, Optional ByVal RelatedObjects As List(Of Object) = Nothing)
         MyBase.InitializeTable(TablePreferncesSet, RelatedObjects)

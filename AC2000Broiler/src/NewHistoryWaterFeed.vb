@@ -95,8 +95,7 @@ Public Class NewHistoryWaterFeed
 
     Protected Sub SetWaterDiffData()
 
-        Dim Water As Single = CalulateWaterDiffData(m_sngPreviousValue, m_objHistoryRecord.ControllerData.DailyValueWater)
-        m_objHistoryRecord.UpdateData(StructMember.DiffPercent, Water)
+        m_objHistoryRecord.UpdateData(StructMember.DiffPercent, CalulateWaterDiffData(m_sngPreviousValue, m_objHistoryRecord.ControllerData.DailyValueWater))
         ' Stored only after the change is worked out, so the next record is compared with this
         ' one.
         m_sngPreviousValue = m_objHistoryRecord.ControllerData.DailyValueWater
@@ -105,8 +104,7 @@ Public Class NewHistoryWaterFeed
 
     Protected Sub SetFeedDiffData()
 
-        Dim Feed As Single = CalulateWaterDiffData(m_sngPreviousValue, m_objHistoryRecord.ControllerData.DailyValueFeed)
-        m_objHistoryRecord.UpdateData(StructMember.DiffPercent, Feed)
+        m_objHistoryRecord.UpdateData(StructMember.DiffPercent, CalulateWaterDiffData(m_sngPreviousValue, m_objHistoryRecord.ControllerData.DailyValueFeed))
         m_sngPreviousValue = m_objHistoryRecord.ControllerData.DailyValueFeed
 
     End Sub

@@ -38,10 +38,8 @@ Public Module modConsts
     Public Function Last100WeightsFactory(ByVal ControllerVersionMinor As Short, ByRef RelatedTables As List(Of Object)) As cAC2000Table
         ' Every call adds a new WeightPointer to the caller's list, so repeated calls keep growing
         ' it.
-        Dim TableToReturn As cAC2000Table
         RelatedTables.Add(New WeightPointer)
-        TableToReturn = New Last_100_Weights
-        Return TableToReturn
+        Return New Last_100_Weights
     End Function
 
 
