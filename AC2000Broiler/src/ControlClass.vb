@@ -162,7 +162,7 @@ Public Class ControlCooling
         Dim max_temp As Object = 0
 
         m_objCheckValidationResult.CheckValidationChanges = TableDataBeforeChange.Copy
-        m_objCheckValidationResult.ErrorCode = 0
+        m_objCheckValidationResult.ErrorCode = CheckValidErrorCodes.NO_ERROR
         m_objCheckValidationResult.ErrorMsg = ""
 
         'check if cell is empty
