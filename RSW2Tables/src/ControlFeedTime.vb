@@ -97,7 +97,7 @@ Public Class ControlFeedTime
         ' Edits go to a copy of the table before the change, so a rejected value never reaches the
         ' caller's table.
         m_objCheckValidationResult.CheckValidationChanges = TableDataBeforeChange.Copy
-        m_objCheckValidationResult.ErrorCode = 0
+        m_objCheckValidationResult.ErrorCode = CheckValidErrorCodes.NO_ERROR
         m_objCheckValidationResult.ErrorMsg = ""
 
         ' If the default check fails, the copy is returned without the new value.
