@@ -98,19 +98,19 @@ Public Class HistoryFeedSupply
         m_objQueueRecord = m_objRecordsQueue.Dequeue
         m_objTableRecordToAdd = m_dtObjTableDB.NewRow
 
-        m_objTableRecordToAdd("RecordIndex") = CType(m_objQueueRecord.RecordIndex, Object)
+        m_objTableRecordToAdd("RecordIndex") = m_objQueueRecord.RecordIndex
 
         m_intListAddedIndexes.Add(Val(m_objTableRecordToAdd("RecordIndex")))
 
         ' The record carries a single DOS-format date, so Date1 and Date2 always show the same
         ' day.
-        m_objTableRecordToAdd("Date1") = CType((FromIntToDate_DosFormat(m_objQueueRecord.Ddate)).ToShortDateString(), Object)
+        m_objTableRecordToAdd("Date1") = (FromIntToDate_DosFormat(m_objQueueRecord.Ddate)).ToShortDateString()
         ' "{0:0}" rounds to a whole number with no group separators; for example, 12.6 shows as
         ' "13".
         m_objTableRecordToAdd("Supply1") = String.Format("{0:0}", WeightToViewNoFormat(m_objQueueRecord.Qty1))
         m_objTableRecordToAdd("Inv1") = String.Format("{0:0}", WeightToViewNoFormat(m_objQueueRecord.Inventory1))
 
-        m_objTableRecordToAdd("Date2") = CType((FromIntToDate_DosFormat(m_objQueueRecord.Ddate)).ToShortDateString(), Object)
+        m_objTableRecordToAdd("Date2") = (FromIntToDate_DosFormat(m_objQueueRecord.Ddate)).ToShortDateString()
         m_objTableRecordToAdd("Supply2") = String.Format("{0:0}", WeightToViewNoFormat(m_objQueueRecord.Qty2))
         m_objTableRecordToAdd("Inv2") = String.Format("{0:0}", WeightToViewNoFormat(m_objQueueRecord.Inventory2))
 

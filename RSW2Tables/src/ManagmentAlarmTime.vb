@@ -113,7 +113,7 @@ Public Class ManagmentAlarmTime
                 m_objCheckValidationResult.CheckValidationChanges.Rows(row_num)(col_num) = value
                 ' help_array keeps the last accepted value. It is what a rejected edit is
                 ' reset to.
-                DirectCast(help_array, Object(,))(row_num, col_num) = value
+                help_array(row_num, col_num) = value
                 Return m_objCheckValidationResult
         End Select
 
@@ -121,10 +121,10 @@ Public Class ManagmentAlarmTime
             m_objCheckValidationResult.ErrorCode = CheckValidErrorCodes.OUT_OF_RANGE 'Out of range
             m_objCheckValidationResult.ErrorMsg = MyBase.SetLanguageKey("Rsw2_Msg0", New List(Of String) From {min_limit.ToString, "...", max_limit.ToString})
             'Set Error data here, in this stage we will use help array to set old value
-            m_objCheckValidationResult.CheckValidationChanges.Rows(row_num)(col_num) = DirectCast(help_array, Object(,))(row_num, col_num)
+            m_objCheckValidationResult.CheckValidationChanges.Rows(row_num)(col_num) = help_array(row_num, col_num)
         Else
             m_objCheckValidationResult.CheckValidationChanges.Rows(row_num)(col_num) = value
-            DirectCast(help_array, Object(,))(row_num, col_num) = value
+            help_array(row_num, col_num) = value
         End If
 
         Return m_objCheckValidationResult

@@ -35,7 +35,7 @@ Public Class ManagmentGrowthDay
         'Set flock number (demand only)
         Me.m_objFlockNum.CopyData(DalnoMex.DataDirection.SEND)
         ' If the flock number fails to send, this table is not sent and False is returned.
-        If (DirectCast(Me.m_objFlockNum, SolnoLio.cTable).TransmitData(Primery, offset) = False) Then Return False
+        If (Me.m_objFlockNum.TransmitData(Primery, offset) = False) Then Return False
         'The order need to be send first the flock number and then this table
         Me.CopyData(DalnoMex.DataDirection.SEND)
         Return MyBase.TransmitData(Primery, offset)
@@ -116,10 +116,10 @@ Public Class ManagmentGrowthDay
             m_objCheckValidationResult.ErrorCode = CheckValidErrorCodes.OUT_OF_RANGE 'Out of range
             m_objCheckValidationResult.ErrorMsg = SetLanguageKey("Rsw2_Msg0", New List(Of String) From {min_limit.ToString, "...", max_limit.ToString})
             'Set Error data here, in this stage we will use help array to set old value
-            m_objCheckValidationResult.CheckValidationChanges.Rows(row_num)(col_num) = DirectCast(help_array, Object(,))(row_num, col_num)
+            m_objCheckValidationResult.CheckValidationChanges.Rows(row_num)(col_num) = help_array(row_num, col_num)
         Else
             m_objCheckValidationResult.CheckValidationChanges.Rows(row_num)(col_num) = value
-            DirectCast(help_array, Object(,))(row_num, col_num) = value
+            help_array(row_num, col_num) = value
         End If
 
         Return m_objCheckValidationResult
