@@ -85,15 +85,12 @@ Public Class ActiveAlarm
     ' Overrides Functions
     ' ++++++++++++++++++
     Public Overrides Sub InitializeTable(TablePreferncesSet As Object, Optional ByVal RelatedObjects As List(Of Object) = Nothing)
-        Dim loc_struct_size As Int32
-
         MyBase.InitializeTable(TablePreferncesSet, RelatedObjects)
 
         m_objActiveAlarm = New ActiveAlarm_Struct
         ' The record size follows the structure's field layout, so adding or retyping a field
         ' changes it.
-        loc_struct_size = sizeof(m_objActiveAlarm)
-        m_intRecordSize = loc_struct_size
+        m_intRecordSize = sizeof(m_objActiveAlarm)
         SetRowsAndColsNum()
         m_listStructActiveAlarm.Clear()
     End Sub

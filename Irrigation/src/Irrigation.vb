@@ -476,7 +476,7 @@ Public Class HistoryViewItemsDefinition
                 Me.MetadataTable.Rows.InsertAt(dataRowToAdd, startRowIndex + 1 + increase(x))
                 visibleIndex += 1
             Catch ex As Exception
-                WriteErrorToFile("cIrrigationProTable", "AddDevicesRowsToMDT", CType(m_intControllerID, Byte), CType(m_intTableCommandID, Int16), ex.ToString)
+                WriteErrorToFile("cIrrigationProTable", "AddDevicesRowsToMDT", CType(m_intControllerID, Byte), m_intTableCommandID, ex.ToString)
                 ' Returns on the first failure. Rows already inserted stay, and the template row
                 ' is not removed.
                 Return False

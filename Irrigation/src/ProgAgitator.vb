@@ -128,18 +128,18 @@ Private Const TotalDosing As Integer = 2
         Return m_objCheckValidationResult
     End Select
 
-    If CStr(value.ToString) = "" Then
-      m_objCheckValidationResult.CheckValidationChanges.Rows(row_num).Item(col_num) = CType(help_array(row_num, col_num), Object)
+    If value.ToString = "" Then
+      m_objCheckValidationResult.CheckValidationChanges.Rows(row_num).Item(col_num) = help_array(row_num, col_num)
       Return m_objCheckValidationResult
     End If
 
     ' Rows 0 to 3 hold minutes and seconds as text; only the mode row must be a number.
     If Not Utilities.CheckMinus(value) Or (row_num = 4 And Not IsNumeric(value)) Then
-      m_objCheckValidationResult.CheckValidationChanges.Rows(row_num).Item(col_num) = CType(help_array(row_num, col_num), Object)
+      m_objCheckValidationResult.CheckValidationChanges.Rows(row_num).Item(col_num) = help_array(row_num, col_num)
       Return m_objCheckValidationResult
     End If
 
-    m_objCheckValidationResult.CheckValidationChanges.Rows(row_num).Item(col_num) = CType(value, Object)
+    m_objCheckValidationResult.CheckValidationChanges.Rows(row_num).Item(col_num) = value
 
     ' The accepted text becomes the restore value for the next edit of this cell.
     help_array(row_num, col_num) = value

@@ -55,9 +55,8 @@ Public Class ProgCooling
     End Sub
     Public Overrides Sub InitializeTable(TablePreferncesSet As Object, Optional RelatedObjects As List(Of Object) = Nothing)
         MyBase.InitializeTable(TablePreferncesSet, RelatedObjects)
-        Dim SizeofAB As Integer = Utilities.sizeof(m_structCooling)
         ' One record holds all eight programs: sizeof of one program times MAX_COOLING_PROG.
-        struct_size = (SizeofAB * MAX_COOLING_PROG)
+        struct_size = (Utilities.sizeof(m_structCooling) * MAX_COOLING_PROG)
         m_intRecordSize = struct_size
         m_intTotalTableDataSize = m_intRecordSize
     End Sub

@@ -277,7 +277,6 @@ Public Class ProgExtCondition : Inherits cIrrigationTable
 
     Public Overrides Function GetMinMaxValue(ByVal row_num As Integer, ByVal col_num As Integer, ByVal dt_table As DataTable, ByVal UserUnitSettings As Object) As NumricMinMaxValueObject
         Dim sensorIndex As Single
-        Dim MinMaxValueObject As NumricMinMaxValueObject
 
         m_objNumricMinMaxValue.Message = ""
 
@@ -294,8 +293,7 @@ Public Class ProgExtCondition : Inherits cIrrigationTable
                 Return (m_objNumricMinMaxValue)
         End Select
 
-        MinMaxValueObject = ExtractBoundariesFromSensor(sensorIndex)
-        Return (MinMaxValueObject)
+        Return ExtractBoundariesFromSensor(sensorIndex)
     End Function
 
     Private Function ExtractBoundariesFromSensor(ByVal sensorIndex As Integer) As NumricMinMaxValueObject

@@ -227,18 +227,18 @@ Public Class ProgFilterFlushing : Inherits cIrrigationTable
         Return m_objCheckValidationResult
     End Select
 
-    If CStr(value.ToString) = "" Then
-      m_objCheckValidationResult.CheckValidationChanges.Rows(row_num).Item(col_num) = CType(help_array(row_num, col_num), Object)
+    If value.ToString = "" Then
+      m_objCheckValidationResult.CheckValidationChanges.Rows(row_num).Item(col_num) = help_array(row_num, col_num)
       Return m_objCheckValidationResult
     End If
 
     ' Rows 3, 4 and 6 hold numbers; the other rows hold times as text.
     If Not Utilities.CheckMinus(value) Or ((row_num = 3 Or row_num = 4 Or row_num = 6) And Not IsNumeric(value)) Then
-      m_objCheckValidationResult.CheckValidationChanges.Rows(row_num).Item(col_num) = CType(help_array(row_num, col_num), Object)
+      m_objCheckValidationResult.CheckValidationChanges.Rows(row_num).Item(col_num) = help_array(row_num, col_num)
       Return m_objCheckValidationResult
     End If
 
-    m_objCheckValidationResult.CheckValidationChanges.Rows(row_num).Item(col_num) = CType(value, Object)
+    m_objCheckValidationResult.CheckValidationChanges.Rows(row_num).Item(col_num) = value
 
     ' The accepted text becomes the restore value for this cell.
     help_array(row_num, col_num) = value

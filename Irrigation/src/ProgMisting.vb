@@ -193,18 +193,18 @@ Public Class ProgMisting
         End If
 
         If value.ToString = "" Then
-            m_objCheckValidationResult.CheckValidationChanges.Rows(CInt(row_num))(CInt(col_num)) = help_array(CInt(row_num), CInt(col_num))
+            m_objCheckValidationResult.CheckValidationChanges.Rows(row_num)(col_num) = help_array(row_num, col_num)
             Return m_objCheckValidationResult
         End If
 
         'Check if it is numeric; the time columns hold their times as text
         If Not Utilities.CheckMinus(value) Or (col_num < START_VALUE_COL And Not IsNumeric(value)) Then
-            m_objCheckValidationResult.CheckValidationChanges.Rows(CInt(row_num))(CInt(col_num)) = help_array(CInt(row_num), CInt(col_num))
+            m_objCheckValidationResult.CheckValidationChanges.Rows(row_num)(col_num) = help_array(row_num, col_num)
             Return m_objCheckValidationResult
         End If
 
-        m_objCheckValidationResult.CheckValidationChanges.Rows(CInt(row_num))(CInt(col_num)) = value
-        help_array(CInt(row_num), CInt(col_num)) = value
+        m_objCheckValidationResult.CheckValidationChanges.Rows(row_num)(col_num) = value
+        help_array(row_num, col_num) = value
 
 
         Return m_objCheckValidationResult

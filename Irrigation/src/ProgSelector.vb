@@ -147,17 +147,17 @@ Public Class ProgSelector : Inherits cIrrigationTable
         Return m_objCheckValidationResult
     End Select
 
-    If CStr(value.ToString) = "" Then
-      m_objCheckValidationResult.CheckValidationChanges.Rows(row_num).Item(col_num) = CType(help_array(row_num, col_num), Object)
+    If value.ToString = "" Then
+      m_objCheckValidationResult.CheckValidationChanges.Rows(row_num).Item(col_num) = help_array(row_num, col_num)
       Return m_objCheckValidationResult
     End If
 
     If Not Utilities.CheckMinus(value) Or (Not IsNumeric(value)) Then
-      m_objCheckValidationResult.CheckValidationChanges.Rows(row_num).Item(col_num) = CType(help_array(row_num, col_num), Object)
+      m_objCheckValidationResult.CheckValidationChanges.Rows(row_num).Item(col_num) = help_array(row_num, col_num)
       Return m_objCheckValidationResult
     End If
 
-    m_objCheckValidationResult.CheckValidationChanges.Rows(row_num).Item(col_num) = CType(value, Object)
+    m_objCheckValidationResult.CheckValidationChanges.Rows(row_num).Item(col_num) = value
 
     ' The accepted text becomes the restore value for this cell.
     help_array(row_num, col_num) = value

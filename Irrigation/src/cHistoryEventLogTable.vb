@@ -80,7 +80,7 @@ Public Class HistoryAlarms
       ' After the loop this holds the index of the last record in the block.
       Me.m_intCurrentPCIndex = Me.m_objHistoryRecord.RecordIndex
 
-      DirectCast(Me.m_objRecordsQueue, Queue(Of Object)).Enqueue(Me.m_objHistoryRecord)
+      Me.m_objRecordsQueue.Enqueue(Me.m_objHistoryRecord)
       DisposeObject(Me.m_objHistoryRecord)
     Next
     Me.m_intHistoryIndex = i
@@ -90,15 +90,15 @@ Public Class HistoryAlarms
   Protected Overrides Sub AddReceivedRecordToDB()
     ' Each call moves at most one queued record into the table; an empty queue leaves the table
     ' unchanged.
-    If DirectCast(Me.m_objRecordsQueue, Queue(Of Object)).Count = 0 Then Exit Sub
+    If Me.m_objRecordsQueue.Count = 0 Then Exit Sub
 
-    Me.m_objQueueRecord = DirectCast(Me.m_objRecordsQueue, Queue(Of Object)).Dequeue
+    Me.m_objQueueRecord = Me.m_objRecordsQueue.Dequeue
     If Me.m_objQueueRecord Is Nothing Then Exit Sub
 
     Me.m_objTableRecordToAdd = Me.m_dtObjTableDB.NewRow
     Me.m_objTableRecordToAdd.Item("RecordIndex") = Me.m_objQueueRecord.RecordIndex
     Me.m_objTableRecordToAdd.Item("Day") = Me.m_objQueueRecord.Day
-    DirectCast(Me.m_intListAddedIndexes, List(Of Object)).Add(Val(Me.m_objQueueRecord.RecordIndex))
+    Me.m_intListAddedIndexes.Add(Val(Me.m_objQueueRecord.RecordIndex))
 
     Me.m_objTableRecordToAdd.Item("Valve_Num") = Me.m_objQueueRecord.Valve_Num
     ' Month must be 1 to 12, or MonthName throws; with an English culture, day 5 and month 3 give
