@@ -160,7 +160,7 @@ Public Class ProgCooling
 
         Dim RetError As CheckValidErrorCodes = CheckDefaultValidation(value)
 
-        If RetError <> 0 Then
+        If RetError <> CheckValidErrorCodes.NO_ERROR Then
             Return m_objCheckValidationResult
         End If
 

@@ -127,7 +127,7 @@ Public Class ProgWaterHeating
         Dim RetError As CheckValidErrorCodes = CheckDefaultValidation(value)
 
         ' A non-zero default-validation code returns the reset result without changing the cell.
-        If RetError <> 0 Then
+        If RetError <> CheckValidErrorCodes.NO_ERROR Then
             Return m_objCheckValidationResult
         End If
 
