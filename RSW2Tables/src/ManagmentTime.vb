@@ -229,7 +229,7 @@ Public Class ManagmentTime
             m_objDate.dd = temp_time.Day
             m_objDate.MM = temp_time.Month
             m_objDate.yy = year_offset
-            m_objDate.CopyData(0)
+            m_objDate.CopyData(DataDirection.SEND)
 
             m_deviceTime = new_time
 
