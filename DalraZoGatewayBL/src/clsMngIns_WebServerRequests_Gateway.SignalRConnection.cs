@@ -358,7 +358,7 @@ namespace DalraZo.GatewayBL
         /// </summary>
         private void sendOnGatewayConnectedData()
         {
-            //#499 do in new thread
+            //do in new thread
             Task.Factory.StartNew(() =>
             {
                 if (!isSendingGatwayConnectedData && HubConnection != null && HubConnection.State == ConnectionState.Connected && gatewaysRequestsHub != null)
