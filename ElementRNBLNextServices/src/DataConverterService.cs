@@ -24,8 +24,7 @@ namespace Element.RNBLNext.Services
         {
             try
             {
-                var rnblData = await RnblData.Create(halTable, isForExportData);
-                return rnblData;
+                return await RnblData.Create(halTable, isForExportData);
             }
             catch(Exception ex)
             {
@@ -221,7 +220,7 @@ namespace Element.RNBLNext.Services
                 {
                     foreach (var rnblDataTableKey in rnblData.Keys)
                     {
-                        var rnblDataTable = (RnblDataTable)rnblData[rnblDataTableKey];
+                        var rnblDataTable = rnblData[rnblDataTableKey];
                         var dataTable = new DataTable(rnblDataTable.RnblTableName);
                         switch (rnblDataTable.RnblTableName.ToLower())
                         {
@@ -336,7 +335,7 @@ namespace Element.RNBLNext.Services
                     var hasData = false;
                     foreach (var rnblDataTableKey in rnblData.Keys)
                     {
-                        var rnblDataTable = (RnblDataTable)rnblData[rnblDataTableKey];
+                        var rnblDataTable = rnblData[rnblDataTableKey];
                         var attributesTable = new DataTable("Attributes");
                         var secondaryMdtTable = new DataTable("SecondaryMDT");
                         var mdtTable = new DataTable("MDT");
@@ -497,11 +496,11 @@ namespace Element.RNBLNext.Services
                                         mdtRow["IsFilter"] = mdt.IsFilter;
                                         mdtRow["Filters"] = mdt.Filters;
                                         mdtRow["ReadOnlyCondition"] = mdt.ReadOnlyCondition;
-                                        mdtRow["MinValue"] = ((TableGridsMetaDataFieldFromMdt)mdt).MinValue;
-                                        mdtRow["MaxValue"] = ((TableGridsMetaDataFieldFromMdt)mdt).MaxValue;
-                                        mdtRow["DefaultValue"] = ((TableGridsMetaDataFieldFromMdt)mdt).DefaultValue;
-                                        mdtRow["DataType"] = ((TableGridsMetaDataFieldFromMdt)mdt).DataType;
-                                        mdtRow["UnitType"] = ((TableGridsMetaDataFieldFromMdt)mdt).UnitType;
+                                        mdtRow["MinValue"] = mdt.MinValue;
+                                        mdtRow["MaxValue"] = mdt.MaxValue;
+                                        mdtRow["DefaultValue"] = mdt.DefaultValue;
+                                        mdtRow["DataType"] = mdt.DataType;
+                                        mdtRow["UnitType"] = mdt.UnitType;
                                         mdtRow["CellFieldName"] = mdt.CellFieldName;
                                         mdtRow["IsMandatory"] = mdt.IsMandatory;
                                         mdtRow["IsColumnLocked"] = mdt.IsColumnLocked;

@@ -309,8 +309,7 @@ namespace Element.RNBLNext.Services
             {
                 SendVirtualTable(requestId, 1, VirtualTableTokenId);
                 var msTimeOut = GetRequestTimeOut();
-                var res = await tcs.Task.TimeoutAfter(msTimeOut);
-                return res;
+                return await tcs.Task.TimeoutAfter(msTimeOut);
             }
             catch (TimeoutException)
             {
@@ -351,9 +350,7 @@ namespace Element.RNBLNext.Services
                 }
 
                 var msTimeOut = GetRequestTimeOut();
-                var res = await tcs.Task.TimeoutAfter(msTimeOut);
-
-                return res;
+                return await tcs.Task.TimeoutAfter(msTimeOut);
             }
             catch (TimeoutException)
             {
@@ -386,9 +383,7 @@ namespace Element.RNBLNext.Services
             {
                 SendActiveAlarms(requestId, houseNumber, roomNumber);
                 var msTimeOut = GetRequestTimeOut();
-                var res = await tcs.Task.TimeoutAfter(msTimeOut);
-
-                return res;
+                return await tcs.Task.TimeoutAfter(msTimeOut);
             }
             catch (TimeoutException)
             {
@@ -421,9 +416,7 @@ namespace Element.RNBLNext.Services
             {
                 SendNetVersion(reqId, houseNumber, roomNumber);
                 var msTimeOut = GetRequestTimeOut();
-                var res = await tcs.Task.TimeoutAfter(msTimeOut);
-
-                return res;
+                return await tcs.Task.TimeoutAfter(msTimeOut);
             }
             catch (TimeoutException)
             {
@@ -455,8 +448,7 @@ namespace Element.RNBLNext.Services
             {
                 SendDashboard(requestId, houseNumber, roomNumber, tokenId, isCached);
                 var msTimeOut = GetRequestTimeOut();
-                var res = await tcs.Task.TimeoutAfter(msTimeOut);
-                return res;
+                return await tcs.Task.TimeoutAfter(msTimeOut);
             }
             catch (TimeoutException)
             {
@@ -486,8 +478,7 @@ namespace Element.RNBLNext.Services
             {
                 SendGetCommand(requestId, name, houseNumber, tokenId, isCached, roomNumber);
                 var msTimeOut = GetRequestTimeOut();
-                var res = await tcs.Task.TimeoutAfter(msTimeOut);
-                return res;
+                return await tcs.Task.TimeoutAfter(msTimeOut);
             }
             catch (TimeoutException)
             {
@@ -524,8 +515,7 @@ namespace Element.RNBLNext.Services
             {
                 SendSetCommand(requestId, houseNumber, roomNumber, table, tokenId);
                 var msTimeOut = GetRequestTimeOut();
-                var setRes = await tcs.Task.TimeoutAfter(msTimeOut);
-                return setRes;
+                return await tcs.Task.TimeoutAfter(msTimeOut);
 
             }
             catch (TimeoutException)
@@ -555,8 +545,7 @@ namespace Element.RNBLNext.Services
             {
                 SendCacheSignature(requestId, houseNumber, tokenId, roomNumber);
                 var msTimeOut = GetRequestTimeOut();
-                var res = await tcs.Task.TimeoutAfter(msTimeOut);
-                return res;
+                return await tcs.Task.TimeoutAfter(msTimeOut);
             }
             catch (TimeoutException)
             {

@@ -83,7 +83,7 @@ namespace Element.RNBLNext.Services
                             if (colType == ControllerType.SL_ROOM_UNIT)
                             {
                                 var roomStat = room.Rows.FirstOrDefault(x => x.Name == "DeviceStatus");
-                                if (roomStat != null && uint.Parse(roomStat.Value) == 3)
+                                if (roomStat != null && (DeviceStatus)uint.Parse(roomStat.Value) == DeviceStatus.Connected)
                                 {
                                     if (roomId != null) siteMapItem.RoomNumbers.Add(int.Parse(roomId.Value));
                                 }

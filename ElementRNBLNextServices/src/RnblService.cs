@@ -103,9 +103,7 @@ namespace Element.RNBLNext.Services
 
         public async Task<Dictionary<int, SiteMapItem>> GetSiteMapping()
         {
-            var dict = await LoadSiteMapping();
-
-            return dict;
+            return await LoadSiteMapping();
         }
 
         public async Task InitializeFarm(int numberOfHouses)
@@ -171,9 +169,7 @@ namespace Element.RNBLNext.Services
 
         public ControllerLayout GetControllerLayout(int houseNum)
         {
-            var c = GetControllerLayoutInternal(houseNum);
-
-            return c;
+            return GetControllerLayoutInternal(houseNum);
         }
 
         public async Task<bool> SendSetCommandAsync(string requestId, int houseNumber, int roomNumber, DataSet dataSet, int menuId, string tokenID = "")
@@ -682,8 +678,7 @@ namespace Element.RNBLNext.Services
                 return null;
             }
 
-            var controllerLayout = controller.ControllerLayout;
-            return controllerLayout;
+            return controller.ControllerLayout;
         }
 
         private void ValidateCache(int houseNum, int roomNum)
