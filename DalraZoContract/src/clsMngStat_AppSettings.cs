@@ -435,7 +435,7 @@ namespace DalraZo.Contract {
                 Baudrate = 0;
             }
 
-            DalraZo.Contract.Enums.eRuntimeModes objTemp = (DalraZo.Contract.Enums.eRuntimeModes)(DalraZo.Contract.Enums.eRuntimeModes.TouchController);
+            DalraZo.Contract.Enums.eRuntimeModes objTemp = DalraZo.Contract.Enums.eRuntimeModes.TouchController;
             if (DalraZo.Contract.Enums.eRuntimeModes.TryParse(System.Web.Configuration.WebConfigurationManager.AppSettings["RuntimeMode"], out objTemp))
             {
                 RuntimeMode = objTemp;
@@ -470,7 +470,7 @@ namespace DalraZo.Contract {
 
             if (string.IsNullOrWhiteSpace(GatewayDBConnectionString))
             {
-                GatewayDBConnectionString = "Data Source={0}; Max Database Size=" + ((int)(4091)).ToString() + @";";
+                GatewayDBConnectionString = "Data Source={0}; Max Database Size=" + 4091.ToString() + @";";
             }
 
 
