@@ -422,8 +422,7 @@ namespace DalraZo.Core
 
         public static T.clsResponseCommandData CopyCommandDataObject(T.clsResponseCommandData prmCommandData)
         {
-            T.clsResponseCommandData result = new T.clsResponseCommandData(prmCommandData.HouseNumber, prmCommandData.MenuID, prmCommandData.RequestID, prmCommandData.dsData.Copy());
-            return result;
+            return new T.clsResponseCommandData(prmCommandData.HouseNumber, prmCommandData.MenuID, prmCommandData.RequestID, prmCommandData.dsData.Copy());
         }
         
         private bool isHistoryIrrigationTable(string controllerType,int commandId)

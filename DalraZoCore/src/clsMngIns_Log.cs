@@ -300,7 +300,7 @@ namespace DalraZo.Core
 
         public void AddGatewayInfoMessageToLog(string prmMsg, eLogActionType prmLogActionType, clsGatewayInfo prmGatewayInfo)
         {
-            AddGatewayInfoMessageToLog(prmMsg, prmLogActionType, prmGatewayInfo, (string)null);
+            AddGatewayInfoMessageToLog(prmMsg, prmLogActionType, prmGatewayInfo, null);
         }
 
         public void AddGatewayInfoMessageToLog(string prmMsg, eLogActionType prmLogActionType, clsGatewayInfo prmGatewayInfo, string prmGatewayConnectionId)

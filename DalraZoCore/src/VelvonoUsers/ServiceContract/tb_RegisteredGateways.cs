@@ -12,8 +12,7 @@ namespace DalraZo.Core.VelvonoUsers.ServiceContract
     {
         public tb_RegisteredGateways Clone()
         {
-            var newObj = this.MemberwiseClone() as tb_RegisteredGateways;
-            return newObj;
+            return this.MemberwiseClone() as tb_RegisteredGateways;
         }
 
         [DataMember()]
