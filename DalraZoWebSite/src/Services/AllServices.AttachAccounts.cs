@@ -64,7 +64,7 @@ namespace DalraZo.WebSite.Services
             }
             catch (Exception ex)
             {
-                var error = (clsGlobals.LogManagerObj as clsHelperMngBase_Log).AddExceptionMessageToLog(ex, "AllServices.DeAttachUserFromAccount");
+                var error = clsGlobals.LogManagerObj.AddExceptionMessageToLog(ex, "AllServices.DeAttachUserFromAccount");
                 resp = respFactory.CreateExceptionResponse(202, error);
             }
             return resp;
@@ -114,7 +114,7 @@ namespace DalraZo.WebSite.Services
             }
             catch (Exception ex)
             {
-                var error = (clsGlobals.LogManagerObj as clsHelperMngBase_Log).AddExceptionMessageToLog(ex, "AllServices.AttachUserToAccount");
+                var error = clsGlobals.LogManagerObj.AddExceptionMessageToLog(ex, "AllServices.AttachUserToAccount");
                 resp = respFactory.CreateExceptionResponse(202, error);
             }
             return resp;
@@ -159,7 +159,7 @@ namespace DalraZo.WebSite.Services
             }
             catch (Exception ex)
             {
-                var error = (clsGlobals.LogManagerObj as clsHelperMngBase_Log).AddExceptionMessageToLog(ex, "AllServices.DeAttachAccountFromSubAccount");
+                var error = clsGlobals.LogManagerObj.AddExceptionMessageToLog(ex, "AllServices.DeAttachAccountFromSubAccount");
                 resp = respFactory.CreateExceptionResponse(202, error);
             }
             return resp;
@@ -203,7 +203,7 @@ namespace DalraZo.WebSite.Services
             }
             catch (Exception ex)
             {
-                var error = (clsGlobals.LogManagerObj as clsHelperMngBase_Log).AddExceptionMessageToLog(ex, "AllServices.AttachAccountToSubAccount");
+                var error = clsGlobals.LogManagerObj.AddExceptionMessageToLog(ex, "AllServices.AttachAccountToSubAccount");
                 resp = respFactory.CreateExceptionResponse(202, error);
             }
             return resp;
@@ -242,7 +242,7 @@ namespace DalraZo.WebSite.Services
             }
             catch (Exception ex)
             {
-                var error = (clsGlobals.LogManagerObj as clsHelperMngBase_Log).AddExceptionMessageToLog(ex, "AllServices.GetUserByMail");
+                var error = clsGlobals.LogManagerObj.AddExceptionMessageToLog(ex, "AllServices.GetUserByMail");
                 resp = respFactory.CreateExceptionResponse(202, error);
             }
             return resp;
@@ -288,7 +288,7 @@ namespace DalraZo.WebSite.Services
             }
             catch (Exception ex)
             {
-                var error = (clsGlobals.LogManagerObj as clsHelperMngBase_Log).AddExceptionMessageToLog(ex, "AllServices.IsNativeAppUser");
+                var error = clsGlobals.LogManagerObj.AddExceptionMessageToLog(ex, "AllServices.IsNativeAppUser");
                 resp = respFactory.CreateExceptionResponse(202, error);
             }
             return resp;
@@ -331,7 +331,7 @@ namespace DalraZo.WebSite.Services
             }
             catch (Exception ex)
             {
-                var error = (clsGlobals.LogManagerObj as clsHelperMngBase_Log).AddExceptionMessageToLog(ex, "AllServices.UpdateSubAccountsAccessType");
+                var error = clsGlobals.LogManagerObj.AddExceptionMessageToLog(ex, "AllServices.UpdateSubAccountsAccessType");
                 resp = respFactory.CreateExceptionResponse(202, error);
             }
             return resp;
@@ -376,7 +376,7 @@ namespace DalraZo.WebSite.Services
             }
             catch (Exception ex)
             {
-                var error = (clsGlobals.LogManagerObj as clsHelperMngBase_Log).AddExceptionMessageToLog(ex, "AllServices.SavePendingInvitations");
+                var error = clsGlobals.LogManagerObj.AddExceptionMessageToLog(ex, "AllServices.SavePendingInvitations");
                 resp = respFactory.CreateExceptionResponse(202, error);
             }
             return resp;
@@ -414,7 +414,7 @@ namespace DalraZo.WebSite.Services
             }
             catch (Exception ex)
             {
-                error = (clsGlobals.LogManagerObj as clsHelperMngBase_Log).AddExceptionMessageToLog(ex, "AllServices.RNBL_InitController");
+                error = clsGlobals.LogManagerObj.AddExceptionMessageToLog(ex, "AllServices.RNBL_InitController");
                 resp = respFactory.CreateExceptionResponse(202, error);
             }
             return resp;
@@ -566,7 +566,7 @@ namespace DalraZo.WebSite.Services
             }
             catch (Exception ex)
             {
-                error = (clsGlobals.LogManagerObj as clsHelperMngBase_Log).AddExceptionMessageToLog(ex, "AllServices.RNBL_GetCommandData");
+                error = clsGlobals.LogManagerObj.AddExceptionMessageToLog(ex, "AllServices.RNBL_GetCommandData");
                 resp = respFactory.CreateExceptionResponse(0, error);
             }
             return resp;

@@ -116,9 +116,9 @@ namespace DalraZo.WebSite.Services
             }
             catch (Exception Exceptionobj)
             {
-                ErrorMessage = ((clsHelperMngBase_Log)clsGlobals.LogManagerObj).AddExceptionMessageToLog(Exceptionobj, "AllServices.RNBL_GetMinMaxValue");
+                ErrorMessage = clsGlobals.LogManagerObj.AddExceptionMessageToLog(Exceptionobj, "AllServices.RNBL_GetMinMaxValue");
 
-                ServiceResponse = ResponseFactory.CreateExceptionResponse((int)0, ErrorMessage);
+                ServiceResponse = ResponseFactory.CreateExceptionResponse(0, ErrorMessage);
             }
 
             return ServiceResponse;
@@ -235,9 +235,9 @@ namespace DalraZo.WebSite.Services
             }
             catch (Exception Exceptionobj)
             {
-                ErrorMessage = ((clsHelperMngBase_Log)clsGlobals.LogManagerObj).AddExceptionMessageToLog(Exceptionobj, "AllServices.RNBL_CheckValidition");
+                ErrorMessage = clsGlobals.LogManagerObj.AddExceptionMessageToLog(Exceptionobj, "AllServices.RNBL_CheckValidition");
 
-                ServiceResponse = ResponseFactory.CreateExceptionResponse((int)0, ErrorMessage);
+                ServiceResponse = ResponseFactory.CreateExceptionResponse(0, ErrorMessage);
             }
 
             return ServiceResponse;

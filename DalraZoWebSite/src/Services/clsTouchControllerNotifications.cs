@@ -38,7 +38,7 @@ namespace DalraZo.WebSite.Services
 
             DateTime dtMinute = new DateTime(prmOverviewStatus.ControllerDT.Year, prmOverviewStatus.ControllerDT.Month, prmOverviewStatus.ControllerDT.Day, prmOverviewStatus.ControllerDT.Hour, prmOverviewStatus.ControllerDT.Minute, 0);
 
-            context.Clients.All.onGrowthTimeChanged((int)prmOverviewStatus.GrowthDay, dtMinute.ToString("HH:mm"), prmOverviewStatus.HouseStatus);
+            context.Clients.All.onGrowthTimeChanged(prmOverviewStatus.GrowthDay, dtMinute.ToString("HH:mm"), prmOverviewStatus.HouseStatus);
         }
 
         public static void OnAlarmChanged(List<AlarmData> prmLstAlarms)
