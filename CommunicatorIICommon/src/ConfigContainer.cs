@@ -44,8 +44,7 @@ namespace CommunicatorIICommon
             var logFileName = Path.Combine(_actualFolder.Value, FileName);
             var s = logFileName.SafeRead();
             s = LowerNames(s);
-            var stringReader = new StringReader(s);
-            return stringReader;
+            return new StringReader(s);
         }
 
         private static string LowerNames(string s)

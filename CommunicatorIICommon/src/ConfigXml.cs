@@ -69,20 +69,17 @@ namespace CommunicatorIICommon
 
         private static string DeduceMDTFolder()
         {
-            var res = System.IO.Path.Combine(VelvonoFolder, ParserMDTFolderName);
-            return res;
+            return System.IO.Path.Combine(VelvonoFolder, ParserMDTFolderName);
         }
 
         private static string DeduceGwcmFolder()
         {
-            var res = System.IO.Path.Combine(VelvonoFolder, GwcmFolderValue);
-            return res; 
+            return System.IO.Path.Combine(VelvonoFolder, GwcmFolderValue);
         }
 
         private static string DeduceGwcmPower_Folder()
         {
-            var res = System.IO.Path.Combine(VelvonoFolder, GwcmFolderPowerValue);
-            return res; 
+            return System.IO.Path.Combine(VelvonoFolder, GwcmFolderPowerValue);
         }
 
         [XmlElement("communicatorfolder")] public string CommunicatorFolder { get; set; } = SafeDefaultFolder;

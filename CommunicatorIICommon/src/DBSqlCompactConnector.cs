@@ -9,7 +9,7 @@ namespace CommunicatorIICommon
 {
     public class DbSqlCompactConnector<T> : IDbLowLevelConnector<T> where T : RESTable<T>, new()
     {
-        private static SqlCeConnection _connection = (SqlCeConnection)AlarmsSqlCompactConnection.Singleton;
+        private static SqlCeConnection _connection = AlarmsSqlCompactConnection.Singleton;
         DataTable _dataTable = null;
         readonly object _syncObject = new object();
 

@@ -101,8 +101,7 @@ namespace CommunicatorIICommon
     {
         public static HousesTable GetHouse(this IEnumerable<HousesTable> collection, string universalId)
         {
-           var temp = collection.FirstOrDefault(one => one.UniversalId() == universalId);
-            return temp;
+            return collection.FirstOrDefault(one => one.UniversalId() == universalId);
         }
         public static string GetUniversalId(this IEnumerable<HousesTable> collection, int houseId)
         {
