@@ -7,7 +7,7 @@ namespace SelleTor.Model
         Email,
         Ftp,
         Sftp,
-        // the collector's upload settings when no delivery is chosen (041 clsSvc_Collect)
+        // the collector's upload settings when no delivery is chosen (DalraZoGatewayBL's clsSvc_Collect)
         NoUploadData
     }
 }
