@@ -18,7 +18,7 @@ CREATE TABLE VelvonoWeb.tb_LorviNorLog (
     "CreatedTimeStamp" timestamp NOT NULL DEFAULT now()
 );
 
--- [VelvonoWeb].[AddLorviNorLogRecord]: one record of the updater's download and install steps (040/044 AddLorviNorLogRecord).
+-- [VelvonoWeb].[AddLorviNorLogRecord]: one record of the updater's download and install steps (DalraZoCore's and DalraZoWebAppBL's AddLorviNorLogRecord).
 CREATE OR REPLACE FUNCTION VelvonoWeb.AddLorviNorLogRecord(SessionID varchar, GatewayCode varchar, ActionTypeID int,
     Version varchar, InstalledVersion varchar, ConnectedFromCountry varchar)
 RETURNS void LANGUAGE sql AS $$
@@ -37,8 +37,8 @@ CREATE TABLE VelvonoWeb.tb_Log (
     "StepNumber" int
 );
 
--- The gateways registered at the web server (044 reads GatewayCode; RegisterCombox adds by serial number, which is the
--- gateway's code). Columns unquoted: 044 names them in plain SQL text.
+-- The gateways registered at the web server (DalraZoWebAppBL reads GatewayCode; RegisterCombox adds by serial number, which is the
+-- gateway's code). Columns unquoted: DalraZoWebAppBL names them in plain SQL text.
 DROP TABLE IF EXISTS VelvonoWeb.tb_RegisteredGateways CASCADE;
 CREATE TABLE VelvonoWeb.tb_RegisteredGateways (
     ID serial PRIMARY KEY,
@@ -102,7 +102,7 @@ CREATE TABLE VelvonoWeb.tb_LogEvents (
     "ExceptionMetaData" text
 );
 
--- [VelvonoWeb].[GetLogEvents]: a page of the event log (040 clsMngStat_GatewayDB.GetLogEvents, 044 GetLogEvents), as two
+-- [VelvonoWeb].[GetLogEvents]: a page of the event log (DalraZoCore's clsMngStat_GatewayDB.GetLogEvents, DalraZoWebAppBL's GetLogEvents), as two
 -- result sets: the number of matching rows, then the page's rows. LowLevelEventTypeIDs is the XML list of the log actions to
 -- show (<Root><Item LowLevelEventTypeID="n"/></Root>); an empty text filter or date is no filter; a date comes as a
 -- timestamp or as an empty text, hence its polymorphic type.
@@ -132,7 +132,7 @@ BEGIN
     RETURN NEXT;
 END $$;
 
--- [VelvonoWeb].[GetSpecificRequestEventLogs]: the log rows of one request from the central site (040 clsMngStat_GatewayDB).
+-- [VelvonoWeb].[GetSpecificRequestEventLogs]: the log rows of one request from the central site (DalraZoCore's clsMngStat_GatewayDB).
 CREATE OR REPLACE FUNCTION VelvonoWeb.GetSpecificRequestEventLogs(SignalR_Request_RequestID varchar)
 RETURNS SETOF VelvonoWeb.tb_LogEvents LANGUAGE sql AS $$
     SELECT * FROM VelvonoWeb.tb_LogEvents l WHERE l."SpecificGatewayRequestID" = SignalR_Request_RequestID ORDER BY l."TimeStamp", l."LogID";

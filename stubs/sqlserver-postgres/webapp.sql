@@ -1,5 +1,5 @@
--- Stands in for the SQL Server database of the DalraZo central web site's business layer (044), in PostgreSQL 15:
--- the users of schema WebSecurity and the gateways' records of schema VelvonoWeb, with the procedures that 044 calls
+-- Stands in for the SQL Server database of the DalraZo central web site's business layer (DalraZoWebAppBL), in PostgreSQL 15:
+-- the users of schema WebSecurity and the gateways' records of schema VelvonoWeb, with the procedures that DalraZoWebAppBL calls
 -- (as functions with named arguments, see schema.sql). Load it after schema.sql; run again at will.
 -- Columns are unquoted (lower case): the code names some of them in plain SQL text; a DataTable finds them by any case.
 
@@ -201,7 +201,7 @@ RETURNS void LANGUAGE sql AS $$
     VALUES (prmSerialNumber, prmSerialNumber, prmComments, prmVersionNumber, prmRegisteredByUserID);
 $$;
 
--- VelvonoWeb.TestUserLogin: the factory tester's login on the central site (043 clsMngStat_TestsRunner.Login): the active web user of that name or e-mail and password.
+-- VelvonoWeb.TestUserLogin: the factory tester's login on the central site (DalraZoTestCommboxBL's clsMngStat_TestsRunner.Login): the active web user of that name or e-mail and password.
 CREATE OR REPLACE FUNCTION VelvonoWeb.TestUserLogin(prmUsername varchar, prmPassword varchar)
 RETURNS TABLE (ID int, FirstName varchar, LastName varchar, Username varchar, Email varchar, Phone varchar) LANGUAGE sql AS $$
     SELECT ID, FirstName, LastName, Username, Email, PhoneNumber FROM WebSecurity.ValidateUserLogin(prmUsername, prmPassword);
