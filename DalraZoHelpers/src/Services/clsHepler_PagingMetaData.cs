@@ -26,8 +26,7 @@ namespace DalraZo.Helpers.Services
         {
             get
             {
-                int returned = (PageNumber - 1) * PageSize + 1;
-                return returned;
+                return (PageNumber - 1) * PageSize + 1;
             }
         }
 
