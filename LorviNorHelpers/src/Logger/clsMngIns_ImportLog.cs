@@ -338,9 +338,7 @@ namespace LorviNor.Helpers.Logger
                         break;
                     case "Gateway":
                         DateTime dateTimeValue = clsHelperMngStat_Convert.ChkNullDate(curDataRow["TimeStamp"]);
-                        var x = lstKnownServerGatewayTimeGapInMs - lstKnownServerGatewayNetworkLatencyInMs;
-                        DateTime tmp = dateTimeValue.AddMilliseconds(x);
-                        curDataRow["UnionTimeStamp"] = tmp;
+                        curDataRow["UnionTimeStamp"] = dateTimeValue.AddMilliseconds(lstKnownServerGatewayTimeGapInMs - lstKnownServerGatewayNetworkLatencyInMs);
                         break;
                     case "TouchController":
                         curDataRow["UnionTimeStamp"] = curDataRow["TimeStamp"];

@@ -40,8 +40,7 @@ namespace LorviNor.Helpers.Services
         {
             public clsHelper_ServiceResponse<TReponse> CreateResponse(TReponse prmResponse)
             {
-                clsHelper_ServiceResponse<TReponse> returned = new clsHelper_ServiceResponse<TReponse>(prmResponse);
-                return returned;
+                return new clsHelper_ServiceResponse<TReponse>(prmResponse);
             }
 
             public clsHelper_ServiceResponse<TReponse> CreateNotInSessionResponse(string prmMessage)
