@@ -512,9 +512,7 @@ namespace DalraZo.WebAppBL
 
         public override List<tb_Accounts> GetGatewayAccounts(int prmUserID, int prmGatewayID)
         {
-            var userAccounts = usersManagerObj.GetUserAccounts(prmUserID).Where(account => account.LstGateways != null && account.LstGateways.Any(gateway => gateway.ID == prmGatewayID)).ToList();
-
-            return userAccounts;
+            return usersManagerObj.GetUserAccounts(prmUserID).Where(account => account.LstGateways != null && account.LstGateways.Any(gateway => gateway.ID == prmGatewayID)).ToList();
         }
 
         public override Dictionary<string, string> CreateAccount(int prmOwnerUserID, string prmAccountName, string prmAccountPassword)
@@ -882,9 +880,7 @@ namespace DalraZo.WebAppBL
                     if (gatewayConnectionObj != null)
                     {
                         dynamic currGatewayConnection = clsMngIns_GatewaysRequests_Web.Instace.CurrUser_ConnectedGatewayClient;
-                        var p = currGatewayConnection != null;
-
-                        if (p)
+                        if (currGatewayConnection != null)
                         {
                             var reqParams = new clsGetSpecificRequestEventLogsParams()
                             {

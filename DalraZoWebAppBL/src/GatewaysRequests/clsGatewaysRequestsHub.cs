@@ -101,17 +101,17 @@ namespace DalraZo.WebAppBL.GatewaysRequests
                 {
                     gatewayInfo = new clsGatewayInfo
                     {
-                        GatewayName = (string) Context.QueryString["GatewayName"],
-                        GatewayAliasName = (string) Context.QueryString["GatewayAliasName"],
-                        GatewayToken = (string) Context.QueryString["GatewayToken"],
-                        GatewayVersion = (string) Context.QueryString["GatewayVersion"],
+                        GatewayName = Context.QueryString["GatewayName"],
+                        GatewayAliasName = Context.QueryString["GatewayAliasName"],
+                        GatewayToken = Context.QueryString["GatewayToken"],
+                        GatewayVersion = Context.QueryString["GatewayVersion"],
                         WebDBInstanceObj = clsMngIns_GatewaysRequests_Web.Instace.WebDBObj,
                     };
 
                     // gateway type
                     if (Enum.IsDefined(typeof(eHouseType), Context.QueryString["GatewayType"]))
                     {
-                        gatewayInfo.GatewayType = (eHouseType)Enum.Parse(typeof(eHouseType), (string)Context.QueryString["GatewayType"]);
+                        gatewayInfo.GatewayType = (eHouseType)Enum.Parse(typeof(eHouseType), Context.QueryString["GatewayType"]);
                     }
                     else
                     {
