@@ -104,14 +104,12 @@ namespace LorviNor.Versions.Combox
 
         public clsSystemActionResult Finalize(int prmTimeoutInSeconds, Dictionary<eSystemActionParameter, object> prmDicExternalParameters)
         {
-            clsSystemActionResult ret = new clsSystemActionResult();
-            return ret;
+            return new clsSystemActionResult();
         }
 
         public clsSystemActionResult Rollback(int prmTimeoutInSeconds, Dictionary<eSystemActionParameter, object> prmDicExternalParameters)
         {
-            clsSystemActionResult ret = new clsSystemActionResult();
-            return ret;
+            return new clsSystemActionResult();
         }
 
         public clsSystemActionResult Validate(int prmTimeoutInSeconds, Dictionary<eSystemActionParameter, object> prmDicExternalParameters)
@@ -145,8 +143,7 @@ namespace LorviNor.Versions.Combox
 
         public clsSystemActionResult ValidateApplicationsResponse(int prmTimeoutInSeconds, Dictionary<eSystemActionParameter, object> prmDicExternalParameters)
         {
-            clsSystemActionResult ret = new clsSystemActionResult();
-            return ret;
+            return new clsSystemActionResult();
         }
 
         #endregion ISystemVersion Members

@@ -155,9 +155,7 @@ namespace LorviNor.Versions.Combox
 
         public string GetSqlUpgradeScript(int prmTimeoutInSeconds, Dictionary<eSystemActionParameter, object> prmDicExternalParameters)
         {
-            string sqlUpgradeResult = "";
-
-            return sqlUpgradeResult;
+            return "";
         }
 
         public clsSystemActionResult RunApplications(int prmTimeoutInSeconds, Dictionary<eSystemActionParameter, object> prmDicExternalParameters)
@@ -185,9 +183,7 @@ namespace LorviNor.Versions.Combox
 
         public clsSystemActionResult ValidateApplicationsResponse(int prmTimeoutInSeconds, Dictionary<eSystemActionParameter, object> prmDicExternalParameters)
         {
-            clsSystemActionResult res = new clsSystemActionResult();
-
-            return res;
+            return new clsSystemActionResult();
         }
     }
 

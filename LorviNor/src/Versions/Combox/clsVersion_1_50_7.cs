@@ -298,9 +298,7 @@ namespace LorviNor.Versions.Combox
 
         public string GetSqlUpgradeScript(int prmTimeoutInSeconds, Dictionary<eSystemActionParameter, object> prmDicExternalParameters)
         {
-            string sqlUpgradeResult = "";
-
-            return sqlUpgradeResult;
+            return "";
         }
 
         public clsSystemActionResult RunApplications(int prmTimeoutInSeconds, Dictionary<eSystemActionParameter, object> prmDicExternalParameters)
@@ -325,9 +323,7 @@ namespace LorviNor.Versions.Combox
 
         public clsSystemActionResult ValidateApplicationsResponse(int prmTimeoutInSeconds, Dictionary<eSystemActionParameter, object> prmDicExternalParameters)
         {
-            clsSystemActionResult res = new clsSystemActionResult();
-
-            return res;
+            return new clsSystemActionResult();
         }
     }
 }

@@ -587,8 +587,7 @@ namespace LorviNor.Versions.Combox
         #region ValidateApplicationsResponse...
         public clsSystemActionResult ValidateApplicationsResponse(int prmTimeoutInSeconds, Dictionary<eSystemActionParameter, object> prmDicExternalParameters)
         {
-            clsSystemActionResult lclsSystemActionResult = new clsSystemActionResult();
-            return lclsSystemActionResult;
+            return new clsSystemActionResult();
         }
         #endregion ValidateApplicationsResponse...
 

@@ -183,9 +183,7 @@ namespace LorviNor.Versions.TouchController
 
         public clsSystemActionResult RunApplications(int prmTimeoutInSeconds, Dictionary<eSystemActionParameter, object> prmDicExternalParameters)
         {
-            clsSystemActionResult objResult = new clsSystemActionResult();
-
-            return objResult;
+            return new clsSystemActionResult();
         }
 
         public clsSystemActionResult ValidateApplicationsResponse(int prmTimeoutInSeconds, Dictionary<eSystemActionParameter, object> prmDicExternalParameters)

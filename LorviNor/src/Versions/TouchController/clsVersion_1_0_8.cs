@@ -129,9 +129,7 @@ namespace LorviNor.Versions.TouchController
 
         public string GetSqlUpgradeScript(int prmTimeoutInSeconds, Dictionary<eSystemActionParameter, object> prmDicExternalParameters)
         {
-            string sSqlScript = "";
-
-            return sSqlScript;
+            return "";
         }
 
         public clsSystemActionResult RunApplications(int prmTimeoutInSeconds, Dictionary<eSystemActionParameter, object> prmDicExternalParameters)
@@ -153,9 +151,7 @@ namespace LorviNor.Versions.TouchController
 
         public clsSystemActionResult ValidateApplicationsResponse(int prmTimeoutInSeconds, Dictionary<eSystemActionParameter, object> prmDicExternalParameters)
         {
-            clsSystemActionResult Result = new clsSystemActionResult();
-
-            return Result;
+            return new clsSystemActionResult();
         }
 
         #endregion
