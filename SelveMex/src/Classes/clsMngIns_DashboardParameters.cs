@@ -106,8 +106,7 @@ namespace SelveMex.Classes
 
         private string GetKeyForController(clsControllerInfo prmControllerInfoObj)
         {
-            string r = $"{prmControllerInfoObj.ControllerType.ToString()}_{prmControllerInfoObj.ControllerVersion}";
-            return r;
+            return $"{prmControllerInfoObj.ControllerType.ToString()}_{prmControllerInfoObj.ControllerVersion}";
         }
 
         private void initControllersFamilies()
@@ -145,7 +144,7 @@ namespace SelveMex.Classes
                 lstTemp_ALL_NEW_PLATINUMS.Add(oControlelrType.ToString());
                 lstTemp_ALL_NEW_PLATINUMS_WITHOUT_LAYERS.Add(oControlelrType.ToString());
 
-                if (oControlelrType.ToString().ToString().Contains("BREEDER"))
+                if (oControlelrType.ToString().Contains("BREEDER"))
                 {
                     lstTemp_ALL_BREEDER_PLATINUMS.Add(oControlelrType.ToString());
                 }

@@ -36,7 +36,7 @@ namespace SelveMex.Classes.Core
             long l_RetVal = 0;
             if ((!IsDBNull(i_PrmNum)) && (i_PrmNum != null))
             {
-                l_RetVal = (long)Convert.ToInt64(i_PrmNum);
+                l_RetVal = Convert.ToInt64(i_PrmNum);
 
             }
 
@@ -50,7 +50,7 @@ namespace SelveMex.Classes.Core
                 l_RetVal = 0;
             else if ((!IsDBNull(i_PrmNum)) && (i_PrmNum != null))
             {
-                l_RetVal = (double)Convert.ToDouble(i_PrmNum);
+                l_RetVal = Convert.ToDouble(i_PrmNum);
 
             }
 
@@ -92,7 +92,7 @@ namespace SelveMex.Classes.Core
             if ((!IsDBNull(i_PrmNum)) && (i_PrmNum != null))
             {
 
-                l_RetVal = (int)Convert.ToInt32(i_PrmNum);
+                l_RetVal = Convert.ToInt32(i_PrmNum);
 
             }
 
