@@ -323,7 +323,7 @@ namespace CFControllerRequestBL.NornetraClass
                     case "int_m1000_float":
                         for (int i = 0; i < count; i++)
                         {
-                            intData = Get_uint32_BL(pDataObj, (int)pStartIndex, bIsBigEndian);
+                            intData = Get_uint32_BL(pDataObj, pStartIndex, bIsBigEndian);
                             fVal = (float)intData / 1000.0F;
                             sb.Append(fVal.ToString(CultureInfo.InvariantCulture));
                             if (i != (count - 1))
@@ -335,7 +335,7 @@ namespace CFControllerRequestBL.NornetraClass
                     case "int_m100_float":
                         for (int i = 0; i < count; i++)
                         {
-                            intData = Get_uint32_BL(pDataObj, (int)pStartIndex, bIsBigEndian);
+                            intData = Get_uint32_BL(pDataObj, pStartIndex, bIsBigEndian);
                             fVal = (float)intData / 100.0F;
                             sb.Append(fVal.ToString(CultureInfo.InvariantCulture));
                             if (i != (count - 1))
@@ -347,7 +347,7 @@ namespace CFControllerRequestBL.NornetraClass
                     case "int_m30_float":
                         for (int i = 0; i < count; i++)
                         {
-                            intData = Get_uint32_BL(pDataObj, (int)pStartIndex, bIsBigEndian);
+                            intData = Get_uint32_BL(pDataObj, pStartIndex, bIsBigEndian);
                             fVal = (float)intData / 30.0F;
                             sb.Append(fVal.ToString(CultureInfo.InvariantCulture));
                             if (i != (count - 1))
@@ -359,7 +359,7 @@ namespace CFControllerRequestBL.NornetraClass
                     case "int_m10_float":
                         for (int i = 0; i < count; i++)
                         {
-                            intData = Get_uint32_BL(pDataObj, (int)pStartIndex, bIsBigEndian);
+                            intData = Get_uint32_BL(pDataObj, pStartIndex, bIsBigEndian);
                             fVal = (float)intData / 10.0F;
                             sb.Append(fVal.ToString(CultureInfo.InvariantCulture));
                             if (i != (count - 1))
@@ -371,7 +371,7 @@ namespace CFControllerRequestBL.NornetraClass
                     case "float":
                         for (int i = 0; i < count; i++)
                         {
-                            fVal = Get_float32_BL(pDataObj, (int)pStartIndex, bIsBigEndian);
+                            fVal = Get_float32_BL(pDataObj, pStartIndex, bIsBigEndian);
                             sb.Append(fVal.ToString(CultureInfo.InvariantCulture));
                             if (i != (count - 1))
                                 sb.Append(pFSeperatorVal);
@@ -383,7 +383,7 @@ namespace CFControllerRequestBL.NornetraClass
                     case "float_F1":
                         for (int i = 0; i < count; i++)
                         {
-                            fVal = Get_float32_BL(pDataObj, (int)pStartIndex, bIsBigEndian);
+                            fVal = Get_float32_BL(pDataObj, pStartIndex, bIsBigEndian);
                             sb.Append(fVal.ToString(CultureInfo.InvariantCulture));
                             if (i != (count - 1))
                                 sb.Append(pFSeperatorVal);
@@ -395,7 +395,7 @@ namespace CFControllerRequestBL.NornetraClass
                     case "float_F2":
                         for (int i = 0; i < count; i++)
                         {
-                            fVal = Get_float32_BL(pDataObj, (int)pStartIndex, bIsBigEndian);
+                            fVal = Get_float32_BL(pDataObj, pStartIndex, bIsBigEndian);
                             sb.Append(fVal.ToString(CultureInfo.InvariantCulture));
                             if (i != (count - 1))
                                 sb.Append(pFSeperatorVal);
@@ -407,7 +407,7 @@ namespace CFControllerRequestBL.NornetraClass
                     case "float_F3":
                         for (int i = 0; i < count; i++)
                         {
-                            fVal = Get_float32_BL(pDataObj, (int)pStartIndex, bIsBigEndian);
+                            fVal = Get_float32_BL(pDataObj, pStartIndex, bIsBigEndian);
                             sb.Append(fVal.ToString(CultureInfo.InvariantCulture));
                             if (i != (count - 1))
                                 sb.Append(pFSeperatorVal);
@@ -418,7 +418,7 @@ namespace CFControllerRequestBL.NornetraClass
                     case "float_m1000_float":
                         for (int i = 0; i < count; i++)
                         {
-                            fVal = Get_float32_BL(pDataObj, (int)pStartIndex, bIsBigEndian) * 1000;
+                            fVal = Get_float32_BL(pDataObj, pStartIndex, bIsBigEndian) * 1000;
                             sb.Append(fVal.ToString(CultureInfo.InvariantCulture));
                             if (i != (count - 1))
                                 sb.Append(pFSeperatorVal);
@@ -429,7 +429,7 @@ namespace CFControllerRequestBL.NornetraClass
                     case "float_m100_float":
                         for (int i = 0; i < count; i++)
                         {
-                            fVal = Get_float32_BL(pDataObj, (int)pStartIndex, bIsBigEndian) * (float)100.0;
+                            fVal = Get_float32_BL(pDataObj, pStartIndex, bIsBigEndian) * (float)100.0;
                             sb.Append(fVal.ToString(CultureInfo.InvariantCulture));
                             if (i != (count - 1))
                                 sb.Append(pFSeperatorVal);
@@ -440,7 +440,7 @@ namespace CFControllerRequestBL.NornetraClass
                     case "float_m60_float":
                         for (int i = 0; i < count; i++)
                         {
-                            fVal = Get_float32_BL(pDataObj, (int)pStartIndex, bIsBigEndian) * 60;
+                            fVal = Get_float32_BL(pDataObj, pStartIndex, bIsBigEndian) * 60;
                             sb.Append(fVal.ToString(CultureInfo.InvariantCulture));
                             if (i != (count - 1))
                                 sb.Append(pFSeperatorVal);
@@ -451,7 +451,7 @@ namespace CFControllerRequestBL.NornetraClass
                     case "float_div100_float":
                         for (int i = 0; i < count; i++)
                         {
-                            fVal = Get_float32_BL(pDataObj, (int)pStartIndex, bIsBigEndian) / (float)100.0;
+                            fVal = Get_float32_BL(pDataObj, pStartIndex, bIsBigEndian) / (float)100.0;
                             sb.Append(fVal.ToString(CultureInfo.InvariantCulture));
                             if (i != (count - 1))
                                 sb.Append(pFSeperatorVal);

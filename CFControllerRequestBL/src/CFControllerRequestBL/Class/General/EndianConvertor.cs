@@ -95,11 +95,11 @@ namespace CFControllerRequestBL.Class.General
             p = new byte[4];
             if (bBigEndian == true)
             {
-                p[0] = (byte)pData[offset + 3]; p[1] = (byte)pData[offset + 2]; p[2] = (byte)pData[offset + 1]; p[3] = (byte)pData[offset];
+                p[0] = pData[offset + 3]; p[1] = pData[offset + 2]; p[2] = pData[offset + 1]; p[3] = pData[offset];
             }
             else
             {
-                p[0] = (byte)pData[offset]; p[1] = (byte)pData[offset + 1]; p[2] = (byte)pData[offset + 2]; p[3] = (byte)pData[offset + 3];
+                p[0] = pData[offset]; p[1] = pData[offset + 1]; p[2] = pData[offset + 2]; p[3] = pData[offset + 3];
             }
             return BitConverter.ToSingle(p,0);
         }
@@ -107,17 +107,15 @@ namespace CFControllerRequestBL.Class.General
         public static Int32 Get_uint32_BL(byte[] pData, int offset, bool bBigEndian)
         {
             byte[] p;
-            int val32 = 0;
             p = new byte[4];
             if (bBigEndian == true)
             {
-                p[0] = (byte)pData[offset + 3]; p[1] = (byte)pData[offset + 2]; p[2] = (byte)pData[offset + 1]; p[3] = (byte)pData[offset];
+                p[0] = pData[offset + 3]; p[1] = pData[offset + 2]; p[2] = pData[offset + 1]; p[3] = pData[offset];
             }
             else
             {
-                p[0] = (byte)pData[offset]; p[1] = (byte)pData[offset + 1]; p[2] = (byte)pData[offset + 2]; p[3] = (byte)pData[offset + 3];
+                p[0] = pData[offset]; p[1] = pData[offset + 1]; p[2] = pData[offset + 2]; p[3] = pData[offset + 3];
             }
-            val32 = BitConverter.ToInt32(p, 0);
             return BitConverter.ToInt32(p, 0);
         }
 
@@ -128,11 +126,11 @@ namespace CFControllerRequestBL.Class.General
             
             if (bBigEndian == true)
             {
-                p[0] = (byte)pData[offset + 1]; p[1] = (byte)pData[offset];
+                p[0] = pData[offset + 1]; p[1] = pData[offset];
             }
             else
             {
-                p[0] = (byte)pData[offset]; p[1] = (byte)pData[offset + 1];
+                p[0] = pData[offset]; p[1] = pData[offset + 1];
             }
             return BitConverter.ToInt16(p, 0);
         }
