@@ -21,7 +21,7 @@ namespace CommunicatorII
         {
             foreach (HousesTable house in houses)
             {
-                if (house.Status == 0)
+                if (house.Status == (int)HouseStatuses.isDisconnected)
                     CreateHouseLostAlarm(house);
             }
         }
@@ -64,12 +64,12 @@ namespace CommunicatorII
         {
             foreach (HousesTable oldHouse in _houses)
             {
-                if (oldHouse.Status != 0)
+                if (oldHouse.Status != (int)HouseStatuses.isDisconnected)
                 {
                     if (oldHouse.LastChangeTime == this.LocalNow.ToString())
                         continue;
                     var newHouse = (HousesTable)oldHouse.Clone();
-                    newHouse.Status = 0;
+                    newHouse.Status = (int)HouseStatuses.isDisconnected;
                     newHouse.LastChangeTime = this.LocalNow.ToString();
                     _houses.Update(newHouse, oldHouse);
                 }
@@ -84,7 +84,7 @@ namespace CommunicatorII
             {
                 foreach (HousesTable houseRecord in _houses)
                 {
-                    if (houseRecord.Status == 1)
+                    if (houseRecord.Status == (int)HouseStatuses.isConnected)
                     {
                         result = false;
                         DeleteAlarmAllControllersAreDisconnected();
@@ -146,7 +146,7 @@ namespace CommunicatorII
                 {
                     foreach (HousesTable myTable in _houses)
                     {
-                        if (myTable.ID == alarm.HouseId && myTable.Status == 1)
+                        if (myTable.ID == alarm.HouseId && myTable.Status == (int)HouseStatuses.isConnected)
                             _DbActiveAlarmsExtended.DisableAlarm(alarm, HistoryTable.DisabledMode.DisabledByOperator);
                     }
                 }
@@ -227,7 +227,7 @@ namespace CommunicatorII
                 for (int i = 1; i < cLastDataSentToPowerBoard.Instance.GetArrayOfControllersSize(); i++) {
                     if (cLastDataSentToPowerBoard.Instance.bIsControllerExist(i)) {
                         HousesTable house = DbHouseStaticMethods.GetHouseByControllerID(_houses, i);
-                        if (house != null && house.Status == 1) //RE-connected!!!
+                        if (house != null && house.Status == (int)HouseStatuses.isConnected) //RE-connected!!!
                         {
 
                             DeleteAlarmOfTypeControllerDisconnectedAndReconnecognizedAgain(i);

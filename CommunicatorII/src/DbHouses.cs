@@ -201,7 +201,7 @@ namespace CommunicatorII
 
             if (this.Any(one => (one.UniversalId() == record.UniversalId())) == false)
             {
-                if (record.Status == 0)
+                if (record.Status == (int)HouseStatuses.isDisconnected)
                 {
                     ErrorHandler.DebugMessage("Received record " + record.Name +
                                               " status disconnected do not insert it to house table");
