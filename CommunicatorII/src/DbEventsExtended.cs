@@ -16,8 +16,7 @@ namespace CommunicatorII
         public int GetControllerIDFromHouseID(int HouseID)
         {
             var dbHouses = ObjectFactory.CreateType<DbHouses>();
-            int ControllerID = DbHouseStaticMethods.GetControllerID(dbHouses, HouseID);
-            return ControllerID;
+            return DbHouseStaticMethods.GetControllerID(dbHouses, HouseID);
         }
 
         /// <summary>
