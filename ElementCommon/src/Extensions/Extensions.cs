@@ -48,16 +48,14 @@ namespace Element.Common.Extensions
                     return Convert.ToInt32(bytes[0]);
                 case "0-15":
                     var arr1 = bytes.Take(2).ToArray();
-                    var num1 = BitConverter.ToInt16(arr1, 0);
-                    return num1;
+                    return BitConverter.ToInt16(arr1, 0);
                 case "8-15":
                     return Convert.ToInt32(bytes[1]);
                 case "16-23":
                     return Convert.ToInt32(bytes[2]);
                 case "16-31":
                     var arr = bytes.Skip(2).Take(2).ToArray();
-                    var num2 = BitConverter.ToInt16(arr, 0);
-                    return num2;
+                    return BitConverter.ToInt16(arr, 0);
                 case "8-23":
                     var newNum = BitConverter.ToInt32(bytes, 0);
                     newNum = newNum & 0x00FFFF00;
@@ -104,8 +102,7 @@ namespace Element.Common.Extensions
             if (hour.ToString().Length == 1)
                 hourStr = "0";
 
-            string timeToStr = hourStr + hour + ":" + minStr + min ;
-            return timeToStr;
+            return hourStr + hour + ":" + minStr + min ;
         }
 
         public static string TryRemove(this string str, char charc)
@@ -156,8 +153,7 @@ namespace Element.Common.Extensions
             month = month << 5;
             var day = date.Day;
 
-            var res = year + month + day;
-            return res;
+            return year + month + day;
         }
 
         public static string FromNumToTime(this string timeStr)
@@ -168,8 +164,7 @@ namespace Element.Common.Extensions
             var min = num % 60;
             var hourStr = hour >= 10 ? hour.ToString() : "0" + hour.ToString().Trim();
             var minStr = min >= 10 ? min.ToString() : "0" + min.ToString().Trim();
-            var res = hourStr.Trim() + ":" + minStr.Trim();
-            return res;
+            return hourStr.Trim() + ":" + minStr.Trim();
         }
 
         public static DateTime DosToDate(this string value)
@@ -209,8 +204,7 @@ namespace Element.Common.Extensions
 
             try
             {
-                var date = new DateTime(DateTime.Now.Year, DateTime.Now.Month, DateTime.Now.Day, first, second, third);
-                return date;
+                return new DateTime(DateTime.Now.Year, DateTime.Now.Month, DateTime.Now.Day, first, second, third);
             }
             catch (Exception ex)
             {
@@ -250,8 +244,7 @@ namespace Element.Common.Extensions
 
             //6 middle bits represent minutes
             var numTime = (hour << 11) | (min << 5) | (sec >> 1);
-            var num = (numToday << 16) | numTime;
-            return num;
+            return (numToday << 16) | numTime;
         }
 
         private static bool TryFormat(string value, string format, out string result)
