@@ -384,8 +384,7 @@ namespace NET_Wrapper.Embedded
                     throw;
                 }
                 Thread.Sleep(MinTimeout);
-                var a = request.WaitOne(MaxTimeout);
-                return a;
+                return request.WaitOne(MaxTimeout);
             }
 
             static FileSystemEventHandler Receive = ((sender, eventArgs) =>
