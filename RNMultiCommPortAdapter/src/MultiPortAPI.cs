@@ -556,8 +556,7 @@ namespace RN_MultiCommPortAdapter
             {
                 Regex rgx = new Regex("ERR(.*).err");
                 Match ErrCode = rgx.Match(fileName);
-                string strErr = ErrCode.Groups[1].ToString();
-                return strErr;
+                return ErrCode.Groups[1].ToString();
 
 
             }
