@@ -328,8 +328,7 @@ namespace RNBLNext.Interface
         public Dictionary<string, int> GetSupportedLanguages()
         {
             var languages = Enum.GetValues(typeof(Lang)).Cast<Lang>().Except(new List<Lang> { Lang.KEY, Lang.END_OF_LANGUAGE });
-            var dictionary = languages.ToDictionary(l => l.ToString(), l => (int)l);
-            return dictionary;
+            return languages.ToDictionary(l => l.ToString(), l => (int)l);
         }
 
         public static List<string> GetAvailableBaudRates()

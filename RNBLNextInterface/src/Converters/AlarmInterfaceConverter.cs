@@ -8,8 +8,7 @@ namespace RNBLNext.Interface.Converters {
             if(entityFrom == null)
                 return new clsAlarm();
 
-            clsAlarm alarm = new clsAlarm(entityFrom.HouseNumber, entityFrom.Day, entityFrom.AlarmTime, entityFrom.IsActive, entityFrom.Message);
-            return alarm;
+            return new clsAlarm(entityFrom.HouseNumber, entityFrom.Day, entityFrom.AlarmTime, entityFrom.IsActive, entityFrom.Message);
         }
     }
     public class AlarmDataConverter : BaseConverter<Element.Common.Models.AlarmData, Velvono.Interfaces.Models.AlarmData> {

@@ -8,8 +8,7 @@ namespace RNBLNext.Interface.Converters {
             if(entityFrom == null)
                 return new clsHouseScan();
 
-            clsHouseScan scn = new clsHouseScan(entityFrom.intHouseNumber, (eScanUpdateType)entityFrom.ScanUpdateType, (eScanUpdateResult)entityFrom.ScanUpdateResult, (eScanUpdateMessage)entityFrom.ScanUpdateMessage, entityFrom.strController, entityFrom.strControllerType);
-            return scn;
+            return new clsHouseScan(entityFrom.intHouseNumber, (eScanUpdateType)entityFrom.ScanUpdateType, (eScanUpdateResult)entityFrom.ScanUpdateResult, (eScanUpdateMessage)entityFrom.ScanUpdateMessage, entityFrom.strController, entityFrom.strControllerType);
         }
     }
 }
