@@ -48,7 +48,7 @@ namespace CommunicatorII.LineModem
 
             try
             {
-                DbAlarmSettings oAlarmSettings = (DbAlarmSettings)ObjectFactory.CreateType<DbAlarmSettings>();
+                DbAlarmSettings oAlarmSettings = ObjectFactory.CreateType<DbAlarmSettings>();
 
                 if (oAlarmSettings.Count() > 0)
                 {
