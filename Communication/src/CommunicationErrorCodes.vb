@@ -123,6 +123,6 @@ Public Enum CommunicationErrorCodes
     ''' <summary>Internet error parsing ichip data</summary>
     CE_InternetErrorParsingIChipData
 
-    ''' <summary>The name that the engine (ValbeTix, clsSite.6.vb) uses for CE_None.</summary>
+    ''' <summary>The name that the engine (ValbeTix, clsSite.Communication.vb) uses for CE_None.</summary>
     NONE = CE_None
 End Enum

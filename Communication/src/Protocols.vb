@@ -14,7 +14,7 @@ Public Enum Protocols
     GalneNix
     VelvonoNetMultiPortAdapter
     VelvonoNetXMLMultiPortAdapter
-    ' Names that the engine (ValbeTix) uses: each stands for the member it means (clsSite.6.vb maps
+    ' Names that the engine (ValbeTix) uses: each stands for the member it means (clsSite.Communication.vb maps
     ' DirectCommunicationRNP to RNP, DirectCommunicationMultiCom to IDEA, MultiComPortXML to MULTICOMPORT).
     NOT_DEFINED = NONE
     RNP = GalneNix

@@ -394,14 +394,14 @@ Public Class clsControllerConfiguratorManager
         RelayNCValue
         AnalogOutMin
         AnalogOutMax
-        ' Names that 026 uses for the same values.
+        ' Names that PlatinumPro uses for the same values.
         NC = RelayNCValue
         MIN_VOLT_OUT = AnalogOutMin
         MAX_VOLT_OUT = AnalogOutMax
     End Enum
 
     ''' <summary>
-    ''' Card kinds under the names 026 passes to TotalCards.
+    ''' Card kinds under the names PlatinumPro passes to TotalCards.
     ''' </summary>
     Enum eCardkind
         VIRTUAL_ANALOG_OUT = CARD_KIND.VIRTUAL_PRO

@@ -1,7 +1,7 @@
-' The gateway communication objects that 027 (VelvonoNetAPI.cs, MultiPortAPI.cs) and 029
-' (clsSite.2.vb) import. Only what those files use is here.
+' The gateway communication objects that RNMultiCommPortAdapter (VelvonoNetAPI.cs, MultiPortAPI.cs) and ValbeTix
+' (clsSite.Construction.vb) import. Only what those files use is here.
 Namespace GatewayCommObjects
-    ' GalneNix.GatewayCommObjects: imported by VelvonoNetAPI.cs and, as types, by clsSite.2.vb.
+    ' GalneNix.GatewayCommObjects: imported by VelvonoNetAPI.cs and, as types, by clsSite.Construction.vb.
     Public Class clsWriteDataToController
     End Class
 

@@ -22,7 +22,7 @@ End Enum
 Public Enum eInterfaceConfiguration
     TOUCH = 0
     VELVONO_NET = 1
-    ' 2 and 4 carry the numbers of Velvono.Interfaces' None and Gateway, which 028 copies by number.
+    ' 2 and 4 carry the numbers of Velvono.Interfaces' None and Gateway, which RNBLEngine copies by number.
     None = 2
     RNBL_GATEWAY = 3
     WEB = 4

@@ -42,7 +42,7 @@ Public Class DeviceTablesTests
         Return New DeviceID With {.GroupID = group, .DeviceNumber = number, .IOType = type}.v
     End Function
 
-    ' The relay menu's group list names each group (PrepareMDT); 006 keeps the key name as a group's
+    ' The relay menu's group list names each group (PrepareMDT); DevicesGroupsManager keeps the key name as a group's
     ' name only once LoadDevicesGroupsDefinition sets the fallback names it builds.
     <Fact>
     Public Sub TheRelayLayoutShowsTheIOMapsRelaysOnTheirChannelsAndSendsTheEditedLayout()

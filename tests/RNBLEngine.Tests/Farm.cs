@@ -212,7 +212,7 @@ namespace RNBLEngine.Tests
         {
         }
 
-        // 027 reads every unit through the service little endian (VelvonoNetAPI.Ping), so house 2 is laid so: 7.5.0, its curve's
+        // RNMultiCommPortAdapter reads every unit through the service little endian (VelvonoNetAPI.Ping), so house 2 is laid so: 7.5.0, its curve's
         // day 1 vent 30, heat 28, cool 32. Folder 0 holds the gateway's virtual table, no controller.
         protected override void LayMore()
         {
