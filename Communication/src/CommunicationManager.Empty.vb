@@ -1,6 +1,0 @@
-Option Explicit On
-Imports system.io.ports
-Imports galnenix
-
-Partial Public Class CommunicationManager
-End Class
