@@ -27,23 +27,6 @@ namespace DalraZoWebSite.Tests
             return new[] { "/usr/bin/", "/usr/sbin/", "/usr/local/bin/", "/usr/local/sbin/" }.Select(d => d + prmName).FirstOrDefault(File.Exists);
         }
 
-        private static readonly Random _portPicker = new Random();
-        private static readonly HashSet<int> _portsGiven = new HashSet<int>();
-
-        /// <summary>A port below the ephemeral range, given once: an outgoing connection can't take it before its server binds it (fastcgi-mono-server4 then exits).</summary>
-        private static int freePort()
-        {
-            while (true)
-            {
-                int port = _portPicker.Next(20000, 32000);
-                if (!_portsGiven.Add(port)) continue;
-                var listener = new TcpListener(IPAddress.Loopback, port);
-                try { listener.Start(); } catch (SocketException) { continue; }
-                listener.Stop();
-                return port;
-            }
-        }
-
         private static void copyFolder(string prmFrom, string prmTo)
         {
             foreach (string file in Directory.GetFiles(prmFrom, "*", SearchOption.AllDirectories))
@@ -92,11 +75,11 @@ namespace DalraZoWebSite.Tests
             foreach (string file in new[] { "Global.asax", "Web.config", "Services/AllServices.svc", "Services/InternalServices.svc" })
                 File.Copy(Path.Combine(source, "src", file), Path.Combine(site, file));
 
-            int webPort = freePort(), fastCgiPort = freePort();
+            int webPort = SelleTor.Tests.LocalFtpServer.FreePort(), fastCgiPort = SelleTor.Tests.LocalFtpServer.FreePort();
             string modeConfig = File.ReadAllText(Path.Combine(source, "src", "RuntimeModes", prmModeConfig))
                 .Replace("\\var\\lib\\dalrazo\\" + prmModeFolder + "\\", root.Replace('/', '\\') + "\\")
                 // the central site is this site in web mode; a gateway's central site is the one given, else a port where nothing answers (a call to itself would wait on itself)
-                .Replace("http://127.0.0.1:8081/", prmModeFolder == "web" ? "http://127.0.0.1:" + webPort + "/" : prmCentralSite ?? "http://127.0.0.1:" + freePort() + "/")
+                .Replace("http://127.0.0.1:8081/", prmModeFolder == "web" ? "http://127.0.0.1:" + webPort + "/" : prmCentralSite ?? "http://127.0.0.1:" + SelleTor.Tests.LocalFtpServer.FreePort() + "/")
                 // the gateway communication service's and the parser's folders (README: /tmp/velvono), this test's own
                 .Replace("/tmp/velvono", Path.Combine(_root, "velvono")).Replace("\\tmp\\velvono\\", Path.Combine(_root, "velvono").Replace('/', '\\') + "\\");
             if (prmComPort != null)
@@ -109,7 +92,7 @@ namespace DalraZoWebSite.Tests
             Directory.CreateDirectory(Path.Combine(root, "nginx"));
             File.WriteAllText(Path.Combine(root, "nginx", "nginx.conf"), File.ReadAllText(Path.Combine(source, "nginx-dalrazo.conf"))
                 .Replace("127.0.0.1:8081;", "127.0.0.1:" + webPort + ";").Replace("127.0.0.1:9081;", "127.0.0.1:" + fastCgiPort + ";")
-                .Replace("listen 127.0.0.1:8080;", "listen 127.0.0.1:" + freePort() + ";").Replace("listen 127.0.0.1:8082;", "listen 127.0.0.1:" + freePort() + ";"));
+                .Replace("listen 127.0.0.1:8080;", "listen 127.0.0.1:" + SelleTor.Tests.LocalFtpServer.FreePort() + ";").Replace("listen 127.0.0.1:8082;", "listen 127.0.0.1:" + SelleTor.Tests.LocalFtpServer.FreePort() + ";"));
             _nginxArgs.Add($"-p {root}/nginx -c {root}/nginx/nginx.conf");
             _nginxes.Add(start(FindTool("nginx"), _nginxArgs.Last() + " -g \"daemon off;\""));
             // the engine opens the controller stand-in's pseudo-terminal as a serial port (README)

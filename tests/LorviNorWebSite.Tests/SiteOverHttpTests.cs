@@ -24,23 +24,6 @@ namespace LorviNorWebSite.Tests
             return new[] { "/usr/bin/", "/usr/sbin/", "/usr/local/bin/", "/usr/local/sbin/" }.Select(d => d + prmName).FirstOrDefault(File.Exists);
         }
 
-        private static readonly Random _portPicker = new Random();
-        private static readonly System.Collections.Generic.HashSet<int> _portsGiven = new System.Collections.Generic.HashSet<int>();
-
-        /// <summary>A port below the ephemeral range, given once: an outgoing connection can't take it before its server binds it (fastcgi-mono-server4 then exits).</summary>
-        private static int freePort()
-        {
-            while (true)
-            {
-                int port = _portPicker.Next(20000, 32000);
-                if (!_portsGiven.Add(port)) continue;
-                var listener = new TcpListener(IPAddress.Loopback, port);
-                try { listener.Start(); } catch (SocketException) { continue; }
-                listener.Stop();
-                return port;
-            }
-        }
-
         private void write(string prmPath, string prmText)
         {
             Directory.CreateDirectory(Path.GetDirectoryName(Path.Combine(_root, prmPath)));
@@ -118,7 +101,7 @@ namespace LorviNorWebSite.Tests
                 }
             }
 
-            int webPort = freePort(), fastCgiPort = freePort();
+            int webPort = SelleTor.Tests.LocalFtpServer.FreePort(), fastCgiPort = SelleTor.Tests.LocalFtpServer.FreePort();
             write("nginx/nginx.conf", File.ReadAllText(Path.Combine(source, "nginx-lorvinor.conf")).Replace("127.0.0.1:8090", "127.0.0.1:" + webPort).Replace("127.0.0.1:9090", "127.0.0.1:" + fastCgiPort));
             _nginxArgs = $"-p {_root}/nginx -c {_root}/nginx/nginx.conf";
             _nginx = start(FindTool("nginx"), _nginxArgs + " -g \"daemon off;\"");

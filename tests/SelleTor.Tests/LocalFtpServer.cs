@@ -48,13 +48,24 @@ namespace SelleTor.Tests
         public int Port { get; }
         public string UploadFolder => Path.Combine(Root, "upload");
 
+        private static readonly Random _portPicker = new Random();
+        private static readonly System.Collections.Generic.HashSet<int> _portsGiven = new System.Collections.Generic.HashSet<int>();
+
+        /// <summary>A port below the ephemeral range, given once: an outgoing connection can't take it before its server binds it.</summary>
         public static int FreePort()
         {
-            var listener = new TcpListener(IPAddress.Loopback, 0);
-            listener.Start();
-            int port = ((IPEndPoint)listener.LocalEndpoint).Port;
-            listener.Stop();
-            return port;
+            lock (_portsGiven)
+            {
+                while (true)
+                {
+                    int port = _portPicker.Next(20000, 32000);
+                    if (!_portsGiven.Add(port)) continue;
+                    var listener = new TcpListener(IPAddress.Loopback, port);
+                    try { listener.Start(); } catch (SocketException) { continue; }
+                    listener.Stop();
+                    return port;
+                }
+            }
         }
 
         public void Dispose()
