@@ -4476,6 +4476,10 @@ namespace DalnoMex
                 PSI = (float)(PSI / 0.00001);
                 TempPSI = (float)(PSI * 0.0001450377378);
             }
+            else
+            {
+                TempPSI = PSI;
+            }
             return Convert.ToSingle(string.Format("{0:0.0}",TempPSI)); 
         }
 

@@ -461,6 +461,8 @@ Partial Public Class Utilities
       ElseIf OriginalUnit = LengthUnits.METERIC And Unit = LengthUnits.NON_METRIC Then
          PSI = PSI / 0.00001
          PsiToView = PSI * 0.0001450377378
+      Else
+         PsiToView = PSI
       End If
       ' The result is rounded to one decimal through a string round trip.
       PsiToView = CSng(String.Format("{0:0.0}", PsiToView))

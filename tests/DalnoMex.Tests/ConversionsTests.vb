@@ -10,6 +10,8 @@ Public Class ConversionsTests
         Assert.Equal("22.03", Utilities.WeightToView(WeightUnits.KG, WeightUnits.LB, 10))
         Assert.Equal("10", Utilities.WeightToView(WeightUnits.KG, WeightUnits.KG, 10.4, True))
         Assert.Equal(1000.0F, Utilities.CapacityToView(CapcityUnits.M3H, CapcityUnits.CFM, 1699), 2)
+        ' A pressure already in the wanted unit is shown as it is.
+        Assert.Equal(2.5F, Utilities.PsiToView(LengthUnits.METERIC, LengthUnits.METERIC, 2.5F))
         Assert.Equal("22.4", Utilities.WindSpeedView(SpeedUnits.KM_H, SpeedUnits.MILE_H, 36))
         Assert.Equal("1968", Utilities.WindSpeedView(SpeedUnits.METER_SEC, SpeedUnits.FEET_MIN, 10))
     End Sub
