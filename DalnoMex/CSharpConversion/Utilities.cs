@@ -4026,6 +4026,7 @@ namespace DalnoMex
             try
             {
                 Controller_key += controller_info.ControllerType.ToString() + "_";
+                Controller_key += controller_info.ControllerID + "_";
                 Controller_key += controller_info.ControllerVersionMajor + "_";
                 Controller_key += controller_info.ControllerVersionMinor + "_";
                 Controller_key += controller_info.ControllerVersionRevision.ToString();
