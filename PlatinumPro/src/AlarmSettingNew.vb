@@ -2,8 +2,8 @@ Imports DalnoMex
 Partial Public Class AlarmSettingNew
     Inherits cPlatinumProTable
     ''' <summary>
-    ''' Holds only the entries whose IsDisplay was 1 when received. Receive appends without
-    ''' clearing, so a second receive on the same instance adds to the list.
+    ''' Holds every received entry, shown or not, in the controller's order. Receive appends
+    ''' without clearing, so a second receive on the same instance adds to the list.
     ''' </summary>
     Protected MListStructAlarmSetting As List(Of Object) = New List(Of Object)() ' List of Alarm Settings
 
@@ -162,11 +162,9 @@ Partial Public Class AlarmSettingNew
                 Utilities.ElementConverterA(conv_buf, _mObjAlarmSettingParameters.IsDisplay, DataDirection.FromByteArray, lIntHelper)
                 Dim lStr As String = String.Format("{0} {1} {2} {3} {4}", _mObjAlarmSettingParameters.Type, _mObjAlarmSettingParameters.Num, _mObjAlarmSettingParameters.Value, _mObjAlarmSettingParameters.Title, _mObjAlarmSettingParameters.IsDisplay)
                 Utilities.WriteLoggerFile("AlarmSettingNew", "CopyDataForReceive", 0, 0, lStr)
-                ' Records not marked for display are dropped here. They are not kept anywhere, so
-                ' they are never written back.
-                If _mObjAlarmSettingParameters.IsDisplay = 1 Then
-                    MListStructAlarmSetting.Add(_mObjAlarmSettingParameters)
-                End If
+                ' Records not marked for display are kept too, so that they go back in place; the
+                ' grid skips them.
+                MListStructAlarmSetting.Add(_mObjAlarmSettingParameters)
 
             Next
         Catch ex As Exception
@@ -181,7 +179,7 @@ Partial Public Class AlarmSettingNew
 
     End Function
     Protected Overrides Sub CopyDataForTransmit()
-        ' Writes the kept entries contiguously from offset 1, in the same field order used when
+        ' Writes every entry back where it was read from, in the same field order used when
         ' reading.
         Dim lIntHelper As Integer = 1
         Try
@@ -210,8 +208,7 @@ Partial Public Class AlarmSettingNew
         m_intTableTotalColumns = 2
 
         m_intTableTotalRows = 0
-        ' Because the list holds only displayed entries, this equals its Count unless IsDisplay is
-        ' changed after receive.
+        ' The list also holds the hidden entries, which take no row.
         For i As Integer = 0 To MListStructAlarmSetting.Count - 1
             If MListStructAlarmSetting(i).IsDisplay = 1 Then
                 m_intTableTotalRows += 1

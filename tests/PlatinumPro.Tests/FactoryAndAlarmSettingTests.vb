@@ -26,7 +26,7 @@ Public Class AlarmSettingNewTests
 
     ''' <summary>
     ''' Memory version 18 (version 5 records, not layers): a weight item, a header that takes no
-    ''' grid row, a plain item and a hidden item that is dropped; the edited plain item goes back.
+    ''' grid row, a plain item and a hidden item that takes no row; the edited plain item goes back.
     ''' </summary>
     <Fact>
     Public Sub TheShownItemsGoToTheGridAndTheEditedValueIsSentBack()

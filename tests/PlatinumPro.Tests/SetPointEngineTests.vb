@@ -46,7 +46,8 @@ Public Class SetPointEngineTests
     <Fact>
     Public Sub TheAlarmSettingShowsTheDisplayedItemsAndSavesTheEditedOne()
         ' Memory version 11 (16-byte records): a header that takes no row, the global delay, a hidden
-        ' reminder that is dropped, and the low temperature limit; the advanced alarm mode (114) off.
+        ' reminder that takes no row but goes back in place, and the low temperature limit; the
+        ' advanced alarm mode (114) off.
         Dim records = Function(delay As Single) AlarmRecord(EnumAlarmSetting.HEADEAR_SENSOR_ALARM, 0, modConsts.DEVICE_TITLE.HEADER, 1) _
             .Concat(AlarmRecord(EnumAlarmSetting.GLOBAL_DELAY, delay, modConsts.DEVICE_TITLE.TYPE, 1)) _
             .Concat(AlarmRecord(EnumAlarmSetting.ALARM_REMINDER, 5, modConsts.DEVICE_TITLE.TYPE, 0)) _
@@ -58,7 +59,7 @@ Public Class SetPointEngineTests
 
         data.Rows(0)(1) = "9"
         Assert.Equal(eRNBLResult.API_SUCCESS, m_farm.Save(59, data.DataSet))
-        Assert.Equal(records(9).Take(32).Concat(records(9).Skip(48)).ToArray(), m_farm.Table(59).Take(48).ToArray())
+        Assert.Equal(records(9), m_farm.Table(59))
         Assert.Equal("9", Read(59).Rows(0)(1).ToString)
     End Sub
 End Class
