@@ -49,22 +49,26 @@ Public Class HK_CoolRamping
         m_intTableTotalColumns = 5
     End Sub
     Public Overrides Sub ConvertDataFromStructureToDataTable(ByRef dg_table As datagridTable, SelectedLanguage As Lang)
-        For k As Integer = 0 To m_intTableTotalRows - 1
+        ' k is the pad's slot (pad k + 1); row is its grid row, one per connected pad in slot order.
+        Dim row As Integer = 0
+        For k As Integer = 0 To TotalCoolPad - 1
+            If Not m_objDevicesGroupsManager.IsDeviceConnected("CoolPad", CShort(k + 1), TypeOfIO.Output) Then Continue For
             ' An inactive pad keeps its number but shows "---" in all four data columns.
             If m_structHK.IsActive(k) = 0 Then
-                dg_table.AddData(k + 1, k, 0)
-                dg_table.AddData("---", k, 1)
-                dg_table.AddData("---", k, 2)
-                dg_table.AddData("---", k, 3)
-                dg_table.AddData("---", k, 4)
+                dg_table.AddData(k + 1, row, 0)
+                dg_table.AddData("---", row, 1)
+                dg_table.AddData("---", row, 2)
+                dg_table.AddData("---", row, 3)
+                dg_table.AddData("---", row, 4)
             Else
-                dg_table.AddData(k + 1, k, 0)
-                dg_table.AddData(m_structHK.OnTime(k), k, 1)
-                dg_table.AddData(m_structHK.OffTime(k), k, 2)
-                dg_table.AddData(m_structHK.TimeLeft(k), k, 3)
+                dg_table.AddData(k + 1, row, 0)
+                dg_table.AddData(m_structHK.OnTime(k), row, 1)
+                dg_table.AddData(m_structHK.OffTime(k), row, 2)
+                dg_table.AddData(m_structHK.TimeLeft(k), row, 3)
                 ' CStr of the enum gives its number, so eCycleOnTime yields "CycleStatus2".
-                dg_table.AddData("CycleStatus" & CStr(m_structHK.CycleMode(k)), k, 4)
+                dg_table.AddData("CycleStatus" & CStr(m_structHK.CycleMode(k)), row, 4)
             End If
+            row += 1
         Next k
 
     End Sub
