@@ -97,9 +97,9 @@ Public Class ScaleTestVer3
             Next
 
         Else
-            ' Outside the PRO types, the size is based on the shorter structScaleTest record
-            ' and TotalChannel stays 0.
-            m_intTotalTableDataSize = m_objConfigurator.TotalCardChannels(CARD_KIND.Scale) * Utilities.sizeof(m_structScaleTest)
+            ' Outside the PRO types, each of the scale card channels is one record with weight.
+            m_intTotalTableDataSize = m_objConfigurator.TotalCardChannels(CARD_KIND.Scale) * m_intRecordSize
+            TotalChannel = m_objConfigurator.TotalCardChannels(CARD_KIND.Scale)
 
         End If
 

@@ -1,0 +1,26 @@
+''' <summary>
+''' The scale test of command 314, the temperature and timer settings and the temperature curve's
+''' part of the shared settings grid, as the engine drives a table, on ControllerMemory.
+''' </summary>
+Public Class ScaleTestAndHeatSettingsTests
+
+    <Fact>
+    Public Sub TheScaleTestVer3ShowsEachScaleChannelOutsideThePROTypes()
+        ' A Platinum Pro (none of the PRO types) with a scale card of 2 channels: one record a channel
+        ' of device, weight, A/D, channel and status (12 bytes); nothing connected, both report OK.
+        Dim data As Byte() = Enumerable.Range(0, 2).SelectMany(Function(c) BitConverter.GetBytes(Utilities.NOT_CONNECTED_IO).Concat(BitConverter.GetBytes(0.0F)) _
+            .Concat(BitConverter.GetBytes(CUShort(0))).Concat({CByte(c), CByte(CardStatus.CardOK)})).ToArray()
+        Dim objController As New ControllerMemory
+        objController.Tables(314) = data
+        Dim objTable As New ScaleTestVer3
+        Dim objPrefs = InstallationTests.Installed(objTable, objController, 314, data.Length, 3, New cProgramConfigData(11))
+        Dim objCards As New CardsConfigData
+        objCards.CardsMap = New List(Of CardAttribute) From {New CardAttribute With {.CardKind = CARD_KIND.SCALE_CARD, .CardTotalChannels = 2}}
+        objPrefs.Configurator.UpdateConfiguration(ConfigurationType.Hardware, objCards)
+        objTable.InitializeTable(objPrefs)
+        Assert.True(objTable.ReadData(5))
+        objTable.CopyData(DataDirection.DATA_TO_PC)
+        Dim dg = ClimateProgramTests.Grid(objTable)
+        Assert.Equal({"LangKey_NONE LangKey_OK", "LangKey_NONE LangKey_OK"}, Enumerable.Range(0, 2).Select(Function(r) dg(r, 0) & " " & dg(r, 3)).ToArray())
+    End Sub
+End Class
