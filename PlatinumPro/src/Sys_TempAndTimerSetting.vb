@@ -273,7 +273,7 @@ Public Class Sys_TempAndTimerSetting
                 dg_table(11, 1, -1) = FromNumToTime(Me.m_objSysVentAndCurtainLevels.AtticFromTime)
                 dg_table(12, 1, -1) = FromNumToTime(Me.m_objSysVentAndCurtainLevels.AtticToTime)
                 ' Shows the fan's position in m_listFans. IndexOf returns -1 when the stored ID is
-                ' not in the list.
+                ' not in the list, and UpdateStruct then keeps the stored ID.
                 dg_table(13, 1, -1) = Me.m_listFans.IndexOf(Me.m_objSysVentAndCurtainLevels.AtticStopFanNew)
 
             Case 17 To 23
@@ -369,8 +369,9 @@ Public Class Sys_TempAndTimerSetting
                 ' must fit a Short.
                 Me.m_objSysVentAndCurtainLevels.AtticFromTime = CShort(FromTimeToNum(CStr(dg_table(11, 1, -1))))
                 Me.m_objSysVentAndCurtainLevels.AtticToTime = CShort(FromTimeToNum(CStr(dg_table(12, 1, -1))))
-                ' The cell holds a list position and is mapped back to a fan device ID.
-                Me.m_objSysVentAndCurtainLevels.AtticStopFanNew = m_listFans.Item(CType(dg_table(13, 1, -1), Integer))
+                ' The cell holds a list position and is mapped back to a fan device ID; -1, a
+                ' stored fan no longer in the list, keeps the stored ID.
+                If CType(dg_table(13, 1, -1), Integer) >= 0 Then Me.m_objSysVentAndCurtainLevels.AtticStopFanNew = m_listFans.Item(CType(dg_table(13, 1, -1), Integer))
             Case 17 To 23
                 Me.UpdateStruct_MemVer17(dg_table, AbortTransmit)
             Case Else
@@ -401,7 +402,7 @@ Public Class Sys_TempAndTimerSetting
         Me.m_objSysVentAndCurtainLevels.AtticFromTime = CShort(FromTimeToNum(CStr(dg_table(14, 1, -1))))
         Me.m_objSysVentAndCurtainLevels.AtticToTime = CShort(FromTimeToNum(CStr(dg_table(15, 1, -1))))
 
-        Me.m_objSysVentAndCurtainLevels.AtticStopFanNew = m_listFans.Item(CType(dg_table(16, 1, -1), Integer))
+        If CType(dg_table(16, 1, -1), Integer) >= 0 Then Me.m_objSysVentAndCurtainLevels.AtticStopFanNew = m_listFans.Item(CType(dg_table(16, 1, -1), Integer))
         If MemoryVersion >= 18 Then
             ' Temp_Choice is written only when the grid has row 17.
             Me.m_objSysVentAndCurtainLevels.Temp_Choice = CByte(dg_table(17, 1, -1))
@@ -431,7 +432,7 @@ Public Class Sys_TempAndTimerSetting
         Me.m_objSysVentAndCurtainLevelsVer7.AtticFromTime = CShort(FromTimeToNum(CStr(dg_table(14, 1, -1))))
         Me.m_objSysVentAndCurtainLevelsVer7.AtticToTime = CShort(FromTimeToNum(CStr(dg_table(15, 1, -1))))
 
-        Me.m_objSysVentAndCurtainLevelsVer7.AtticStopFanNew = m_listFans.Item(CType(dg_table(16, 1, -1), Integer))
+        If CType(dg_table(16, 1, -1), Integer) >= 0 Then Me.m_objSysVentAndCurtainLevelsVer7.AtticStopFanNew = m_listFans.Item(CType(dg_table(16, 1, -1), Integer))
 
         Me.m_objSysVentAndCurtainLevelsVer7.TempChoice = CByte(dg_table(17, 1, -1))
     End Sub

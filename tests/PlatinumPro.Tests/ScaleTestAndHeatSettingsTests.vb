@@ -23,4 +23,22 @@ Public Class ScaleTestAndHeatSettingsTests
         Dim dg = ClimateProgramTests.Grid(objTable)
         Assert.Equal({"LangKey_NONE LangKey_OK", "LangKey_NONE LangKey_OK"}, Enumerable.Range(0, 2).Select(Function(r) dg(r, 0) & " " & dg(r, 3)).ToArray())
     End Sub
+
+    <Fact>
+    Public Sub TheTempAndTimerSettingsSaveKeepsAStopFanThatIsNoLongerInTheFanList()
+        ' Memory version 17: the attic stop fan (row 16) holds tunnel fan 2, which is not connected, so
+        ' the grid shows -1 for it; the vent and curtain levels are a version 2 record.
+        Dim objController As New ControllerMemory
+        Dim objTable As New Sys_TempAndTimerSetting
+        Dim objPrefs = InstallationTests.Installed(objTable, objController, 102, 0, 1, New cProgramConfigData(Memory_Version.VER17), InstallationTests.Devices(New Dictionary(Of Short, Short) From {{5, 2}, {6, 4}}))
+        objPrefs.ControllerCommandsSet.Add(XElement.Parse("<Command_110><ID>110</ID><Size>0</Size><Version>2</Version></Command_110>"))
+        objTable.InitializeTable(objPrefs)
+        Dim objLevels = objTable.RelatedObjects.OfType(Of Sys_VentAndCurtainLevels).Single()
+        Dim intFan As Integer = New DeviceID With {.GroupID = 5, .DeviceNumber = 1, .IOType = DeviceIOType.Relay}.v
+        objLevels.AtticStopFanNew = intFan
+        Dim dg = ClimateProgramTests.Grid(objTable)
+        Assert.Equal(-1, CInt(dg(16, 1)))
+        objTable.UpdateStruct(dg)
+        Assert.Equal(intFan, objLevels.AtticStopFanNew)
+    End Sub
 End Class
