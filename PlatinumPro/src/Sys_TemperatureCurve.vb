@@ -1268,8 +1268,9 @@ Public Class Sys_TemperatureCurve
                 If m_intMemoryVersion <> 6 And m_enumPlatinumType <> ControllerConfiguration.ControllerType.platinum12CX AndAlso m_enumPlatinumType <> ControllerConfiguration.ControllerType.PlatinumLG Then .Non_Brood_diff = DiffToTransmit(Utilities.GetValueFromGridByName(dg_table, "SysPar_TempCurv_Non_Brood_diff", 0, 0))
                 If m_enumHeatMode = DalnoMex.VarHeatMode.Proportional Then
                     m_objSysVariabletHeaters.DiffAboveHeat = DiffToTransmit(Utilities.GetValueFromGridByName(dg_table, "SysPar_VarHeat_Proportional_DiffAboveHeat", 0, 0))
-                    m_objSysVariabletHeaters.DiffBelowHeat = DiffToTransmit(Utilities.GetValueFromGridByName(dg_table, "SysPar_VarHeat_HighOutputTemperatureDiff", 0, 0))
-                    m_objSysVariabletHeaters.ResponseTime = DiffToTransmit(Utilities.GetValueFromGridByName(dg_table, "SysPar_VarHeat_LowOutputTemperatureDiff", 0, 0))
+                    m_objSysVariabletHeaters.DiffBelowHeat = DiffToTransmit(Utilities.GetValueFromGridByName(dg_table, "SysPar_VarHeat_Proportional_DiffBelowHeat", 0, 0))
+                    ' Response time is a count, so it is stored without DiffToTransmit.
+                    m_objSysVariabletHeaters.ResponseTime = CShort(Utilities.GetValueFromGridByName(dg_table, "SysPar_VarHeat_ResponseTime", 0, 0))
 
                 Else
                     m_objSysVariabletHeaters.LowOutputTemperatureDiff = DiffToTransmit(Utilities.GetValueFromGridByName(dg_table, "SysPar_VarHeat_Linear_LowOutputTemperatureDiff", 0, 0))

@@ -41,4 +41,28 @@ Public Class ScaleTestAndHeatSettingsTests
         objTable.UpdateStruct(dg)
         Assert.Equal(intFan, objLevels.AtticStopFanNew)
     End Sub
+
+    <Fact>
+    Public Sub TheSharedGridSavesTheProportionalHeatersDiffBelowHeatAndResponseTime()
+        ' Memory version 11, ventilation mode, proportional heat: the variable heaters (a version 3
+        ' record) take the diffs above and below heat and the response time from the rows they show.
+        Dim objController As New ControllerMemory
+        Dim objTable As New Sys_TemperatureCurve
+        Dim objPrefs = InstallationTests.Installed(objTable, objController, 101, 0, 1, New cProgramConfigData(11))
+        objPrefs.ControllerCommandsSet.Add(XElement.Parse("<Command_166><ID>166</ID><Size>18</Size><Version>3</Version></Command_166>"))
+        objTable.InitializeTable(objPrefs)
+        objTable.VentMode = VentMode.Ventilation
+        objTable.HeatMode = VarHeatMode.Proportional
+        Dim dt As New DataTable
+        dt.Columns.Add("key")
+        dt.Columns.Add("value")
+        dt.Rows.Add("SysPar_VarHeat_Proportional_DiffAboveHeat", "1.5")
+        dt.Rows.Add("SysPar_VarHeat_Proportional_DiffBelowHeat", "2.5")
+        dt.Rows.Add("SysPar_VarHeat_ResponseTime", "30")
+        Dim dg As New datagridTable
+        dg.Initialize(dt)
+        objTable.UpdateStructFromDataTable(dg)
+        Dim objHeaters = objTable.RelatedObjects.OfType(Of Sys_VariabletHeaters).Single()
+        Assert.Equal({1.5F, 2.5F, 30.0F}, {objHeaters.DiffAboveHeat, objHeaters.DiffBelowHeat, CSng(objHeaters.ResponseTime)})
+    End Sub
 End Class
