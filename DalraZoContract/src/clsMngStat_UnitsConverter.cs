@@ -376,11 +376,11 @@ namespace DalraZo.Contract
             {
                 if (prmSourceUnitType == eLengthUnits.METERIC && prmTargetUnitType == eLengthUnits.NON_METRIC)
                 {
-                    result = prmValue * (2.54);
+                    result = prmValue / (2.54);
                 }
                 else if (prmSourceUnitType == eLengthUnits.NON_METRIC && prmTargetUnitType == eLengthUnits.METERIC)
                 {
-                    result = prmValue / (2.54);
+                    result = prmValue * (2.54);
                 }
             }
 

@@ -27,6 +27,8 @@ namespace DalraZoContract.Tests
             Assert.Equal(25.0, clsMngStat_UnitsConverter.ConvertUnitValue(77.0, eUnitType.Temperature, eDataDirection.ToController, user, controller), 6);
             Assert.Equal(9.0, clsMngStat_UnitsConverter.ConvertUnitValue(5.0, eUnitType.Temperature_Diff, eDataDirection.ToUser, user, controller), 6);
             Assert.Equal(32.81, clsMngStat_UnitsConverter.ConvertUnitValue(10.0, eUnitType.Length, eDataDirection.ToUser, user, controller), 6);
+            Assert.Equal(10.0, clsMngStat_UnitsConverter.ConvertUnitValue(25.4, eUnitType.Length_CM, eDataDirection.ToUser, user, controller), 6);
+            Assert.Equal(25.4, clsMngStat_UnitsConverter.ConvertUnitValue(10.0, eUnitType.Length_CM, eDataDirection.ToController, user, controller), 6);
             Assert.Equal("77.0", clsMngStat_UnitsConverter.ConvertUnitValue("25", eUnitType.Temperature, eDataDirection.ToUser, user, controller, "0.0"));
         }
 
