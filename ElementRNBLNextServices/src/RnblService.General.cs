@@ -101,8 +101,6 @@ namespace Element.RNBLNext.Services
 
             foreach (var houseGroup in virtualTableResult)
             {
-                numberOfHouses--;
-
                 var controller = new Controller();
 
                 var dmt = houseGroup.Items.FirstOrDefault(x => x.Name == "DeviceModelType");
@@ -127,6 +125,7 @@ namespace Element.RNBLNext.Services
 
                 if (await CheckNetVersion(controller) && houseNumbersToScan.Any((h) => h == controller.DeviceAddress))
                 {
+                    numberOfHouses--;
                     _ControllerManager.Controllers.Add(controller.Id, controller);
                     await Task.Delay(1000); // this is an dummy to postpone the loading of the product MDT until controller is plugged in
                 }

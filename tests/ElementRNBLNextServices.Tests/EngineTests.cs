@@ -192,6 +192,29 @@ namespace Element.RNBLNext.Services.Tests
             }
         }
 
+        // A network scan of house 15 alone, whose row follows the farm's first three in the virtual table.
+        [Fact]
+        public async Task ScanNetworkAddsARequestedHouseThatFollowsOtherHousesInTheVirtualTable()
+        {
+            ScannedFarm();
+            var virtualTable = Path.Combine(_farm.Unit(0), VirtualTableFile + ".bin");
+            var firstFarm = File.ReadAllBytes(virtualTable);
+            File.WriteAllBytes(Path.Combine(_farm.Unit(15), NetVersionFile + ".bin"), new byte[] { 1, 0 });
+            File.WriteAllBytes(virtualTable, firstFarm.Concat(new byte[] { 47, 15, 3, 0, 5, 0, 0, 0 }).ToArray());
+            try
+            {
+                WaitForNoScan();
+                Assert.True(await ((RnblService)_farm.Engine.RnblService).ScanNetworkAsync(new[] { 15 }, false));
+
+                Assert.True(_farm.Engine.ControllerManager.Controllers.ContainsKey(15));
+            }
+            finally
+            {
+                _farm.Engine.ControllerManager.Controllers.Remove(15);
+                File.WriteAllBytes(virtualTable, firstFarm);
+            }
+        }
+
         [Fact]
         public void ADashboardChangeRaisesTheMenuChange()
         {
