@@ -66,6 +66,7 @@ namespace Element.Common
             this.DependentTable = strs[21];
             this.IsHistoryTable = strs[22].ToBool();
             this.IsBackToMainScreenAfterSPSave = strs[23].ToBool();
+            this.IsSendToAll = strs[24].ToBool();
             this.RowsFilter = strs[26];
             this.Comments = strs[27];
             this.Lines = new[] { line };

@@ -104,6 +104,15 @@ namespace Element.Common.Tests
         }
 
         [Fact]
+        public void MenuListKeepsTheSendToAllColumn()
+        {
+            var menus = new MenuListDictionary(new[] { "header",
+                "10\t0\t1\tSet points\tELEMENT\t\t\t\t\t\t\t\t\t3\tSetpoints\t\t\t\ttrue\ttrue\t\t\tfalse\tfalse\ttrue\t\t\t" });
+
+            Assert.True(menus[10].IsSendToAll);
+        }
+
+        [Fact]
         public void BitMaskAndDosDateConversions()
         {
             var date = new System.DateTime(2020, 5, 17);
