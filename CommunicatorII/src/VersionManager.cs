@@ -18,6 +18,8 @@ namespace CommunicatorII
                 string servicename = string.Empty;
 
                 const int countUntilExit = 6; // this is the number of service which we need to get the full service name
+                const int maxPasses = 15; // a service that is not installed is never found: stop looking for it after these passes
+                int passes = 0;
                 bool bDoneSmsSender = false;
                 bool bDonePushNotification = false;
                 bool bDoneMobileToPosUpdater = false;
@@ -108,7 +110,7 @@ namespace CommunicatorII
 
                         ClsConnectToWebApp.SetHardwareProfileToWebApp();                      
                     }
-                    while (totalDone < countUntilExit);
+                    while (totalDone < countUntilExit && ++passes < maxPasses);
                 }
                 catch (Exception ex)
                 {
