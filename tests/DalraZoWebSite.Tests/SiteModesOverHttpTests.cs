@@ -375,6 +375,12 @@ namespace DalraZoWebSite.Tests
                 // the Element engine runs (the stand-in is found by its name) and gives each controller its menus
                 Assert.Contains("Active alarms", waitForMenu(services, 11, token).ToString());
                 Assert.Contains("Active alarms", waitForMenu(services, 12, token).ToString());
+                // the farm's users go to its admin, not to a caller without a session nor to a user who is no admin
+                Assert.Equal("admin", (string)post(services + "GetFarmUsers", "{}", token)["reponseObj"][0]["UserName"]);
+                Assert.False((bool)post(services + "GetFarmUsers", "{}")["isInSession"]);
+                post(services + "SaveLocalUsers", new JObject { ["prmLstUsers"] = new JArray(new JObject { ["UserName"] = "worker", ["Password"] = "pass1", ["IsActive"] = true }) }.ToString(), token);
+                string worker = (string)login(services, "worker", "pass1")["reponseObj"]["FarmUser"]["UserToken"];
+                Assert.False((bool)post(services + "GetFarmUsers", "{}", worker)["isAuthorize"]);
 
                 // the page's link to the gateway's hub, whose connection keeps the tables the user reads
                 using (var hub = new HubConnection(services.Substring(0, services.IndexOf("Services/")), new System.Collections.Generic.Dictionary<string, string> { ["userToken"] = token, ["houseNumber"] = "11" }))

@@ -362,13 +362,23 @@ namespace DalraZo.WebSite.Services
 
             try
             {
+                clsFarmUser lobjCurrentCalltedUser = null;
+
                 switch (clsMngStat_AppSettings.RuntimeMode)
                 {
                     case eRuntimeModes.GatewayRequestsManager:
-                        lobjFarmUsers = clsMngStat_GatewayDB.GetFarmUsers();
+                        if (clsGlobals.GatewayRequestsManagerObj.CurrUser != null)
+                        {
+                            lobjCurrentCalltedUser = clsGlobals.GatewayRequestsManagerObj.CurrUser;
+                            if (lobjCurrentCalltedUser.IsFarmAdmin)
+                            {
+                                lobjFarmUsers = clsMngStat_GatewayDB.GetFarmUsers();
+                            }
+                        }
                         break;
 
                     case eRuntimeModes.GatewayWebFarm:
+                            lobjCurrentCalltedUser = clsMngIns_GatewaysRequests_Web.Instace.CurrUser;
                             if (
                                 (clsMngIns_GatewaysRequests_Web.Instace.CurrUser_ConnectedGatewayObj != null) &&
                                        (clsMngIns_GatewaysRequests_Web.Instace.CurrUser_ConnectedGatewayObj.IsConnected) &&
@@ -401,8 +411,18 @@ namespace DalraZo.WebSite.Services
                         break;
                 }
 
-                lobjServiceResponse = lobjFactory.CreateResponse(lobjFarmUsers);
-                
+                if (lobjCurrentCalltedUser == null)
+                {
+                    lobjServiceResponse = lobjFactory.CreateNotInSessionResponse(string.Empty);
+                }
+                else if ((clsMngStat_AppSettings.RuntimeMode == eRuntimeModes.GatewayRequestsManager) && !lobjCurrentCalltedUser.IsFarmAdmin)
+                {
+                    lobjServiceResponse = lobjFactory.CreateNotAuthorizeResponse("you are not authorized to do this action.");
+                }
+                else
+                {
+                    lobjServiceResponse = lobjFactory.CreateResponse(lobjFarmUsers);
+                }
             }
             catch (Exception ex)
             {
