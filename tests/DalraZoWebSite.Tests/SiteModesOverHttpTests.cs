@@ -274,6 +274,10 @@ namespace DalraZoWebSite.Tests
                 }.ToString(), userToken);
                 post(central + "Signup", new JObject { ["prmUserName"] = "Guest", ["prmUserEmail"] = "guest@example.com", ["prmPassword"] = "Secret-2" }.ToString());
                 string guestToken = (string)login(central, "guest@example.com", "Secret-2")["reponseObj"]["FarmUser"]["UserToken"];
+                // the account's invitations go to its members, not to the guest before he joins
+                string account = new JObject { ["prmAccountID"] = accountID }.ToString();
+                Assert.Equal("guest@example.com", (string)post(central + "GetAccountInvitedUsers", account, userToken)["reponseObj"][0]["UserEmailAddress"]);
+                Assert.Empty(post(central + "GetAccountInvitedUsers", account, guestToken)["reponseObj"]);
                 JToken invitation = post(central + "GetUserPendingInvitations", "{}", guestToken)["reponseObj"][0];
                 invitation["ActivationResponseTypeID"] = 1;
                 post(central + "SavePendingInvitations", new JObject { ["prmLstPendingInvitations"] = new JArray(invitation) }.ToString(), guestToken);
