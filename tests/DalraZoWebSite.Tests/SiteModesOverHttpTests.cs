@@ -297,6 +297,13 @@ namespace DalraZoWebSite.Tests
                     Assert.Equal(serial, (string)dashboard.Task.Result[1]["GatewayName"]);
                     Assert.Equal(2, (int)dashboard.Task.Result[0]["HouseNumber"]);
                 }
+
+                // the guest taken out of the account: its removed users go to its members, not to him
+                JToken guest = post(central + "GetAccountActiveUsers", account, userToken)["reponseObj"].Single(user => (string)user["Email"] == "guest@example.com");
+                guest["IsDeleted"] = true;
+                post(central + "SaveAccountActiveUsers", new JObject { ["prmLstAccountUsers"] = new JArray(guest), ["prmAccountID"] = accountID }.ToString(), userToken);
+                Assert.Equal("guest@example.com", (string)post(central + "GetAccountRemovedUsers", account, userToken)["reponseObj"][0]["Email"]);
+                Assert.Empty(post(central + "GetAccountRemovedUsers", account, guestToken)["reponseObj"]);
             }
         }
 

@@ -600,7 +600,7 @@ namespace DalraZo.WebSite.Services
 
                         lclCurrUser = clsMngIns_GatewaysRequests_Web.Instace.CurrUser;
 
-                        if (lclCurrUser != null)
+                        if (lclCurrUser != null && clsGlobals.WebDBObj.GetAccountDetails(lclCurrUser.ID, prmAccountID) != null)
                         {
                             lclRes = clsGlobals.WebDBObj.GetAccountRemovedUsers(prmAccountID);
                         }
