@@ -346,10 +346,10 @@ Public Class ControlPressure
             ' pressure unit.
             Case 1, 3, 4, 5, 9
                 Select Case PressureUnit
-                    Case PressureUnits.InchWC
+                    Case PressureUnits.mbar
                         m_objNumricMinMaxValue.MinValue = 0
                         m_objNumricMinMaxValue.MaxValue = 1.24
-                    Case PressureUnits.mbar
+                    Case PressureUnits.InchWC
                         m_objNumricMinMaxValue.MinValue = 0
                         m_objNumricMinMaxValue.MaxValue = 0.5
                     Case PressureUnits.Pascal

@@ -100,6 +100,23 @@ Public Class BroilerTablesTests
     End Sub
 
     ''' <summary>
+    ''' Pressure (15), version 1: a pressure row goes up to 124 Pa in the controller's pressure unit
+    ''' (system variable 28), that is 1.24 mbar or 0.5 inches of water.
+    ''' </summary>
+    <Fact>
+    Public Sub APressureRowIsBoundedBy124PascalInTheControllersUnit()
+        Dim objPrefs = Prefs(Command(15, 21))
+        Dim objTable As New ControlPressure
+        objTable.InitializeTable(objPrefs)
+        Dim MaxIn = Function(eUnit As PressureUnits)
+                        objPrefs.PressureUnit = eUnit
+                        Return objTable.GetMinMaxValue(1, 1, Nothing, Nothing).MaxValue
+                    End Function
+
+        Assert.Equal({"1.24", "0.5"}, {MaxIn(PressureUnits.mbar), MaxIn(PressureUnits.InchWC)})
+    End Sub
+
+    ''' <summary>
     ''' Temperature history, three Int16 (min, average, max, in 1/100 degrees) a day, read in
     ''' blocks of two days.
     ''' </summary>
