@@ -355,10 +355,10 @@ Public Class ControlPressure
                     Case PressureUnits.Pascal
                         m_objNumricMinMaxValue.MinValue = 0
                         m_objNumricMinMaxValue.MaxValue = 124
-                    Case PressureUnits.mmWC
+                    Case PressureUnits.CMWC
                         m_objNumricMinMaxValue.MinValue = 0
                         m_objNumricMinMaxValue.MaxValue = 1.27
-                    Case PressureUnits.kPa
+                    Case PressureUnits.mmWC
                         m_objNumricMinMaxValue.MinValue = 0
                         m_objNumricMinMaxValue.MaxValue = 12.7
                 End Select

@@ -101,7 +101,7 @@ Public Class BroilerTablesTests
 
     ''' <summary>
     ''' Pressure (15), version 1: a pressure row goes up to 124 Pa in the controller's pressure unit
-    ''' (system variable 28), that is 1.24 mbar or 0.5 inches of water.
+    ''' (system variable 28), that is 1.24 mbar, 0.5 inches, 1.27 cm or 12.7 mm of water.
     ''' </summary>
     <Fact>
     Public Sub APressureRowIsBoundedBy124PascalInTheControllersUnit()
@@ -113,7 +113,7 @@ Public Class BroilerTablesTests
                         Return objTable.GetMinMaxValue(1, 1, Nothing, Nothing).MaxValue
                     End Function
 
-        Assert.Equal({"1.24", "0.5"}, {MaxIn(PressureUnits.mbar), MaxIn(PressureUnits.InchWC)})
+        Assert.Equal({"1.24", "0.5", "1.27", "12.7"}, {MaxIn(PressureUnits.mbar), MaxIn(PressureUnits.InchWC), MaxIn(PressureUnits.CMWC), MaxIn(PressureUnits.MMWC)})
     End Sub
 
     ''' <summary>
