@@ -292,7 +292,7 @@ Public Class UnlockTableCallArguments
     Public MenuID As Integer
     Public ClientLanguageIndex As Integer
 
-    Public Sub New(ByVal RequestID As String, ByVal TokenID As String, ByVal MenuID As Integer, ByVal ClientLanguageIndex As Integer)
+    Public Sub New(ByVal RequestID As String, ByVal TokenID As String, ByVal HouseNumber As Integer, ByVal MenuID As Integer, ByVal ClientLanguageIndex As Integer)
         Me.RequestID = RequestID
         Me.TokenID = TokenID
         Me.HouseNumber = HouseNumber
