@@ -8,7 +8,7 @@ namespace Velvono.Interfaces.Models
         public int MenuID;
         public int TargetRoomNumber = 0;
         public int ClientLanguageIndex;
-        public UnlockTableCallArguments(string RequestID, string TokenID, int MenuID, int ClientLanguageIndex)
+        public UnlockTableCallArguments(string RequestID, string TokenID, int HouseNumber, int MenuID, int ClientLanguageIndex)
         {
             this.RequestID = RequestID;
             this.TokenID = TokenID;
