@@ -106,12 +106,18 @@ namespace SelleTor.Tests
         }
 
         [Fact]
-        public void SftpToAHostWithoutServerFailsAsException()
+        public void SftpToAHostWithoutServerFailsAsExceptionAndKeepsTheFile()
         {
-            FTPConnectionResult result = new SftpUploader().TestConnection(Settings(TestData.NewFolder(), LocalFtpServer.FreePort()));
+            string folder = TestData.NewFolder();
+            string file = new MainScreenTextExporter().Export(TestData.Params(folder, house: 8));
+            int port = LocalFtpServer.FreePort();
+            FTPConnectionResult result = new SftpUploader().TestConnection(Settings(folder, port));
+            FTPConnectionResult upload = new SftpUploader().UploadFile(Settings(folder, port), file, false);
 
             Assert.False(result.Success);
             Assert.Equal(FTPErrorTypeEnum.Exception, result.ErrorType);
+            Assert.False(upload.Success);
+            Assert.True(File.Exists(file));
         }
     }
 }

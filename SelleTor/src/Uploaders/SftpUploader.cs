@@ -119,13 +119,11 @@ namespace SelleTor.Uploaders
                 runResult.ErrorMessage = FTPErrorMessageEnum.None;
                 return runResult;
             }
-            finally
+
+            // Remove file in local folder.
+            if (File.Exists(fileName))
             {
-                // Remove file in local folder.
-                if (File.Exists(fileName))
-                {
-                    File.Delete(fileName);
-                }
+                File.Delete(fileName);
             }
 
             runResult.Success = true;
