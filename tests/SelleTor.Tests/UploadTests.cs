@@ -119,5 +119,34 @@ namespace SelleTor.Tests
             Assert.False(upload.Success);
             Assert.True(File.Exists(file));
         }
+
+        [Fact]
+        public void SftpRefusesAHostWhoseKeyNoSettingLists()
+        {
+            // Debian's paramiko (python3-paramiko) on 127.0.0.1: an SSH server with a fresh key, which no appSettings "SftpHostKeyFingerprints" lists
+            int port = LocalFtpServer.FreePort();
+            string script = Path.Combine(TestData.NewFolder(), "sshd.py");
+            File.WriteAllText(script, "import socket, paramiko\nkey = paramiko.RSAKey.generate(2048)\ns = socket.socket()\ns.bind(('127.0.0.1', " + port + "))\ns.listen(5)\nwhile True:\n"
+                + "    t = paramiko.Transport(s.accept()[0])\n    t.add_server_key(key)\n    try: t.start_server(server=paramiko.ServerInterface())\n    except Exception: pass\n");
+            using (Process sshd = Process.Start(new ProcessStartInfo("/usr/bin/python3", script) { UseShellExecute = false }))
+            {
+                try
+                {
+                    for (int i = 0; i < 100 && !sshd.HasExited; i++)
+                    {
+                        try { using (new System.Net.Sockets.TcpClient("127.0.0.1", port)) break; }
+                        catch (System.Net.Sockets.SocketException) { Thread.Sleep(100); }
+                    }
+                    FTPConnectionResult result = new SftpUploader().TestConnection(Settings(TestData.NewFolder(), port));
+
+                    Assert.False(result.Success);
+                    Assert.Equal("Key exchange negotiation failed.", result.ExceptionMessage);
+                }
+                finally
+                {
+                    if (!sshd.HasExited) sshd.Kill();
+                }
+            }
+        }
     }
 }

@@ -1,6 +1,8 @@
 using System;
+using System.Configuration;
 using System.IO;
 using System.Reflection;
+using System.Security.Cryptography;
 using System.Text;
 using log4net;
 using Renci.SshNet;
@@ -72,6 +74,7 @@ namespace SelleTor.Uploaders
                     settings.FtpPassword))
                 {
                     sftp.ErrorOccurred += FtpClient_ErrorOccurred;
+                    sftp.HostKeyReceived += SftpClient_HostKeyReceived;
                     sftp.Connect();
                     sftp.ChangeDirectory(targetFolder);
 
@@ -138,6 +141,14 @@ namespace SelleTor.Uploaders
             Log.Error($"SFTP client error occurred, {e.Exception}");
         }
 
+        private void SftpClient_HostKeyReceived(object sender, HostKeyEventArgs e)
+        {
+            // Trust only a host whose key's SHA256 fingerprint, as ssh-keygen -l prints it ("SHA256:..."), is among those the host's
+            // appSettings "SftpHostKeyFingerprints" lists, separated by spaces.
+            string fingerPrint = "SHA256:" + Convert.ToBase64String(SHA256.Create().ComputeHash(e.HostKey)).TrimEnd('=');
+            e.CanTrust = Array.IndexOf((ConfigurationManager.AppSettings["SftpHostKeyFingerprints"] ?? string.Empty).Split(new[] { ' ' }, StringSplitOptions.RemoveEmptyEntries), fingerPrint) >= 0;
+        }
+
         private FTPConnectionResult DeleteTestFile(CollectorSettings settings, string testFileName)
         {
             var runResult = new FTPConnectionResult();
@@ -166,6 +177,7 @@ namespace SelleTor.Uploaders
                     settings.FtpPassword))
                 {
                     sftp.ErrorOccurred += FtpClient_ErrorOccurred;
+                    sftp.HostKeyReceived += SftpClient_HostKeyReceived;
                     sftp.Connect();
                     sftp.ChangeDirectory(targetFolder);
 
