@@ -2,6 +2,7 @@ using Newtonsoft.Json;
 using SelleTor;
 using System;
 using System.Collections.Generic;
+using System.Configuration;
 using System.IO;
 using System.Linq;
 using System.Threading.Tasks;
@@ -259,8 +260,9 @@ namespace DalraZo.GatewayBL.Collect
                 {
                     m_ExportConfigToFtpDataUploader.FtpHostAddress = "ftp.farmdata.example";
                     m_ExportConfigToFtpDataUploader.FtpPortNumber = 21;
-                    m_ExportConfigToFtpDataUploader.FtpUserName = "FTPUser";
-                    m_ExportConfigToFtpDataUploader.FtpPassword = "<FTP_PASSWORD>";
+                    // the Sydanix FTP account: the host's appSettings "SydanixFtpUserName" and "SydanixFtpPassword", else the built-in one
+                    m_ExportConfigToFtpDataUploader.FtpUserName = ConfigurationManager.AppSettings["SydanixFtpUserName"] ?? "FTPUser";
+                    m_ExportConfigToFtpDataUploader.FtpPassword = ConfigurationManager.AppSettings["SydanixFtpPassword"] ?? "<FTP_PASSWORD>";
                     m_ExportConfigToFtpDataUploader.FtpTargetFolder = "Sydanix";
                 }
                 else
