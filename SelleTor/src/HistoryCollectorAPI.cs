@@ -2,6 +2,7 @@ using Newtonsoft.Json;
 using System;
 using System.Collections.Concurrent;
 using System.Collections.Generic;
+using System.Configuration;
 using System.Data;
 using System.IO;
 using System.Net.Http;
@@ -178,8 +179,8 @@ namespace SelleTor
                 {
                     settings.FtpHostAddress = Properties.Settings.Default.FallbackFtpHostAddress;
                     settings.FtpPortNumber = 21;
-                    settings.FtpUserName = "FTP_USERNAME";
-                    settings.FtpPassword = "FTP_PASSWORD";
+                    settings.FtpUserName = ConfigurationManager.AppSettings["FallbackFtpUserName"];
+                    settings.FtpPassword = ConfigurationManager.AppSettings["FallbackFtpPassword"];
                     settings.FtpTargetFolder = "Sydanix";
                 }
 

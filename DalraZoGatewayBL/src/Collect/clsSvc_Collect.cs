@@ -260,9 +260,9 @@ namespace DalraZo.GatewayBL.Collect
                 {
                     m_ExportConfigToFtpDataUploader.FtpHostAddress = "ftp.farmdata.example";
                     m_ExportConfigToFtpDataUploader.FtpPortNumber = 21;
-                    // the Sydanix FTP account: the host's appSettings "SydanixFtpUserName" and "SydanixFtpPassword", else the built-in one
-                    m_ExportConfigToFtpDataUploader.FtpUserName = ConfigurationManager.AppSettings["SydanixFtpUserName"] ?? "FTPUser";
-                    m_ExportConfigToFtpDataUploader.FtpPassword = ConfigurationManager.AppSettings["SydanixFtpPassword"] ?? "<FTP_PASSWORD>";
+                    // the Sydanix FTP account: the host's appSettings "SydanixFtpUserName" and "SydanixFtpPassword"
+                    m_ExportConfigToFtpDataUploader.FtpUserName = ConfigurationManager.AppSettings["SydanixFtpUserName"];
+                    m_ExportConfigToFtpDataUploader.FtpPassword = ConfigurationManager.AppSettings["SydanixFtpPassword"];
                     m_ExportConfigToFtpDataUploader.FtpTargetFolder = "Sydanix";
                 }
                 else
