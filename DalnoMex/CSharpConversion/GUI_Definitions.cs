@@ -413,6 +413,7 @@ namespace DalnoMex
             get { return m_listObjOutputDevicesGroupsMap; }
             set
             {
+                if (value == m_listObjOutputDevicesGroupsMap) return;
                 m_listObjOutputDevicesGroupsMap.Clear();
                 m_listObjOutputDevicesGroupsMap.AddRange(value);
             }
@@ -423,6 +424,7 @@ namespace DalnoMex
             get { return m_listObjInputDevicesGroupsMap; }
             set
             {
+                if (value == m_listObjInputDevicesGroupsMap) return;
                 m_listObjInputDevicesGroupsMap.Clear();
                 m_listObjInputDevicesGroupsMap.AddRange(value);
             }

@@ -19,8 +19,8 @@ Public Class DevicesGroup
         End Get
         Set(value As List(Of DeviceGroupDefinition))
             ' Items are copied into the existing list, so references taken from the getter
-            ' stay live. Assigning the getter's own list back leaves it empty, because Clear
-            ' runs first.
+            ' stay live. Assigning the getter's own list back leaves it as it is.
+            If value Is m_listObjOutputDevicesGroupsMap Then Exit Property
             m_listObjOutputDevicesGroupsMap.Clear()
             m_listObjOutputDevicesGroupsMap.AddRange(value)
         End Set
@@ -32,6 +32,7 @@ Public Class DevicesGroup
         Set(value As List(Of DeviceGroupDefinition))
             ' Same copy rule as OutputDevicesGroupMap: a Nothing value makes AddRange throw
             ' ArgumentNullException.
+            If value Is m_listObjInputDevicesGroupsMap Then Exit Property
             Me.m_listObjInputDevicesGroupsMap.Clear()
             m_listObjInputDevicesGroupsMap.AddRange(value)
         End Set

@@ -36,6 +36,18 @@ Public Class GridHelpersTests
     End Sub
 
     <Fact>
+    Public Sub DeviceGroupLists_AssignedBackToThemselves_KeepTheirGroups()
+        Dim map As New DevicesGroup
+        map.OutputDevicesGroupMap.Add(New DeviceGroupDefinition With {.GroupID = 2, .MaxDevicesForGroup = 4})
+        map.InoutDevicesGroupMap.Add(New DeviceGroupDefinition With {.GroupID = 3, .MaxDevicesForGroup = 2})
+        Dim outputs = map.OutputDevicesGroupMap
+        outputs(0) = New DeviceGroupDefinition With {.GroupID = 2, .MaxDevicesForGroup = 5}
+        map.OutputDevicesGroupMap = outputs
+        map.InoutDevicesGroupMap = map.InoutDevicesGroupMap
+        Assert.Equal({5, 2}, {CInt(map.OutputDevicesGroupMap.Single.MaxDevicesForGroup), CInt(map.InoutDevicesGroupMap.Single.MaxDevicesForGroup)})
+    End Sub
+
+    <Fact>
     Public Sub GridTableValuesAreFoundByKey()
         Dim dt As New DataTable
         dt.Columns.Add("key")
