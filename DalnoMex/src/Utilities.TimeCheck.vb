@@ -37,7 +37,7 @@ Partial Public Class Utilities
                     cont_b = True
                 End If
                 'after all else is well
-                Value = "00:00:" & String.Format(Value, "00")
+                Value = "00:00:" & String.Format("{0:00}", Val(Value))
             Case 3
                 ' InStr gives the 1-based position of the colon or 0, so the Boolean is True
                 ' whenever a colon is present.
@@ -57,7 +57,7 @@ Partial Public Class Utilities
                     cont_b = True
                 End If
                 'after all else is well
-                Value = "00:" & String.Format(hour, "00") & ":" & String.Format(minute, "00")
+                Value = "00:" & String.Format("{0:00}", Val(hour)) & ":" & String.Format("{0:00}", Val(minute))
             Case 4
                 cont_b = InStr(Value, ":")
                 'if cont colon
@@ -75,7 +75,7 @@ Partial Public Class Utilities
                     cont_b = True
                 End If
                 'after all else is well
-                Value = "00:" & String.Format(hour, "00") & ":" & String.Format(minute, "00")
+                Value = "00:" & String.Format("{0:00}", Val(hour)) & ":" & String.Format("{0:00}", Val(minute))
             Case 5
                 ' And does not short-circuit here; a found position And True (-1) stays nonzero,
                 ' so the colon at position 3 alone decides, as in "12:34".
@@ -91,7 +91,7 @@ Partial Public Class Utilities
                         cont_b = True
                     End If
                     'after all else is well
-                    Value = "00:" & String.Format(hour, "00") & ":" & String.Format(minute, "00")
+                    Value = "00:" & String.Format("{0:00}", Val(hour)) & ":" & String.Format("{0:00}", Val(minute))
                 Else
                     cont_b = InStr(Value, ":")
                     'if cont colon
@@ -113,7 +113,7 @@ Partial Public Class Utilities
                         cont_b = True
                     End If
                     'after all else is well
-                    Value = String.Format(hour, "00") & ":" & String.Format(minute, "00") & ":" & String.Format(second, "00")
+                    Value = String.Format("{0:00}", Val(hour)) & ":" & String.Format("{0:00}", Val(minute)) & ":" & String.Format("{0:00}", Val(second))
                 End If
 
             Case 6
@@ -140,7 +140,7 @@ Partial Public Class Utilities
                     cont_b = True
                 End If
                 'after all else is well
-                Value = String.Format(hour, "00") & ":" & String.Format(minute, "00") & ":" & String.Format(second, "00")
+                Value = String.Format("{0:00}", Val(hour)) & ":" & String.Format("{0:00}", Val(minute)) & ":" & String.Format("{0:00}", Val(second))
             Case 7
                 If InStr(Value, ":") And Mid(Value, 2, 1) = ":" Then
                     ' With a colon at position 2 the form is "1:23:45", a one-digit hour.
@@ -157,7 +157,7 @@ Partial Public Class Utilities
                         cont_b = True
                     End If
                     'after all else is well
-                    Value = String.Format(hour, "00") & ":" & String.Format(minute, "00") & ":" & String.Format(second, "00")
+                    Value = String.Format("{0:00}", Val(hour)) & ":" & String.Format("{0:00}", Val(minute)) & ":" & String.Format("{0:00}", Val(second))
                 Else
                     cont_b = InStr(Value, ":")
                     'if cont colon
@@ -181,7 +181,7 @@ Partial Public Class Utilities
                         cont_b = True
                     End If
                     'after all else is well
-                    Value = String.Format(hour, "00") & ":" & String.Format(minute, "00") & ":" & String.Format(second, "00")
+                    Value = String.Format("{0:00}", Val(hour)) & ":" & String.Format("{0:00}", Val(minute)) & ":" & String.Format("{0:00}", Val(second))
 
                 End If
             Case 8
@@ -204,7 +204,7 @@ Partial Public Class Utilities
                         cont_b = True
                     End If
                     'after all else is well
-                    Value = String.Format(hour, "00") & ":" & String.Format(minute, "00") & ":" & String.Format(second, "00")
+                    Value = String.Format("{0:00}", Val(hour)) & ":" & String.Format("{0:00}", Val(minute)) & ":" & String.Format("{0:00}", Val(second))
                 Else
                     cont_b = InStr(Value, ":")
                     'if cont colon

@@ -29,6 +29,9 @@ Public Class ConversionsTests
         ' Eight typed digits are no time, so the old value comes back.
         Dim typed As Object = "12345678", old As Object = "01:00:00"
         Assert.Equal("01:00:00", Utilities.Check_Time_HH_MM_SS(typed, old))
+        ' A one-digit hour is padded to two digits.
+        typed = "12345"
+        Assert.Equal("01:23:45", Utilities.Check_Time_HH_MM_SS(typed, old))
     End Sub
 
     <Fact>
