@@ -68,7 +68,7 @@ namespace CommunicatorII
                 {
                     ///the column with this language(A_L) is the key
                     ///(the second itam in the array is the name of this language)
-                    if (rowData.ItemArray[1].ToString().Contains(nAlarmNumber.ToString()))
+                    if (rowData.ItemArray[1].ToString() == "Alarm_List_" + nAlarmNumber)
                     {
                         ErrorHandler.DebugMessage("In function GetRowByAlarmNumber found wanted row");
                         resultDataRow = rowData;

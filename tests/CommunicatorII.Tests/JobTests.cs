@@ -94,12 +94,16 @@ namespace CommunicatorII.Tests
             var oper = _farm.AddOperator("Dana", "501112222", 0);
             var messages = new AlarmsMessages();
             messages.Add(new ActiveAlarmsTable { HouseId = 0, TypeId = 174, Time = DateTime.Now.ToString() });
+            // alarm 17 has no text of its own; its digits inside Alarm_List_172 must not lend it that text
+            messages.Add(new ActiveAlarmsTable { HouseId = 0, TypeId = 17, Time = DateTime.Now.ToString() });
             messages.TranslateAndSendMessages(oper, false);
             new AsyncConectorJob().Execute(null);
 
             var file = Assert.Single(CommunicatorIIFixture.WaitForFiles(_farm.Container.SmsFolder.InBox, "sms$501112222$"));
             string text = File.ReadAllText(file);
             Assert.Contains("Phone line fault", text);
+            Assert.Contains("Unknown Alarm received", text);
+            Assert.DoesNotContain("All controllers disconnected", text);
             Assert.Contains("Alarms", text);
             File.Delete(file);
         }
