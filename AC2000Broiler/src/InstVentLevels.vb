@@ -481,6 +481,7 @@ Public Class InstVentLevels
                 ' restores from it. For that reason it is updated only after the range check
                 ' passes.
                 help_array(row_num, col_num) = value
+                m_objCheckValidationResult.CheckValidationChanges.Rows(row_num).Item(col_num) = value
 
 
                 '⁠⁠ ע״י בועה לפי סדר עולה StbFanGroup 1 לוקח את הנתונים לתוך 2
@@ -576,6 +577,7 @@ Public Class InstVentLevels
         Else
 
             help_array(row_num, col_num) = value
+            m_objCheckValidationResult.CheckValidationChanges.Rows(row_num).Item(col_num) = value
 
         End If
 

@@ -240,6 +240,10 @@ Public Class BroilerTablesTests
         ' Diff allows up to 20 levels and the first curtain, the column after it, up to 100%.
         Dim intDiff = 12 + If(intVersion = 3, 5, 4)
         Assert.Equal({"20", "100"}, {intDiff, intDiff + 1}.Select(Function(c) objTable.GetMinMaxValue(0, c, dg.TheDataTable, Nothing).MaxValue.ToString).ToArray())
+        ' A fan typed into a row joins the row's group in order, and an accepted On level is kept.
+        Dim objFans = objTable.CheckValidation("2", 0, 3, dg.TheDataTable).CheckValidationChanges
+        Assert.Equal({"1", "2", "3"}, {1, 2, 3}.Select(Function(c) objFans.Rows(0)(c).ToString).ToArray())
+        Assert.Equal("21", objTable.CheckValidation("21", 0, 13, dg.TheDataTable).CheckValidationChanges.Rows(0)(13).ToString)
 
         objTable.UpdateStruct(dg)
         objTable.CopyData(DataDirection.DATA_TO_CONTROLLER)
