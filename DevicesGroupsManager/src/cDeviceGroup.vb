@@ -368,7 +368,7 @@ Public Class cDeviceGroup : Implements IDisposable
         Return m_listGroupDevices(DeviceNumber).ID
     End Function
     Friend Function DeviceIDByChannelNumber(ChannelNumber As UInt16) As Int32
-        Return m_listGroupDevices.Values.FirstOrDefault(Function(x) x.DeviceChannel = ChannelNumber).ID
+        Return If(m_listGroupDevices.Values.FirstOrDefault(Function(x) x.DeviceChannel = ChannelNumber)?.ID, 0)
     End Function
     Friend Function FirstDeviceID() As Int64
         ' SortedList.Item looks up by key, not position. This needs slot 1 to exist, and

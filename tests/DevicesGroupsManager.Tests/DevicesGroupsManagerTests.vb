@@ -14,6 +14,11 @@ Public Class DevicesGroupsManagerTests
         Assert.Equal(intID, manager.GetDeviceIDByChannel(TypeOfIO.Output, CARD_KIND.OUTPUT_Relay, 7))
         Assert.Equal(7S, manager.RelayNumberByDeviceID(CUInt(intID)))
         Assert.Equal(New List(Of Integer) From {intID}, manager.GroupDevicesIDs("TunnelFan", TypeOfIO.Output))
+        ' The group finds the device by its channel as well, and a channel no device holds gives 0.
+        Dim group As cDeviceGroup = manager.GetGroup("TunnelFan", TypeOfIO.Output)
+        Dim byChannel = GetType(cDeviceGroup).GetMethod("DeviceIDByChannelNumber", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
+        Assert.Equal(intID, CInt(byChannel.Invoke(group, {7US})))
+        Assert.Equal(0, CInt(byChannel.Invoke(group, {9US})))
     End Sub
 
     <Fact>
