@@ -120,7 +120,7 @@ Partial Public Class clsControllerManager
                 If objNewRequest IsNot Nothing AndAlso m_objCurrentRequestInProcess IsNot Nothing Then
 
                     'check for new request with different token (table read\save request) 
-                    If m_objCurrentRequestInProcess.Kind <> eRequestKind.Save OrElse m_objCurrentRequestInProcess.Kind <> eRequestKind.SendToAll Then
+                    If m_objCurrentRequestInProcess.Kind <> eRequestKind.Save AndAlso m_objCurrentRequestInProcess.Kind <> eRequestKind.SendToAll Then
 
                         ' And binds tighter than OrElse, so this reads "same token, or (current is
                         ' Cache and new is not Cache)": a background cache fill gives way to any
