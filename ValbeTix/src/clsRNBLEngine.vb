@@ -588,7 +588,7 @@ Partial Public Class clsRNBLEngine : Implements IDisposable
 
 		Catch ex As Exception
 			WriteErrorToFile("clsRNBLEngine", "InitializeFarm", 0, 0, ex.ToString, 0, False)
-			RaiseEventsToGUI(eEvents.OnSystemNotification, 0, 0, eNotificationType.NT_Error, eSystemError.ErrFaildToCreateCommunicationLayer, "Unable to create the communication layer.")
+			RaiseEventsToGUI(eEvents.OnSystemNotification, 0, 0, Nothing, eNotificationType.NT_Error, eSystemError.ErrFaildToCreateCommunicationLayer, "Unable to create the communication layer.")
 
 		End Try
 

@@ -12,8 +12,10 @@ Public Class InitializeFarmTests
             AddHandler objEngine.OnSystemNotification, Sub(House, Room, Token, Notifications) lstErrors.AddRange(Notifications.Select(Function(n) n.ErrCode))
 
             objEngine.InitializeFarm()
+            objEngine.InitializeFarm(New List(Of Integer) From {1, 2})
 
-            Assert.Equal(eSystemError.ErrFaildToCreateCommunicationLayer, Assert.Single(lstErrors))
+            Assert.Equal(2, lstErrors.Count)
+            Assert.All(lstErrors, Sub(e) Assert.Equal(eSystemError.ErrFaildToCreateCommunicationLayer, e))
         End Using
     End Sub
 End Class
