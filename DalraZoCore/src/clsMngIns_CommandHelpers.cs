@@ -248,8 +248,9 @@ namespace DalraZo.Core
             {
                 DataTable dtSecondaryMdt = refDataObj.dsData.Tables["SecondaryMDT"];
 
-                if (dtSecondaryMdt.Columns.Contains("ReadonlyColumnName")
-                    || (dtSecondaryMdt.Columns.Contains("DisplayFormatColumnName") && dtSecondaryMdt.Columns.Contains("DisplayFormat")))
+                bool containsReadonlyColumnName = dtSecondaryMdt.Columns.Contains("ReadonlyColumnName");
+                bool containsDisplayFormat = dtSecondaryMdt.Columns.Contains("DisplayFormatColumnName") && dtSecondaryMdt.Columns.Contains("DisplayFormat");
+                if (containsReadonlyColumnName || containsDisplayFormat)
                 {
                     Dictionary<string, bool> dicReadOnlyConditions = new Dictionary<string, bool>();
                     Dictionary<string, string> dicDisplayFormatConditions = new Dictionary<string, string>();
@@ -259,13 +260,13 @@ namespace DalraZo.Core
                     foreach (DataRow dr in dtSecondaryMdt.Rows)
                     {
                         //setup the readonly table dictionary..
-                        if (!string.IsNullOrWhiteSpace(dr["ReadonlyColumnName"].ToString()) || !string.IsNullOrWhiteSpace(dr["DisplayFormatColumnName"].ToString()))
+                        if ((containsReadonlyColumnName && !string.IsNullOrWhiteSpace(dr["ReadonlyColumnName"].ToString())) || (containsDisplayFormat && !string.IsNullOrWhiteSpace(dr["DisplayFormatColumnName"].ToString())))
                         {
                             if (dr["FromRow"] != DBNull.Value && dr["ToRow"] != DBNull.Value && int.TryParse(dr["FromRow"].ToString(), out fromRow) && int.TryParse(dr["ToRow"].ToString(), out toRow) && fromRow >= 0 && toRow >= 0)
                             {
                                 for (int i = fromRow; i <= toRow; i++)
                                 {
-                                    if (!string.IsNullOrWhiteSpace(dr["ReadonlyColumnName"].ToString()))
+                                    if (containsReadonlyColumnName && !string.IsNullOrWhiteSpace(dr["ReadonlyColumnName"].ToString()))
                                     {
                                         string readOnlyKey = string.Format("{0}_{1}", dr["ReadonlyColumnName"], i);
                                         if (!dicReadOnlyConditions.ContainsKey(readOnlyKey))
@@ -274,7 +275,7 @@ namespace DalraZo.Core
                                         }
                                     }
 
-                                    if (!string.IsNullOrWhiteSpace(dr["DisplayFormatColumnName"].ToString()) && !string.IsNullOrWhiteSpace(dr["DisplayFormat"].ToString()))
+                                    if (containsDisplayFormat && !string.IsNullOrWhiteSpace(dr["DisplayFormatColumnName"].ToString()) && !string.IsNullOrWhiteSpace(dr["DisplayFormat"].ToString()))
                                     {
                                         string displayFormatKey = string.Format("{0}#{1}", dr["DisplayFormatColumnName"], i);
                                         if (!dicDisplayFormatConditions.ContainsKey(displayFormatKey))

@@ -38,5 +38,22 @@ namespace DalraZoCore.Tests
             Assert.Equal("Fan", extensions[0].Groups[1].Items.Rows[1]["RelayTest_DeviceName"]);
             Assert.Equal("Normally closed", extensions[1].Groups[0].GroupText);
         }
+
+        [Fact]
+        public void RowConditionsAreBuiltFromASecondaryMdtWithOnlyTheReadOnlyColumn()
+        {
+            DataTable dtSecondaryMdt = new DataTable("SecondaryMDT");
+            foreach (string column in new[] { "FromRow", "ToRow", "ContainerID", "ReadonlyColumnName" })
+                dtSecondaryMdt.Columns.Add(column);
+            dtSecondaryMdt.Rows.Add("1", "2", "Heaters", "Heater_Level");
+            DataSet ds = new DataSet();
+            ds.Tables.Add(dtSecondaryMdt);
+            clsResponseCommandData commandData = new clsResponseCommandData(1, 30, null, ds);
+
+            new clsMngIns_CommandHelpers(null).PrepareDataForGUI(1, 30, false, ref commandData, new clsFarmUser { Language = "ENGLISH" });
+
+            var readOnlyConditions = (Dictionary<string, bool>)commandData.dsData.Tables["ReadOnlyConditions"].Rows[0]["dicReadOnlyConditions"];
+            Assert.Equal(new[] { "Heater_Level_1", "Heater_Level_2" }, readOnlyConditions.Keys);
+        }
     }
 }
