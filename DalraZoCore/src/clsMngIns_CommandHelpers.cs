@@ -897,7 +897,7 @@ namespace DalraZo.Core
                     //process LOV and resolve settings html template
                     DataTable dtListOfValues = GetListOfValuesAsDataTable(drRow["ListOfValues"].ToString());
                     drRow["ListOfValues_Arr"] = dtListOfValues;
-                    if (drRow["FieldType"].ToString().Trim() == "FT_CheckboxSlider")
+                    if (drRow["FieldType"].ToString().Trim() == "FT_CheckboxSlider" && dtListOfValues != null)
                     {
                         Dictionary<string, string> dicTexts = dtListOfValues.AsEnumerable().ToDictionary(row => row["Value"].ToString(), row => row["Text"].ToString());
                         if (dicTexts.ContainsKey("0")) { falseText = dicTexts["0"]; }
@@ -1342,7 +1342,7 @@ namespace DalraZo.Core
                         DataTable dtListOfValues = GetListOfValuesAsDataTable(currDrvMDT["ListOfValues"].ToString());
                         currDrColumnDefinition["ListOfValues_Arr"] = dtListOfValues;
                         if (new List<string>() {  "ft_togglebtn", "ft_onofftogglebtn" ,
-                            "ft_checkboxslider" , "ft_booleanstring" }.Any(ft => ft == fieldType))
+                            "ft_checkboxslider" , "ft_booleanstring" }.Any(ft => ft == fieldType) && dtListOfValues != null)
                         {
                             Dictionary<string, string> dicTexts = dtListOfValues.AsEnumerable().ToDictionary(row => row["Value"].ToString(), row => row["Text"].ToString());
                             if (dicTexts.ContainsKey("0"))

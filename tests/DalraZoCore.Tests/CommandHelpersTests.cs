@@ -55,5 +55,27 @@ namespace DalraZoCore.Tests
             var readOnlyConditions = (Dictionary<string, bool>)commandData.dsData.Tables["ReadOnlyConditions"].Rows[0]["dicReadOnlyConditions"];
             Assert.Equal(new[] { "Heater_Level_1", "Heater_Level_2" }, readOnlyConditions.Keys);
         }
+
+        [Fact]
+        public void ACheckboxSliderWithoutListOfValuesTakesTheOnAndOffTexts()
+        {
+            DataTable dtMdt = new DataTable("MDT");
+            foreach (string column in new[] { "ScreenTamplate", "FieldName", "FieldType", "ListOfValues", "IsReadOnly", "IsIgnored", "ContainerID", "VisibleIndex", "CellCss", "ColWidth",
+                "EditFormat", "DisplayFormat", "MinValue", "MaxValue", "DefaultValue", "DataType", "UnitType", "KeyPadType", "KeyPadTitle" })
+                dtMdt.Columns.Add(column);
+            dtMdt.Rows.Add("ST_SetPointTable", "Heating_IsOn", "FT_CheckboxSlider", "", "false", "false", "Settings", "1", "", "0", "", "", "-1", "-1", "", "", "", "", "");
+            DataSet ds = new DataSet();
+            ds.Tables.Add(dtMdt);
+            clsResponseCommandData commandData = new clsResponseCommandData(1, 30, null, ds);
+
+            new clsMngIns_CommandHelpers(null).PrepareDataForGUI(1, 30, true, ref commandData, new clsFarmUser { Language = "ENGLISH" });
+            dtMdt.Columns.Add("HeaderText");
+            dtMdt.Columns.Add("GroupName");
+            DataTable dtColumns = clsMngIns_CommandHelpers.CreateColumnsDefinitionObjects(30, false, dtMdt.DefaultView, null, null, null)["ColumnsDefinitions"];
+
+            var settingsMdt = (DataTable)commandData.dsData.Tables["DicMDTByGroup"].Rows[0]["Data"];
+            Assert.Contains("data-on-text='On' data-off-text='Off'", settingsMdt.Rows[0]["SettingsHtmlTemplateStr"].ToString());
+            Assert.Contains("<span class='toggle-label'>On</span><span class='toggle-moving'></span><span class='toggle-label'>Off</span>", dtColumns.Rows[0]["template"].ToString());
+        }
     }
 }
