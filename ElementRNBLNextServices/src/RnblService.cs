@@ -185,9 +185,9 @@ namespace Element.RNBLNext.Services
 
             var setPointAffectedTables = _MetaDataService.ControllersSetPointAffectedTablesDictionary.FirstOrDefault(kvp => kvp.Key.Contains(controller.ControllerMDTVersion.Substring(0, 4)));
 
-            if (setPointAffectedTables.Key != null)
+            if (setPointAffectedTables.Key != null && setPointAffectedTables.Value.TryGetValue(tableName, out var affectedTablesText))
             {
-                var affectedTables = setPointAffectedTables.Value[tableName].Split(',').Select(s => s.Trim()).Where(s => s.IsNotEmpty());
+                var affectedTables = affectedTablesText.Split(',').Select(s => s.Trim()).Where(s => s.IsNotEmpty());
 
                 foreach (var affectedTable in affectedTables)
                 {

@@ -18,7 +18,8 @@ namespace Element.RNBLNext.Services.Tests
     public class EngineTests
     {
         private const uint VirtualTableFile = 2u << 24, NetVersionFile = 1u << 24, SetpointsFile = (3u << 24) + (1u << 16),
-            DashboardFile = (4u << 24) + (1u << 16), ActiveAlarmsFile = (7u << 24) + (1u << 16);
+            DashboardFile = (4u << 24) + (1u << 16), ActiveAlarmsFile = (7u << 24) + (1u << 16),
+            LoginPreferencesFile = (9u << 24) + (1u << 16);
         private const int SetpointsMenu = 10;
         private static readonly object Sync = new object();
         private static clsRNBLEngine _Engine;
@@ -331,6 +332,21 @@ namespace Element.RNBLNext.Services.Tests
             {
                 await SendDataSet(before);
             }
+        }
+
+        [Fact]
+        public async Task ASetOfATableThatIsNoSetPointSucceeds()
+        {
+            ScannedFarm();
+            var table = new Base.DataStructures.DataTable("Data");
+            table.AddColumn("Language");
+            var row = table.NewRow();
+            row[0] = "1";
+            table.Add(row);
+
+            Assert.True(await _farm.Engine.RnblService.SendSetCommandAsync(Guid.NewGuid().ToString(), 11, 0, new Base.DataStructures.DataSet { table }, 40));
+
+            Assert.Equal(new byte[] { 1, 0 }, File.ReadAllBytes(Path.Combine(_farm.Unit(11), LoginPreferencesFile + ".bin")));
         }
 
         [Fact]
