@@ -413,7 +413,7 @@ Partial Public Class clsControllerManager
                                         End If
                                         TableManager.SetCacheMenuTableObject(m_intMenuInProcess, objTableObj)
                                     End If
-                                    NotifyRequestApplicant(Request, eRNBLResult.MenuNotAvailable, objTableObj.MetadataTable, Nothing, Nothing, Nothing, Nothing, 0)
+                                    NotifyRequestApplicant(Request, eRNBLResult.API_SUCCESS, objTableObj.MetadataTable, Nothing, Nothing, Nothing, Nothing, 0)
                                     'Update GUI 
                                     m_enumReadingTableProcessState = ReadWriteTablesStates.Stop_Reading
                                     ' Only clients re-read refreshable tables. The cycle
