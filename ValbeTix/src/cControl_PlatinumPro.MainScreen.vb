@@ -69,9 +69,10 @@ Partial Class cControl_PlatinumPro
                     m_objWarning.CopyData()
                     m_boolIsWarning = False
                     Utilities.WriteLoggerFile("PlatinumPro", "Warning Table", m_intControllerNumber, 0, "TableWarningFlag Is Change!", 0, config_set.DebugSet.LogMainScreenThread)
+                    Return m_objWarning
                 End If
 
-                Return m_objWarning
+                Return Nothing
             Catch ex As Exception
                 Utilities.WriteErrorToFile("PlatinumPro", "Table Warning", m_intControllerNumber, 0, ex.ToString())
                 Return Nothing
