@@ -197,7 +197,6 @@ Partial Public MustInherit Class cController
     End Sub
 
     Public Sub InitializeRequestedTableObject(ByRef _TableObj As cTable, RequestedTableLangaugeName As String)   '16.3.14
-        _TableObj = Nothing            ' create empty present of the object will enable close and reopen the screen without update with error meesage - 28.5.15
         InitiateRelatedTable()         ' initialize all table list that relate to the UI table  '16.6.14
 
         If RequestedTableLangaugeName <> "" Then  'v366
