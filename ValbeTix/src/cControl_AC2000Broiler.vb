@@ -848,8 +848,8 @@ Friend Class cControl_AC2000Broiler
             Exit Sub
         End If
 
-        dataRow(DashboardHouseFields.Room_Press_High_Alarm.ToString()) = DalnoMex.Utilities.GetValueFromGridByName(objTblPressure, "StaticPressure_Low_Alarm")
-        dataRow(DashboardHouseFields.Room_Press_Low_Alarm.ToString()) = DalnoMex.Utilities.GetValueFromGridByName(objTblPressure, "StaticPressure_High_Alarm")
+        dataRow(DashboardHouseFields.Room_Press_High_Alarm.ToString()) = DalnoMex.Utilities.GetValueFromGridByName(objTblPressure, "StaticPressure_High_Alarm")
+        dataRow(DashboardHouseFields.Room_Press_Low_Alarm.ToString()) = DalnoMex.Utilities.GetValueFromGridByName(objTblPressure, "StaticPressure_Low_Alarm")
       
     End Sub
 
