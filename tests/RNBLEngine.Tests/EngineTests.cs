@@ -184,6 +184,7 @@ namespace RNBLEngine.Tests
             Assert.Equal(DBNull.Value, platinum["Heat_Status"]);
             Assert.Equal("LangKey_Off", broiler["Heat_Status"]);
             Assert.Equal(DBNull.Value, broiler["GrowthDay"]);
+            Assert.Equal(new[] { "40", "20" }, new[] { "Room_Press_High_Alarm", "Room_Press_Low_Alarm" }.Select(c => broiler[c].ToString()));
             Assert.Contains(data.Tables["UnitTypes"].Rows.Cast<DataRow>(), r => r["TableName"].ToString() == "Houses");
             Assert.NotNull(data.Tables["Alarms"].Columns["Alarm_Message"]);
             // The site's row: the controllers of all houses, in the dashboard's fixed metric units.

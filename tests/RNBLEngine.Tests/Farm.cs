@@ -18,7 +18,7 @@ namespace RNBLEngine.Tests
     /// the serial line, InitializeFarm with the farm's houses, then OnSiteControllersReady.
     /// A touch panel starts it on its one house instead: InitializeTouch, then OnTouchReady.
     /// House 1: a Platinum Pro (type 20) whose version names its sub type 4, virtual type 1104. House 2: an AC2000 broiler (type 2) with its temperature curve
-    /// (command 10). House 3: an AC2000 breeder (type 3). House 4: an AC2000 broiler whose software
+    /// (command 10) and pressure (15). House 3: an AC2000 breeder (type 3). House 4: an AC2000 broiler whose software
     /// (7.1) the engine does not support. House 5 is not on the line. Houses 6, 7 and 8: an RSW2 (type 4),
     /// an Irrigation (type 91) and a Smart (type 61).
     /// </summary>
@@ -95,7 +95,12 @@ namespace RNBLEngine.Tests
                 // Timer settings (244): five Int16 pairs (off, on); the grid shows the last four.
                 { 244, new byte[] { 0, 0, 0, 0, 30, 0, 10, 0, 40, 0, 20, 0, 0, 0, 0, 0, 0, 0, 0, 0 } }
             });
-            Lay(2, "AC2000Broiler", new Dictionary<int, byte[]> { { 10, Curve(new float[] { 1, 30, 28, 32 }, new float[] { 7, 28, 26, 30 }) } });
+            Lay(2, "AC2000Broiler", new Dictionary<int, byte[]>
+            {
+                { 10, Curve(new float[] { 1, 30, 28, 32 }, new float[] { 7, 28, 26, 30 }) },
+                // Pressure (15), big endian: open, close, delay, then the Int16 min 10, max 50, low alarm 20, high alarm 40 and hysteresis 5, then two Singles.
+                { 15, new byte[] { 0, 0, 0, 0, 10, 0, 50, 0, 20, 0, 40, 0, 5, 0, 0, 0, 0, 0, 0, 0, 0 } }
+            });
             Lay(3, "AC2000Breeder");
             Lay(4, "AC2000Broiler", new Dictionary<int, byte[]> { { 1, ControllerSimulator.Farm.Version(0, 0, 7, 1, 0, true) } });
             Lay(6, "RSW2");
