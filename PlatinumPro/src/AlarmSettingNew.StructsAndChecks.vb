@@ -261,8 +261,9 @@ Partial Public Class AlarmSettingNew
         ' "Alarmset_Advanced_HighLowPressureDiff".
         Dim FirstLevelLocation As String = CStr(m_objCheckValidationResult.CheckValidationChanges.Rows(row_num)(0)).Split(".")(0)
         Dim error_code As CheckValidErrorCodes = CheckDefaultValidation(value)
-        ' Returns before anything is written to the copy or to help_array.
-        If error_code <> CheckValidErrorCodes.Default Then
+        ' A value that fails the default check returns before anything is written to the copy or
+        ' to help_array.
+        If error_code <> CheckValidErrorCodes.NoError Then
             Return m_objCheckValidationResult
         End If
         If value.ToString = "" Then
