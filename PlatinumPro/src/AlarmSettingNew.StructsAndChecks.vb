@@ -268,9 +268,11 @@ Partial Public Class AlarmSettingNew
         End If
         If value.ToString = "" Then
             m_objCheckValidationResult.CheckValidationChanges.Rows(row_num)(col_num) = help_array(row_num, col_num)
+            Return m_objCheckValidationResult
         End If
         If Utilities.CheckMinus(value) = False Or IsNumeric(value) = False Then
             m_objCheckValidationResult.CheckValidationChanges.Rows(row_num)(col_num) = help_array(row_num, col_num)
+            Return m_objCheckValidationResult
         End If
         Select Case FirstLevelLocation
             Case "Alarmset_Advanced_FirstDayCurveForOverflow"

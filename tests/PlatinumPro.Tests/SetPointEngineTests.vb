@@ -57,11 +57,13 @@ Public Class SetPointEngineTests
         Dim data As DataTable = Read(59)
         Assert.Equal({"7", "3"}, data.Rows.Cast(Of DataRow).Take(2).Select(Function(r) r(1).ToString).ToArray())
         ' The site checks an edited cell on its copy of the table, whose first column names each
-        ' row's field: a number goes into the changes.
+        ' row's field: a number goes into the changes, and what is not a number gives way to the
+        ' last number taken.
         Dim site As DataSet = data.DataSet.Copy()
         site.Tables("Data").Rows(0)(0) = "Alarmset_GlobalAlarmDelay"
         Dim check = Function(value As String) m_farm.Engine.CheckValidition(New CheckValidationCallArguments("test", 1, 59, value, 0, 1, site, 1)).CheckValidationChanges.Rows(0)(1).ToString
         Assert.Equal("9", check("9"))
+        Assert.Equal("9", check("x"))
 
         data.Rows(0)(1) = "9"
         Assert.Equal(eRNBLResult.API_SUCCESS, m_farm.Save(59, data.DataSet))
