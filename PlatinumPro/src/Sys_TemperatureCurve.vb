@@ -66,8 +66,8 @@ Public Class Sys_TemperatureCurve
     End Sub
     ''' <summary>
     ''' Sends this table first at offset 0, then each object in _RelatedObjects at the caller's
-    ''' offset. The first failure or exception stops the loop and returns False, so later tables are
-    ''' not sent.
+    ''' offset. A failed send of this table, or the first failure or exception in the loop, returns
+    ''' False, so later tables are not sent.
     ''' </summary>
     ' The temperature and timer settings screen sends the curve as TransmitData does.
     Public Function TransmitDataForTempTimerSettings(ByVal Primery As Byte, ByVal offset As UInt16) As Boolean
@@ -89,6 +89,8 @@ Public Class Sys_TemperatureCurve
                     Return False
                 End Try
             Next
+        Else
+            Return False
         End If
         Return True
     End Function

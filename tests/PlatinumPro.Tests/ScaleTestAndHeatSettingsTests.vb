@@ -65,4 +65,15 @@ Public Class ScaleTestAndHeatSettingsTests
         Dim objHeaters = objTable.RelatedObjects.OfType(Of Sys_VariabletHeaters).Single()
         Assert.Equal({1.5F, 2.5F, 30.0F}, {objHeaters.DiffAboveHeat, objHeaters.DiffBelowHeat, CSng(objHeaters.ResponseTime)})
     End Sub
+
+    <Fact>
+    Public Sub ACurveWhoseOwnSendFailsIsReportedAsFailed()
+        ' Offline, with no folder for the controller's files, the curve's own send fails.
+        Dim objTable As New Sys_TemperatureCurve
+        Dim objPrefs = InstallationTests.Installed(objTable, New ControllerMemory, 101, 0, 1, New cProgramConfigData(11))
+        objPrefs.IsOfflineMode = True
+        objTable.InitializeTable(objPrefs)
+        DalnoMex.modConsts.OfflineFolder = Path.Combine(TestFolders.Root, "NoOffline") & "/"
+        Assert.False(objTable.TransmitData(5, 0))
+    End Sub
 End Class
