@@ -187,13 +187,14 @@ Public Class LightDimmerComm
         If MyBase.CheckDefaultValidation(value) <> CheckValidErrorCodes.CHECK_VALID_SUCCESS Then Return m_objCheckValidationResult
 
 
-        ' Zero means no dimmer, and it is accepted without an availability check.
+        ' Zero means no dimmer, and it is accepted without an availability check. The row is
+        ' recorded as holding no dimmer, so the one it held is free for other rows.
         If value = 0 Then
 
             Dim closeCommandId As Integer
 
             closeCommandId = (From x In Me.m_strListLightDimmer
-                            Where x.Value = Me.help_array(row_num, col_num)
+                            Where x.Value = value
                             Select x.Key).ElementAtOrDefault(0)
 
             If notAvalibleLightDimmersTemp.ContainsKey(row_num) Then

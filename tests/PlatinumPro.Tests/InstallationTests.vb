@@ -32,6 +32,28 @@ Public Class InstallationTests
     End Sub
 
     <Fact>
+    Public Sub ALightDimmerClearedFromOneAddressCanBeChosenOnAnother()
+        ' Ten addresses (237), one device ID each: address 1 holds dimmer 1 of the light dimmer group
+        ' (50, two dimmers), the others none.
+        Dim intNone As Integer = NewDevicesManager().NONE_DEVICE_ID
+        Dim intDimmer As Integer = New DeviceID With {.GroupID = 50, .DeviceNumber = 0, .IOType = DeviceIOType.Other}.v
+        Dim data As Byte() = {intDimmer}.Concat(Enumerable.Repeat(intNone, 9)).SelectMany(Function(v) BitConverter.GetBytes(v)).ToArray()
+        Dim objController As New ControllerMemory
+        objController.Tables(237) = data
+        Dim objTable As New LightDimmerComm
+        objTable.InitializeTable(Installed(objTable, objController, 237, data.Length, 1, New cProgramConfigData(11), Devices(New Dictionary(Of Short, Short) From {{50, 2}})))
+        objTable.TableSize = data.Length
+        Assert.True(objTable.ReadData(5))
+        objTable.CopyData(DataDirection.DATA_TO_PC)
+        Dim dt As DataTable = ClimateProgramTests.Grid(objTable).TheDataTable
+        Assert.Equal("1", dt.Rows(0)(1).ToString)
+
+        ' Clearing address 1 frees dimmer 1, so address 2 takes it as asked.
+        Assert.Equal("0", objTable.CheckValidation("0", 0, 1, dt).CheckValidationChanges.Rows(0)(1).ToString)
+        Assert.Equal("1", objTable.CheckValidation("1", 1, 1, dt).CheckValidationChanges.Rows(1)(1).ToString)
+    End Sub
+
+    <Fact>
     Public Sub TheInstallationDataIsReadAndOnlyTheUnitsAndModesAreSentBack()
         ' Memory version 16 (39 bytes): zero pressure, WOD reduce and initial birds (4 bytes each), level
         ' control (2), then one byte a field from the temperature unit (14) to the reminder flag (38).
