@@ -159,6 +159,10 @@ Public Class Sys_VentAndCurtainLevelsTableVer7
         Dim Attic_To_Level As Byte
         Dim Inlet2_Level() As Byte
         Dim Temp_Choice As Byte
+        ' Not in the version 7 record, so CopyDataVer7 leaves them out; the standard grid shows and
+        ' keeps them here only.
+        Dim Inlet2_Calib As Byte
+        Dim Power_Up_Calib As Byte
 
         ''' <summary>
         ''' Vent is the upper bound, so each array holds Vent + 1 elements.

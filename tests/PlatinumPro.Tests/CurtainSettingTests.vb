@@ -40,4 +40,25 @@ Public Class CurtainSettingTests
         Assert.Equal(data, objController.Tables(&H6E))
     End Sub
 
+    <Fact>
+    Public Sub TheVersion7CurtainSetupShowsItsStandardRows()
+        ' A Platinum Pro (two vents: one day and level pair) in standard vent mode: the zone inlet
+        ' block (14 bytes), attic temperatures 18 and 30, tunnel fan 1 as the attic stop fan, day 5,
+        ' no curtain stop fan, attic times 08:00 to 20:00, then the bytes up to the temperature choice.
+        Dim intFan As Integer = New DeviceID With {.GroupID = 5, .DeviceNumber = 0, .IOType = DeviceIOType.Relay}.v
+        Dim data As Byte() = New Byte(13) {}.Concat(BitConverter.GetBytes(18.0F)).Concat(BitConverter.GetBytes(30.0F)).Concat(BitConverter.GetBytes(intFan)) _
+            .Concat({5S, 0S, 480S, 1200S}.SelectMany(Function(v) BitConverter.GetBytes(v))).Concat(New Byte(5) {}).ToArray()
+        Dim objController As New ControllerMemory
+        objController.Tables(110) = data
+        Dim objTable As New Sys_VentAndCurtainLevelsTableVer7
+        Dim objDevices = InstallationTests.Devices(New Dictionary(Of Short, Short) From {{5, 2}, {6, 4}})
+        objTable.InitializeTable(InstallationTests.Installed(objTable, objController, 110, data.Length, 1, New cProgramConfigData(24), objDevices))
+        objTable.TableSize = data.Length
+        objTable.VentMode = VentMode.STANDARD
+        Assert.True(objTable.ReadData(5))
+        objTable.CopyData(DataDirection.DATA_TO_PC)
+        Dim dg = ClimateProgramTests.Grid(objTable)
+        Assert.Equal({"18", "30", "08:00", "20:00", "TunnelFan"}, Enumerable.Range(4, 5).Select(Function(r) dg(r, 1).ToString).ToArray())
+    End Sub
+
 End Class
