@@ -280,7 +280,7 @@ Partial Public Class AlarmSettingNew
                 ' keep that spacing. Raising the first day to 30 while the last day is 25 makes
                 ' the last day 30 too.
                 Dim LastDayWithoutMalFunction As Object = TableDataBeforeChange.Rows(row_num + 2)(col_num)
-                If value > LastDayWithoutMalFunction Then
+                If Val(value) > Val(LastDayWithoutMalFunction) Then
                     m_objCheckValidationResult.CheckValidationChanges.Rows(row_num + 2)(col_num) = value
                 End If
 
@@ -289,7 +289,7 @@ Partial Public Class AlarmSettingNew
                 ' The shutdown pressure diff is read from the row directly below. It is raised to
                 ' match, in line with the minimum GetMinMaxValue gives the shutdown row.
                 Dim ShutDownPressureDiff As Object = TableDataBeforeChange.Rows(row_num + 1)(col_num)
-                If value > ShutDownPressureDiff Then
+                If Val(value) > Val(ShutDownPressureDiff) Then
                     m_objCheckValidationResult.CheckValidationChanges.Rows(row_num + 1)(col_num) = value
 
                 End If

@@ -64,6 +64,10 @@ Public Class SetPointEngineTests
         Dim check = Function(value As String) m_farm.Engine.CheckValidition(New CheckValidationCallArguments("test", 1, 59, value, 0, 1, site, 1)).CheckValidationChanges.Rows(0)(1).ToString
         Assert.Equal("9", check("9"))
         Assert.Equal("9", check("x"))
+        ' The first overflow day raises the last one, two rows down, only when it is later.
+        site.Tables("Data").Rows(0)(0) = "Alarmset_Advanced_FirstDayCurveForOverflow"
+        site.Tables("Data").Rows(2)(1) = "25"
+        Assert.Equal("25", m_farm.Engine.CheckValidition(New CheckValidationCallArguments("test", 1, 59, "9", 0, 1, site, 1)).CheckValidationChanges.Rows(2)(1).ToString)
 
         data.Rows(0)(1) = "9"
         Assert.Equal(eRNBLResult.API_SUCCESS, m_farm.Save(59, data.DataSet))
