@@ -26,7 +26,7 @@ Public Enum CheckValidErrorCodes
     CheckValue_GeneralError = -9989
     clean_exit_with_no_error = EC_NoError
     CustomMessage = -9988
-    [Default] = -9987
+    [Default] = EC_NoError
     DEVICE_NOT_DEFINED = EC_NotDefined
     DEVICE_SELECTED_IN_OTHER_PLACE = EC_DeviceAssigned
     EmptyCell = EC_EmptyCell

@@ -263,7 +263,7 @@ Partial Public Class AlarmSettingNew
         Dim error_code As CheckValidErrorCodes = CheckDefaultValidation(value)
         ' A value that fails the default check returns before anything is written to the copy or
         ' to help_array.
-        If error_code <> CheckValidErrorCodes.NoError Then
+        If error_code <> CheckValidErrorCodes.Default Then
             Return m_objCheckValidationResult
         End If
         If value.ToString = "" Then
