@@ -73,7 +73,12 @@ Public Class ScaleTestAndHeatSettingsTests
         Dim objPrefs = InstallationTests.Installed(objTable, New ControllerMemory, 101, 0, 1, New cProgramConfigData(11))
         objPrefs.IsOfflineMode = True
         objTable.InitializeTable(objPrefs)
+        Dim strOldFolder As String = DalnoMex.modConsts.OfflineFolder
         DalnoMex.modConsts.OfflineFolder = Path.Combine(TestFolders.Root, "NoOffline") & "/"
-        Assert.False(objTable.TransmitData(5, 0))
+        Try
+            Assert.False(objTable.TransmitData(5, 0))
+        Finally
+            DalnoMex.modConsts.OfflineFolder = strOldFolder
+        End Try
     End Sub
 End Class
