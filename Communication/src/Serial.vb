@@ -123,8 +123,10 @@ Friend Class Serial : Inherits BaseTransport
         ' Nothing for an Integer is 0, so 0 falls back to m_intBaudRate.
         Device.BaudRate = IIf(baudRate = Nothing, m_intBaudRate, baudRate)
 
-' In touch mode, open failures other than IOException close the port and retry with no limit. A
+' In touch mode, a port found open is closed and opened again, and other failures except
+' IOException close the port and retry once a second until the connect's wait time has passed. A
 ' missing port never retries.
+        Dim dtmReOpenUntil As Date = Date.Now.AddMilliseconds(m_intWaitTimeForEstablishConnection)
 ReOpen:
         Try
             Device.Open()
@@ -145,7 +147,8 @@ ReOpen:
             m_enumErrorCode = TransporterErrorsCodes.TE_ComPortAlreadyOpen
             Log(String.Format("[OpenPort],[{0}]", ex.ToString), True, False)
             Device.Close()
-            If m_isTouch = True Then
+            If m_isTouch = True AndAlso Date.Now < dtmReOpenUntil Then
+                Threading.Thread.Sleep(1000)
                 GoTo ReOpen
             End If
             Return False
@@ -313,8 +316,9 @@ ReOpen:
                                       Optional ByVal _ServerURL As String = "", _
                                       Optional ByVal _ServerAccessPortNumber As Integer = -1, Optional ByVal isTouch As Boolean = False) As Boolean
 
-        ' Must be set before OpenPort, because it controls the open retry.
+        ' Both must be set before OpenPort, because they control the open retry.
         m_isTouch = isTouch
+        m_intWaitTimeForEstablishConnection = _WaitTimeForEstablishConnection
         Me.OpenPort(_PortName, _BaudRate)
 
         ' Success is judged by the port state, not by the OpenPort result. ConnectionProcessComplete is raised in
