@@ -58,9 +58,10 @@ Public Class ConnectDeviceToDeviceTableBaseClass
 
     Public Overrides Sub InitializeTable(ByVal TablePreferncesSet As Object, Optional ByVal RelatedObjects As List(Of Object) = Nothing)
         MyBase.InitializeTable(TablePreferncesSet, RelatedObjects)
-        ' Record size comes from the structure layout, and the total buffer size is rows times
-        ' record size. For example, 10 rows need 10 × m_intRecordSize bytes.
-        m_intRecordSize = Len(m_structTableSetup.mStructDatacesChangeData)
+        ' Record size comes from the structure layout less the feed type, which this table neither
+        ' reads nor writes, and the total buffer size is rows times record size. For example, 10
+        ' rows need 10 × m_intRecordSize bytes.
+        m_intRecordSize = Len(m_structTableSetup.mStructDatacesChangeData) - Len(m_structTableSetup.mStructDatacesChangeData.mFeedType)
         m_listExistSlaveDevicesNumber = New SortedSet(Of Short)(m_objDevicesGroupsManager.GroupDevicesNumbers(m_strSlaveDeviceGroupName, m_enumSlaveDeviceCardKind, True))
         ' Every existing slave starts as available. Receiving then removes the slaves that rows
         ' already use.
