@@ -261,8 +261,8 @@ Public Class WaterAndFeedBreederVer24
 
         m_intIndex = 1
 
-        ' One Try covers all rows. A failure in any row stops writing the rest, leaves the
-        ' buffer partly filled and reports nothing.
+        ' One Try covers all rows. A failure in any row stops writing the rest and is passed on
+        ' to the caller, which reports the transmit as failed.
         Try
 
             For l_sntRowCounter As Int32 = 0 To TOTAL_ROWS - 1
@@ -285,7 +285,7 @@ Public Class WaterAndFeedBreederVer24
             Next
 
         Catch ex As Exception
-
+            Throw
         End Try
     End Sub
 
