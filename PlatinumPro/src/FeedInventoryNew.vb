@@ -83,13 +83,13 @@ Public Class FeedInventoryNew
                     m_listObjSiloData(j) = m_structFeedInventorySilo
                 Next
             Else
-                ' Each pending entry replaces only the weight of the record under its key.
-                ' DeviceID and SiloChannel are kept.
+                ' Each pending change, entered in the shown weight unit, is added to the weight of
+                ' the record under its key. DeviceID and SiloChannel are kept.
                 For Each item In m_listTotalFeedInventorySilo
                     m_structFeedInventorySilo = New structFeedInventorySilo
                     m_structFeedInventorySilo.DeviceID = m_listObjSiloData(item.Key).DeviceID
                     m_structFeedInventorySilo.SiloChannel = m_listObjSiloData(item.Key).SiloChannel
-                    m_structFeedInventorySilo.SiloWeight = item.Value
+                    m_structFeedInventorySilo.SiloWeight = m_listObjSiloData(item.Key).SiloWeight + WeightToTransmit(item.Value)
                     m_listObjSiloData(item.Key) = m_structFeedInventorySilo
                 Next
             End If
