@@ -1761,6 +1761,11 @@ namespace DalnoMex
 
                 FileSystem.WriteAllText(target_main_file, MainFileLines + Environment.NewLine, true, enc);
             }
+            else
+            {
+                AlarmsFileLines += ValuesLine + ControllerAlarmData;
+                FileSystem.WriteAllText(target_alarm_file, AlarmsFileLines + Environment.NewLine, true, enc);
+            }
 
         }
         public static bool CSVCollectFileExist(string NameOfFileToCheck, bool DeleteExist = false)
@@ -1789,6 +1794,7 @@ namespace DalnoMex
                 if (DeleteExist)
                 {
                     FileSystem.DeleteFile(NameOfFileToCheck);
+                    return false;
                 }
             }
             else
