@@ -1124,7 +1124,7 @@ namespace DalraZo.Core
 
                     // build screen container id, container is defined by tab
                     //try to look for selected tab
-                    clsPageContentItem tabItem = currMenuItemObj.PageObj.lsElement.Find(item => item.Type == eContentType.Tab && item.Param.ContainsKey("TabsCommands") && item.Param.ContainsKey("TabsContainers"));
+                    clsPageContentItem tabItem = currMenuItemObj?.PageObj?.lsElement.Find(item => item.Type == eContentType.Tab && item.Param.ContainsKey("TabsCommands") && item.Param.ContainsKey("TabsContainers"));
                     if (tabItem != null)
                     {
                         string[] tabCommandsLsStr = tabItem.Param["TabsCommands"].ToString().Split('#');
@@ -1142,7 +1142,7 @@ namespace DalraZo.Core
                     //no tabs.. try to look for selected table
                     else
                     {
-                        screenContainerID = currMenuItemObj.PageObj.lsElement
+                        screenContainerID = currMenuItemObj?.PageObj?.lsElement
                             .Where(item => item.Type == eContentType.Table || item.Type == eContentType.Table_History)
                             .Select(item => item.Param["ID"].ToString())
 
@@ -1163,7 +1163,7 @@ namespace DalraZo.Core
                     }
 
                     // handle case of second references if page contain complex table and not definetion in field level
-                    if (currMenuItemObj.PageObj.lsElement.Any(item => item.Type == eContentType.Table_History) && currDataObj.dsData.Tables.Contains("SecondaryMDT") &&
+                    if (currMenuItemObj?.PageObj != null && currMenuItemObj.PageObj.lsElement.Any(item => item.Type == eContentType.Table_History) && currDataObj.dsData.Tables.Contains("SecondaryMDT") &&
                         currDataObj.dsData.Tables["SecondaryMDT"].Rows.Count > 0 && currDataObj.dsData.Tables.Contains("Data")) 
                     {
                         // handle readonly - If the screen is a complex table screen, all rows a grouped by secondary MDT definition

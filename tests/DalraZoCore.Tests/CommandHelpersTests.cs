@@ -77,5 +77,28 @@ namespace DalraZoCore.Tests
             Assert.Contains("data-on-text='On' data-off-text='Off'", settingsMdt.Rows[0]["SettingsHtmlTemplateStr"].ToString());
             Assert.Contains("<span class='toggle-label'>On</span><span class='toggle-moving'></span><span class='toggle-label'>Off</span>", dtColumns.Rows[0]["template"].ToString());
         }
+
+        [Fact]
+        public void AMenuTableOfAHouseWithoutItsMenuLayoutGetsItsColumns()
+        {
+            DataTable dtMdt = new DataTable("MDT");
+            foreach (string column in new[] { "ScreenTamplate", "FieldName", "HeaderText", "GroupName", "FieldType", "ListOfValues", "IsReadOnly", "IsIgnored", "ContainerID", "VisibleIndex", "CellCss", "ColWidth",
+                "EditFormat", "DisplayFormat", "MinValue", "MaxValue", "DefaultValue", "DataType", "UnitType", "KeyPadType", "KeyPadTitle" })
+                dtMdt.Columns.Add(column);
+            dtMdt.Rows.Add("ST_MenuTable", "Day", "Day", "", "FT_Number", "", "true", "false", "Table1", "1", "", "0", "", "", "-1", "-1", "", "", "", "", "");
+            DataTable dtData = new DataTable("Data");
+            dtData.Columns.Add("Day");
+            dtData.Rows.Add("7");
+            DataSet ds = new DataSet();
+            ds.Tables.Add(dtMdt);
+            ds.Tables.Add(dtData);
+            clsResponseCommandData commandData = new clsResponseCommandData(1, 48, null, ds);
+
+            new clsMngIns_CommandHelpers(null).PrepareDataForGUI(1, 48, false, ref commandData, new clsFarmUser { Language = "ENGLISH" });
+
+            DataRow grid = Assert.Single(commandData.dsData.Tables["GridTables"].Rows.Cast<DataRow>());
+            Assert.Equal("Day", ((DataTable)grid["ColumnsDefinitions"]).Rows[0]["field"]);
+            Assert.Equal("7", ((DataTable)grid["Data"]).Rows[0]["Day"]);
+        }
     }
 }
