@@ -235,8 +235,8 @@ Public Class cUnits
         Const INVALID = 10000
         Const UNDEFINED = 10100
 
-        ' ShowFZero wins over everything, including the sentinels, and always gives "0".
-        If ShowFZero Then
+        ' With ShowFZero a raw 0 in Fahrenheit is shown as "0" instead of being converted.
+        If ShowFZero And temp_unit = DalnoMex.TempUnits.Fahrenheit And temp = 0 Then
             Return "0"
         ElseIf temp = INVALID Then
             Return "- - -"

@@ -246,6 +246,8 @@ Public Class TableTests
         ' An entered 0 F is sent as 0, and the sentinels are shown as text.
         Assert.Equal(0.0F, objTable.TempToTransmit(0))
         Assert.Equal("- - -", objTable.TempToView(10000))
+        ' ShowFZero keeps a raw 0 at "0" and converts every other temperature.
+        Assert.Equal({"0", "158"}, {objTable.TempToView(0, True), objTable.TempToView(70, True)})
         objPrefs.TemperatureUnit = TempUnits.Celsius
         Assert.Equal("25", objTable.TempToView(25))
     End Sub
