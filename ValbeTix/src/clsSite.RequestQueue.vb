@@ -433,7 +433,8 @@ Partial Friend Class clsSite
         Try
 
             ' This loop has no normal exit; it ends only through an exception, and cancellation
-            ' arrives as one and is logged like any other error.
+            ' arrives as one and is logged like any other error. Any other failure starts the
+            ' task again, as the touch task does.
             While (1)
 
                 token.ThrowIfCancellationRequested
@@ -476,6 +477,7 @@ Partial Friend Class clsSite
             End While
         Catch ex As Exception
             WriteErrorToFile("clsSite", "WebMainScreenRequestManager", ERROR_LEVELS.med, 0, ex.ToString())
+            If Not token.IsCancellationRequested Then RaiseEvent RestartMainScreenProcess()
         End Try
 
     End Sub
