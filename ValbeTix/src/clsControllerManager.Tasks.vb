@@ -457,9 +457,18 @@ Partial Public Class clsControllerManager
         ' m_disposed makes repeated Dispose calls do nothing.
         If Not m_disposed Then
             ' The request loop ends on m_disposed; its task must have ended before it is disposed.
+            ' A request or cache task still running is cancelled and awaited for the same reason.
             m_disposed = True
             If disposing Then
                 m_mainRequestTask?.Wait()
+                m_tokenSource?.Cancel()
+                m_cacheTokenSource?.Cancel()
+                For Each objTask As Task In {m_objTask, m_objUpdateCacheTask}
+                    Try
+                        objTask?.Wait()
+                    Catch ex As AggregateException
+                    End Try
+                Next
                 ' Dispose managed objects.
                 m_backCurrentTableObj?.Dispose()
                 m_mainRequestTask?.Dispose()

@@ -39,4 +39,23 @@ Public Class RequestsTests
             Assert.False(objSave.IsCanceled, Kind.ToString())
         Next
     End Sub
+
+    ''' <summary>
+    ''' The site disposes a house whose cache refresh still runs; the refresh checks its token
+    ''' between the controller reads, as UpdateCache does.
+    ''' </summary>
+    <Fact>
+    Public Sub AHouseDisposedWhileItsCacheRefreshRunsStopsItFirst()
+        config_set = New Config
+        EventManagerObj = New clsEventsManager
+        Dim inner As BindingFlags = BindingFlags.NonPublic Or BindingFlags.Instance
+        Dim objHouse As New clsControllerManager(3, Nothing, Nothing, eInterfaceConfiguration.VELVONO_NET, 10)
+        Dim Token = CType(GetType(clsControllerManager).GetField("m_cacheCancellationToken", inner).GetValue(objHouse), CancellationToken)
+        Dim objCache As Task = Task.Run(Sub() Token.WaitHandle.WaitOne(10000))
+        GetType(clsControllerManager).GetField("m_objUpdateCacheTask", inner).SetValue(objHouse, objCache)
+
+        objHouse.Dispose()
+
+        Assert.True(objCache.IsCompleted)
+    End Sub
 End Class
