@@ -716,6 +716,7 @@ Partial Public Class clsRNBLEngine : Implements IDisposable
 	''' Any failure while building or queuing the search request is dropped without a log entry.
 	''' </summary>
 	Public Sub Search(ByVal Arguments As SearchCallArguments)
+		SyncLock m_objRequestDetails
 		ResetRequest()
 		m_objRequestDetails.SetDetails(Arguments.RequestID, Arguments.TokenID, eRequestTypes.RT_GET, eRequestKind.Search, _
 									   ePriority.Regular, ePersonality.European, Lang.English, Arguments.HousesNumberToFind)
@@ -725,11 +726,13 @@ Partial Public Class clsRNBLEngine : Implements IDisposable
 		Catch ex As Exception
 
 		End Try
+		End SyncLock
 
 
 	End Sub
 
 	Public Sub SearchRange(ByVal Arguments As SearchRangeCallArguments)
+		SyncLock m_objRequestDetails
 		ResetRequest()
 		' The maximum number of houses on site travels in the menu ID slot (_IDRequested), and the
 		' houses to search in Value. With no house list, the request targets house 1.
@@ -741,6 +744,7 @@ Partial Public Class clsRNBLEngine : Implements IDisposable
 		Catch ex As Exception
 			WriteErrorToFile("clsRNBLEngine", "SearchRange", 0, 0, ex.ToString, 0, False)
 		End Try
+		End SyncLock
 	End Sub
 
 #End Region
@@ -795,6 +799,7 @@ Partial Public Class clsRNBLEngine : Implements IDisposable
 															Arguments.ResponseCallback)
 		WriteLoggerFile("clsRNBLEngine", "GetControllerLayout", 0, 0, $"{System.DateTime.Now.ToString("HH:mm:ss.fff")} - Recieved GetControllerLayout request with the following params: {requestDescription}", 0, config_set.DebugSet.LogRequestResponse, True, "RequestLog", True, True)
 		Dim startTime As DateTime = System.DateTime.Now
+		SyncLock m_objRequestDetails
 		ResetRequest()
 		' The house number is passed in the menu ID slot, and the house is also the only target.
 		m_objRequestDetails.SetDetails(Arguments.RequestID, Arguments.TokenID, eRequestTypes.RT_GET, eRequestKind.ControllerMenuLayout, _
@@ -805,6 +810,7 @@ Partial Public Class clsRNBLEngine : Implements IDisposable
 		Catch ex As Exception
 			WriteErrorToFile("clsRNBLEngine", "GetControllerLayout", 0, 0, $"Failed creating a new request and adding to queue. Exception: {ex}")
 		End Try
+		End SyncLock
 		Dim finishTime As DateTime = System.DateTime.Now
 		' Only the time to build and queue the request is measured here, not the time until the
 		' response arrives.
@@ -812,6 +818,7 @@ Partial Public Class clsRNBLEngine : Implements IDisposable
 	End Sub
 
 	Public Sub GetControllersLayouts(ByVal Arguments As GetControllersMenuLayoutCallArguments)
+		SyncLock m_objRequestDetails
 		ResetRequest()
 		m_objRequestDetails.SetDetails(Arguments.RequestID, Arguments.TokenID, eRequestTypes.RT_GET, eRequestKind.ControllersMenuLayout, _
 									   ePriority.High, ePersonality.Israeli, Arguments.ClientLanguageIndex, Arguments.TargetHousesNumber, _RequestRoomNumber:=Arguments.TargetRoomNumber)
@@ -821,6 +828,7 @@ Partial Public Class clsRNBLEngine : Implements IDisposable
 		Catch ex As Exception
 			WriteErrorToFile("clsRNBLEngine", "GetControllersLayouts", 0, 0, $"Failed creating a new request and adding to queue. Exception: {ex}")
 		End Try
+		End SyncLock
 	End Sub
 
 #End Region
@@ -897,6 +905,7 @@ Partial Public Class clsRNBLEngine : Implements IDisposable
 										  IsBoomRunning = Not IsBoomRunning
 										  Do
 											  WriteLoggerFile(RNBL_TOKENID, "GetMainScreenForEmbedded", 0, 0, "Is Boom Running " & IsBoomRunning, 0, True, False, "", False, True)
+											  SyncLock m_objRequestDetails
 											  ResetRequest()
 											  Dim _aryTargetHouses As List(Of Integer) = (New Integer() {Arguments.TargetHouseNumber}).ToList()
 
@@ -910,6 +919,7 @@ Partial Public Class clsRNBLEngine : Implements IDisposable
 											  Catch ex As Exception
 
 											  End Try
+											  End SyncLock
 											  ' Cancellation is checked after each request is
 											  ' queued, so one more request may go out after
 											  ' cancelling. The resulting
@@ -980,6 +990,7 @@ Partial Public Class clsRNBLEngine : Implements IDisposable
 
 		WriteLoggerFile("clsRNBLEngine", "Save", 0, 0, $"{System.DateTime.Now.ToString("HH:mm:ss.fff")} - Recieved Save request with the following params: {requestDescription}", 0, config_set.DebugSet.LogRequestResponse, True, "RequestLog", True, True)
 
+		SyncLock m_objRequestDetails
 		ResetRequest()
 		' Save uses Realtime priority and copies the DataSet, so the caller may reuse its own copy
 		' after this call.
@@ -991,6 +1002,7 @@ Partial Public Class clsRNBLEngine : Implements IDisposable
 		Catch ex As Exception
 			WriteErrorToFile("clsRNBLEngine", "Save", 0, 0, $"Failed creating a new request and adding to queue. Exception: {ex}")
 		End Try
+		End SyncLock
 	End Sub
 
 #End Region
@@ -1011,6 +1023,7 @@ Partial Public Class clsRNBLEngine : Implements IDisposable
 		' The request goes only to suitable houses, with the source house passed to CreateRequest.
 		' No request is sent when no house is suitable.
 		If m_objSite.m_listSuitableHouses.Count <> 0 Then
+			SyncLock m_objRequestDetails
 			ResetRequest()
 
 			m_objRequestDetails.SetDetails(Arguments.RequestID, Arguments.TokenID, eRequestTypes.RT_UPDATE, eRequestKind.SendToAll, _
@@ -1022,6 +1035,7 @@ Partial Public Class clsRNBLEngine : Implements IDisposable
 			Catch ex As Exception
 				WriteErrorToFile("clsRNBLEngine", "SendToAll", 0, 0, $"Failed creating a new request and adding to queue. Exception: {ex}")
 			End Try
+			End SyncLock
 		End If
 	End Sub
 
@@ -1037,6 +1051,7 @@ Partial Public Class clsRNBLEngine : Implements IDisposable
 #Region "StopSiren"
 
 	Public Sub StopSiren(ByVal Arguments As StopSirenCallArguments)
+		SyncLock m_objRequestDetails
 		ResetRequest()
 		m_objRequestDetails.SetDetails(Arguments.RequestID, Arguments.TokenID, eRequestTypes.RT_UPDATE, eRequestKind.StopSiren, _
 									   ePriority.High, ePersonality.European, Arguments.ClientLanguageIndex, New List(Of Integer)(New Integer() {Arguments.HouseNumber}), _RequestRoomNumber:=Arguments.TargetRoomNumber)
@@ -1046,6 +1061,7 @@ Partial Public Class clsRNBLEngine : Implements IDisposable
 		Catch ex As Exception
 			WriteErrorToFile("clsRNBLEngine", "StopSiren", 0, 0, $"Failed creating a new request and adding to queue. Exception: {ex}")
 		End Try
+		End SyncLock
 	End Sub
 
 #End Region
@@ -1059,6 +1075,7 @@ Partial Public Class clsRNBLEngine : Implements IDisposable
 														 Arguments.ResponseCallback)
 		WriteLoggerFile("clsRNBLEngine", "GetSiteControllersInfo", 0, 0, $"{System.DateTime.Now.ToString("HH:mm:ss.fff")} - Recieved GetSiteControllersInfo request with the following params: {requestDescription}", 0, config_set.DebugSet.LogRequestResponse, True, "RequestLog", True, True)
 
+		SyncLock m_objRequestDetails
 		ResetRequest()
 		m_objRequestDetails.SetDetails(Arguments.RequestID, Arguments.TokenID, eRequestTypes.RT_GET, eRequestKind.SiteControllersInfo, _
 									   ePriority.High, ePersonality.Israeli, CType(0, Lang), Nothing, 0)
@@ -1068,6 +1085,7 @@ Partial Public Class clsRNBLEngine : Implements IDisposable
 		Catch ex As Exception
 			WriteErrorToFile("clsRNBLEngine", "GetSiteControllersInfo", 0, 0, $"Failed creating a new request and adding to queue. Exception: {ex}")
 		End Try
+		End SyncLock
 	End Sub
 
 #End Region
@@ -1083,6 +1101,7 @@ Partial Public Class clsRNBLEngine : Implements IDisposable
 														 Arguments.ResponseCallBack)
 		WriteLoggerFile("clsRNBLEngine", "GetControllerStatus", 0, 0, $"{System.DateTime.Now.ToString("HH:mm:ss.fff")} - Recieved GetControllerStatus request with the following params: {requestDescription}", 0, config_set.DebugSet.LogRequestResponse, True, "RequestLog", True, True)
 
+		SyncLock m_objRequestDetails
 		ResetRequest()
 		Dim TargetHouses As List(Of Integer) = (New Integer() {Arguments.TargetHouseNumber}).ToList()
 		m_objRequestDetails.SetDetails(Arguments.RequestID, Arguments.TokenID, eRequestTypes.RT_GET, eRequestKind.ControllerStatus, _
@@ -1095,6 +1114,7 @@ Partial Public Class clsRNBLEngine : Implements IDisposable
 		Catch ex As Exception
 			WriteErrorToFile("clsRNBLEngine", "GetControllerStatus", 0, 0, $"Failed creating a new request and adding to queue. Exception: {ex}")
 		End Try
+		End SyncLock
 
 	End Sub
 
