@@ -407,11 +407,11 @@ Partial Friend Class clsSite
                                 If intNumberOfControllerInAlarm = 0 Then
                                     curHouse(DashboardHouseFields.PERCENT_ROOMS_IN_ALARM.ToString) = "N/A"
                                 Else
-                                    ' The house percentage is the house's share of the site-wide
-                                    ' alarm count, not of its own rooms. Example: 2 of the site's
-                                    ' 8 in alarm gives 25. If this house's alarm count is DBNull,
-                                    ' CInt throws and the remaining houses are skipped.
-                                    curHouse(DashboardHouseFields.PERCENT_ROOMS_IN_ALARM.ToString) = (CInt(curHouse(DashboardHouseFields.NUMBER_OF_ROOMS_IN_ALARM.ToString)) / intNumberOfControllerInAlarm * 100)
+                                    ' The house percentage is the share of its own active rooms
+                                    ' in alarm. Example: 1 of its 4 rooms in alarm gives 25. If
+                                    ' this house's alarm count is DBNull, CInt throws and the
+                                    ' remaining houses are skipped.
+                                    curHouse(DashboardHouseFields.PERCENT_ROOMS_IN_ALARM.ToString) = (CInt(curHouse(DashboardHouseFields.NUMBER_OF_ROOMS_IN_ALARM.ToString)) / CInt(curHouse(DashboardHouseFields.NUMBER_OF_ACTIVE_ROOMS.ToString)) * 100)
                                 End If
                             End If
                         Next
