@@ -288,9 +288,10 @@ Public Enum DashboardGlobalFields
     AccumulatedVolume = 3
     GlobalTemperatureAverageOutside = 4
     NUMBER_CONTROLLERS_IN_ALARM = 5
-    PERCENT_CONTROLLERS_IN_ALARM = 6
+    TOTAL_CONTROLLERS = 6
     SumVolume = 7
-    TOTAL_CONTROLLERS = 8
+    ' After the two columns that its share is worked out from (clsSite.FillGlobalDashboard).
+    PERCENT_CONTROLLERS_IN_ALARM = 8
 End Enum
 
 Public Enum DashboardAlarmFields

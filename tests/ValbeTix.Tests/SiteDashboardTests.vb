@@ -44,6 +44,8 @@ Public Class SiteDashboardTests
             Dim Percent = Function(Number As Integer) dsResult.Tables("Houses").Select("House_Number = '" & Number & "'")(0)(DashboardHouseFields.PERCENT_ROOMS_IN_ALARM.ToString).ToString()
             Assert.Equal("25", Percent(1))
             Assert.Equal("100", Percent(2))
+            ' the site's share of its rooms in alarm: 3 of 6
+            Assert.Equal("50", dsResult.Tables("Global").Rows(0)(DashboardGlobalFields.PERCENT_CONTROLLERS_IN_ALARM.ToString).ToString())
         End Using
     End Sub
 End Class
