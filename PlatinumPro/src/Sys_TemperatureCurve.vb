@@ -1261,9 +1261,11 @@ Public Class Sys_TemperatureCurve
                 .Min_Heater = CType(Utilities.GetValueFromGridByName(dg_table, "SysPar_TempCurv_Min_Heater", 0, 0), Byte)
 
                 ' m_objSysCycleHeater is created only from memory version 11 on.
-                m_objSysCycleHeater.Low_Diff = DiffToTransmit(Utilities.GetValueFromGridByName(dg_table, "SysPar_CycleHeater_Low_Diff", 0, 0))
-                m_objSysCycleHeater.High_Diff = DiffToTransmit(Utilities.GetValueFromGridByName(dg_table, "SysPar_CycleHeater_High_Diff", 0, 0))
-                m_objSysCycleHeater.Min_On_Time = CType(Utilities.GetValueFromGridByName(dg_table, "SysPar_CycleHeater_Min_On_Time", 0, 0), Int32)
+                If m_intMemoryVersion >= 11 Then
+                    m_objSysCycleHeater.Low_Diff = DiffToTransmit(Utilities.GetValueFromGridByName(dg_table, "SysPar_CycleHeater_Low_Diff", 0, 0))
+                    m_objSysCycleHeater.High_Diff = DiffToTransmit(Utilities.GetValueFromGridByName(dg_table, "SysPar_CycleHeater_High_Diff", 0, 0))
+                    m_objSysCycleHeater.Min_On_Time = CType(Utilities.GetValueFromGridByName(dg_table, "SysPar_CycleHeater_Min_On_Time", 0, 0), Int32)
+                End If
 
                 ' This parses as (version <> 6 And not 12CX) AndAlso not LG, the same condition as
                 ' in InsertDataToTableRows.

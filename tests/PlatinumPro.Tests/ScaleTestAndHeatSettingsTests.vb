@@ -64,6 +64,17 @@ Public Class ScaleTestAndHeatSettingsTests
         objTable.UpdateStructFromDataTable(dg)
         Dim objHeaters = objTable.RelatedObjects.OfType(Of Sys_VariabletHeaters).Single()
         Assert.Equal({1.5F, 2.5F, 30.0F}, {objHeaters.DiffAboveHeat, objHeaters.DiffBelowHeat, CSng(objHeaters.ResponseTime)})
+
+        ' Memory version 10 has no cycle heater; the same grid saves there too.
+        Dim objOld As New Sys_TemperatureCurve
+        Dim objOldPrefs = InstallationTests.Installed(objOld, New ControllerMemory, 101, 0, 1, New cProgramConfigData(10))
+        objOldPrefs.ControllerCommandsSet.Add(XElement.Parse("<Command_166><ID>166</ID><Size>18</Size><Version>3</Version></Command_166>"))
+        objOld.InitializeTable(objOldPrefs)
+        objOld.VentMode = VentMode.Ventilation
+        objOld.HeatMode = VarHeatMode.Proportional
+        objOld.UpdateStructFromDataTable(dg)
+        objHeaters = objOld.RelatedObjects.OfType(Of Sys_VariabletHeaters).Single()
+        Assert.Equal({1.5F, 2.5F, 30.0F}, {objHeaters.DiffAboveHeat, objHeaters.DiffBelowHeat, CSng(objHeaters.ResponseTime)})
     End Sub
 
     <Fact>
