@@ -207,9 +207,9 @@ Public Class Sys_TemperatureCurve
                         ' one. That adds 6 * 4 - 1 = 23 rows, because Rad_Diff_New(0) is already
                         ' in the base count.
                         If m_objSysRadiantHeaters.Table_Version = 2 AndAlso m_objSysRadiantHeaters.RadLowSet = 1 Then m_intTableTotalRows += 6 * 4 - 1
-                        ' Adds 2 + 1 = 3 rows from memory version 29, where THI settings are
-                        ' appended at the end of the grid.
-                        If m_intMemoryVersion >= 29 Then m_intTableTotalRows += 2 + 1
+                        ' Adds the THI settings appended at the end of the grid: 3 rows from
+                        ' memory version 29, 4 from version 33.
+                        If m_intMemoryVersion >= 29 Then m_intTableTotalRows += If(m_intMemoryVersion >= 33, 4, 3)
                     Case ControllerConfiguration.ControllerType.platinum11, ControllerConfiguration.ControllerType.platinum10
                         ' platinum11/platinum10 show only offset and reminder.
                         m_intTableTotalRows = 2
@@ -228,9 +228,9 @@ Public Class Sys_TemperatureCurve
                             Else
                                 m_intTableTotalRows = 17
                             End If
-                            ' Adds the same 23 extra radiant rows and 3 THI rows as for 12CX/LG.
+                            ' Adds the same 23 extra radiant rows and THI rows as for 12CX/LG.
                             If m_objSysRadiantHeaters.Table_Version = 2 AndAlso m_objSysRadiantHeaters.RadLowSet = 1 Then m_intTableTotalRows += 6 * 4 - 1
-                            If m_intMemoryVersion >= 29 Then m_intTableTotalRows += 2 + 1
+                            If m_intMemoryVersion >= 29 Then m_intTableTotalRows += If(m_intMemoryVersion >= 33, 4, 3)
                         End If
                 End Select
 

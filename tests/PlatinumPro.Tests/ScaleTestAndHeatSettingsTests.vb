@@ -77,6 +77,35 @@ Public Class ScaleTestAndHeatSettingsTests
         Assert.Equal({1.5F, 2.5F, 30.0F}, {objHeaters.DiffAboveHeat, objHeaters.DiffBelowHeat, CSng(objHeaters.ResponseTime)})
     End Sub
 
+    ' A curve on a Platinum Pro of the given memory version and heat mode, with its radiant heaters
+    ' (102) and variable heaters (166) of the given record versions.
+    Private Shared Function Curve(intMemory As Integer, intRadiant As Integer, intVariable As Integer, mode As VarHeatMode) As Sys_TemperatureCurve
+        Dim objTable As New Sys_TemperatureCurve
+        Dim objProgram As New cProgramConfigData(intMemory)
+        objProgram.HeatMode = mode
+        Dim objPrefs = InstallationTests.Installed(objTable, New ControllerMemory, 101, 0, 1, objProgram)
+        objPrefs.ControllerCommandsSet.Add(XElement.Parse(String.Format("<Command_102><ID>102</ID><Size>0</Size><Version>{0}</Version></Command_102>", intRadiant)))
+        objPrefs.ControllerCommandsSet.Add(XElement.Parse(String.Format("<Command_166><ID>166</ID><Size>18</Size><Version>{0}</Version></Command_166>", intVariable)))
+        objTable.InitializeTable(objPrefs)
+        objTable.HeatMode = mode
+        Return objTable
+    End Function
+
+    <Fact>
+    Public Sub TheCurveGridShowsAndSavesTheTHIRows()
+        ' Memory version 33, linear heat: the curve, cycle heater and radiant (version 2) rows, the
+        ' two variable heater diffs (a version 2 record), then the four THI rows from row 17.
+        Dim objTable = Curve(33, 2, 2, VarHeatMode.LINEAR)
+        Dim objTHI = objTable.RelatedObjects.OfType(Of Sys_THI).Single()
+        objTHI.Thi_RhSet_Ver33 = 70
+        objTHI.MaxTempOffsetBelowRef_Ver33 = 3
+        Dim dg = ClimateProgramTests.Grid(objTable)
+        Assert.Equal({"70", "0", "0", "3"}, Enumerable.Range(17, 4).Select(Function(r) dg(r, 1).ToString).ToArray())
+        dg(20, 1) = "4"
+        objTable.UpdateStruct(dg)
+        Assert.Equal({70.0F, 4.0F}, {CSng(objTHI.Thi_RhSet_Ver33), objTHI.MaxTempOffsetBelowRef_Ver33})
+    End Sub
+
     <Fact>
     Public Sub ACurveWhoseOwnSendFailsIsReportedAsFailed()
         ' Offline, with no folder for the controller's files, the curve's own send fails.
