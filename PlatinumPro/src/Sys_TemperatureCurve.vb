@@ -772,14 +772,12 @@ Public Class Sys_TemperatureCurve
                                 m_objSysVariabletHeaters.LowOutputTemperatureDiff = DiffToTransmit(dg_table.Item(i, 1))
                                 i += 1
                                 m_objSysVariabletHeaters.HighOutputTemperatureDiff = DiffToTransmit(dg_table.Item(i, 1))
-                                i += 1
                             Else
                                 m_objSysVariabletHeaters.DiffAboveHeat = DiffToTransmit(dg_table.Item(i, 1))
                                 i += 1
                                 m_objSysVariabletHeaters.DiffBelowHeat = DiffToTransmit(dg_table.Item(i, 1))
                                 i += 1
                                 m_objSysVariabletHeaters.ResponseTime = CType(dg_table.Item(i, 1), Int16)
-                                i += 1
                             End If
                         End If
 

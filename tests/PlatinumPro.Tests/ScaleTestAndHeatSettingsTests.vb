@@ -104,6 +104,15 @@ Public Class ScaleTestAndHeatSettingsTests
         dg(20, 1) = "4"
         objTable.UpdateStruct(dg)
         Assert.Equal({70.0F, 4.0F}, {CSng(objTHI.Thi_RhSet_Ver33), objTHI.MaxTempOffsetBelowRef_Ver33})
+
+        ' Memory version 29, proportional heat, radiant heaters of version 1 (three rows): the three
+        ' THI rows follow the three variable heater rows, from row 17 too.
+        objTable = Curve(29, 1, 3, VarHeatMode.PROPORTIONAL)
+        objTHI = objTable.RelatedObjects.OfType(Of Sys_THI).Single()
+        objTHI.Thi_RhSet = 71
+        objTHI.Max_TempOffset = 4
+        objTable.UpdateStruct(ClimateProgramTests.Grid(objTable))
+        Assert.Equal({71.0F, 4.0F}, {CSng(objTHI.Thi_RhSet), objTHI.Max_TempOffset})
     End Sub
 
     <Fact>
