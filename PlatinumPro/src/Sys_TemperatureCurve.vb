@@ -1012,7 +1012,7 @@ Public Class Sys_TemperatureCurve
             ' sit directly below its low row. The comparison is against stored heater values
             ' converted by DiffToView, not against the grid.
             Case "SysPar_VarHeat_LowOutputTemperatureDiff"
-                If System.Convert.ToDecimal(value) > System.Convert.ToDecimal(DiffToView(m_objSysVariabletHeaters.LowOutputTemperatureDiff)) Then
+                If System.Convert.ToDecimal(value) > System.Convert.ToDecimal(DiffToView(m_objSysVariabletHeaters.HighOutputTemperatureDiff)) Then
                     m_objCheckValidationResult.CheckValidationChanges.Rows(row_num + 1)(col_num) = value
                 End If
             Case "SysPar_VarHeat_Linear_LowOutputTemperatureDiff"

@@ -116,6 +116,23 @@ Public Class ScaleTestAndHeatSettingsTests
     End Sub
 
     <Fact>
+    Public Sub ALowOutputDiffRaisedPastTheHighOneRaisesItToo()
+        ' Memory version 10: the variable heaters' low and high output diffs, 2 and 10, in the rows
+        ' they show.
+        Dim objTable = Curve(10, 1, 2, VarHeatMode.LINEAR)
+        Dim objHeaters = objTable.RelatedObjects.OfType(Of Sys_VariabletHeaters).Single()
+        objHeaters.LowOutputTemperatureDiff = 2
+        objHeaters.HighOutputTemperatureDiff = 10
+        Dim dt As New DataTable
+        dt.Columns.Add("key")
+        dt.Columns.Add("value")
+        dt.Rows.Add("SysPar_VarHeat_LowOutputTemperatureDiff", "2")
+        dt.Rows.Add("SysPar_VarHeat_HighOutputTemperatureDiff", "10")
+        Assert.Equal("10", objTable.CheckValidation("3", 0, 1, dt).CheckValidationChanges.Rows(1)(1))
+        Assert.Equal("12", objTable.CheckValidation("12", 0, 1, dt).CheckValidationChanges.Rows(1)(1))
+    End Sub
+
+    <Fact>
     Public Sub ACurveWhoseOwnSendFailsIsReportedAsFailed()
         ' Offline, with no folder for the controller's files, the curve's own send fails.
         Dim objTable As New Sys_TemperatureCurve
