@@ -58,6 +58,7 @@ namespace RNBLNext.Interface
             _numberHousesToSearch = numberHousesToSearch;
         }
         bool _SiteControllersReady = false;
+        int _ScansOn = 0; // the scans asked for here that have not ended: once none is on, the site info is what they loaded, also when none told it ready
         public clsRNBLEngine(eInterfaceConfiguration touch, GUIConfig guiObj)
         {
             _Touch = touch;
@@ -170,6 +171,7 @@ namespace RNBLNext.Interface
 
         public async void InitializeFarm(int numberOfHouses)
         {
+            Interlocked.Increment(ref _ScansOn);
             _SiteControllersReady = false;
             try
             {
@@ -179,10 +181,13 @@ namespace RNBLNext.Interface
             {
                 _Logger.Error(ex.Message);
             }
+            if (Interlocked.Decrement(ref _ScansOn) == 0)
+                _SiteControllersReady = true;
         }
 
         public async void InitializeFarm(List<int> houseNumbersToScan)
         {
+            Interlocked.Increment(ref _ScansOn);
             _SiteControllersReady = false;
             try
             {
@@ -192,6 +197,8 @@ namespace RNBLNext.Interface
             {
                 _Logger.Error(ex.Message);
             }
+            if (Interlocked.Decrement(ref _ScansOn) == 0)
+                _SiteControllersReady = true;
         }
 
         public async void GetTable(GetTableCallArguments args )
@@ -258,13 +265,19 @@ namespace RNBLNext.Interface
 
         public async void ReScanFarm(int numberOfHouses)
         {
+            Interlocked.Increment(ref _ScansOn);
             _SiteControllersReady = false;
             await _RnblService.ScanFarm(numberOfHouses, true);
+            if (Interlocked.Decrement(ref _ScansOn) == 0)
+                _SiteControllersReady = true;
         }
         public async void ReScanFarm(List<int> houseNumbersToScan, bool prmIsAllHousesRescan)
         {
+            Interlocked.Increment(ref _ScansOn);
             _SiteControllersReady = false;
             await _RnblService.ScanFarm(houseNumbersToScan, true, prmIsAllHousesRescan);
+            if (Interlocked.Decrement(ref _ScansOn) == 0)
+                _SiteControllersReady = true;
         }
         public void GetControllerStatus(GetControllerStatusCallArguments arguments)
         {

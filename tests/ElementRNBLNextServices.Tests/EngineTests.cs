@@ -246,6 +246,22 @@ namespace Element.RNBLNext.Services.Tests
 
             Assert.True(answered.Wait(TimeSpan.FromSeconds(20)));
             Assert.Contains(11, houses.Keys);
+
+            // a scan that finds no house tells no controllers ready: the info answers once it has ended, with the houses known
+            var another = new clsRNBLEngine(eInterfaceConfiguration.None, null);
+            WaitForNoScan();
+            another.InitializeFarm(new List<int> { 99 });
+            try
+            {
+                houses = null;
+                Assert.True(Task.Run(() => another.GetSiteControllersInfo(new GetSiteControllersInfoCallArguments("2", "", 0, (result, id, data, status) => houses = status))).Wait(TimeSpan.FromSeconds(20)));
+                Assert.Contains(11, houses.Keys);
+            }
+            finally
+            {
+                WaitForNoScan();
+                _farm.Engine.RnblService.ScanFarm(new List<int> { 11 }, true, false).Wait(); // the farm's state is Ready again (no house found left it HouseNotFound)
+            }
         }
 
         // ValidateCache, run by each room's dashboard timer, reads the hot tables (menu 20, ActiveAlarms) and tells the client.
