@@ -24,11 +24,19 @@ namespace CommunicatorII
 
             public DateTime TimeWeSendTheMessage { get; set; }
 
+            private static readonly object KeySync = new object();
+            private static long _LastKey;
+
             public QueueMessage(string message)
             {
                 Message = message;
                 Counter = 3;
-                UniqueKey = (DateTime.Now - DateTime.Today).Ticks.ToString();
+                lock (KeySync)
+                {
+                    // a message made within the same clock tick as the one before still gets a key of its own
+                    _LastKey = Math.Max((DateTime.Now - DateTime.Today).Ticks, _LastKey + 1);
+                    UniqueKey = _LastKey.ToString();
+                }
                 TimeWeSendTheMessage = DateTime.MaxValue;
             }
         }
