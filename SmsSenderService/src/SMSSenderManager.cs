@@ -165,6 +165,10 @@ namespace SmsSenderService
             {
                 MyFileSystemWatcher.SetIsModemReady(false);
             }
+            else
+            {
+                MyFileSystemWatcher.SetIsModemReady(true);
+            }
             NotifyAlarmServer.Instance.CreateMsgModemQuality(eventArgs.GetModemQuality());
         }
         void OnModemParameters(ModemParametersEventArgs eventArgs)
