@@ -28,7 +28,7 @@ namespace SelleTor.Model
         HistoryDataForAllHousesCollection = 5,
         UpdateCaseOnConvertToRnblNewVersion = 6,
         MmlFeedintCollection = 7,
-        FeedCastCollection = 7
+        FeedCastCollection = 8
     }
 #endif
 
