@@ -1169,6 +1169,7 @@ Partial Public Class clsRNBLEngine : Implements IDisposable
 
 		Catch ex As Exception
 			WriteErrorToFile("clsRNBLEngine", "RunComTest", 0, 0, ex.ToString, 0, False)
+			m_objComTestCommunication = Nothing
 			Return False
 
 		End Try
