@@ -318,8 +318,9 @@ Partial Friend Class clsSite
 
     Friend Sub StartMainScreenRequestsManager()
 
-        ' The previous source is disposed before the new one replaces it, and the local token is
+        ' The previous source is cancelled and disposed before the new one replaces it, and the local token is
         ' captured so the new task watches this run's token, not the public token field.
+        m_objMainScreenRequestsManagerToken?.Cancel()
         m_objMainScreenRequestsManagerToken?.Dispose()
         m_objMainScreenRequestsManagerToken = New CancellationTokenSource
         Dim token As CancellationToken = m_objMainScreenRequestsManagerToken.Token

@@ -43,4 +43,19 @@ Public Class MainScreenPollingTests
             End Try
         End Using
     End Sub
+
+    <Fact>
+    Public Sub ARestartedPollingStopsThePreviousOne()
+        Dim objGUI As New GUIConfig With {.COM_PORT = "/dev/null", .Baudrate = 9600,
+            .WorkingFolder = Path.Combine(Path.GetTempPath(), "valbetix_" & Guid.NewGuid().ToString("N"))}
+        Dim inner As BindingFlags = BindingFlags.NonPublic Or BindingFlags.Instance
+        Using objEngine As New clsRNBLEngine(eInterfaceConfiguration.WEB, objGUI, 1)
+            Dim objSite = CType(GetType(clsRNBLEngine).GetProperty("m_objSite", inner).GetValue(objEngine), clsSite)
+            objSite.StartMainScreenRequestsManager()
+            Dim objFirst = CType(GetType(clsSite).GetField("m_objMainScreenRequestsManagerToken", inner).GetValue(objSite), CancellationTokenSource).Token
+            objSite.StartMainScreenRequestsManager()
+            objSite.CancelMainScreenTasks()
+            Assert.True(objFirst.IsCancellationRequested, "the first polling task's token is not cancelled")
+        End Using
+    End Sub
 End Class
