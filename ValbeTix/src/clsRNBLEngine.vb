@@ -2151,7 +2151,7 @@ Partial Public Class clsRNBLEngine : Implements IDisposable
 		End Function
 		Public Overloads Function GetHashCode(ByVal obj As RNBLRequest) As Integer _
 		Implements IEqualityComparer(Of RNBLRequest).GetHashCode
-			Return obj.ID.GetHashCode
+			Return obj.Properties.First.RequestedMenuID.GetHashCode
 		End Function
 	End Class
 	Friend Class UserRnblRequestEqualityComparer

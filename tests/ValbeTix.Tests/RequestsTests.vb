@@ -58,4 +58,11 @@ Public Class RequestsTests
 
         Assert.True(objCache.IsCompleted)
     End Sub
+
+    ''' <summary>Two requests of one menu and one user, as the queue compares them, under other IDs.</summary>
+    <Fact>
+    Public Sub EqualRequestsOfOtherIDsAreOneInAHashedSet()
+        Dim arrRequests = {Request(clsRNBLEngine.eRequestKind.Table), Request(clsRNBLEngine.eRequestKind.Table)}
+        Assert.Single(arrRequests.Distinct(New clsRNBLEngine.RNBLRequestEqualityComparer))
+    End Sub
 End Class
