@@ -2167,7 +2167,7 @@ Partial Public Class clsRNBLEngine : Implements IDisposable
 		End Function
 		Public Overloads Function GetHashCode(ByVal obj As RNBLRequest) As Integer _
 		Implements IEqualityComparer(Of RNBLRequest).GetHashCode
-			Return obj.GetHashCode
+			Return If(obj.TokenID, "").GetHashCode
 		End Function
 	End Class
 

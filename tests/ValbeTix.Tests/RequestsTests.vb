@@ -64,5 +64,6 @@ Public Class RequestsTests
     Public Sub EqualRequestsOfOtherIDsAreOneInAHashedSet()
         Dim arrRequests = {Request(clsRNBLEngine.eRequestKind.Table), Request(clsRNBLEngine.eRequestKind.Table)}
         Assert.Single(arrRequests.Distinct(New clsRNBLEngine.RNBLRequestEqualityComparer))
+        Assert.Single(arrRequests.Distinct(New clsRNBLEngine.UserRnblRequestEqualityComparer))
     End Sub
 End Class
