@@ -298,7 +298,7 @@ Public Class clsRNP
     ''' <summary>
     ''' Returns True only when the state machine ended with Answer 2. _conv_buf has TotalMessageSize
     ''' as its upper bound, so conv_buf must hold at least TotalMessageSize + 1 bytes; a shorter
-    ''' buffer makes Array.Copy throw, the exception is swallowed, and conv_buf is left unchanged.
+    ''' buffer makes Array.Copy throw, conv_buf is left unchanged, and False is returned.
     ''' </summary>
     Public Function ReadMessage(ByRef conv_buf() As Byte, ByVal SlaveID As Byte, ByVal MessageCommand As Short, ByVal TotalMessageSize As UShort,
                                 ByVal MessageOffset As UShort, ByVal MessageVersion As Byte, Optional ByVal ReloadConfig As Boolean = False) As Boolean
@@ -332,6 +332,7 @@ Public Class clsRNP
 
 
                 Catch ex As Exception
+                    Return False
                 End Try
 
                 Return True

@@ -36,6 +36,12 @@ Public Class clsRNPTests
     End Sub
 
     <Fact>
+    Public Sub ReadMessage_FailsWhenTheBufferCannotTakeTheTable()
+        Dim buffer(9) As Byte
+        Assert.False(m_rnp.ReadMessage(buffer, 1, 5, 20, 0, 1))
+    End Sub
+
+    <Fact>
     Public Sub ReadMessage_AtAnOffsetBelowItsSizeKeepsBothBlocksInOrder()
         ' A history read of 20 bytes at 10 comes in two blocks (10 at 10, then 10 at 20).
         Dim buffer(20) As Byte
