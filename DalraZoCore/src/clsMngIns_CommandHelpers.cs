@@ -1060,7 +1060,8 @@ namespace DalraZo.Core
 
                         if (dtData != null && drVisible["FromRow"] != null && drVisible["ToRow"] != null && int.TryParse(drVisible["FromRow"].ToString(), out fromRow) && int.TryParse(drVisible["ToRow"].ToString(), out toRow) && fromRow >= 0 && toRow >= 0)
                         {
-                            dtSliced = dtData.AsEnumerable().Where((row, index) => index >= fromRow && index <= toRow).CopyToDataTable();
+                            DataRow[] slicedRows = dtData.AsEnumerable().Where((row, index) => index >= fromRow && index <= toRow).ToArray();
+                            dtSliced = slicedRows.Length > 0 ? slicedRows.CopyToDataTable() : dtData.Clone();
                             dtSliced = ResolveDataTableFieldTypesAndUnitTypes(prmCommandID, dtSliced, dtMDT.DefaultView.ToTable(), prmFarmUser, prmControllerUnitSettings, isHistoryTable);
                         }
                         else

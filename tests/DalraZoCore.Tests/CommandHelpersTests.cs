@@ -100,5 +100,36 @@ namespace DalraZoCore.Tests
             Assert.Equal("Day", ((DataTable)grid["ColumnsDefinitions"]).Rows[0]["field"]);
             Assert.Equal("7", ((DataTable)grid["Data"]).Rows[0]["Day"]);
         }
+
+        [Fact]
+        public void AComplexGridRangeBeyondTheDataRowsGetsAnEmptyGrid()
+        {
+            string languageFile = Path.GetTempFileName();
+            File.WriteAllText(languageFile, "MsgTag\tENGLISH\n");
+            clsFarmUser.MultiLanguageManagerObj = new clsHelperMngIng_MultiLanguage(languageFile, "ENGLISH");
+            File.Delete(languageFile);
+            DataTable dtMdt = new DataTable("MDT");
+            foreach (string column in new[] { "ScreenTamplate", "FieldName", "HeaderText", "GroupName", "FieldType", "ListOfValues", "IsReadOnly", "IsIgnored", "ContainerID", "VisibleIndex", "CellCss", "ColWidth",
+                "EditFormat", "DisplayFormat", "MinValue", "MaxValue", "DefaultValue", "DataType", "UnitType", "KeyPadType", "KeyPadTitle" })
+                dtMdt.Columns.Add(column);
+            dtMdt.Rows.Add("ST_MenuTable", "Day", "Day", "", "FT_Number", "", "true", "false", "Table1", "1", "", "0", "", "", "-1", "-1", "", "", "", "", "");
+            DataTable dtData = new DataTable("Data");
+            dtData.Columns.Add("Day");
+            dtData.Rows.Add("7");
+            DataTable dtSecondaryMdt = new DataTable("SecondaryMDT");
+            foreach (string column in new[] { "FromRow", "ToRow", "ContainerID" })
+                dtSecondaryMdt.Columns.Add(column);
+            dtSecondaryMdt.Rows.Add("0", "0", "Table1");
+            dtSecondaryMdt.Rows.Add("3", "4", "Table1");
+            DataSet ds = new DataSet();
+            ds.Tables.Add(dtMdt);
+            ds.Tables.Add(dtData);
+            ds.Tables.Add(dtSecondaryMdt);
+            clsResponseCommandData commandData = new clsResponseCommandData(1, 30, null, ds);
+
+            new clsMngIns_CommandHelpers(null).PrepareDataForGUI(1, 30, false, ref commandData, new clsFarmUser { Language = "ENGLISH" });
+
+            Assert.Equal(new[] { 1, 0 }, commandData.dsData.Tables["GridTables"].Rows.Cast<DataRow>().Select(grid => ((DataTable)grid["Data"]).Rows.Count));
+        }
     }
 }
