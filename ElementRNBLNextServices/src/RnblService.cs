@@ -253,7 +253,7 @@ namespace Element.RNBLNext.Services
 
 
 
-            if (_SiteMapDictionary == null || (_SiteMapDictionary.Count == 0 && dict.Count != 0))
+            if (_SiteMapDictionary == null || _SiteMapDictionary.Count != dict.Count)
             {
                 _SiteMapDictionary = dict;
                 OnSiteMappingChange?.Invoke(dict);
