@@ -320,6 +320,11 @@ namespace Element.RNBLNext.Services
             RaiseOnScanProgress(-1, -1, new HouseScan(-1, -1, ScanUpdateType.Scan, ScanUpdateResult.End, ScanUpdateMessage.Success, "25", result.Message));
 
             var dict = await GetSiteMapping();
+            if (dict == null)
+            {
+                RaiseOnScanProgress(-1, -1, new HouseScan(-1, -1, ScanUpdateType.Scan, ScanUpdateResult.End, ScanUpdateMessage.Failed, "100", ""));
+                return false;
+            }
 
             UpdateSiteMapInternal(dict);
             _Logger.Info("RNBLNext-RnblService-SearchHouses-with-numberOfHouses:" + numberOfHouses.ToString() + "- siteMap size:" + dict.Count);
@@ -397,6 +402,11 @@ namespace Element.RNBLNext.Services
 
 
             var dict = await GetSiteMapping();
+            if (dict == null)
+            {
+                RaiseOnScanProgress(-1, -1, new HouseScan(-1, -1, ScanUpdateType.Scan, ScanUpdateResult.End, ScanUpdateMessage.Failed, "100", ""));
+                return false;
+            }
 
             UpdateSiteMapInternal(dict);
             _Logger.Info("RNBLNext-RnblService-SearchHouses-with-houseNumbersToScan-result:" + result.GwResult + "- dict size:" + dict.Count);

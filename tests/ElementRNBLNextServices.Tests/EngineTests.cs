@@ -193,6 +193,38 @@ namespace Element.RNBLNext.Services.Tests
             }
         }
 
+        // The gateway's net search answers, but the virtual table read next for the site map is dropped: that scan ends as failed, and the next one runs.
+        [Fact]
+        public async Task AScanWhoseSiteMapFailsToLoadEndsAndTheNextScanFindsTheHouse()
+        {
+            ScannedFarm();
+            var firstFarm = File.ReadAllBytes(Path.Combine(_farm.Unit(0), VirtualTableFile + ".bin"));
+            void Restore() => File.WriteAllBytes(Path.Combine(_farm.Unit(0), VirtualTableFile + ".bin"), firstFarm);
+            var drop = true;
+            var scanned = new List<int>();
+            Element.Common.Delegates.OnScanProgressEventHandler handler = (house, room, scan) =>
+            {
+                if (drop && scan.ScanUpdateMessage == ScanUpdateMessage.Success && scan.strController == "25") { drop = false; Directory.Delete(_farm.Unit(0), true); }
+                if (scan.ScanUpdateType == ScanUpdateType.House) scanned.Add(house);
+            };
+            WaitForNoScan();
+            _farm.Engine.RnblService.OnScanProgress += handler;
+            try
+            {
+                await _farm.Engine.RnblService.ScanFarm(new List<int> { 11 }, true, false);
+                Restore();
+                WaitForNoScan();
+                await _farm.Engine.RnblService.ScanFarm(new List<int> { 11 }, true, false);
+
+                Assert.Equal(new[] { 11 }, scanned);
+            }
+            finally
+            {
+                _farm.Engine.RnblService.OnScanProgress -= handler;
+                Restore();
+            }
+        }
+
         // A network scan of house 15 alone, whose row follows the farm's first three in the virtual table.
         [Fact]
         public async Task ScanNetworkAddsARequestedHouseThatFollowsOtherHousesInTheVirtualTable()
