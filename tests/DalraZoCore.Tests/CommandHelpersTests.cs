@@ -14,10 +14,7 @@ namespace DalraZoCore.Tests
         [Fact]
         public void SwitchesAndRelaysAreGroupedByExtensionBoxInGroupsOfFive()
         {
-            string languageFile = Path.GetTempFileName();
-            File.WriteAllText(languageFile, "MsgTag\tENGLISH\nDeviceGroup_Fans\tFan\nAP_SwitchesAndRelays_NormallyClose\tNormally closed\n");
-            clsFarmUser.MultiLanguageManagerObj = new clsHelperMngIng_MultiLanguage(languageFile, "ENGLISH");
-            File.Delete(languageFile);
+            UseEnglish("DeviceGroup_Fans\tFan\nAP_SwitchesAndRelays_NormallyClose\tNormally closed\n");
 
             DataTable dtData = new DataTable("Data");
             foreach (string column in new[] { "RelayTest_ExtBoxNumber", "RelayTest_RelayNumber", "RelayTest_DeviceName", "RelayTest_RelayCardType", "RelayTest_CurrentVal" })
@@ -81,18 +78,7 @@ namespace DalraZoCore.Tests
         [Fact]
         public void AMenuTableOfAHouseWithoutItsMenuLayoutGetsItsColumns()
         {
-            DataTable dtMdt = new DataTable("MDT");
-            foreach (string column in new[] { "ScreenTamplate", "FieldName", "HeaderText", "GroupName", "FieldType", "ListOfValues", "IsReadOnly", "IsIgnored", "ContainerID", "VisibleIndex", "CellCss", "ColWidth",
-                "EditFormat", "DisplayFormat", "MinValue", "MaxValue", "DefaultValue", "DataType", "UnitType", "KeyPadType", "KeyPadTitle" })
-                dtMdt.Columns.Add(column);
-            dtMdt.Rows.Add("ST_MenuTable", "Day", "Day", "", "FT_Number", "", "true", "false", "Table1", "1", "", "0", "", "", "-1", "-1", "", "", "", "", "");
-            DataTable dtData = new DataTable("Data");
-            dtData.Columns.Add("Day");
-            dtData.Rows.Add("7");
-            DataSet ds = new DataSet();
-            ds.Tables.Add(dtMdt);
-            ds.Tables.Add(dtData);
-            clsResponseCommandData commandData = new clsResponseCommandData(1, 48, null, ds);
+            clsResponseCommandData commandData = new clsResponseCommandData(1, 48, null, MenuTableOfOneDay());
 
             new clsMngIns_CommandHelpers(null).PrepareDataForGUI(1, 48, false, ref commandData, new clsFarmUser { Language = "ENGLISH" });
 
@@ -104,10 +90,33 @@ namespace DalraZoCore.Tests
         [Fact]
         public void AComplexGridRangeBeyondTheDataRowsGetsAnEmptyGrid()
         {
+            UseEnglish("");
+            DataTable dtSecondaryMdt = new DataTable("SecondaryMDT");
+            foreach (string column in new[] { "FromRow", "ToRow", "ContainerID" })
+                dtSecondaryMdt.Columns.Add(column);
+            dtSecondaryMdt.Rows.Add("0", "0", "Table1");
+            dtSecondaryMdt.Rows.Add("3", "4", "Table1");
+            DataSet ds = MenuTableOfOneDay();
+            ds.Tables.Add(dtSecondaryMdt);
+            clsResponseCommandData commandData = new clsResponseCommandData(1, 30, null, ds);
+
+            new clsMngIns_CommandHelpers(null).PrepareDataForGUI(1, 30, false, ref commandData, new clsFarmUser { Language = "ENGLISH" });
+
+            Assert.Equal(new[] { 1, 0 }, commandData.dsData.Tables["GridTables"].Rows.Cast<DataRow>().Select(grid => ((DataTable)grid["Data"]).Rows.Count));
+        }
+
+        // The users' language manager, on an English language file holding these tags' lines.
+        private static void UseEnglish(string prmTagLines)
+        {
             string languageFile = Path.GetTempFileName();
-            File.WriteAllText(languageFile, "MsgTag\tENGLISH\n");
+            File.WriteAllText(languageFile, "MsgTag\tENGLISH\n" + prmTagLines);
             clsFarmUser.MultiLanguageManagerObj = new clsHelperMngIng_MultiLanguage(languageFile, "ENGLISH");
             File.Delete(languageFile);
+        }
+
+        // A menu table's MDT (one read-only field, Day, in container Table1) and its data (one row, day 7).
+        private static DataSet MenuTableOfOneDay()
+        {
             DataTable dtMdt = new DataTable("MDT");
             foreach (string column in new[] { "ScreenTamplate", "FieldName", "HeaderText", "GroupName", "FieldType", "ListOfValues", "IsReadOnly", "IsIgnored", "ContainerID", "VisibleIndex", "CellCss", "ColWidth",
                 "EditFormat", "DisplayFormat", "MinValue", "MaxValue", "DefaultValue", "DataType", "UnitType", "KeyPadType", "KeyPadTitle" })
@@ -116,20 +125,10 @@ namespace DalraZoCore.Tests
             DataTable dtData = new DataTable("Data");
             dtData.Columns.Add("Day");
             dtData.Rows.Add("7");
-            DataTable dtSecondaryMdt = new DataTable("SecondaryMDT");
-            foreach (string column in new[] { "FromRow", "ToRow", "ContainerID" })
-                dtSecondaryMdt.Columns.Add(column);
-            dtSecondaryMdt.Rows.Add("0", "0", "Table1");
-            dtSecondaryMdt.Rows.Add("3", "4", "Table1");
             DataSet ds = new DataSet();
             ds.Tables.Add(dtMdt);
             ds.Tables.Add(dtData);
-            ds.Tables.Add(dtSecondaryMdt);
-            clsResponseCommandData commandData = new clsResponseCommandData(1, 30, null, ds);
-
-            new clsMngIns_CommandHelpers(null).PrepareDataForGUI(1, 30, false, ref commandData, new clsFarmUser { Language = "ENGLISH" });
-
-            Assert.Equal(new[] { 1, 0 }, commandData.dsData.Tables["GridTables"].Rows.Cast<DataRow>().Select(grid => ((DataTable)grid["Data"]).Rows.Count));
+            return ds;
         }
     }
 }

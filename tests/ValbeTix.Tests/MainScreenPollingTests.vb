@@ -1,4 +1,3 @@
-Imports System.Reflection
 Imports System.Threading
 
 ''' <summary>
@@ -20,13 +19,10 @@ Public Class MainScreenPollingTests
 
     <Fact>
     Public Sub AFailedMainScreenReadDoesNotEndThePolling()
-        Dim objGUI As New GUIConfig With {.COM_PORT = "/dev/null", .Baudrate = 9600,
-            .WorkingFolder = Path.Combine(Path.GetTempPath(), "valbetix_" & Guid.NewGuid().ToString("N"))}
-        Dim inner As BindingFlags = BindingFlags.NonPublic Or BindingFlags.Instance
-        Using objEngine As New clsRNBLEngine(eInterfaceConfiguration.WEB, objGUI, 1)
-            Dim objSite = CType(GetType(clsRNBLEngine).GetProperty("m_objSite", inner).GetValue(objEngine), clsSite)
+        Using objEngine As clsRNBLEngine = NewWebEngine(1)
+            Dim objSite As clsSite = SiteOf(objEngine)
             Dim objHouse As New House With {.Controller = New cControl_Generic(Nothing)}
-            CType(GetType(clsSite).GetField("dicControllerManagers", inner).GetValue(objSite), clsMngIns_ControllersManagerDictionary).AddManager(1, objHouse)
+            HousesOf(objSite).AddManager(1, objHouse)
             Dim intOldInterval As Integer = FastMainScreenRefreshIntervalInMs
             FastMainScreenRefreshIntervalInMs = 50
             Try
@@ -46,13 +42,10 @@ Public Class MainScreenPollingTests
 
     <Fact>
     Public Sub ARestartedPollingStopsThePreviousOne()
-        Dim objGUI As New GUIConfig With {.COM_PORT = "/dev/null", .Baudrate = 9600,
-            .WorkingFolder = Path.Combine(Path.GetTempPath(), "valbetix_" & Guid.NewGuid().ToString("N"))}
-        Dim inner As BindingFlags = BindingFlags.NonPublic Or BindingFlags.Instance
-        Using objEngine As New clsRNBLEngine(eInterfaceConfiguration.WEB, objGUI, 1)
-            Dim objSite = CType(GetType(clsRNBLEngine).GetProperty("m_objSite", inner).GetValue(objEngine), clsSite)
+        Using objEngine As clsRNBLEngine = NewWebEngine(1)
+            Dim objSite As clsSite = SiteOf(objEngine)
             objSite.StartMainScreenRequestsManager()
-            Dim objFirst = CType(GetType(clsSite).GetField("m_objMainScreenRequestsManagerToken", inner).GetValue(objSite), CancellationTokenSource).Token
+            Dim objFirst = MainScreenTokenOf(objSite)
             objSite.StartMainScreenRequestsManager()
             objSite.CancelMainScreenTasks()
             Assert.True(objFirst.IsCancellationRequested, "the first polling task's token is not cancelled")

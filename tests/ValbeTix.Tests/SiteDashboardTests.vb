@@ -1,4 +1,3 @@
-Imports System.Reflection
 Imports System.Threading
 
 ''' <summary>
@@ -24,12 +23,8 @@ Public Class SiteDashboardTests
 
     <Fact>
     Public Sub EachHouseShowsTheShareOfItsOwnRoomsInAlarm()
-        Dim objGUI As New GUIConfig With {.COM_PORT = "/dev/null", .Baudrate = 9600,
-            .WorkingFolder = Path.Combine(Path.GetTempPath(), "valbetix_" & Guid.NewGuid().ToString("N"))}
-        Dim inner As BindingFlags = BindingFlags.NonPublic Or BindingFlags.Instance
-        Using objEngine As New clsRNBLEngine(eInterfaceConfiguration.WEB, objGUI, 2)
-            Dim objSite = CType(GetType(clsRNBLEngine).GetProperty("m_objSite", inner).GetValue(objEngine), clsSite)
-            Dim dicHouses = CType(GetType(clsSite).GetField("dicControllerManagers", inner).GetValue(objSite), clsMngIns_ControllersManagerDictionary)
+        Using objEngine As clsRNBLEngine = NewWebEngine(2)
+            Dim dicHouses = HousesOf(SiteOf(objEngine))
             dicHouses.AddManager(1, New House(1, 4, 1) With {.Controller = New cControl_Generic(Nothing)})
             dicHouses.AddManager(2, New House(2, 2, 2) With {.Controller = New cControl_Generic(Nothing)})
             Dim dsResult As DataSet = Nothing
